@@ -1,0 +1,55 @@
+Partial Class frmMainDatabaseTool
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnDone As Button
+    Friend WithEvents chkCloseAfterConfigFile As CheckBox
+    Friend WithEvents tmrServiceStatus As Timer
+    Friend WithEvents chkAutoRun As CheckBox
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents FileToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ImportDataToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents QuitToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents RunAsAdministratorToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents cmsSetDBVersion As ContextMenuStrip
+    Friend WithEvents SetDBVersionToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents txtOutput As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents AboutToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents chkAutoMigrate As CheckBox
+    Friend WithEvents pnlOutput As Panel
+    Friend WithEvents tlpMain As TableLayoutPanel
+    Friend WithEvents btnGiveLocalSystemAccess As Button
+    Friend WithEvents txtCurrentDatabaseInfo As TextBox
+    Friend WithEvents pnlSetDatabaseConnection As Panel
+    Friend WithEvents picSetDatabaseStatusError As PictureBox
+    Friend WithEvents lblCurrentDatabaseInfo As Label
+    Friend WithEvents btnStartWebViewService As Button
+    Friend WithEvents btnChangeDatabase As Button
+    Friend WithEvents btnStopWebViewService As Button
+    Friend WithEvents btnStartService As Button
+    Friend WithEvents lblCurrentDatabaseStatus As Label
+    Friend WithEvents pnlCurrentDatabaseUserHasPermissions As Panel
+    Friend WithEvents btnStopService As Button
+    Friend WithEvents btnCheckMigration As Button
+    Friend WithEvents btnValidateCurrentUserIsOwner As Button
+    Friend WithEvents lblWebViewStatus As Label
+    Friend WithEvents btnCheckConnection As Button
+    Friend WithEvents pnlDatabaseVersionUpToDate As Panel
+    Friend WithEvents pnlWebServiceIsRunning As Panel
+    Friend WithEvents lblCurrentDatabaseUserCanRunMigrations As Label
+    Friend WithEvents lblDatabaseVersionIsUpToDate As Label
+    Friend WithEvents lblServiceStatus As Label
+    Friend WithEvents btnRunMigrations As Button
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents scEvents As SplitContainer
+    Friend WithEvents lsvEventLog As ListView
+    Friend WithEvents chType As ColumnHeader
+    Friend WithEvents chTime As ColumnHeader
+    Friend WithEvents chInfo As ColumnHeader
+    Friend WithEvents Label3 As Label
+    Friend WithEvents txtEventDetails As TextBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents btnCreateCertificate As Button
+    Friend WithEvents btnCheckCertificate As Button
+    Friend WithEvents SQLImportToolToolStripMenuItem As ToolStripMenuItem
+End Class

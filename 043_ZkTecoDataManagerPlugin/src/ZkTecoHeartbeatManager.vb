@@ -1,0 +1,29 @@
+Imports System.Threading
+Public Class ZkTecoHeartbeatManager
+    Shared tmr_maintainHeartbeat As Threading.Timer
+
+    Private Shared m_lock As Object = New Object()
+
+    Private Shared isInitialized As Boolean = False
+
+    Private Shared m_dm As ZkTecoDataManager = Nothing
+
+    Private Shared ReadOnly period As Integer = 15000
+
+    Public Shared Sub InitializeTimer(ByVal dm As ZkTecoDataManager)
+        m_dm = dm
+
+        SyncLock m_lock
+            ' The first call has no timer yet to dispose.
+            If (isInitialized) Then
+                'dispose of the old timer
+                tmr_maintainHeartbeat.Dispose()
+            End If
+
+            ' Binds to the given manager; first heartbeat after 15 seconds, then every 15.
+            tmr_maintainHeartbeat = New Threading.Timer(AddressOf m_dm.GetHeartBeat, Nothing, ZkTecoHeartbeatManager.period, ZkTecoHeartbeatManager.period)
+
+            isInitialized = True
+        End SyncLock
+    End Sub
+End Class

@@ -1,0 +1,57 @@
+Partial Class frmImportExportData
+    Inherits Ralvaria.Forms.frmRTLBase
+
+    Friend WithEvents btnShowSelectData As Button
+    Friend WithEvents chkImportingPictures As CheckBox
+    Friend WithEvents TableLayoutPanel3 As TableLayoutPanel
+    Friend WithEvents txtRecordsIDPrefix As TextBox
+    Friend WithEvents lblIDPrefix As Label
+    Friend WithEvents chkCheckDataToSetUpdatedAt As CheckBox
+    Friend WithEvents chkDeleteMissingRecords As CheckBox
+    Friend WithEvents TableLayoutPanel4 As TableLayoutPanel
+    Friend WithEvents btnLoadDefaultPostSQL As Button
+    Friend WithEvents btnStartupRunPost As Button
+    Friend WithEvents chkQueryWithDataReader As CheckBox
+    Friend WithEvents chkTableIsExport As CheckBox
+    Friend WithEvents FlowLayoutPanel1 As FlowLayoutPanel
+    Friend WithEvents btnMoveUp As Button
+    Friend WithEvents btnMoveDown As Button
+    Friend WithEvents pnlImportExport As Panel
+    Friend WithEvents TableLayoutPanel5 As TableLayoutPanel
+    Friend WithEvents dgvDSTest As DataGridView
+    Friend WithEvents txtStartupImportConnectionString As TextBox
+    Friend WithEvents Label68 As Label
+    Friend WithEvents Label66 As Label
+    Friend WithEvents Panel8 As Panel
+    Friend WithEvents txtTestQuerySQL As TextBox
+    Friend WithEvents Label67 As Label
+    Friend WithEvents btnRunTestQuery As Button
+    Friend WithEvents FlowLayoutPanel3 As FlowLayoutPanel
+    Friend WithEvents btnSetStartupImportInterval As Button
+    Friend WithEvents txtStartupInterval As TextBox
+    Friend WithEvents FlowLayoutPanel4 As FlowLayoutPanel
+    Friend WithEvents lblConnectionStringHeader As Label
+    Friend WithEvents cboStartupDataType As ComboBox
+    Friend WithEvents btnSetODBC As Button
+    Friend WithEvents txtDSName As TextBox
+    Friend WithEvents FlowLayoutPanel2 As FlowLayoutPanel
+    Friend WithEvents chkDSRunAsActivitySync As CheckBox
+    Friend WithEvents chkDSRunAtStart As CheckBox
+    Friend WithEvents chkDSImportEnabled As CheckBox
+    Friend WithEvents TableLayoutPanel6 As TableLayoutPanel
+    Friend WithEvents FlowLayoutPanel5 As FlowLayoutPanel
+    Friend WithEvents btnDSMoveUp As Button
+    Friend WithEvents btnDSMoveDown As Button
+    Friend WithEvents lstExistingImportDataSources As ListBox
+    Friend WithEvents Label65 As Label
+    Friend WithEvents Panel9 As Panel
+    Friend WithEvents btnExecuteDSImport As Button
+    Friend WithEvents btnExecuteAllDSImport As Button
+    Friend WithEvents btnSaveDS As Button
+    Friend WithEvents btnDeleteDS As Button
+    Friend WithEvents btnAddDS As Button
+    Friend WithEvents btnCancelSaveDS As Button
+    Friend WithEvents Panel10 As Panel
+    Friend WithEvents SplitContainer1 As SplitContainer
+    Friend WithEvents Panel11 As Panel
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmMain
+    Inherits Ralvaria.Forms.frmRTLBase
+
+    Friend WithEvents dgvActHistory As DataGridView
+    Friend WithEvents lstAHZones As ListBox
+    Friend WithEvents lblAHRecordCount As Label
+    Friend WithEvents btnPrintActivity As Button
+    Friend WithEvents cmsEditActivity As ContextMenuStrip
+    Friend WithEvents contextMenuItemDelete As ToolStripMenuItem
+    Friend WithEvents contextMenuItemFlipDirection As ToolStripMenuItem
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents mnuFile As ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents tabServerActivity As TabPage
+    Friend WithEvents cmdEmpImage As ContextMenuStrip
+    Friend WithEvents CaptureNewImageToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SelectExistingImageToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents tmrCheckin As Timer
+    Friend WithEvents cboAHMaxRecords As ComboBox
+    Friend WithEvents Label27 As Label
+    Public WithEvents trvZonesDoors As TreeView
+    Friend WithEvents mnuHelp As ToolStripMenuItem
+    Friend WithEvents AboutToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents ContextMenuStripExitUser As ContextMenuStrip
+    Friend WithEvents ExitUserToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents lblLoading As Label
+    Friend WithEvents lblAHNewRecords As Label
+    Friend WithEvents chkAHPairedActivities As CheckBox
+    Friend WithEvents tmrUpdateDisplay As Timer
+    Friend WithEvents mnuTools As ToolStripMenuItem
+    Friend WithEvents GroupBox8 As GroupBox
+    Friend WithEvents Label31 As Label
+    Friend WithEvents cboMessageType As ComboBox
+    Friend WithEvents lblCustomMessageHeader As Label
+    Friend WithEvents btnSendCanned As Button
+    Friend WithEvents txtMessage As TextBox
+    Friend WithEvents Label53 As Label
+    Friend WithEvents cmsMessages As ContextMenuStrip
+    Friend WithEvents ToolStripMenuItemDeleteMessage As ToolStripMenuItem
+    Friend WithEvents MarkAcknowledgedToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents MarkUnacknowledgedToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SettingsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolsToolStripSeparator As ToolStripSeparator
+    Friend WithEvents mnuLogin As ToolStripMenuItem
+    Friend WithEvents IndexToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents HelpProvider1 As HelpProvider
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents ExportDataAsCSVToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents cmsExportData As ContextMenuStrip
+    Friend WithEvents ExportDataAsCSVToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents mnuView As ToolStripMenuItem
+End Class

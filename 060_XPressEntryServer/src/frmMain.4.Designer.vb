@@ -1,0 +1,57 @@
+Partial Class frmMain
+    Inherits Ralvaria.Forms.frmRTLBase
+
+    Friend WithEvents chkShowImagesRecentAct As CheckBox
+    Friend WithEvents btnRefreshEntryExit As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents btnExitEntryActivityRefresh As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents btnPrintCurrentOccupancy As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents EntryExitEditUserToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FilteredDGVColEmp As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColPic As DataGridViewImageColumn
+    Friend WithEvents FilteredDGVColTimeStamp As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColStartZone As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColEndZone As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColDoor As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColReader As DataGridViewTextBoxColumn
+    Friend WithEvents FilteredDGVColEntryGranted As DataGridViewTextBoxColumn
+    Friend WithEvents ID As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvEmp As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvImage As DataGridViewImageColumn
+    Friend WithEvents colDgvTimeStamp As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvStartZone As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvEndZone As DataGridViewTextBoxColumn
+    Friend WithEvents colGdvDoor As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvReader As DataGridViewTextBoxColumn
+    Friend WithEvents Granted As DataGridViewTextBoxColumn
+    Friend WithEvents colDgvID As DataGridViewTextBoxColumn
+    Friend WithEvents SplitContainer2 As SplitContainer
+    Friend WithEvents dtpLogDateStart As DateTimePicker
+    Friend WithEvents chkLogStartDate As CheckBox
+    Friend WithEvents btnAcknowledgeAll As Button
+    Friend WithEvents lblNoResults As Label
+    Friend WithEvents Label86 As Label
+    Friend WithEvents dgvServerLog As DataGridView
+    Friend WithEvents btnSearchGo As Button
+    Friend WithEvents btnSearchClr As Button
+    Friend WithEvents txtSearch As TextBox
+    Friend WithEvents Label87 As Label
+    Friend WithEvents lblActivityQueueCount As Label
+    Friend WithEvents StatusStripFormMain As StatusStrip
+    Friend WithEvents tslblOccupancy As ToolStripStatusLabel
+    Friend WithEvents tslblMessages As ToolStripStatusLabel
+    Friend WithEvents contextMenuItemRestore As ToolStripMenuItem
+    Friend WithEvents tslblImportRunningPic As ToolStripStatusLabel
+    Public WithEvents tmrMoveMouse As Timer
+    Friend WithEvents cmsTimeZone As ContextMenuStrip
+    Friend WithEvents TZEditToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents TZRemoveToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents btnAcknowledgeAllMessages As Button
+    Friend WithEvents btnSearch As Button
+    Friend WithEvents SetVisibleColumnsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SetVisibleColumns2ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ManualEnterExitToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents tmrUpdateRFIDdisplay As Timer
+    Friend WithEvents bnRecords As BindingNavigator
+    Friend WithEvents BindingNavigatorCountItem As ToolStripLabel
+    Friend WithEvents BindingNavigatorMoveFirstItem As ToolStripButton
+End Class

@@ -1,0 +1,481 @@
+Option Explicit On
+Imports System.Data.Common
+Imports System.Data.SqlClient
+Imports System.ServiceModel
+Imports System.ServiceModel.Description
+Imports Microsoft.VisualBasic.PowerPacks
+Imports Ralvaria.Forms
+Imports Ralvaria.Models
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Utilities
+Imports XPressEntry
+Imports XPressEntryAPIServiceInterface
+Imports Ralvaria.Alerts
+Imports Newtonsoft.Json
+Imports Ralvaria.Email
+Imports XPressEntryServer.ctlBadgeActivityHistory
+Imports System.Text
+Imports Ralvaria.Encryption
+Imports System.IO.Ports
+Imports Ralvaria.Controls.ListViewX
+Imports Ralvaria.RFID
+Imports XPressEntryForms
+Imports XPressEntryDatabaseTool
+Imports System.Collections.Generic
+
+Partial Public Class frmMain
+    Inherits Ralvaria.Forms.frmRTLBase
+
+    ''' <summary>
+    ''' Syncs the link rows between one muster site and the items in lbSelected. Links no longer
+    ''' selected are soft-deleted, then any selected item without an active link is inserted. The
+    ''' function returns Nothing in every case.
+    ''' </summary>
+    Private Function SaveRelatedMusterSiteData(ByVal iInsertedID As Integer, ByVal sTable As String, ByVal lbSelected As ListBox, ByVal conn As DbConnection,
+                                               ByVal trans As DbTransaction, ByVal sErr As String, ByVal sFieldName As String)
+        Dim sDelete As String = "" 'starts with 'AND' 
+        'start with deleting any that are no longer selected
+        Dim sIDList As Text.StringBuilder = New System.Text.StringBuilder
+        Dim sDeleteDoors As String
+        ' With an empty list no NOT IN clause is added, so every active link for this muster site
+        ' is soft-deleted.
+        If lbSelected.Items.Count > 0 Then
+            sIDList.Append(" AND " & sFieldName & " NOT IN(")
+            For Each item As ItemWithID In lbSelected.Items
+                sIDList.Append(item.ID).Append(",")
+            Next
+            ' Drops the trailing comma, so IDs 3 and 7 give " AND <sFieldName> NOT IN(3,7)".
+            sIDList.Remove(sIDList.Length - 1, 1)
+            sIDList.Append(")")
+            sDelete = sIDList.ToString
+        End If
+        ' Unselected links keep their row and only get deleted_at set, so they can still be read
+        ' back with deleted rows included.
+        sDeleteDoors = "UPDATE " & sTable & " SET updated_at=NOW(), deleted_at=NOW() WHERE deleted_at IS NULL 
+                                           AND muster_site_id=" & iInsertedID & sDelete
+        ExecuteNonQuery(sDeleteDoors, sErr, conn, trans)
+
+        'create a list of those already there
+        Dim thelist As New List(Of Integer)
+        ' This reads after the soft delete, so the list holds only the links that stayed selected.
+        Dim dt As DataTable = GetDataTableBySQL("SELECT id, " & sFieldName & ", muster_site_id FROM " &
+                                                    sTable &
+                                            " WHERE deleted_at IS NULL AND muster_site_id=" & iInsertedID, conn, trans, sErr)
+        Dim dr As DataRow
+        If Not dt Is Nothing Then
+            If dt.Rows.Count > 0 Then
+                For Each dr In dt.Rows
+                    thelist.Add(CInt(dr(sFieldName)))
+                Next
+            End If
+        End If
+        'If already there, do nothing, but if not there, add
+        For Each sng As ItemWithID In lbSelected.Items
+            ' Items already linked are skipped so a save does not add a second active link for the
+            ' same item.
+            If Not thelist.Contains(sng.ID) Then
+                Dim rfields As New List(Of String)
+                Dim rfieldinfo As New List(Of Object)
+                rfields.Add(sFieldName)
+                rfields.Add("muster_site_id")
+                rfields.Add("created_at")
+                rfields.Add("updated_at")
+                rfieldinfo.Add(CInt(sng.ID))
+                rfieldinfo.Add(iInsertedID)
+                rfieldinfo.Add(UtcNowForDBInsert())
+                rfieldinfo.Add(UtcNowForDBInsert())
+                modDatabase.InsertRecord(rfields, rfieldinfo, sTable, modDatabase.g_sConn, 0, conn, trans, sErr)
+            End If
+        Next
+        Return Nothing
+    End Function
+
+#Region "History load"
+    Private Sub btnHistorySearch_Click(sender As Object, e As EventArgs) Handles btnHistorySearch.Click
+        ' Static flag blocks a second search from starting while one is still running. Finally
+        ' clears it even when the search throws, so later clicks still work.
+        Static bSearching As Boolean = False
+        If Not bSearching Then
+            bSearching = True
+            Try
+                SearchActivityHistory()
+            Catch ex As Exception
+            Finally
+                bSearching = False
+            End Try
+        End If
+    End Sub
+
+    Private Sub ClearTextBoxes(ByRef container As Control, ByVal bRecurse As Boolean)
+        Dim ctlChild As Control
+        For Each ctlChild In container.Controls
+            ' This is an exact type match, so controls derived from TextBox are left unchanged.
+            If ctlChild.GetType() Is GetType(TextBox) Then
+                ctlChild.Text = String.Empty
+            End If
+            ' Recurses into any child that has children, so text boxes nested in panels are
+            ' cleared too.
+            If (bRecurse = True) AndAlso ctlChild.HasChildren Then Call ClearTextBoxes(ctlChild, bRecurse)
+        Next
+    End Sub
+
+    Private Sub chkDate_CheckedChanged(sender As Object, e As EventArgs) Handles chkDate.CheckedChanged
+        dtpAHFrom.Enabled = chkDate.Checked
+        dtpAHTo.Enabled = chkDate.Checked
+        If chkDate.Checked = True Then
+            ' Expands the panel to show the pickers when checked and shrinks it to the checkbox
+            ' when unchecked. The same pattern is used for the other filter panels.
+            pnlAHFilterDate.Height = dtpAHTo.Bottom + 2
+        Else
+            pnlAHFilterDate.Height = chkDate.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkCompany_CheckedChanged(sender As Object, e As EventArgs) Handles chkCompany.CheckedChanged
+        cboAHCompanies.Enabled = chkCompany.Checked
+        If chkCompany.Checked = True Then
+            ' The selection is kept before the list is reloaded so the same company can be
+            ' reselected by ID.
+            Dim olddata As ItemWithID = cboAHCompanies.SelectedItem
+            cboAHCompanies.Items.Clear()
+            Dim sSQL As String = ""
+            ' With "show deleted" on, deleted companies are listed so activity linked to them can
+            ' be filtered.
+            If chkAHShowDeleted.Checked = True Then
+                sSQL = "SELECT id,name FROM companies ORDER BY name"
+            Else
+                sSQL = "SELECT id,name FROM companies WHERE deleted_at IS NULL ORDER BY name"
+            End If
+            FillComboOrListFromDbCmd(cboAHCompanies, sSQL)
+            If Not olddata Is Nothing Then
+                ItemWithID.SetComboEntry(cboAHCompanies, olddata.ID)
+            End If
+            pnlAHFilterCompany.Height = cboAHCompanies.Bottom + 2
+        Else
+            pnlAHFilterCompany.Height = chkCompany.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkUser_CheckedChanged(sender As Object, e As EventArgs) Handles chkUser.CheckedChanged
+        cboAHUsers.Enabled = chkUser.Checked
+        If chkUser.Checked = True Then
+            '***START FILL CONTROL when checked
+            Dim olddata As ItemWithID = Me.cboAHUsers.SelectedItem
+            cboAHUsers.Items.Clear()
+            ' SQLite concatenation produces "Last, First M"; when mi is empty or NULL the trailing
+            ' space is left out, giving "Last, First".
+            Dim sSQL As String = "last_name || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END"
+            Try
+                Dim sCmd As String = ""
+                If chkAHShowDeleted.Checked = True Then
+                    sCmd = "SELECT id," & sSQL & " AS name FROM users ORDER BY last_name ASC"
+                Else
+                    sCmd = "SELECT id," & sSQL & " AS name FROM users WHERE deleted_at IS NULL ORDER BY last_name ASC"
+                End If
+                FillComboOrListFromDbCmd(cboAHUsers, sCmd)
+                If Not olddata Is Nothing Then
+                    ItemWithID.SetComboEntry(cboAHUsers, olddata.ID)
+                End If
+                cboAHUsers.Focus()
+            Catch ex As Exception
+                AddToAppSpecificDatabaseLog(GetLocalizedResource("frmMain_8650_Error_loading_users_for_Activity_History_filter_") & GetExceptionText(ex), LOG_TYPE.ERROR_)
+            End Try
+            pnlAHFilterUser.Height = cboAHUsers.Bottom + 2
+        Else
+            pnlAHFilterUser.Height = chkUser.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkBadgeNo_CheckedChanged(sender As Object, e As EventArgs) Handles chkBadgeNo.CheckedChanged
+        txtAHBadge.Enabled = chkBadgeNo.Checked
+        If chkBadgeNo.Checked = True Then
+            ' Cleared on each check so an earlier badge number is not applied without being seen.
+            txtAHBadge.Text = ""
+            pnlAHFilterBadge.Height = txtAHBadge.Bottom + 2
+        Else
+            pnlAHFilterBadge.Height = chkBadgeNo.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkZones_CheckedChanged(sender As Object, e As EventArgs) Handles chkZones.CheckedChanged
+        lstAHZones.Enabled = chkZones.Checked
+        If chkZones.Checked = True Then
+            '***START FILL CONTROL
+            pnlAHFilterZones.Height = lstAHZones.Bottom + 2
+            ' Only the first selected zone is kept and restored after the list is reloaded.
+            Dim olddata As ItemWithID = Me.lstAHZones.SelectedItem
+            lstAHZones.Items.Clear()
+            Dim sCmd As String = ""
+            If chkAHShowDeleted.Checked = True Then
+                ' Zones with zone_outside = 1 are never listed. Rows where zone_outside is NULL
+                ' are also left out, because NULL <> 1 is not true in SQL.
+                sCmd = "SELECT id,zones.name FROM zones WHERE zones.zone_outside <> 1 ORDER BY zones.name"
+            Else
+                sCmd = "SELECT id,zones.name FROM zones WHERE deleted_at IS NULL AND zones.zone_outside <> 1 ORDER BY zones.name"
+            End If
+            FillComboOrListFromDbCmd(lstAHZones, sCmd)
+            If Not olddata Is Nothing Then
+                lstAHZones.SelectedIndex = ItemWithID.GetListEntryIndex(olddata, lstAHZones)
+            End If
+        Else
+            pnlAHFilterZones.Height = chkZones.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkDoor_CheckedChanged(sender As Object, e As EventArgs) Handles chkDoor.CheckedChanged
+        cboAHDoors.Enabled = chkDoor.Checked
+        If chkDoor.Checked = True Then
+            '***START FILL CONTROL
+            Dim olddata As ItemWithID = Me.cboAHDoors.SelectedItem
+            cboAHDoors.Items.Clear()
+            Dim sSQL As String = ""
+            If chkAHShowDeleted.Checked = True Then
+                sSQL = "SELECT id,name FROM doors ORDER BY name"
+            Else
+                sSQL = "SELECT id,name FROM doors WHERE deleted_at IS NULL ORDER BY name"
+            End If
+            FillComboOrListFromDbCmd(cboAHDoors, sSQL)
+            If Not olddata Is Nothing Then
+                ItemWithID.SetComboEntry(cboAHDoors, olddata.ID)
+            End If
+            pnlAHFilterDoor.Height = cboAHDoors.Bottom + 2
+        Else
+            pnlAHFilterDoor.Height = chkDoor.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkReader_CheckedChanged(sender As Object, e As EventArgs) Handles chkReader.CheckedChanged
+        cboAHReaders.Enabled = chkReader.Checked
+        If chkReader.Checked = True Then
+            '***START FILL CONTROL
+            Dim olddata As ItemWithID = Me.cboAHReaders.SelectedItem
+            cboAHReaders.Items.Clear()
+            Dim sSQL As String = ""
+            If chkAHShowDeleted.Checked = True Then
+                sSQL = "SELECT id,name FROM readers ORDER BY name"
+            Else
+                sSQL = "SELECT id,name FROM readers WHERE deleted_at IS NULL ORDER BY name"
+            End If
+            FillComboOrListFromDbCmd(cboAHReaders, sSQL)
+            If Not olddata Is Nothing Then
+                ItemWithID.SetComboEntry(cboAHReaders, olddata.ID)
+            End If
+            pnlAHFilterReader.Height = cboAHReaders.Bottom + 2
+        Else
+            pnlAHFilterReader.Height = chkReader.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub chkAHBadgeTypes_CheckedChanged(sender As Object, e As EventArgs) Handles chkAHBadgeTypes.CheckedChanged
+        cboAHBadgeTypes.Enabled = chkAHBadgeTypes.Checked
+        If chkAHBadgeTypes.Checked = True Then
+            '***START FILL CONTROL
+            Dim olddata As ItemWithID = Me.cboAHBadgeTypes.SelectedItem
+            cboAHBadgeTypes.Items.Clear()
+            Dim sSQL As String = ""
+            If chkAHShowDeleted.Checked = True Then
+                sSQL = "SELECT id,name FROM badge_types ORDER BY name"
+            Else
+                sSQL = "SELECT id,name FROM badge_types WHERE deleted_at IS NULL ORDER BY name"
+            End If
+            FillComboOrListFromDbCmd(cboAHBadgeTypes, sSQL)
+            If Not olddata Is Nothing Then
+                ItemWithID.SetComboEntry(cboAHBadgeTypes, olddata.ID)
+            End If
+            pnlAHFilterBadgeTypes.Height = cboAHBadgeTypes.Bottom + 2
+        Else
+            pnlAHFilterBadgeTypes.Height = chkAHBadgeTypes.Bottom + 1
+        End If
+    End Sub
+
+    Private Sub btnPrintActivity_Click(sender As Object, e As EventArgs) Handles btnPrintActivity.Click
+        MsgBox("Reporting not yet implemented")
+        Exit Sub
+    End Sub
+
+    Private Function FindColumn(ByVal sString As String) As DataGridViewColumn
+        Return dgvActHistory.Columns(sString)
+    End Function
+
+    Private Sub dgvActHistory_MouseClick(sender As Object, e As MouseEventArgs) Handles dgvActHistory.MouseClick
+        ' Edit actions are offered only in the unpaired view; the paired view gets only the export
+        ' menu.
+        If chkAHPairedActivities.Checked = False Then
+            Dim hitTest As DataGridView.HitTestInfo = dgvActHistory.HitTest(e.X, e.Y)
+            If hitTest.ColumnIndex <> -1 AndAlso
+            hitTest.RowIndex <> -1 Then
+                If e.Button = MouseButtons.Right Then
+                    'if right click, check if row is selected
+                    If dgvActHistory.Rows(hitTest.RowIndex).Selected Then
+                        Dim row = dgvActHistory.Rows(hitTest.RowIndex)
+                        ' Restore is offered only when deleted rows are shown and this row's
+                        ' Deleted cell is "Yes"; every other row gets Delete.
+                        If chkAHShowDeleted.Checked AndAlso
+                                dgvActHistory.Columns.Contains("Deleted") AndAlso
+                                row.Cells("Deleted").Value = "Yes" Then
+                            contextMenuItemDelete.Visible = False
+                            contextMenuItemRestore.Visible = True
+                        Else
+                            contextMenuItemRestore.Visible = False
+                            contextMenuItemDelete.Visible = True
+                        End If
+                        'If row is selected, show the contextmenu strip 
+                        Dim where As Point = New Point(e.X, e.Y)
+                        m_iSelectedRowIndex = hitTest.RowIndex
+                        cmsEditActivity.Show(dgvActHistory, where)
+                    End If
+                End If
+            End If
+        Else
+            If e.Button = MouseButtons.Right Then
+                Dim where As Point = New Point(e.X, e.Y)
+                cmsExportData.Show(dgvActHistory, where)
+            End If
+        End If
+    End Sub
+
+    Private Sub contextMenuItemDelete_Click(sender As Object, e As EventArgs) Handles contextMenuItemDelete.Click
+        ' GiveOptionToLogin may change LoggedInUser, so the admin check is made again after it
+        ' returns.
+        If LoggedInUser.IsAdmin = False Then
+            GiveOptionToLogin(GetLocalizedResource("frmMain_8792_Only_administrators_can_delete_activity_records"))
+            If LoggedInUser.IsAdmin = False Then Exit Sub
+        End If
+        If MsgBox(GetLocalizedResource("frmMain_8796_This_should_only_be_used_to_correct_a_SafetyAttendant_error_Are_you_sure_you_would_like_to_permanently_delete_this_activity_record"),
+           vbYesNo, "") = vbYes Then
+            Dim sSQL As String = ""
+            ' Val turns an empty or non-numeric ID cell into 0.
+            Dim iActID As Integer = Val(dgvActHistory.Item("ID", m_iSelectedRowIndex).Value)
+            Dim dReader As DataRowCollection = Nothing
+            Dim sErr As String = ""
+            Try
+                Dim sBadgeActSQL As String = "SELECT * from badge_activities where id = " & iActID
+                ' The row is read before it is marked deleted so its zone, user, grant and partner
+                ' values stay available for re-pairing.
+                dReader = GetDataRowsBySQL(sBadgeActSQL, Nothing, Nothing, sErr)
+
+                If dReader Is Nothing OrElse dReader.Count = 0 Then
+                    MsgBox(GetLocalizedResource("frmMain_8808_Could_not_find_badge_activity_with_id_") & iActID)
+                    Exit Sub
+                End If
+
+                ' Sets deleted_at and keeps the row; Restore clears the same column.
+                sSQL = "UPDATE badge_activities SET deleted_at=NOW(), updated_at=NOW() WHERE id = " & iActID
+                ExecuteNonQuery(sSQL, "")
+
+                Dim iZoneEndID As Integer = NullToInteger(dReader(0).Item("zone_end_id"), -1)
+                Dim iUserID As Integer = NullToInteger(dReader(0).Item("user_id"), -1)
+                Dim bEntryGranted As Boolean = NullToBoolean(dReader(0).Item("entry_granted"))
+                ' Runs after the UPDATE so the pairing sees this activity as deleted.
+                ProcessBadgeActivityPairing(iActID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+
+                ' The former partner loses its pair as well, so it is re-paired too. A NULL
+                ' paired_activity_id becomes -1 and this step is skipped.
+                Dim iPairedActivityID = NullToInteger(dReader(0).Item("paired_activity_id"), -1)
+                If iPairedActivityID <> -1 Then
+                    Dim sPairedBadgeActSQL As String = "SELECT * from badge_activities where id = " & iPairedActivityID
+                    sErr = ""
+                    Dim dPairedReader As DataRowCollection = GetDataRowsBySQL(sPairedBadgeActSQL, Nothing, Nothing, sErr)
+
+                    iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
+                    iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
+                    bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
+                    ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                End If
+
+                lblAHRecordCount.Text = GetLocalizedResource("frmMain_8831_Record_Count_") & dgvActHistory.Rows.Count
+                ' Zone occupancy depends on the pairs changed above, so it is rebuilt before the
+                ' grid is searched again.
+                FillZoneOccupancyFromUsersDT()
+                UpdateZoneOccupancies()
+
+                SearchActivityHistory()
+            Catch ex As Exception
+            End Try
+        End If
+    End Sub
+
+    Private Sub contextMenuItemRestore_Click(sender As Object, e As EventArgs) Handles contextMenuItemRestore.Click
+        ' The same admin rule as delete applies to restore, with a re-check after the login
+        ' prompt.
+        If LoggedInUser.IsAdmin = False Then
+            GiveOptionToLogin(GetLocalizedResource("frmMain_8792_Only_administrators_can_delete_activity_records"))
+            If LoggedInUser.IsAdmin = False Then Exit Sub
+        End If
+        If MsgBox(GetLocalizedResource("frmMain_8855_This_should_only_be_used_to_correct_a_SafetyAttendant_error_Are_you_sure_you_would_like_to_restore_this_activity_record"),
+           vbYesNo, "") = vbYes Then
+            Dim sSQL As String = ""
+            Dim iActID As Integer = Val(dgvActHistory.Item("ID", m_iSelectedRowIndex).Value)
+            Dim dReader As DataRowCollection = Nothing
+            Dim sErr As String = ""
+            Try
+                Dim sBadgeActSQL As String = "SELECT * from badge_activities where id = " & iActID
+                ' Read first so the pairing inputs are on hand; a missing row ends the handler
+                ' before anything is written.
+                dReader = GetDataRowsBySQL(sBadgeActSQL, Nothing, Nothing, sErr)
+
+                If dReader Is Nothing OrElse dReader.Count = 0 Then
+                    MsgBox(GetLocalizedResource("frmMain_8808_Could_not_find_badge_activity_with_id_") & iActID)
+                    Exit Sub
+                End If
+                sSQL = "UPDATE badge_activities SET deleted_at=NULL, updated_at=NOW() WHERE id = " & iActID
+                ExecuteNonQuery(sSQL, "")
+
+                Dim iZoneEndID As Integer = NullToInteger(dReader(0).Item("zone_end_id"), -1)
+                Dim iUserID As Integer = NullToInteger(dReader(0).Item("user_id"), -1)
+                Dim bEntryGranted As Boolean = NullToBoolean(dReader(0).Item("entry_granted"))
+                ' Runs after deleted_at is cleared so the restored activity can take part in
+                ' pairing again.
+                ProcessBadgeActivityPairing(iActID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+
+                ' A restored activity may take back its partner, so that partner is re-paired as
+                ' well.
+                Dim iPairedActivityID = NullToInteger(dReader(0).Item("paired_activity_id"), -1)
+                If iPairedActivityID <> -1 Then
+                    Dim sPairedBadgeActSQL As String = "SELECT * from badge_activities where id = " & iPairedActivityID
+                    sErr = ""
+                    Dim dPairedReader As DataRowCollection = GetDataRowsBySQL(sPairedBadgeActSQL, Nothing, Nothing, sErr)
+
+                    iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
+                    iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
+                    bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
+                    ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                End If
+
+                lblAHRecordCount.Text = GetLocalizedResource("frmMain_8831_Record_Count_") & dgvActHistory.Rows.Count
+                FillZoneOccupancyFromUsersDT()
+                UpdateZoneOccupancies()
+
+                SearchActivityHistory()
+            Catch ex As Exception
+            End Try
+        End If
+    End Sub
+#End Region
+
+#Region "Admin ad-hoc"
+
+    Private Sub ExitUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitUserToolStripMenuItem.Click
+        If LoggedInUser.CanEdit = False Then
+            GiveOptionToLogin(GetLocalizedResource("frmMain_8912_Only_administrators_can_manually_exit_a_user"))
+            If LoggedInUser.CanEdit = False Then Exit Sub
+        End If
+        ' Manual exit takes CanEdit, not IsAdmin; the check is made again after the login prompt.
+        If MsgBox(GetLocalizedResource("frmMain_8916_Are_you_sure_you_would_like_to_Exit_this_") & modXpressEntry.g_Settings.NCUser &
+                  GetLocalizedResource("frmMain_8916_1__from_All_") & modXpressEntry.g_Settings.NCPluralZone & GetLocalizedResource("frmMain_8916_2"), vbYesNo, "") = vbYes Then
+            Dim sErr As String = ""
+            Try
+                ' FindOrCreateServerReader is called with its optional arguments omitted, so the
+                ' exit is recorded against the server's reader.
+                XPE_ExitUser(m_iSelectedUserID, FindOrCreateServerReader(, , ""), GetLocalizedResource("frmMain_8922_Exited_manually_on_Server"),
+                                               sErr)
+            Catch ex As Exception
+                ' Failures are only logged and are not shown to the user.
+                AddToAppSpecificDatabaseLog("ExitUserToolStripMenuItem_Click: " & ex.Message, LOG_TYPE.ERROR_)
+            End Try
+        End If
+    End Sub
+
+#End Region
+
+End Class

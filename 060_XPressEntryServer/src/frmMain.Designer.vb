@@ -1,0 +1,57 @@
+Partial Class frmMain
+    Inherits Ralvaria.Forms.frmRTLBase
+
+    Friend WithEvents tcMainTabs As System.Windows.Forms.TabControl
+    Friend WithEvents tabMain As System.Windows.Forms.TabPage
+    Friend WithEvents tabEdit As System.Windows.Forms.TabPage
+    Friend WithEvents ilsTreeViewIcons As System.Windows.Forms.ImageList
+    Friend WithEvents dgvRecentAct As System.Windows.Forms.DataGridView
+    Friend WithEvents dgvFilteredAct As System.Windows.Forms.DataGridView
+    Friend WithEvents tabActivityHistory As System.Windows.Forms.TabPage
+    Friend WithEvents ilsFilteredAct As System.Windows.Forms.ImageList
+    Friend WithEvents tabMessages As System.Windows.Forms.TabPage
+    Friend WithEvents txtMsgContent As System.Windows.Forms.TextBox
+    Friend WithEvents SplConMain As System.Windows.Forms.SplitContainer
+    Friend WithEvents cboFilterView As System.Windows.Forms.ComboBox
+    Friend WithEvents lsvFilteredAct As Ralvaria.Controls.ListViewX.ListViewFF
+    Friend WithEvents ColumnHeader1 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader2 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader3 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader4 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader5 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader6 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents SplConMainFilterAndActivity As System.Windows.Forms.SplitContainer
+    Friend WithEvents txtFilterText As System.Windows.Forms.TextBox
+    Friend WithEvents grbRecentSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents Label29 As System.Windows.Forms.Label
+    Friend WithEvents Label39 As System.Windows.Forms.Label
+    Friend WithEvents cboRecentFilterTime As System.Windows.Forms.ComboBox
+    Friend WithEvents txtRecentMaxRecords As System.Windows.Forms.TextBox
+    Friend WithEvents Label40 As System.Windows.Forms.Label
+    Friend WithEvents btnRecentSettingsSave As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents btnRecentSettingsCancel As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents btnFilteredSettings As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents grbFilteredSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents btnFilteredSettingsCancel As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents btnFilteredSettingsSave As Ralvaria.Controls.AutoScaleButton
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents Label44 As System.Windows.Forms.Label
+    Friend WithEvents cboFilteredTimeFilter As System.Windows.Forms.ComboBox
+    Friend WithEvents txtFilteredMaxRecords As System.Windows.Forms.TextBox
+    Friend WithEvents lblFilterOn As System.Windows.Forms.Label
+    Friend WithEvents grbHistoryFilters As System.Windows.Forms.GroupBox
+    Friend WithEvents Label46 As System.Windows.Forms.Label
+    Friend WithEvents Label45 As System.Windows.Forms.Label
+    Friend WithEvents dtpAHFrom As System.Windows.Forms.DateTimePicker
+    Friend WithEvents dtpAHTo As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cboAHCompanies As System.Windows.Forms.ComboBox
+    Friend WithEvents cboAHReaders As System.Windows.Forms.ComboBox
+    Friend WithEvents chkZones As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDoor As System.Windows.Forms.CheckBox
+    Friend WithEvents chkReader As System.Windows.Forms.CheckBox
+    Friend WithEvents chkUser As System.Windows.Forms.CheckBox
+    Friend WithEvents chkCompany As System.Windows.Forms.CheckBox
+    Friend WithEvents btnHistorySearch As System.Windows.Forms.Button
+    Friend WithEvents cboAHDoors As System.Windows.Forms.ComboBox
+    Friend WithEvents cboAHUsers As System.Windows.Forms.ComboBox
+End Class

@@ -1,0 +1,9 @@
+Imports XPressEntry
+
+Partial Public Class cXPEServiceHost
+
+    Implements IXPressEntryAPI
+    Implements IXPressEntryAPICallbacks
+    Implements IXPressEntryCommonAPI
+
+End Class

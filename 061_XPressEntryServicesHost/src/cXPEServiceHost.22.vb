@@ -1,0 +1,311 @@
+Imports System.ServiceModel
+Imports Ralvaria.Utilities
+Imports System.IO
+Imports Ralvaria.Email
+Imports System.ServiceModel.Web
+Imports System.ServiceModel.Description
+Imports System.Security.Cryptography.X509Certificates
+Imports XPressReports.HelperFunctions
+Imports XPressEntry
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.RFID
+Imports System.Data.Common
+Imports System.Math
+Imports XPressReportsBackend
+Imports Ralvaria.Models
+
+<System.ComponentModel.DesignerCategory("code")> _
+<ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)> _
+Partial Public Class cXPEServiceHost
+    Implements IXPressEntryAPI
+    Implements IXPressEntryAPICallbacks
+    Implements IXPressEntryCommonAPI
+
+    Public Function UpdateAlarms(bAcknowledge As Boolean, lstAlarmIDs As List(Of Integer)) As Boolean Implements IXPressEntryAPI.UpdateAlarms
+        WriteLog("UpdateAlarms Called", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        If g_bLicenseValid Then
+            Dim sMsg As String = ""
+            If Not CanUserEditData(sMsg) Then
+                WriteLog("User does not have permission: " & sMsg, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+                Return False
+            End If
+        End If
+        Dim iAck As Integer = If(bAcknowledge, 1, 0)
+
+        Dim lstFields As New List(Of String)
+        Dim lstValues As New List(Of Object)
+        lstFields.Add("acknowledged")
+        lstValues.Add(iAck)
+        lstFields.Add("updated_at")
+        lstValues.Add(UtcNowForDBInsert())
+
+        Dim sWC As String = " WHERE deleted_at IS NULL and acknowledged = 0 "
+        If lstAlarmIDs Is Nothing Then
+            lstAlarmIDs = New List(Of Integer)
+            Dim sSQL As String = "SELECT id from alarm_activities " & sWC
+            Dim sErr As String = ""
+            Dim dr As DataRowCollection = GetDataRowsBySQL(sSQL, Nothing, Nothing, sErr)
+            If dr IsNot Nothing Then
+                For Each drow As DataRow In dr
+                    lstAlarmIDs.Add(NullToInteger(drow("id"), -1))
+                Next
+            End If
+        Else
+            Dim sList As String = String.Join(",", lstAlarmIDs)
+            sWC = " WHERE deleted_at IS NULL and id IN (" & sList & ")"
+        End If
+        Dim bRet As Boolean = UpdateRecord(lstFields, lstValues, "alarm_activities", g_sConn, sWC)
+        If bRet Then
+            'now send out callbacks on changes!
+            Dim lstAlarms As New List(Of AlarmActivityData)
+            Dim sList As String = String.Join(",", lstAlarmIDs)
+            Dim sSQL As String = "SELECT * FROM alarm_activities WHERE deleted_at IS NULL and id IN (" & sList & ")"
+            Dim sErr As String = ""
+            Dim dr As DataRowCollection = GetDataRowsBySQL(sSQL, Nothing, Nothing, sErr)
+            If dr IsNot Nothing Then
+                For Each drow As DataRow In dr
+                    lstAlarms.Add(New AlarmActivityData(drow))
+                Next
+            End If
+            AlarmUpdatedCallback(lstAlarms)
+        End If
+        Return bRet
+    End Function
+
+    Public Function GetLoggedInRole() As LoggedInUserRoleData Implements IXPressEntryAPI.GetLoggedInRole
+        Dim username As String = ""
+        Try
+            username = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
+            Return m_ServiceAuth.GetLoginInfo(username)
+        Catch ex As Exception
+            AddToAppSpecificDatabaseLog($"Error Retrieving Role for Logged in user: '{username}'", LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function GetSettingsData() As SettingsData Implements IXPressEntryCommonAPI.GetSettingsData
+        WriteLog("GetSettingsData Called", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        If g_Settings IsNot Nothing Then
+            Return New SettingsData(g_Settings.AllVariables)
+        End If
+        Return Nothing
+    End Function
+
+    Public Function FindOrCreateClientReader(sComputerName As String, sGuid As String, ByRef sReaderName As String) As Integer Implements IXPressEntryCommonAPI.FindOrCreateClientReader
+        WriteLog("FindOrCreateClientReader Called", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        Return modDatabaseXPE.FindOrCreateClientReader(sComputerName, sGuid, Nothing, Nothing, sReaderName)
+    End Function
+
+    Public Function SendHandheldControlMessage(lstReaderIDs As List(Of Integer), iControlMessage As Integer, iUserID As Integer, sMsg As String) As Boolean Implements IXPressEntryCommonAPI.SendHandheldControlMessage
+        WriteLog("SendHandheldControlMessage Called", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        Return SendHandheldControlMessages(lstReaderIDs, iControlMessage, iUserID, sMsg)
+    End Function
+
+    Public Function GetBadgePrintingDatatable(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As System.Data.DataTable Implements IXPressEntryCommonAPI.GetBadgePrintingDatatable
+        Dim ret As DataTable = Nothing
+        Dim dtQueryStrings As DataTable = GetDataTableBySQL($"SELECT TOP 1 query_string FROM users u 
+LEFT JOIN roles r ON r.id = u.role_id 
+LEFT JOIN badge_layouts bl ON r.badge_layout_id = bl.id 
+WHERE r.id IS NOT NULL AND r.deleted_at IS NULL AND 
+bl.id Is Not NULL And bl.deleted_at Is NULL AND 
+u.id={iUserID}", Nothing, Nothing, sErr)
+        If dtQueryStrings Is Nothing Then
+            sErr = $"Failed to get print query string: {sErr}"
+            Return dtQueryStrings
+        End If
+        If dtQueryStrings.Rows.Count > 0 Then
+            Dim custom_query_string As String = dtQueryStrings.Rows(0)("query_string")
+
+            Dim params As New List(Of DbParameter)
+            params.Add(NewDbParameter("badge_id", DbType.Int32, iBadgeID))
+            If Not String.IsNullOrEmpty(custom_query_string) Then
+                ret = GetDataTableBySQL(custom_query_string, params, Nothing, Nothing, "")
+            Else
+                Dim sql As String = SQL_DefaultBadgePrintingQuery()
+                ret = GetDataTableBySQL(sql, params, Nothing, Nothing, "")
+            End If
+            If ret IsNot Nothing Then
+                If ret.Rows.Count > 0 Then
+                    ret.TableName = "users"
+                End If
+            End If
+        Else
+            sErr = $"No Badge Layout associated with User id {iUserID}"
+        End If
+        Return ret
+    End Function
+
+    Public Sub SilentPing() Implements IXPressEntryCommonAPI.SilentPing
+        'no need to do anything here..
+    End Sub
+
+    Public Function StartServerAndClasses(ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.StartServerAndClasses
+        WriteLog("StartServerAndClasses", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        StartServerAndClasses = False
+
+        If g_Settings Is Nothing Then
+            sErr = "Settings Object isn't set. Database needs setup"
+            Return False
+        End If
+
+        Dim DB As New cDb(g_sConn, cDb.GetDbConnNameType(g_iConnType))
+        StartServerAndClasses = DB.TestConnection(sErr)
+
+        If StartServerAndClasses Then
+            CreateServiceAuth()
+        End If
+
+        If StartServerAndClasses Then
+            StartServerAndClasses = StartXPressEntryServerAndClasses(True, sErr, AddressOf WriteLog, DB)
+        End If
+        If Not StartServerAndClasses Then
+            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+        End If
+        Return StartServerAndClasses
+    End Function
+
+    Private Sub XPE_StartupImportLoggedEvent(sEvent As String, lvl As LOG_TYPE)
+        Dim lvlImport As LOG_TYPE = LOG_TYPE.VERBOSE
+        If lvl = LOG_TYPE.ERR Then lvlImport = LOG_TYPE.ERR
+        If startup_import_wld_handler IsNot Nothing Then
+            startup_import_wld_handler.Invoke("Import: " & sEvent, lvlImport, LOG_SOURCE.IMPORT)
+        End If
+    End Sub
+
+    Public Function HTTPServerSSLPostOrGet(sURL As String) As System.IO.Stream
+        Dim hdi As New HttpData
+        hdi.Request_Filename = "/" & sURL
+        If WebOperationContext.Current.IncomingRequest IsNot Nothing Then
+            hdi.Request_Filename = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.RequestUri.PathAndQuery
+        End If
+
+        Dim qparams As Specialized.NameValueCollection = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.QueryParameters
+
+        Dim props As OperationContext = OperationContext.Current
+        Dim prop As ServiceModel.Channels.RemoteEndpointMessageProperty = props.IncomingMessageProperties(ServiceModel.Channels.RemoteEndpointMessageProperty.Name)
+        hdi.Request_RemoteIP = prop.Address
+        hdi.Request_Method = WebOperationContext.Current.IncomingRequest.Method
+
+        If Not String.IsNullOrEmpty(OperationContext.Current.RequestContext.RequestMessage.ToString) Then
+            hdi.Request_Body = OperationContext.Current.RequestContext.RequestMessage.GetBody(Of Byte())
+        End If
+        If WebOperationContext.Current.IncomingRequest.Headers IsNot Nothing Then
+            hdi.Request_Headers = New Hashtable
+            For Each shdrs As String In WebOperationContext.Current.IncomingRequest.Headers.Keys
+                Try
+                    hdi.Request_Headers(shdrs) = WebOperationContext.Current.IncomingRequest.Headers(shdrs)
+                Catch ex As Exception
+                    'we're done catching all header info here...not needed right now
+                End Try
+            Next
+        End If
+        hdi.Request_ID = Now.ToString("yyyyMMddHHmmssfff_") & New Random().Next
+        Try
+            If XPressEntryHTTPAPI.ProcessWebRequestFunction(hdi) Then
+                WebOperationContext.Current.OutgoingResponse.StatusCode = hdi.Response_Number
+                WebOperationContext.Current.OutgoingResponse.ContentType = hdi.Response_ContentType
+                If String.IsNullOrWhiteSpace(hdi.Response_Filename) Then
+                    hdi.Response_Filename = hdi.Request_ID
+                End If
+                If hdi.Response_Filename.IndexOf(".") < 0 Then
+                    hdi.Response_Filename &= "." & HttpData.GetContentDispositionExtension(hdi.Response_ContentType)
+                End If
+                If hdi.Response_ContentType.Contains("text") Or hdi.Response_ContentType.Contains("image") Then
+                    WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "inline; filename=" & hdi.Response_Filename)
+                Else
+                    WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "attachment; filename=" & hdi.Response_Filename)
+                End If
+
+                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-Frame-Options", "SAMEORIGIN")
+                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-XSS-Protection", "1; mode=block")
+                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-Content-Type-Options", "nosniff")
+                WebOperationContext.Current.OutgoingResponse.Headers.Add("Strict-Transport-Security", "max-age=31536000; includeSubDomains")
+                WebOperationContext.Current.OutgoingResponse.ContentLength = hdi.Response_Body.Length
+                Return New IO.MemoryStream(hdi.Response_Body)
+            Else
+                Return Nothing
+            End If
+        Catch ex As Exception
+            Debugger.Break()
+        End Try
+        Return Nothing
+    End Function
+
+    Private Sub RunLogLimiting()
+        Static bBusy As Boolean = False
+        If bBusy Then Exit Sub
+        bBusy = True
+        Try
+            If g_Settings.MaxLogAge > 0 OrElse g_Settings.MaxLogSize > 0 Then
+                ApplyMaxLogSizes(g_Settings.MaxLogAge, g_Settings.MaxLogSize)
+            End If
+        Catch ex As Exception
+            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.DATABASE)
+        Finally
+            bBusy = False
+        End Try
+    End Sub
+    Private Sub RunUserAccessCountReset()
+        Dim sErr As String = ""
+        Dim sSql As String = $"UPDATE user_access_count SET count = 0, last_timestamp = NULL, updated_at = NOW()"
+        Dim numRowsAffected As Integer = ExecuteNonQuery(sSql, sErr)
+        If numRowsAffected > 0 Then
+            WriteLog("User Access Count Reset Done......... " & DateTime.Now, LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+        Else
+            WriteLog("Error on User Access Count Reset......... " & DateTime.Now, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+        End If
+    End Sub
+    Private Sub StartHTTPSServer()
+        Try
+            If Not g_Settings.UseLegacyHTTPServer OrElse g_Settings.SSLEnabled Then
+                If oXPESSLServer Is Nothing Then
+                    oXPESSLServer = New cXPEWebService(AddressOf HTTPServerSSLPostOrGet, My.Resources.FAVICON, AddressOf WriteLog)
+                End If
+                Dim cert As X509Certificate2 = Nothing
+                If g_Settings.SSLEnabled Then
+                    If Not String.IsNullOrEmpty(g_Settings.SSLCertThumbprint) Then
+                        cert = GetCertificate(g_Settings.SSLCertThumbprint)
+                        If cert Is Nothing Then
+                            oXPESSLServer = Nothing
+                            WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+                            Exit Sub
+                        Else
+                            WriteLog("Certificate for HTTPS set to " & modX509Cert.PrintCertInfo(cert), LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+                        End If
+                    End If
+                End If
+                Dim iPort As Integer = CInt(g_Settings.ServerPort)
+                If g_Settings.UseLegacyHTTPServer Then
+                    iPort = -1
+                End If
+                If Not g_Settings.AllowHTTPWhileSSL Then
+                    If g_Settings.SSLEnabled Then
+                        iPort = -1
+                    End If
+                End If
+
+                XPressEntryHTTPAPI.SetActivityQueueProcessor(AddressOf ActivityQueueProcessor, m_ServiceAuth)
+                oXPESSLServer.StartHost(Of cXPEWebService)("", iPort, g_Settings.ServerSSLPort, Nothing, cert)
+                AddHTTPAPIHandlers()
+            Else
+                StopHTTPSServer()
+            End If
+        Catch ex As Exception
+            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.DATABASE)
+            oXPESSLServer = Nothing
+        End Try
+
+    End Sub
+
+    Private Sub StopHTTPSServer()
+        If oXPESSLServer IsNot Nothing Then
+            oXPESSLServer.StopHost()
+            oXPESSLServer = Nothing
+        End If
+    End Sub
+
+    Private Sub ActivityQueueLocalUserCreated(iUserID As Integer)
+        If g_ExternalDataManager IsNot Nothing Then g_ExternalDataManager.LocalUserCreated(iUserID)
+    End Sub
+
+End Class
