@@ -285,7 +285,7 @@ Public Class AMAGDataManager
 
                 RaiseLoggedEvent("Successfully Updated XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.ERROR)
             End If
         End If
 
@@ -311,7 +311,7 @@ Public Class AMAGDataManager
 
                 RaiseLoggedEvent("Successfully Updated XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), Logging.LOG_TYPE.ERROR)
             End If
         End If
 
@@ -727,7 +727,7 @@ Public Class AMAGDataManager
 
         Catch ex As Exception
             bRet = False
-            Me.RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, Logging.LOG_TYPE.ERR)
+            Me.RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -866,7 +866,7 @@ Public Class AMAGDataManager
                     Dim lCardNumber As Long = -1
 
                     If Not String.IsNullOrEmpty(sCardNumber) AndAlso Not Long.TryParse(sCardNumber, lCardNumber) Then
-                        RaiseLoggedEvent("Failed to parse long for card number: " & sCardNumber & " with CardID: " & NullToInteger(dr("CardID"), -1), Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to parse long for card number: " & sCardNumber & " with CardID: " & NullToInteger(dr("CardID"), -1), Logging.LOG_TYPE.ERROR)
                     End If
 
                     If lCardNumber > 0 Then
@@ -879,7 +879,7 @@ Public Class AMAGDataManager
                             ' form, and AMAGMapBadge performs the reverse step.
                             sCardNumber = BitConverter.ToInt32(BitConverter.GetBytes(lCardNumber), 0).ToString()
                         Catch ex As Exception
-                            RaiseLoggedEvent("Failed to convert signed badge number to unsigned badge number", Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to convert signed badge number to unsigned badge number", Logging.LOG_TYPE.ERROR)
                         End Try
 
                         ' Each clause pairs the card number with the customer code on alias
@@ -905,7 +905,7 @@ Public Class AMAGDataManager
 
         Else
 
-            RaiseLoggedEvent("Partial Sync Failure.  Error pulling updated cardholders- " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Partial Sync Failure.  Error pulling updated cardholders- " & sErr, Logging.LOG_TYPE.ERROR)
 
         End If
 
@@ -1097,7 +1097,7 @@ Public Class AMAGDataManager
                             iErrCount = iErrCount + 1
 
                             If rdr Is Nothing Then
-                                RaiseLoggedEvent("DataReader is nothing: " & ex.Message & vbCrLf & ". Exiting Function", Logging.LOG_TYPE.ERR)
+                                RaiseLoggedEvent("DataReader is nothing: " & ex.Message & vbCrLf & ". Exiting Function", Logging.LOG_TYPE.ERROR)
                                 bRet = False
                                 Exit While
                             Else
@@ -1108,7 +1108,7 @@ Public Class AMAGDataManager
                                 If iErrCount > 5 Then
 
                                     bRet = False
-                                    RaiseLoggedEvent("Error Count Exceeded: " & ex.Message & vbCrLf & ". Exiting Function", Logging.LOG_TYPE.ERR)
+                                    RaiseLoggedEvent("Error Count Exceeded: " & ex.Message & vbCrLf & ". Exiting Function", Logging.LOG_TYPE.ERROR)
                                     Exit While
 
                                 End If
@@ -1117,7 +1117,7 @@ Public Class AMAGDataManager
                             Dim sMessage As String = "Failed to retrieve user: " & ex.Message & vbCrLf &
                         "Error: " & ex.Message
 
-                            RaiseLoggedEvent(sMessage, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent(sMessage, Logging.LOG_TYPE.ERROR)
 
                         End Try
 
@@ -1157,7 +1157,7 @@ Public Class AMAGDataManager
                 sErrMessage = ex.InnerException.ToString
             End If
 
-            RaiseLoggedEvent("Failed to Get Users and images: " & vbCrLf & ex.Message & vbCrLf & sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Users and images: " & vbCrLf & ex.Message & vbCrLf & sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End Try
 
@@ -1225,7 +1225,7 @@ Public Class AMAGDataManager
 
         Catch ex As Exception
             bRet = False
-            Me.RaiseLoggedEvent("Failed to Get Badges: " & ex.Message, Logging.LOG_TYPE.ERR)
+            Me.RaiseLoggedEvent("Failed to Get Badges: " & ex.Message, Logging.LOG_TYPE.ERROR)
 
         End Try
 
@@ -1325,7 +1325,7 @@ Public Class AMAGDataManager
 
         Catch ex As Exception
             bRet = False
-            Me.RaiseLoggedEvent("Failed to Get Groups Users: " & ex.Message, Logging.LOG_TYPE.ERR)
+            Me.RaiseLoggedEvent("Failed to Get Groups Users: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -2005,14 +2005,14 @@ Public Class AMAGDataManager
             dt = m_dbAMAG.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
 
             If dt Is Nothing Then
-                RaiseLoggedEvent("Failed to get Activities: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Activities: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return Nothing
             End If
 
             RaiseLoggedEvent("Downloaded " & dt.Rows.Count & " Activities", Logging.LOG_TYPE.INFORMATION)
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2044,14 +2044,14 @@ Public Class AMAGDataManager
 
 
             If m_dtCompanies Is Nothing Then
-                RaiseLoggedEvent("Failed to get Companies: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Companies: " & sErr, Logging.LOG_TYPE.ERROR)
             Else
                 RaiseLoggedEvent("Downloaded " & m_dtCompanies.Rows.Count & " Companies", Logging.LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception
             RaiseLoggedEvent("Failed to get Amag Companies: " & vbCrLf &
-                ex.Message, Logging.LOG_TYPE.ERR)
+                ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2168,14 +2168,14 @@ Public Class AMAGDataManager
             dt = m_dbAMAG.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
 
             If dt Is Nothing Then
-                RaiseLoggedEvent("Failed to get Badges: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Badges: " & sErr, Logging.LOG_TYPE.ERROR)
             Else
                 RaiseLoggedEvent("Downloaded " & dt.Rows.Count & " Badges", Logging.LOG_TYPE.INFORMATION)
             End If
 
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Badges: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Badges: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2234,7 +2234,7 @@ Public Class AMAGDataManager
                 RaiseLoggedEvent("Downloaded " & dtGroups.Rows.Count & " Reader Groups", Logging.LOG_TYPE.INFORMATION)
 
             Else
-                RaiseLoggedEvent("Failed to get Reader Groups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Reader Groups: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             'ACCESS CODES
@@ -2252,7 +2252,7 @@ Public Class AMAGDataManager
                 RaiseLoggedEvent("Downloaded " & dtAccessCodes.Rows.Count & " Access Codes", Logging.LOG_TYPE.INFORMATION)
 
             Else
-                RaiseLoggedEvent("Failed to get Access Codes: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Access Codes: " & sErr, Logging.LOG_TYPE.ERROR)
 
             End If
 
@@ -2272,13 +2272,13 @@ Public Class AMAGDataManager
                 RaiseLoggedEvent("Downloaded " & dtAccessGroupReaders.Rows.Count & " User Readers", Logging.LOG_TYPE.INFORMATION)
 
             Else
-                RaiseLoggedEvent("Failed to get Access Groups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Access Groups: " & sErr, Logging.LOG_TYPE.ERROR)
 
             End If
 
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Groups: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Groups: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2313,11 +2313,11 @@ Public Class AMAGDataManager
             If Not dt Is Nothing Then
                 RaiseLoggedEvent("Downloaded " & dt.Rows.Count & " Readers", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to download readers: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to download readers: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2352,11 +2352,11 @@ Public Class AMAGDataManager
             If Not dt Is Nothing Then
                 RaiseLoggedEvent("Downloaded " & dt.Rows.Count & " Time Codes", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Time Codes: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Time Codes: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2406,7 +2406,7 @@ Public Class AMAGDataManager
             dtIntervals = m_dbAMAG.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
 
             If dtIntervals Is Nothing Then
-                RaiseLoggedEvent("Failed to get Time Codes: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Time Codes: " & sErr, Logging.LOG_TYPE.ERROR)
             Else
                 RaiseLoggedEvent("Downloaded " & dtIntervals.Rows.Count & " Time Code Intervals", Logging.LOG_TYPE.INFORMATION)
             End If
@@ -2468,7 +2468,7 @@ Public Class AMAGDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get time codes: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get time codes: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
 
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
@@ -2534,7 +2534,7 @@ Public Class AMAGDataManager
 
                 RaiseLoggedEvent("Downloaded " & dt2.Rows.Count & " Readers Reader Groups", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Readers Reader Groups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Readers Reader Groups: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             ''ACCESS GROUP ACCESS CODES READER GROUPS
@@ -2559,7 +2559,7 @@ Public Class AMAGDataManager
 
                 RaiseLoggedEvent("Downloaded " & dtAuthCodeGroupReaderRights.Rows.Count & " Access Groups Reader Groups", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Access Groups Reader Groups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Access Groups Reader Groups: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
 
@@ -2584,7 +2584,7 @@ Public Class AMAGDataManager
 
                 RaiseLoggedEvent("Downloaded " & dtAuthCodeReaderRights.Rows.Count & " Access Groups Reader Access Group", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Access Groups Reader Access Group: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Access Groups Reader Access Group: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             'Access Groups - USER READERS
@@ -2604,7 +2604,7 @@ Public Class AMAGDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn.State = ConnectionState.Closed Then conn.Close()
             If Not conn Is Nothing Then conn.Dispose()
@@ -2700,7 +2700,7 @@ Public Class AMAGDataManager
                     RaiseLoggedEvent("Downloaded " & dtAccessCodesGroups.Rows.Count & " Card Holder Access Groups", Logging.LOG_TYPE.INFORMATION)
                 End If
             Else
-                RaiseLoggedEvent("Failed to get GroupsUsers AccessGroups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get GroupsUsers AccessGroups: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             If dtReadersGroups IsNot Nothing Then
@@ -2711,7 +2711,7 @@ Public Class AMAGDataManager
                 End If
                 RaiseLoggedEvent("Downloaded " & dtReadersGroups.Rows.Count & " Card Holder Reader Groups", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get GroupsUsers ReaderGroups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get GroupsUsers ReaderGroups: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
 
@@ -2729,13 +2729,13 @@ Public Class AMAGDataManager
                 End If
                 RaiseLoggedEvent("Downloaded " & dtHolderReaders.Rows.Count & " Card Holder/Readers", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Users Readers: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Users Readers: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
 
         Catch ex As Exception
             RaiseLoggedEvent("Failed to Get Amag Groups Users: " & vbCrLf &
-                ex.Message, Logging.LOG_TYPE.ERR)
+                ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If Not conn.State = ConnectionState.Closed Then conn.Close()
@@ -2882,7 +2882,7 @@ Public Class AMAGDataManager
             End If
 
         Catch ex As Exception
-            Me.RaiseLoggedEvent("Failed to set Custom field for user: " & user.id & ". " & sField & " field may not exist. Please Check AMAG database view columns to verify that field exists", Logging.LOG_TYPE.ERR)
+            Me.RaiseLoggedEvent("Failed to set Custom field for user: " & user.id & ". " & sField & " field may not exist. Please Check AMAG database view columns to verify that field exists", Logging.LOG_TYPE.ERROR)
         End Try
 
 
@@ -2940,7 +2940,7 @@ Public Class AMAGDataManager
                 ' GetCardholdersPartial.
                 sFormattedBadgeNumer = BitConverter.ToUInt32(BitConverter.GetBytes(lBadgeNo), 0).ToString()
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to convert signed badge number to unsigned badge number", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to convert signed badge number to unsigned badge number", Logging.LOG_TYPE.ERROR)
                 sFormattedBadgeNumer = NullToString(dr.Item("badge_no"), "")
             End Try
         Else
@@ -3198,13 +3198,13 @@ Public Class AMAGDataManager
         ti.start_time = Date.Parse(dr.Item("start_time"))
         ti.end_time = Date.Parse(dr.Item("end_time"))
 
-        ti.monday = NullToBool(dr.Item("monday"), False)
-        ti.tuesday = NullToBool(dr.Item("tuesday"), False)
-        ti.wednesday = NullToBool(dr.Item("wednesday"), False)
-        ti.thursday = NullToBool(dr.Item("thursday"), False)
-        ti.friday = NullToBool(dr.Item("friday"), False)
-        ti.saturday = NullToBool(dr.Item("saturday"), False)
-        ti.sunday = NullToBool(dr.Item("sunday"), False)
+        ti.monday = NullToBoolean(dr.Item("monday"), False)
+        ti.tuesday = NullToBoolean(dr.Item("tuesday"), False)
+        ti.wednesday = NullToBoolean(dr.Item("wednesday"), False)
+        ti.thursday = NullToBoolean(dr.Item("thursday"), False)
+        ti.friday = NullToBoolean(dr.Item("friday"), False)
+        ti.saturday = NullToBoolean(dr.Item("saturday"), False)
+        ti.sunday = NullToBoolean(dr.Item("sunday"), False)
 
         Return ti
 
@@ -3431,10 +3431,10 @@ Public Class AMAGDataManager
 
             If resSQL <= 0 Then
                 RaiseLoggedEvent("Failed to insert record: " & sErr & vbCrLf &
-                                "User- " & First & " " & Last, Logging.LOG_TYPE.ERR)
+                                "User- " & First & " " & Last, Logging.LOG_TYPE.ERROR)
                 iErrorCount = iErrorCount + 1
                 If iErrorCount > 5 Then
-                    RaiseLoggedEvent("Excessive failures- Exiting import loop", Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Excessive failures- Exiting import loop", Logging.LOG_TYPE.ERROR)
                     Exit For
                 End If
             End If

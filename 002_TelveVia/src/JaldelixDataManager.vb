@@ -255,8 +255,8 @@ Public Class JaldelixDataManager
             ' full_text is read as a query string. A missing "online" key counts as offline,
             ' and a missing or non-numeric message_id becomes -1.
             Dim hashTextSA As System.Collections.Specialized.NameValueCollection = HttpUtility.ParseQueryString(ba.full_text)
-            Dim bOnline = NullToBool(hashTextSA("online"), False)
-            Dim iMessageID = NullToInt(hashTextSA("message_id"), -1)
+            Dim bOnline = NullToBoolean(hashTextSA("online"), False)
+            Dim iMessageID = NullToInteger(hashTextSA("message_id"), -1)
             Dim bOff As Boolean = Not bOnline OrElse GetOfflineFromMessageID(iMessageID)
 
 
@@ -349,7 +349,7 @@ Public Class JaldelixDataManager
                         Dim response As HttpResponseMessage
 
                         If m_bVerbose Then
-                            RaiseEvent CMMRaiseLoggedEvent(sBody, Logging.LOG_TYPE.API_PASS)
+                            RaiseEvent CMMRaiseLoggedEvent(sBody, Logging.LOG_TYPE.VERBOSE)
                         End If
                         poTask = client.SendAsync(request, HttpCompletionOption.ResponseHeadersRead)
                         ' With the default iTimeout of -1 this waits without limit. When it
@@ -381,7 +381,7 @@ Public Class JaldelixDataManager
                         convertTask.Wait(iTimeout)
                         sResp = convertTask.Result
                         If m_bVerbose Then
-                            RaiseEvent CMMRaiseLoggedEvent(sResp, Logging.LOG_TYPE.API_PASS)
+                            RaiseEvent CMMRaiseLoggedEvent(sResp, Logging.LOG_TYPE.VERBOSE)
                         End If
                         resultCode = response.StatusCode
                         bResult = resultCode = HttpStatusCode.OK
@@ -573,7 +573,7 @@ Public Class JaldelixDataManager
         If m_htSettings.ContainsKey("server_ip") Then m_XMPServerIP = m_htSettings("server_ip").ToString.TrimEnd("/"c)
         If m_htSettings.ContainsKey("client_id") Then m_sUsername = CStr(m_htSettings("client_id"))
         If m_htSettings.ContainsKey("client_secret") Then m_sPassword = CStr(m_htSettings("client_secret"))
-        If m_htSettings.ContainsKey("page_size") Then m_pageSize = NullToInt(m_htSettings("page_size"))
+        If m_htSettings.ContainsKey("page_size") Then m_pageSize = NullToInteger(m_htSettings("page_size"))
         If m_htSettings.ContainsKey("access_token") Then m_accessToken = CStr(m_htSettings("access_token"))
         If m_htSettings.ContainsKey("server_port") Then m_XMPPort = CInt(m_htSettings("server_port"))
         If m_htSettings.ContainsKey("use_https") Then m_bXMPUseHTTPS = CBool(m_htSettings("use_https"))
@@ -594,7 +594,7 @@ Public Class JaldelixDataManager
             Dim cmmList As Hashtable = CType(m_htSettings("cmm_list"), Hashtable)
             If cmmList IsNot Nothing Then
                 If cmmList.Count = 0 Then
-                    RaiseLoggedEvent("Please add CMM panels in Setup form", Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Please add CMM panels in Setup form", Logging.LOG_TYPE.ERROR)
                 End If
                 For Each de As DictionaryEntry In cmmList
                     Dim oCommPanel As CMMPanel = CType(DeSerializeDataFromB64(CStr(de.Value)), CMMPanel)
@@ -661,7 +661,7 @@ Public Class JaldelixDataManager
         Dim ret As Boolean = RunPartialUpdate(True, sErr)
 
         If Not ret Then
-            RaiseLoggedEvent("Error In Partial Update: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Partial Update: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return ret
     End Function
@@ -700,7 +700,7 @@ Public Class JaldelixDataManager
         End If
 
         If Not retVal Then
-            RaiseLoggedEvent("Error In Full Update: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Full Update: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return retVal
     End Function
@@ -834,7 +834,7 @@ Public Class JaldelixDataManager
             m_iOccupancyPosition = (nextPosition, offset)
             RaiseTableStateChangedFromDataManager("occupancy_position", m_iOccupancyPosition.ToString())
         Else
-            RaiseLoggedEvent("Occupancy Update Failed with error: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Occupancy Update Failed with error: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bSuccess
     End Function
@@ -1104,8 +1104,8 @@ Public Class JaldelixDataManager
                 new_door.external_id = String.Format("{0}_{1}", cmm_name, CStr(i))
                 ' Zones already stored for this door are kept. Only a missing row or value
                 ' falls back to ROOM_IN and ROOM_OUT.
-                new_door.zone_1_id = NullToInt(g_dbConn.GetFieldFromField(new_door.external_id, "doors", "zone_1_id", "", , , "external_id"), -1)
-                new_door.zone_2_id = NullToInt(g_dbConn.GetFieldFromField(new_door.external_id, "doors", "zone_2_id", "", , , "external_id"), -1)
+                new_door.zone_1_id = NullToInteger(g_dbConn.GetFieldFromField(new_door.external_id, "doors", "zone_1_id", "", , , "external_id"), -1)
+                new_door.zone_2_id = NullToInteger(g_dbConn.GetFieldFromField(new_door.external_id, "doors", "zone_2_id", "", , , "external_id"), -1)
                 If new_door.zone_1_id = -1 Then
                     new_door.zone_1_id = ZONE_DEFAULTS.ROOM_IN
                 End If
@@ -1153,7 +1153,7 @@ Public Class JaldelixDataManager
             Dim request As HttpRequestMessage = New HttpRequestMessage(HttpMethod.Get, sRoute)
             If m_bVerboseAPIData Then
                 sLogMsg = "Checking API alive at route " & sRoute
-                RaiseLoggedEvent(sLogMsg, Logging.LOG_TYPE.API_PASS)
+                RaiseLoggedEvent(sLogMsg, Logging.LOG_TYPE.VERBOSE)
             End If
             bRet = m_HttpXMPClient.SendAsync(request).GetAwaiter.GetResult().StatusCode = HttpStatusCode.OK
         Catch ex As Exception
@@ -1266,7 +1266,7 @@ Public Class JaldelixDataManager
         If tableName = "pictures" Then
             iRet = oRes.Count
         ElseIf CType(oRes, JObject).ContainsKey("Used") Then
-            iRet = NullToInt(oRes("Used"))
+            iRet = NullToInteger(oRes("Used"))
         End If
 
         Return iRet
@@ -1361,12 +1361,12 @@ Public Class JaldelixDataManager
             sMessage &= " Pulling pictures created since " & dtPartial.ToString("O") & "."
         End If
 
-        RaiseLoggedEvent(sMessage, Logging.LOG_TYPE.API_PASS)
+        RaiseLoggedEvent(sMessage, Logging.LOG_TYPE.VERBOSE)
         Dim total_to_add As Integer = JaldelixRESTGetRecordCount(sErr, "pictures", dtPartial)
         ' A partial run with nothing new returns early and leaves the last sync time
         ' unchanged. A failed count (-1) does not stop the pull.
         If bPartial AndAlso total_to_add = 0 Then
-            RaiseLoggedEvent("No new pictures to pull.", Logging.LOG_TYPE.API_PASS)
+            RaiseLoggedEvent("No new pictures to pull.", Logging.LOG_TYPE.VERBOSE)
             Return True
         End If
         Try
@@ -1392,7 +1392,7 @@ Public Class JaldelixDataManager
                     If picTime > dtPartial Then dtPartial = picTime
                     total += 1
                     If total Mod 100 = 0 Then
-                        RaiseLoggedEvent("Pulled " & total & "/" & total_to_add & " pictures", Logging.LOG_TYPE.API_PASS)
+                        RaiseLoggedEvent("Pulled " & total & "/" & total_to_add & " pictures", Logging.LOG_TYPE.VERBOSE)
                     End If
                     If total Mod 2000 = 0 AndAlso sAllPictures.Count > 0 Then
                         RaisePicturesUpdated(sAllPictures)
@@ -1461,7 +1461,7 @@ Public Class JaldelixDataManager
         If bPartial Then dtPartial = GetLastSyncByTable(tableName)
 
         Try
-            RaiseLoggedEvent("Begin Update " & tableName, Logging.LOG_TYPE.TRACE)
+            RaiseLoggedEvent("Begin Update " & tableName, Logging.LOG_TYPE.DEBUG)
             totalCount = JaldelixRESTGetRecordCount(sErr, tableName, dtPartial)
             ' If the count request fails (-1), CInt(-1 / 500 + 1) gives 1, so only the first
             ' page is pulled.
@@ -1521,7 +1521,7 @@ Public Class JaldelixDataManager
                             Next
                             currentPage += 1
                             If iCount Mod m_pageSize = 0 Then
-                                RaiseLoggedEvent("Mapped " & tableName & " " & iCount & " / " & totalCount, Logging.LOG_TYPE.TRACE)
+                                RaiseLoggedEvent("Mapped " & tableName & " " & iCount & " / " & totalCount, Logging.LOG_TYPE.DEBUG)
                             End If
                             If bHasConnection AndAlso sqlTrans IsNot Nothing Then sqlTrans.Commit()
                         Catch ex As Exception
@@ -1570,7 +1570,7 @@ Public Class JaldelixDataManager
             sErr = "Exception in update " & tableName & ":" & GetExceptionText(ex)
             bRet = False
         End Try
-        RaiseLoggedEvent("End Update " & tableName, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("End Update " & tableName, Logging.LOG_TYPE.DEBUG)
         Return bRet
     End Function
 
@@ -1678,7 +1678,7 @@ Public Class JaldelixDataManager
                 ' replaced. Because slices are 20, currentIndex - 1 lands exactly on multiples
                 ' of 1000.
                 If (currentIndex - 1) Mod 1000 = 0 Then
-                    RaiseLoggedEvent($"Processed {currentIndex - 1} / {totalCount}", Logging.LOG_TYPE.API_PASS)
+                    RaiseLoggedEvent($"Processed {currentIndex - 1} / {totalCount}", Logging.LOG_TYPE.VERBOSE)
                     ' The transaction is disposed without Commit, which rolls back anything
                     ' written through it.
                     sqlTrans?.Dispose()
@@ -1822,7 +1822,7 @@ Public Class JaldelixDataManager
             ' When the token has expired and no refresh token is stored, neither branch above
             ' runs and bLoginOK stays False. The request is then not sent.
             If Not bLoginOK Then
-                RaiseLoggedEvent("Failed to authorize to REST API: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to authorize to REST API: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return Nothing
             End If
 
@@ -1836,7 +1836,7 @@ Public Class JaldelixDataManager
             If m_bVerboseAPIData Then
                 Dim sSendMsg As String = "Sending Request: " & sLogMsg
                 If Not String.IsNullOrEmpty(sBody) Then sSendMsg &= " with content: " & sBody
-                RaiseLoggedEvent(sSendMsg, Logging.LOG_TYPE.API_PASS)
+                RaiseLoggedEvent(sSendMsg, Logging.LOG_TYPE.VERBOSE)
             End If
 
             'this is request
@@ -1849,9 +1849,9 @@ Public Class JaldelixDataManager
                 ' content be read again here after ParseAPIResponse has already read it.
                 sResp = If(oResponse IsNot Nothing, oResponse.Content.ReadAsStringAsync.GetAwaiter.GetResult(), "No response")
                 If sErr <> "" Then
-                    RaiseLoggedEvent("Failed Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.API_PASS)
+                    RaiseLoggedEvent("Failed Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.VERBOSE)
                 Else
-                    RaiseLoggedEvent("Successful Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.API_PASS)
+                    RaiseLoggedEvent("Successful Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.VERBOSE)
                 End If
 
 
@@ -1866,7 +1866,7 @@ Public Class JaldelixDataManager
                     If m_bVerboseAPIData Then
                         Dim sRetryMsg As String = "Sending Request: " & sLogMsg
                         If Not String.IsNullOrEmpty(sBody) Then sRetryMsg &= " with content: " & sBody
-                        RaiseLoggedEvent(sRetryMsg, Logging.LOG_TYPE.API_PASS)
+                        RaiseLoggedEvent(sRetryMsg, Logging.LOG_TYPE.VERBOSE)
                     End If
                     Dim retryRequest As HttpRequestMessage = New HttpRequestMessage(method, sRoute)
 
@@ -1882,9 +1882,9 @@ Public Class JaldelixDataManager
                     If m_bVerboseAPIData Then
                         sResp = If(oResponse IsNot Nothing, oResponse.Content.ReadAsStringAsync.GetAwaiter.GetResult(), "No response")
                         If sErr <> "" Then
-                            RaiseLoggedEvent("Failed Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.API_PASS)
+                            RaiseLoggedEvent("Failed Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.VERBOSE)
                         Else
-                            RaiseLoggedEvent("Successful Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.API_PASS)
+                            RaiseLoggedEvent("Successful Response: " & oResponse.StatusCode & " with content: " & vbCrLf & sResp, Logging.LOG_TYPE.VERBOSE)
                         End If
                     End If
                 End If
@@ -2046,7 +2046,7 @@ Public Class JaldelixDataManager
 
     Private Function MapValidationMessageData(objMessage As JObject) As BaseData
         Dim vErrorCode As New ValidationMessageData()
-        Dim code As Integer = NullToInt(objMessage("EventID"), -1)
+        Dim code As Integer = NullToInteger(objMessage("EventID"), -1)
 
         vErrorCode.external_id = code
         vErrorCode.message_id = code
@@ -2125,7 +2125,7 @@ Public Class JaldelixDataManager
             End If
         Catch ex As Exception
             ' Any error drops every timezone of this profile and returns Nothing.
-            RaiseLoggedEvent("Exception in map timezone: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in map timezone: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
             lstTimeZones = Nothing
             lstTimeZoneIntervals = Nothing
             lstReturn = Nothing
@@ -2244,7 +2244,7 @@ Public Class JaldelixDataManager
                     bdg.user_id = CInt(usersArr(0)("id"))
                 End If
 
-                If NullToBool(prof("Temporary"), False) Then
+                If NullToBoolean(prof("Temporary"), False) Then
                     If prof("ValidFrom") IsNot Nothing AndAlso prof("ValidFrom").Type <> JTokenType.Null Then
                         bdg.activation_date = NullableToDate(prof("ValidFrom"))?.ToUniversalTime()
                     End If

@@ -202,11 +202,11 @@ Public Class AvigilonACMDataManager
             If g_dbConn.CreateTableIfNecessary("ACM_BadgeStatus", g_htOnGuardTableCreateStatements("ACM_BadgeStatus"), g_htOnGuardTableVersions("ACM_BadgeStatus"), "") Then
                 Dim sSql As String = ""
                 If Not FillBadgeStatusFromDatabase(sSql) Then
-                    MyBase.RaiseLoggedEvent("Error Filling Badge Statuses:" & sSql, LOG_TYPE.LOG_ERROR)
+                    MyBase.RaiseLoggedEvent("Error Filling Badge Statuses:" & sSql, LOG_TYPE.ERROR)
                 End If
             End If
         Catch ex As Exception
-            MyBase.RaiseLoggedEvent("Exception Filling Badge Statuses:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Exception Filling Badge Statuses:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
     End Sub
@@ -356,12 +356,12 @@ Public Class AvigilonACMDataManager
             request.AddParameter("application/xml", sPostData, ParameterType.RequestBody)
         End If
         If m_bOverlyVerboseAPIData Then
-            MyBase.RaiseLoggedEvent(method.ToString & " Request to :" & sAPIRoute & vbCrLf & "Data:" & vbCrLf & sPostData, LOG_TYPE.LOG_STANDARD)
+            MyBase.RaiseLoggedEvent(method.ToString & " Request to :" & sAPIRoute & vbCrLf & "Data:" & vbCrLf & sPostData, LOG_TYPE.INFORMATION)
         End If
         Dim responseData = client.Execute(request)
         If responseData.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                MyBase.RaiseLoggedEvent(method.ToString & " request Returned in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & responseData.Content, LOG_TYPE.LOG_STANDARD)
+                MyBase.RaiseLoggedEvent(method.ToString & " request Returned in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & responseData.Content, LOG_TYPE.INFORMATION)
             End If
 
             For Each header In responseData.Headers
@@ -374,7 +374,7 @@ Public Class AvigilonACMDataManager
             Return ACTIVITY_RESULT.SUCCESS
         Else
             Dim iaResult As ACTIVITY_RESULT = ACTIVITY_RESULT.FAILED
-            MyBase.RaiseLoggedEvent("Error " & method.ToString & " data to Avigilon API: " & responseData.StatusCode & ":" & responseData.StatusDescription & ":" & responseData.ErrorMessage, LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error " & method.ToString & " data to Avigilon API: " & responseData.StatusCode & ":" & responseData.StatusDescription & ":" & responseData.ErrorMessage, LOG_TYPE.ERROR)
             If responseData.StatusCode = 0 Then '0 is coding for "Not Verified"
                 iaResult = ACTIVITY_RESULT.SERVER_NOT_AVAILABLE
                 If responseData.ErrorException IsNot Nothing Then
@@ -407,13 +407,13 @@ Public Class AvigilonACMDataManager
         client.FollowRedirects = False
         request.AddHeader("Content-Type", "application/xml")
         If m_bOverlyVerboseAPIData Then
-            MyBase.RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.LOG_STANDARD)
+            MyBase.RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.INFORMATION)
         End If
         Dim responseData = client.Execute(request)
         Dim xd As XmlDocument = Nothing
         If responseData.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                MyBase.RaiseLoggedEvent("Full XML Returned in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & responseData.Content, LOG_TYPE.LOG_STANDARD)
+                MyBase.RaiseLoggedEvent("Full XML Returned in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & responseData.Content, LOG_TYPE.INFORMATION)
             End If
             Using sReader As New StringReader(responseData.Content)
                 xd = New XmlDocument
@@ -427,7 +427,7 @@ Public Class AvigilonACMDataManager
             If responseData.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(responseData.ErrorException, 25)
             End If
-            MyBase.RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             xd = Nothing
         End If
         Return xd
@@ -594,7 +594,7 @@ Public Class AvigilonACMDataManager
                     'Just use the first one
                     xGatewayNode = xd.SelectSingleNode("gateways").FirstChild
                 Else
-                    MyBase.RaiseLoggedEvent("Gateway Was Specified as " & m_sSpecifiedGatewayCN, LOG_TYPE.LOG_STANDARD)
+                    MyBase.RaiseLoggedEvent("Gateway Was Specified as " & m_sSpecifiedGatewayCN, LOG_TYPE.INFORMATION)
 
                     For Each n As XmlNode In xd.SelectSingleNode("gateways")
                         If n("cn").InnerText.ToLower.Equals(m_sSpecifiedGatewayCN) Then
@@ -604,7 +604,7 @@ Public Class AvigilonACMDataManager
                     Next
                     If xGatewayNode Is Nothing Then
                         xGatewayNode = xd.SelectSingleNode("gateways").FirstChild
-                        MyBase.RaiseLoggedEvent("Specified Gateway(" & m_sSpecifiedGatewayCN & ") NOT Found. Using: " & xGatewayNode.OuterXml, LOG_TYPE.LOG_ERROR)
+                        MyBase.RaiseLoggedEvent("Specified Gateway(" & m_sSpecifiedGatewayCN & ") NOT Found. Using: " & xGatewayNode.OuterXml, LOG_TYPE.ERROR)
                     End If
                 End If
 
@@ -663,7 +663,7 @@ where evtypeaddress=8 " & sFilter & "
 --Add a time filter here
 ORDER BY  loggeddateutc DESC, identitydn
 "
-        MyBase.RaiseLoggedEvent("Querying for PostGRE Activities: " & sSQL, LOG_TYPE.LOG_STANDARD)
+        MyBase.RaiseLoggedEvent("Querying for PostGRE Activities: " & sSQL, LOG_TYPE.INFORMATION)
         Dim dr As DataRowCollection = GetPgDataRowsBySQL(sSQL, Nothing, Nothing, sErr)
         If dr IsNot Nothing Then
             If dr.Count > 0 Then 'We found activities
@@ -694,7 +694,7 @@ ORDER BY  loggeddateutc DESC, identitydn
                 End If
             End If
         Else
-            MyBase.RaiseLoggedEvent("PostGRE pull of activities failed: " & sErr, LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("PostGRE pull of activities failed: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bRet
@@ -750,7 +750,7 @@ ORDER BY trxdateutc DESC
                 MyBase.RaiseUsersLastZoneUpdated(lstZones, False)
             End If
         Else
-            MyBase.RaiseLoggedEvent("PostGRE pull of occupancy failed: " & sErr, LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("PostGRE pull of occupancy failed: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bRet
@@ -786,13 +786,13 @@ ORDER BY trxdateutc DESC
 
     Private Function MapPostGreActivity(dr As DataRow, htUsers As Hashtable, htReaderZones As Hashtable, htReaders As Hashtable) As ActivityData
         If htUsers Is Nothing Then
-            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: Users Hashtable is Empty", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: Users Hashtable is Empty", LOG_TYPE.ERROR)
         End If
         If htReaderZones Is Nothing Then
-            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: ReadersZones Hashtable is Empty", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: ReadersZones Hashtable is Empty", LOG_TYPE.ERROR)
         End If
         If htReaders Is Nothing Then
-            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: htReaders Hashtable is Empty", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("MapPostGreActivity Error: htReaders Hashtable is Empty", LOG_TYPE.ERROR)
         End If
 
         Dim ad As New BadgeActivityData
@@ -860,7 +860,7 @@ ORDER BY trxdateutc DESC
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
         'Sync all our Base Records that need to be complete for Activities
         Dim sErr As String = ""
-        MyBase.RaiseLoggedEvent("Partial Table Update Begin: " & " " & Now.ToLongTimeString, LOG_TYPE.LOG_IMPORT_SYNC)
+        MyBase.RaiseLoggedEvent("Partial Table Update Begin: " & " " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
 
         For Each t In g_Tables
             If t.m_listEnum = modDataManagerEnums.LISTS.USERS Then
@@ -868,7 +868,7 @@ ORDER BY trxdateutc DESC
             End If
         Next
         UpdatePartials(True, sErr)
-        MyBase.RaiseLoggedEvent("Partial Table Update Finish: " & " " & Now.ToLongTimeString, LOG_TYPE.LOG_IMPORT_SYNC)
+        MyBase.RaiseLoggedEvent("Partial Table Update Finish: " & " " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
 
         For Each t In g_Tables
             If t.m_listEnum = modDataManagerEnums.LISTS.USERS Then
@@ -882,7 +882,7 @@ ORDER BY trxdateutc DESC
         Dim bRet As Boolean = True
         Dim sErr As String = ""
 
-        MyBase.RaiseLoggedEvent("Full Table Update Begin: " & " " & Now.ToLongTimeString, LOG_TYPE.LOG_IMPORT_SYNC)
+        MyBase.RaiseLoggedEvent("Full Table Update Begin: " & " " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         For Each t In g_Tables
             t.m_busy = True
         Next
@@ -891,7 +891,7 @@ ORDER BY trxdateutc DESC
             bRet = UpdateUsersBadgesPhotos(False, sErr)
         End If
         'Sync all our base records that need to be complete for Activities
-        MyBase.RaiseLoggedEvent("Full Table Update Finish: " & " " & Now.ToLongTimeString, LOG_TYPE.LOG_IMPORT_SYNC)
+        MyBase.RaiseLoggedEvent("Full Table Update Finish: " & " " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         For Each t In g_Tables
             t.m_busy = False
         Next
@@ -952,7 +952,7 @@ ORDER BY trxdateutc DESC
         Dim bRet As Boolean = False
         Dim xd As XmlDocument = GetAvigilonAPIData("/udef_lists/badge_status.xml")
         If xd Is Nothing Then
-            MyBase.RaiseLoggedEvent("Error Getting Badge Statuses from Avigilon", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Getting Badge Statuses from Avigilon", LOG_TYPE.ERROR)
             Return False
         ElseIf xd("lookups") IsNot Nothing Then
             m_htBadgeStatus.Clear()
@@ -1082,7 +1082,7 @@ ORDER BY trxdateutc DESC
             StartThreadToWaitForTcpMessages()
 
         Catch ex As Exception
-            MyBase.RaiseLoggedEvent("Error Starting XML Events Handler" & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Starting XML Events Handler" & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Sub StartThreadToWaitForTcpMessages()
@@ -1107,10 +1107,10 @@ ORDER BY trxdateutc DESC
             sIP = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
 
-        MyBase.RaiseLoggedEvent("Watcher Client Connected" & sIP, LOG_TYPE.LOG_DEBUG)
+        MyBase.RaiseLoggedEvent("Watcher Client Connected" & sIP, LOG_TYPE.DEBUG)
     End Sub
     Private Sub OnClientError(ByVal tc As AvigilonThreadedTCPClient, ByVal sErrorMessage As String)
-        MyBase.RaiseLoggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, LOG_TYPE.LOG_ERROR)
+        MyBase.RaiseLoggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, LOG_TYPE.ERROR)
         m_bWatcherThreadError = True
     End Sub
     Private Sub OnProcessTcpData(tc As AvigilonThreadedTCPClient, baData() As Byte, iReadLen As Integer)
@@ -1138,7 +1138,7 @@ ORDER BY trxdateutc DESC
                 sMessages = sMessages.Substring(iEndPtr + "</EVENT>".Length)
                 'Add this message to the queue!
                 If m_bOverlyVerboseAPIData Then
-                    MyBase.RaiseLoggedEvent(tc.ClientNumber & " Watcher Message: " & sValidMessage, LOG_TYPE.LOG_STANDARD)
+                    MyBase.RaiseLoggedEvent(tc.ClientNumber & " Watcher Message: " & sValidMessage, LOG_TYPE.INFORMATION)
                 End If
                 Me.InsertSoftwareEventObjectIntoMessageQueue(sValidMessage, "", False)
             End If
@@ -1154,7 +1154,7 @@ ORDER BY trxdateutc DESC
             sIP = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
 
-        MyBase.RaiseLoggedEvent("Watcher Client Disconnected" & sIP, LOG_TYPE.LOG_DEBUG)
+        MyBase.RaiseLoggedEvent("Watcher Client Disconnected" & sIP, LOG_TYPE.DEBUG)
         tc.Connected = False
         tc.TcpClient.Close()
 
@@ -1163,7 +1163,7 @@ ORDER BY trxdateutc DESC
         End SyncLock
     End Sub
     Private Sub ListenForWatcherThreadConnections()
-        MyBase.RaiseLoggedEvent("Starting Watcher Thread On Port:" & m_iXMLPort, LOG_TYPE.LOG_STANDARD)
+        MyBase.RaiseLoggedEvent("Starting Watcher Thread On Port:" & m_iXMLPort, LOG_TYPE.INFORMATION)
         Dim local As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iXMLPort)
         listener = New TcpListener(local)
 
@@ -1172,7 +1172,7 @@ ORDER BY trxdateutc DESC
             m_bWatcherThreadRunning = True
             While True
                 If m_bStopWatcherThread Then
-                    MyBase.RaiseLoggedEvent("Exited Avigilon Watcher Thread", LOG_TYPE.LOG_IMPORT_SYNC)
+                    MyBase.RaiseLoggedEvent("Exited Avigilon Watcher Thread", LOG_TYPE.ACTIONS)
                     Exit While
                 End If
                 Thread.Sleep(50)
@@ -1208,7 +1208,7 @@ ORDER BY trxdateutc DESC
                 End If
             End While
         Catch ex As Exception
-            MyBase.RaiseLoggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If listener IsNot Nothing Then
                 listener.Stop()
@@ -1275,11 +1275,11 @@ ORDER BY trxdateutc DESC
             End If
             If iAbortCounter Mod 5 = 0 Then
                 If m_bWatcherThreadRunning And m_bSyncThreadRunning Then
-                    MyBase.RaiseLoggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iAbortCounter, LOG_TYPE.LOG_IMPORT_SYNC)
+                    MyBase.RaiseLoggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iAbortCounter, LOG_TYPE.ACTIONS)
                 ElseIf m_bWatcherThreadRunning Then
-                    MyBase.RaiseLoggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iAbortCounter, LOG_TYPE.LOG_IMPORT_SYNC)
+                    MyBase.RaiseLoggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iAbortCounter, LOG_TYPE.ACTIONS)
                 ElseIf m_bSyncThreadRunning Then
-                    MyBase.RaiseLoggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iAbortCounter, LOG_TYPE.LOG_IMPORT_SYNC)
+                    MyBase.RaiseLoggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iAbortCounter, LOG_TYPE.ACTIONS)
                 End If
             End If
             Thread.Sleep(1000)
@@ -1466,7 +1466,7 @@ ORDER BY trxdateutc DESC
                 End If
             ElseIf sEventType = "13" AndAlso (sEventSubType = "plasecIdentity" OrElse sEventSubType = "plasecToken" OrElse sEventSubType = "plasecIdentitybinary") Then 'this is a user/audit event
                 If m_bOverlyVerboseAPIData Then
-                    MyBase.RaiseLoggedEvent("User Audit Event Detected:" & sMsg, LOG_TYPE.LOG_STANDARD)
+                    MyBase.RaiseLoggedEvent("User Audit Event Detected:" & sMsg, LOG_TYPE.INFORMATION)
                 End If
                 Dim sExternalID As String = ""
                 Dim sSourceDN As String = ""
@@ -1507,14 +1507,14 @@ ORDER BY trxdateutc DESC
 
             Else
                 If m_bOverlyVerboseAPIData Then
-                    MyBase.RaiseLoggedEvent("Unknown XML Message Type " & vbCrLf & sMsg & vbCrLf & sMsg, LOG_TYPE.LOG_STANDARD)
+                    MyBase.RaiseLoggedEvent("Unknown XML Message Type " & vbCrLf & sMsg & vbCrLf & sMsg, LOG_TYPE.INFORMATION)
                 End If
                 Return True
             End If
 
         Catch ex As Exception
             bRet = False
-            MyBase.RaiseLoggedEvent("Error Parsing XML Message " & vbCrLf & sMsg & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Parsing XML Message " & vbCrLf & sMsg & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -1544,7 +1544,7 @@ ORDER BY trxdateutc DESC
             End If
         Catch ex As Exception
             bRet = False
-            MyBase.RaiseLoggedEvent("Error Getting Areas:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Getting Areas:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         'Only take action if we were successful
@@ -1646,7 +1646,7 @@ ORDER BY trxdateutc DESC
 
         Catch ex As Exception
             bRet = False
-            MyBase.RaiseLoggedEvent("Error in UpdateRoles:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error in UpdateRoles:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -1948,7 +1948,7 @@ ORDER BY trxdateutc DESC
                         End If
                     Next
                 End If
-                MyBase.RaiseLoggedEvent("Getting Badge/Photo Data for Identity : " & ud.external_id, LOG_TYPE.LOG_STANDARD)
+                MyBase.RaiseLoggedEvent("Getting Badge/Photo Data for Identity : " & ud.external_id, LOG_TYPE.INFORMATION)
                 'This is a Base user object.. lets get this guy's Badge and Picture data
                 Dim sIdentity2 As String = ParseForNamespaceField(ud.external_id, "cn")
                 Dim xdTokens As XmlDocument = GetAvigilonAPIData("/identities/" & sIdentity2 & "/tokens.xml")
@@ -2132,7 +2132,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
                             Next
                         End If
 
-                        MyBase.RaiseLoggedEvent("Getting Badge/Photo Data for Identity (" & iCount & "/" & iTotal & "): " & ud.external_id, LOG_TYPE.LOG_STANDARD)
+                        MyBase.RaiseLoggedEvent("Getting Badge/Photo Data for Identity (" & iCount & "/" & iTotal & "): " & ud.external_id, LOG_TYPE.INFORMATION)
                         lstUsers.Add(ud)
 
                         'This is a Base user object.. lets get this guy's Badge and Picture data
@@ -2165,7 +2165,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
             End If
 
         Catch ex As Exception
-            MyBase.RaiseLoggedEvent("Error in identities sync: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error in identities sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -2240,7 +2240,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
         If xd("modifyTimestamp") IsNot Nothing Then
             ud.external_data = xd("modifyTimestamp").InnerText 'We use this field to query by change date
         Else
-            MyBase.RaiseLoggedEvent("IDENTITY RECORD DID NOT HAVE modifyTimestamp. USING NOW.", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("IDENTITY RECORD DID NOT HAVE modifyTimestamp. USING NOW.", LOG_TYPE.ERROR)
             ud.external_data = Date.UtcNow.ToString("yyyyMMddhhmmss") & "Z"
         End If
 
@@ -2286,7 +2286,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
                 Next
             End If
         Catch ex As Exception
-            MyBase.RaiseLoggedEvent("Failed to set Custom field for user: " & ud.id & ". " & sCustomFieldName & " field may not exist. Please Check AMAG database view columns to verify that field exists", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Failed to set Custom field for user: " & ud.id & ". " & sCustomFieldName & " field may not exist. Please Check AMAG database view columns to verify that field exists", LOG_TYPE.ERROR)
         End Try
 
 
@@ -2531,7 +2531,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
         Dim sLocationOut As String = ""
         If obj Is Nothing Then
             'Not sure what we passed in. Just skip it
-            MyBase.RaiseLoggedEvent("Error Modifying External Record: No data object passed", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Modifying External Record: No data object passed", LOG_TYPE.ERROR)
             Return ACTIVITY_RESULT.INVALID_DATA
 
         End If
@@ -2540,7 +2540,7 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
         'Local Delete Handling
         If eType = UpdateType.DELETE_LOCAL Then
             'We have deleted the record locally already. Just bail as we CANNOT take a locally deleted record and do anything to it and send it remoter
-            MyBase.RaiseLoggedEvent("Error Modifying External Record: Local Deleted Record", LOG_TYPE.LOG_ERROR)
+            MyBase.RaiseLoggedEvent("Error Modifying External Record: Local Deleted Record", LOG_TYPE.ERROR)
             Return ACTIVITY_RESULT.INVALID_DATA
         End If
 

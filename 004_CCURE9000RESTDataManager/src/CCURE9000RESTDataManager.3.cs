@@ -60,7 +60,7 @@ namespace CCURE9000RESTDataManager
         {
             string sErr = "";
             bool ret = false;
-            RaiseLoggedEvent($"Beginning CCURE reconnect attempts...", LOG_TYPE.UPDATE);
+            RaiseLoggedEvent($"Beginning CCURE reconnect attempts...", LOG_TYPE.DEBUG);
             // Retries every 5 seconds with no limit until both the status check and the SignalR
             // restart succeed, so this task only completes once connected.
             while (!ret)
@@ -69,7 +69,7 @@ namespace CCURE9000RESTDataManager
                 ret = GetStatus(ref sErr);
                 if (ret)
                 {
-                    RaiseLoggedEvent($"Connected to CCURE, attempting to reconnect signalR...", LOG_TYPE.UPDATE);
+                    RaiseLoggedEvent($"Connected to CCURE, attempting to reconnect signalR...", LOG_TYPE.DEBUG);
                     ret = StartSignalRConnection(ref sErr);
                 }
             }

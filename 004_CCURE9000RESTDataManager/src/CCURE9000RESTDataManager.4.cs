@@ -28,13 +28,13 @@ namespace CCURE9000RESTDataManager
         /// </summary>
         public override bool UpdateSingleTable(object sender, modDataManagerEnums.LISTS listName, bool bPartial, ref string sErr, ref object oPreviousSyncData)
         {
-            RaiseLoggedEvent($"Starting Single Table Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.LOG_USER_ANALYTICS);
+            RaiseLoggedEvent($"Starting Single Table Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.ACTIONS);
 
             bool bSuccess = BeginSession(ref sErr);
 
             if (bSuccess == false)
             {
-                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR);
 
                 return bSuccess;
             }
@@ -92,7 +92,7 @@ namespace CCURE9000RESTDataManager
                             // instead of skipping them.
                             DateTime dtModifiedFrom_last_modifiedhGroupsUsers = System.DateTime.Now;
                             RaiseLoggedEvent($"Split sync enabled, so pull groups.",
-                                LOG_TYPE.LOG_ANALYTICS);
+                                LOG_TYPE.ACTIONS);
 
                             // Split sync pulls assignments one clearance at a time, so the full
                             // clearance list is fetched first, never partial, so every group is
@@ -168,7 +168,7 @@ namespace CCURE9000RESTDataManager
                             // again taken before the first request.
                             DateTime dtModifiedFrom_last_modifiedhGroupReaders = System.DateTime.Now;
                             RaiseLoggedEvent($"Split sync enabled, so pull groups.",
-                                LOG_TYPE.LOG_ANALYTICS);
+                                LOG_TYPE.ACTIONS);
 
                             bSuccess = UpdateGeneric("Clearance", "groups",
                                                       new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
@@ -229,7 +229,7 @@ namespace CCURE9000RESTDataManager
                             // guarded by bSuccess, which the session check has already made true.
                             DateTime dtModifiedFrom_last_modifiedhGroupZones = System.DateTime.Now;
                             RaiseLoggedEvent($"Split sync enabled, so pull groups.",
-                                LOG_TYPE.LOG_ANALYTICS);
+                                LOG_TYPE.ACTIONS);
 
                             if (bSuccess)
                             {
@@ -345,7 +345,7 @@ namespace CCURE9000RESTDataManager
                         else
                         {
                             RaiseLoggedEvent($"Not pulling pictures, must change in data manager settings.",
-                                            LOG_TYPE.LOG_ANALYTICS);
+                                            LOG_TYPE.ACTIONS);
                         }
                         #endregion
                         break;
@@ -373,7 +373,7 @@ namespace CCURE9000RESTDataManager
                         #endregion
                         break;
                     default:
-                        RaiseLoggedEvent($"Custom Table Sync Not Supported for {listName}", LOG_TYPE.ERROR_MSG);
+                        RaiseLoggedEvent($"Custom Table Sync Not Supported for {listName}", LOG_TYPE.ERROR);
                         break;
                 }
 
@@ -381,7 +381,7 @@ namespace CCURE9000RESTDataManager
                 // exception text in front of any earlier error.
                 if (!bSuccess)
                 {
-                    RaiseLoggedEvent($"Single Table Sync failure due to error: {sErr}", LOG_TYPE.ERROR_MSG);
+                    RaiseLoggedEvent($"Single Table Sync failure due to error: {sErr}", LOG_TYPE.ERROR);
                 }
             }
             catch (Exception ex)
@@ -389,7 +389,7 @@ namespace CCURE9000RESTDataManager
                 // The exception text is limited by the count given to GetExceptionText. The
                 // caller's sErr is replaced by this combined message.
                 sErr = $"Single Table Sync failure due to error: {modGeneral.GetExceptionText(ex, 25)}\n{sErr}";
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR);
             }
 
             return bSuccess;
@@ -402,14 +402,14 @@ namespace CCURE9000RESTDataManager
         /// </summary>
         public override bool UpdatePartialTables(object sender)
         {
-            RaiseLoggedEvent($"Starting Partial Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.LOG_USER_ANALYTICS);
+            RaiseLoggedEvent($"Starting Partial Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.ACTIONS);
 
             string sErr = "";
             bool bSuccess = BeginSession(ref sErr);
 
             if (bSuccess == false)
             {
-                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR);
 
                 return bSuccess;
             }
@@ -506,17 +506,17 @@ namespace CCURE9000RESTDataManager
 
                 if (bSuccess)
                 {
-                    RaiseLoggedEvent($"Partial Sync Success", LOG_TYPE.LOG_USER_ANALYTICS);
+                    RaiseLoggedEvent($"Partial Sync Success", LOG_TYPE.ACTIONS);
                 }
                 else
                 {
-                    RaiseLoggedEvent($"Partial Sync Failure: {sErr}", LOG_TYPE.ERROR_MSG);
+                    RaiseLoggedEvent($"Partial Sync Failure: {sErr}", LOG_TYPE.ERROR);
                 }
             }
             catch (Exception ex)
             {
                 sErr = $"Partial Sync failure due to error: {modGeneral.GetExceptionText(ex, 25)}\n{sErr}";
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR);
             }
 
             return bSuccess;
@@ -529,14 +529,14 @@ namespace CCURE9000RESTDataManager
         /// </summary>
         public override bool UpdateTables(object sender)
         {
-            RaiseLoggedEvent($"Starting Full Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.LOG_USER_ANALYTICS);
+            RaiseLoggedEvent($"Starting Full Sync: {DateTime.Now.ToLongTimeString()}", LOG_TYPE.ACTIONS);
 
             string sErr = "";
             bool bSuccess = BeginSession(ref sErr);
 
             if (bSuccess == false)
             {
-                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent($"Unable to connect to CCURE due to error: {sErr}", LOG_TYPE.ERROR);
 
                 return bSuccess;
             }
@@ -628,17 +628,17 @@ namespace CCURE9000RESTDataManager
 
                 if (bSuccess)
                 {
-                    RaiseLoggedEvent($"Full Sync Success", LOG_TYPE.LOG_USER_ANALYTICS);
+                    RaiseLoggedEvent($"Full Sync Success", LOG_TYPE.ACTIONS);
                 }
                 else
                 {
-                    RaiseLoggedEvent($"Full Sync Failure: {sErr}", LOG_TYPE.ERROR_MSG);
+                    RaiseLoggedEvent($"Full Sync Failure: {sErr}", LOG_TYPE.ERROR);
                 }
             }
             catch (Exception ex)
             {
                 sErr = $"Full Sync failure due to error: {modGeneral.GetExceptionText(ex, 25)}\n{sErr}";
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR_MSG);
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR);
             }
 
             return bSuccess;
@@ -678,7 +678,7 @@ namespace CCURE9000RESTDataManager
             else if (singleSync)
             {
                 RaiseLoggedEvent($"Companies currently not being pulled. Change in data manager settings.",
-                            LOG_TYPE.LOG_ANALYTICS);
+                            LOG_TYPE.ACTIONS);
             }
 
             return bSuccess;

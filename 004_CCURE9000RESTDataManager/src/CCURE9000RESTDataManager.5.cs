@@ -27,11 +27,11 @@ namespace CCURE9000RESTDataManager
 
             if (m_bPullOccupancy == false)
             {
-                RaiseLoggedEvent("Not pulling occupancy, change in sync options.", LOG_TYPE.DETAILED);
+                RaiseLoggedEvent("Not pulling occupancy, change in sync options.", LOG_TYPE.VERBOSE);
                 return false;
             }
 
-            RaiseLoggedEvent("Starting Occupancy Sync. " + DateTime.Now.ToLongTimeString(), LOG_TYPE.START);
+            RaiseLoggedEvent("Starting Occupancy Sync. " + DateTime.Now.ToLongTimeString(), LOG_TYPE.ACTIONS);
 
             string sErr = "";
             bool bRet = BeginSession(ref sErr);
@@ -116,7 +116,7 @@ namespace CCURE9000RESTDataManager
 
                 if (bRet)
                 {
-                    RaiseLoggedEvent("Occupancy Sync Success.", LOG_TYPE.START);
+                    RaiseLoggedEvent("Occupancy Sync Success.", LOG_TYPE.ACTIONS);
                     RaiseTableStateChangedFromDataManager("last_occupancy_sync", dLatestAccess.ToString());
                     m_htSettings["last_occupancy_sync"] = dLatestAccess.ToString();
                 }
@@ -199,7 +199,7 @@ namespace CCURE9000RESTDataManager
                     lstMainData.AddRange(lstDBData);
                     lstDBData.Clear();
                     progress = ((double)page / (double)pages) * 100.00;
-                    RaiseLoggedEvent("User Sync Progress: " + ((int)progress).ToString() + "%", LOG_TYPE.DETAILED);
+                    RaiseLoggedEvent("User Sync Progress: " + ((int)progress).ToString() + "%", LOG_TYPE.VERBOSE);
                     page++;
                 }
                 else
@@ -256,7 +256,7 @@ namespace CCURE9000RESTDataManager
                 //Mark all users per clearance group for default clearance
                 if ((String.IsNullOrEmpty(m_sClearanceGroup) == false) & (m_iDefaultClearanceProfileID != -1))
                 {
-                    RaiseLoggedEvent("Updating Default Clearances Profiles", LOG_TYPE.START);
+                    RaiseLoggedEvent("Updating Default Clearances Profiles", LOG_TYPE.ACTIONS);
                     string strIDsQuery = "select distinct users.id From users inner join groups_users gu on gu.user_id = users.id " +
                      "inner join groups g on g.id = gu.group_id where g.name='" + m_sClearanceGroup.Replace("'", "''") + "' and gu.deleted_at IS NULL AND users.deleted_at IS NULL" +
                      " and g.deleted_at IS NULL AND users.external_id is not null AND gu.external_id IS NOT NULL AND g.external_id IS NOT NULL";
@@ -288,7 +288,7 @@ namespace CCURE9000RESTDataManager
 
                         int iUpd = g_dbConn.ExecuteNonQuery(ref sqlQuery, ref sErr);
 
-                        RaiseLoggedEvent("Updated " + iUpd.ToString() + " Clearances Profiles", LOG_TYPE.START);
+                        RaiseLoggedEvent("Updated " + iUpd.ToString() + " Clearances Profiles", LOG_TYPE.ACTIONS);
                     }
 
                     //Remove Default Clearance from users not in clearance group based on last sync and do not touch ones with different clearance options
@@ -304,7 +304,7 @@ namespace CCURE9000RESTDataManager
 
                     int iR = g_dbConn.ExecuteNonQuery(ref sqlQueryR, ref sErr);
 
-                    RaiseLoggedEvent("Removed " + iR.ToString() + " Clearances Profiles", LOG_TYPE.START);
+                    RaiseLoggedEvent("Removed " + iR.ToString() + " Clearances Profiles", LOG_TYPE.ACTIONS);
 
                 }
 
@@ -515,9 +515,9 @@ namespace CCURE9000RESTDataManager
 
                         progress = ((double)page / (double)pages) * 100.00;
                         if(groupId == null)
-                            RaiseLoggedEvent(XPETableName.ToUpper() + " Sync Progress: " + ((int)progress).ToString() + "%", LOG_TYPE.DETAILED);
+                            RaiseLoggedEvent(XPETableName.ToUpper() + " Sync Progress: " + ((int)progress).ToString() + "%", LOG_TYPE.VERBOSE);
                         else
-                            RaiseLoggedEvent(XPETableName.ToUpper() + " Sync Progress for Group " + groupId + ": " + ((int)progress).ToString() + "%", LOG_TYPE.DETAILED);
+                            RaiseLoggedEvent(XPETableName.ToUpper() + " Sync Progress for Group " + groupId + ": " + ((int)progress).ToString() + "%", LOG_TYPE.VERBOSE);
                         page++;
                     }
                     else

@@ -550,7 +550,7 @@ namespace CCURE9000RESTDataManager
                     isEntry = modGeneral.NullToInteger(r["zone_2_id"], INVALID_ID) == obj.zone_end_id;
                     if (isEntry || obj.GetType() == typeof(VerifyActivityData))
                     {
-                        reader = modGeneral.NullToInt(r["external_entry_reader_id"], INVALID_ID);
+                        reader = modGeneral.NullToInteger(r["external_entry_reader_id"], INVALID_ID);
                     }
                     else
                     {

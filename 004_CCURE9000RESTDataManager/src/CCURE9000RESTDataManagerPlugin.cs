@@ -46,7 +46,7 @@ namespace CCURE9000RESTDataManager
             {
                 // Exceptions are logged and not rethrown, so one bad notification does not break
                 // the receive callback.
-                RaiseLoggedEvent("Exception in Software event received: " + modGeneral.GetExceptionText(ex), LOG_TYPE.ERR_LOG);
+                RaiseLoggedEvent("Exception in Software event received: " + modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR);
             }
         }
 
@@ -61,7 +61,7 @@ namespace CCURE9000RESTDataManager
 
             if (!success)
             {
-                RaiseLoggedEvent("Not connected so unable to register SignalR notifications", LOG_TYPE.ERR_LOG);
+                RaiseLoggedEvent("Not connected so unable to register SignalR notifications", LOG_TYPE.ERROR);
                 return false;
             }
 
@@ -102,7 +102,7 @@ namespace CCURE9000RESTDataManager
                 catch (Exception ex)
                 {
                     sErr = sErr + ex.Message + "\n";
-                    RaiseLoggedEvent("Unable to get live updates from CCURE, " + sErr, LOG_TYPE.ERR_LOG);
+                    RaiseLoggedEvent("Unable to get live updates from CCURE, " + sErr, LOG_TYPE.ERROR);
                 }
             }
             // Success needs both a connected hub and empty error text; any message collected above
@@ -114,7 +114,7 @@ namespace CCURE9000RESTDataManager
             else
             {
                 success = false;
-                RaiseLoggedEvent("Unable to get live updates from CCURE, " + sErr, LOG_TYPE.ERR_LOG);
+                RaiseLoggedEvent("Unable to get live updates from CCURE, " + sErr, LOG_TYPE.ERROR);
             }
             return success;
         }
@@ -131,7 +131,7 @@ namespace CCURE9000RESTDataManager
             sDetails += "\nHubException SignalR Error with Status Code: " + StatusCode.ToString() +
                         " and Response Body: " + bodyResponse;
 
-            RaiseLoggedEvent(sDetails, LOG_TYPE.ERR_LOG);
+            RaiseLoggedEvent(sDetails, LOG_TYPE.ERROR);
         }
 
         #endregion SignalR

@@ -84,14 +84,14 @@ Public Class ProwatchDTUDataManager
                 Dim lstFields = modDataManagerTypeHelper.GetFieldsForDataType(GetType(PwDtuServiceReference.PwBadge), True, True)
 
                 Try
-                    RaiseLoggedEvent("Grabbing First Badge to get Custom Fields ", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                    RaiseLoggedEvent("Grabbing First Badge to get Custom Fields ", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     Dim lstFilters As New List(Of PwDtuServiceReference.PwFilterBadge)
                     Dim lstSorts As New List(Of PwDtuServiceReference.PwSortBadge)
                     Dim result As PwDtuServiceReference.PwStatusQueryBadges = PwDtuServiceClientInstance.QueryBadgesPaging(1, 1, lstFilters.ToArray, lstSorts.ToArray, True)
 
                     If result.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Success Then
                         If result.Badges IsNot Nothing AndAlso result.Badges.Count() = 0 Then
-                            RaiseLoggedEvent("No Badge Records!", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("No Badge Records!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         Else
                             For Each cf In result.Badges(0).CustomBadgeFields
                                 lstFields.Add(cf.ColumnName)
@@ -365,7 +365,7 @@ Public Class ProwatchDTUDataManager
             bRet = RunAuditLogEventForProwatch(eventObj, conn, trans, lst, sErr)
         End If
         If bRet = False Then
-            RaiseLoggedEvent("Error Processing Software Event:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Processing Software Event:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End If
         Return bRet
     End Function
@@ -388,10 +388,10 @@ Public Class ProwatchDTUDataManager
                 bRet = RunAuditLogEventForProwatch(obj, conn, Nothing, lBaseData, sErr)
             End If
             If bRet = False Then
-                RaiseLoggedEvent("Error Processing Software Event: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Processing Software Event: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in ProcessSoftwareEvent: " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Exception in ProcessSoftwareEvent: " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -467,7 +467,7 @@ Public Class ProwatchDTUDataManager
     ''' </summary>
     Private Sub FillUserLookupDictionary(conn As Data.Common.DbConnection, trans As Data.Common.DbTransaction)
 
-        RaiseLoggedEvent("Filling User Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+        RaiseLoggedEvent("Filling User Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim ht As Hashtable = GetTableMappingsIntoHashTable("users", "external_id", False, conn, trans)
 
         m_dicUserLookup.Clear()
@@ -477,7 +477,7 @@ Public Class ProwatchDTUDataManager
     End Sub
     Private Sub FillGroupLookupDictionary(conn As Data.Common.DbConnection, trans As Data.Common.DbTransaction)
 
-        RaiseLoggedEvent("Filling Groups Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+        RaiseLoggedEvent("Filling Groups Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim ht As Hashtable = GetTableMappingsIntoHashTable("groups", "external_id", False, conn, trans)
 
         m_dicGroupLookup.Clear()
@@ -489,7 +489,7 @@ Public Class ProwatchDTUDataManager
     End Sub
     Private Sub FillBadgeTypesLookupDictionary(conn As Data.Common.DbConnection, trans As Data.Common.DbTransaction)
 
-        RaiseLoggedEvent("Filling Badge Types Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+        RaiseLoggedEvent("Filling Badge Types Lookup Table", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim ht As Hashtable = GetTableMappingsIntoHashTable("badge_types", "external_id", False, conn, trans)
 
         m_dicBadgeTypes.Clear()
@@ -578,14 +578,14 @@ Public Class ProwatchDTUDataManager
 
             Dim dtLocalReaders = g_dbConn.GetDataTableBySQL("SELECT * from readers where deleted_at IS NULL AND (external_data = @hardware_id) ", lstSearchParams, conn, trans, sErr)
             If dtLocalReaders Is Nothing Then
-                RaiseLoggedEvent("Error Pulling Reader for Event: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Pulling Reader for Event: " & sErr, Logging.LOG_TYPE.ERROR)
                 sErr = "Error Pulling Reader for Event: " & sErr
                 Return False
             End If
             ' A HardwareID with no local reader is not an error. It returns True so that the
             ' queued event counts as handled and is dropped.
             If dtLocalReaders.Rows.Count = 0 Then
-                RaiseLoggedEvent("No Reader Found for Event" & vbNewLine & EventHelper.EventToString(evtObject), Logging.LOG_TYPE.LOG_DEBUG_3)
+                RaiseLoggedEvent("No Reader Found for Event" & vbNewLine & EventHelper.EventToString(evtObject), Logging.LOG_TYPE.DEBUG)
                 sErr = "No Reader Found for Event" & vbNewLine & EventHelper.EventToString(evtObject)
                 Return True
             End If
@@ -598,7 +598,7 @@ Public Class ProwatchDTUDataManager
 deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data IS NOT NULL AND paired_external_data=@hardware_id))",
                                                           lstSearchParams2, conn, trans, sErr)
             If dtLocalDoors Is Nothing Then
-                RaiseLoggedEvent("Error Pulling Door for Event: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Pulling Door for Event: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
             ' No door carries this HardwareID, so try the doors whose entry or exit reader column
@@ -610,16 +610,16 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                                           & " OR external_exit_reader_id=" & iReaderID & ")", conn, trans, sErr)
 
                 If dtLocalDoors Is Nothing Then
-                    RaiseLoggedEvent("Error Pulling Door based on external reader_id for Event: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Pulling Door based on external reader_id for Event: " & sErr, Logging.LOG_TYPE.ERROR)
                     Return False
                 End If
                 If dtLocalDoors.Rows.Count = 0 Then
                     If Not m_bPullOccupancy Then
-                        RaiseLoggedEvent("Can't Retrieve Door for Event: " & sErr, Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Can't Retrieve Door for Event: " & sErr, Logging.LOG_TYPE.DEBUG)
                     End If
                     bNoDoorFound = True
                 Else
-                    RaiseLoggedEvent("External Reader is Mapped to Local Door", Logging.LOG_TYPE.LOG_DEBUG_3)
+                    RaiseLoggedEvent("External Reader is Mapped to Local Door", Logging.LOG_TYPE.DEBUG)
                 End If
             End If
             If Not bNoDoorFound Then
@@ -729,12 +729,12 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             If currentLastZoneObject.current_zone_id > 0 Then
                 sMsg &= "Zone: " & CStr(currentLastZoneObject.current_zone_id) & vbNewLine
             End If
-            RaiseLoggedEvent(sMsg, Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent(sMsg, Logging.LOG_TYPE.DEBUG)
 
         Catch ex As Exception
             bRet = False
             RaiseLoggedEvent("Error in RunSoftwareEventForProwatch: " & vbNewLine &
-                             modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+                             modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -765,7 +765,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             Catch ex As Exception
                 bRet = False
                 RaiseLoggedEvent("Error in RunAuditLogEventForProwatch" & vbNewLine &
-                                 modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+                                 modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 
             End Try
         End If
@@ -931,18 +931,18 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
                 If m_bEnableMSMQ Then
                     If Not InsertSoftwareEventObjectIntoMessageQueue(al, sErr) Then
-                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 Else
                     If Not InsertSoftwareEventObjectIntoDatabase(al, modDataManagerEnums.LISTS.AUDITLOG, False, sErr) Then
-                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 End If
 
 
             Catch ex As Exception
 
-                RaiseLoggedEvent("Error during insert software event into queue- " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error during insert software event into queue- " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
 
             End Try
 
@@ -959,19 +959,19 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Dim sErr As String = ""
 
         If Not m_lstEventTypes.Contains(p.EventCode.ToString) Then
-            RaiseLoggedEvent("Prowatch Event Code Skipped: " & p.EventCode & vbNewLine & EventHelper.EventToString(p) & vbNewLine, Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Prowatch Event Code Skipped: " & p.EventCode & vbNewLine & EventHelper.EventToString(p) & vbNewLine, Logging.LOG_TYPE.DEBUG)
             Return
         Else
-            RaiseLoggedEvent("Prowatch Event Received: " & vbNewLine & EventHelper.EventToString(p) & vbNewLine, Logging.LOG_TYPE.LOG_DEBUG_2)
+            RaiseLoggedEvent("Prowatch Event Received: " & vbNewLine & EventHelper.EventToString(p) & vbNewLine, Logging.LOG_TYPE.DEBUG)
         End If
 
         If m_bEnableMSMQ Then
             If Not InsertSoftwareEventObjectIntoMessageQueue(p, sErr) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
             End If
         Else
             If Not InsertSoftwareEventObjectIntoDatabase(p, modDataManagerEnums.LISTS.SOFTWARE_EVENTS, True, sErr) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
             End If
         End If
 
@@ -982,7 +982,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
     ''' </summary>
     Public Overrides Sub StartWatchingTables()
         If (Not m_bActivitiesFromDM) AndAlso (m_bPullOccupancy = False) Then
-            RaiseLoggedEvent("Prowatch DM Needs to Pull Occupancy or Activites to Watch Tables", Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Prowatch DM Needs to Pull Occupancy or Activites to Watch Tables", Logging.LOG_TYPE.ERROR)
             Return
         End If
 
@@ -1012,12 +1012,12 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             End If
 
             Dim sUrl As String = $"{sSignalREventsPrefix}{m_sServerIP}:{m_sSignalREventsPort}/pwevents"
-            RaiseLoggedEvent($"Starting up SignalR Event Subscription at {sUrl}", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_INFO)
+            RaiseLoggedEvent($"Starting up SignalR Event Subscription at {sUrl}", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
             eventSubscription = New ProwatchEventSubscription(sUrl, m_sSignalREventsUser, m_sSignalREventsWorkstation, AddressOf RaiseLoggedEvent, m_bTraceSignalREvents)
             AddHandler eventSubscription.OnProwatchEvent, AddressOf OnProwatchEvent
             eventSubscription.Subscribe()
         Catch ex As Exception
-            RaiseLoggedEvent($"Error Starting up SignalR:{modGeneral.GetExceptionText(ex)}", Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent($"Error Starting up SignalR:{modGeneral.GetExceptionText(ex)}", Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Public Overrides Sub StopWatchingTables()
@@ -1039,13 +1039,13 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
             Dim sDataChangeUrl As String = $"{sDataChangePrefix}{m_sServerIP}:{m_sSignalRDataChangePort}/PWDataService"
 
-            RaiseLoggedEvent($"Starting SignalR Data Change Connection to {sDataChangeUrl}", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent($"Starting SignalR Data Change Connection to {sDataChangeUrl}", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             dataChangeSubscription = New ProwatchDataChangeSubscription(sDataChangeUrl, m_sSignalRDataChangeUserName, AddressOf RaiseLoggedEvent, m_bTraceSignalRDataChange)
             AddHandler dataChangeSubscription.OnAuditLogDataChange, AddressOf OnAuditLogDataChange
 
             dataChangeSubscription.Subscribe()
         Catch ex As Exception
-            RaiseLoggedEvent($"Error Starting up SignalR:{modGeneral.GetExceptionText(ex)}", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent($"Error Starting up SignalR:{modGeneral.GetExceptionText(ex)}", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Sub StopSignalREventsSubscription()
@@ -1209,7 +1209,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                      "Reader HWID: " & sScopedReaderHWID & vbNewLine &
                      "timestamp: " & CStr(obj.timestamp) & vbNewLine &
                      "transCode: " & CStr(xpeReader.EventType) & vbNewLine &
-                     "transType: " & xpeReader.EventType.ToString, Logging.LOG_TYPE.LOG_DEBUG_3)
+                     "transType: " & xpeReader.EventType.ToString, Logging.LOG_TYPE.DEBUG)
             Dim sEventMessage = "Sending IssueReaderEvent Activity Via API: " & vbNewLine &
                     "badge: " & obj.badge_no & vbNewLine &
                     "Reader ID: " & sHWID & vbNewLine &
@@ -1265,16 +1265,16 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
     ''' </summary>
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
 
-        RaiseLoggedEvent("UpdateActivities ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdateActivities ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean = False
         Dim sError As String = ""
         If m_bActivitiesFromDM Then
             bSuccess = UpdateOccupancyFromPW(sError)
             If Not bSuccess Then
-                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sError, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sError, Logging.LOG_TYPE.ERROR)
             End If
         End If
-        RaiseLoggedEvent("UpdateActivities ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdateActivities ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
         Return bSuccess
     End Function
@@ -1285,14 +1285,14 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         If m_bPullOccupancy Then
             bSuccess = UpdateOccupancyFromPW(sError)
             If Not bSuccess Then
-                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sError, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sError, Logging.LOG_TYPE.ERROR)
             End If
         End If
         Return bSuccess
     End Function
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("UpdatePartialTables ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdatePartialTables ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean = True
 
         Dim sError As String = ""
@@ -1312,17 +1312,17 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             If bSuccess Then bSuccess = UpdateUserPartialInfo(sError)
             If Not bSuccess Then
                 RaiseLoggedEvent("Error During Partial Sync:" & vbNewLine &
-                                sError, Logging.LOG_TYPE.LOG_ERROR)
+                                sError, Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in UpdateTables:" & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in UpdateTables:" & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
-        RaiseLoggedEvent("UpdatePartialTables ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdatePartialTables ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
-        RaiseLoggedEvent("UpdateTables ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdateTables ProwatchDTU Start", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean = True
 
 
@@ -1342,13 +1342,13 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             If bSuccess AndAlso m_bPicturesOutsideUsers Then bSuccess = UpdatePictures("", sError)
 
             If Not bSuccess Then
-                RaiseLoggedEvent("Error in UpdateTables for Prowatch DTU: " & sError, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error in UpdateTables for Prowatch DTU: " & sError, Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in UpdateTables:" & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in UpdateTables:" & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
 
-        RaiseLoggedEvent("UpdateTables ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("UpdateTables ProwatchDTU Stop", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Return bSuccess
 
     End Function
@@ -1425,7 +1425,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             conn.Open()
 
             'Fill the Lookup tables
-            RaiseLoggedEvent("Filling Lookup Tables for readers and doors ", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Filling Lookup Tables for readers and doors ", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim dtReaders = g_dbConn.GetDataRowsBySQL("SELECT * from readers where " & NonNullExternalIDForThisPrefix() & " and deleted_at IS NULL", conn, Nothing, sErr)
             If dtReaders IsNot Nothing Then
                 For Each dr As DataRow In dtReaders
@@ -1451,7 +1451,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 If dtActivityZones.Count > 0 Then
                     For Each dr As DataRow In dtActivityZones
                         'For each area, get the list of users/readers.
-                        RaiseLoggedEvent("Getting Area Occupants for AreaID: " & NullToString(dr.Item("external_id"), ""), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Getting Area Occupants for AreaID: " & NullToString(dr.Item("external_id"), ""), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         ' The server knows the area by its own id, so the DM prefix is removed
                         ' first.
                         Dim resultAreaOccupants As PwDtuServiceReference.PwStatusGetAreaOcc = PwDtuServiceClientInstance.GetAreaOccupants(RemoveDMPrefix(NullToString(dr.Item("external_id"), "")))
@@ -1473,7 +1473,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                         sLogDebugMsg.AppendLine("Area.Description:" & userOccupied.Area.Description)
                                         sLogDebugMsg.AppendLine("Area.AreaID:" & userOccupied.Area.AreaID)
                                     End If
-                                    RaiseLoggedEvent(sLogDebugMsg.ToString, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                    RaiseLoggedEvent(sLogDebugMsg.ToString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                                 End If
                                 ' The occupant is still listed with id -1. Their badge id is kept
                                 ' so that the cardholder can be pulled after the loop.
@@ -1481,7 +1481,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                 If iUserID <= 0 Then
                                     lstBadgesToPull.Add(userOccupied.BadgeID)
                                     If m_bDebugOccupancy Then
-                                        RaiseLoggedEvent("BadgeID Not found in XPE:" & userOccupied.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                        RaiseLoggedEvent("BadgeID Not found in XPE:" & userOccupied.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                                     End If
                                 End If
 
@@ -1583,7 +1583,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
                 Catch ex As Exception
                     RaiseLoggedEvent("Error Mapping Zones for Badges " & vbNewLine &
-                                     modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+                                     modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
                     bRet = False
                 End Try
 
@@ -1619,7 +1619,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
         While (bRepeat)
             ' The number logged is the end offset of the page. For example, page 2 logs 100.
-            RaiseLoggedEvent("Getting " & CStr(iPageSize) & " BadgesBlobs " & CStr(iCurrentPage * iPageSize), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+            RaiseLoggedEvent("Getting " & CStr(iPageSize) & " BadgesBlobs " & CStr(iCurrentPage * iPageSize), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim result As PwDtuServiceReference.PwStatusGetBadgeBlobs = PwDtuServiceClientInstance.GetBadgesBlobs(iPageSize, iCurrentPage)
 
             If result.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Success AndAlso result.BadgeBlobs IsNot Nothing Then
@@ -1699,7 +1699,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 'Good practice To check failed status
                 If resultGetAllLogDevices.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Success Then
                     If resultGetAllLogDevices.LogDevices IsNot Nothing Then
-                        RaiseLoggedEvent("Returned " & CStr(resultGetAllLogDevices.LogDevices.Length) & " Devices", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Returned " & CStr(resultGetAllLogDevices.LogDevices.Length) & " Devices", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
                         For Each ld As PwDtuServiceReference.PwLogDev In resultGetAllLogDevices.LogDevices
                             'Apply name filter
@@ -1730,15 +1730,15 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
 
             If bReturn = False Then
-                RaiseLoggedEvent("Failed to get reader Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+                RaiseLoggedEvent("Failed to get reader Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
                 bReturn = False
                 Exit For
             Else
                 Try
-                    RaiseLoggedEvent("Processing PWLogDev: " & CStr(lstReaders_DataService_LogDevice.Count), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+                    RaiseLoggedEvent("Processing PWLogDev: " & CStr(lstReaders_DataService_LogDevice.Count), Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                     For Each ld In lstReaders_DataService_LogDevice
                         If m_bDebugLogDevInfo Then
-                            RaiseLoggedEvent(PrintLogDev(ld), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent(PrintLogDev(ld), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         End If
                         Dim lstReaderData As List(Of BaseData) = MapProwatchDTUReader(ld)
                         If lstReaderData IsNot Nothing AndAlso lstReaderData.Count > 0 Then
@@ -1748,10 +1748,10 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         End If
                     Next
 
-                    RaiseLoggedEvent(CStr(lstReaders.Count) & " PWLogDev Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+                    RaiseLoggedEvent(CStr(lstReaders.Count) & " PWLogDev Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     bReturn = True
                 Catch ex As Exception
-                    RaiseLoggedEvent("Error downloading PWLogDev " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error downloading PWLogDev " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                     bReturn = False
                     Exit For
                 End Try
@@ -1873,7 +1873,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
         If bReturn = False Then
             'Do NOT remove all rows from DB that are existing - Just exit the routine.
-            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
         Else
             For Each bt In lstClearCodes
                 Dim o = MapProwatchDTUGroup(bt)
@@ -1914,7 +1914,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
             bReturn = True
         Catch ex As Exception
-            RaiseLoggedEvent("Error mapping PwClearCodeLD " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error mapping PwClearCodeLD " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -1954,7 +1954,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
             group.name = pw.Description
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Mapping PW DTU Group: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in Mapping PW DTU Group: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             Return Nothing
         End Try
 
@@ -2017,7 +2017,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End Try
 
         If Not bSuccess Then
-            RaiseLoggedEvent("Failed to get company " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+            RaiseLoggedEvent("Failed to get company " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
         Else
             Try
                 For Each pwCompany In lstPWCompanies
@@ -2026,10 +2026,10 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         lstCompanies.Add(o)
                     End If
                 Next
-                RaiseLoggedEvent(CStr(lstCompanies.Count) & " PWCompany Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+                RaiseLoggedEvent(CStr(lstCompanies.Count) & " PWCompany Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 bSuccess = True
             Catch ex As Exception
-                RaiseLoggedEvent("Error downloading PWCompany " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error downloading PWCompany " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
         End If
 
@@ -2220,7 +2220,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End Try
 
         If Not bSuccess Then
-            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
         Else
             Try
                 For Each pwArea In lstPWZones
@@ -2231,10 +2231,10 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     End If
                 Next
 
-                RaiseLoggedEvent(CStr(lstZones.Count) & " PWArea Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+                RaiseLoggedEvent(CStr(lstZones.Count) & " PWArea Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 bSuccess = True
             Catch ex As Exception
-                RaiseLoggedEvent("Error downloading PWArea " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error downloading PWArea " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
         End If
 
@@ -2269,7 +2269,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Dim lstReaders As New List(Of ReaderData)
 
         Try
-            RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             ' The door mapper needs local reader ids, so readers are read from the database rather
             ' than from the server.
             Dim dtReaders = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", Nothing, Nothing, "")
@@ -2279,7 +2279,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 Next
             End If
 
-            RaiseLoggedEvent("Calling GetAreas(True) on DTU API", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Calling GetAreas(True) on DTU API", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             ' GetAreas(True) is used here because LogDevs are read below, whereas UpdateZones
             ' passes False and reads no LogDevs.
             Dim resultGetAreas As PwDtuServiceReference.PwStatusGetAreas = PwDtuServiceClientInstance().GetAreas(True)
@@ -2303,7 +2303,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End Try
 
         If Not bSuccess Then
-            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
         Else
             Try
                 Dim htZones As Hashtable = GetTableMappingsIntoHashTable("zones", "external_id", False, Nothing, Nothing)
@@ -2313,7 +2313,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
                         For Each ld As PwDtuServiceReference.PwAreaLogDev In pwArea.LogDevs
                             If m_bDebugLogDevInfo Then
-                                RaiseLoggedEvent("AreaLogDev: " & PrintAreaLogDev(ld), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("AreaLogDev: " & PrintAreaLogDev(ld), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             'Map with the local dictionary
                             Dim blnFound As Boolean = False
@@ -2325,11 +2325,11 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     End If
                 Next
 
-                RaiseLoggedEvent(CStr(lstDoors.Count) & " PWArea.LogDevs as Doors Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+                RaiseLoggedEvent(CStr(lstDoors.Count) & " PWArea.LogDevs as Doors Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 bSuccess = True
             Catch ex As Exception
                 RaiseLoggedEvent("Error downloading PWArea.LogDevs as Doors " & vbNewLine &
-                                 modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                                 modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                 bSuccess = False
             End Try
         End If
@@ -2529,7 +2529,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
         If Not bSuccess Then
             'Do NOT remove all rows from DB that are existing - Just exit the routine.
-            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
+            RaiseLoggedEvent("Failed to get badge Types " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING) ''I don't think this should be a LOG_ERROR for our purposes.
         Else
             Try
                 For Each pwBadgeType In lstPWBadgeTypes
@@ -2539,10 +2539,10 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     End If
                 Next
 
-                RaiseLoggedEvent(CStr(lstBadgeTypes.Count) & " PWBadge Types Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+                RaiseLoggedEvent(CStr(lstBadgeTypes.Count) & " PWBadge Types Added " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 bSuccess = True
             Catch ex As Exception
-                RaiseLoggedEvent("Error downloading PWBadge Types " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error downloading PWBadge Types " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
         End If
 
@@ -2594,7 +2594,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         ' invalid is empty for a null status or status 0, and holds the status name otherwise.
         ' Group memberships are built only for cards whose invalid is empty.
         If pw.CardStatus Is Nothing Then
-            RaiseLoggedEvent("Card Status Was Null for " & pw.CardNumber, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Card Status Was Null for " & pw.CardNumber, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             badge.invalid = ""
         ElseIf CInt(pw.CardStatus) = 0 Then
             badge.invalid = ""
@@ -2610,7 +2610,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             badge.external_data_2 = pw.CardType.BadgeTypeID
 
         Else
-            RaiseLoggedEvent("Card - CardType Was Null for " & pw.CardNumber, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Card - CardType Was Null for " & pw.CardNumber, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         End If
         Return badge
     End Function
@@ -2637,7 +2637,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End If
 
         If pw.BadgeID Is Nothing Then
-            RaiseLoggedEvent("Badge ID Was Empty!", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Badge ID Was Empty!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Return False
         End If
 
@@ -2701,13 +2701,13 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             For Each Card In pw.Cards
 
                 If Card Is Nothing Then
-                    RaiseLoggedEvent("Single Card Was NULL!", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                    RaiseLoggedEvent("Single Card Was NULL!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     Continue For
 
                 End If
 
                 If Card.CardNumber Is Nothing OrElse Card.CardNumber = "" Then
-                    RaiseLoggedEvent("Single Card NUMBER was NULL!", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                    RaiseLoggedEvent("Single Card NUMBER was NULL!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     Continue For
                 End If
                 ' Cards whose number starts with the exclude filter are skipped, even when no
@@ -2732,19 +2732,19 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     ' external_data_2 keeps the code id for the later group-id lookup.
                     For Each clearanceCode In Card.ClearanceCodes
                         If clearanceCode Is Nothing Then
-                            RaiseLoggedEvent("Card ClearanceCode is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("Card ClearanceCode is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             Continue For
                         End If
                         If clearanceCode.ClearCode Is Nothing OrElse String.IsNullOrEmpty(clearanceCode.ClearCode.ClearCodeID) Then
-                            RaiseLoggedEvent("Card ClearanceCode.ClearCode is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("Card ClearanceCode.ClearCode is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             Continue For
                         End If
                         If String.IsNullOrEmpty(clearanceCode.BadgeID) Then
-                            RaiseLoggedEvent("Card ClearanceCode.BadgeID is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("Card ClearanceCode.BadgeID is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             Continue For
                         End If
                         If String.IsNullOrEmpty(clearanceCode.CardNumber) Then
-                            RaiseLoggedEvent("Card ClearanceCode.CardNumber is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("Card ClearanceCode.CardNumber is Empty", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             Continue For
                         End If
 
@@ -2775,7 +2775,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
     ''' </summary>
     Private Sub AddMissingOrUpdatedBadge(lstBadges As List(Of BaseData), ByRef lstOut As List(Of BaseData), conn As Data.Common.DbConnection, trans As Data.Common.DbTransaction, bRemoveDeleted As Boolean)
 
-        RaiseLoggedEvent("Downloading Missing/Updated Cards info for " & CStr(lstBadges.Count) & " Cards", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("Downloading Missing/Updated Cards info for " & CStr(lstBadges.Count) & " Cards", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         For Each badge In lstBadges
 
             Dim resultGetCard As PwDtuServiceReference.PwStatusGetCard = PwDtuServiceClientInstance().GetCard(badge.external_id)
@@ -2807,12 +2807,12 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Dim lstdeletedGroupUsers As New List(Of BaseData)
         Dim lstdeletedBadges As New List(Of BaseData)
         Dim lstdeletedUsers As New List(Of BaseData)
-        RaiseLoggedEvent("Downloading Missing Cardholder info for " & CStr(lstUserIDs.Count) & " Users", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_2)
+        RaiseLoggedEvent("Downloading Missing Cardholder info for " & CStr(lstUserIDs.Count) & " Users", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
         Dim i As Integer = 0
         For Each sBadgeID In lstUserIDs
             i += 1
-            RaiseLoggedEvent("Getting Cardholder info for BadgeID: " & sBadgeID & " " & CStr(i) & "/" & CStr(lstUserIDs.Count), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Getting Cardholder info for BadgeID: " & sBadgeID & " " & CStr(i) & "/" & CStr(lstUserIDs.Count), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim resultgetBadge As PwDtuServiceReference.PwStatusGetBadge = PwDtuServiceClientInstance().GetBadge(sBadgeID, True)
 
             ' Three outcomes. Success with badges maps them. Fail with "No records found" counts
@@ -2872,14 +2872,14 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     End If
                 Else
                     'resultgetBadge shows success, but returns no data
-                    RaiseLoggedEvent("Non Success Result: No Badges Found despite Success result", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Non Success Result: No Badges Found despite Success result", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                     bNonErrorResult = False
                 End If
             ElseIf resultgetBadge.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Fail AndAlso resultgetBadge.TransStatusText = "No records found" Then
 
 
             Else
-                RaiseLoggedEvent("Non Success Result: " & CStr(resultgetBadge.TransStatus) & " " & resultgetBadge.TransStatusText, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Non Success Result: " & CStr(resultgetBadge.TransStatus) & " " & resultgetBadge.TransStatusText, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                 bNonErrorResult = False
             End If
         Next
@@ -2926,14 +2926,14 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
     Private Function BuildPWFilterList() As List(Of PwDtuServiceReference.PwFilterBadge)
         Dim lstFilters As New List(Of PwDtuServiceReference.PwFilterBadge)
         If m_bOnlyActiveBadges Then
-            RaiseLoggedEvent("Filtering Active Badges Only", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Filtering Active Badges Only", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim filterActiveOnly As New PwDtuServiceReference.PwFilterBadge()
             filterActiveOnly.FilterString = "Active"
             filterActiveOnly.FilterField = PwDtuServiceReference.pwFilterBadgeField.BadgeStatusDesc
             lstFilters.Add(filterActiveOnly)
         End If
         If m_bOnlyActiveCards Then
-            RaiseLoggedEvent("Filtering Active Cards Only", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Filtering Active Cards Only", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim filterCardsActiveOnly As New PwDtuServiceReference.PwFilterBadge()
             filterCardsActiveOnly.FilterCardStatus = PwDtuServiceReference.PwCard.pwCardStatus.Active
 
@@ -2942,7 +2942,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End If
         If Not String.IsNullOrEmpty(m_sLastNamefilter) Then
             'sLastName Starts with m_sLastNamefilter
-            RaiseLoggedEvent("Filtering Last Name Starts With " & m_sLastNamefilter, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Filtering Last Name Starts With " & m_sLastNamefilter, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim filter1 As New PwDtuServiceReference.PwFilterBadge
             filter1.FilterField = PwDtuServiceReference.pwFilterBadgeField.BadgeLastName
             filter1.FilterComparer = PwDtuServiceReference.pwFilterComparer.StartsWith
@@ -2970,14 +2970,14 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         filter.FilterComparer = PwDtuServiceReference.pwFilterComparer.GreaterThanEqualTo
         lstFilters.Add(filter)
         Try
-            RaiseLoggedEvent("Querying for Cards Changed Since " & Format(dtDate, "yyyy-MM-dd HH:mm:ss.fff"), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+            RaiseLoggedEvent("Querying for Cards Changed Since " & Format(dtDate, "yyyy-MM-dd HH:mm:ss.fff"), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             resultQueryCards = PwDtuServiceClientInstance.QueryCards(lstFilters.ToArray, lstSorts.ToArray, False)
             If resultQueryCards IsNot Nothing AndAlso resultQueryCards.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Success Then
                 lstBadgeIDsChanged = New List(Of String)
                 If resultQueryCards.Cards Is Nothing Then
-                    RaiseLoggedEvent("Error Getting Modified Cards from Service", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Getting Modified Cards from Service", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                 ElseIf resultQueryCards.Cards.Count > 0 Then
-                    RaiseLoggedEvent("Getting Modified Cards from Service", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                    RaiseLoggedEvent("Getting Modified Cards from Service", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     For Each c As PwDtuServiceReference.PwCard In resultQueryCards.Cards
                         lstBadgeIDsChanged.Add(c.BadgeID)
                     Next
@@ -2985,7 +2985,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in QueryCards for field:" & field.ToString & " Date:" & CStr(dtDate), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in QueryCards for field:" & field.ToString & " Date:" & CStr(dtDate), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return lstBadgeIDsChanged
     End Function
@@ -3072,7 +3072,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Catch ex As Exception
             bRet = False
             sErr = modGeneral.GetExceptionText(ex, 25)
-            RaiseLoggedEvent("Error Getting Partial user Info: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Getting Partial user Info: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -3136,7 +3136,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     Dim lstFilters As List(Of PwDtuServiceReference.PwFilterBadge) = BuildPWFilterList()
 
                     If Not String.IsNullOrEmpty(sCompany) Then
-                        RaiseLoggedEvent("Filtering Company Code " & sCompany, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Filtering Company Code " & sCompany, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         Dim filter As New PwDtuServiceReference.PwFilterBadge
                         filter.FilterField = PwDtuServiceReference.pwFilterBadgeField.CardCompanyDesc
                         filter.FilterString = sCompany
@@ -3145,12 +3145,12 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
                     'Only the Badge ID and Card list from QueryBadges is good - all other data points in this method should be IGNORED.
                     If m_bDisablePagination Then
-                        RaiseLoggedEvent("Grabbing All Badge Data via QueryBadges", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Grabbing All Badge Data via QueryBadges", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         resultQueryBadges = PwDtuServiceClientInstance.QueryBadges(lstFilters.ToArray, lstSorts.ToArray)
                         bResultsFromServer = False
 
                     Else
-                        RaiseLoggedEvent("Grabbing Page of Data " & CStr((iPage - 1) * m_iPageSize) & " - " & CStr(iPage * m_iPageSize), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                        RaiseLoggedEvent("Grabbing Page of Data " & CStr((iPage - 1) * m_iPageSize) & " - " & CStr(iPage * m_iPageSize), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
                         ' Each page is tried twice. After the second failure, the result is judged
                         ' below like any other.
@@ -3166,7 +3166,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                             If resultQueryBadges IsNot Nothing AndAlso resultQueryBadges.TransStatus = PwDtuServiceReference.PwStatus.pwTransStatus.Success Then
                                 Exit For
                             Else
-                                RaiseLoggedEvent("Retrying Paginated Badge Query on page " & CStr(iPage) & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                                RaiseLoggedEvent("Retrying Paginated Badge Query on page " & CStr(iPage) & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                             End If
                         Next
 
@@ -3177,37 +3177,37 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         If resultQueryBadges.Badges IsNot Nothing AndAlso resultQueryBadges.Badges.Count = 0 Then
                             'Nothing to update
                             bResultsFromServer = False
-                            RaiseLoggedEvent("End of Paginated. ", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                            RaiseLoggedEvent("End of Paginated. ", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         Else
                             If m_bDisablePagination Then
-                                RaiseLoggedEvent("All Badge Data Retrieved. " & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("All Badge Data Retrieved. " & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             Else
-                                RaiseLoggedEvent("Paginated Data Retrieved. " & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("Paginated Data Retrieved. " & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstUserData Is Nothing Then
-                                RaiseLoggedEvent("lstUserData is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstUserData is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
 
                             If lstAllUserExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllUserExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllUserExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstPictureData Is Nothing Then
-                                RaiseLoggedEvent("lsPictures is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lsPictures is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstBadgeData Is Nothing Then
-                                RaiseLoggedEvent("lstBadges is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstBadges is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstAllBadgeExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllBadgeExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllBadgeExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstAllGroupUserExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllGroupUserExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllGroupUserExternalIDs is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstGroupUserRecords Is Nothing Then
-                                RaiseLoggedEvent("lstGroupUserRecords is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstGroupUserRecords is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If g_dbConn Is Nothing Then
-                                RaiseLoggedEvent("g_dbConn is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("g_dbConn is NULL before mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             ' Without pagination, the ids from the single QueryBadges call are
                             ' handed to AddMissingCardholders with deletion enabled. The function
@@ -3236,35 +3236,35 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                                           lstBadgeData, lstAllBadgeExternalIDs, lstAllGroupUserExternalIDs, lstGroupUserRecords, False) Then
                                     iProcessed += 1
                                     If iProcessed > 0 AndAlso iProcessed Mod 50 = 0 Then
-                                        RaiseLoggedEvent("Looking up user data for record " & CStr(iProcessed) & "/" & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                        RaiseLoggedEvent("Looking up user data for record " & CStr(iProcessed) & "/" & CStr(resultQueryBadges.Badges.Count) & " Records Retrieved", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                                     End If
                                 End If
 
                             Next
                             If lstUserData Is Nothing Then
-                                RaiseLoggedEvent("lstUserData is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstUserData is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
 
                             If lstAllUserExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllUserExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllUserExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstPictureData Is Nothing Then
-                                RaiseLoggedEvent("lsPictures is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lsPictures is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstBadgeData Is Nothing Then
-                                RaiseLoggedEvent("lstBadges is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstBadges is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstAllBadgeExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllBadgeExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllBadgeExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstAllGroupUserExternalIDs Is Nothing Then
-                                RaiseLoggedEvent("lstAllGroupUserExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstAllGroupUserExternalIDs is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If lstGroupUserRecords Is Nothing Then
-                                RaiseLoggedEvent("lstGroupUserRecords is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("lstGroupUserRecords is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             If g_dbConn Is Nothing Then
-                                RaiseLoggedEvent("g_dbConn is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("g_dbConn is NULL after mapping", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                             End If
                             ' Users are raised before their cards, photos and memberships, which
                             ' are attached to them as dependencies.
@@ -3274,7 +3274,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                             End If
                             If lstBadgeData.Count > 0 OrElse lstGroupUserRecords.Count > 0 OrElse lstPictureData.Count > 0 Then
 
-                                RaiseLoggedEvent("Opening Connection for Mapping of Records. Badges: " & CStr(lstBadgeData.Count) & " Groups_Users:" & CStr(lstGroupUserRecords.Count) & " Pictures:" & CStr(lstPictureData.Count), Ralvaria.Utilities.Logging.LOG_TYPE.LOG_DEBUG_3)
+                                RaiseLoggedEvent("Opening Connection for Mapping of Records. Badges: " & CStr(lstBadgeData.Count) & " Groups_Users:" & CStr(lstGroupUserRecords.Count) & " Pictures:" & CStr(lstPictureData.Count), Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                                 'Need to look this stuff up later
                                 Dim conn As Data.Common.DbConnection = Nothing
                                 Try
@@ -3357,7 +3357,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         End Try
 
         If Not bSuccess Then
-            RaiseLoggedEvent("Failed to get users " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_WARNING)
+            RaiseLoggedEvent("Failed to get users " & vbNewLine & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Else
             ' Anything local with this prefix that is absent from the ids collected across all
             ' pages is treated as removed.
@@ -3460,7 +3460,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                     If eOrigBadgeTypeCopy IsNot Nothing Then
                                         htCustomMap.Item(ipulled) = eOrigBadgeTypeCopy.Description
                                     Else
-                                        RaiseLoggedEvent("BadgeType Value Not Found for " & pw.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                                        RaiseLoggedEvent("BadgeType Value Not Found for " & pw.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                                     End If
                                 Else
                                     htCustomMap.Item(ipulled) = fld.GetValue(pw)
@@ -3476,7 +3476,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                 If eOrigBadgeTypeCopy IsNot Nothing Then
                                     propField.SetValue(user, eOrigBadgeTypeCopy.Description)
                                 Else
-                                    RaiseLoggedEvent("BadgeType Value Not Found for " & pw.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+                                    RaiseLoggedEvent("BadgeType Value Not Found for " & pw.BadgeID, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                                 End If
                             Else
                                 propField.SetValue(user, fld.GetValue(pw))

@@ -203,10 +203,10 @@ Public Class BoschDataManager
     End Sub
 
     Public Overrides Function ShowSettingsForm() As DialogResult
-        RaiseLoggedEvent("Begin ShowSettingsForm", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("Begin ShowSettingsForm", Logging.LOG_TYPE.VERBOSE)
         Dim frmSettings As New frmBoschDataManager
         Dim ret As DialogResult = frmSettings.ShowBoschDataSetup(m_htSettings, g_dbConn)
-        RaiseLoggedEvent("End ShowSettingsForm", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("End ShowSettingsForm", Logging.LOG_TYPE.VERBOSE)
         Return ret
     End Function
 
@@ -224,13 +224,13 @@ Public Class BoschDataManager
             ' The test also recreates m_BoschConn, so AddActivity runs on the current connection
             ' string.
             If TestBoschConnection(sErr) Then
-                RaiseLoggedEvent("Bosch Connection String is Valid. Sending activities.", Logging.LOG_TYPE.LOG_VERBOSE)
+                RaiseLoggedEvent("Bosch Connection String is Valid. Sending activities.", Logging.LOG_TYPE.VERBOSE)
                 SendXPressEntryActivitiesToDM(sender)
             Else
-                RaiseLoggedEvent("Invalid connection string: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Invalid connection string: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
         End If
-        RaiseLoggedEvent("Sent Command to Update Activities", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("Sent Command to Update Activities", Logging.LOG_TYPE.VERBOSE)
         Return True
     End Function
 
@@ -242,7 +242,7 @@ Public Class BoschDataManager
     ' Outputs:  RetVal  Activity_result
     '***************************************************************************************************************
     Public Overrides Function AddActivity(ByVal obj As ActivityData, ByVal sender As Object, ByRef sErr As String, Optional ByVal conn As System.Data.Common.DbConnection = Nothing, Optional ByVal trans As System.Data.Common.DbTransaction = Nothing) As ACTIVITY_RESULT
-        RaiseLoggedEvent("Begin AddActivity", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("Begin AddActivity", Logging.LOG_TYPE.VERBOSE)
         Dim eRetVal As ACTIVITY_RESULT
 
         Dim Idx As Integer
@@ -426,13 +426,13 @@ Public Class BoschDataManager
         ' ExecuteNonQuery returns -1, and every event would count as Failed.
         If RowsAffected > 0 Then
             eRetVal = ACTIVITY_RESULT.Success
-            RaiseLoggedEvent("Event Sent: " & Idx, Logging.LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("Event Sent: " & Idx, Logging.LOG_TYPE.DEBUG)
         Else
             eRetVal = ACTIVITY_RESULT.Failed
-            RaiseLoggedEvent("Failed to send event: " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to send event: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
 
-        RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.VERBOSE)
         AddActivity = eRetVal
 
     End Function
@@ -443,7 +443,7 @@ Public Class BoschDataManager
             ' Only raises a flag under the lock. The worker thread does the partial sync.
             m_SyncClass.PartialSyncRequested = True
         End SyncLock
-        RaiseLoggedEvent("Sent Command to update partial tables", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("Sent Command to update partial tables", Logging.LOG_TYPE.VERBOSE)
         Return True
     End Function
 
@@ -452,7 +452,7 @@ Public Class BoschDataManager
             ' Only raises a flag under the lock. The worker thread does the full sync.
             m_SyncClass.FullSyncRequested = True
         End SyncLock
-        RaiseLoggedEvent("Sent Command to update tables", Logging.LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("Sent Command to update tables", Logging.LOG_TYPE.VERBOSE)
         Return True
     End Function
 

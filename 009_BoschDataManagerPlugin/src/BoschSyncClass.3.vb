@@ -204,11 +204,11 @@ Partial Public Class BoschSyncClass
                 Exit While
             ElseIf iTries Mod 5 = 0 Then
                 If (m_bWatcherThreadRunning And m_bSyncThreadRunning) Then
-                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFORMATION)
                 ElseIf m_bWatcherThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFORMATION)
                 ElseIf m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iTries, Logging.LOG_TYPE.INFORMATION)
                 End If
             End If
 
@@ -219,14 +219,14 @@ Partial Public Class BoschSyncClass
 
         If Not m_WatcherThread Is Nothing Then
             If m_bWatcherThreadRunning Then
-                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now. This may require a service restart", Logging.LOG_TYPE.ERR)
+                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now. This may require a service restart", Logging.LOG_TYPE.ERROR)
                 m_WatcherThread.Abort()
             End If
         End If
 
         If Not m_SyncThread Is Nothing Then
             If m_bSyncThreadRunning Then
-                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Logging.LOG_TYPE.INFO)
+                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Logging.LOG_TYPE.INFORMATION)
                 m_SyncThread.Abort()
             End If
         End If
@@ -247,11 +247,11 @@ Partial Public Class BoschSyncClass
                 Exit While
             ElseIf iTries Mod 5 = 0 Then
                 If (m_bWatcherThreadRunning And m_bSyncThreadRunning) Then
-                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Logging.LOG_TYPE.INFORMATION)
                 ElseIf m_bWatcherThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Watcher Threads", Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Watcher Threads", Logging.LOG_TYPE.INFORMATION)
                 ElseIf m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Sync Threads", Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Waiting to Stop Sync Threads", Logging.LOG_TYPE.INFORMATION)
                 End If
             End If
             Thread.Sleep(1000)
@@ -260,14 +260,14 @@ Partial Public Class BoschSyncClass
 
         If Not m_WatcherThread Is Nothing Then
             If m_bWatcherThreadRunning Then
-                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now.", Logging.LOG_TYPE.INFO)
+                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now.", Logging.LOG_TYPE.INFORMATION)
                 m_WatcherThread.Abort()
             End If
         End If
 
         If Not m_SyncThread Is Nothing Then
             If m_bSyncThreadRunning Then
-                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.  This may require a service restart", Logging.LOG_TYPE.ERR)
+                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.  This may require a service restart", Logging.LOG_TYPE.ERROR)
                 m_SyncThread.Abort()
             End If
         End If
@@ -284,7 +284,7 @@ Partial Public Class BoschSyncClass
         Dim bIsLoggedIn As Boolean = tryLogin(sError, engine)
         If bIsLoggedIn = False Then
             RaiseloggedEvent("Failed to login: " & sError & vbCrLf &
-                             "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERR)
+                             "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERROR)
         Else
 
             Dim bEventWatcherSetUp As Boolean = False
@@ -303,12 +303,12 @@ Partial Public Class BoschSyncClass
                     If engine.StartEventMessageDistribution(iLastEvent, m_sMyIP, m_iEventPort.ToString, iStreamID) Then
                         bEventWatcherSetUp = True
                     Else
-                        RaiseloggedEvent("Failed to Start Event Message Distribution:" & engine.GetLastErrorCode, Logging.LOG_TYPE.ERR)
+                        RaiseloggedEvent("Failed to Start Event Message Distribution:" & engine.GetLastErrorCode, Logging.LOG_TYPE.ERROR)
                         m_WatcherThread = Nothing
                     End If
                 Catch ex As Exception
                     RaiseloggedEvent("Failed to start event message distribution: " & ex.Message & vbCrLf &
-                                     "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERR)
+                                     "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERROR)
                     ' This stops only the watcher side. The sync loop below still runs.
                     m_bStopWatcherThread = True
                 End Try
@@ -318,7 +318,7 @@ Partial Public Class BoschSyncClass
             ' StopThread may already have set this flag while the login above was running.
             If Not m_bStopSyncThread Then
 
-                RaiseloggedEvent("Entered Sync Thread", Logging.LOG_TYPE.INFO)
+                RaiseloggedEvent("Entered Sync Thread", Logging.LOG_TYPE.INFORMATION)
                 ' Starting at 1970 makes the one-hour check below true until the first failed sync
                 ' is recorded.
                 Dim dtLastQueueProcessed As Date = New DateTime(1970, 1, 1)
@@ -348,9 +348,9 @@ Partial Public Class BoschSyncClass
                             ' by SetSettings from last_event.
                             bEventWatcherSetUp = engine.StartEventMessageDistribution(m_lLastEvent, m_sMyIP, m_iEventPort.ToString, 0)
                             If bEventWatcherSetUp Then
-                                RaiseloggedEvent("Successfully restarted event message distribution", Logging.LOG_TYPE.INFO)
+                                RaiseloggedEvent("Successfully restarted event message distribution", Logging.LOG_TYPE.INFORMATION)
                             Else
-                                RaiseloggedEvent("Failed to Start Event Message Distribution", Logging.LOG_TYPE.ERR)
+                                RaiseloggedEvent("Failed to Start Event Message Distribution", Logging.LOG_TYPE.ERROR)
                             End If
                         End If
                     End If
@@ -391,7 +391,7 @@ Partial Public Class BoschSyncClass
                             If bIsLoggedIn = False And Not m_bStopSyncThread Then
                                 iFailCount += 1
                                 dtLastQueueProcessed = DateTime.Now
-                                RaiseloggedEvent("Full Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.SURE)
+                                RaiseloggedEvent("Full Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.DEBUG)
                             End If
                         End If
 
@@ -405,7 +405,7 @@ Partial Public Class BoschSyncClass
                             If bIsLoggedIn = False And Not m_bStopSyncThread Then
                                 iFailCount += 1
                                 dtLastQueueProcessed = DateTime.Now
-                                RaiseloggedEvent("Paritial Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.SURE)
+                                RaiseloggedEvent("Paritial Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.DEBUG)
                             End If
                         End If
 
@@ -417,7 +417,7 @@ Partial Public Class BoschSyncClass
                             If bIsLoggedIn = False And Not m_bStopSyncThread Then
                                 iFailCount += 1
                                 dtLastQueueProcessed = DateTime.Now
-                                RaiseloggedEvent("Activity Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.SURE)
+                                RaiseloggedEvent("Activity Sync Failed.  Failure Counter Set to " & iFailCount, Logging.LOG_TYPE.DEBUG)
                             End If
                         End If
 
@@ -441,7 +441,7 @@ Partial Public Class BoschSyncClass
 
                     Catch ex As Exception
                         iFailCount += 1
-                        RaiseloggedEvent("Error during Sync Process.: " & ex.Message, Logging.LOG_TYPE.ERR)
+                        RaiseloggedEvent("Error during Sync Process.: " & ex.Message, Logging.LOG_TYPE.ERROR)
                         ' m_bWaitingForSyncThread is cleared on error as well, so nothing keeps
                         ' waiting on a sync pass that failed.
                         m_bWaitingForSyncThread = False
@@ -451,7 +451,7 @@ Partial Public Class BoschSyncClass
             End If
 
             'Cleanup
-            RaiseloggedEvent("Exited Sync Thread", Logging.LOG_TYPE.INFO)
+            RaiseloggedEvent("Exited Sync Thread", Logging.LOG_TYPE.INFORMATION)
 
             ' Distribution is stopped only if it was started on this engine.
             If bEventWatcherSetUp AndAlso Not engine Is Nothing Then
@@ -557,12 +557,12 @@ Partial Public Class BoschSyncClass
             sDetails = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
 
-        RaiseloggedEvent("Watcher Client Connected" & sDetails, Logging.LOG_TYPE.SURE)
+        RaiseloggedEvent("Watcher Client Connected" & sDetails, Logging.LOG_TYPE.DEBUG)
     End Sub
 
     Private Sub OnClientError(ByVal tc As BoschThreadedTCPClient, ByVal sErrorMessage As String)
         'Paralell Scheme.  pass all errors frmo here to Main thread
-        RaiseloggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, Logging.LOG_TYPE.ERR)
+        RaiseloggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, Logging.LOG_TYPE.ERROR)
         ' The sync thread picks this flag up, stops event distribution and logs out. It then logs
         ' in again on a later pass.
         m_bWatcherThreadError = True

@@ -23,7 +23,7 @@ Partial Public Class BoschSyncClass
         If (tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing) Then
             sIPBit = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
-        Me.RaiseloggedEvent("Watcher Client Disconnected" & sIPBit, LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("Watcher Client Disconnected" & sIPBit, LOG_TYPE.DEBUG)
 
         On Error Resume Next
 
@@ -43,11 +43,11 @@ Partial Public Class BoschSyncClass
 
         sData = sData.Trim
         If (String.IsNullOrEmpty(m) = False) Then
-            Me.RaiseloggedEvent(tc.ClientNumber & "Watcher Previous Message Prepended: " & m & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.LOG_DEBUG)
+            Me.RaiseloggedEvent(tc.ClientNumber & "Watcher Previous Message Prepended: " & m & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.DEBUG)
             sData = m & sData
             m = ""
         Else
-            Me.RaiseloggedEvent(tc.ClientNumber & " Watcher Message: " & sData, LOG_TYPE.LOG_DEBUG)
+            Me.RaiseloggedEvent(tc.ClientNumber & " Watcher Message: " & sData, LOG_TYPE.DEBUG)
         End If
 
         Dim oMessages() As String = sData.Split(vbCr)
@@ -61,7 +61,7 @@ Partial Public Class BoschSyncClass
                 If (iCount > oMessages.Count - 1) Then
                     If (sMsg.Trim.StartsWith("/lgnr")) Then
                         If (String.IsNullOrEmpty(Me.ParseParameter(sMsg, "host"))) Then
-                            Me.RaiseloggedEvent("Last Message on Stack Saved: " & sMsg, LOG_TYPE.LOG_DEBUG)
+                            Me.RaiseloggedEvent("Last Message on Stack Saved: " & sMsg, LOG_TYPE.DEBUG)
                             m = sMsg
                             Continue For
                         End If
@@ -100,7 +100,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Sub ListenForWatcherThreadConnections()
 
-        Me.RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & m_iEventPort, LOG_TYPE.LOG_DEBUG)
+        Me.RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & m_iEventPort, LOG_TYPE.DEBUG)
 
         ' Listen for a new connection.
         Dim localAdd As New IPEndPoint(IPAddress.Any, m_iEventPort)
@@ -111,7 +111,7 @@ Partial Public Class BoschSyncClass
             While (True)
 
                 If (m_bStopWatcherThread = True) Then
-                    Me.RaiseloggedEvent("Exited Bosch Watcher Thread", LOG_TYPE.LOG_INFO)
+                    Me.RaiseloggedEvent("Exited Bosch Watcher Thread", LOG_TYPE.INFORMATION)
                     Exit While
                 End If
 
@@ -145,7 +145,7 @@ Partial Public Class BoschSyncClass
 
             End While
         Catch ex As Exception
-            Me.RaiseloggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseloggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.ERROR)
             Exit Sub
         Finally
             If (listener IsNot Nothing) Then
@@ -165,7 +165,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Sub WatcherThread()
 
-        Me.RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & m_iEventPort, LOG_TYPE.LOG_DEBUG)
+        Me.RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & m_iEventPort, LOG_TYPE.DEBUG)
 
         ' Listen for a new connection.
         Dim localAdd As New IPEndPoint(IPAddress.Parse(m_sMyIP), m_iEventPort)
@@ -174,7 +174,7 @@ Partial Public Class BoschSyncClass
             listener.Start()
 
             m_bWatcherThreadRunning = True
-            Me.RaiseloggedEvent("Waiting for a connection... ", LOG_TYPE.LOG_OTHER)
+            Me.RaiseloggedEvent("Waiting for a connection... ", LOG_TYPE.DEBUG)
             Dim connectedClient As TcpClient = listener.AcceptTcpClient ' client created
             connectedClient.ReceiveTimeout = 40000
 
@@ -182,7 +182,7 @@ Partial Public Class BoschSyncClass
             While (True)
 
                 If (m_bStopWatcherThread = True) Then
-                    Me.RaiseloggedEvent("Exited Bosch Watcher Thread", LOG_TYPE.LOG_INFO)
+                    Me.RaiseloggedEvent("Exited Bosch Watcher Thread", LOG_TYPE.INFORMATION)
                     Exit While
                 End If
 
@@ -200,11 +200,11 @@ Partial Public Class BoschSyncClass
 
                         sData = sData.Trim
                         If (String.IsNullOrEmpty(sPreviousMessage) = False) Then
-                            Me.RaiseloggedEvent("Watcher Previous Message Prepended: " & sPreviousMessage & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.LOG_DEBUG)
+                            Me.RaiseloggedEvent("Watcher Previous Message Prepended: " & sPreviousMessage & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.DEBUG)
                             sData = sPreviousMessage & sData
                             sPreviousMessage = ""
                         Else
-                            Me.RaiseloggedEvent("Watcher Message: " & sData, LOG_TYPE.LOG_DEBUG)
+                            Me.RaiseloggedEvent("Watcher Message: " & sData, LOG_TYPE.DEBUG)
                         End If
                         Dim oMessages() As String = sData.Split(vbCr)
                         Dim oModels As New List(Of BaseData)
@@ -217,7 +217,7 @@ Partial Public Class BoschSyncClass
                                 If (iCount > oMessages.Count - 1) Then
                                     If (sMsg.Trim.StartsWith("/lgnr")) Then
                                         If (String.IsNullOrEmpty(Me.ParseParameter(sMsg, "host"))) Then
-                                            Me.RaiseloggedEvent("Last Message on Stack Saved: " & sMsg, LOG_TYPE.LOG_DEBUG)
+                                            Me.RaiseloggedEvent("Last Message on Stack Saved: " & sMsg, LOG_TYPE.DEBUG)
                                             sPreviousMessage = sMsg
                                             Continue For
                                         End If
@@ -245,7 +245,7 @@ Partial Public Class BoschSyncClass
                         If (oModels.Count > 0) Then Me.RaiseActivitiesAdded(oModels)
                     End If
                 Catch ex As Exception
-                    Me.RaiseloggedEvent("Event Received but an error was thrown.  Continuing Loop.  Error: " & ex.Message & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+                    Me.RaiseloggedEvent("Event Received but an error was thrown.  Continuing Loop.  Error: " & ex.Message & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                     m_bWatcherThreadError = True
                     m_bWaitingForSyncThread = True
                     While (m_bWaitingForSyncThread = True)
@@ -274,7 +274,7 @@ Partial Public Class BoschSyncClass
 
             End While
         Catch ex As Exception
-            Me.RaiseloggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseloggedEvent("Error in watcher Thread: " & ex.Message, LOG_TYPE.ERROR)
             Exit Sub
         Finally
             If (listener IsNot Nothing) Then
@@ -306,11 +306,11 @@ Partial Public Class BoschSyncClass
 
         Dim bOK As Boolean = True
 
-        Me.RaiseloggedEvent("Begin UpdateTables", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("Begin UpdateTables", LOG_TYPE.DEBUG)
 
         bOK = Me.RunSync(engine, False)
 
-        Me.RaiseloggedEvent("End UpdateTables", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("End UpdateTables", LOG_TYPE.DEBUG)
 
         Return bOK
 
@@ -405,11 +405,11 @@ Partial Public Class BoschSyncClass
 
         Dim bOK As Boolean = True
 
-        Me.RaiseloggedEvent("Begin UpdatePartialTables", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("Begin UpdatePartialTables", LOG_TYPE.DEBUG)
 
         bOK = Me.RunSync(engine, True)
 
-        Me.RaiseloggedEvent("End UpdatePartialTables", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("End UpdatePartialTables", LOG_TYPE.DEBUG)
 
         Return bOK
 
@@ -419,12 +419,12 @@ Partial Public Class BoschSyncClass
 
         Dim bOK As Boolean = True
 
-        Me.RaiseloggedEvent("Begin UpdateActivities", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("Begin UpdateActivities", LOG_TYPE.DEBUG)
         If (Me.m_bStopSyncThread = True) Then
             Return False
         End If
 
-        Me.RaiseloggedEvent("End UpdateActivities", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("End UpdateActivities", LOG_TYPE.DEBUG)
 
         Return bOK
 
@@ -435,7 +435,7 @@ Partial Public Class BoschSyncClass
         Dim iUpdated As Integer = 0
         Dim sError As String = ""
 
-        Me.RaiseloggedEvent("Updating UDFs", LOG_TYPE.LOG_OTHER)
+        Me.RaiseloggedEvent("Updating UDFs", LOG_TYPE.DEBUG)
 
         Dim oUpdates As New List(Of BaseData)
         Dim sSQL As String
@@ -467,7 +467,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateReaders(ByRef engine As AccessEngine, bPartial As Boolean) As Boolean
         Dim bOK As Boolean = False
 
-        Me.RaiseloggedEvent("Begin Update Readers", LOG_TYPE.LOG_DEBUG)
+        Me.RaiseloggedEvent("Begin Update Readers", LOG_TYPE.DEBUG)
 
         'Get the readers model and read in from Access and convert
         Dim models As New List(Of BaseData)
@@ -483,7 +483,7 @@ Partial Public Class BoschSyncClass
                 Dim rc As API_RETURN_CODES_CS = rs.Select(" LEFT(d.parameters, 254) AS parameters,d.description,d.displaytext,d.id,d.orderno,d.systemtype,d.dateupdated,d.datecreated,dig.devgroupid", "devices d LEFT JOIN devicesingroup dig ON d.id=dig.devid", sWhere)
 
                 If (rc = API_RETURN_CODES_CS.SUCCESS) Then
-                    Me.RaiseloggedEvent("Reader Query Success", LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseloggedEvent("Reader Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0
                     While (rs.FetchNextRow = True)
@@ -493,7 +493,7 @@ Partial Public Class BoschSyncClass
                             models.Add(oMdl)
                         End If
                         If (iCount Mod 100 = 0) Then
-                            Me.RaiseloggedEvent("Downloaded " & iCount & " readers", LOG_TYPE.LOG_OTHER)
+                            Me.RaiseloggedEvent("Downloaded " & iCount & " readers", LOG_TYPE.DEBUG)
                         End If
                     End While
                     If (bPartial = False) Then
@@ -507,13 +507,13 @@ Partial Public Class BoschSyncClass
                     bOK = True
                 Else
                     bOK = False
-                    Me.RaiseloggedEvent("Failed to query readers. Error message: " & rc.ToString, LOG_TYPE.LOG_ERROR)
+                    Me.RaiseloggedEvent("Failed to query readers. Error message: " & rc.ToString, LOG_TYPE.ERROR)
                 End If
 
             End Using
         Catch ex As Exception
             ' log the exception
-            Me.RaiseloggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseloggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.ERROR)
             bOK = False
         End Try
 
@@ -529,7 +529,7 @@ Partial Public Class BoschSyncClass
 
         Dim bOK As Boolean = False
 
-        Me.RaiseloggedEvent("Begin Update Companies", LOG_TYPE.LOG_DEBUG)
+        Me.RaiseloggedEvent("Begin Update Companies", LOG_TYPE.DEBUG)
 
         'Get the companies model and read in from Access and convert
         Dim models As New List(Of BaseData)
@@ -546,7 +546,7 @@ Partial Public Class BoschSyncClass
                 Dim rc As API_RETURN_CODES_CS = rs.Select("companyid,name,dateupdated,datecreated", "companies", sWhere)
 
                 If (rc = API_RETURN_CODES_CS.SUCCESS) Then
-                    Me.RaiseloggedEvent("companies Query Success", LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseloggedEvent("companies Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0
                     While (rs.FetchNextRow = True)
@@ -556,7 +556,7 @@ Partial Public Class BoschSyncClass
                             models.Add(oMdl)
                         End If
                         If (iCount Mod 100 = 0) Then
-                            Me.RaiseloggedEvent("Downloaded " & iCount & " companies", LOG_TYPE.LOG_OTHER)
+                            Me.RaiseloggedEvent("Downloaded " & iCount & " companies", LOG_TYPE.DEBUG)
                         End If
                     End While
                     If (bPartial = False) Then
@@ -570,13 +570,13 @@ Partial Public Class BoschSyncClass
                     bOK = True
                 Else
                     bOK = False
-                    Me.RaiseloggedEvent("Failed to query companies. Error message: " & rc.ToString, LOG_TYPE.LOG_ERROR)
+                    Me.RaiseloggedEvent("Failed to query companies. Error message: " & rc.ToString, LOG_TYPE.ERROR)
                 End If
 
             End Using
         Catch ex As Exception
             ' log the exception
-            Me.RaiseloggedEvent("Failed to update companies: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseloggedEvent("Failed to update companies: " & ex.Message, LOG_TYPE.ERROR)
             bOK = False
         End Try
 
@@ -588,7 +588,7 @@ Partial Public Class BoschSyncClass
 
         Dim bOK As Boolean = False
 
-        Me.RaiseloggedEvent("Begin Update Zones", LOG_TYPE.LOG_DEBUG)
+        Me.RaiseloggedEvent("Begin Update Zones", LOG_TYPE.DEBUG)
 
         'Get the zones model and read in from Access and convert
         Dim models As New List(Of BaseData)
@@ -605,7 +605,7 @@ Partial Public Class BoschSyncClass
                 Dim rc As API_RETURN_CODES_CS = rs.Select("areaid,name,description,parentarea,dateupdated,datecreated", "areas", sWhere)
 
                 If (rc = API_RETURN_CODES_CS.SUCCESS) Then
-                    Me.RaiseloggedEvent("Zone Query Success", LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseloggedEvent("Zone Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0
                     While (rs.FetchNextRow = True)
@@ -615,7 +615,7 @@ Partial Public Class BoschSyncClass
                             models.Add(oMdl)
                         End If
                         If (iCount Mod 100 = 0) Then
-                            Me.RaiseloggedEvent("Downloaded " & iCount & " zones", LOG_TYPE.LOG_OTHER)
+                            Me.RaiseloggedEvent("Downloaded " & iCount & " zones", LOG_TYPE.DEBUG)
                         End If
                     End While
                     If (bPartial = False) Then
@@ -629,13 +629,13 @@ Partial Public Class BoschSyncClass
                     bOK = True
                 Else
                     bOK = False
-                    Me.RaiseloggedEvent("Failed to query zones. Error message: " & rc.ToString, LOG_TYPE.LOG_ERROR)
+                    Me.RaiseloggedEvent("Failed to query zones. Error message: " & rc.ToString, LOG_TYPE.ERROR)
                 End If
 
             End Using
         Catch ex As Exception
             ' log the exception
-            Me.RaiseloggedEvent("Failed to update zones: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseloggedEvent("Failed to update zones: " & ex.Message, LOG_TYPE.ERROR)
             bOK = False
         End Try
 

@@ -27,7 +27,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateDoors(ByRef engine As AccessEngine, bPartial As Boolean, htZones As Hashtable) As Boolean
         Dim bResult As Boolean = False
         Dim sMsg As String = ""
-        RaiseLoggedEvent("Begin Update Doors", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Begin Update Doors", LOG_TYPE.DEBUG)
         Dim listDoors As New List(Of BaseData)
         Try
             Using q As New ACEQuery(engine)
@@ -43,7 +43,7 @@ Partial Public Class BoschSyncClass
                 Dim sStartTime As Date = DateTime.Now
                 Dim intRes As API_RETURN_CODES_CS = q.Select("devgroupid,devgroup,type,description,displaytext,parameters,dateupdated,datecreated,direction,orderno", "devicegroups", sSearch)
                 If intRes = API_RETURN_CODES_CS.OK Then
-                    RaiseLoggedEvent("Door Query Success", LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("Door Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
 
                     'Load readers from DotNet to map accordingly
@@ -86,7 +86,7 @@ Partial Public Class BoschSyncClass
                         End If
 
                         ' Progress is logged every 100 rows.
-                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " doors", LOG_TYPE.RECORD_CYCLE)
+                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " doors", LOG_TYPE.DEBUG)
                     End While
 
                     ' Deletions are only worked out on a full sync. A partial list holds only
@@ -153,7 +153,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Function UpdateUsers(ByRef engine As AccessEngine, bPartial As Boolean, ByRef lPersons As List(Of BaseData), htCompaniesLookup As Hashtable) As Boolean
         Dim bResult As Boolean = False
-        RaiseLoggedEvent("Begin Update Users", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Begin Update Users", LOG_TYPE.DEBUG)
         Try
             Using q As New ACEQuery(engine)
                 ' The LEFT JOIN gives a null AUTHUNTIL for non-visitors, so they pass; visitors
@@ -174,7 +174,7 @@ Partial Public Class BoschSyncClass
                      sSearch)
 
                 If intRes = API_RETURN_CODES_CS.OK Then
-                    RaiseLoggedEvent("Person Query Success", LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("Person Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
                     While q.FetchNextRow()
                         nCounter += 1
@@ -184,7 +184,7 @@ Partial Public Class BoschSyncClass
                             lPersons.Add(_user)
                         End If
 
-                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " users", LOG_TYPE.RECORD_CYCLE)
+                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " users", LOG_TYPE.DEBUG)
                     End While
                     If bPartial = False Then
                         Dim deletedRecords As List(Of BaseData) = GetDeletedRecords("users", lPersons)
@@ -242,7 +242,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Function UpdateBadges(ByRef engine As AccessEngine, bPartial As Boolean, lUsers As List(Of BaseData), ByRef htUserLookup As Hashtable) As Boolean
         Dim bResult As Boolean = False
-        RaiseLoggedEvent("Begin Update Badges", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Begin Update Badges", LOG_TYPE.DEBUG)
         Dim listCards As New List(Of BaseData)
         ' bPartial is reset to False further down when there are no users, so the original mode is
         ' kept here and used to decide whether removed badges are reported.
@@ -324,7 +324,7 @@ Partial Public Class BoschSyncClass
                     Dim sFields = "c.*, " & sSelectLock & ", b.remarks"
                     Dim sTable = "cards c LEFT JOIN blacklist b ON b.cardid=c.cardid"
 
-                    RaiseLoggedEvent("Querying Cards: SELECT " & sFields & " FROM " & sTable & " WHERE " & sSearch, LOG_TYPE.TRACE_DB)
+                    RaiseLoggedEvent("Querying Cards: SELECT " & sFields & " FROM " & sTable & " WHERE " & sSearch, LOG_TYPE.DATABASE)
                     Dim intRes As API_RETURN_CODES_CS = q.Select(sFields, sTable, sSearch)
 
                     If Not intRes = API_RETURN_CODES_CS.OK Then
@@ -332,7 +332,7 @@ Partial Public Class BoschSyncClass
                         RaiseLoggedEvent("Failed to query cards. Error message: " & intRes.ToString, LOG_TYPE.ERROR)
                     Else
                         bResult = True
-                        RaiseLoggedEvent("Badge Query Success", LOG_TYPE.TRACE)
+                        RaiseLoggedEvent("Badge Query Success", LOG_TYPE.DEBUG)
                     End If
 
                     Dim nCounter As Integer = 0
@@ -344,7 +344,7 @@ Partial Public Class BoschSyncClass
                         ElseIf _card IsNot Nothing Then
                             listCards.Add(_card)
                         End If
-                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " Badges", LOG_TYPE.RECORD_CYCLE)
+                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " Badges", LOG_TYPE.DEBUG)
                     End While
                 End Using
             End While
@@ -402,7 +402,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateLockedOutBadges(ByRef engine As AccessEngine) As Boolean
         Dim bResult As Boolean = True
 
-        RaiseLoggedEvent("Begin Update Lockouts", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Begin Update Lockouts", LOG_TYPE.DEBUG)
 
         Dim sFields As String = "LOCKID, PERSID, CAUSEOFLOCK"
         Dim sTable As String = "LOCKOUTS"
@@ -417,7 +417,7 @@ Partial Public Class BoschSyncClass
                 'Get lockedout cards and build the lockouts list
                 Dim intRes As API_RETURN_CODES_CS
 
-                RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sFields & " FROM " & sTable & " WHERE " & sWhereAlwaysTrue, LOG_TYPE.TRACE_DB)
+                RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sFields & " FROM " & sTable & " WHERE " & sWhereAlwaysTrue, LOG_TYPE.DATABASE)
                 intRes = q.Select(sFields, sTable, "")
 
                 If intRes <> API_RETURN_CODES_CS.OK Then
@@ -425,7 +425,7 @@ Partial Public Class BoschSyncClass
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & intRes.ToString, LOG_TYPE.ERROR)
                 Else
                     bResult = True
-                    RaiseLoggedEvent("Lockout Query Success", LOG_TYPE.TRACE_DB)
+                    RaiseLoggedEvent("Lockout Query Success", LOG_TYPE.DATABASE)
                 End If
 
                 Dim nCounter As Integer = 0
@@ -489,7 +489,7 @@ Partial Public Class BoschSyncClass
             bResult = False
         End Try
 
-        RaiseLoggedEvent("End Update Lockouts", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("End Update Lockouts", LOG_TYPE.DEBUG)
         Return bResult
     End Function
 
@@ -516,7 +516,7 @@ Partial Public Class BoschSyncClass
         Dim sSQL As String = "SELECT id, external_id from " & sTable & " WHERE external_id is not null AND external_id <> '' AND " & sParentFieldMapping & " IN (" & sParents & ")"
         If bCheckDeletedAt Then sSQL &= " AND deleted_at IS NULL "
 
-        RaiseLoggedEvent("DB Query for deleted records: " & sSQL, LOG_TYPE.TRACE_DB)
+        RaiseLoggedEvent("DB Query for deleted records: " & sSQL, LOG_TYPE.DATABASE)
 
         Dim listExternalIDs As HashSet(Of String) = New HashSet(Of String)
         Dim rwUsersData As DataRowCollection
@@ -552,7 +552,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Function UpdateGroups(ByRef engine As AccessEngine, bPartial As Boolean, ByRef lGroups As List(Of BaseData), htTimezoneLookup As Hashtable) As Boolean
         Dim bResult As Boolean = False
-        RaiseLoggedEvent("Begin Update Groups", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Begin Update Groups", LOG_TYPE.DEBUG)
         Dim conn As DbConnection = Nothing
         Try
             Using q As New ACEQuery(engine)
@@ -567,7 +567,7 @@ Partial Public Class BoschSyncClass
                 Dim intRes As API_RETURN_CODES_CS = q.Select("*", "Authorizations", sSearch)
 
                 If intRes = API_RETURN_CODES_CS.OK Then
-                    RaiseLoggedEvent("Authorization Query Success", LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("Authorization Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
                     While q.FetchNextRow()
                         nCounter += 1
@@ -576,7 +576,7 @@ Partial Public Class BoschSyncClass
                             lGroups.Add(_group)
                         End If
 
-                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " groups", LOG_TYPE.RECORD_CYCLE)
+                        If nCounter Mod 100 = 0 Then RaiseLoggedEvent("Downloaded " & nCounter & " groups", LOG_TYPE.DEBUG)
                     End While
 
                     If bPartial = False Then

@@ -25,7 +25,7 @@ Partial Public Class BoschSyncClass
 
         Dim success = False
 
-        RaiseloggedEvent("Begin Update XPE Badge Activity:", Logging.LOG_TYPE.INFO)
+        RaiseloggedEvent("Begin Update XPE Badge Activity:", Logging.LOG_TYPE.INFORMATION)
 
         Dim objConn As DbConnection = Nothing
 
@@ -60,7 +60,7 @@ Partial Public Class BoschSyncClass
                 Dim res As API_RETURN_CODES_CS = QUERY.Select("persid,areaid,FORMAT(accesstime, 'yyyy-MM-dd HH:mm:ss') as accesstime,parkingareaid,accesstimep", "currentaccessstate", sCondizione)
 
                 If res = API_RETURN_CODES_CS.API_SUCCESS Then
-                    RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.INFO)
+                    RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.INFORMATION)
 
                     Dim userLastZoneItems As New List(Of BaseData)
 

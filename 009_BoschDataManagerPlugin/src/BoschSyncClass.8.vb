@@ -362,7 +362,7 @@ Partial Public Class BoschSyncClass
 #Region "Bosch Server Connection Functions(Obsolete)"
     Private Function tryLogin(ByRef sErr As String, ByRef engine As AccessEngine) As Boolean
         ' Only the server and user name are logged.
-        RaiseloggedEvent("Trying to Login to Bosch Server: " & m_server & " with user " & m_username, Logging.LOG_TYPE.CONNECTION)
+        RaiseloggedEvent("Trying to Login to Bosch Server: " & m_server & " with user " & m_username, Logging.LOG_TYPE.DEBUG)
         Dim nLogin As New API_RETURN_CODES_CS
         ' Any return code other than RET_OK is reported through sErr by its enum name.
         nLogin = engine.Login(m_username, m_password, m_server)

@@ -114,7 +114,7 @@ Public Class KabaExosDataManager
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
         If Not m_bActivitiesFromDM Then Return False 'Leave this here for the chance that they use it and dont mind the extra call
 
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
 
         Return True
     End Function
@@ -135,14 +135,14 @@ Public Class KabaExosDataManager
     End Function
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Dim bSuccess As Boolean = True
         Dim sErr As String = ""
         bSuccess = RunPartialupdate(True, sErr)
 
         If bSuccess Then bSuccess = UpdateUsersAndBadges(True, sErr)
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Return bSuccess
     End Function
 
@@ -210,7 +210,7 @@ Public Class KabaExosDataManager
         Dim lstInvalidUsers As New List(Of BaseData)
         Dim lstInvalidBadges As New List(Of BaseData)
 
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
 
         bSuccess = RunPartialupdate(False, sErr)
 
@@ -218,7 +218,7 @@ Public Class KabaExosDataManager
 
         If bSuccess Then bSuccess = UpdateOccupancyKaba(False)
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Return bSuccess
     End Function
 
@@ -345,9 +345,9 @@ Public Class KabaExosDataManager
                 Dim sDetailModel As String = "accessRights/accessRightDetails/" & sAccessRightId
                 Dim request As RestRequest = BuildRestRequest(sDetailModel)
                 Dim rest = Me.GetRestClient
-                RaiseLoggedEvent("Making Detail API Query: " & rest.BuildUri(request).PathAndQuery, Logging.LOG_TYPE.API)
+                RaiseLoggedEvent("Making Detail API Query: " & rest.BuildUri(request).PathAndQuery, Logging.LOG_TYPE.VERBOSE)
                 Dim response As RestResponse = rest.Execute(request)
-                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success:" & vbCrLf & JToken.Parse(response.Content.ToString()).ToString(Newtonsoft.Json.Formatting.Indented), Logging.LOG_TYPE.API)
+                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success:" & vbCrLf & JToken.Parse(response.Content.ToString()).ToString(Newtonsoft.Json.Formatting.Indented), Logging.LOG_TYPE.VERBOSE)
 
                 Dim templateObj As JObject = JObject.Parse(response.Content)
 
@@ -759,7 +759,7 @@ Public Class KabaExosDataManager
             request.AddOrUpdateParameter(New Parameter("$top", iCurrentIterationResults, ParameterType.QueryString, True))
 
 
-            RaiseLoggedEvent("Making API Query: " & rest.BuildUri(request).PathAndQuery, Logging.LOG_TYPE.API)
+            RaiseLoggedEvent("Making API Query: " & rest.BuildUri(request).PathAndQuery, Logging.LOG_TYPE.VERBOSE)
             Dim response As IRestResponse = rest.Execute(request)
             If Not response.IsSuccessful Then
                 If response.StatusCode = 401 Then
@@ -775,14 +775,14 @@ Public Class KabaExosDataManager
             End If
 
             If response.IsSuccessful Then
-                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success in (" & stpw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content.ToString(), Logging.LOG_TYPE.API)
+                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success in (" & stpw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content.ToString(), Logging.LOG_TYPE.VERBOSE)
 
                 Dim curPageData As JArray
 
                 Dim templateObj As JObject = JObject.Parse(response.Content)
                 curPageData = templateObj("value")
 
-                RaiseLoggedEvent("results:" & curPageData.Count, Logging.LOG_TYPE.API)
+                RaiseLoggedEvent("results:" & curPageData.Count, Logging.LOG_TYPE.VERBOSE)
 
                 jObjTotal.Merge(curPageData)
 

@@ -135,20 +135,20 @@ Public Class Bosch5DataManager
         Dim sErrACE As String = ""
         Dim sErrEventLog As String = ""
 
-        RaiseLoggedEvent("Attempting to connect to ACE DB...", Logging.LOG_TYPE.HIGH_VOLUME_DIAGNOSTIC)
+        RaiseLoggedEvent("Attempting to connect to ACE DB...", Logging.LOG_TYPE.VERBOSE)
         bSuccessACE = TestBoschACEConnection(sErrACE)
         If bSuccessACE = False Then
             sErr = sErr & sErrACE
         Else
-            RaiseLoggedEvent("Connected to ACE DB!", Logging.LOG_TYPE.INFORMATION_SUCCESS)
+            RaiseLoggedEvent("Connected to ACE DB!", Logging.LOG_TYPE.INFORMATION)
         End If
 
-        RaiseLoggedEvent("Attempting to connect to Event Log DB...", Logging.LOG_TYPE.HIGH_VOLUME_DIAGNOSTIC)
+        RaiseLoggedEvent("Attempting to connect to Event Log DB...", Logging.LOG_TYPE.VERBOSE)
         bSuccessEventLog = TestBoschEventLogConnection(sErrEventLog)
         If bSuccessEventLog = False Then
             sErr = sErr & vbCrLf & sErrEventLog
         Else
-            RaiseLoggedEvent("Connected to EventLog DB!", Logging.LOG_TYPE.INFORMATION_SUCCESS)
+            RaiseLoggedEvent("Connected to EventLog DB!", Logging.LOG_TYPE.INFORMATION)
         End If
 
         ' Both databases are always tested, so sErr can report both failures at once.
@@ -287,11 +287,11 @@ Public Class Bosch5DataManager
     End Sub
 
     Public Overrides Function ShowSettingsForm() As System.Windows.Forms.DialogResult
-        RaiseLoggedEvent("Begin ShowSettingsForm", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Begin ShowSettingsForm", Logging.LOG_TYPE.DEBUG)
         Dim frm As New frmBosch5DataManager
         Dim eRes As DialogResult = frm.ShowBoschDataSetup(m_htSettings, g_dbConn)
 
-        RaiseLoggedEvent("End ShowSettingsForm", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("End ShowSettingsForm", Logging.LOG_TYPE.DEBUG)
         Return eRes
 
     End Function
@@ -309,14 +309,14 @@ Public Class Bosch5DataManager
             Dim sErr As String = ""
             Dim boDBexists As Boolean = CheckBoschDB(sErr)
             If boDBexists Then
-                RaiseLoggedEvent("Connected to BOSCH DB. Sending activities.", Logging.LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent("Connected to BOSCH DB. Sending activities.", Logging.LOG_TYPE.DEBUG)
                 SendXPressEntryActivitiesToDM(sender)
             Else
                 RaiseLoggedEvent("Failed to connect to BOSCH DB: " & sErr, Logging.LOG_TYPE.WARNING)
             End If
         End If
 
-        RaiseLoggedEvent("Sent Command to Update Activities", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Sent Command to Update Activities", Logging.LOG_TYPE.DEBUG)
         Return True
 
     End Function
@@ -359,7 +359,7 @@ Public Class Bosch5DataManager
                 End If
             End Using
         Catch ex As Exception
-            RaiseLoggedEvent("Unable to check for stored procedures with error: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.DEBUGGING)
+            RaiseLoggedEvent("Unable to check for stored procedures with error: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.DEBUG)
         End Try
 
         Return bDoesExist
@@ -375,7 +375,7 @@ Public Class Bosch5DataManager
                              ByRef sErr As String, Optional conn As System.Data.Common.DbConnection = Nothing,
                              Optional trans As DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
 
-        RaiseLoggedEvent("Begin AddActivity", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Begin AddActivity", Logging.LOG_TYPE.DEBUG)
 
         Dim eRes As modXPEModelDataTypes.ACTIVITY_RESULT = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
 
@@ -586,7 +586,7 @@ Public Class Bosch5DataManager
         ' ExecuteNonQuery returns the rows affected. The location update is attempted only after
         ' the event row was written.
         If iRetVal > 0 Then
-            RaiseLoggedEvent("Event Sent: " & obj.timestamp.ToLocalTime, Logging.LOG_TYPE.HIGH_VOLUME_DIAGNOSTIC)
+            RaiseLoggedEvent("Event Sent: " & obj.timestamp.ToLocalTime, Logging.LOG_TYPE.VERBOSE)
 
             ' The integer flag is read as a Boolean, so any non-zero value counts as known.
             If iUserKnown Then
@@ -618,16 +618,16 @@ Public Class Bosch5DataManager
                         ' Finally also runs after the Return in the Catch above, so a missing
                         ' procedure is still logged as a failed occupancy update.
                         If iRetVal > 0 Then
-                            RaiseLoggedEvent("Updated user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Updated user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
                         Else
-                            RaiseLoggedEvent("Failed to update user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Failed to update user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
                             eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
                         End If
                     End Try
                 End If
             End If
         Else
-            RaiseLoggedEvent("Event Failed to send.", Logging.LOG_TYPE.DEBUGGING)
+            RaiseLoggedEvent("Event Failed to send.", Logging.LOG_TYPE.DEBUG)
         End If
 
         ' iRetVal holds the occupancy update's result when that update ran, and the event insert's
@@ -635,7 +635,7 @@ Public Class Bosch5DataManager
         If iRetVal > 0 Then
             eRes = modXPEModelDataTypes.ACTIVITY_RESULT.OK
         End If
-        RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.DEBUG)
         Return eRes
 
     End Function
@@ -650,7 +650,7 @@ Public Class Bosch5DataManager
         End SyncLock
 
         'Signal that we should run a sync
-        RaiseLoggedEvent("Sent Command to update partial tables", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Sent Command to update partial tables", Logging.LOG_TYPE.DEBUG)
 
         'Return
         Return True
@@ -666,7 +666,7 @@ Public Class Bosch5DataManager
         End SyncLock
 
         'Signal that we should run a sync
-        RaiseLoggedEvent("Sent Command to update tables", Logging.LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Sent Command to update tables", Logging.LOG_TYPE.DEBUG)
 
         'Return
         Return True
@@ -681,7 +681,7 @@ Public Class Bosch5DataManager
             m_SyncClass.CustomSyncRequested = True
         End SyncLock
 
-        RaiseLoggedEvent("Custom Sync Finished Running Now : " & DateAndTime.Now.ToLongTimeString(), Logging.LOG_TYPE.SYSTEM)
+        RaiseLoggedEvent("Custom Sync Finished Running Now : " & DateAndTime.Now.ToLongTimeString(), Logging.LOG_TYPE.ACTIONS)
 
         Return True
 

@@ -277,11 +277,11 @@ Partial Public Class Bosch5SyncClass
             End If
             If iSecondsPast Mod 5 = 0 Then
                 If m_bWatcherThreadRunning And m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.DEBUG)
                 ElseIf m_bWatcherThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Watcher Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.DEBUG)
                 ElseIf m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds past: " & iSecondsPast, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
             Thread.Sleep(1000)
@@ -291,14 +291,14 @@ Partial Public Class Bosch5SyncClass
         ' raises ThreadAbortException inside that thread.
         If m_WatcherThread IsNot Nothing Then
             If m_bWatcherThreadRunning Then
-                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now. This may require a service restart", Logging.LOG_TYPE.LOGGED_WARNING)
+                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now. This may require a service restart", Logging.LOG_TYPE.WARNING)
                 m_WatcherThread.Abort()
             End If
         End If
 
         If m_SyncThread IsNot Nothing Then
             If m_bSyncThreadRunning Then
-                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Logging.LOG_TYPE.DEBUG)
                 m_SyncThread.Abort()
             End If
         End If
@@ -320,13 +320,13 @@ Partial Public Class Bosch5SyncClass
             End If
             If iSecondsPast Mod 5 = 0 Then
                 If m_bWatcherThreadRunning And m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Logging.LOG_TYPE.DEBUG)
 
                 ElseIf m_bWatcherThreadRunning Then
 
-                    RaiseloggedEvent("Waiting to Stop Watcher Threads", Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Watcher Threads", Logging.LOG_TYPE.DEBUG)
                 ElseIf m_bSyncThreadRunning Then
-                    RaiseloggedEvent("Waiting to Stop Sync Threads", Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                    RaiseloggedEvent("Waiting to Stop Sync Threads", Logging.LOG_TYPE.DEBUG)
                 End If
             End If
             Thread.Sleep(1000)
@@ -334,14 +334,14 @@ Partial Public Class Bosch5SyncClass
 
         If m_WatcherThread IsNot Nothing Then
             If m_bWatcherThreadRunning Then
-                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now.", Logging.LOG_TYPE.LOGGED_CONFIRMATION)
+                RaiseloggedEvent("Watcher Thread did not stop.  Aborting now.", Logging.LOG_TYPE.DEBUG)
                 m_WatcherThread.Abort()
             End If
         End If
 
         If m_SyncThread IsNot Nothing Then
             If m_bSyncThreadRunning Then
-                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.  This may require a service restart", Logging.LOG_TYPE.LOGGED_WARNING)
+                RaiseloggedEvent("Sync Thread did not stop.  Aborting now.  This may require a service restart", Logging.LOG_TYPE.WARNING)
                 m_SyncThread.Abort()
             End If
         End If

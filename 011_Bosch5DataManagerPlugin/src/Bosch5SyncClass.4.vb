@@ -16,28 +16,28 @@ Partial Public Class Bosch5SyncClass
         Dim engine As New AccessEngine()
         Dim bSuccess As Boolean = tryLogin(sErr, engine)
         If Not bSuccess Then
-            RaiseloggedEvent("Failed to login: " + sErr + vbCrLf + "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERR)
+            RaiseloggedEvent("Failed to login: " + sErr + vbCrLf + "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERROR)
         Else
             Dim bSaveEventsStarted As Boolean = False
             If m_bActivitiesFromDM Then
                 Try
                     StartThreadToWaitForTcpMessages()
                     Dim iLastEvent As Integer = CInt(m_lLastEvent)
-                    RaiseloggedEvent("Calling StartEventMessageDistribution for Log #" & iLastEvent & " on " & m_sMyIP & ":" & m_iEventPort.ToString, Logging.LOG_TYPE.DEV)
+                    RaiseloggedEvent("Calling StartEventMessageDistribution for Log #" & iLastEvent & " on " & m_sMyIP & ":" & m_iEventPort.ToString, Logging.LOG_TYPE.DEBUG)
                     Dim iEventMode As Integer = 0
                     If engine.StartEventMessageDistribution(CUInt(iLastEvent), m_sMyIP, m_iEventPort.ToString, iEventMode) Then
                         bSaveEventsStarted = True
                     Else
-                        RaiseloggedEvent("Failed to Start Event Message Distribution:" & engine.GetErrorString(engine.GetLastErrorCode()), Logging.LOG_TYPE.ERR)
+                        RaiseloggedEvent("Failed to Start Event Message Distribution:" & engine.GetErrorString(engine.GetLastErrorCode()), Logging.LOG_TYPE.ERROR)
                         m_WatcherThread = Nothing
                     End If
                 Catch exc As Exception
-                    RaiseloggedEvent("Failed to start event message distribution: " & exc.Message + vbCrLf + "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERR)
+                    RaiseloggedEvent("Failed to start event message distribution: " & exc.Message + vbCrLf + "Please check your settings, press Save settings to try again.", Logging.LOG_TYPE.ERROR)
                     m_bStopWatcherThread = True
                 End Try
             End If
             If Not m_bStopSyncThread Then
-                RaiseloggedEvent("Entered Sync Thread", Logging.LOG_TYPE.SYS)
+                RaiseloggedEvent("Entered Sync Thread", Logging.LOG_TYPE.DEBUG)
                 Dim dtLastFailure As Date = New Date(1970, 1, 1)
                 Dim iSuccFailCount As Integer = 0
                 UpdateUDFs()
@@ -57,9 +57,9 @@ Partial Public Class Bosch5SyncClass
                             'If this is a service or a bat file with no last_event #, it will never receive a single event, only ones after it starts
                             bSaveEventsStarted = engine.StartEventMessageDistribution(CUInt(m_lLastEvent), m_sMyIP, m_iEventPort.ToString, 0)
                             If bSaveEventsStarted Then
-                                RaiseloggedEvent("Successfully restarted event message distribution", Logging.LOG_TYPE.SYS)
+                                RaiseloggedEvent("Successfully restarted event message distribution", Logging.LOG_TYPE.DEBUG)
                             Else
-                                RaiseloggedEvent("Failed to Start Event Message Distribution- " & CInt(engine.GetLastErrorCode()), Logging.LOG_TYPE.ERR)
+                                RaiseloggedEvent("Failed to Start Event Message Distribution- " & CInt(engine.GetLastErrorCode()), Logging.LOG_TYPE.ERROR)
                             End If
                         End If
                     End If
@@ -83,7 +83,7 @@ Partial Public Class Bosch5SyncClass
                                 If Not m_bStopSyncThread Then
                                     iSuccFailCount += 1
                                     dtLastFailure = Date.Now
-                                    RaiseloggedEvent("Full Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.SPT)
+                                    RaiseloggedEvent("Full Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.DEBUG)
                                 End If
                             End If
                         End If
@@ -95,7 +95,7 @@ Partial Public Class Bosch5SyncClass
                                 If Not m_bStopSyncThread Then
                                     iSuccFailCount += 1
                                     dtLastFailure = Date.Now
-                                    RaiseloggedEvent("Partial Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.SPT)
+                                    RaiseloggedEvent("Partial Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.DEBUG)
                                 End If
                             End If
                         End If
@@ -107,7 +107,7 @@ Partial Public Class Bosch5SyncClass
                                 If Not m_bStopSyncThread Then
                                     iSuccFailCount += 1
                                     dtLastFailure = Date.Now
-                                    RaiseloggedEvent("Activity Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.SPT)
+                                    RaiseloggedEvent("Activity Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.DEBUG)
                                 End If
                             End If
                         End If
@@ -120,7 +120,7 @@ Partial Public Class Bosch5SyncClass
                                 If Not m_bStopSyncThread Then
                                     iSuccFailCount += 1
                                     dtLastFailure = Date.Now
-                                    RaiseloggedEvent("Custom Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.SPT)
+                                    RaiseloggedEvent("Custom Sync Failed.  Failure Counter Set to " & CStr(iSuccFailCount), Logging.LOG_TYPE.DEBUG)
                                 End If
                             End If
                         End If
@@ -134,12 +134,12 @@ Partial Public Class Bosch5SyncClass
                         End If
                     Catch exc As Exception
                         iSuccFailCount += 1
-                        RaiseloggedEvent("Error during Sync Process.: " + exc.Message, Logging.LOG_TYPE.ERR)
+                        RaiseloggedEvent("Error during Sync Process.: " + exc.Message, Logging.LOG_TYPE.ERROR)
                         m_bWaitingForSyncThread = False
                     End Try
                 End While
             End If
-            RaiseloggedEvent("Exited Sync Thread", Logging.LOG_TYPE.SYS)
+            RaiseloggedEvent("Exited Sync Thread", Logging.LOG_TYPE.DEBUG)
             If bSaveEventsStarted Then
                 If engine IsNot Nothing Then
                     engine.StopEventMessageDistribution()
@@ -229,7 +229,7 @@ Partial Public Class Bosch5SyncClass
         If tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing Then
             sRemoteIP = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
-        RaiseloggedEvent("Watcher Client Connected" + sRemoteIP, Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Watcher Client Connected" + sRemoteIP, Logging.LOG_TYPE.DEBUG)
     End Sub
 
     ''' <summary>
@@ -239,7 +239,7 @@ Partial Public Class Bosch5SyncClass
     ''' <param name="sErrorMessage"></param>
     ''' <remarks></remarks>
     Private Sub OnClientError(ByVal tc As Bosch5ThreadedTCPClient, ByVal sErrorMessage As String)
-        RaiseloggedEvent("Watcher Client Error" & ControlChars.NewLine & sErrorMessage, Logging.LOG_TYPE.ERR)
+        RaiseloggedEvent("Watcher Client Error" & ControlChars.NewLine & sErrorMessage, Logging.LOG_TYPE.ERROR)
         m_bWatcherThreadError = True
     End Sub
 
@@ -254,7 +254,7 @@ Partial Public Class Bosch5SyncClass
         If tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing Then
             sRemoteIP = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
         End If
-        RaiseloggedEvent("Watcher Client Disconnected" + sRemoteIP, Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Watcher Client Disconnected" + sRemoteIP, Logging.LOG_TYPE.DEBUG)
 
         'try to close gracefully.
         On Error Resume Next
@@ -275,11 +275,11 @@ Partial Public Class Bosch5SyncClass
         sMessage = sMessage.Trim()
 
         If Not String.IsNullOrEmpty(sPreviousEventMessage) Then
-            RaiseloggedEvent(CStr(tc.ClientNumber) & "Watcher Previous Message Prepended: " + sPreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEV)
+            RaiseloggedEvent(CStr(tc.ClientNumber) & "Watcher Previous Message Prepended: " + sPreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
             sMessage = sPreviousEventMessage & sMessage
             sPreviousEventMessage = ""
         Else
-            RaiseloggedEvent(CStr(tc.ClientNumber) & " Watcher Message: " + sMessage, Logging.LOG_TYPE.DEV)
+            RaiseloggedEvent(CStr(tc.ClientNumber) & " Watcher Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
         End If
         'sometimes the message contains more than one event, splitting like this is safe, as long as it's just added back on signaling. 
         Dim saMessages() As String = sMessage.Split(ControlChars.Cr)
@@ -302,7 +302,7 @@ Partial Public Class Bosch5SyncClass
             If LineCntr > saMessages.Count - 1 Then
                 If Message.Trim().StartsWith("/lgnr") Then
                     If String.IsNullOrEmpty(ParseParameter(Message, "host")) Then
-                        RaiseloggedEvent("Last Message on Stack Saved: " + Message, Logging.LOG_TYPE.DEV)
+                        RaiseloggedEvent("Last Message on Stack Saved: " + Message, Logging.LOG_TYPE.DEBUG)
                         sPreviousEventMessage = Message
                         Continue For
                     End If
@@ -333,7 +333,7 @@ Partial Public Class Bosch5SyncClass
 
 
     Private Sub ListenForWatcherThreadConnections()
-        RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEV)
+        RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEBUG)
 
         Dim tlist As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
         listener = New TcpListener(tlist)
@@ -342,7 +342,7 @@ Partial Public Class Bosch5SyncClass
             m_bWatcherThreadRunning = True
             While True
                 If m_bStopWatcherThread Then
-                    RaiseloggedEvent("Exited Bosch Watcher Thread", Logging.LOG_TYPE.SYS)
+                    RaiseloggedEvent("Exited Bosch Watcher Thread", Logging.LOG_TYPE.DEBUG)
                     Exit While
                 End If
                 Thread.Sleep(50)
@@ -373,7 +373,7 @@ Partial Public Class Bosch5SyncClass
 
             End While
         Catch exc As Exception
-            RaiseloggedEvent("Error in watcher Thread: " + exc.Message, Logging.LOG_TYPE.ERR)
+            RaiseloggedEvent("Error in watcher Thread: " + exc.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If listener IsNot Nothing Then
                 listener.Stop()
@@ -385,7 +385,7 @@ Partial Public Class Bosch5SyncClass
     End Sub
 
     Private Sub WatcherThread()
-        RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEV)
+        RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEBUG)
 
         Dim tlist As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
         Dim listener As TcpListener = New TcpListener(tlist)
@@ -393,13 +393,13 @@ Partial Public Class Bosch5SyncClass
             listener.Start()
             m_bWatcherThreadRunning = True
 
-            RaiseloggedEvent("Waiting for a connection... ", Logging.LOG_TYPE.SPT)
+            RaiseloggedEvent("Waiting for a connection... ", Logging.LOG_TYPE.DEBUG)
             Dim client As TcpClient = listener.AcceptTcpClient
             client.ReceiveTimeout = 1000 * 40
             Dim sPreviousEventMessage As String = ""
             While True
                 If m_bStopWatcherThread Then
-                    RaiseloggedEvent("Exited Bosch Watcher Thread", Logging.LOG_TYPE.SYS)
+                    RaiseloggedEvent("Exited Bosch Watcher Thread", Logging.LOG_TYPE.DEBUG)
                     Exit While
                 End If
                 Try
@@ -414,11 +414,11 @@ Partial Public Class Bosch5SyncClass
                         sMessage = sMessage.Trim()
 
                         If Not String.IsNullOrEmpty(sPreviousEventMessage) Then
-                            RaiseloggedEvent("Watcher Previous Message Prepended: " + sPreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEV)
+                            RaiseloggedEvent("Watcher Previous Message Prepended: " + sPreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
                             sMessage = sPreviousEventMessage & sMessage
                             sPreviousEventMessage = ""
                         Else
-                            RaiseloggedEvent("Watcher Message: " + sMessage, Logging.LOG_TYPE.DEV)
+                            RaiseloggedEvent("Watcher Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
                         End If
                         'sometimes the message contains more than one event, splitting like this is safe, as long as it's just added back on signaling. 
                         Dim saMessages() As String = sMessage.Split(ControlChars.Cr)
@@ -441,7 +441,7 @@ Partial Public Class Bosch5SyncClass
                             If LineCntr > saMessages.Count - 1 Then
                                 If Message.Trim().StartsWith("/lgnr") Then
                                     If String.IsNullOrEmpty(ParseParameter(Message, "host")) Then
-                                        RaiseloggedEvent("Last Message on Stack Saved: " + Message, Logging.LOG_TYPE.DEV)
+                                        RaiseloggedEvent("Last Message on Stack Saved: " + Message, Logging.LOG_TYPE.DEBUG)
                                         sPreviousEventMessage = Message
                                         Continue For
                                     End If
@@ -471,7 +471,7 @@ Partial Public Class Bosch5SyncClass
                         'real activity list populated for event addition.
                     End If
                 Catch exc As Exception
-                    RaiseloggedEvent("Event Received but an error was thrown.  Continuing Loop.  Error: " & exc.Message & vbNewLine & Ralvaria.Utilities.GetExceptionText(exc, 25), Logging.LOG_TYPE.ERR)
+                    RaiseloggedEvent("Event Received but an error was thrown.  Continuing Loop.  Error: " & exc.Message & vbNewLine & Ralvaria.Utilities.GetExceptionText(exc, 25), Logging.LOG_TYPE.ERROR)
                     m_bWatcherThreadError = True
                     m_bWaitingForSyncThread = True
                     While m_bWaitingForSyncThread
@@ -498,7 +498,7 @@ Partial Public Class Bosch5SyncClass
                 client.ReceiveTimeout = 1000 * 40
             End While
         Catch exc As Exception
-            RaiseloggedEvent("Error in watcher Thread: " + exc.Message, Logging.LOG_TYPE.ERR)
+            RaiseloggedEvent("Error in watcher Thread: " + exc.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If listener IsNot Nothing Then
                 listener.Stop()
@@ -510,10 +510,10 @@ Partial Public Class Bosch5SyncClass
     End Sub
 
     Private Function FullSync(ByVal engine As AccessEngine) As Boolean
-        RaiseloggedEvent("Begin UpdateTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Begin UpdateTables", Logging.LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean
         bSuccess = RunSync(engine, False)
-        RaiseloggedEvent("End UpdateTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("End UpdateTables", Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     Private Function RunSync(ByVal engine As AccessEngine, ByVal bPartial As Boolean) As Boolean
@@ -592,29 +592,29 @@ Partial Public Class Bosch5SyncClass
     End Function
 
     Private Function PartialSync(ByVal engine As AccessEngine) As Boolean
-        RaiseloggedEvent("Begin UpdatePartialTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Begin UpdatePartialTables", Logging.LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean
         bSuccess = RunSync(engine, True)
-        RaiseloggedEvent("End UpdatePartialTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("End UpdatePartialTables", Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
 
     Private Function OccupancySync(engine As AccessEngine) As Boolean
-        RaiseloggedEvent("Begin UpdateOccupancy", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Begin UpdateOccupancy", Logging.LOG_TYPE.DEBUG)
         Dim bSuccess = True
         If m_bPullOccupancy Then
             If bSuccess Then bSuccess = UpdateOccupancy(engine)
         End If
         If m_bStopSyncThread Then Return False
-        RaiseloggedEvent("End UpdateOccupancy", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("End UpdateOccupancy", Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
 
     Private Function CustomSync(engine As AccessEngine) As Boolean
-        RaiseloggedEvent("Begin UpdateCustomTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("Begin UpdateCustomTables", Logging.LOG_TYPE.DEBUG)
         Dim bSuccess = False
         If m_lstCustomSyncTables Is Nothing OrElse m_lstCustomSyncTables.Count = 0 Then
-            RaiseloggedEvent("NO CUSTOM TABLES SPECIFIED", Logging.LOG_TYPE.ERR)
+            RaiseloggedEvent("NO CUSTOM TABLES SPECIFIED", Logging.LOG_TYPE.ERROR)
             'just leave
         Else
             Dim sErr As String = ""
@@ -622,14 +622,14 @@ Partial Public Class Bosch5SyncClass
             For Each ctSync In m_lstCustomSyncTables
                 bSuccess = UpdateSingleTable(engine, ctSync.iDMTable, ctSync.bPartial, sErr, refTable)
                 If Not bSuccess Then
-                    RaiseloggedEvent("Custom Table Error In " & ctSync.iDMTable.ToString() & " " & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseloggedEvent("Custom Table Error In " & ctSync.iDMTable.ToString() & " " & sErr, Logging.LOG_TYPE.ERROR)
                     Exit For
                 End If
             Next
         End If
 
         If m_bStopSyncThread Then Return False
-        RaiseloggedEvent("End UpdateCustomTables", Logging.LOG_TYPE.SPT)
+        RaiseloggedEvent("End UpdateCustomTables", Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
 

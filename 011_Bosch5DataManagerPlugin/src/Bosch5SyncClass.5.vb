@@ -159,7 +159,7 @@ Partial Public Class Bosch5SyncClass
 
                         If reader IsNot Nothing Then lReaders.Add(reader)
 
-                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " readers", Logging.LOG_TYPE._DBGDETAIL)
+                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " readers", Logging.LOG_TYPE.VERBOSE)
                     Loop
 
                     If Not bPartial Then
@@ -176,11 +176,11 @@ Partial Public Class Bosch5SyncClass
                     bReturn = True
                 Else
                     bReturn = False
-                    RaiseloggedEvent("Failed to query readers. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent("Failed to query readers. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                 End If
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update readers: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update readers: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         End Try
         Return bReturn
@@ -216,7 +216,7 @@ Partial Public Class Bosch5SyncClass
 
                         If company IsNot Nothing Then lCompanies.Add(company)
 
-                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " companies", Logging.LOG_TYPE._DBGDETAIL)
+                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " companies", Logging.LOG_TYPE.VERBOSE)
                     Loop
 
                     If Not bPartial Then
@@ -231,11 +231,11 @@ Partial Public Class Bosch5SyncClass
                     bReturn = True
                 Else
                     bReturn = False
-                    RaiseloggedEvent("Failed to query companies. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent("Failed to query companies. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                 End If
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update companies: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update companies: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         End Try
         Return bReturn
@@ -270,7 +270,7 @@ Partial Public Class Bosch5SyncClass
 
                         If zone IsNot Nothing Then lZones.Add(zone)
 
-                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " zones", Logging.LOG_TYPE._DBGDETAIL)
+                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " zones", Logging.LOG_TYPE.VERBOSE)
                     Loop
 
                     If Not bPartial Then
@@ -285,11 +285,11 @@ Partial Public Class Bosch5SyncClass
                     bReturn = True
                 Else
                     bReturn = False
-                    RaiseloggedEvent("Failed to query zones. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent("Failed to query zones. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                 End If
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update zones: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update zones: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         End Try
         Return bReturn
@@ -360,7 +360,7 @@ Partial Public Class Bosch5SyncClass
 
                         If doors IsNot Nothing Then lTempDoors.AddRange(doors)
 
-                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " doors", Logging.LOG_TYPE._DBGDETAIL)
+                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " doors", Logging.LOG_TYPE.VERBOSE)
                     Loop
 
                     If Not bPartial Then
@@ -375,11 +375,11 @@ Partial Public Class Bosch5SyncClass
                     bReturn = True
                 Else
                     bReturn = False
-                    RaiseloggedEvent("Failed to query doors. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent("Failed to query doors. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                 End If
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update doors: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update doors: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         End Try
         Return bReturn
@@ -439,7 +439,7 @@ Partial Public Class Bosch5SyncClass
 
                         If user IsNot Nothing Then lPersons.Add(user)
 
-                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " users", Logging.LOG_TYPE._DBGDETAIL)
+                        If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " users", Logging.LOG_TYPE.VERBOSE)
                     Loop
 
                     If Not bPartial Then
@@ -485,11 +485,11 @@ Partial Public Class Bosch5SyncClass
                     bReturn = True
                 Else
                     bReturn = False
-                    RaiseloggedEvent("Failed to query users. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent("Failed to query users. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                 End If
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update users: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update users: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         End Try
         Return bReturn
@@ -578,14 +578,14 @@ Partial Public Class Bosch5SyncClass
                     Dim sQueryTable = "[acedb].[bsuser].[CARDS] c"
 
                     ' Logs the full card query for troubleshooting, only at FULL_DEBUG level.
-                    RaiseloggedEvent("Querying Cards: SELECT " & projections & " FROM " & sQueryTable & " WHERE " & sCriteria, Logging.LOG_TYPE.FULL_DEBUG)
+                    RaiseloggedEvent("Querying Cards: SELECT " & projections & " FROM " & sQueryTable & " WHERE " & sCriteria, Logging.LOG_TYPE.VERBOSE)
 
                     Dim result As API_RETURN_CODES_CS = hQuery.Select(projections, sQueryTable, sCriteria)
 
 
                     If result <> API_RETURN_CODES_CS.ACE_S_OKAY Then
                         bReturn = False
-                        RaiseloggedEvent("Failed to query cards. Error message: " & result.ToString, Logging.LOG_TYPE.CRISIS)
+                        RaiseloggedEvent("Failed to query cards. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                     Else
                         bReturn = True
                         RaiseloggedEvent("Badge Query Success", Logging.LOG_TYPE.DEBUG)
@@ -605,7 +605,7 @@ Partial Public Class Bosch5SyncClass
                                 lCards.Add(badge)
                             End If
 
-                            If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " Badges", Logging.LOG_TYPE._DBGDETAIL)
+                            If iCount Mod 100 = 0 Then RaiseloggedEvent("Downloaded " & CStr(iCount) & " Badges", Logging.LOG_TYPE.VERBOSE)
                         Loop
                     End If
 
@@ -615,7 +615,7 @@ Partial Public Class Bosch5SyncClass
                 If Not bReturn Then
                     Dim sErr As String = engine.GetErrorString(engine.GetLastErrorCode)
 
-                    RaiseloggedEvent(sErr, Logging.LOG_TYPE.CRISIS)
+                    RaiseloggedEvent(sErr, Logging.LOG_TYPE.CRITICAL)
                 End If
             Loop
 
@@ -651,7 +651,7 @@ Partial Public Class Bosch5SyncClass
 
             End If
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update badges: " & ex.Message, Logging.LOG_TYPE.CRISIS)
+            RaiseloggedEvent("Failed to update badges: " & ex.Message, Logging.LOG_TYPE.CRITICAL)
             bReturn = False
         Finally
             If dbConnection IsNot Nothing Then

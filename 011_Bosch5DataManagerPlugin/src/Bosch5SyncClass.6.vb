@@ -17,7 +17,7 @@ Partial Public Class Bosch5SyncClass
     Private Function UpdateLockedOutBadges(ByRef engine As AccessEngine) As Boolean
 
         UpdateLockedOutBadges = True
-        RaiseLoggedEvent("Begin Update Lockouts", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("Begin Update Lockouts", Logging.LOG_TYPE.VERBOSE)
         Dim sArgs As String = "LOCKID, PERSID, CAUSEOFLOCK"
         Dim sTable As String = "LOCKOUTS"
         ' The date is an eight-digit year-month-day string, so comparing it with LOCKEDFROM and
@@ -29,14 +29,14 @@ Partial Public Class Bosch5SyncClass
             Dim persidsToLockout As New Hashtable
             Dim rc As API_RETURN_CODES_CS
             Using qv As New ACEQuery(engine)
-                RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sArgs & " FROM " & sTable & " WHERE " & sWhere, Logging.LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sArgs & " FROM " & sTable & " WHERE " & sWhere, Logging.LOG_TYPE.DEBUG)
                 rc = qv.Select(sArgs, sTable, "")
                 If rc <> API_RETURN_CODES_CS.DB_FUNC_OK Then
                     UpdateLockedOutBadges = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & rc.ToString, Logging.LOG_TYPE.CRITICAL)
                 Else
                     UpdateLockedOutBadges = True
-                    RaiseLoggedEvent("Lockout Query Success", Logging.LOG_TYPE.DEBUG_INFO)
+                    RaiseLoggedEvent("Lockout Query Success", Logging.LOG_TYPE.DEBUG)
                 End If
                 Dim count As Integer = 0
                 Do While qv.FetchNextRow()
@@ -98,7 +98,7 @@ Partial Public Class Bosch5SyncClass
             RaiseLoggedEvent("Error Updating Lockouts: " & GetExceptionText(e, 25), Logging.LOG_TYPE.CRITICAL)
             UpdateLockedOutBadges = False
         End Try
-        RaiseLoggedEvent("End Update Lockouts", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("End Update Lockouts", Logging.LOG_TYPE.VERBOSE)
 
     End Function
 #End Region
@@ -134,7 +134,7 @@ Partial Public Class Bosch5SyncClass
         If bCheckDeletedAt Then
             selectstring &= " AND deleted_at IS NULL "
         End If
-        RaiseLoggedEvent("DB Query for deleted records: " & selectstring, Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("DB Query for deleted records: " & selectstring, Logging.LOG_TYPE.DEBUG)
 
         ' Query DB
         Dim existingIds As New HashSet(Of String)
@@ -169,7 +169,7 @@ Partial Public Class Bosch5SyncClass
     ''' </summary>
     Private Function UpdateGroups(ByRef engine As AccessEngine, bPartial As Boolean, ByRef lGroups As List(Of Ralvaria.Models.BaseData), htTimezoneLookup As Hashtable) As Boolean
         UpdateGroups = False
-        RaiseLoggedEvent("Begin Update Groups", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("Begin Update Groups", Logging.LOG_TYPE.VERBOSE)
         Dim conn As DbConnection = Nothing
         Dim sErr As String = ""
 
@@ -186,7 +186,7 @@ Partial Public Class Bosch5SyncClass
                 End If
                 rc = qv.Select("*", "Authorizations", sWhere)
                 If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
-                    RaiseLoggedEvent("Authorization Query Success", Logging.LOG_TYPE.DEBUG_VERBOSE)
+                    RaiseLoggedEvent("Authorization Query Success", Logging.LOG_TYPE.VERBOSE)
                     Dim count As Integer = 0
                     Do While qv.FetchNextRow()
                         count += 1
@@ -195,7 +195,7 @@ Partial Public Class Bosch5SyncClass
                             lGroups.Add(g)
                         End If
                         If count Mod 100 = 0 Then
-                            RaiseLoggedEvent("Downloaded " & count & " groups", Logging.LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Downloaded " & count & " groups", Logging.LOG_TYPE.INFORMATION)
                         End If
                     Loop
                     ' Deletions can only be worked out on a full run. A partial download does not
@@ -236,7 +236,7 @@ Partial Public Class Bosch5SyncClass
     Private Function UpdateGroupsUsers(ByRef engine As AccessEngine, bPartial As Boolean, lUsers As List(Of Ralvaria.Models.BaseData), _
                                        htGroupsLookup As Hashtable, htUserLookup As Hashtable) As Boolean
         UpdateGroupsUsers = True
-        RaiseLoggedEvent("Begin Update Groups Users", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("Begin Update Groups Users", Logging.LOG_TYPE.VERBOSE)
         Dim sWhere As String = ""
         ' A partial run with no changed users has nothing to query and counts as success.
         If bPartial And lUsers.Count = 0 Then
@@ -282,12 +282,12 @@ Partial Public Class Bosch5SyncClass
                     End If
                     If Not bPartial OrElse Not String.IsNullOrEmpty(sPids) Then
 
-                        RaiseLoggedEvent("AuthPerPerson Query : " & sPWhere, Logging.LOG_TYPE.DEBUG_INFO)
+                        RaiseLoggedEvent("AuthPerPerson Query : " & sPWhere, Logging.LOG_TYPE.DEBUG)
                         rc = qv.Select("ID, PERSID, AUTHID", "authperperson", sPWhere)
 
                         If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
                             UpdateGroupsUsers = True
-                            RaiseLoggedEvent("AuthPerPerson Query Success", Logging.LOG_TYPE.DEBUG_VERBOSE)
+                            RaiseLoggedEvent("AuthPerPerson Query Success", Logging.LOG_TYPE.VERBOSE)
                             ' The lookups are loaded only after a successful query, and only when
                             ' the caller passed none, so tables the caller supplied are reused.
                             If htGroupsLookup Is Nothing Then
@@ -303,7 +303,7 @@ Partial Public Class Bosch5SyncClass
                                     lGroupsUsers.Add(ug)
                                 End If
                                 If iGroupsUsersFound Mod 100 = 0 Then
-                                    RaiseLoggedEvent("Downloaded " & iGroupsUsersFound & " AuthorizationsPerPerson", Logging.LOG_TYPE.INFO)
+                                    RaiseLoggedEvent("Downloaded " & iGroupsUsersFound & " AuthorizationsPerPerson", Logging.LOG_TYPE.INFORMATION)
                                 End If
                             Loop
                         Else
@@ -313,11 +313,11 @@ Partial Public Class Bosch5SyncClass
                     End If
 
                     If Not bPartial OrElse Not String.IsNullOrEmpty(sVids) Then
-                        RaiseLoggedEvent("AuthPerVisitor Query : " & sVWhere, Logging.LOG_TYPE.DEBUG_INFO)
+                        RaiseLoggedEvent("AuthPerVisitor Query : " & sVWhere, Logging.LOG_TYPE.DEBUG)
                         rc = qv.Select("ID, PERSID, AUTHID", "AUTHPERVISITOR", sVWhere)
                         If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
                             UpdateGroupsUsers = True
-                            RaiseLoggedEvent("AuthPerVisitor Query Success", Logging.LOG_TYPE.DEBUG_VERBOSE)
+                            RaiseLoggedEvent("AuthPerVisitor Query Success", Logging.LOG_TYPE.VERBOSE)
                             If htGroupsLookup Is Nothing Then
                                 htGroupsLookup = GetTableMappingsIntoHashTable.Invoke("groups")
                             End If
@@ -331,7 +331,7 @@ Partial Public Class Bosch5SyncClass
                                     lGroupsUsers.Add(ug)
                                 End If
                                 If iGroupsUsersFound Mod 100 = 0 Then
-                                    RaiseLoggedEvent("Downloaded " & iGroupsUsersFound & " AuthorizationsPerPerson", Logging.LOG_TYPE.INFO)
+                                    RaiseLoggedEvent("Downloaded " & iGroupsUsersFound & " AuthorizationsPerPerson", Logging.LOG_TYPE.INFORMATION)
                                 End If
                             Loop
                         Else
@@ -377,7 +377,7 @@ Partial Public Class Bosch5SyncClass
     ''' </summary>
     Private Function UpdateGroupsReaders(engine As AccessEngine, bPartial As Boolean, lGroups As List(Of Ralvaria.Models.BaseData)) As Boolean
         UpdateGroupsReaders = False
-        RaiseLoggedEvent("Begin Update Groups Readers", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("Begin Update Groups Readers", Logging.LOG_TYPE.VERBOSE)
         Dim conn As DbConnection = Nothing
         Dim sErr As String = ""
         Dim lGroupsReaders As New List(Of Ralvaria.Models.BaseData)
@@ -416,7 +416,7 @@ Partial Public Class Bosch5SyncClass
                         RaiseLoggedEvent("Failed to query groups readers. Error message: " & rc.ToString(), Logging.LOG_TYPE.CRITICAL)
                     Else
                         UpdateGroupsReaders = True
-                        RaiseLoggedEvent("Rcpperauth Query Success", Logging.LOG_TYPE.DEBUG_VERBOSE)
+                        RaiseLoggedEvent("Rcpperauth Query Success", Logging.LOG_TYPE.VERBOSE)
                         Dim affectedcount As Integer = 0
                         Do While qv.FetchNextRow()
                             affectedcount += 1
@@ -469,7 +469,7 @@ Partial Public Class Bosch5SyncClass
                                 lGroupsReaders.Add(lr)
                             End If
                             If affectedcount Mod 100 = 0 Then
-                                RaiseLoggedEvent("Downloaded " & affectedcount & " Groups Readers", Logging.LOG_TYPE.INFO)
+                                RaiseLoggedEvent("Downloaded " & affectedcount & " Groups Readers", Logging.LOG_TYPE.INFORMATION)
                             End If
                         Loop
                     End If
@@ -523,7 +523,7 @@ Partial Public Class Bosch5SyncClass
     ''' </summary>
     Private Function UpdateTimeZones(engine As AccessEngine, bPartial As Boolean, ByRef lTimezones As List(Of Ralvaria.Models.BaseData)) As Boolean
         UpdateTimeZones = False
-        RaiseLoggedEvent("Begin Update TimeZones", Logging.LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("Begin Update TimeZones", Logging.LOG_TYPE.VERBOSE)
         Dim conn As DbConnection = Nothing
         Dim sErr As String = ""
 
@@ -541,7 +541,7 @@ Partial Public Class Bosch5SyncClass
                 End If
                 rc = qv.Select("*", "timemodels", sWhere)
                 If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
-                    RaiseLoggedEvent("Time Model Query Success", Logging.LOG_TYPE.DEBUG_VERBOSE)
+                    RaiseLoggedEvent("Time Model Query Success", Logging.LOG_TYPE.VERBOSE)
                     Dim count As Integer = 0
                     Do While qv.FetchNextRow()
                         count += 1
@@ -550,7 +550,7 @@ Partial Public Class Bosch5SyncClass
                             lTimezones.Add(t)
                         End If
                         If count Mod 100 = 0 Then
-                            RaiseLoggedEvent("Downloaded " & count & " timezones", Logging.LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Downloaded " & count & " timezones", Logging.LOG_TYPE.INFORMATION)
                         End If
                     Loop
                     ' As with groups, deletions are worked out only from a full download.

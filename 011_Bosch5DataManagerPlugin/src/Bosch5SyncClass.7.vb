@@ -17,7 +17,7 @@ Partial Public Class Bosch5SyncClass
 
         Dim fSuccess As Boolean = False
         Dim nResult As API_RETURN_CODES_CS
-        RaiseloggedEvent("Begin Update TimeZone Intervals", Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseloggedEvent("Begin Update TimeZone Intervals", Logging.LOG_TYPE.DEBUG)
 
         Dim objTran As DbTransaction = Nothing
         Dim objConn As DbConnection = Nothing
@@ -36,7 +36,7 @@ Partial Public Class Bosch5SyncClass
                 nResult = QUERY.Select("DMPERTM.TMID,DAYMODELSAC.DMID,DAYMODELSAC.NAME,DAYMODELSAC.DESCRIPTION,DAYMODELSAC.INTERVAL1B,DAYMODELSAC.INTERVAL1E,DAYMODELSAC.INTERVAL2B,DAYMODELSAC.INTERVAL2E,DAYMODELSAC.INTERVAL3B,DAYMODELSAC.INTERVAL3E", "DMPERTM LEFT JOIN DAYMODELSAC ON DAYMODELSAC.DMID = DMPERTM.DMID", sWhere)
 
                 If (nResult = API_RETURN_CODES_CS.OK) Then
-                    RaiseloggedEvent("Timezone Interval Query Success", Logging.LOG_TYPE.LOG_DEBUG)
+                    RaiseloggedEvent("Timezone Interval Query Success", Logging.LOG_TYPE.DEBUG)
                     Dim htTimezonesIntervals As New Hashtable
 
                     Dim sSql As String = "SELECT * FROM timezone_intervals WHERE external_id IS NOT NULL"
@@ -77,7 +77,7 @@ Partial Public Class Bosch5SyncClass
                         End If
 
                         If (iCount Mod 100 = 0) Then
-                            RaiseloggedEvent("Downloaded " & iCount & " timezones", Logging.LOG_TYPE.LOG_INFO)
+                            RaiseloggedEvent("Downloaded " & iCount & " timezones", Logging.LOG_TYPE.INFORMATION)
                         End If
                     Loop
 
@@ -96,13 +96,13 @@ Partial Public Class Bosch5SyncClass
                     fSuccess = True
                 Else
                     fSuccess = False
-                    RaiseloggedEvent("Failed to query timezones intervals. Error message: " & nResult.ToString(), Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseloggedEvent("Failed to query timezones intervals. Error message: " & nResult.ToString(), Logging.LOG_TYPE.ERROR)
                 End If
 
             End Using
 
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update timezones intervals: " & ex.Message, Logging.LOG_TYPE.LOG_ERROR)
+            RaiseloggedEvent("Failed to update timezones intervals: " & ex.Message, Logging.LOG_TYPE.ERROR)
 
             fSuccess = False
 
@@ -126,7 +126,7 @@ Partial Public Class Bosch5SyncClass
 
         Dim fSuccess As Boolean = False
         Dim nResult As API_RETURN_CODES_CS
-        RaiseloggedEvent("Begin Update Holidays", Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseloggedEvent("Begin Update Holidays", Logging.LOG_TYPE.DEBUG)
         Dim nDate As DateTime = Now
 
         Dim objTran As DbTransaction = Nothing
@@ -143,7 +143,7 @@ Partial Public Class Bosch5SyncClass
                 nResult = QUERY.Select("*", "specialdays", strWhere)
 
                 If (nResult = API_RETURN_CODES_CS.OK) Then
-                    RaiseloggedEvent("Special Day Query Success", Logging.LOG_TYPE.LOG_DEBUG)
+                    RaiseloggedEvent("Special Day Query Success", Logging.LOG_TYPE.DEBUG)
                     Dim iCount As Integer = 0
                     Do While (QUERY.FetchNextRow)
                         iCount += 1
@@ -154,7 +154,7 @@ Partial Public Class Bosch5SyncClass
                         End If
 
                         If (iCount Mod 100 = 0) Then
-                            RaiseloggedEvent("Downloaded " & iCount & " holidays", Logging.LOG_TYPE.LOG_INFO)
+                            RaiseloggedEvent("Downloaded " & iCount & " holidays", Logging.LOG_TYPE.INFORMATION)
                         End If
 
                     Loop
@@ -176,13 +176,13 @@ Partial Public Class Bosch5SyncClass
                     fSuccess = True
                 Else
                     fSuccess = False
-                    RaiseloggedEvent("Failed to query holidays. Error message: " & nResult.ToString(), Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseloggedEvent("Failed to query holidays. Error message: " & nResult.ToString(), Logging.LOG_TYPE.ERROR)
                 End If
 
             End Using
 
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update holidays: " & ex.Message, Logging.LOG_TYPE.LOG_ERROR)
+            RaiseloggedEvent("Failed to update holidays: " & ex.Message, Logging.LOG_TYPE.ERROR)
 
             fSuccess = False
 
@@ -203,7 +203,7 @@ Partial Public Class Bosch5SyncClass
     Private Function UpdatePictures(ByVal engine As AccessEngine, ByVal bPartial As Boolean) As Boolean
 
         If Not m_bDownloadPictures Then
-            Me.RaiseloggedEvent("Pictures sync disabled... skipping.", Logging.LOG_TYPE.LOG_DEBUG)
+            Me.RaiseloggedEvent("Pictures sync disabled... skipping.", Logging.LOG_TYPE.DEBUG)
             Return True
         End If
 
@@ -222,14 +222,14 @@ Partial Public Class Bosch5SyncClass
 
             ' Abort if we can't create a new connection to Bosch5 DB
             If Not bRet Then
-                RaiseloggedEvent("Bosch DB not connected. Aborting Pictures Download.", Logging.LOG_TYPE.LOG_ERROR)
+                RaiseloggedEvent("Bosch DB not connected. Aborting Pictures Download.", Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End If
 
         Try
 
-            RaiseloggedEvent("Begin Update Pictures", Logging.LOG_TYPE.LOG_DEBUG)
+            RaiseloggedEvent("Begin Update Pictures", Logging.LOG_TYPE.DEBUG)
             If (bPartial) Then
                 Dim sLastUpdatedTime = GetTableLastUpdated("pictures", "external_data")
                 strWhere = "p.DATEUPDATED > '" & sLastUpdatedTime & "' OR p.DATECREATED > '" & sLastUpdatedTime & "'"
@@ -270,13 +270,13 @@ Partial Public Class Bosch5SyncClass
                     Continue_Loop = False
                 End If
 
-                RaiseloggedEvent("Pulling pictures with query: " & sQuery, Logging.LOG_TYPE.LOG_VERBOSE)
+                RaiseloggedEvent("Pulling pictures with query: " & sQuery, Logging.LOG_TYPE.VERBOSE)
 
                 Dim dt = m_BoschConn.GetDataTableBySQL(sQuery, Nothing, Nothing, sError)
 
                 If dt Is Nothing Then
                     bRet = False
-                    RaiseloggedEvent("Failed to pull pictures with error: " & sError, Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseloggedEvent("Failed to pull pictures with error: " & sError, Logging.LOG_TYPE.ERROR)
                     Exit While
                 End If
 
@@ -287,7 +287,7 @@ Partial Public Class Bosch5SyncClass
                     Continue While
                 End If
 
-                RaiseloggedEvent("Picture Query Success for page " & iPage, Logging.LOG_TYPE.LOG_DEBUG)
+                RaiseloggedEvent("Picture Query Success for page " & iPage, Logging.LOG_TYPE.DEBUG)
 
                 ' A short page is the last page. When the page size is zero or less, the loop has
                 ' already been ended by the single unpaged query.
@@ -331,7 +331,7 @@ Partial Public Class Bosch5SyncClass
                 lPictures.Clear()
             End If
 
-            RaiseloggedEvent("All pictures downloaded. Total: " & iCount, Logging.LOG_TYPE.LOG_INFO)
+            RaiseloggedEvent("All pictures downloaded. Total: " & iCount, Logging.LOG_TYPE.INFORMATION)
 
             ' Full sync only. lPictureKeys holds every picture id seen across all pages, not just
             ' the last page.
@@ -342,7 +342,7 @@ Partial Public Class Bosch5SyncClass
             End If
 
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update pictures: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseloggedEvent("Failed to update pictures: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 
             bRet = False
 
@@ -360,7 +360,7 @@ Partial Public Class Bosch5SyncClass
 
         Dim bRet As Boolean = False
 
-        RaiseloggedEvent("Begin Update XPE Badge Activity:", Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseloggedEvent("Begin Update XPE Badge Activity:", Logging.LOG_TYPE.DEBUG)
 
         Dim objConn As DbConnection = Nothing
 
@@ -398,7 +398,7 @@ Partial Public Class Bosch5SyncClass
                 Dim nResult As API_RETURN_CODES_CS = QUERY.Select("persid,areaid,FORMAT(accesstime, 'yyyy-MM-dd HH:mm:ss') as accesstime,parkingareaid,accesstimep", "currentaccessstate", sWhere)
 
                 If (nResult = API_RETURN_CODES_CS.OK) Then
-                    RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.LOG_DEBUG)
+                    RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.DEBUG)
 
                     ' Holds the zones to be updated
                     Dim lUserZones As New List(Of BaseData)
@@ -422,7 +422,7 @@ Partial Public Class Bosch5SyncClass
                             lUserZones.Add(userLastZone)
                         End If
                         If (iCount Mod 100 = 0) Then
-                            RaiseloggedEvent("Downloaded " & iCount & " XPE Badge Activity ", Logging.LOG_TYPE.LOG_INFO)
+                            RaiseloggedEvent("Downloaded " & iCount & " XPE Badge Activity ", Logging.LOG_TYPE.INFORMATION)
                         End If
                     Loop
 
@@ -437,14 +437,14 @@ Partial Public Class Bosch5SyncClass
                     RaiseTableStateChangedFromDataManager("occupancy_sync_last_run", dtQueryTime.ToString)
                 Else
                     bRet = False
-                    RaiseloggedEvent("Failed to query User Last Zone:. Error message: " & nResult.ToString(), Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseloggedEvent("Failed to query User Last Zone:. Error message: " & nResult.ToString(), Logging.LOG_TYPE.ERROR)
                 End If
 
                 QUERY.Reset()
 
             End Using
         Catch ex As Exception
-            RaiseloggedEvent("Failed to update User Last Zone: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseloggedEvent("Failed to update User Last Zone: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 
             bRet = False
 
@@ -746,7 +746,7 @@ Partial Public Class Bosch5SyncClass
                 xCard.badge_no = System.Convert.ToInt32(r_cardNum, 16)
                 xCard.facility_code = System.Convert.ToInt32(r_fac, 16)
             Catch ex As Exception
-                RaiseloggedEvent("Failed to convert hex card number to decimal. Employee Number-" & r_cardNum & ". Facility Code-" & r_fac, Logging.LOG_TYPE.LOG_ERROR)
+                RaiseloggedEvent("Failed to convert hex card number to decimal. Employee Number-" & r_cardNum & ". Facility Code-" & r_fac, Logging.LOG_TYPE.ERROR)
                 xCard.badge_no = r_cardNum
                 xCard.facility_code = r_fac
             End Try

@@ -437,12 +437,12 @@ Partial Public Class Bosch5SyncClass
     End Function
 
     Private Function tryLogin(ByRef sErr As String, ByRef engine As AccessEngine) As Boolean
-        RaiseloggedEvent($"Trying to Login to Bosch Server: {m_server} with user {m_username}", LOG_TYPE.LogInfo)
+        RaiseloggedEvent($"Trying to Login to Bosch Server: {m_server} with user {m_username}", LOG_TYPE.INFORMATION)
         Dim ret As API_RETURN_CODES_CS = engine.Login(m_username, m_password, m_server)
         ' True only for API_S_SUCCESS. sErr is set only on failure, to the name of the returned
         ' code.
         If ret = API_RETURN_CODES_CS.API_S_SUCCESS Then
-            RaiseloggedEvent("Successfully logged into Bosch API!", LOG_TYPE.LogGood)
+            RaiseloggedEvent("Successfully logged into Bosch API!", LOG_TYPE.INFORMATION)
             Return True
         Else
             sErr = $"Failed to connect: {ret.ToString}"

@@ -84,7 +84,7 @@ Public Class XPressEntryService
     ''' </summary>
     Protected Overrides Sub OnStart(ByVal args() As String)
         If Not Execute(args) Then
-            WriteLog("XPressEntry Service Failed to Start", LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_XPE_SERVICE)
+            WriteLog("XPressEntry Service Failed to Start", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             ' Reports the failed start by stopping at once, so the service does not stay running
             ' with no host.
             Me.Stop()
@@ -168,7 +168,7 @@ Public Class XPressEntryService
 
             ' This load fills g_sConn and g_iConnType. The host is never built without them.
             If TryLoadDatabaseLocationFromGlobalINI(strError) = False Then
-                WriteLog("Could Not Load INI File: " & strError, LOG_TYPE.LOG_ERROR)
+                WriteLog("Could Not Load INI File: " & strError, LOG_TYPE.ERROR)
                 Execute = False
                 Exit Function
             End If
@@ -179,7 +179,7 @@ Public Class XPressEntryService
             If oXPEService.StartServiceHost(29999, strCertThumbPrint) Is Nothing Then bSinglePass = False
 
         Catch ex As Exception
-            WriteLog("Error Starting XPressEntry Service : " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            WriteLog("Error Starting XPressEntry Service : " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bSinglePass = False
         End Try
 
@@ -194,18 +194,18 @@ Public Class XPressEntryService
                 bSinglePass = True   ' If server started ok and we have a DB, then call it good for services.
                 If bSinglePass And bPerformIDPAction Then
                     If strIDPAction = "DataManagerPartialSync" Then
-                        ' Guid.Empty with SyncType.Partial runs a one-off partial sync, and its
+                        ' Guid.Empty with SyncType.PartialDataSync runs a one-off partial sync, and its
                         ' result decides whether start-up reports success.
-                        bSinglePass = oXPEService.DataManagerRunSyncNow(Guid.Empty, SyncType.Partial)
+                        bSinglePass = oXPEService.DataManagerRunSyncNow(Guid.Empty, SyncType.PartialDataSync)
                     Else
                         ' An unrecognised action is only logged and does not fail start-up.
-                        WriteLog("Unknown action passed to CLI", LOG_TYPE.LOG_ERROR)
+                        WriteLog("Unknown action passed to CLI", LOG_TYPE.ERROR)
                     End If
                 End If
             End If
         Catch ex As Exception
-            WriteLog(GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
-            WriteLog("Error Starting Server: " & ex.Message & SettingsToString, LOG_TYPE.LOG_ERROR)
+            WriteLog(GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+            WriteLog("Error Starting Server: " & ex.Message & SettingsToString, LOG_TYPE.ERROR)
             Execute = False
             Exit Function
         End Try
@@ -213,10 +213,10 @@ Public Class XPressEntryService
         ' A False result makes OnStart stop the service, or makes Main show the error banner when
         ' run by hand.
         If bSinglePass = False Then
-            WriteLog("Error Starting XPressEntry Service!", LOG_TYPE.LOG_ERROR)
+            WriteLog("Error Starting XPressEntry Service!", LOG_TYPE.ERROR)
             Execute = False
         Else
-            WriteLog("Server Running: " & SettingsToString, LOG_TYPE.LOG_MESSAGE)
+            WriteLog("Server Running: " & SettingsToString, LOG_TYPE.INFORMATION)
             Execute = True
         End If
 
@@ -238,16 +238,16 @@ Public Class XPressEntryService
     ''' Shared so it can be passed as the host's logging delegate. Prints to the console only when
     ''' run by hand, and always writes to "XPressEntry Log".
     ''' </summary>
-    Public Shared Sub WriteLog(ByVal sMessage As String, Optional ByVal iType As LOG_TYPE = LOG_TYPE.LOG_MESSAGE, Optional ByVal iSource As LOG_SOURCE = LOG_SOURCE.LOG_XPE_SERVICE)
+    Public Shared Sub WriteLog(ByVal sMessage As String, Optional ByVal iType As LOG_TYPE = LOG_TYPE.INFORMATION, Optional ByVal iSource As LOG_SOURCE = LOG_SOURCE.SERVICE)
         If Environment.UserInteractive Then
             Dim OriginColour As ConsoleColor = Console.ForegroundColor
-            If iType = LOG_TYPE.LOG_ERROR Then
+            If iType = LOG_TYPE.ERROR Then
                 ConsoleWindow.SetForegroundColor(ConsoleColor.Magenta)
-            ElseIf iType = LOG_TYPE.LOG_DEBUG Then
+            ElseIf iType = LOG_TYPE.DEBUG Then
                 ConsoleWindow.SetForegroundColor(ConsoleColor.Yellow)
-            ElseIf iType = LOG_TYPE.LOG_IMPORT Then
+            ElseIf iType = LOG_TYPE.ACTIONS Then
                 ConsoleWindow.SetForegroundColor(ConsoleColor.Green)
-            ElseIf iType = LOG_TYPE.LOG_DATARECEIVED Then
+            ElseIf iType = LOG_TYPE.VERBOSE Then
                 ConsoleWindow.SetForegroundColor(ConsoleColor.Blue)
             Else
                 ConsoleWindow.SetForegroundColor(ConsoleColor.White)
@@ -265,7 +265,7 @@ Public Class XPressEntryService
         End If
         ' Only LOG_ERROR becomes an Error entry. Every other type is written as Information.
         Dim iLogType As System.Diagnostics.EventLogEntryType = EventLogEntryType.Information
-        If iType = LOG_TYPE.LOG_ERROR Then
+        If iType = LOG_TYPE.ERROR Then
             iLogType = EventLogEntryType.Error
         End If
         l.WriteEntry(sMessage, iLogType)
@@ -286,15 +286,15 @@ Public Class XPressEntryService
 
     End Sub
     Private Sub OnThreadException(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
-        WriteLog(GetExceptionText(e.Exception, 25), LOG_TYPE.LOG_MESSAGE)
+        WriteLog(GetExceptionText(e.Exception, 25), LOG_TYPE.INFORMATION)
     End Sub
     Private Sub UnhandledExceptionEventRaised(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
         ' Only terminating exceptions are logged. The inner Try keeps a logging failure from
         ' throwing out of the handler.
         If e.IsTerminating Then
-            WriteLog("Critical Application Error", LOG_TYPE.LOG_MESSAGE)
+            WriteLog("Critical Application Error", LOG_TYPE.INFORMATION)
             Try
-                WriteLog(GetExceptionText(TryCast(e.ExceptionObject, Exception), 25), LOG_TYPE.LOG_MESSAGE)
+                WriteLog(GetExceptionText(TryCast(e.ExceptionObject, Exception), 25), LOG_TYPE.INFORMATION)
             Catch ex As Exception
             End Try
         End If

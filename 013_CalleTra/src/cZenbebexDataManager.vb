@@ -47,7 +47,7 @@ Public Class ZenbebexDataManager
 	End Function
 
 	Public Overrides Function UpdateTables(sender As Object) As Boolean
-		RaiseLoggedEvent("Full Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+		RaiseLoggedEvent("Full Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 		' This only sets a flag; the sync thread does the work on its next pass. It returns True
 		' even when nothing is watching.
 		If m_SyncClass IsNot Nothing Then m_SyncClass.FullSyncRequested = True
@@ -55,7 +55,7 @@ Public Class ZenbebexDataManager
 	End Function
 
 	Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-		RaiseLoggedEvent("Partial Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+		RaiseLoggedEvent("Partial Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 		If m_SyncClass IsNot Nothing Then m_SyncClass.PartialSyncRequested = True
 		Return True
 	End Function
@@ -64,20 +64,20 @@ Public Class ZenbebexDataManager
 		' Activity requests are acted on only when activities are pulled from the access system.
 		' If the sync class is Nothing, nothing is logged.
 		If m_SyncClass IsNot Nothing And m_bActivitiesFromDM Then
-			RaiseLoggedEvent("Activity Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+			RaiseLoggedEvent("Activity Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 			m_SyncClass.ActivitySyncRequested = True
 		ElseIf m_SyncClass IsNot Nothing And m_bActivitiesFromDM = False Then
-			RaiseLoggedEvent("Activity Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+			RaiseLoggedEvent("Activity Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 		End If
 		Return True
 	End Function
 
 	Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
 		If m_SyncClass IsNot Nothing And m_bPullOccupancy Then
-			RaiseLoggedEvent("Occupancy Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+			RaiseLoggedEvent("Occupancy Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 			m_SyncClass.OccupancySyncRequested = True
 		ElseIf m_SyncClass IsNot Nothing And m_bPullOccupancy = False Then
-			RaiseLoggedEvent("Occupancy Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION_MESSAGE)
+			RaiseLoggedEvent("Occupancy Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 		End If
 		Return True
 	End Function
@@ -216,7 +216,7 @@ Public Class ZenbebexDataManager
 		' The third argument is True only when the transaction carries a history ID. A failure is
 		' logged, not thrown.
 		If Not InsertSoftwareEventObjectIntoMessageQueue(vt, sErr, vt.iTransID <> 0) Then
-			RaiseLoggedEvent("Failed to insert Zenbebex transaction into Message Queue: " & sErr, LOG_TYPE.ERROR_MESSAGE)
+			RaiseLoggedEvent("Failed to insert Zenbebex transaction into Message Queue: " & sErr, LOG_TYPE.ERROR)
 		End If
 	End Sub
 

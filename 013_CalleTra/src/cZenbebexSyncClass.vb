@@ -287,13 +287,13 @@ Public Class cZenbebexSyncClass
     ''' only on failure.
     ''' </summary>
     Public Function EnqueueActivity(ByVal ad As Ralvaria.Models.ActivityData, ByRef sErr As String) As modXPEModelDataTypes.ACTIVITY_RESULT
-        Dim retval As Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT = Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVIY_RESULT_SUCCESS
+        Dim retval As Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT = Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_SUCCESS
 
         Try
             m_ActivityQueue.Enqueue(ad)
         Catch ex As Exception
             sErr = "Failed to enqueue activity due to error: " & vbCrLf & Ralvaria.Utilities.modGeneral.GetExceptionText(ex, 25)
-            retval = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVIY_RESULT_ERROR
+            retval = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_ERROR
         End Try
         Return retval
     End Function
@@ -407,7 +407,7 @@ Public Class cZenbebexSyncClass
             If iWait > 35 Then Exit While
             If iWait Mod 5 = 0 Then
                 If m_bSyncThreadRunning Then
-                    RaiseEvent RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds passed: " & iWait, Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                    RaiseEvent RaiseloggedEvent("Waiting to Stop Sync Thread. Seconds passed: " & iWait, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 End If
             End If
             Thread.Sleep(1000)
@@ -415,7 +415,7 @@ Public Class cZenbebexSyncClass
 
         If Me.m_SyncThread IsNot Nothing Then
             If m_bSyncThreadRunning Then
-                RaiseEvent RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                RaiseEvent RaiseloggedEvent("Sync Thread did not stop.  Aborting now.", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 m_SyncThread.Abort()
             End If
         End If
@@ -441,7 +441,7 @@ Public Class cZenbebexSyncClass
             RaiseEvent RaiseloggedEvent("Failed to Connect to Zenbebex Services: " & SMS_API.ReturnCodeToString(iRet), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             CloseAPI(API)
         Else
-            RaiseEvent RaiseloggedEvent("Successfully Connected to Zenbebex Services", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+            RaiseEvent RaiseloggedEvent("Successfully Connected to Zenbebex Services", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
             Dim iConsErrors As Integer = 0 'restart the API after 5 consecutive errors
             Do
@@ -497,7 +497,7 @@ Public Class cZenbebexSyncClass
                     ' restart happens, so failures accumulate across passes.
                     If iConsErrors > 5 Then
                         iConsErrors = 0
-                        RaiseEvent RaiseloggedEvent("Zenbebex Sync Attempting Reconnect", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                        RaiseEvent RaiseloggedEvent("Zenbebex Sync Attempting Reconnect", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         ' RestartAPI blocks this thread for 10 seconds. If reconnecting fails,
                         ' later steps fail or throw, and the counters lead to another restart
                         ' attempt.
@@ -509,7 +509,7 @@ Public Class cZenbebexSyncClass
                     iConsErrors += 1
                     If iConsErrors >= 3 Then
                         iConsErrors = 0
-                        RaiseEvent RaiseloggedEvent("Zenbebex Sync Attempting Reconnect", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                        RaiseEvent RaiseloggedEvent("Zenbebex Sync Attempting Reconnect", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                         RestartAPI(API)
                     End If
 
@@ -545,7 +545,7 @@ Public Class cZenbebexSyncClass
     ''' skips all the steps after it.
     ''' </summary>
     Private Function RunFullSync(ByVal API As SMS_API) As Boolean
-        RaiseEvent RaiseloggedEvent("Running Full Sync", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Running Full Sync", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bRet = True
 
         If bRet Then bRet = UpdateUsers(API, False)
@@ -560,7 +560,7 @@ Public Class cZenbebexSyncClass
         If bRet Then bRet = UpdateUserZones(API, False)
         'other functions, such as pictures, occupancy, etc will be handled automatically
 
-        RaiseEvent RaiseloggedEvent("Full Sync Completed", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Full Sync Completed", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Return bRet
     End Function
 
@@ -570,7 +570,7 @@ Public Class cZenbebexSyncClass
     ''' </summary>
     Private Function RunPartialSync(ByVal API As SMS_API) As Boolean
 
-        RaiseEvent RaiseloggedEvent("Running Partial Sync", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Running Partial Sync", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bRet = True
 
         If m_bDoDBQuery Then
@@ -590,13 +590,13 @@ Public Class cZenbebexSyncClass
         If bRet Then bRet = UpdateUserZones(API, True)
         'other functions, such as pictures, occupancy, etc will be handled automatically
 
-        RaiseEvent RaiseloggedEvent("Partial Sync Completed", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Partial Sync Completed", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Return bRet
     End Function
 
     Private Function RunActivitySync(ByVal API As SMS_API) As Boolean
 
-        RaiseEvent RaiseloggedEvent("Running Activity Sync", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Running Activity Sync", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bRet = True
 
         If bRet Then bRet = UpdateActivities(API)
@@ -606,7 +606,7 @@ Public Class cZenbebexSyncClass
 
     Private Function RunOccupancySync(ByVal API As SMS_API) As Boolean
 
-        RaiseEvent RaiseloggedEvent("Running Occupancy Sync", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+        RaiseEvent RaiseloggedEvent("Running Occupancy Sync", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bRet = True
 
         If bRet Then bRet = UpdateUsersLastZones(API)
@@ -623,7 +623,7 @@ Public Class cZenbebexSyncClass
         Dim bRet As Boolean = False
         Dim sErr As String = ""
         Dim bSuccess As Boolean = False
-        RaiseEvent RaiseloggedEvent("Sending Activity id: " & actData.id, Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+        RaiseEvent RaiseloggedEvent("Sending Activity id: " & actData.id, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
         Dim dbconn As System.Data.Common.DbConnection = Nothing
         Try
@@ -756,7 +756,7 @@ Public Class cZenbebexSyncClass
                 Dim r As SMSAPIReturnCode = API.SendTransaction(iTrnHisID, iTransCodeId, iSystemId, iAreaId, iControllerId, iDeviceId, icardholderId, iIssueCode, iCardreadData, iKeyboardData, iFloorNumber, iReserved, CUInt(lEncodedId), dtTransDate)
 
                 If r = SMSAPIReturnCode.LBAPI_SUCCESS Then
-                    RaiseEvent RaiseloggedEvent("Successfully Added Transaction id " & iTrnHisID, Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                    RaiseEvent RaiseloggedEvent("Successfully Added Transaction id " & iTrnHisID, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     bSuccess = True
                 Else
                     RaiseEvent RaiseloggedEvent("Failed to Add transaction id " & iTrnHisID & "- " & SMS_API.ReturnCodeToString(r), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
@@ -1855,13 +1855,13 @@ Public Class cZenbebexSyncClass
                 Dim dtStop As DateTime = NullToDate(dr("IntervalStop"))
                 ti.start_time = New DateTime(2021, 1, 1, dtStart.Hour, dtStart.Minute, dtStart.Second)
                 ti.end_time = New DateTime(2021, 1, 1, dtStop.Hour, dtStop.Minute, dtStop.Second)
-                ti.sunday = NullToBool(dr("Sunday"), False)
-                ti.monday = NullToBool(dr("Monday"), False)
-                ti.tuesday = NullToBool(dr("Tuesday"), False)
-                ti.wednesday = NullToBool(dr("Wednesday"), False)
-                ti.thursday = NullToBool(dr("Thursday"), False)
-                ti.friday = NullToBool(dr("Friday"), False)
-                ti.saturday = NullToBool(dr("Saturday"), False)
+                ti.sunday = NullToBoolean(dr("Sunday"), False)
+                ti.monday = NullToBoolean(dr("Monday"), False)
+                ti.tuesday = NullToBoolean(dr("Tuesday"), False)
+                ti.wednesday = NullToBoolean(dr("Wednesday"), False)
+                ti.thursday = NullToBoolean(dr("Thursday"), False)
+                ti.friday = NullToBoolean(dr("Friday"), False)
+                ti.saturday = NullToBoolean(dr("Saturday"), False)
 
             End If
 
@@ -1948,9 +1948,9 @@ Public Class cZenbebexSyncClass
             If iWait > 35 Then Exit While
             If iWait Mod 5 = 0 Then
                 If m_bSyncThreadRunning Then
-                    RaiseEvent RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                    RaiseEvent RaiseloggedEvent("Waiting to Stop Watcher and Sync Threads", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 ElseIf m_bSyncThreadRunning Then
-                    RaiseEvent RaiseloggedEvent("Waiting to Stop Sync Threads", Ralvaria.Utilities.Logging.LOG_TYPE.TRACE)
+                    RaiseEvent RaiseloggedEvent("Waiting to Stop Sync Threads", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 End If
             End If
             Thread.Sleep(1000)

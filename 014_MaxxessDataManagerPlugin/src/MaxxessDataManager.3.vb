@@ -86,7 +86,7 @@ Partial Public Class MaxxessDataManager
                     End If
                 Else
 
-                    RaiseLoggedEvent("Error in Query:" & sAPIRoute & vbCrLf & "StatusCode: " & response.StatusCode & " " & NullToString(response.StatusDescription, ""), Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+                    RaiseLoggedEvent("Error in Query:" & sAPIRoute & vbCrLf & "StatusCode: " & response.StatusCode & " " & NullToString(response.StatusDescription, ""), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
 
                     bRetData = False
 
@@ -94,7 +94,7 @@ Partial Public Class MaxxessDataManager
             Catch ex As Exception
                 bDoWhileData = False
                 bRetData = False
-                RaiseLoggedEvent("Error Getting API Data:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+                RaiseLoggedEvent("Error Getting API Data:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
             If bRetData Then iPageNumber += 1
         Loop
@@ -132,10 +132,10 @@ Partial Public Class MaxxessDataManager
                     Return jObjFullResults("data").Item("modelData")
                 End If
             Else
-                RaiseLoggedEvent("Error in Query:" & sAPIRoute & vbCrLf & "StatusCode: " & response.StatusCode & " " & NullToString(response.StatusDescription, ""), Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+                RaiseLoggedEvent("Error in Query:" & sAPIRoute & vbCrLf & "StatusCode: " & response.StatusCode & " " & NullToString(response.StatusDescription, ""), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Getting API Data:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+            RaiseLoggedEvent("Error Getting API Data:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return Nothing
     End Function

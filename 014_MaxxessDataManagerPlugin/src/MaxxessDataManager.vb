@@ -92,7 +92,7 @@ Partial Public Class MaxxessDataManager
         Dim lstFields As New List(Of String)
         lstFields.Add("allowed")
         If Not UpdateUDFs(sErr2, lstFields, Nothing, Nothing, Nothing) Then
-            MyBase.RaiseLoggedEvent("Failed update UDFs: " & sErr2, Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+            MyBase.RaiseLoggedEvent("Failed update UDFs: " & sErr2, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End If
     End Sub
 
@@ -224,11 +224,11 @@ Partial Public Class MaxxessDataManager
                 End Using
             Catch E As Exception
                 sErr = "Error sending activity"
-                Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.PERMENANT_FAILURE
+                Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.PERMANENT_FAILURE
             End Try
         Catch ex As Exception
             sErr = "Error adding activity: " & GetExceptionText(ex, 25)
-            Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.PERMENANT_FAILURE
+            Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.PERMANENT_FAILURE
         End Try
         Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.UPDATED
     End Function
@@ -456,7 +456,7 @@ Partial Public Class MaxxessDataManager
 
         Catch ex As Exception
             bStatus = False
-            MyBase.RaiseLoggedEvent("Error in UpdateGenericTable: " & vbCrLf & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+            MyBase.RaiseLoggedEvent("Error in UpdateGenericTable: " & vbCrLf & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then conn.Close()
@@ -680,7 +680,7 @@ Partial Public Class MaxxessDataManager
             ' Update user data
             For Each sTemplate As String In m_sTemplateList
                 If String.IsNullOrEmpty(sTemplate) Then
-                    MyBase.RaiseLoggedEvent("No Cardholder Template Selected. Please check DM Settings.", Ralvaria.Utilities.Logging.LOG_TYPE.RoutineError)
+                    MyBase.RaiseLoggedEvent("No Cardholder Template Selected. Please check DM Settings.", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                     Return False
                 End If
                 Dim sAPIRoute As String = "/EmpPerson?templateName=" & sTemplate

@@ -277,7 +277,7 @@ Public Class CALLARELMultiAccessAPI
                     logLine += " with content: " & sBody
                 End If
                 If IsNothing(m_dm) = False Then
-                    m_dm.RaiseLoggedEvent(logLine, LOG_TYPE.LOG_OUTBOUND_MESSAGE)
+                    m_dm.RaiseLoggedEvent(logLine, LOG_TYPE.VERBOSE)
                 End If
             End If
 
@@ -292,7 +292,7 @@ Public Class CALLARELMultiAccessAPI
                     sContent = "[access token response hidden]"
                 End If
                 If IsNothing(m_dm) = False Then
-                    m_dm.RaiseLoggedEvent("Response: " & hrmRet.StatusCode & " with content: " & vbCrLf & sContent, LOG_TYPE.LOG_OUTBOUND_MESSAGE)
+                    m_dm.RaiseLoggedEvent("Response: " & hrmRet.StatusCode & " with content: " & vbCrLf & sContent, LOG_TYPE.VERBOSE)
                 End If
             End If
 
@@ -307,7 +307,7 @@ Public Class CALLARELMultiAccessAPI
                             logLine += " with content: " & sBody
                         End If
                         If IsNothing(m_dm) = False Then
-                            m_dm.RaiseLoggedEvent(logLine, LOG_TYPE.LOG_OUTBOUND_MESSAGE)
+                            m_dm.RaiseLoggedEvent(logLine, LOG_TYPE.VERBOSE)
                         End If
                     End If
                     httpRequestMessage = New HttpRequestMessage(method, sRoute)
@@ -322,7 +322,7 @@ Public Class CALLARELMultiAccessAPI
                     If Me.m_bVerboseAPIData Then
                         Dim sContent As String = newHrmRet.Content.ReadAsStringAsync().GetAwaiter().GetResult()
                         If IsNothing(m_dm) = False Then
-                            m_dm.RaiseLoggedEvent("Response: " & newHrmRet.StatusCode & " with content: " & vbCrLf & sContent, LOG_TYPE.LOG_OUTBOUND_MESSAGE)
+                            m_dm.RaiseLoggedEvent("Response: " & newHrmRet.StatusCode & " with content: " & vbCrLf & sContent, LOG_TYPE.VERBOSE)
                         End If
                     End If
                     If (newHrmRet IsNot Nothing AndAlso newHrmRet.StatusCode = HttpStatusCode.OK) Then

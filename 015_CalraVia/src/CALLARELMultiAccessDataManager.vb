@@ -77,7 +77,7 @@ Partial Public Class CALLARELMultiAccessDataManager
             m_clientSecret = m_htSettings("client_secret")
         End If
         If m_htSettings.ContainsKey("page_size") Then
-            m_pageSize = NullToInt((m_htSettings("page_size")), -1)
+            m_pageSize = NullToInteger((m_htSettings("page_size")), -1)
         End If
         If m_htSettings.ContainsKey("access_token") Then
             m_accessToken = m_htSettings("access_token")
@@ -125,7 +125,7 @@ Partial Public Class CALLARELMultiAccessDataManager
             Dim eventData As CALLARELMultiAccessObjects.SCSMAEventData = JsonConvert.DeserializeObject(Of CALLARELMultiAccessObjects.SCSMAEventData)(jsonData)
             SoftwareEventHandler(eventData, Nothing)
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to process SignalR data: " + GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to process SignalR data: " + GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Function ServiceCertificateCallback(message, cert, chain, errors)
@@ -183,7 +183,7 @@ Partial Public Class CALLARELMultiAccessDataManager
         End Try
 
         If Not res Then
-            RaiseLoggedEvent("Error in ProcessMessageQueueSoftwareEventList: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in ProcessMessageQueueSoftwareEventList: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
 
         Return res
@@ -207,7 +207,7 @@ Partial Public Class CALLARELMultiAccessDataManager
                 If InsertSoftwareEventObjectIntoMessageQueue(New CALLARELMultiAccessObjects.SCSMAEvent(sender, e), sErr, False) Then
                     RaiseLoggedEvent("Software Event Inserted for:" & swEvent.Entity, Logging.LOG_TYPE.INFORMATION)
                 Else
-                    RaiseLoggedEvent("Software Event Inserted Failed for:" & swEvent.Entity & vbCrLf & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Software Event Inserted Failed for:" & swEvent.Entity & vbCrLf & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             Else
                 'Do immediate processing -- not recommended
@@ -363,7 +363,7 @@ Partial Public Class CALLARELMultiAccessDataManager
                     If data.BadgeId Is Nothing Then
                         Return True ' No user ID, nothing to do
                     End If
-                    Dim userId As Integer = NullToInt(g_dbConn.GetFieldFromField(GetExternalIDPrefix() & data.BadgeId, "badges", "user_id", "", conn, trans, "external_id"), -1)
+                    Dim userId As Integer = NullToInteger(g_dbConn.GetFieldFromField(GetExternalIDPrefix() & data.BadgeId, "badges", "user_id", "", conn, trans, "external_id"), -1)
                     If userId = -1 Then
                         sErr = "Unable to delete badgeRule since no user found with badge ID: " & data.BadgeId
                         Return False ' Cannot proceed without user ID
@@ -437,16 +437,16 @@ Partial Public Class CALLARELMultiAccessDataManager
     Public Overrides Function AddActivity(ByVal obj As ActivityData, ByVal oSessionArgument As Object, ByRef sErr As String, Optional ByVal conn As System.Data.Common.DbConnection = Nothing, Optional ByVal trans As System.Data.Common.DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
         'SEND THE ACTIVITY REQUEST
         Dim nActivityResult As modXPEModelDataTypes.ACTIVITY_RESULT
-        obj.badge_id = NullToInt(g_dbConn.GetFieldFromID(obj.badge_id, "badges", "external_id", "", conn, trans), -1)
-        Dim door_id As Integer = NullToInt(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_id", "", conn, trans), -1)
+        obj.badge_id = NullToInteger(g_dbConn.GetFieldFromID(obj.badge_id, "badges", "external_id", "", conn, trans), -1)
+        Dim door_id As Integer = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_id", "", conn, trans), -1)
         Dim reader_id As Integer = -1
         'Get the readers for the door and use the one that is not the exit reader. either would do for the activity post ?
-        Dim readerEntryId As Integer = NullToInt(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_entry_reader_id", "", conn, trans), -1)
+        Dim readerEntryId As Integer = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_entry_reader_id", "", conn, trans), -1)
         If readerEntryId = -1 Then
-            readerEntryId = NullToInt(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_exit_reader_id", "", conn, trans), -1)
+            readerEntryId = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_exit_reader_id", "", conn, trans), -1)
         End If
 
-        reader_id = NullToInt(g_dbConn.GetFieldFromID(readerEntryId, "readers", "external_id", "", conn, trans), -1)
+        reader_id = NullToInteger(g_dbConn.GetFieldFromID(readerEntryId, "readers", "external_id", "", conn, trans), -1)
 
         If door_id <> -1 Then
             obj.door_id = door_id
@@ -467,7 +467,7 @@ Partial Public Class CALLARELMultiAccessDataManager
         nActivityResult = m_API.AddActivity(obj, sErr)
         If nActivityResult <> modXPEModelDataTypes.ACTIVITY_RESULT.ACT_RESULT_SUCCESS Then
             'Send reason if available for the failure in the sErr variable
-            RaiseLoggedEvent("Error sending activity: " + sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error sending activity: " + sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return nActivityResult
 
@@ -509,7 +509,7 @@ Partial Public Class CALLARELMultiAccessDataManager
         End If
 
         If Not res Then
-            RaiseLoggedEvent("Error In Partial Update: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Partial Update: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
 
         Return res
@@ -547,7 +547,7 @@ Partial Public Class CALLARELMultiAccessDataManager
         End If
 
         If Not res Then
-            RaiseLoggedEvent("Error In Full Update: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Full Update: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
 
         Return res
@@ -658,7 +658,7 @@ Partial Public Class CALLARELMultiAccessDataManager
                     End If
 
                     If pageInfo.CurrentPage * m_pageSize <= pageInfo.TotalRecordCount Then
-                        RaiseLoggedEvent($"Pulled {pageInfo.CurrentPage * m_pageSize} / {pageInfo.TotalRecordCount} {sTable} records", Logging.LOG_TYPE.VERBOSE_API)
+                        RaiseLoggedEvent($"Pulled {pageInfo.CurrentPage * m_pageSize} / {pageInfo.TotalRecordCount} {sTable} records", Logging.LOG_TYPE.VERBOSE)
                     End If
 
                     pageInfo.CurrentPage += 1
@@ -742,7 +742,7 @@ Partial Public Class CALLARELMultiAccessDataManager
                     End If
 
                     If pageInfo.CurrentPage * m_pageSize <= pageInfo.TotalRecordCount Then
-                        RaiseLoggedEvent($"Pulled {pageInfo.CurrentPage * m_pageSize} / {pageInfo.TotalRecordCount} {sTable1} records", Logging.LOG_TYPE.VERBOSE_API)
+                        RaiseLoggedEvent($"Pulled {pageInfo.CurrentPage * m_pageSize} / {pageInfo.TotalRecordCount} {sTable1} records", Logging.LOG_TYPE.VERBOSE)
                     End If
                     pageInfo.CurrentPage += 1
                 End If
@@ -778,7 +778,7 @@ Partial Public Class CALLARELMultiAccessDataManager
         Dim trans As Common.DbTransaction = Nothing
 
         Try
-            RaiseLoggedEvent("Deleting duplicate badges...", Logging.LOG_TYPE.VERBOSE_API)
+            RaiseLoggedEvent("Deleting duplicate badges...", Logging.LOG_TYPE.VERBOSE)
             conn = g_dbConn.CreateDbConnection(sErr)
             conn.Open()
             trans = conn.BeginTransaction()
@@ -1116,7 +1116,7 @@ CONTINUE_HERE:
                                           .zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & door.EndZoneId, "zones", "external_id", 1, False, conn, trans, False)}
 
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in MapDoorData: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in MapDoorData: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
             doorData = Nothing
         End Try
 
@@ -1220,7 +1220,7 @@ CONTINUE_HERE:
             If Not bFound Then
                 'The user associated to the badge should already exist
                 'We can determine the user DB ID by looking in the badge table for that value
-                Dim userId As Integer = NullToInt(g_dbConn.GetFieldFromField(GetExternalIDPrefix() & badgeRule.BadgeId, "badges", "user_id", "", conn, trans, "external_id"), -1)
+                Dim userId As Integer = NullToInteger(g_dbConn.GetFieldFromField(GetExternalIDPrefix() & badgeRule.BadgeId, "badges", "user_id", "", conn, trans, "external_id"), -1)
                 userExtId = g_dbConn.GetFieldFromID(userId, "users", "external_id", "", conn, trans)
                 groupsUserData.user_id = userId
             End If
@@ -1236,7 +1236,7 @@ CONTINUE_HERE:
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in MapGroupsUserData: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in MapGroupsUserData: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
             groupsUserData = Nothing
         End Try
 
@@ -1248,14 +1248,14 @@ CONTINUE_HERE:
     ''' SignalR Methods
     Private Async Function HandleSignalRDisconnected(ex As Exception) As Task
         If Not ex Is Nothing Then
-            RaiseLoggedEvent("SignalR connection disconnected with exception: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("SignalR connection disconnected with exception: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         Else
-            RaiseLoggedEvent("SignalR connection closed by server or client", Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("SignalR connection closed by server or client", Logging.LOG_TYPE.ERROR)
         End If
 
         Await DisposeSignalRConnection()
 
-        RaiseLoggedEvent("Attempting to reconnect SignalR...", Logging.LOG_TYPE.ERR)
+        RaiseLoggedEvent("Attempting to reconnect SignalR...", Logging.LOG_TYPE.ERROR)
 
         StartSignalRHub()
     End Function
@@ -1304,7 +1304,7 @@ CONTINUE_HERE:
                 Await m_hubConnection.DisposeAsync()
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in Dispose SignalR Connection: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in Dispose SignalR Connection: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         Finally
             m_hubSubcription = Nothing
             m_hubConnection = Nothing
@@ -1317,10 +1317,10 @@ CONTINUE_HERE:
                 RegisterSignalRSubscription()
                 RaiseLoggedEvent("Successfully started SignalR connection.", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to connect to SignalR Hub connection, will try automatic reconnect.", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to connect to SignalR Hub connection, will try automatic reconnect.", Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to start signalr connection with exception: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to start signalr connection with exception: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1328,7 +1328,7 @@ CONTINUE_HERE:
         Try
             Await DisposeSignalRConnection()
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to stop SignalR Hub: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to stop SignalR Hub: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 

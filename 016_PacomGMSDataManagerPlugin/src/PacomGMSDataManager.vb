@@ -171,7 +171,7 @@ Public Class PacomGMSDataManager
     Overrides Function UpdatePartialTables(ByVal sender As Object) As Boolean
         Dim bRet As Boolean = True
         Call GetStatus("")
-        RaiseLoggedEvent("Partial Table Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Partial Table Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Dim lstUsers As New List(Of BaseData)
 
         If bRet Then
@@ -208,14 +208,14 @@ Public Class PacomGMSDataManager
             m_htSettings.Item("last_partial_sync") = m_dtLastPartialUpdate
             RaiseTableStateChangedFromDataManager("last_partial_sync", m_dtLastPartialUpdate)
         End If
-        RaiseLoggedEvent("Partial Table Update Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Partial Table Update Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
 
         Return bRet
     End Function
     Overrides Function UpdateTables(ByVal sender As Object) As Boolean
         Dim bRet As Boolean = True
         Call GetStatus("")
-        RaiseLoggedEvent("Full Table Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Full Table Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
 
         If bRet Then
             bRet = GetGroups()
@@ -245,12 +245,12 @@ Public Class PacomGMSDataManager
         If bRet Then
             bRet = GetBadgesAndUserGroups()
         End If
-        RaiseLoggedEvent("Full Table Update Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Full Table Update Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Return bRet
     End Function
     Overrides Function UpdateActivities(ByVal sender As Object) As Boolean
         Dim bRet As Boolean = True
-        RaiseLoggedEvent("Activity Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Activity Update Begin: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         If m_bActivitiesToDM Then
             SendXPressEntryActivitiesToDM(sender)
         End If
@@ -258,14 +258,14 @@ Public Class PacomGMSDataManager
         If m_bActivitiesFromDM Then
             bRet = GetActivitiesFromDM(m_sLastDMActivity)
         End If
-        RaiseLoggedEvent("Update Activities Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Update Activities Finish: " & DateAndTime.Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Return bRet
     End Function
     Overrides Function SendXPressEntryActivitiesToDM(ByVal sender As Object) As Boolean
         If Not m_bActivitiesToDM Then
             Return False
         End If
-        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_START)
+        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bLogin As Boolean = False
         Dim sErr As String = ""
         If m_clientContext Is Nothing Then
@@ -274,7 +274,7 @@ Public Class PacomGMSDataManager
             bLogin = True
         End If
         If Not bLogin Then
-            RaiseLoggedEvent("Failed to Add Activity.  Login Failed: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Failed to Add Activity.  Login Failed: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             Return False
         End If
         Return MyBase.SendXPressEntryActivitiesToDM(m_clientContext)
@@ -290,7 +290,7 @@ Public Class PacomGMSDataManager
     Overrides Function AddActivity(obj As Ralvaria.Models.ActivityData, s As Object, ByRef sErr As String,
                                    Optional conn As System.Data.Common.DbConnection = Nothing,
                                    Optional trans As System.Data.Common.DbTransaction = Nothing) As Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT
-        RaiseLoggedEvent("Sending Activity", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Sending Activity", Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Dim iRetCode As Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT = Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS
         Dim sReaderID As String = CStr(obj.reader_id)
         Dim iSiteNo As Integer = 0
@@ -325,7 +325,7 @@ Public Class PacomGMSDataManager
             End If
 
             Dim sql As String = "SELECT * from doors where id=" & CStr(obj.door_id)
-            RaiseLoggedEvent("DB Query: " + sql, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_INFO)
+            RaiseLoggedEvent("DB Query: " + sql, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
             Dim dr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sql, conn, trans, sErr)
 
@@ -406,9 +406,9 @@ Public Class PacomGMSDataManager
         Catch ex As Exception
             sErr = "Error occured in send activity: " & GetExceptionText(ex, 25)
             iRetCode = Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.ERROR_OTHER
-            RaiseLoggedEvent("Send Activity Failed", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Send Activity Failed", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
-        RaiseLoggedEvent("Integrated Event Send Activity", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("Integrated Event Send Activity", Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Return iRetCode
     End Function
 
@@ -500,7 +500,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Getting users: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Getting users: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -530,7 +530,7 @@ Public Class PacomGMSDataManager
                 End If
             Catch ex As Exception
                 bRet = False
-                RaiseLoggedEvent("Error Getting groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+                RaiseLoggedEvent("Error Getting groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
 
             If bRet Then
@@ -546,7 +546,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get  Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+            RaiseLoggedEvent("Failed to Get  Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         End Try
         Return bRet
     End Function
@@ -568,7 +568,7 @@ Public Class PacomGMSDataManager
                 Next
             Catch ex As Exception
                 bRet = False
-                RaiseLoggedEvent("Error Getting Timezones: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+                RaiseLoggedEvent("Error Getting Timezones: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End Try
             If bRet Then
                 allObjTimezones = GetDeletedRecords("timezones", objTimezones, True, Nothing)
@@ -582,7 +582,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -623,7 +623,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get TimezoneIntervals: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Failed to Get TimezoneIntervals: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -664,7 +664,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Readers : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+            RaiseLoggedEvent("Failed to Get Readers : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         End Try
         Return bRet
     End Function
@@ -740,7 +740,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally            'This last line of code runs regard less of what happens above
             If dbConn IsNot Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
@@ -888,7 +888,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Badges & User Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Failed to Get Badges & User Groups: " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If dbConn IsNot Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
@@ -1013,7 +1013,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return objTimezones
     End Function
@@ -1056,7 +1056,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in Readers mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Readers mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return retData
     End Function
@@ -1085,7 +1085,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bret = False
-            RaiseLoggedEvent("Error Occured in Group Readers mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Group Readers mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return retData
     End Function
@@ -1152,7 +1152,7 @@ Public Class PacomGMSDataManager
         Catch ex As Exception
             retData = Nothing
             bRet = False
-            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return retData
     End Function
@@ -1246,19 +1246,19 @@ Public Class PacomGMSDataManager
                         End If
                     End If
                 Else
-                    RaiseLoggedEvent("Cannot map reader!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+                    RaiseLoggedEvent("Cannot map reader!!", Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 End If
             End If
         Catch ex As Exception
             retData = Nothing
-            RaiseLoggedEvent("Error Occured in Activity mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Activity mapping!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
 
         Return retData
     End Function
 
     Public Function LookupTransactionData(eventActivityObject As CardAccessEventInfo, ByRef lst As List(Of BaseData), bRet As Boolean, conn As Common.DbConnection, trans As Common.DbTransaction, ByRef sErr As String) As List(Of BaseData)
-        RaiseLoggedEvent("Processing CardAccess Event!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("Processing CardAccess Event!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Try
 
             Dim dtWorkDate As DateTime = NullToDate(eventActivityObject.TxnTime)
@@ -1302,14 +1302,14 @@ Public Class PacomGMSDataManager
         Catch ex As Exception
             bRet = False
             sErr = ex.Message
-            RaiseLoggedEvent("Exception in CardAccess Event : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Exception in CardAccess Event : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return lst
     End Function
     Public Function LookupCardData(cardId As String, ByRef lst As List(Of BaseData), bRet As Boolean, action As CardHolderEventInfo.tAction, ByRef sErr As String) As List(Of BaseData)
         Dim userData As BaseData = Nothing
         Dim picData As PictureData = Nothing
-        RaiseLoggedEvent("Processing CardHolderDataChange Event!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("Processing CardHolderDataChange Event!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Try
             Dim query1 As String = "SELECT dbo.fn_FormatCardnumber(CardNumber) As formattedCardNumber, CardNumber, LastName, FirstName, MidleName,PersonalID,Street,City,State,Zip,HomePhone,OfficePhone,dbo.fn_GetGmsDateTime(ModDate,ModTime) AS DateModified FROM carddetail WHERE dbo.fn_FormatCardnumber(CardNumber)= '" & Replace(cardId, "'", "''") & "'"
             Dim dstb As DataSet = SqlDataAccess.ExecuteDataset(CommandType.Text, query1)
@@ -1319,7 +1319,7 @@ Public Class PacomGMSDataManager
                 bRet = False
             Else
                 If dstb IsNot Nothing AndAlso dstb.Tables(0).Rows(0) IsNot Nothing Then
-                    RaiseLoggedEvent("In ds!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+                    RaiseLoggedEvent("In ds!!", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                     userData = MapUserData(dstb.Tables(0).Rows(0))
                     picData = MapPicture(dstb.Tables(0).Rows(0))
                 End If
@@ -1408,12 +1408,12 @@ Public Class PacomGMSDataManager
         Catch ex As Exception
             bRet = False
             sErr = ex.Message
-            RaiseLoggedEvent("Exception in CardHolderDataChange Event : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Exception in CardHolderDataChange Event : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return lst
     End Function
     Public Function ProcessEvents(obj As Object, ByRef lst As List(Of BaseData), conn As Common.DbConnection, trans As Common.DbTransaction, ByRef sErr As String) As Boolean
-        RaiseLoggedEvent("In Process Events!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+        RaiseLoggedEvent("In Process Events!!", Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
         Dim bRet As Boolean = True
 
         Try
@@ -1443,13 +1443,13 @@ Public Class PacomGMSDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in Events!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error Occured in Events!!" + ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
     Public Sub OnChanged(source As Object, e As FileSystemEventArgs)
         Dim ServerErr As String = ""
-        RaiseLoggedEvent("Event File Changed!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("Event File Changed!!", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
         Dim bError As Boolean = False
         Try
 
@@ -1458,7 +1458,7 @@ Public Class PacomGMSDataManager
                 While Not actualFile.EndOfStream
                     Dim obj As Object = actualFile.ReadLine()
                     If Not ProcessEvents(obj, lst, Nothing, Nothing, ServerErr) Then
-                        RaiseLoggedEvent("error processing file line: " + obj.ToString + vbCrLf + ServerErr, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+                        RaiseLoggedEvent("error processing file line: " + obj.ToString + vbCrLf + ServerErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                     End If
                 End While
             End Using
@@ -1476,7 +1476,7 @@ Public Class PacomGMSDataManager
             End If
         Catch ex As Exception
             bError = False
-            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1566,13 +1566,13 @@ Public Class PacomGMSDataManager
             If bRet AndAlso activititesAdded.Count > 0 Then
                 If m_bActivitiesFromDM Then
                     RaiseActivitiesAdded(activititesAdded)
-                    RaiseLoggedEvent("Activities Added", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_WARN)
+                    RaiseLoggedEvent("Activities Added", Ralvaria.Utilities.Logging.LOG_TYPE.WARNING)
                 End If
             End If
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in Pacom UpdateActivities:" & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Error in Pacom UpdateActivities:" & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If dbConn IsNot Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
@@ -1605,7 +1605,7 @@ Public Class PacomGMSDataManager
                 fsw = New FileSystemWatcher(sDirectory)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in XML File : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_ERR)
+            RaiseLoggedEvent("Exception in XML File : " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Private fsw As FileSystemWatcher = Nothing

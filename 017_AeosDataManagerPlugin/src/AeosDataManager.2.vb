@@ -18,7 +18,7 @@ Partial Public Class AeosDataManager
 
         Dim lstTimezones As New List(Of BaseData)
         Dim lstTimezoneIntervals As New List(Of BaseData)
-        RaiseLoggedEvent("NedapUpdateTimezones", LOG_TYPE.FUNCTION_CALL)
+        RaiseLoggedEvent("NedapUpdateTimezones", LOG_TYPE.DEBUG)
 
         Try
             '// Step1 - Loop through the timeschedules records *3* times, days, holidays and extra periods
@@ -56,11 +56,11 @@ Partial Public Class AeosDataManager
                         odTimezone.lstDependencies.Add(New BaseDataDependency("timezone_id", odTimezoneInterval, ""))
                     End If
                 Next
-                RaiseLoggedEvent(lstTimezones.Count & " Timezones Added " & vbCrLf & sErr, LOG_TYPE.INFO)
+                RaiseLoggedEvent(lstTimezones.Count & " Timezones Added " & vbCrLf & sErr, LOG_TYPE.INFORMATION)
                 bReturn = True
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error updating Timezones " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating Timezones " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         ' Removal detection runs only after a completed fetch, so a failed call never feeds a
@@ -98,7 +98,7 @@ Partial Public Class AeosDataManager
         Dim bReturn = False
 
         Dim lstDoors As New List(Of BaseData)
-        RaiseLoggedEvent("NedapUpdateDoors", LOG_TYPE.FUNCTION_CALL)
+        RaiseLoggedEvent("NedapUpdateDoors", LOG_TYPE.DEBUG)
 
         ' This query runs outside the Try, so a database error here propagates to the caller.
         Dim dadDoors = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", Nothing, Nothing, "")
@@ -134,7 +134,7 @@ Partial Public Class AeosDataManager
             ' A null response for one type is skipped, and the run still counts as complete.
             bReturn = True
         Catch ex As Exception
-            RaiseLoggedEvent("Error updating doors: " & vbCrLf & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating doors: " & vbCrLf & ex.Message, LOG_TYPE.ERROR)
             bReturn = False
         End Try
 
@@ -168,7 +168,7 @@ Partial Public Class AeosDataManager
         Dim bReturn = False
 
         Dim lstBadgeTypes As New List(Of BaseData)
-        RaiseLoggedEvent("NedapUpdateBadgeTypes", LOG_TYPE.FUNCTION_CALL)
+        RaiseLoggedEvent("NedapUpdateBadgeTypes", LOG_TYPE.DEBUG)
 
         Try
 
@@ -200,7 +200,7 @@ Partial Public Class AeosDataManager
             ' A null response leaves lstBadgeTypes empty and still counts as complete.
             bReturn = True
         Catch ex As Exception
-            RaiseLoggedEvent("Error updating badge types " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating badge types " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
         End Try
 
@@ -226,7 +226,7 @@ Partial Public Class AeosDataManager
     ''' schedules. The links are then resolved to local group, timezone and reader ids.
     ''' </summary>
     Private Function UpdateGroupsAndGroupReaders(ByRef sErr As String) As Boolean
-        RaiseLoggedEvent("NedapUpdateGroups", LOG_TYPE.FUNCTION_CALL)
+        RaiseLoggedEvent("NedapUpdateGroups", LOG_TYPE.DEBUG)
         Dim bReturn = False
 
         Dim lstGroups As New List(Of BaseData)
@@ -247,7 +247,7 @@ Partial Public Class AeosDataManager
                 ' A null response also ends paging.
                 While iRecords >= iPageSize
 
-                    RaiseLoggedEvent("Getting the list of EntranceGroups: for " & sUOAT & " Record:" & iTotalRecords & " PageSize:" & iPageSize, LOG_TYPE.FUNCTION_CALL)
+                    RaiseLoggedEvent("Getting the list of EntranceGroups: for " & sUOAT & " Record:" & iTotalRecords & " PageSize:" & iPageSize, LOG_TYPE.DEBUG)
                     '// /Entrance Groups
                     Dim sEntranceGroupxml = getSoapRequestXml("EntranceGroupSearchInfo", "EntranceGroupInfo", "UnitOfAuthType", sUOAT, iTotalRecords, iPageSize)
 
@@ -308,7 +308,7 @@ Partial Public Class AeosDataManager
                 iTotalRecords = 0
                 iRecords = iPageSize
                 While iRecords >= iPageSize
-                    RaiseLoggedEvent("Getting the list of Templates: for " & sUOAT & " Record:" & iTotalRecords & " PageSize:" & iPageSize, LOG_TYPE.FUNCTION_CALL)
+                    RaiseLoggedEvent("Getting the list of Templates: for " & sUOAT & " Record:" & iTotalRecords & " PageSize:" & iPageSize, LOG_TYPE.DEBUG)
 
                     '// Templates SearchInfo - UnitofAuthType doesn't seem to filter for templates
                     Dim sTemplatexml = getSoapRequestXml("TemplateSearchInfo", "TemplateInfo", "UnitOfAuthType", sUOAT, iTotalRecords, iPageSize)
@@ -408,7 +408,7 @@ Partial Public Class AeosDataManager
             bReturn = True
         Catch ex As Exception
 
-            RaiseLoggedEvent("Error updating groups: " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating groups: " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
             bReturn = False
         End Try

@@ -29,16 +29,16 @@ Partial Public Class AeosDataManager
         Dim iRecordNoOfTotal As Integer = 0
         Dim iPageSize As Integer = m_iMaxNumberUserRecords
 
-        RaiseLoggedEvent("NedapUpdateUsers", LOG_TYPE.INFO)
+        RaiseLoggedEvent("NedapUpdateUsers", LOG_TYPE.INFORMATION)
         Try
             While True
                 Dim sSoapCommand = ""
 
                 If m_bEnableUserPaging Then
-                    RaiseLoggedEvent("Querying using Paging FindPerson for " & m_iMaxNumberUserRecords & " Records. Record: " & iRecordNoOfTotal & " PageSize:" & iPageSize, LOG_TYPE.DEVELOPER_DEBUG)
+                    RaiseLoggedEvent("Querying using Paging FindPerson for " & m_iMaxNumberUserRecords & " Records. Record: " & iRecordNoOfTotal & " PageSize:" & iPageSize, LOG_TYPE.DEBUG)
 
                 Else
-                    RaiseLoggedEvent("Querying using FindPerson for all results", LOG_TYPE.DEVELOPER_DEBUG)
+                    RaiseLoggedEvent("Querying using FindPerson for all results", LOG_TYPE.DEBUG)
 
                 End If
 
@@ -65,7 +65,7 @@ Partial Public Class AeosDataManager
                             foundUser.external_id = person.external_id
                             lstFoundUserIDs.Add(foundUser)
 
-                            RaiseLoggedEvent("Getting CarrierIdImage for Carrier ID: " & person.external_id, LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Getting CarrierIdImage for Carrier ID: " & person.external_id, LOG_TYPE.INFORMATION)
                             ' Each person costs two extra requests, one for images and one for
                             ' profile groups. A Nothing response skips that part for the person
                             ' only.
@@ -97,7 +97,7 @@ Partial Public Class AeosDataManager
                                 Next
                             End If
 
-                            RaiseLoggedEvent("Getting ProfileInfo for Carrier ID: " & person.external_id, LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Getting ProfileInfo for Carrier ID: " & person.external_id, LOG_TYPE.INFORMATION)
                             Dim sSoapCommandProfile = getSoapRequestXml("CarrierIdProfile", Nothing, Nothing, person.external_id, -1, 1000)
                             Dim sProfileInfoXML = callSoapRequest(sSoapCommandProfile, "")
                             If sProfileInfoXML IsNot Nothing Then
@@ -169,7 +169,7 @@ Partial Public Class AeosDataManager
             ' run therefore deletes nothing, rather than deleting every record it had not yet
             ' reached.
             bRet = False
-            RaiseLoggedEvent("Error updating users: " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating users: " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         ' Removal runs only after the loop ends. Any local user, picture or group link whose
@@ -198,7 +198,7 @@ Partial Public Class AeosDataManager
         Dim lstUpdatedBadges As New List(Of BaseData)
         Dim lstFoundBadgeIDs As New List(Of BaseData)
 
-        RaiseLoggedEvent("NedapUpdateBadge", LOG_TYPE.INFO)
+        RaiseLoggedEvent("NedapUpdateBadge", LOG_TYPE.INFORMATION)
         Try
             Dim htBadgeTypes As New Hashtable()
 
@@ -231,10 +231,10 @@ Partial Public Class AeosDataManager
             ' through tokens per badge type instead.
             If (bPartial) Then
                 'For Partial need to get all Badges for users in DB.
-                RaiseLoggedEvent("Getting Local XPE List of Users", LOG_TYPE.DEVELOPER_DEBUG)
+                RaiseLoggedEvent("Getting Local XPE List of Users", LOG_TYPE.DEBUG)
                 Dim htUsers As Hashtable = GetTableMappingsIntoHashTable("users", "external_id", False, Nothing, Nothing)
                 For Each userId As String In htUsers.Keys
-                    RaiseLoggedEvent("Getting Badges for User ID " & userId, LOG_TYPE.INFO)
+                    RaiseLoggedEvent("Getting Badges for User ID " & userId, LOG_TYPE.INFORMATION)
                     Dim sSoapCommand = getSoapRequestXml("CarrierIdToken", Nothing, Nothing, userId, -1, 1000)
                     Dim sXML As String = callSoapRequest(sSoapCommand, "")
                     If sXML IsNot Nothing Then
@@ -264,7 +264,7 @@ Partial Public Class AeosDataManager
             Else
                 'For Full a GetTokenList Service Call is allowed.
                 'Get the list of tokens we are interested in based on Identifier (Badge Type)
-                RaiseLoggedEvent("Getting Local XPE List of Users", LOG_TYPE.DEVELOPER_DEBUG)
+                RaiseLoggedEvent("Getting Local XPE List of Users", LOG_TYPE.DEBUG)
                 Dim htUsers As Hashtable = GetTableMappingsIntoHashTable("users", "external_id", False, Nothing, Nothing)
                 Dim liTotalBadges As Integer = 0
                 For Each identifierType As String In htBadgeTypes.Keys
@@ -276,7 +276,7 @@ Partial Public Class AeosDataManager
 
                     'Increase Record Number Until we have everything.
                     While liCountOfTokens >= liPageSize
-                        RaiseLoggedEvent("Getting the list Tokens for IdentifierType: " & identifierType & " Record:" & liRecordNoOfTotal & " PageSize:" & liPageSize, LOG_TYPE.INFO)
+                        RaiseLoggedEvent("Getting the list Tokens for IdentifierType: " & identifierType & " Record:" & liRecordNoOfTotal & " PageSize:" & liPageSize, LOG_TYPE.INFORMATION)
                         Dim sSoapCommand = getSoapRequestXmlForBadges(identifierType, liRecordNoOfTotal, liPageSize, "", -1)
                         Dim sXML As String = callSoapRequest(sSoapCommand, "")
                         If sXML IsNot Nothing Then
@@ -326,11 +326,11 @@ Partial Public Class AeosDataManager
 
                 Next
                 'Finally Tell plugin how many Badges found.
-                RaiseLoggedEvent("MapBadge Total: " & liTotalBadges, LOG_TYPE.DEVELOPER_DEBUG)
+                RaiseLoggedEvent("MapBadge Total: " & liTotalBadges, LOG_TYPE.DEBUG)
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to update badges: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to update badges: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If bRet Then

@@ -210,7 +210,7 @@ Partial Public Class AeosDataManager
                     Return Nothing
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error in NedapMapPicture: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error in NedapMapPicture: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 Return Nothing
             End Try
         Else
@@ -330,7 +330,7 @@ Partial Public Class AeosDataManager
 
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error in NedapMapGroupUser: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error in NedapMapGroupUser: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 Return Nothing
             End Try
         Else
@@ -498,7 +498,7 @@ Partial Public Class AeosDataManager
                 End If
 
             Else
-                RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.DATA)
+                RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.WARNING)
             End If
 
             If htUsers IsNot Nothing Then
@@ -677,7 +677,7 @@ Partial Public Class AeosDataManager
         Dim requestXml As String = xmlDoc.OuterXml
         ' This logs the full request text whenever debug data is on.
         If m_bDebugData Then
-            RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXml, LOG_TYPE.All)
+            RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXml, LOG_TYPE.VERBOSE)
         End If
         Return requestXml
 
@@ -722,7 +722,7 @@ Partial Public Class AeosDataManager
 
         Dim requestXml As String = xmlDoc.OuterXml
         If m_bDebugData Then
-            RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXml, LOG_TYPE.All)
+            RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXml, LOG_TYPE.VERBOSE)
         End If
         Return requestXml
 

@@ -86,7 +86,7 @@ Partial Public Class AeosDataManager
 
         Dim requestXmlStr = requestXml.OuterXml
 
-        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.API)
+        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.VERBOSE)
 
         Return requestXmlStr
     End Function
@@ -157,7 +157,7 @@ Partial Public Class AeosDataManager
 
         Dim requestXmlStr = requestXml.OuterXml
 
-        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.API)
+        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.VERBOSE)
 
         Return requestXmlStr
     End Function
@@ -203,7 +203,7 @@ Partial Public Class AeosDataManager
 
         Dim requestXmlStr = requestXml.OuterXml
 
-        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.API)
+        If m_bDebugData Then RaiseLoggedEvent("Request:  " & Environment.NewLine & requestXmlStr, LOG_TYPE.VERBOSE)
 
         Return requestXmlStr
     End Function
@@ -257,7 +257,7 @@ Partial Public Class AeosDataManager
             Using response As HttpWebResponse = request.GetResponse()
                 Dim dataStream = response.GetResponseStream()
                 resp = New StreamReader(dataStream).ReadToEnd()
-                If m_bDebugData Then RaiseLoggedEvent("Response:  " & Environment.NewLine & resp, LOG_TYPE.API)
+                If m_bDebugData Then RaiseLoggedEvent("Response:  " & Environment.NewLine & resp, LOG_TYPE.VERBOSE)
             End Using
         Catch ex As WebException
             ' An HTTP error status that comes with a response reports its status description; a
@@ -265,13 +265,13 @@ Partial Public Class AeosDataManager
             If ex.Response IsNot Nothing Then
                 Dim exResp = CType(ex.Response, HttpWebResponse)
                 sErr = exResp.StatusDescription
-                RaiseLoggedEvent($"Api Error: {exResp.StatusDescription}", LOG_TYPE.ERR)
+                RaiseLoggedEvent($"Api Error: {exResp.StatusDescription}", LOG_TYPE.ERROR)
             Else
                 sErr = ex.Message
-                RaiseLoggedEvent($"Api Error: {ex.Message}{vbCrLf}", LOG_TYPE.ERR)
+                RaiseLoggedEvent($"Api Error: {ex.Message}{vbCrLf}", LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent($"Api Error: {vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.ERR)
+            RaiseLoggedEvent($"Api Error: {vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.ERROR)
         End Try
 
         Return resp
@@ -287,7 +287,7 @@ Partial Public Class AeosDataManager
         Dim sAeosVersion = ""
         Try
             If soapResponse Is Nothing Then
-                RaiseLoggedEvent("Error Parsing VersionResponse from AEOS Nedap:", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Parsing VersionResponse from AEOS Nedap:", LOG_TYPE.ERROR)
                 Return sAeosVersion
             End If
 
@@ -312,7 +312,7 @@ Partial Public Class AeosDataManager
 
             Return sAeosVersion
         Catch ex As Exception
-            RaiseLoggedEvent($"Error Parsing VersionResponse from AEOS Nedap:{vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.ERR)
+            RaiseLoggedEvent($"Error Parsing VersionResponse from AEOS Nedap:{vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.ERROR)
         End Try
         Return sAeosVersion
     End Function
@@ -363,7 +363,7 @@ Partial Public Class AeosDataManager
                 ' The loop stops at the first entry with missing settings and returns False.
                 ' Clients already started for earlier entries keep running.
                 If String.IsNullOrEmpty(oSettings.AEPUUsername) OrElse String.IsNullOrEmpty(oSettings.AEPUPassword) OrElse String.IsNullOrEmpty(oSettings.AEPUName) OrElse String.IsNullOrEmpty(oSettings.AEPUPort) Then
-                    RaiseLoggedEvent("Invalid AEPU Settings for Sending Activities", LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Invalid AEPU Settings for Sending Activities", LOG_TYPE.ERROR)
                     Return False
                 End If
                 ' AEPUPort must hold a numeric string; CInt throws otherwise, and this method has
@@ -416,15 +416,15 @@ Partial Public Class AeosDataManager
 
 #Region "ThreadedTCP Client Event Handling"
     Private Sub ClientConnected(sender As Object)
-        RaiseLoggedEvent("TCP Client Connected", LOG_TYPE.INFO)
+        RaiseLoggedEvent("TCP Client Connected", LOG_TYPE.INFORMATION)
     End Sub
 
     Private Sub ClientErrorMessage(sender As Object, sMsg As String)
-        RaiseLoggedEvent("Error from TCP Client:" & sMsg, LOG_TYPE.ERR)
+        RaiseLoggedEvent("Error from TCP Client:" & sMsg, LOG_TYPE.ERROR)
     End Sub
 
     Private Sub SubscriptionMessage(sender As Object, sMsg As String)
-        RaiseLoggedEvent(sMsg, LOG_TYPE.EVENTS)
+        RaiseLoggedEvent(sMsg, LOG_TYPE.DEBUG)
     End Sub
 
     Private Sub NedapIncomingEventReceived(sender As Object, baRecvBytes As Byte(), iReadLen As Integer)
@@ -439,7 +439,7 @@ Partial Public Class AeosDataManager
             For Each sEvent In aSplitEvents
                 If String.IsNullOrWhiteSpace(sEvent) Then Continue For
                 If String.IsNullOrEmpty(sEvent) Then
-                    RaiseLoggedEvent("Unknown Single Event from Nedap:" & sEvent, LOG_TYPE.API)
+                    RaiseLoggedEvent("Unknown Single Event from Nedap:" & sEvent, LOG_TYPE.VERBOSE)
                 Else
                     sEvent = sEvent.TrimStart()
                     ' A trailing '|' is forced so the stored event text always ends with one. For
@@ -465,12 +465,12 @@ Partial Public Class AeosDataManager
                                     If Me.m_bEnableMSMQ Then
                                         'Add to MSMQ Software Event
                                         If Not Me.InsertSoftwareEventObjectIntoMessageQueue(sEvent, sErr, False) Then
-                                            RaiseLoggedEvent($"Failed TypeOf insert software event into queue- {sErr}", LOG_TYPE.ERR)
+                                            RaiseLoggedEvent($"Failed TypeOf insert software event into queue- {sErr}", LOG_TYPE.ERROR)
                                         End If
                                     Else
                                         'Add to Software Event
                                         If Not Me.InsertSoftwareEventObjectIntoDatabase(sEvent, LISTS.MessageQueueSoftwareEvent, False, sErr, "", False) Then
-                                            RaiseLoggedEvent($"Failed TypeOf insert software event into queue- {sErr}", LOG_TYPE.ERR)
+                                            RaiseLoggedEvent($"Failed TypeOf insert software event into queue- {sErr}", LOG_TYPE.ERROR)
                                         End If
                                     End If
                                 End If

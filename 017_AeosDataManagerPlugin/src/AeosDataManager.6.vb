@@ -54,7 +54,7 @@ Partial Public Class AeosDataManager
             Dim soapRequest As String = getSoapRequestXmlForSingleUser("", "", Integer.Parse(arParts(14)), -1)
             Dim s As String = callSoapRequest(soapRequest, "")
             If (s Is Nothing) Then
-                RaiseLoggedEvent("Badge user data not found for user " + arParts(14).ToString, LOG_TYPE.LOG_CHECK)
+                RaiseLoggedEvent("Badge user data not found for user " + arParts(14).ToString, LOG_TYPE.WARNING)
                 Return (False)
             End If
             Dim d As XmlDocument = New XmlDocument()
@@ -64,13 +64,13 @@ Partial Public Class AeosDataManager
             nsManager.AddNamespace("aeosws", "http://www.nedap.com/aeosws/schema")
             Dim userNode As XmlNode = d.SelectSingleNode("//aeosws:Person", nsManager)
             If (userNode Is Nothing) Then
-                RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.LOG_CHECK)
+                RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.WARNING)
                 Return (False)
             End If
             ud = NedapMapUser(userNode, nsManager)
         End If
         If (ud Is Nothing) Then
-            RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.LOG_CHECK)
+            RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.WARNING)
             Return (True)
         End If
         lst.Add(ud)
@@ -79,7 +79,7 @@ Partial Public Class AeosDataManager
         Dim s1 As String = callSoapRequest(soapRequestBadge, "")
 
         If s1 Is Nothing Then
-            RaiseLoggedEvent("Badge data not found:", LOG_TYPE.LOG_CHECK)
+            RaiseLoggedEvent("Badge data not found:", LOG_TYPE.WARNING)
             Return (False)
         End If
 
@@ -102,12 +102,12 @@ Partial Public Class AeosDataManager
         nodeList = d1.SelectNodes("//aeosws:IdentifierList/aeosws:Identifier", nsManager1)
         For Each snode As XmlNode In nodeList
             If (snode Is Nothing) Then
-                RaiseLoggedEvent("Badge data not found:", LOG_TYPE.LOG_CHECK)
+                RaiseLoggedEvent("Badge data not found:", LOG_TYPE.WARNING)
                 Return (False)
             End If
             Dim bd As BadgeData = NedapMapBadge(snode, hshBadgeTypes, -1L, nsManager1)
             If (bd Is Nothing) Then
-                RaiseLoggedEvent("Badge data not found:", LOG_TYPE.LOG_CHECK)
+                RaiseLoggedEvent("Badge data not found:", LOG_TYPE.WARNING)
                 Return (False)
             End If
             ' An empty selection list lets every badge type through. Otherwise external_data_2
@@ -120,7 +120,7 @@ Partial Public Class AeosDataManager
                     ud.lstDependencies.Add(New BaseDataDependency("user_id", bd, ""))
                     lst.Add(bd)
                 Else
-                    RaiseLoggedEvent("Badge type is not selected on the identifiers type list. So ignoring the badge:", LOG_TYPE.LOG_CHECK)
+                    RaiseLoggedEvent("Badge type is not selected on the identifiers type list. So ignoring the badge:", LOG_TYPE.WARNING)
                 End If
             Else
                 'There are no idlist types selected. Send the badge.
@@ -183,7 +183,7 @@ Partial Public Class AeosDataManager
 
     Private Sub LookUpUserPicture(ByRef lst As List(Of BaseData), ByRef ud As UserData)
         If m_bDownloadPicturesInEvents Then
-            RaiseLoggedEvent("Getting CarrierIdImage for Carrier ID: " + ud.external_id, LOG_TYPE.LOG_CHECK)
+            RaiseLoggedEvent("Getting CarrierIdImage for Carrier ID: " + ud.external_id, LOG_TYPE.WARNING)
 
             ' The server is queried with the carrier id stripped of the DM prefix, while the
             ' queued records keep ud.external_id.
@@ -221,7 +221,7 @@ Partial Public Class AeosDataManager
 
             End If
         Else
-            RaiseLoggedEvent("Getting CarrierIdImage Disabled: ", LOG_TYPE.LOG_CHECK)
+            RaiseLoggedEvent("Getting CarrierIdImage Disabled: ", LOG_TYPE.WARNING)
         End If
     End Sub
 
@@ -230,7 +230,7 @@ Partial Public Class AeosDataManager
     ''' local link for that carrier as deleted, while a Nothing response leaves the links untouched.
     ''' </summary>
     Private Sub LookUpUserTemplates(ByRef lst As List(Of BaseData), ByRef ud As UserData, ByRef conn As Data.Common.DbConnection, ByRef trans As Data.Common.DbTransaction, ByRef sErr As String)
-        RaiseLoggedEvent("Getting ProfileInfo for Carrier ID: " + ud.external_id, LOG_TYPE.LOG_CHECK)
+        RaiseLoggedEvent("Getting ProfileInfo for Carrier ID: " + ud.external_id, LOG_TYPE.WARNING)
 
         Dim soapRequest As String = getSoapRequestXml("CarrierIdProfile", Nothing, Nothing, RemoveDMPrefix(ud.external_id), -1, 1000)
         Dim s As String = callSoapRequest(soapRequest, "")
@@ -248,7 +248,7 @@ Partial Public Class AeosDataManager
             If lstGroupUser IsNot Nothing AndAlso lstGroupUser.Count > 0 Then
                 lst.AddRange(lstGroupUser)
             Else
-                RaiseLoggedEvent("No groups found for the user. Carrier ID: " & ud.external_id, LOG_TYPE.LOG_CHECK)
+                RaiseLoggedEvent("No groups found for the user. Carrier ID: " & ud.external_id, LOG_TYPE.WARNING)
                 ' Get Existing Groups for the user and send a delete 
                 Dim sql As String = "SELECT * FROM groups_users WHERE external_data='" & SqlQuote(RemoveDMPrefix(ud.external_id)) & "' AND deleted_at IS NULL AND external_id IS NOT NULL"
                 Dim dr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sql, conn, trans, sErr)
@@ -354,7 +354,7 @@ Partial Public Class AeosDataManager
     Private Sub DeleteUserAndGroups(ByRef lst As List(Of BaseData), ByRef drcUsers As DataRowCollection, ByRef conn As Data.Common.DbConnection, ByRef trans As Data.Common.DbTransaction, ByRef sErr As String)
         Dim ud As New UserData(drcUsers(0))
         If (ud.id = -1) Then
-            RaiseLoggedEvent("User Delete Error - Unknown User data fetched: ", LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("User Delete Error - Unknown User data fetched: ", LOG_TYPE.ERROR)
             Return
         End If
         ud.deleted_at = cDb.UtcNowForDBInsert()
@@ -394,12 +394,12 @@ Partial Public Class AeosDataManager
     ''' </summary>
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
         Dim bValue As Boolean = True
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
         If m_bActivitiesToDM Then SendXPressEntryActivitiesToDM(sender)
         If m_bActivitiesFromDM Then
             bValue = GetActivitiesFromDM(m_sLastDMActivity)
         End If
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
         Return (bValue)
     End Function
 
@@ -486,7 +486,7 @@ Partial Public Class AeosDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error In Nedap UpdateActivities:" & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error In Nedap UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If (conn IsNot Nothing) Then
                 ' The connection is closed and disposed only if it is still open.
@@ -501,7 +501,7 @@ Partial Public Class AeosDataManager
         'Send our data to our manager
         If lstACtivitiesData.Count > 0 Then RaiseActivitiesAdded(lstACtivitiesData)
 
-        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
         Return (bRet)
     End Function
 

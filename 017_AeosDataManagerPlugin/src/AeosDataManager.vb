@@ -137,7 +137,7 @@ Partial Public Class AeosDataManager
             Dim sIPBadgeSettings = CStr(m_htSettings("ip_badge_settings"))
 
             If m_bDebugData Then
-                RaiseLoggedEvent("IPBadge Settings: " + vbNewLine + sIPBadgeSettings, Logging.LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("IPBadge Settings: " + vbNewLine + sIPBadgeSettings, Logging.LOG_TYPE.DEBUG)
             End If
 
             ' Multiple card types can be configured and each type has an activity and a list of doors per activity type
@@ -172,7 +172,7 @@ Partial Public Class AeosDataManager
             Dim sSocketInterfaceSettings = CStr(m_htSettings("socket_interface_settings"))
 
             If m_bDebugData Then
-                RaiseLoggedEvent("SocketInterfaceSettings Settings: " + vbNewLine + sSocketInterfaceSettings, Logging.LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("SocketInterfaceSettings Settings: " + vbNewLine + sSocketInterfaceSettings, Logging.LOG_TYPE.DEBUG)
             End If
 
             ' Multiple card types can be configured and each type has an activity and a list of doors per activity type
@@ -259,7 +259,7 @@ Partial Public Class AeosDataManager
             ' The object was stopped just above in every case, so with activities turned off it
             ' stays stopped after new settings are applied.
             If Not StartActivitySendingObject() Then
-                RaiseLoggedEvent("Error Logging into InterfaceServer", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Logging into InterfaceServer", Logging.LOG_TYPE.ERROR)
             End If
         End If
     End Sub
@@ -306,7 +306,7 @@ Partial Public Class AeosDataManager
         If bSuccess Then bSuccess = UpdateBadges(False, Nothing, sErr)
 
         If Not bSuccess Then
-            RaiseLoggedEvent("Error in UpdateTables for Nedap: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in UpdateTables for Nedap: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
 
         RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString(), Logging.LOG_TYPE.VERBOSE)
@@ -394,7 +394,7 @@ Partial Public Class AeosDataManager
             If bSuccess Then
                 RaiseLoggedEvent("Successfully Updated XPE Occupancy: " + Now.ToLongTimeString(), Logging.LOG_TYPE.VERBOSE)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " + Now.ToLongTimeString(), Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " + Now.ToLongTimeString(), Logging.LOG_TYPE.ERROR)
             End If
         End If
 
@@ -404,7 +404,7 @@ Partial Public Class AeosDataManager
     End Function
 
     Public Function UpdateUsersOccupancy() As Boolean
-        RaiseLoggedEvent("NedapUpdateOccupancyCount", Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("NedapUpdateOccupancyCount", Logging.LOG_TYPE.DEBUG)
         Dim result As Boolean = False
         Dim lstUsersLastZone = New List(Of BaseData)
         Dim htZoneListByName = New Hashtable
@@ -433,7 +433,7 @@ Partial Public Class AeosDataManager
                     ' people in a zone the calls return 100, 100 and 50; with exactly 200, a third
                     ' call returns nothing and ends the loop.
                     While iEndRecord >= iPageSize
-                        RaiseLoggedEvent("Getting the list CarrierPresenceSearchInfo: for " & AccessAreaName & " Record:" & iRecord & " PageSize:" & iPageSize, Logging.LOG_TYPE.DEBUG_INFO)
+                        RaiseLoggedEvent("Getting the list CarrierPresenceSearchInfo: for " & AccessAreaName & " Record:" & iRecord & " PageSize:" & iPageSize, Logging.LOG_TYPE.DEBUG)
                         ' The presence search filters by zone name, while the mapper is given the
                         ' local zone id, so each person is tied to the local zone row.
                         Dim xmlsoapstr As String = getSoapRequestXml("CarrierPresenceSearchInfo", "PresenceSearchInfo", "EntranceZoneName", AccessAreaName, iRecord, iPageSize)
@@ -475,7 +475,7 @@ Partial Public Class AeosDataManager
         Catch ex As Exception
             ' An exception stops all remaining zones, but the people already collected are still
             ' raised below.
-            RaiseLoggedEvent("Error while pulling or mapping occupancy count: " + GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error while pulling or mapping occupancy count: " + GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
 
         ' Zones that returned no people add nothing here, so an empty result raises no update at
@@ -496,7 +496,7 @@ Partial Public Class AeosDataManager
         ' Added a hashtable to pass into DB layer - using a list instead.
         Dim lstAreas = New List(Of BaseData)
 
-        RaiseLoggedEvent("NedapUpdateZones", Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("NedapUpdateZones", Logging.LOG_TYPE.DEBUG)
 
         Try
             Dim xmlsoapstr As String = getSoapRequestXml("EntranceZoneSearchInfo", "EntranceZoneSearch", Nothing, Nothing, -1, 1000)
@@ -526,7 +526,7 @@ Partial Public Class AeosDataManager
             bSuccess = True
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error in NedapUpdateZones " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in NedapUpdateZones " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             bSuccess = False
         End Try
 
@@ -555,7 +555,7 @@ Partial Public Class AeosDataManager
         Dim lstReaders = New List(Of BaseData)
 
 
-        RaiseLoggedEvent("NedapUpdateReaders", Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("NedapUpdateReaders", Logging.LOG_TYPE.DEBUG)
 
         Try
             Dim xmlsoapstr As String = getSoapRequestXml("AccessPointSearchInfo", "AccessPointInfo", Nothing, Nothing, -1, 1000)
@@ -587,7 +587,7 @@ Partial Public Class AeosDataManager
             bSuccess = True
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error updating readers " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error updating readers " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
 
         If (bSuccess = True) Then

@@ -24,7 +24,7 @@ Partial Public Class AeosDataManager
 
         Dim bSuccess As Boolean = True
 
-        RaiseLoggedEvent("Started Processing Event:  " & sMsgData, LOG_TYPE.DEBUGGING)
+        RaiseLoggedEvent("Started Processing Event:  " & sMsgData, LOG_TYPE.DEBUG)
 
         Try
 
@@ -35,7 +35,7 @@ Partial Public Class AeosDataManager
 
 
             If String.IsNullOrEmpty(sMsgData) Then
-                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUG)
                 Return True
             End If
 
@@ -46,7 +46,7 @@ Partial Public Class AeosDataManager
 
             ' More than 12 parts guarantees that fields 0 to 12 exist for every branch below.
             If sEventParams.Length > 12 Then
-                RaiseLoggedEvent("Parsing Event with " & sEventParams.Length & " Parts : " & sMsgData, LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent("Parsing Event with " & sEventParams.Length & " Parts : " & sMsgData, LOG_TYPE.DEBUG)
 
                 Dim sEventID = sEventParams(5)
                 If sEventID Is Nothing Then
@@ -76,7 +76,7 @@ Partial Public Class AeosDataManager
                         eventDateTime = eventDateTime.AddMinutes(eventTime.Minute)
                         eventDateTime = eventDateTime.AddHours(eventTime.Hour)
 
-                        RaiseLoggedEvent("Time Parsed As: " & eventTime.Hour & "H " & eventTime.Minute & "M " & eventTime.Second, LOG_TYPE.DEBUGGING)
+                        RaiseLoggedEvent("Time Parsed As: " & eventTime.Hour & "H " & eventTime.Minute & "M " & eventTime.Second, LOG_TYPE.DEBUG)
                         Dim objData As BadgeActivityData = New BadgeActivityData()
                         Dim readerFullID = sEventParams(4)
                         ' The reader field may be "prefix:name". Only the text after the first
@@ -230,7 +230,7 @@ Partial Public Class AeosDataManager
 
                         bSuccess = True
                     Else
-                        RaiseLoggedEvent("Event Ignored due to wrong type or activity processing not set", LOG_TYPE.NOTICE)
+                        RaiseLoggedEvent("Event Ignored due to wrong type or activity processing not set", LOG_TYPE.WARNING)
                         Return True
                     End If
 
@@ -241,13 +241,13 @@ Partial Public Class AeosDataManager
                     If sEventParams(11) = "Carrier" Then
                         Dim soapRequestContents = ""
                         If sEventParams(9) = "Create" Or sEventParams(9) = "Update" Then
-                            RaiseLoggedEvent("Carrier event from Nedap: Getting user details", LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Carrier event from Nedap: Getting user details", LOG_TYPE.DEBUG)
 
                             ' When the check accepts field 12, it is parsed as an integer
                             ' carrier id. A value that is not an integer throws, and the catch
                             ' returns False.
                             If CheckIfUserSearchByCarrierId(sEventParams(12)) Then
-                                RaiseLoggedEvent("Carrier Event for ID : " & sEventParams(12) & " from Nedap", LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Carrier Event for ID : " & sEventParams(12) & " from Nedap", LOG_TYPE.DEBUG)
 
                                 Dim sUserRequest As String = getSoapRequestXmlForSingleUser("", "", Integer.Parse(sEventParams(12)), -1)
 
@@ -258,14 +258,14 @@ Partial Public Class AeosDataManager
 
                             Else
 
-                                RaiseLoggedEvent("Carrier" & sEventParams(9) & " event from Nedap: " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Carrier" & sEventParams(9) & " event from Nedap: " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
 
 
                                 ' With badge-issue processing on, carrier Create events are
                                 ' skipped here and users come in through 1411 Issue badge
                                 ' events. Carrier Update events are still processed.
                                 If m_bProcessUsersInBadgeIssueEvents = True AndAlso sEventParams(9) = "Create" Then
-                                    RaiseLoggedEvent("Process Users in Badge Issue Events is set. Parsing carrier create event is skipped: " & sMsgData, LOG_TYPE.DEBUGGING)
+                                    RaiseLoggedEvent("Process Users in Badge Issue Events is set. Parsing carrier create event is skipped: " & sMsgData, LOG_TYPE.DEBUG)
                                     Return True
                                 End If
 
@@ -276,7 +276,7 @@ Partial Public Class AeosDataManager
                                 ' Name-based search needs a parsed name. Without one the event
                                 ' is logged and treated as handled.
                                 If user Is Nothing Then
-                                    RaiseLoggedEvent("Unknown user lastname in carrier event message:" & sMsgData, LOG_TYPE.ErrorMsg)
+                                    RaiseLoggedEvent("Unknown user lastname in carrier event message:" & sMsgData, LOG_TYPE.ERROR)
                                     Return True
                                 End If
 
@@ -293,7 +293,7 @@ Partial Public Class AeosDataManager
 
                         ElseIf sEventParams(9) = "Delete" Then
 
-                            RaiseLoggedEvent("Carrier delete event from AEOS: " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Carrier delete event from AEOS: " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
 
                             Dim sSQLSelect As String
 
@@ -314,7 +314,7 @@ Partial Public Class AeosDataManager
                                 ' delete handling instead, so name-based carrier deletes are
                                 ' skipped.
                                 If m_bDeleteUserInBadgeDeleteEvents Then
-                                    RaiseLoggedEvent("User delete in issue badge delete event is set! Ignoring Carrier delete event for : " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                                    RaiseLoggedEvent("User delete in issue badge delete event is set! Ignoring Carrier delete event for : " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
                                     Return True
                                 End If
 
@@ -323,7 +323,7 @@ Partial Public Class AeosDataManager
                                 Dim userData As UserData = getUserDataFromMessage(sEventParams(10))
 
                                 If userData Is Nothing Then
-                                    RaiseLoggedEvent("Carrier delete Error - Unknown user lastname in carrier event message:" & sMsgData, LOG_TYPE.ErrorMsg)
+                                    RaiseLoggedEvent("Carrier delete Error - Unknown user lastname in carrier event message:" & sMsgData, LOG_TYPE.ERROR)
                                     Return True
                                 End If
 
@@ -335,14 +335,14 @@ Partial Public Class AeosDataManager
                                     ' Two or more users with the same first and last name are
                                     ' left alone rather than picking one to delete.
                                     If suserRows.Count > 1 Then
-                                        RaiseLoggedEvent("Carrier Delete Event - Fetched more than one user with same name: Igonring the user delete for : " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                                        RaiseLoggedEvent("Carrier Delete Event - Fetched more than one user with same name: Igonring the user delete for : " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
                                         Return True
                                     End If
                                     DeleteUserAndGroups(lst, suserRows, conn, trans, soapRequestContents)
                                     Return True
 
                                 Else
-                                    RaiseLoggedEvent("Carrier Delete Error - Unknown Username got or not able to fetch currect user : " & sEventParams(10).ToString(), LOG_TYPE.ErrorMsg)
+                                    RaiseLoggedEvent("Carrier Delete Error - Unknown Username got or not able to fetch currect user : " & sEventParams(10).ToString(), LOG_TYPE.ERROR)
                                     ' An unmatched name on a delete returns False, while the
                                     ' carrier-id delete path returns True when nothing
                                     ' matches.
@@ -360,7 +360,7 @@ Partial Public Class AeosDataManager
                 ElseIf sEventParams(0) = "Event:GE" AndAlso sEventParams(5) = "1411" Then
 
                     If sEventParams(11) = "Issue badge" Then
-                        RaiseLoggedEvent("Started Parsing Issue Badge Data..." & sMsgData, LOG_TYPE.INFO)
+                        RaiseLoggedEvent("Started Parsing Issue Badge Data..." & sMsgData, LOG_TYPE.INFORMATION)
 
                         Dim sSQLSelect = ""
                         Dim whereClause As String = ""
@@ -372,7 +372,7 @@ Partial Public Class AeosDataManager
                         ' An empty badge field is logged and treated as handled so that it is
                         ' not retried.
                         If String.IsNullOrEmpty(badges) Then
-                            RaiseLoggedEvent("Error on Issuebadge Parse - badge data empty: " & sMsgData, LOG_TYPE.ErrorMsg)
+                            RaiseLoggedEvent("Error on Issuebadge Parse - badge data empty: " & sMsgData, LOG_TYPE.ERROR)
                             Return True
                         End If
 
@@ -383,7 +383,7 @@ Partial Public Class AeosDataManager
                         Dim badgeNoWithPrefix = badges.Split(" ")
 
                         If badgeNoWithPrefix.Length < 1 Then
-                            RaiseLoggedEvent("Error on Issuebadge Parse - Error on badge data fetch: " & sMsgData, LOG_TYPE.ErrorMsg)
+                            RaiseLoggedEvent("Error on Issuebadge Parse - Error on badge data fetch: " & sMsgData, LOG_TYPE.ERROR)
                             Return True
                         End If
 
@@ -391,13 +391,13 @@ Partial Public Class AeosDataManager
                         Dim badgeNumber As String = badgeNoWithPrefix(badgeNoWithPrefix.Length - 1)
 
                         If String.IsNullOrEmpty(badgeNumber) Then
-                            RaiseLoggedEvent("Error on Issuebadge Parse - No badge number fetched :" & sMsgData, LOG_TYPE.ErrorMsg)
+                            RaiseLoggedEvent("Error on Issuebadge Parse - No badge number fetched :" & sMsgData, LOG_TYPE.ERROR)
                             Return True
                         End If
 
                         If sEventParams(9) = "Delete" Then
 
-                            RaiseLoggedEvent("Badge delete event from AEOS: " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Badge delete event from AEOS: " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
 
                             sSQLSelect = "SELECT * FROM badges WHERE badge_no ='" & Replace(badgeNumber, "'", "''") & "' AND deleted_at IS NULL and external_id IS NOT NULL"
 
@@ -431,7 +431,7 @@ Partial Public Class AeosDataManager
                                     End If
 
                                     If userID = -1 Then
-                                        RaiseLoggedEvent("Issuebadge Badge User Delete Error - Unknown carrier id for user is fetched: ", LOG_TYPE.ErrorMsg)
+                                        RaiseLoggedEvent("Issuebadge Badge User Delete Error - Unknown carrier id for user is fetched: ", LOG_TYPE.ERROR)
                                         Return True
                                     End If
 
@@ -459,11 +459,11 @@ Partial Public Class AeosDataManager
                                             DeleteUserAndGroups(lst, suserRows, conn, trans, whereClause)
                                             bSuccess = True
                                         Else
-                                            RaiseLoggedEvent("Issuebadge Badge User Delete - User is not deleted from AEOS, Ignoring User Delete: ", LOG_TYPE.DEBUGGING)
+                                            RaiseLoggedEvent("Issuebadge Badge User Delete - User is not deleted from AEOS, Ignoring User Delete: ", LOG_TYPE.DEBUG)
                                         End If
 
                                     Else
-                                        RaiseLoggedEvent("Issuebadge User Delete Error : No user data fetched  : " & sMsgData, LOG_TYPE.ErrorMsg)
+                                        RaiseLoggedEvent("Issuebadge User Delete Error : No user data fetched  : " & sMsgData, LOG_TYPE.ERROR)
                                         ' The soft-deleted badge is already in lst when this
                                         ' failure is reported.
                                         bSuccess = False
@@ -501,11 +501,11 @@ Partial Public Class AeosDataManager
                                     ' and the badge search is still sent.
                                     sBadgeTypeId = RemoveDMPrefix(badgeTypeData.external_id)
                                 Else
-                                    RaiseLoggedEvent("Unknown badge type got:" & sMsgData, LOG_TYPE.DEBUGGING)
+                                    RaiseLoggedEvent("Unknown badge type got:" & sMsgData, LOG_TYPE.DEBUG)
                                 End If
 
                             Else
-                                RaiseLoggedEvent("Unknown badge type Name:" & badgeTypeName, LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Unknown badge type Name:" & badgeTypeName, LOG_TYPE.DEBUG)
 
                             End If
 
@@ -526,7 +526,7 @@ Partial Public Class AeosDataManager
                             ' A missing badge response is a failure, unlike an unresolved
                             ' badge type.
                             If sBadgeResponse Is Nothing Then
-                                RaiseLoggedEvent("Badge data not found for badge number : " & badgeNumber, LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Badge data not found for badge number : " & badgeNumber, LOG_TYPE.DEBUG)
                                 Return False
                             End If
 
@@ -572,7 +572,7 @@ Partial Public Class AeosDataManager
                                 End If
 
                                 If carrierId < 0 Then
-                                    RaiseLoggedEvent("Carrier Id not found for badge number : " & badgeNumber, LOG_TYPE.DEBUGGING)
+                                    RaiseLoggedEvent("Carrier Id not found for badge number : " & badgeNumber, LOG_TYPE.DEBUG)
                                     Return False
                                 End If
 
@@ -582,7 +582,7 @@ Partial Public Class AeosDataManager
                                 Dim sUserResponse As String = callSoapRequest(soapRequestContents, "")
 
                                 If sUserResponse Is Nothing Then
-                                    RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.DEBUGGING)
+                                    RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.DEBUG)
                                     Return False
                                 End If
 
@@ -629,7 +629,7 @@ Partial Public Class AeosDataManager
 
                                                     lst.Add(badgeData)
                                                 Else
-                                                    RaiseLoggedEvent("Badge type is not selected on the identifiers type list. So ignoring the badge:", LOG_TYPE.DEBUGGING)
+                                                    RaiseLoggedEvent("Badge type is not selected on the identifiers type list. So ignoring the badge:", LOG_TYPE.DEBUG)
                                                 End If
                                             Else
 
@@ -639,7 +639,7 @@ Partial Public Class AeosDataManager
                                             End If
 
                                         Else
-                                            RaiseLoggedEvent("Badge data not found:", LOG_TYPE.DEBUGGING)
+                                            RaiseLoggedEvent("Badge data not found:", LOG_TYPE.DEBUG)
 
                                         End If
 
@@ -648,7 +648,7 @@ Partial Public Class AeosDataManager
                                             LookUpUserTemplates(lst, userData, conn, trans, whereClause)
                                         End If
                                     Else
-                                        RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.DEBUGGING)
+                                        RaiseLoggedEvent("Badge user data not found:", LOG_TYPE.DEBUG)
                                     End If
                                 Next
                             Next
@@ -668,25 +668,25 @@ Partial Public Class AeosDataManager
                         ' source is ignored.
                         If sEventParams(8) = "system" Then
                             If m_bProcessProfileUpdateEvents = False Then
-                                RaiseLoggedEvent("Process Profile Update Events is not Enabled:", LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Process Profile Update Events is not Enabled:", LOG_TYPE.DEBUG)
                                 Return True
                             End If
 
                             Dim sSQLSelect = ""
-                            RaiseLoggedEvent("Started Parsing Profile Update Event Data..." & sMsgData, LOG_TYPE.DEBUGGING)
+                            RaiseLoggedEvent("Started Parsing Profile Update Event Data..." & sMsgData, LOG_TYPE.DEBUG)
 
                             If sEventParams(9) = "Update" Then
 
-                                RaiseLoggedEvent("Profile" & sEventParams(9) & " event from Nedap: " & sEventParams(10).ToString(), LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Profile" & sEventParams(9) & " event from Nedap: " & sEventParams(10).ToString(), LOG_TYPE.DEBUG)
 
                                 ' Get the user's name from the event
                                 Dim user As UserData = getUserDataFromMessage(sEventParams(10))
                                 If user Is Nothing Then
-                                    RaiseLoggedEvent("Error Parsing Profile Update : Unknown user lastname: " & sMsgData, LOG_TYPE.ErrorMsg)
+                                    RaiseLoggedEvent("Error Parsing Profile Update : Unknown user lastname: " & sMsgData, LOG_TYPE.ERROR)
                                     Return True
                                 End If
 
-                                RaiseLoggedEvent("Profile Update event from Nedap: Getting user details", LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Profile Update event from Nedap: Getting user details", LOG_TYPE.DEBUG)
 
                                 If CheckIfUserSearchByCarrierId(sEventParams(12)) Then
 
@@ -733,7 +733,7 @@ Partial Public Class AeosDataManager
                                                 modificationDateRangeUntilStr = eventDateTime.AddSeconds(3).ToString("yyyy-MM-ddTHH:mm:ss")
                                             End If
 
-                                            RaiseLoggedEvent("Modification Date Range From: " & modificationDateRangeFrom & " - Modification Date Range Until: " & modificationDateRangeUntilStr, LOG_TYPE.DEBUGGING)
+                                            RaiseLoggedEvent("Modification Date Range From: " & modificationDateRangeFrom & " - Modification Date Range Until: " & modificationDateRangeUntilStr, LOG_TYPE.DEBUG)
 
                                             Dim soapRequestContents = getSoapRequestXmlForSingleVisitor(user.last_name, user.first_name, -1, 0, modificationDateRangeFrom, modificationDateRangeUntilStr)
 
@@ -744,7 +744,7 @@ Partial Public Class AeosDataManager
                                             ParseUserSoapResponse(soapResponse, lst, conn, trans, sSQLSelect, bSuccess, True)
                                             Return bSuccess
                                         Else
-                                            RaiseLoggedEvent("No date time in profile update event, Ignoring event processing", LOG_TYPE.DEBUGGING)
+                                            RaiseLoggedEvent("No date time in profile update event, Ignoring event processing", LOG_TYPE.DEBUG)
                                             Return True
                                         End If
                                     Else
@@ -759,7 +759,7 @@ Partial Public Class AeosDataManager
                             Else
                                 ' Profile actions other than Update are logged and return
                                 ' True.
-                                RaiseLoggedEvent("Event message Format incorrect, Exit parsing..:" & sMsgData, LOG_TYPE.DEBUGGING)
+                                RaiseLoggedEvent("Event message Format incorrect, Exit parsing..:" & sMsgData, LOG_TYPE.DEBUG)
 
                             End If
 
@@ -780,16 +780,16 @@ Partial Public Class AeosDataManager
 
             ElseIf sEventParams.Length > 0 Then
                 bSuccess = True
-                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUG)
             Else
                 bSuccess = True
-                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent("Unknown Single Event from Nedap:" & sMsgData, LOG_TYPE.DEBUG)
             End If
 
         Catch ex As Exception
             ' Any exception is logged with its text and returns False. Records added to lst
             ' before the exception stay there.
-            RaiseLoggedEvent("Error Parsing Single Event from Nedap:" & sMsgData & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ErrorMsg)
+            RaiseLoggedEvent("Error Parsing Single Event from Nedap:" & sMsgData & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             Return False
         End Try
 

@@ -270,7 +270,7 @@ Partial Public Class AeosDataManager
                     If m_bVerboseTCP Then
                         sLogMsg &= vbCrLf & "Activity Sent: " & sMessage & vbCrLf & "Response:" & sResult
                     End If
-                    RaiseLoggedEvent(sLogMsg, LOG_TYPE.LOG_INFO)
+                    RaiseLoggedEvent(sLogMsg, LOG_TYPE.INFORMATION)
 
                 Else
                     eResult = ACTIVITY_RESULT.RESULT_FAILURE
@@ -351,7 +351,7 @@ Partial Public Class AeosDataManager
                 If m_bVerboseTCP Then
                     sLogMsg &= " " & sMessage
                 End If
-                RaiseLoggedEvent(sLogMsg, LOG_TYPE.LOG_INFO)
+                RaiseLoggedEvent(sLogMsg, LOG_TYPE.INFORMATION)
             Else
                 ' A failed send maps to RESULT_DATABASEERROR so AddActivity can fall back to
                 ' sockets.

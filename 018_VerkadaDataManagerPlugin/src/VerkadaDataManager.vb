@@ -106,7 +106,7 @@ Public Class VerkadaDataManager
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
 
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         If (m_bActivitiesToDM = True) Then ' Activities to We Dont Collect the Activities From Verkada Cloud. No activity add in verkada.
         End If
@@ -115,14 +115,14 @@ Public Class VerkadaDataManager
             GetActivitiesFromDM(m_sLastDMActivity)
         End If
 
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return True
 
 
     End Function
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Dim bRet As Boolean = GetStatus("")
         Dim lstDoors As New List(Of BaseData)
         Dim lstGroups As New List(Of BaseData)
@@ -133,12 +133,12 @@ Public Class VerkadaDataManager
             bRet = UpdateGroups(lstGroups)
         End If
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return True
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Dim bRet As Boolean = True
         Dim lstPartialData As New List(Of Ralvaria.Models.BaseData)
 
@@ -153,7 +153,7 @@ Public Class VerkadaDataManager
             bRet = UpdatePictures()
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATIVE)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return True
 
 
@@ -240,7 +240,7 @@ Public Class VerkadaDataManager
                         sLastUpdate = dtLimitOffset.ToString("yyyy-MM-ddTHH:mm:sszzz")
                     End If
                 Catch ex As Exception
-                    RaiseLoggedEvent("Error in update activities: " & ex.ToString, LOG_TYPE.DEBUG_INFO)
+                    RaiseLoggedEvent("Error in update activities: " & ex.ToString, LOG_TYPE.DEBUG)
                 End Try
             End If
 
@@ -281,7 +281,7 @@ Public Class VerkadaDataManager
 
                     If rtn AndAlso lstActivities.Count > 0 AndAlso m_bActivitiesFromDM = True Then
                         RaiseActivitiesAdded(lstActivities)
-                        RaiseLoggedEvent("Activities Added", LOG_TYPE.INFORMATIVE)
+                        RaiseLoggedEvent("Activities Added", LOG_TYPE.INFORMATION)
                     End If
 
                     If bActivitiesAdded Then
@@ -380,7 +380,7 @@ Public Class VerkadaDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in fetching groups:  " & ex.Message, LOG_TYPE.INFORMATIVE)
+            RaiseLoggedEvent("Error in fetching groups:  " & ex.Message, LOG_TYPE.INFORMATION)
         End Try
 
         Return bRet
@@ -691,7 +691,7 @@ Public Class VerkadaDataManager
                     If Not String.IsNullOrEmpty(usrIdEx) Then
                         iProcessed += 1
 
-                        RaiseLoggedEvent("Downloading picture " & iProcessed.ToString & "/" & dt.Rows.Count.ToString, LOG_TYPE.DEBUG_INFO)
+                        RaiseLoggedEvent("Downloading picture " & iProcessed.ToString & "/" & dt.Rows.Count.ToString, LOG_TYPE.DEBUG)
                         Try
                             Dim bytepict As Byte() = GetPictureData("/access/v1/access_users/user/profile_photo?user_id=" & usrIdEx & "&original=false")
 
@@ -704,7 +704,7 @@ Public Class VerkadaDataManager
 
                                 lstRemovedPictures.Add(data)
                             Else
-                                RaiseLoggedEvent("Requested picture not found", LOG_TYPE.DEBUG_INFO)
+                                RaiseLoggedEvent("Requested picture not found", LOG_TYPE.DEBUG)
                             End If
                         Catch ex As Exception
 
@@ -1026,7 +1026,7 @@ Public Class VerkadaDataManager
                         End If
                     End If
                 Else
-                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.INFORMATIVE)
+                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.INFORMATION)
                 End If
 
                 If data.badge_id < 1 Then
@@ -1103,7 +1103,7 @@ Public Class VerkadaDataManager
         request.AddHeader(APIKEY, m_sAPILegacyKey)
 
         If (m_bOverlyVerboseAPIData) Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG_INFO)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
 
         Dim response As RestResponse = restClient.Execute(request)
@@ -1120,7 +1120,7 @@ Public Class VerkadaDataManager
 
             End If
             If m_bOverlyVerboseAPIData = True Then
-                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms)", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms)", LOG_TYPE.DEBUG)
             End If
             If tmr_APISessionRenew Is Nothing AndAlso m_timeoutSession > 0 Then
                 Dim time As Integer = (m_timeoutSession * 60 * 1000) / 3 ' Heartbeat every 1/3 the timeout
@@ -1166,7 +1166,7 @@ Public Class VerkadaDataManager
 
         If m_bOverlyVerboseAPIData Then
 
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG_INFO)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
 
         Dim response As RestResponse = restClient.Execute(request)
@@ -1176,7 +1176,7 @@ Public Class VerkadaDataManager
 
             Dim jsonBody As String = response.Content
             If m_bOverlyVerboseAPIData = True Then
-                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             End If
             rtn = JArray.Parse(jsonBody)
         Else
@@ -1209,7 +1209,7 @@ Public Class VerkadaDataManager
         Dim response As RestResponse = restClient.Execute(request)
         If response.IsSuccessful Then
             If m_bOverlyVerboseAPIData = True Then
-                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             End If
             Dim jsonBody As String = response.Content
             rtn = JObject.Parse(jsonBody)

@@ -369,7 +369,7 @@ Partial Public Class KantechDataManager
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
         Dim bSuccess As Boolean = True
 
-        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Try
             If m_bPullOccupancy Then
@@ -393,7 +393,7 @@ Partial Public Class KantechDataManager
         End Try
 
         If bSuccess Then
-            RaiseLoggedEvent("Occupancy Pull Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+            RaiseLoggedEvent("Occupancy Pull Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         End If
 
         Return bSuccess
@@ -405,7 +405,7 @@ Partial Public Class KantechDataManager
         Dim sErr As String = ""
         Dim bSuccess As Boolean = True
 
-        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Try
 
@@ -433,7 +433,7 @@ Partial Public Class KantechDataManager
         End Try
 
         If bSuccess Then
-            RaiseLoggedEvent("Activity Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+            RaiseLoggedEvent("Activity Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Else
             RaiseLoggedEvent("Activity Failed.  Login Error: " & sErr & ". " & Now.ToLongTimeString, Logging.LOG_TYPE.Error)
         End If
@@ -447,7 +447,7 @@ Partial Public Class KantechDataManager
         Dim sErr As String = ""
         Dim bSuccess As Boolean = True
 
-        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Dim dtThisSync As DateTime = DateTime.MinValue
         ' Snapshot taken under the lock. It is written back only if it is later than the current
@@ -507,7 +507,7 @@ Partial Public Class KantechDataManager
             RaiseLoggedEvent("Error In Partial Sync: " & ex.Message, Logging.LOG_TYPE.Error)
         End Try
 
-        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         If bSuccess Then
 
@@ -532,7 +532,7 @@ Partial Public Class KantechDataManager
         Dim sErr As String = ""
         Dim bSuccess As Boolean = True
 
-        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Dim dtThisSync As DateTime = DateTime.MinValue
         SyncLock m_oLastSync
@@ -603,7 +603,7 @@ Partial Public Class KantechDataManager
             RaiseTableStateChangedFromDataManager("last_sync", m_dtLastSync)
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.Activity)
+        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Return bSuccess
 

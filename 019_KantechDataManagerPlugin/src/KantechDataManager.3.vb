@@ -22,11 +22,11 @@ Partial Public Class KantechDataManager
         'Function takes a List of either a Site, Keypad or Reader
         'Will return a list of strings representing ID's tha have Changed
         Dim lModified As New List(Of Integer)
-        RaiseLoggedEvent("Checking Modified " & objName.ToString, LOG_TYPE.API_CALLS)
+        RaiseLoggedEvent("Checking Modified " & objName.ToString, LOG_TYPE.VERBOSE)
         ' Only this path returns Nothing. Server errors and failed requests return an empty list,
         ' so callers must handle both.
         If m_sSessionKey = "" Then
-            RaiseLoggedEvent("Empty Session Key in check modified (" & objName.ToString & ")", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Empty Session Key in check modified (" & objName.ToString & ")", LOG_TYPE.ERROR)
             Return Nothing
         End If
         Dim sDay As String = ""
@@ -37,12 +37,12 @@ Partial Public Class KantechDataManager
         ' The enum converts to its numeric value, which is sent as ComponentID.
         Dim sURIParams() As String = {m_sSessionKey, objName, sDay, sTime}
         Dim sPath As String = BuildURL(sURI, sURIParams)
-        RaiseLoggedEvent("Full Path " & sPath, LOG_TYPE.API_CALL_PARAMS)
+        RaiseLoggedEvent("Full Path " & sPath, LOG_TYPE.VERBOSE)
         'Send Request to Server and Process it
         Dim xEl As XElement = GetResponseFromRequestSimple(sPath, sErr, -1, "GET", Nothing)
         If xEl IsNot Nothing Then
             If xEl.<Error>.Any Then
-                RaiseLoggedEvent("Error Checking Modified (" & objName.ToString & ").  Message " & xEl.Descendants("ErrorMessage").Value, LOG_TYPE.ERRORS)
+                RaiseLoggedEvent("Error Checking Modified (" & objName.ToString & ").  Message " & xEl.Descendants("ErrorMessage").Value, LOG_TYPE.ERROR)
             Else
                 Dim lComponentInfo As List(Of XElement) = (From ID In xEl.Descendants("ComponentInfo") Select ID).ToList
                 If lComponentInfo IsNot Nothing AndAlso lComponentInfo.Count > 0 Then
@@ -63,7 +63,7 @@ Partial Public Class KantechDataManager
                 End If
             End If
         Else
-            RaiseLoggedEvent("Error Checking Modified: " & sErr, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error Checking Modified: " & sErr, LOG_TYPE.ERROR)
         End If
         Return lModified
     End Function
@@ -136,7 +136,7 @@ Partial Public Class KantechDataManager
         If xEl IsNot Nothing Then
             bRet = True
         Else
-            RaiseLoggedEvent("Failed to log out: " & sErr, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Failed to log out: " & sErr, LOG_TYPE.ERROR)
         End If
         Return bRet
     End Function
@@ -203,14 +203,14 @@ Partial Public Class KantechDataManager
         End If
         If bSuccess Then
             sErr = "Session Successfully Created. Session Number" & m_sSessionKey
-            RaiseLoggedEvent(sErr, LOG_TYPE.PROGRESS)
+            RaiseLoggedEvent(sErr, LOG_TYPE.DEBUG)
         Else
             If sErr = "" Then
                 sErr = "Server was found but session could Not be created. Please check your username And password And try again in a few minutes."
             ElseIf sErr = "One Or more errors occurred." Then
                 sErr = sErr & vbCrLf & "Server Not found at " & m_sURL & "."
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         End If
         'If we found and existing session and successfully closed it, then update the sessions array
         If bFoundExistingSession Then
@@ -315,7 +315,7 @@ Partial Public Class KantechDataManager
         Dim sURI = "/SmartService/EventsAndStayAlive?sdKey={0}"
         Dim sURIParams() As String = {m_sSessionKey}
         Dim sPath As String = BuildURL(sURI, sURIParams)
-        RaiseLoggedEvent("Full Path: " & sPath, LOG_TYPE.API_CALL_PARAMS)
+        RaiseLoggedEvent("Full Path: " & sPath, LOG_TYPE.VERBOSE)
 
         Dim xEl As XElement = GetResponseFromRequestSimple(sPath, sErr, iStatusID, "GET", Nothing)
         ' A stale status triggers one forced session restart and a single retry of the download.
@@ -325,7 +325,7 @@ Partial Public Class KantechDataManager
         Return xEl
     End Function
     Public Function DownloadLatestEvents(ByRef sErr As String) As XElement
-        RaiseLoggedEvent("Get latest Activity", LOG_TYPE.PROGRESS)
+        RaiseLoggedEvent("Get latest Activity", LOG_TYPE.DEBUG)
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
             Return Nothing
@@ -355,7 +355,7 @@ Partial Public Class KantechDataManager
         Dim iEventID = hsValues("ENUM")
         If iEventID IsNot Nothing Then
             If m_bLogIncommingEventIds Then
-                RaiseLoggedEvent("Activity Recieved. Event ID Value- " & xEl.ToString, LOG_TYPE.PROGRESS)
+                RaiseLoggedEvent("Activity Recieved. Event ID Value- " & xEl.ToString, LOG_TYPE.DEBUG)
             End If
             ' Only event numbers listed in m_lEventIdsToProcess are mapped. An event without ENUM
             ' returns Nothing.
@@ -528,17 +528,17 @@ Partial Public Class KantechDataManager
                     Next
                 Else
                     'Failed to Get Data
-                    RaiseLoggedEvent("Failed to get " & sXPETableName & " data: " & sErr, LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("Failed to get " & sXPETableName & " data: " & sErr, LOG_TYPE.ERROR)
                     bSuccess = False
                 End If
             Else
                 'Failed to Get Data
-                RaiseLoggedEvent("Failed to get " & sXPETableName & " data: " & GetSmartLinkErrorMessage(iStatus), LOG_TYPE.ERRORS)
+                RaiseLoggedEvent("Failed to get " & sXPETableName & " data: " & GetSmartLinkErrorMessage(iStatus), LOG_TYPE.ERROR)
                 bSuccess = False
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to update " & sXPETableName & " " & ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Failed to update " & sXPETableName & " " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If dbConn IsNot Nothing Then
                 If dbConn.State = ConnectionState.Open Then dbConn.Close()

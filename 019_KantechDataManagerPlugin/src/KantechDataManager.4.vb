@@ -45,16 +45,16 @@ Partial Public Class KantechDataManager
                     If lDeletedReaders.Count > 0 Then RaiseReadersRemoved(lDeletedReaders)
                     If lReaderData.Count > 0 Then RaiseReadersUpdated(lReaderData)
                 Else
-                    RaiseLoggedEvent("Failed to get Door data " & sError, LOG_TYPE.ltError)
+                    RaiseLoggedEvent("Failed to get Door data " & sError, LOG_TYPE.ERROR)
                     bRet = False
                 End If
             Else
-                RaiseLoggedEvent("Failed to get Door data: " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ltError)
+                RaiseLoggedEvent("Failed to get Door data: " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ERROR)
                 bRet = False
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Door Data " & ex.Message, LOG_TYPE.ltError)
+            RaiseLoggedEvent("Failed to Get Door Data " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
                 If dbConn.State = ConnectionState.Open Then dbConn.Close()
@@ -92,11 +92,11 @@ Partial Public Class KantechDataManager
                         Next
                     Else
                         bAllSuccess = False
-                        RaiseLoggedEvent("Failed to get Schedule for Site ID " & iSiteID & ". Error Message- " & sError, LOG_TYPE.ltError)
+                        RaiseLoggedEvent("Failed to get Schedule for Site ID " & iSiteID & ". Error Message- " & sError, LOG_TYPE.ERROR)
                     End If
                 Else
                     bAllSuccess = False
-                    RaiseLoggedEvent("Failed to get Schedule for Site ID " & iSiteID & ". Error Message- " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ltError)
+                    RaiseLoggedEvent("Failed to get Schedule for Site ID " & iSiteID & ". Error Message- " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ERROR)
                 End If
             Next
             ' Removal is only worked out when every site answered, so a site that failed does
@@ -109,7 +109,7 @@ Partial Public Class KantechDataManager
             If lTimeZones.Count > 0 Then RaiseTimezonesUpdated(lTimeZones)
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Timezone Data " & ex.Message, LOG_TYPE.ltError)
+            RaiseLoggedEvent("Failed to Get Timezone Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -151,17 +151,17 @@ Partial Public Class KantechDataManager
                             Next
                         Else
                             bAllSuccess = False
-                            RaiseLoggedEvent("Failed to get Timezone Interval Data for schedule id " & iScheduleID & ". Error- " & sError, LOG_TYPE.ltError)
+                            RaiseLoggedEvent("Failed to get Timezone Interval Data for schedule id " & iScheduleID & ". Error- " & sError, LOG_TYPE.ERROR)
                         End If
                     Else
                         bAllSuccess = False
-                        RaiseLoggedEvent("Failed to get Timezone Interval Data for schedule id " & iScheduleID & ". Error- " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ltError)
+                        RaiseLoggedEvent("Failed to get Timezone Interval Data for schedule id " & iScheduleID & ". Error- " & GetSmartLinkErrorMessage(iErrorStatus), LOG_TYPE.ERROR)
                     End If
                 Next
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get TimezoneInterval Data " & ex.Message, LOG_TYPE.ltError)
+            RaiseLoggedEvent("Failed to Get TimezoneInterval Data " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
                 If dbConn.State = ConnectionState.Open Then dbConn.Close()
@@ -267,14 +267,14 @@ Partial Public Class KantechDataManager
                                 Next
                             End If
                         Else
-                            RaiseLoggedEvent("Failed to get groups readers for Group ID " & iGroupID & ". Error- " & sError, LOG_TYPE.ltError)
+                            RaiseLoggedEvent("Failed to get groups readers for Group ID " & iGroupID & ". Error- " & sError, LOG_TYPE.ERROR)
                         End If
                     End If
                 Next
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get GroupsReaders Data " & ex.Message, LOG_TYPE.ltError)
+            RaiseLoggedEvent("Failed to Get GroupsReaders Data " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
                 If dbConn.State = ConnectionState.Open Then dbConn.Close()
@@ -297,7 +297,7 @@ Partial Public Class KantechDataManager
     ''' exception was thrown.
     ''' </summary>
     Private Function UpdateUsersAndAccessGroups(ByRef dtLastSync As Date) As Boolean
-        RaiseLoggedEvent("Begin Update Users And Groups Users", LOG_TYPE.ltDebug)
+        RaiseLoggedEvent("Begin Update Users And Groups Users", LOG_TYPE.DEBUG)
         Dim sError = ""
         Dim bAllSuccess = True
 
@@ -334,7 +334,7 @@ Partial Public Class KantechDataManager
                 End If
                 Dim bGetGroupsSuccess = True
 
-                RaiseLoggedEvent("Begin Update Groups Users", LOG_TYPE.ltDebug)
+                RaiseLoggedEvent("Begin Update Groups Users", LOG_TYPE.DEBUG)
                 With g_dbConn
                     Dim sgo As String = ""
                     dbConn = .CreateDbConnection(sgo)
@@ -402,7 +402,7 @@ Partial Public Class KantechDataManager
                         End If
                     Else
                         bGetGroupsSuccess = False
-                        RaiseLoggedEvent("Failed to get Card Access Level: " & sError, LOG_TYPE.ltError)
+                        RaiseLoggedEvent("Failed to get Card Access Level: " & sError, LOG_TYPE.ERROR)
                     End If
                 Next
 
@@ -436,7 +436,7 @@ Partial Public Class KantechDataManager
                 End If
             Catch ex As Exception
                 ' Returning here skips the summary log below. The Finally still runs.
-                RaiseLoggedEvent(GetExceptionText(ex, 25), LOG_TYPE.ltError)
+                RaiseLoggedEvent(GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 Return False
             Finally
                 If Not dbConn Is Nothing AndAlso dbConn.State <> ConnectionState.Closed Then
@@ -449,9 +449,9 @@ Partial Public Class KantechDataManager
             bAllSuccess = False
         End If
         If bAllSuccess = True Then
-            RaiseLoggedEvent("End Update Users and Groups Users- Success", LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("End Update Users and Groups Users- Success", LOG_TYPE.DEBUG)
         Else
-            RaiseLoggedEvent("Failed to Get Users and Groups Users: " & sError, LOG_TYPE.ltError)
+            RaiseLoggedEvent("Failed to Get Users and Groups Users: " & sError, LOG_TYPE.ERROR)
         End If
         UpdateUsersAndAccessGroups = bAllSuccess
     End Function
@@ -460,7 +460,7 @@ Partial Public Class KantechDataManager
     ''' With bPartial, only pictures of users updated since the last update are fetched.
     ''' </summary>
     Private Function UpdatePictures(Optional ByVal bPartial As Boolean = False) As Boolean
-        RaiseLoggedEvent("Begin Update Pictures", LOG_TYPE.ltDebug)
+        RaiseLoggedEvent("Begin Update Pictures", LOG_TYPE.DEBUG)
 
         Dim sError = ""
         Dim bAllSuccess = True
@@ -490,12 +490,12 @@ Partial Public Class KantechDataManager
         Dim iPicturesFound = UpdatePicturesMultiThreaded(sSQL, m_sPictureFields, m_iPicturesPerThread, iSyncType, sError)
         tWatch.Stop()
 
-        RaiseLoggedEvent(tWatch.ElapsedMilliseconds & " Milliseconds to get " & iPicturesFound & " pictures", LOG_TYPE.ltTrace)
+        RaiseLoggedEvent(tWatch.ElapsedMilliseconds & " Milliseconds to get " & iPicturesFound & " pictures", LOG_TYPE.DEBUG)
 
         If bAllSuccess = True Then
-            RaiseLoggedEvent("End Update Pictures- Success", LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("End Update Pictures- Success", LOG_TYPE.DEBUG)
         Else
-            RaiseLoggedEvent("End Update Pictures- Failure. " & sError, LOG_TYPE.ltError)
+            RaiseLoggedEvent("End Update Pictures- Failure. " & sError, LOG_TYPE.ERROR)
         End If
         UpdatePictures = bAllSuccess
     End Function

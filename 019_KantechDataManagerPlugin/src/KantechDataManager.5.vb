@@ -12,7 +12,7 @@ Partial Public Class KantechDataManager
 
 #Region "MLL Specific Functions"
     Private Function UpdateUsersPartial(ByRef sErr As String, ByRef dtLastSync As DateTime) As Boolean
-        RaiseLoggedEvent("Updating Users Partial", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Updating Users Partial", Logging.LOG_TYPE.VERBOSE)
 
         Dim bReturn As Boolean = True
         Dim lUsersRemovedToReturn As New List(Of BaseData)
@@ -71,7 +71,7 @@ Partial Public Class KantechDataManager
 
                     lUsersModified.Add(xnCard)
                 Else
-                    RaiseLoggedEvent("Failed to get user for external Card ID " & sCardID & ". Error- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Failed to get user for external Card ID " & sCardID & ". Error- " & sErr, Logging.LOG_TYPE.ERROR)
                 End If
 
             Next
@@ -84,7 +84,7 @@ Partial Public Class KantechDataManager
 
             If lUsersModified IsNot Nothing AndAlso lUsersModified.Count > 0 Then
 
-                RaiseLoggedEvent("Updating Badges and Groups Users", Logging.LOG_TYPE.LOG_DETAIL)
+                RaiseLoggedEvent("Updating Badges and Groups Users", Logging.LOG_TYPE.VERBOSE)
 
                 lDBData = g_dbConn.CreateDbConnection(sErr)
                 lDBData.Open()
@@ -125,7 +125,7 @@ Partial Public Class KantechDataManager
                                 lGroupsUsersRemovedToReturn.AddRange(alGrpUsrRemove)
                             End If
                         Else
-                            RaiseLoggedEvent("Failed to get Removed Groups Users for user- " & iUserID & ". Error- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent("Failed to get Removed Groups Users for user- " & iUserID & ". Error- " & sErr, Logging.LOG_TYPE.ERROR)
                         End If
 
                         'Now map Badges
@@ -144,7 +144,7 @@ Partial Public Class KantechDataManager
                                 lBadgesRemovedToReturn.AddRange(alBadgesRemove)
                             End If
                         Else
-                            RaiseLoggedEvent("Failed to get Removed Badges for user- " & iUserID & ". Error- " & sErr, Logging.LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent("Failed to get Removed Badges for user- " & iUserID & ". Error- " & sErr, Logging.LOG_TYPE.ERROR)
                         End If
 
                     End If
@@ -155,7 +155,7 @@ Partial Public Class KantechDataManager
 
             If AllModifiedCards.Count > 0 Then
 
-                RaiseLoggedEvent("Updated Pictures", Logging.LOG_TYPE.LOG_DETAIL)
+                RaiseLoggedEvent("Updated Pictures", Logging.LOG_TYPE.VERBOSE)
 
                 ' Pictures are requested for every modified card ID, including cards whose details
                 ' failed to load above. A picture is kept only when its status is valid.
@@ -174,7 +174,7 @@ Partial Public Class KantechDataManager
             ' A failed run can therefore report group, badge and picture changes while returning
             ' False.
             bReturn = False
-            RaiseLoggedEvent("Error updating Users in Partial Sync: " & ex.Message, Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error updating Users in Partial Sync: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             ' The connection is opened only when there are card details to map, so it may still be
             ' Nothing here.
@@ -220,7 +220,7 @@ Partial Public Class KantechDataManager
 
     Private Function KantechGetTest(ByRef sErr As String, ByRef iStatusID As Integer) As XElement
 
-        RaiseLoggedEvent("Downloading Test", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Test", Logging.LOG_TYPE.VERBOSE)
 
         ' As in every download in this region, an empty session key returns Nothing with sErr set
         ' and sends no request.
@@ -237,7 +237,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnTest As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnTest
@@ -248,7 +248,7 @@ Partial Public Class KantechDataManager
 
         'http://x.x.x.x:8080/SmartService/Sites?sdKey={0}
 
-        RaiseLoggedEvent("Downloading Sites", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Sites", Logging.LOG_TYPE.VERBOSE)
 
         ' Takes the session from the caller rather than m_sSessionKey, so sites can be listed with
         ' a session that is not stored on this instance.
@@ -263,7 +263,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnSites As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iErrorCode, "GET", Nothing)
 
@@ -275,7 +275,7 @@ Partial Public Class KantechDataManager
 
         'http://x.x.x.x:8080/SmartService/Sites?sdKey={0}
 
-        RaiseLoggedEvent("Downloading Sites", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Sites", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -288,7 +288,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnSites As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iErrorCode, "GET", Nothing)
 
@@ -298,7 +298,7 @@ Partial Public Class KantechDataManager
 
     Public Function KantechGetReportID(ByRef sErr As String, ByVal dtLastAccessGranted As DateTime, Optional ByRef iErrorCode As Integer = -1) As XElement
 
-        RaiseLoggedEvent("Downloading Report", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Report", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -328,7 +328,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Return GetResponseFromRequestSimple(sFullPath, sErr, iErrorCode, "GET", Nothing)
 
@@ -336,7 +336,7 @@ Partial Public Class KantechDataManager
 
     Private Function KantechGetDoorsFeatures(ByRef sErr As String, ByRef iStatusID As Integer) As XElement
 
-        RaiseLoggedEvent("Downloading Doors Features", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Doors Features", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -349,7 +349,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnDoorsFeatures As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnDoorsFeatures
@@ -360,7 +360,7 @@ Partial Public Class KantechDataManager
 
         'Gets all schedules from the Kantech system
 
-        RaiseLoggedEvent("Downloading Schedules", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Schedules", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -374,7 +374,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnSchedules As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnSchedules
@@ -385,7 +385,7 @@ Partial Public Class KantechDataManager
 
         'Gets all intervals from the Kantech system
 
-        RaiseLoggedEvent("Downloading Schedules", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Schedules", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -399,7 +399,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnSchedules As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnSchedules
@@ -410,7 +410,7 @@ Partial Public Class KantechDataManager
 
         'Gets all members of a given group
 
-        RaiseLoggedEvent("Downloading Groups Readers", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Groups Readers", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -424,7 +424,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnAccessLevels As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnAccessLevels
@@ -435,7 +435,7 @@ Partial Public Class KantechDataManager
 
         'Gets all access levels from the Kantech system
 
-        RaiseLoggedEvent("Downloading Access Levels", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Access Levels", Logging.LOG_TYPE.VERBOSE)
 
         If m_sSessionKey = "" Then
             sErr = "Empty Session Key"
@@ -448,7 +448,7 @@ Partial Public Class KantechDataManager
 
         Dim sFullPath As String = BuildURL(sSuffix, astrParams)
 
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnAccessLevels As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         Return xnAccessLevels
@@ -511,18 +511,18 @@ Partial Public Class KantechDataManager
 
         While Not bDone
 
-            RaiseLoggedEvent("Downloading " & iUsersPerCycle & " Users beginning with Primary Key " & astrParams(1), Logging.LOG_TYPE.LOG_DETAIL)
+            RaiseLoggedEvent("Downloading " & iUsersPerCycle & " Users beginning with Primary Key " & astrParams(1), Logging.LOG_TYPE.VERBOSE)
 
             ' The chosen scheme is prefixed only when m_sURL does not already contain it.
             sFullPath = If(m_sURL.Contains(sPreamble), m_sURL, sPreamble & m_sURL) & String.Format(sSuffix, astrParams)
-            RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
 
             Dim xnCards As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
             ' A failed batch ends paging, but users from earlier batches are still returned, so
             ' the list can be partial.
             If Not StatusIsValid(iStatusID) Then
-                RaiseLoggedEvent("We may have not pulled all badges.  Badges will not be removed.  Smartlink error message- " & GetSmartLinkErrorMessage(iStatusID), Logging.LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("We may have not pulled all badges.  Badges will not be removed.  Smartlink error message- " & GetSmartLinkErrorMessage(iStatusID), Logging.LOG_TYPE.ERROR)
                 Exit While
             End If
 
@@ -573,12 +573,12 @@ Partial Public Class KantechDataManager
                 bDone = True
 
                 If iTmpUserCount > 0 Then
-                    RaiseLoggedEvent("Downloaded " & iTmpUserCount & " User(s). " & iCurrentCount & " Total.", Logging.LOG_TYPE.LOG_DETAIL)
+                    RaiseLoggedEvent("Downloaded " & iTmpUserCount & " User(s). " & iCurrentCount & " Total.", Logging.LOG_TYPE.VERBOSE)
                 End If
 
             ElseIf (iTmpUserCount = iUsersPerCycle) Then
 
-                RaiseLoggedEvent("Downloaded " & iUsersPerCycle & " Users. " & iCurrentCount & " Total.", Logging.LOG_TYPE.LOG_DETAIL)
+                RaiseLoggedEvent("Downloaded " & iUsersPerCycle & " Users. " & iCurrentCount & " Total.", Logging.LOG_TYPE.VERBOSE)
 
             End If
 
@@ -596,7 +596,7 @@ Partial Public Class KantechDataManager
 
         End While
 
-        RaiseLoggedEvent(lUsersToReturn.Count & " Users Download", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent(lUsersToReturn.Count & " Users Download", Logging.LOG_TYPE.VERBOSE)
 
         Return lUsersToReturn
 
@@ -619,7 +619,7 @@ Partial Public Class KantechDataManager
         'Login to get the session ID
         Dim sActiveSession As String = SendLogin(sErr)
         If sActiveSession = "" Then
-            RaiseLoggedEvent("No valid session.", Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("No valid session.", Logging.LOG_TYPE.ERROR)
             Return Nothing
         End If
 
@@ -633,15 +633,15 @@ Partial Public Class KantechDataManager
         Dim astrParams(0) As String
         astrParams(0) = sActiveSession
 
-        RaiseLoggedEvent("Downloading Card Extended Fields", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Downloading Card Extended Fields", Logging.LOG_TYPE.VERBOSE)
 
         Dim sFullPath As String
         sFullPath = If(m_sURL.Contains(sPreamble), m_sURL, sPreamble & m_sURL) & String.Format(sSuffix, astrParams)
-        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
         Dim xnCards As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
         If Not StatusIsValid(iStatusID) Then
-            RaiseLoggedEvent("Failed to pull card field info.  Smartlink error message- " & GetSmartLinkErrorMessage(iStatusID), Logging.LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to pull card field info.  Smartlink error message- " & GetSmartLinkErrorMessage(iStatusID), Logging.LOG_TYPE.ERROR)
             ' An error status returns the empty list rather than Nothing.
             Return lDataFields
         End If
@@ -673,7 +673,7 @@ Partial Public Class KantechDataManager
         End Try
 
         SendLogOut(sErr, sActiveSession)
-        RaiseLoggedEvent("Found " & iCount & " Card Fields Total.", Logging.LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Found " & iCount & " Card Fields Total.", Logging.LOG_TYPE.VERBOSE)
 
         Return lDataFields
 

@@ -57,13 +57,13 @@ Partial Public Class KantechDataManager
 
             While bComplete = False
 
-                RaiseLoggedEvent(String.Format("Downloading {0} Badges Starting at Primary Key {1}", iNumberOfRows, sArgs(1)), LOG_TYPE.FULL)
+                RaiseLoggedEvent(String.Format("Downloading {0} Badges Starting at Primary Key {1}", iNumberOfRows, sArgs(1)), LOG_TYPE.VERBOSE)
 
                 ' The protocol is prepended only when the configured URL does not already contain
                 ' it.
                 Dim sFullPath As String = IIf(m_sURL.Contains(sProtocol), m_sURL, sProtocol & m_sURL) & String.Format(sPathWithQuery, sArgs)
 
-                RaiseLoggedEvent("Full Path: " & sFullPath, LOG_TYPE.DEV_DEBUG)
+                RaiseLoggedEvent("Full Path: " & sFullPath, LOG_TYPE.DEBUG)
 
                 Dim xItemResponse As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
@@ -117,10 +117,10 @@ Partial Public Class KantechDataManager
                 If iRowsGottenThisTime < iNumberOfRows Then
                     bComplete = True
                     If iRowsGottenThisTime > 0 Then
-                        RaiseLoggedEvent("Downloaded " & iRowsGottenThisTime & " Badges(s). " & iRowsGotten & " Total.", LOG_TYPE.NORMAL)
+                        RaiseLoggedEvent("Downloaded " & iRowsGottenThisTime & " Badges(s). " & iRowsGotten & " Total.", LOG_TYPE.INFORMATION)
                     End If
                 ElseIf iRowsGottenThisTime = iNumberOfRows Then
-                    RaiseLoggedEvent("Downloaded " & iNumberOfRows & " Badges. " & iRowsGotten & " Total.", LOG_TYPE.NORMAL)
+                    RaiseLoggedEvent("Downloaded " & iNumberOfRows & " Badges. " & iRowsGotten & " Total.", LOG_TYPE.INFORMATION)
                 End If
 
                 ' The next page starts at the number before the first underscore in the last
@@ -168,7 +168,7 @@ Partial Public Class KantechDataManager
 
         Dim sURL As String = BuildURL(sFullPath, sArgs)
 
-        RaiseLoggedEvent("Full Path: " & sURL, LOG_TYPE.DEV_DEBUG)
+        RaiseLoggedEvent("Full Path: " & sURL, LOG_TYPE.DEBUG)
 
         Return GetResponseFromRequestSimple(sURL, sErr, iErrorCode, "GET", Nothing)
     End Function
@@ -304,7 +304,7 @@ Partial Public Class KantechDataManager
                 iCurrentTotal = CInt(Math.Floor(iCurrentTotal / m_iIncrementPicture) * m_iIncrementPicture)
 
                 If iCurrentTotal > iOldTotal Then
-                    RaiseLoggedEvent("Downloaded Pictures From " & iCurrentTotal & " Users", LOG_TYPE.NORMAL)
+                    RaiseLoggedEvent("Downloaded Pictures From " & iCurrentTotal & " Users", LOG_TYPE.INFORMATION)
                 End If
 
                 iOldTotal = iCurrentTotal
@@ -318,7 +318,7 @@ Partial Public Class KantechDataManager
                         ' copied and cleared under the lock, and RaisePicturesUpdated runs outside
                         ' the lock.
                         If Not m_lbdFull.Count <= m_iUpdatePicturesPer Then
-                            RaiseLoggedEvent("Updating " & m_lbdFull.Count & " pictures", LOG_TYPE.FULL)
+                            RaiseLoggedEvent("Updating " & m_lbdFull.Count & " pictures", LOG_TYPE.VERBOSE)
                             lMoveThese = New List(Of BaseData)
                             lMoveThese.AddRange(m_lbdFull)
                             m_lbdFull.Clear()
@@ -327,7 +327,7 @@ Partial Public Class KantechDataManager
                 Else
                     SyncLock (m_olbdPartial)
                         If Not m_lbdPartial.Count <= m_iUpdatePicturesPer Then
-                            RaiseLoggedEvent("Updating " & m_lbdPartial.Count & " pictures", LOG_TYPE.FULL)
+                            RaiseLoggedEvent("Updating " & m_lbdPartial.Count & " pictures", LOG_TYPE.VERBOSE)
                             lMoveThese = New List(Of BaseData)
                             lMoveThese.AddRange(m_lbdPartial)
                             m_lbdPartial.Clear()
@@ -351,7 +351,7 @@ Partial Public Class KantechDataManager
             If synctype = SyncTypes.FULL Then
                 SyncLock (m_olbdFull)
                     If m_lbdFull.Count > 0 Then
-                        RaiseLoggedEvent("Updating " & m_lbdFull.Count & " pictures", LOG_TYPE.FULL)
+                        RaiseLoggedEvent("Updating " & m_lbdFull.Count & " pictures", LOG_TYPE.VERBOSE)
                         lMoveTheseEnd = New List(Of BaseData)
                         lMoveTheseEnd.AddRange(m_lbdFull)
                         m_lbdFull.Clear()
@@ -360,7 +360,7 @@ Partial Public Class KantechDataManager
             Else
                 SyncLock (m_olbdPartial)
                     If m_lbdPartial.Count > 0 Then
-                        RaiseLoggedEvent("Updating " & m_lbdPartial.Count & " pictures", LOG_TYPE.FULL)
+                        RaiseLoggedEvent("Updating " & m_lbdPartial.Count & " pictures", LOG_TYPE.VERBOSE)
                         lMoveTheseEnd = New List(Of BaseData)
                         lMoveTheseEnd.AddRange(m_lbdPartial)
                         m_lbdPartial.Clear()

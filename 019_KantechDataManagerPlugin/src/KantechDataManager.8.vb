@@ -100,7 +100,7 @@ Partial Public Class KantechDataManager
         End Try
 
         ' Only a parsed response is logged; failures are reported through sErr alone.
-        If m_bEnableVerboseLogging AndAlso xResponse IsNot Nothing Then RaiseLoggedEvent("Response: " & xResponse.ToString, LOG_TYPE.LOG_TYPE_MESSAGE_VERBOSE)
+        If m_bEnableVerboseLogging AndAlso xResponse IsNot Nothing Then RaiseLoggedEvent("Response: " & xResponse.ToString, LOG_TYPE.VERBOSE)
 
         Return xResponse
     End Function
@@ -189,7 +189,7 @@ Partial Public Class KantechDataManager
             ' Only positive status codes count as failures; the failing id is logged and skipped,
             ' and it is not counted toward a batch.
             If Not StatusIsValid(iStatus) Then
-                RaiseLoggedEvent("Failed to get picture id " & iID & ". " & GetSmartLinkErrorMessage(iStatus), LOG_TYPE.LOG_TYPE_ERROR)
+                RaiseLoggedEvent("Failed to get picture id " & iID & ". " & GetSmartLinkErrorMessage(iStatus), LOG_TYPE.ERROR)
             Else
                 Try
                     Dim bdPic As PictureData = KantechMapPicture(xmlPic, iID)
@@ -253,7 +253,7 @@ Partial Public Class KantechDataManager
                     m_lbdFull.AddRange(lPictures)
                 End If
 
-                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.LOG_TYPE_MESSAGE_DEBUG)
+                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.DEBUG)
             End SyncLock
         Else
             SyncLock m_olbdPartial
@@ -261,7 +261,7 @@ Partial Public Class KantechDataManager
                     System.Threading.Interlocked.Add(m_iTotalPartial, lPictures.Count)
                     m_lbdPartial.AddRange(lPictures)
                 End If
-                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.LOG_TYPE_MESSAGE_DEBUG)
+                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.DEBUG)
             End SyncLock
         End If
     End Sub
@@ -284,7 +284,7 @@ Partial Public Class KantechDataManager
                     m_lbdFull.AddRange(lPictures)
                 End If
 
-                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.LOG_TYPE_MESSAGE_DEBUG)
+                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.DEBUG)
             End SyncLock
         Else
             SyncLock m_olbdPartial
@@ -293,7 +293,7 @@ Partial Public Class KantechDataManager
                     System.Threading.Interlocked.Add(m_iTotalPartial, lPictures.Count)
                     m_lbdPartial.AddRange(lPictures)
                 End If
-                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.LOG_TYPE_MESSAGE_DEBUG)
+                RaiseLoggedEvent("Range Added Picture Count:" & lPictures.Count, LOG_TYPE.DEBUG)
             End SyncLock
         End If
     End Sub
@@ -517,7 +517,7 @@ Partial Public Class KantechDataManager
                     If StatusIsValid(iStatus) AndAlso dDownloadedEvents IsNot Nothing Then
 
                         Dim iNumLogs = dDownloadedEvents.Elements("SmartLinkDataRow").Count()
-                        RaiseLoggedEvent("Downloaded " & iNumLogs & " events", LOG_TYPE.LOG_TYPE_MESSAGE_DEBUG)
+                        RaiseLoggedEvent("Downloaded " & iNumLogs & " events", LOG_TYPE.DEBUG)
                         ' An empty poll sets bGotOldestEvent, but then there are no rows to pass
                         ' it to; every non-empty batch passes False.
                         If dDownloadedEvents.Elements("SmartLinkDataRow").Count() = 0 Then
@@ -543,7 +543,7 @@ Partial Public Class KantechDataManager
                     If m_bExitThread Then Exit While
 
                 Catch ex As Exception
-                    RaiseLoggedEvent("Error in message thread- " & ex.Message, LOG_TYPE.LOG_TYPE_ERROR)
+                    RaiseLoggedEvent("Error in message thread- " & ex.Message, LOG_TYPE.ERROR)
                 End Try
                 ' m_iThreadWait is in milliseconds and is waited after every poll, including the
                 ' last one before exit.
@@ -551,10 +551,10 @@ Partial Public Class KantechDataManager
             End While
 
             If Not bConfigured Then
-                RaiseLoggedEvent("Failed to create table watching session.  Please check login and press save to restart watcher", LOG_TYPE.LOG_TYPE_ERROR)
+                RaiseLoggedEvent("Failed to create table watching session.  Please check login and press save to restart watcher", LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to start message thread: " & ex.Message, LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("Failed to start message thread: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         m_bThreadRunning = False

@@ -112,7 +112,7 @@ Partial Public Class KantechDataManager
 
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error Set Settings: " & vbNewLine + ex.Message, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Set Settings: " & vbNewLine + ex.Message, Logging.LOG_TYPE.ERROR)
             End Try
 
             ' Each value is converted to the field's type as it is assigned. A conversion that
@@ -239,7 +239,7 @@ Partial Public Class KantechDataManager
         Dim sExtBadgeID As String = ""
         Dim sExtDoorID As String = ""
         Dim iExtReaderID As Integer = -1
-        RaiseLoggedEvent("Sending Activity", Logging.LOG_TYPE.OP)
+        RaiseLoggedEvent("Sending Activity", Logging.LOG_TYPE.DEBUG)
         ' AddActivity does not log in itself. It relies on a session already held in
         ' m_sSessionKey.
         If m_sSessionKey = "" Then
@@ -398,7 +398,7 @@ Partial Public Class KantechDataManager
             RaiseLoggedEvent("Successfully added badge activity id: " & obj.id, Logging.LOG_TYPE.DATABASE)
             iRet = ACTIVITY_RESULT.DMA_SUCCESS
         Else
-            RaiseLoggedEvent("Failed to add activity: " & GetSmartLinkErrorMessage(iXMLStatus) & ". " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to add activity: " & GetSmartLinkErrorMessage(iXMLStatus) & ". " & sErr, Logging.LOG_TYPE.ERROR)
             ' Status 13 is the only failure reported as DMA_UNREGISTERED. Every other failure,
             ' including a missing response, is DMA_FAIL.
             If (iXMLStatus = 13) Then

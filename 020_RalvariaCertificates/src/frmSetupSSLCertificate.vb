@@ -177,10 +177,10 @@ Public Class frmSetupSSLCertificate
         ' Yes selects SHA512 and No selects SHA256.
         If result = MsgBoxResult.No Then
             ' use SHA256
-            CreateSelfSignedCertificate(certName, "SHA256", 2048)
+            newCert = CreateSelfSignedCertificate(certName, "SHA256", 2048)
         Else
             ' use SHA512
-            CreateSelfSignedCertificate(certName, "SHA512", 2048)
+            newCert = CreateSelfSignedCertificate(certName, "SHA512", 2048)
         End If
 
         ' show default value on reload

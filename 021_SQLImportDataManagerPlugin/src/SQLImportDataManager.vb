@@ -113,14 +113,14 @@ Public Class SQLImportDataManager
             conn = Nothing
             Dim bSuccess = imp.RunFullImport
             If bSuccess Then
-                RaiseLoggedEvent("Import Success", Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Import Success", Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Import Failed", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Import Failed", Logging.LOG_TYPE.ERROR)
             End If
             Return bSuccess
         Catch ex As Exception
             ' Any exception, including a failed Open, is logged and reported as a failed import.
-            RaiseLoggedEvent("Error in RunImportByID: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in RunImportByID: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             Return False
         End Try
     End Function
@@ -155,10 +155,10 @@ Public Class SQLImportDataManager
 
 
         If result Then
-            RaiseLoggedEvent("Connection Success", Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("Connection Success", Logging.LOG_TYPE.INFORMATION)
         Else
             ' A failed test is logged at INFO level, not ERR.
-            RaiseLoggedEvent("Connection Failed", Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("Connection Failed", Logging.LOG_TYPE.INFORMATION)
         End If
         Return result
     End Function

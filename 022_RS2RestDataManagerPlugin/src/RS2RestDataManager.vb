@@ -248,14 +248,14 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
         Dim bSuccess As Boolean = True
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         If m_bActivitiesToDM Then
             bSuccess = SendXPressEntryActivitiesToDM(sender)
         End If
         If bSuccess And m_bActivitiesFromDM Then
             bSuccess = GetActivitiesFromDM(m_sLastDMActivity)
         End If
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         Return bSuccess
     End Function
 
@@ -305,7 +305,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         If lstMainActivities.Count > 0 Then
             RaiseActivitiesAdded(lstMainActivities)
-            RaiseLoggedEvent("Activities Added", LOG_TYPE.LOG_EXTENDED_DEBUG)
+            RaiseLoggedEvent("Activities Added", LOG_TYPE.VERBOSE)
         End If
 
         lstMainActivities.Clear()
@@ -372,10 +372,10 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 If activityData.zone_end_id <= 0 Then
                     activityData.zone_end_id = -1
                     activityData.ignore_occupancy_update = True
-                    RaiseLoggedEvent("Map Activity: Card " & activityData.badge_no & " Ignore Empty Area", LOG_TYPE.LOG_ULTRA_DEBUG)
+                    RaiseLoggedEvent("Map Activity: Card " & activityData.badge_no & " Ignore Empty Area", LOG_TYPE.VERBOSE)
                 End If
             Else
-                RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.LOG_EXTENDED_DEBUG)
+                RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.VERBOSE)
             End If
 
             If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(sBadgeID) Then
@@ -422,7 +422,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & sExternalID.Replace("'", "''") & "'"
         Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQLCheckDuplicatExtID, conn, Nothing, "")
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-            RaiseLoggedEvent("RS2 Event Already Existing in badge_activities:  ", LOG_TYPE.LOG_EXTENDED_DEBUG)
+            RaiseLoggedEvent("RS2 Event Already Existing in badge_activities:  ", LOG_TYPE.VERBOSE)
             Return True
         End If
 
@@ -467,7 +467,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error In RS2 UpdateActivities:" & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error In RS2 UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -482,7 +482,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
     End Function
 
     Public Overrides Function AddActivity(activityData As ActivityData, sender As Object, ByRef sErr As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
-        RaiseLoggedEvent("Sending Activity", LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Sending Activity", LOG_TYPE.VERBOSE)
         '' This function allows you to have a single access control to write out to the back end database server.
         '' Otherwise, simply look up data you need in the object for your data manager to send a single line activity. 
 
@@ -495,7 +495,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         Dim sReaderName As String = activityData.reader_name
         Dim iBadgeNo As Integer = NullToInteger(activityData.badge_no, -1)
         If iBadgeNo <= 0 Then
-            RaiseLoggedEvent("Cannot send an activity with invalid badge no to Access IT.", LOG_TYPE.LOG_ALERT_WARN)
+            RaiseLoggedEvent("Cannot send an activity with invalid badge no to Access IT.", LOG_TYPE.WARNING)
             Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_UNRECOVERABLE
         End If
         Dim iFacilityCode As Integer
@@ -509,7 +509,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
             If TypeOf activityData Is BadgeActivityData Then
                 sSQL = "SELECT * from doors where id=" & activityData.door_id
-                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.VERBOSE)
                 Dim rDoors As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
                 If rDoors Is Nothing Then
                     Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_DATABASE_QUERY_FAIL
@@ -640,7 +640,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
             ACTIVITY_RESULT = PostRS2APIData(urlPath, sJsonBody, sErr)
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Post Data: " & sJsonBody, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("Post Data: " & sJsonBody, LOG_TYPE.VERBOSE)
             End If
         Catch ex As Exception
             ACTIVITY_RESULT = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_TEMPORARY_FAIL
@@ -657,7 +657,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 #Region "Table Updates"
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         Dim bSuccess As Boolean
         bSuccess = True
 
@@ -683,14 +683,14 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         If bSuccess Then bSuccess = UpdateBadges(lstMainBadges, True)
         If bSuccess Then bSuccess = UpdateUserGroups(lstMainBadges, lstMainUsers, True)
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         Return True
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
 
 
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
 
         Dim sErr As String = ""
         Dim bSuccess As Boolean = True
@@ -725,7 +725,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         ' Full Group Reader Update is Required For Full Updates
         If bSuccess Then bSuccess = UpdateGroupReadersTimeZones()
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
 
 
         Return bSuccess
@@ -799,7 +799,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
     End Function
 
     Public Overrides Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lstOut As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-        RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.VERBOSE)
         Dim bSuccess As Boolean = True
         Dim jsonMessage As JObject = CType(DeserializeSoftwareEventObject(CStr(obj)), JObject)
         If jsonMessage Is Nothing Then
@@ -835,7 +835,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End Using
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Try
@@ -886,7 +886,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
                     If lstUsers.Count > 0 Then
                         RaiseUsersUpdated(lstUsers, Nothing)
-                        RaiseLoggedEvent("Users added : " & iOffset * iItemsReturned, LOG_TYPE.LOG_EXTENDED_DEBUG)
+                        RaiseLoggedEvent("Users added : " & iOffset * iItemsReturned, LOG_TYPE.VERBOSE)
                     End If
                     If lstPictures.Count > 0 Then
                         RaisePicturesUpdated(lstPictures)
@@ -907,7 +907,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If bSuccess AndAlso Not bPartial Then
@@ -961,7 +961,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             Next
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get TimezoneInterval Data " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get TimezoneInterval Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If bSuccess Then
@@ -1013,7 +1013,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             Next
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get Reader Groups: " & ex.Message, LOG_TYPE.ERROR)
         End Try
         If bSuccess Then
             Dim lstMainGroupReadersRemoved As List(Of BaseData) = GetDeletedRecords("groups_readers", lstMainGroupReaders, True, Nothing)
@@ -1124,7 +1124,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                         bSuccess = False
                     End If
                 Else
-                    RaiseLoggedEvent("Failed to Download Card Access Info for User : " & sUserID, LOG_TYPE.LOG_ALERT_ERROR)
+                    RaiseLoggedEvent("Failed to Download Card Access Info for User : " & sUserID, LOG_TYPE.ERROR)
                     bSuccess = False
                 End If
             Next
@@ -1161,7 +1161,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.ERROR)
             Return bSuccess
         End Try
 
@@ -1250,12 +1250,12 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                         iItemsReturned = 0
                     End If
                 Else
-                    RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " Offset- " & iOffset, LOG_TYPE.LOG_ALERT_ERROR)
+                    RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " Offset- " & iOffset, LOG_TYPE.ERROR)
                     bSuccess = False
                     iItemsReturned = 0
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " Offset- " & iOffset & " message- " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+                RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " Offset- " & iOffset & " message- " & ex.Message, LOG_TYPE.ERROR)
                 bSuccess = False
                 iItemsReturned = 0
             End Try
@@ -1423,7 +1423,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                         iItemsReturned = 0
                     End If
                 Else
-                    RaiseLoggedEvent("Failed to Download Cards.  Size- " & m_iPageSize & " Offset- " & iOffset, LOG_TYPE.LOG_ALERT_ERROR)
+                    RaiseLoggedEvent("Failed to Download Cards.  Size- " & m_iPageSize & " Offset- " & iOffset, LOG_TYPE.ERROR)
                     bSuccess = False
                     iItemsReturned = 0
                 End If
@@ -1440,7 +1440,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.ERROR)
             Return bSuccess
         End Try
 
@@ -1449,17 +1449,17 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
     End Function
 
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         Dim bSuccess As Boolean
         If m_bPullOccupancy Then
             bSuccess = UpdateUsersOccupancy()
             If bSuccess Then
-                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.LOG_ALERT_ERROR)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.ERROR)
             End If
         End If
-        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_EXTENDED_DEBUG)
+        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         Return True
     End Function
 
@@ -1665,7 +1665,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End If
         Catch ex As Exception
             groupUser = Nothing
-            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return groupUser
     End Function
@@ -1785,7 +1785,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 Return Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" & ex.Message, LOG_TYPE.ERROR)
             Return Nothing
         End Try
 
@@ -1831,7 +1831,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End If
         Catch ex As Exception
             newBadge = Nothing
-            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return newBadge
@@ -1891,7 +1891,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
     Public Overrides Sub StartWatchingTables()
         If Not (m_bActivitiesFromDM Or m_bPullOccupancy) Then
-            RaiseLoggedEvent("RS2 DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("RS2 DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.ERROR)
             Return
         End If
         m_bSoftwareEventsEnabled = True
@@ -1917,7 +1917,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             sUrl = IIf(True, "https", "http") & "://" & m_sServer & IIf(String.IsNullOrEmpty(m_sServerPort), "", ":" & m_sServerPort) & "/signalr"
             Dim headers As New Dictionary(Of String, String)
 
-            RaiseLoggedEvent("Starting SignalR Connection to " & sUrl, LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("Starting SignalR Connection to " & sUrl, LOG_TYPE.VERBOSE)
             hubConn = New HubConnection(sUrl)
             hubConn.Credentials = New NetworkCredential(m_sUsername, m_sPassword)
 
@@ -1934,10 +1934,10 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             EventSrvProxy.JsonSerializer.NullValueHandling = NullValueHandling.Ignore
             AddHandler EventSrvProxy.JsonSerializer.Error, AddressOf JsonSerializerError
 
-            RaiseLoggedEvent("SignalR Connection Created and Attempting to Connect to Server", LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("SignalR Connection Created and Attempting to Connect to Server", LOG_TYPE.VERBOSE)
             hubConn.Start().ContinueWith(AddressOf OnConnectionStart).Wait()
         Catch ex As Exception
-            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1945,11 +1945,11 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         If (task.IsFaulted = False) Then
             If EventSrvProxy IsNot Nothing Then
                 EventSrvProxy.Invoke("subscribe")
-                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.VERBOSE)
             End If
         Else
             If task.Exception IsNot Nothing Then
-                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.LOG_ALERT_ERROR)
+                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.ERROR)
             End If
             RetrySoftwareEventConnection()
         End If
@@ -1962,7 +1962,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         Try
             If EventSrvProxy IsNot Nothing Then
-                RaiseLoggedEvent("SignalR Event Subscription Stopped", LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("SignalR Event Subscription Stopped", LOG_TYPE.VERBOSE)
                 EventSrvProxy.Invoke("unsubscribe")
                 EventSrvProxy = Nothing
             End If
@@ -1975,24 +1975,24 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
     Private Sub ConnectionError(ex As Exception)
         Try
-            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
             RetrySoftwareEventConnection()
 
         Catch e As Exception
-            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & e.ToString, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & e.ToString, LOG_TYPE.ERROR)
 
         End Try
     End Sub
 
     Private Sub JsonSerializerError(sender As Object, e As Newtonsoft.Json.Serialization.ErrorEventArgs)
-        RaiseLoggedEvent("Error On Event Connection: JSON serializer error: {0}" & e.CurrentObject.ToString, LOG_TYPE.LOG_ALERT_ERROR)
+        RaiseLoggedEvent("Error On Event Connection: JSON serializer error: {0}" & e.CurrentObject.ToString, LOG_TYPE.ERROR)
     End Sub
 
     Private Sub RetrySoftwareEventConnection()
         If m_bSoftwareEventsEnabled Then
 
-            RaiseLoggedEvent("Retrying SignalR connection", LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("Retrying SignalR connection", LOG_TYPE.VERBOSE)
             StopSignalRSubscription()
             Thread.Sleep(2000)
             If m_bSoftwareEventsEnabled Then
@@ -2031,19 +2031,19 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         Try
             userJsonObject = CType(CType(obj.Item("A"), JToken), JArray).Item(0)
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in DeserializeSoftwareEventObject : " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Exception in DeserializeSoftwareEventObject : " & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return userJsonObject
     End Function
 
     Private Sub OnEventHandler(RS2EventPostData As JToken)
-        RaiseLoggedEvent("RS2 Event Received:  " & RS2EventPostData.ToString, LOG_TYPE.LOG_ULTRA_DEBUG)
+        RaiseLoggedEvent("RS2 Event Received:  " & RS2EventPostData.ToString, LOG_TYPE.VERBOSE)
         Try
             Dim sErr As String = ""
             Dim json As JObject = CType(CType(JToken.Parse(RS2EventPostData.ToString).Item("A"), JArray).Item(0), JObject)
             ProcessEvents(json, sErr)
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in OnEventHandler : " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Exception in OnEventHandler : " & ex.Message, LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -2065,7 +2065,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
@@ -2078,7 +2078,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
     Public Overrides Function GetTableDataFields(iList As modDataManagerEnums.LISTS) As List(Of String)
         Dim lstFields As New List(Of String)
         Try
-            RaiseLoggedEvent("Grabbing users data to get Custom Fields ", LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("Grabbing users data to get Custom Fields ", LOG_TYPE.VERBOSE)
             Select Case iList
                 Case modDataManagerEnums.LISTS.USERS
                     Dim jrUsers As JArray = GetRS2APIDataAsArray("/cardholders?includeAllData=true", 1, 1)
@@ -2096,14 +2096,14 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                             Next
                         End If
                     Else
-                        DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : No badges found ", LOG_TYPE.LOG_ALERT_ERROR, LOG_SOURCE.LOG_SOURCE_SERVER)
+                        DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : No badges found ", LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
                     End If
                     Return lstFields
                 Case Else
                     Return New List(Of String)
             End Select
         Catch ex As Exception
-            DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : " & ex.Message, LOG_TYPE.LOG_ALERT_ERROR, LOG_SOURCE.LOG_SOURCE_SERVER)
+            DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
         End Try
         Return lstFields
     End Function
@@ -2151,13 +2151,13 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         authenticator.Authenticate(client, request)
 
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.VERBOSE)
         End If
 
         Dim restResponse As IRestResponse = client.Execute(request)
         If restResponse.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("Api Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.VERBOSE)
             End If
             response = JArray.Parse(restResponse.Content)
         Else
@@ -2166,7 +2166,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 sErr &= vbNewLine & restResponse.ErrorMessage
             End If
             If restResponse.ErrorException IsNot Nothing Then sErr &= vbNewLine & GetExceptionText(restResponse.ErrorException, 25)
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             response = Nothing
         End If
         Return response
@@ -2190,7 +2190,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         Dim restResponse As IRestResponse = client.Execute(request)
         If restResponse.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("Api Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.VERBOSE)
             End If
             response = JObject.Parse(restResponse.Content)
         Else
@@ -2199,7 +2199,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 sErr &= vbNewLine & restResponse.ErrorMessage
             End If
             If restResponse.ErrorException IsNot Nothing Then sErr &= vbNewLine & GetExceptionText(restResponse.ErrorException, 25)
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ALERT_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             response = Nothing
         End If
         Return response
@@ -2227,14 +2227,14 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         authenticator.Authenticate(client, request)
         request.AddJsonBody(sJsonBody)
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.LOG_ULTRA_DEBUG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.VERBOSE)
         End If
 
         Dim restResponse As IRestResponse = client.Execute(request)
         If restResponse.IsSuccessful Then
             PostRS2APIData = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_SUCCESS
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Post Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("Api Post Success in (" & timer.ElapsedMilliseconds & "ms):" & vbNewLine & restResponse.Content, LOG_TYPE.VERBOSE)
             End If
         Else
             PostRS2APIData = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_TEMPORARY_FAIL
@@ -2251,7 +2251,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             sErr = sErrPostData
             Dim sContent As String = restResponse.Content
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Error Details from API : " & vbNewLine & restResponse.Content, LOG_TYPE.LOG_ULTRA_DEBUG)
+                RaiseLoggedEvent("Error Details from API : " & vbNewLine & restResponse.Content, LOG_TYPE.VERBOSE)
             End If
         End If
 

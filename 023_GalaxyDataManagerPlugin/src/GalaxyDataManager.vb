@@ -185,7 +185,7 @@ Public Class GalaxyDataManager
     ''' and udf_access_field, which fall back to defaults.
     ''' </summary>
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As Ralvaria.Utilities.cDb)
-        RaiseLoggedEvent("Set Settings start" & IIf(_IsMaster, "- XPressEntry is Master", ""), Logging.LOG_TYPE.EXTENDED)
+        RaiseLoggedEvent("Set Settings start" & IIf(_IsMaster, "- XPressEntry is Master", ""), Logging.LOG_TYPE.VERBOSE)
         MyBase.SetSettings(ht, dbConn)
         If ht.ContainsKey("is_master") Then _IsMaster = ht("is_master")
         If (ht.ContainsKey("pull_users_badges_if_master")) Then _PullUsersBadgesIfMaster = ht("pull_users_badges_if_master")
@@ -224,7 +224,7 @@ Public Class GalaxyDataManager
         ' This is the page size for picture downloads; see UpdatePictures.
         If ht.ContainsKey("pictures_per_query") Then m_iPicturesPerQuery = ht("pictures_per_query")
         If ht.ContainsKey("reader_type_ids") Then m_sReaderTypeIDs = ht("reader_type_ids")
-        RaiseLoggedEvent("Set Settings" & IIf(_IsMaster, "- XPressEntry is Master", ""), Logging.LOG_TYPE.EXTENDED)
+        RaiseLoggedEvent("Set Settings" & IIf(_IsMaster, "- XPressEntry is Master", ""), Logging.LOG_TYPE.VERBOSE)
     End Sub
 
     Public Overrides Function ShowSettingsForm() As System.Windows.Forms.DialogResult
@@ -726,7 +726,7 @@ Public Class GalaxyDataManager
 
         Try
             dtGData = cGalaxy.GetCardholderLastAccess("", -1, sErr)
-            RaiseLoggedEvent(dtGData.Rows.Count & " CardholderLastAccess Downloaded " & vbCrLf & sErr, Logging.LOG_TYPE.EXTENDED)
+            RaiseLoggedEvent(dtGData.Rows.Count & " CardholderLastAccess Downloaded " & vbCrLf & sErr, Logging.LOG_TYPE.VERBOSE)
 
             bReturn = (dtGData IsNot Nothing)
         Catch ex As Exception
@@ -820,7 +820,7 @@ Public Class GalaxyDataManager
                 Next
 
                 If newList.Count > 0 Then
-                    RaiseLoggedEvent("Downloaded " & iDownloadedPictures & "/" & iTotalPictures & " pictures.", Logging.LOG_TYPE.EXTENDED)
+                    RaiseLoggedEvent("Downloaded " & iDownloadedPictures & "/" & iTotalPictures & " pictures.", Logging.LOG_TYPE.VERBOSE)
                     RaisePicturesUpdated(newList)
                 End If
 
@@ -862,7 +862,7 @@ Public Class GalaxyDataManager
         Dim bSuccess As Boolean = True
         ' If XPE is master then push changes up to galaxy
         If _IsMaster Then
-            RaiseLoggedEvent("XPE is Master.  Updated Galaxy Users", Logging.LOG_TYPE.EXTENDED)
+            RaiseLoggedEvent("XPE is Master.  Updated Galaxy Users", Logging.LOG_TYPE.VERBOSE)
             ' The watermarks are copied before pushing, so they are persisted and announced only
             ' when a push actually moved one.
             Dim tempdtLastUserSetInactive As DateTime = _dtLastUserSetInactive
@@ -944,7 +944,7 @@ Public Class GalaxyDataManager
         Dim bSuccess As Boolean = True
         ' If XPE is master then push changes up to galaxy
         If _IsMaster Then
-            RaiseLoggedEvent("XPE is Master.  Updated Galaxy Users", Logging.LOG_TYPE.EXTENDED)
+            RaiseLoggedEvent("XPE is Master.  Updated Galaxy Users", Logging.LOG_TYPE.VERBOSE)
             Dim tempdtLastUserSetInactive As DateTime = _dtLastUserSetInactive
             Dim tempdtLastPushedUser As DateTime = _dtLastPushedUser
             Dim tempdtLastPushedBadge As DateTime = _dtLastPushedBadge

@@ -240,7 +240,7 @@ Public Class GallagherDataManager
         End If
 
         If m_bVerboseApiData Then
-            RaiseLoggedEvent("API Query: " & sURL, Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("API Query: " & sURL, Logging.LOG_TYPE.INFORMATION)
         End If
 
         Return sURL
@@ -265,7 +265,7 @@ Public Class GallagherDataManager
             bReturn = True
             Dim jResponse As JObject = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
             'Create API routes to various end points using features and a sanity check on the API
@@ -282,7 +282,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
             sErr = sErrMessage
             bReturn = False
         End If
@@ -311,7 +311,7 @@ Public Class GallagherDataManager
             m_APIDictionary("events") = jObj("features")("events")("events")("href")
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Adding Gallagher API Routes: " & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Adding Gallagher API Routes: " & ex.Message, Logging.LOG_TYPE.ERROR)
 
         End Try
     End Sub
@@ -352,7 +352,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
         Else
@@ -364,7 +364,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End If
 
@@ -397,7 +397,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
         Else
@@ -409,7 +409,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End If
 
@@ -472,7 +472,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
         Else
@@ -484,7 +484,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End If
 
@@ -522,7 +522,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
         Else
@@ -534,7 +534,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End If
 
@@ -572,7 +572,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
 
         Else
@@ -584,7 +584,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
 
         End If
         Return jResponse
@@ -619,7 +619,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
             Return Nothing
         End If
     End Function
@@ -645,7 +645,7 @@ Public Class GallagherDataManager
         If rResponse.IsSuccessful Then
             jResponse = JObject.Parse(rResponse.Content)
             If m_bVerboseApiData Then
-                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("API Response: " & jResponse.ToString, Logging.LOG_TYPE.INFORMATION)
             End If
         Else
             Dim sErrMessage = "Error Getting API Data: " & rResponse.StatusDescription & " : " & rResponse.StatusDescription
@@ -656,7 +656,7 @@ Public Class GallagherDataManager
             If Not rResponse.ErrorException Is Nothing Then
                 sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
             End If
-            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
         End If
 
         Return jResponse
@@ -732,7 +732,7 @@ Public Class GallagherDataManager
                                         sFields = sFields & ",pdf_" & idNumber
                                     End If
                                 Catch ex As Exception
-                                    RaiseLoggedEvent("Gallagher custom field not found: " + sFieldName, Logging.LOG_TYPE.ERR)
+                                    RaiseLoggedEvent("Gallagher custom field not found: " + sFieldName, Logging.LOG_TYPE.ERROR)
                                 End Try
                             End If
                         End If
@@ -741,7 +741,7 @@ Public Class GallagherDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error on getting Gallagher custom field : " & vbCrLf & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error on getting Gallagher custom field : " & vbCrLf & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -1782,9 +1782,9 @@ Public Class GallagherDataManager
         Catch ex As Exception
             user = Nothing
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping User Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping User Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping User Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping User Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -1849,7 +1849,7 @@ Public Class GallagherDataManager
                 End If
             Catch ex As Exception
 
-                RaiseLoggedEvent("Failed to set Custom field for user: " & user.first_name & " " & user.last_name, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to set Custom field for user: " & user.first_name & " " & user.last_name, Logging.LOG_TYPE.ERROR)
             End Try
 
         End If
@@ -1871,9 +1871,9 @@ Public Class GallagherDataManager
             pic = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Picture Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Picture Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Picture Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Picture Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -1889,9 +1889,9 @@ Public Class GallagherDataManager
             lTZ = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Timezone Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Timezone Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Timezone Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Timezone Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -1961,9 +1961,9 @@ Public Class GallagherDataManager
             retVal = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Timezone Interval Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Timezone Interval Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Timezone Interval Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Timezone Interval Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -1979,9 +1979,9 @@ Public Class GallagherDataManager
             bt = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Badge Types Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Badge Types Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Badge Types Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Badge Types Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -2021,7 +2021,7 @@ Public Class GallagherDataManager
                         ' Logged per card only with verbose logging, because this runs for every
                         ' badge.
                         If m_bEnableVerboseDMLogs Then
-                            RaiseLoggedEvent("Badge No: " & badgeEntity.badge_no & " External ID: " & badgeEntity.external_id & " User ID: " & badgeEntity.user_id & " User External ID: " & sUserID & " Badge Type ID: " & badgeEntity.badge_type_id & " Badge Type External ID: " & badgeTypeExternalId, Logging.LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Badge No: " & badgeEntity.badge_no & " External ID: " & badgeEntity.external_id & " User ID: " & badgeEntity.user_id & " User External ID: " & sUserID & " Badge Type ID: " & badgeEntity.badge_type_id & " Badge Type External ID: " & badgeTypeExternalId, Logging.LOG_TYPE.INFORMATION)
                         End If
 
                         badgeEntity.activation_date = Convert.ToDateTime(jItem("from")).ToLocalTime
@@ -2038,13 +2038,13 @@ Public Class GallagherDataManager
                     Next
                 Catch ex As Exception
                     If m_bEnableVerboseDMLogs Then
-                        RaiseLoggedEvent("Failed to map Badge: Could not parse card info: User ID:" & sUserID & ex.Message, Logging.LOG_TYPE.INFO)
+                        RaiseLoggedEvent("Failed to map Badge: Could not parse card info: User ID:" & sUserID & ex.Message, Logging.LOG_TYPE.INFORMATION)
                         If sUserID <> "" Then
-                            RaiseLoggedEvent("Failed Gallagher User ID:" & sUserID, Logging.LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Failed Gallagher User ID:" & sUserID, Logging.LOG_TYPE.INFORMATION)
                             If htUsers.ContainsKey(sUserID) Then
-                                RaiseLoggedEvent("Failed XPE User ID:" & htUsers(sUserID), Logging.LOG_TYPE.INFO)
+                                RaiseLoggedEvent("Failed XPE User ID:" & htUsers(sUserID), Logging.LOG_TYPE.INFORMATION)
                             Else
-                                RaiseLoggedEvent("Failed XPE User ID.  Hash does not contian key: " & sUserID, Logging.LOG_TYPE.INFO)
+                                RaiseLoggedEvent("Failed XPE User ID.  Hash does not contian key: " & sUserID, Logging.LOG_TYPE.INFORMATION)
                             End If
                         End If
                     End If
@@ -2068,9 +2068,9 @@ Public Class GallagherDataManager
             groupEntity = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Group Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Group Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Group Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Group Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -2105,7 +2105,7 @@ Public Class GallagherDataManager
                             entity.user_id = htUsers(sUserID)
                             xLib.Add(entity)
                         Catch ex As Exception
-                            RaiseLoggedEvent("Error mapping Group User Data: " & jItem.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Error mapping Group User Data: " & jItem.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
                         End Try
                     End If
                 Next
@@ -2113,9 +2113,9 @@ Public Class GallagherDataManager
         Catch ex As Exception
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Group User Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Group User Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Group User Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Group User Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -2131,9 +2131,9 @@ Public Class GallagherDataManager
             zone = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Zone Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Zone Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Zone Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Zone Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -2164,9 +2164,9 @@ Public Class GallagherDataManager
             door = Nothing
 
             If m_bEnableVerboseDMLogs Then
-                RaiseLoggedEvent("Error mapping Door Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Error mapping Door Data: " & jObj.ToString & vbCrLf & ex.Message, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Error mapping Door Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping Door Data. Error shown with verbose logging enabled", Logging.LOG_TYPE.ERROR)
             End If
         End Try
 
@@ -2286,7 +2286,7 @@ Public Class GallagherDataManager
                 If activityData.zone_start_id <> activityData.zone_end_id Then
 
                     sSQL = "SELECT * from doors where id=" & activityData.door_id
-                    RaiseLoggedEvent("DB Query: " & sSQL, Logging.LOG_TYPE.INFO)
+                    RaiseLoggedEvent("DB Query: " & sSQL, Logging.LOG_TYPE.INFORMATION)
                     'Retrieve and update the card data
                     Dim drDoor As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
 
@@ -2402,7 +2402,7 @@ Public Class GallagherDataManager
             ' Any exception while building or sending returns RESULT_SKIP with the text in sErr,
             ' rather than a connection error.
             iResult = ACTIVITY_RESULT.RESULT_SKIP
-            RaiseLoggedEvent("Send Activity Failed", Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Send Activity Failed", Logging.LOG_TYPE.ERROR)
         End Try
 
 
@@ -2434,8 +2434,8 @@ Public Class GallagherDataManager
         rClient.FollowRedirects = False
 
         rRequest.AddJsonBody(sJsonBody)
-        RaiseLoggedEvent("API Post Route:" & sAPIRoute, Logging.LOG_TYPE.INFO)
-        RaiseLoggedEvent("API Post Data:" & sJsonBody, Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("API Post Route:" & sAPIRoute, Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent("API Post Data:" & sJsonBody, Logging.LOG_TYPE.INFORMATION)
         Dim rResponse = rClient.Execute(rRequest)
 
         If rResponse.IsSuccessful Then
@@ -2457,7 +2457,7 @@ Public Class GallagherDataManager
                 If Not rResponse.ErrorException Is Nothing Then
                     sErrMessage = sErrMessage & vbCrLf & GetExceptionText(rResponse.ErrorException)
                 End If
-                RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErrMessage, Logging.LOG_TYPE.ERROR)
                 Return ACTIVITY_RESULT.RESULT_SKIP
             End If
 

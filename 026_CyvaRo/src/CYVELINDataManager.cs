@@ -135,7 +135,7 @@ namespace CyvaRo {
                 sErr = "";
                 success = StartEventServer( ref sErr );
                 if( success ) {
-                    RaiseLoggedEvent( "CYVELIN Event Server Running.", LOG_TYPE.NOTICE );
+                    RaiseLoggedEvent( "CYVELIN Event Server Running.", LOG_TYPE.WARNING );
                 }
                 else {
                     RaiseLoggedEvent( "Error Creating Event Server: " + sErr, LOG_TYPE.CRITICAL );
@@ -147,7 +147,7 @@ namespace CyvaRo {
             base.StopWatchingTables();
 
             eventServer?.Dispose();
-            RaiseLoggedEvent( "CYVELIN Event Server Stopped.", LOG_TYPE.NOTICE );
+            RaiseLoggedEvent( "CYVELIN Event Server Stopped.", LOG_TYPE.WARNING );
         }
 
         public override bool UpdateSingleTable(object sender, modDataManagerEnums.LISTS listName, bool bPartial, ref string sErr, ref object oPreviousSyncData)
@@ -255,7 +255,7 @@ namespace CyvaRo {
                 return modXPEModelDataTypes.ACTIVITY_RESULT.ERROR_DATABASE;
             }
             else if( badgeRows.Count != 1 ) {
-                RaiseLoggedEvent( "Unknown Badge, sending empty badge data.", LOG_TYPE.NOTICE );
+                RaiseLoggedEvent( "Unknown Badge, sending empty badge data.", LOG_TYPE.WARNING );
             }
             else {
                 DataRow badgeRow = badgeRows[ 0 ];
@@ -546,7 +546,7 @@ namespace CyvaRo {
                 foreach( DataRow row in rows ) {
                     if( row != null && row[ "id" ] != null ) {
                         List<BaseData> mappedGroupHolidays =
-                            MapGroupsHolidays( terminalJSON, modGeneral.NullToInt( row[ "id" ], INVALID_ID ) );
+                            MapGroupsHolidays( terminalJSON, modGeneral.NullToInteger( row[ "id" ], INVALID_ID ) );
                         if( mappedGroupHolidays != null ) {
                             newGroupsHolidays.AddRange( mappedGroupHolidays );
                         }
@@ -795,8 +795,8 @@ namespace CyvaRo {
                 if( getZonesRows != null &&  getZonesRows.Count > 1 ) {
                     DataRow rzRow = getZonesRows[ 0 ];
                     DataRow ozRow = getZonesRows[ 1 ];
-                    doorData.zone_1_id = modGeneral.NullToInt( rzRow[ "id" ], INVALID_ID );
-                    doorData.zone_2_id = modGeneral.NullToInt( ozRow[ "id" ], INVALID_ID );
+                    doorData.zone_1_id = modGeneral.NullToInteger( rzRow[ "id" ], INVALID_ID );
+                    doorData.zone_2_id = modGeneral.NullToInteger( ozRow[ "id" ], INVALID_ID );
                     doorData.zone_start_name = modGeneral.NullToString( rzRow[ "name" ], "" );
                     doorData.zone_end_name = modGeneral.NullToString( ozRow[ "name" ], "" );
                 }
@@ -1082,7 +1082,7 @@ namespace CyvaRo {
                     var innerE = (System.Net.HttpListenerException)e.InnerException;
                     //Error already running
                     if( innerE.ErrorCode == 183 ) {
-                        RaiseLoggedEvent( "Event server already running at " + uriString, LOG_TYPE.NOTICE );
+                        RaiseLoggedEvent( "Event server already running at " + uriString, LOG_TYPE.WARNING );
                         ret = true;
                     }
 
@@ -1112,7 +1112,7 @@ namespace CyvaRo {
                 return false;
             }
 
-            RaiseLoggedEvent( "Attempting to start CYVELIN Event Server at " + uriString, LOG_TYPE.NOTICE );
+            RaiseLoggedEvent( "Attempting to start CYVELIN Event Server at " + uriString, LOG_TYPE.WARNING );
             return RunEventServer( uriString, ref sErr );
         }
 
@@ -1135,7 +1135,7 @@ namespace CyvaRo {
             else {
                 eventLogString += "badge with ID " + badgeId.ToString();
             }
-            RaiseLoggedEvent( eventLogString, LOG_TYPE.NOTICE );
+            RaiseLoggedEvent( eventLogString, LOG_TYPE.WARNING );
 
             if( isPermit ) {
                 issuanceBadge = api.GetPermitDetails( badgeId, ref sErr );

@@ -146,13 +146,13 @@ Partial Public Class BioStarDataManager
 
           ' A badge number that is not numeric is only logged. The insert still goes ahead.
           If Not Long.TryParse(sCardNumber, uCardNumber) Then
-            RaiseLoggedEvent("Invalid Badge Number, could not convert to integer- " & sActivity, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Invalid Badge Number, could not convert to integer- " & sActivity, LOG_TYPE.ERROR)
           End If
 
         End If
 
       Else
-        RaiseLoggedEvent("Sending Unknown Badge: " & obj.badge_no, LOG_TYPE.WARN)
+        RaiseLoggedEvent("Sending Unknown Badge: " & obj.badge_no, LOG_TYPE.WARNING)
         sCardNumber = obj.badge_no
       End If
 
@@ -194,12 +194,12 @@ Partial Public Class BioStarDataManager
             iIndexID = iMaxId + 1
           End If
         Catch ex As Exception
-          RaiseLoggedEvent("Failed to fetch id from log table in BioStar : " & sLogTable, LOG_TYPE.ERR)
+          RaiseLoggedEvent("Failed to fetch id from log table in BioStar : " & sLogTable, LOG_TYPE.ERROR)
           Return ACTIVITY_RESULT.RetryableError
         End Try
       Else
         Try
-          RaiseLoggedEvent("Creating log table in BioStar : " & sLogTable, LOG_TYPE.TRACE)
+          RaiseLoggedEvent("Creating log table in BioStar : " & sLogTable, LOG_TYPE.DEBUG)
           ' IF NOT EXISTS keeps this from failing if the table appears between the existence check
           ' and this statement. The column layout is the one the INSERT below writes to.
           Dim sCreateLogTableSql As String = "CREATE TABLE IF NOT EXISTS biostar2_ac." & sLogTable & " (`EVTLGUID` int(11) NOT NULL AUTO_INCREMENT,`SRVDT` datetime DEFAULT NULL,`DEVDT` int(11) DEFAULT NULL,`DEVUID` int(11) NOT NULL,`PKTDEVID` int(11) NOT NULL,`DEVLGIDX` decimal(38,0) NOT NULL,`IMGLGUID` char(32) COLLATE utf8_unicode_ci DEFAULT NULL,`USRID` char(128) COLLATE utf8_unicode_ci DEFAULT NULL,`USRGRUID` int(11) DEFAULT NULL,`EVT` int(11) DEFAULT NULL,`CRDSL` int(11) DEFAULT NULL,`TNAKEY` int(11) DEFAULT NULL,`DRUID` int(11) DEFAULT NULL,`ZNUID` int(11) DEFAULT NULL,`ELVTUID` int(11) DEFAULT NULL,`DRUID1` int(11) DEFAULT NULL,`DRUID2` int(11) DEFAULT NULL,`DRUID3` int(11) DEFAULT NULL,`IS_DST` int(11) DEFAULT NULL,`TMZN_HALF` int(11) DEFAULT NULL,`TMZN_HOUR` int(11) DEFAULT NULL,`TMZN_NEGTV` int(11) DEFAULT NULL,`USRUDTBYDEV` char(1) COLLATE utf8_unicode_ci DEFAULT NULL,`HINT` varchar(50) COLLATE utf8_unicode_ci DEFAULT NULL,`TEMPER` int(11) DEFAULT NULL,PRIMARY KEY (`EVTLGUID`),UNIQUE KEY `UNIQUE_DEVLOG` (`PKTDEVID`,`DEVLGIDX`),KEY `IDX_USRID` (`USRID`),KEY `IDX_USRGRUID` (`USRGRUID`),KEY `IDX_EVT` (`EVT`),KEY `IDX_DEVUID` (`DEVUID`),KEY `IDX_HINT` (`HINT`),KEY `EVDT_UID_DT_T_LG202501_IX` (`DEVDT`),KEY `IX_TN_DYN_T_LG202501_LG` (`IMGLGUID`)) ENGINE=InnoDB AUTO_INCREMENT=42 DEFAULT CHARSET=utf8 COLLATE=utf8_unicode_ci;"
@@ -207,7 +207,7 @@ Partial Public Class BioStarDataManager
           cmdCreateLogTable.ExecuteNonQuery()
 
         Catch ex As Exception
-          RaiseLoggedEvent("Failed to create log table in BioStar : " & sLogTable, LOG_TYPE.ERR)
+          RaiseLoggedEvent("Failed to create log table in BioStar : " & sLogTable, LOG_TYPE.ERROR)
           Return ACTIVITY_RESULT.RetryableError
         End Try
       End If
@@ -279,7 +279,7 @@ Partial Public Class BioStarDataManager
       ' A successful insert is reported as AlreadySent.
       If cmdLogInsert.ExecuteNonQuery() > 0 Then
         eRet = ACTIVITY_RESULT.AlreadySent
-        RaiseLoggedEvent("Activity added to Biostar db", LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Activity added to Biostar db", LOG_TYPE.DEBUG)
       Else
         sErr = "Failed to insert activity: " & sErr & vbCrLf & "Card Number: " & uCardNumber & " Customer Code:" & uCustomerCode
         eRet = ACTIVITY_RESULT.InvalidData
@@ -305,7 +305,7 @@ Partial Public Class BioStarDataManager
   End Function
 
   Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-    RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+    RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
     Dim bS As Boolean = False
 
     Dim sErr As String = ""
@@ -329,7 +329,7 @@ Partial Public Class BioStarDataManager
     If bS Then bS = UpdateTimeZones(tSD)
     If bS Then bS = UpdateHolidays()
 
-    RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+    RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
     Return True
 
 
@@ -338,7 +338,7 @@ Partial Public Class BioStarDataManager
   Public Overrides Function UpdateTables(sender As Object) As Boolean
     Dim sErr As String = ""
 
-    RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+    RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
     Dim sUserGroups As New List(Of BaseData)
     Dim bS As Boolean = False
@@ -361,7 +361,7 @@ Partial Public Class BioStarDataManager
     If bS Then bS = UpdateBadgeTypes()
     If bS Then bS = UpdateBadges()
 
-    RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+    RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
     ' This returns True even when a step failed.
     Return True
 
@@ -446,7 +446,7 @@ Partial Public Class BioStarDataManager
   End Function
 
   Public Overrides Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lstOut As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-    RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.TRACE)
+    RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.DEBUG)
     Dim bProcess As Boolean = True
 
     Dim jData As JObject = DeserializeSoftwareEventObject(obj)

@@ -379,7 +379,7 @@ and ("
                         ' Only users carrying a flag are counted. With 250 such users, progress is
                         ' logged at 100 and 200.
                         If nRecordCounter Mod 100 = 0 Then
-                            RaiseLoggedEvent("Retrieving Biostar Personnel Data " & nRecordCounter & "/" & lstRows.Count, LOG_TYPE.Info)
+                            RaiseLoggedEvent("Retrieving Biostar Personnel Data " & nRecordCounter & "/" & lstRows.Count, LOG_TYPE.INFORMATION)
                         End If
                     End If
                 Next

@@ -563,7 +563,7 @@ Partial Public Class BioStarDataManager
             End If
         Catch ex As Exception
             bd = Nothing
-            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.LogTypeError)
+            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bd

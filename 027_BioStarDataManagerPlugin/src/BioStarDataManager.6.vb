@@ -113,7 +113,7 @@ Partial Public Class BioStarDataManager
                         End If
                     End If
                 Else
-                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.LOG_WARNING)
+                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.WARNING)
                 End If
 
 
@@ -157,7 +157,7 @@ Partial Public Class BioStarDataManager
                 eventData = Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in parsing events " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in parsing events " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return eventData
@@ -197,7 +197,7 @@ Partial Public Class BioStarDataManager
         request1.AddJsonBody(JSON_LOGIN)
 
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DebugStep)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim resp1 As IRestResponse = client1.Execute(request1)
 
@@ -225,7 +225,7 @@ Partial Public Class BioStarDataManager
 
             End If
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DebugStep)
+                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
             End If
 
             'start an apac session renewal timer to run at 1/3 of the timeout so we don't get flagged as disconnected
@@ -241,7 +241,7 @@ Partial Public Class BioStarDataManager
             If resp1.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(resp1.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             bOK = False
         End If
 
@@ -262,7 +262,7 @@ Partial Public Class BioStarDataManager
         request1.AddJsonBody(eventSearchData)
 
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DebugStep)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim resp1 As IRestResponse = client1.Execute(request1)
         Dim JSONObject As JObject = Nothing
@@ -276,7 +276,7 @@ Partial Public Class BioStarDataManager
             End If
             JSONObject = JObject.Parse(resp1.Content)
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DebugStep)
+                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
             End If
         Else
             Dim sErr As String = "Error Getting API Data: " & resp1.StatusDescription & " : " & resp1.StatusDescription
@@ -286,7 +286,7 @@ Partial Public Class BioStarDataManager
             If resp1.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(resp1.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         End If
         Return JSONObject
     End Function
@@ -304,7 +304,7 @@ Partial Public Class BioStarDataManager
         request1.AddJsonBody(addDeviceData)
 
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DebugStep)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim resp1 As IRestResponse = client1.Execute(request1)
 
@@ -317,7 +317,7 @@ Partial Public Class BioStarDataManager
                 m_sApacsSSLSession = CStr(resp1.Headers(1).Value)
             End If
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DebugStep)
+                RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
             End If
         Else
             Dim sErr As String = "Error Posting API Data: " & resp1.StatusDescription & " : " & resp1.StatusDescription
@@ -327,7 +327,7 @@ Partial Public Class BioStarDataManager
             If resp1.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(resp1.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             bOK = False
         End If
         Return bOK
@@ -403,13 +403,13 @@ Partial Public Class BioStarDataManager
         request1.AddHeader("bs-session-id", m_sApacsSSLSession)
 
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DebugStep)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim resp1 As IRestResponse = client1.Execute(request1)
 
         If resp1.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DebugStep)
+                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
             End If
 
             Return JObject.Parse(resp1.Content)
@@ -423,7 +423,7 @@ Partial Public Class BioStarDataManager
             If resp1.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(resp1.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             Return Nothing
         End If
     End Function
@@ -445,13 +445,13 @@ Partial Public Class BioStarDataManager
 
         End If
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DebugStep)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim resp1 As IRestResponse = client1.Execute(request1)
 
         If resp1.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DebugStep)
+                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
             End If
             Return resp1.Content.ToString.Replace("""", "")
 
@@ -463,7 +463,7 @@ Partial Public Class BioStarDataManager
             If resp1.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(resp1.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             Return ""
         End If
 

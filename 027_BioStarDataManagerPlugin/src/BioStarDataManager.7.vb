@@ -18,7 +18,7 @@ Partial Public Class BioStarDataManager
     Public Overrides Sub StartWatchingTables()
         Try
 
-            If Not (m_bActivitiesFromDM Or m_bPullOccupancy) Then Me.RaiseLoggedEvent("BioStar DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.LOG_ERROR) : Exit Sub
+            If Not (m_bActivitiesFromDM Or m_bPullOccupancy) Then Me.RaiseLoggedEvent("BioStar DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.ERROR) : Exit Sub
 
             GetBioStarAPILogin("/login", True)
 
@@ -31,7 +31,7 @@ Partial Public Class BioStarDataManager
 
             'SSL.
 
-            If String.IsNullOrEmpty(m_sSSLCertPath) Then Me.RaiseLoggedEvent("Save SSL Cert path from BioStar DM settings to be able to listen for events!", LOG_TYPE.LOG_ERROR) : Exit Sub
+            If String.IsNullOrEmpty(m_sSSLCertPath) Then Me.RaiseLoggedEvent("Save SSL Cert path from BioStar DM settings to be able to listen for events!", LOG_TYPE.ERROR) : Exit Sub
             Dim cert As New X509Certificate(m_sSSLCertPath)
 
             'use for remote http access:
@@ -56,34 +56,34 @@ Partial Public Class BioStarDataManager
             Thread.Sleep(5000)
 
             If wsWatcher.State = WebSocketState.Open Then
-                Me.RaiseLoggedEvent("Websocket Opened.", LOG_TYPE.LOG_DEBUG)
+                Me.RaiseLoggedEvent("Websocket Opened.", LOG_TYPE.DEBUG)
 
             Else
-                Me.RaiseLoggedEvent("Not opened?!", LOG_TYPE.LOG_DEBUG)
+                Me.RaiseLoggedEvent("Not opened?!", LOG_TYPE.DEBUG)
 
             End If
 
         Catch ex As Exception
-            Me.RaiseLoggedEvent(ex.Message, LOG_TYPE.LOG_ERROR)
+            Me.RaiseLoggedEvent(ex.Message, LOG_TYPE.ERROR)
         End Try
     End Sub
 
     Private Sub WebsocketConnectionError(sender As Object, e As ErrorEventArgs)
-        Me.RaiseLoggedEvent(e.ToString, LOG_TYPE.LOG_ERROR)
+        Me.RaiseLoggedEvent(e.ToString, LOG_TYPE.ERROR)
     End Sub
 
     Private Sub WebsocketConnectionOpened(sender As Object, e As EventArgs)
         wsWatcher.Send("bs-session-id=" & m_sApacsSSLSession)
         Dim sData = GetBioStarAPIStringData("/events/start", True)
-        Me.RaiseLoggedEvent("RESPONSE :" & sData, LOG_TYPE.LOG_DEBUG)
+        Me.RaiseLoggedEvent("RESPONSE :" & sData, LOG_TYPE.DEBUG)
     End Sub
 
     Private Sub WebsocketConnectionClosed(sender As Object, e As EventArgs)
-        Me.RaiseLoggedEvent("Connection Closed" & e.ToString, LOG_TYPE.LOG_ERROR)
+        Me.RaiseLoggedEvent("Connection Closed" & e.ToString, LOG_TYPE.ERROR)
     End Sub
 
     Private Sub WebSocketClientMessage(sender As Object, e As MessageReceivedEventArgs)
-        If m_bOverlyVerboseAPIData Then Me.RaiseLoggedEvent("MESSAGE FROM BIOSTAR : " & e.Message, LOG_TYPE.LOG_DEBUG)
+        If m_bOverlyVerboseAPIData Then Me.RaiseLoggedEvent("MESSAGE FROM BIOSTAR : " & e.Message, LOG_TYPE.DEBUG)
 
         Dim sRawData = ""
         Dim bProcess = True

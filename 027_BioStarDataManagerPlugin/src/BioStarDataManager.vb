@@ -217,7 +217,7 @@ Partial Public Class BioStarDataManager
 
         Const FUNCTION_NAME As String = "Load3Events"
 
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
 
         ' Outgoing activities are sent before incoming ones are pulled. The return value reflects
         ' only the pull and stays True when pulling is turned off.
@@ -234,7 +234,7 @@ Partial Public Class BioStarDataManager
 
 
         End If
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
 
         Return bRet
     End Function
@@ -292,7 +292,7 @@ Partial Public Class BioStarDataManager
 
         Catch ex As Exception
             GetActivitiesFromDM = False
-            RaiseLoggedEvent("Error In BioStar UpdateActivities:" & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error In BioStar UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             ' The connection is closed before paging starts, so no database connection is held
             ' during the API calls.
@@ -395,19 +395,19 @@ Partial Public Class BioStarDataManager
                         ' Each page is raised on its own and then cleared, so a later failure does
                         ' not withdraw activities already raised from earlier pages.
                         RaiseActivitiesAdded(DataSet)
-                        RaiseLoggedEvent("Activities Added", LOG_TYPE.LOG_DETAIL)
+                        RaiseLoggedEvent("Activities Added", LOG_TYPE.VERBOSE)
                     End If
 
                     DataSet.Clear()
                 Else
-                    RaiseLoggedEvent("Error in get activities from BioStar : Empty Response from API", LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error in get activities from BioStar : Empty Response from API", LOG_TYPE.ERROR)
                     moreDataFlag = False
                     GetActivitiesFromDM = False
                 End If
             End While
         Catch ex As Exception
             GetActivitiesFromDM = False
-            RaiseLoggedEvent("Error in get activities from BioStar : " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in get activities from BioStar : " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
     End Function
@@ -467,7 +467,7 @@ Partial Public Class BioStarDataManager
             If dtExists IsNot Nothing AndAlso dtExists.Rows.Count > 0 Then
                 ' Record already exists, let's ignore this line
                 ProcessEvents = True
-                RaiseLoggedEvent("Biostar Event Already Existing in badge_activities:  ", LOG_TYPE.LOG_DETAIL)
+                RaiseLoggedEvent("Biostar Event Already Existing in badge_activities:  ", LOG_TYPE.VERBOSE)
                 Exit Function
             End If
 
@@ -521,7 +521,7 @@ Partial Public Class BioStarDataManager
 
         Catch ex As Exception
             ProcessEvents = False
-            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in OnChanged Event " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
     End Function

@@ -111,7 +111,7 @@ Partial Public Class EvmeriaAPACSDataManager
                                     lst.Add(userGroup)
                                 Next
                             Else
-                                RaiseLoggedEvent($"Failed to get Removed Groups Users for user- {bg.user_id}. Error- {sErr}", LOG_TYPE.ERR_LOG)
+                                RaiseLoggedEvent($"Failed to get Removed Groups Users for user- {bg.user_id}. Error- {sErr}", LOG_TYPE.ERROR)
                             End If
 
                         End If
@@ -120,7 +120,7 @@ Partial Public Class EvmeriaAPACSDataManager
         Catch ex As Exception
             ' Exceptions are logged and swallowed, so lst may already hold the badge and some
             ' memberships.
-            RaiseLoggedEvent("Failed to Get Card Data " + ex.Message, LOG_TYPE.ERR_LOG)
+            RaiseLoggedEvent("Failed to Get Card Data " + ex.Message, LOG_TYPE.ERROR)
         End Try
 
         ' Apart from a missing API response, the result is whatever bRet held on entry.
@@ -218,7 +218,7 @@ Partial Public Class EvmeriaAPACSDataManager
         Catch ex As Exception
             ' Exceptions are logged and swallowed. bRet keeps the value it had when the error
             ' occurred, for example True if the response had already arrived.
-            RaiseLoggedEvent("Failed to Get " + typeId + " - " + ex.Message, LOG_TYPE.ERR_LOG)
+            RaiseLoggedEvent("Failed to Get " + typeId + " - " + ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bRet

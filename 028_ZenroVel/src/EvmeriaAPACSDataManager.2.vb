@@ -23,7 +23,7 @@ Partial Public Class EvmeriaAPACSDataManager
 
 #Region "Tabel Updates"
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.STATUS)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Dim sSubAction As String = ""
         Dim bSuccess As Boolean = True
         Dim oGroupData As New List(Of BaseData)
@@ -76,12 +76,12 @@ Partial Public Class EvmeriaAPACSDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.STATUS)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Return bSuccess
     End Function
     Public Overrides Function UpdateTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.STATUS)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Dim sSubAction As String = ""
         Dim bSuccess As Boolean = True
         Dim oGroupData As New List(Of BaseData)
@@ -147,7 +147,7 @@ Partial Public Class EvmeriaAPACSDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.STATUS)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Return bSuccess
     End Function
@@ -167,7 +167,7 @@ Partial Public Class EvmeriaAPACSDataManager
                     If m_bPullCompanies Then
                         bSuccess = UpdateCompanies()
                     Else
-                        RaiseLoggedEvent("Pulling companies is disabled", LOG_TYPE.STATUS)
+                        RaiseLoggedEvent("Pulling companies is disabled", LOG_TYPE.INFORMATION)
                     End If
                 Case DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES
                     bSuccess = UpdateActivities(sender)
@@ -214,7 +214,7 @@ Partial Public Class EvmeriaAPACSDataManager
                         End If
                         bSuccess = UpdatePictures(oData)
                     Else
-                        RaiseLoggedEvent("Download pictures is disabled", LOG_TYPE.STATUS)
+                        RaiseLoggedEvent("Download pictures is disabled", LOG_TYPE.INFORMATION)
                     End If
                 Case Else
                     bSuccess = False
@@ -271,7 +271,7 @@ Partial Public Class EvmeriaAPACSDataManager
 
     Private Function GetEvmeriaAPIData(sAPIRoute As String) As JObject
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DBG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim oStopWatch As Stopwatch = New Stopwatch()
         oStopWatch.Start()
@@ -290,9 +290,9 @@ Partial Public Class EvmeriaAPACSDataManager
         If oResponse.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
                 If (sAPIRoute.Contains("cardholderimage")) Then
-                    RaiseLoggedEvent("Api Success in (" & oStopWatch.ElapsedMilliseconds & "ms):", LOG_TYPE.DBG)
+                    RaiseLoggedEvent("Api Success in (" & oStopWatch.ElapsedMilliseconds & "ms):", LOG_TYPE.DEBUG)
                 Else
-                    RaiseLoggedEvent("Api Success in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                    RaiseLoggedEvent("Api Success in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
                 End If
             End If
 
@@ -307,7 +307,7 @@ Partial Public Class EvmeriaAPACSDataManager
                 If Not oResponse.ErrorException Is Nothing Then
                     sDetails += vbCrLf + GetExceptionText(oResponse.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sDetails, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sDetails, LOG_TYPE.ERROR)
                 HandleApiError(oResponse)
             End If
 
@@ -322,19 +322,19 @@ Partial Public Class EvmeriaAPACSDataManager
             Dim err As TApException = JsonConvert.DeserializeObject(Of TApException)(content)
 
             If (err.ErrorCode IsNot Nothing) Then
-                RaiseLoggedEvent("API Error : " & err.ToString(), LOG_TYPE.ERR)
+                RaiseLoggedEvent("API Error : " & err.ToString(), LOG_TYPE.ERROR)
             Else
                 Dim errInfo As TApExceptionInfo = JsonConvert.DeserializeObject(Of TApExceptionInfo)(content)
-                RaiseLoggedEvent("API Error : " & errInfo.ToString(), LOG_TYPE.ERR)
+                RaiseLoggedEvent("API Error : " & errInfo.ToString(), LOG_TYPE.ERROR)
             End If
         End If
     End Sub
 
     Private Function PostEvmeriaAPIData(sAPIRoute As String, sJsonBody As String, ByRef sErr As String) As ACTIVITY_RESULT
         Dim eResult As ACTIVITY_RESULT = ACTIVITY_RESULT.STARTED
-        RaiseLoggedEvent("Posting data to APACS server", LOG_TYPE.DBG)
+        RaiseLoggedEvent("Posting data to APACS server", LOG_TYPE.DEBUG)
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DBG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
         Dim oStopWatch As Stopwatch = New Stopwatch()
         oStopWatch.Start()
@@ -354,7 +354,7 @@ Partial Public Class EvmeriaAPACSDataManager
         If oResponse.IsSuccessful Then
             eResult = ACTIVITY_RESULT.ACK
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Post Success in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                RaiseLoggedEvent("Api Post Success in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
             End If
         Else
             If oResponse.StatusCode = HttpStatusCode.InternalServerError Then
@@ -409,7 +409,7 @@ Partial Public Class EvmeriaAPACSDataManager
     Private Function GetEvmeriaAPILogin(ByRef sErr As String, ByRef statusCode As String) As Boolean
         Dim sAPIRoute As String = "/global/permission/login"
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DBG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
 
         Dim bSuccess As Boolean = False
@@ -431,7 +431,7 @@ Partial Public Class EvmeriaAPACSDataManager
         If oResponse.IsSuccessful Then
             bSuccess = True
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                RaiseLoggedEvent("Logged in (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
             End If
 
             Me.m_sApacsSession = oResponse.Headers.ToList().Find(Function(p) p.Name = HDR_APACS_SESSION).Value.ToString()
@@ -448,7 +448,7 @@ Partial Public Class EvmeriaAPACSDataManager
             If Not oResponse.ErrorException Is Nothing Then
                 sDetails += vbCrLf + GetExceptionText(oResponse.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sDetails, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sDetails, LOG_TYPE.ERROR)
             bSuccess = False
             sErr = sDetails
         End If
@@ -459,7 +459,7 @@ Partial Public Class EvmeriaAPACSDataManager
     Public Function GetEvmeriaAPILogout(ByRef sErr As String, sessionKey As String) As Boolean
         Dim sAPIRoute As String = "/global/permission/logout"
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DBG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
 
         Dim bSuccess As Boolean = False
@@ -480,7 +480,7 @@ Partial Public Class EvmeriaAPACSDataManager
         If oResponse.IsSuccessful Then
             bSuccess = True
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged out (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                RaiseLoggedEvent("Logged out (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
             End If
 
             m_sApacsSession = ""
@@ -495,7 +495,7 @@ Partial Public Class EvmeriaAPACSDataManager
             If Not oResponse.ErrorException Is Nothing Then
                 sDetails += vbCrLf + GetExceptionText(oResponse.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sDetails, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sDetails, LOG_TYPE.ERROR)
             bSuccess = False
         End If
 
@@ -505,7 +505,7 @@ Partial Public Class EvmeriaAPACSDataManager
     Private Function GetEvmeriaAPIHereIam(ByRef sErr As String, ByRef statusCode As String) As Boolean
         Dim sAPIRoute As String = "/hereiam"
         If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DBG)
+            RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         End If
 
         Dim bSuccess As Boolean = False
@@ -528,12 +528,12 @@ Partial Public Class EvmeriaAPACSDataManager
         If oResponse.StatusCode = HttpStatusCode.NoContent Then  '204 
             bSuccess = True
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("APACS Session Updated (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                RaiseLoggedEvent("APACS Session Updated (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
             End If
         Else
             bSuccess = False
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Logged out from APACS server (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DBG)
+                RaiseLoggedEvent("Logged out from APACS server (" & oStopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & oResponse.Content, LOG_TYPE.DEBUG)
             End If
         End If
 

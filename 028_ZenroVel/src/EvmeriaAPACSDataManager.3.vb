@@ -152,7 +152,7 @@ Partial Public Class EvmeriaAPACSDataManager
             bResult = False
             ' Any exception skips removal detection, because the users gathered so far would be
             ' only part of the set.
-            RaiseLoggedEvent("Failed to Get Users " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Users " & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bResult
     End Function
@@ -169,7 +169,7 @@ Partial Public Class EvmeriaAPACSDataManager
                 ' and fails the whole pass.
                 For Each user As UserData In lstUsers
                     iProgress += 1
-                    RaiseLoggedEvent("Downloading picture " & iProgress.ToString & "/" & lstUsers.Count.ToString, LOG_TYPE.SECURITY)
+                    RaiseLoggedEvent("Downloading picture " & iProgress.ToString & "/" & lstUsers.Count.ToString, LOG_TYPE.DEBUG)
                     ' Users without external_id or external_data are skipped. Their pictures are
                     ' then absent from lstPicturesIDs and count as missing in the removal check.
                     If user.external_id IsNot Nothing AndAlso user.external_data IsNot Nothing Then 'note external_data contains picture blobid
@@ -181,7 +181,7 @@ Partial Public Class EvmeriaAPACSDataManager
                             ' data is released batch by batch.
                             lstPicturesIDs.Add(New BaseData With {.external_id = objPicture.external_id})
                         Else
-                            RaiseLoggedEvent("Requested picture not found", LOG_TYPE.SECURITY)
+                            RaiseLoggedEvent("Requested picture not found", LOG_TYPE.DEBUG)
                         End If
 
                         ' Pictures are passed on in batches of PICTURES_PER_UPDATE. For example,
@@ -196,7 +196,7 @@ Partial Public Class EvmeriaAPACSDataManager
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Get Pictures Data " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Pictures Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         ' This runs after the Catch as well, so pictures fetched before a failure are still passed
@@ -236,7 +236,7 @@ Partial Public Class EvmeriaAPACSDataManager
             externalUserIDs = GetTableMappingsIntoHashTable("users", "external_id", False, dbConnection, Nothing)
             badgeTypesExternalIDs = GetTableMappingsIntoHashTable("badge_types", "external_id", False, dbConnection, Nothing)
         Catch ex As Exception
-            RaiseLoggedEvent("Error on UpdateBadges : " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error on UpdateBadges : " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If dbConnection IsNot Nothing Then
                 If dbConnection.State <> Data.ConnectionState.Closed Then
@@ -302,7 +302,7 @@ Partial Public Class EvmeriaAPACSDataManager
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bResult
     End Function
@@ -323,7 +323,7 @@ Partial Public Class EvmeriaAPACSDataManager
             externalUserIDs = GetTableMappingsIntoHashTable("users", "external_id", False, dbConnection, Nothing)
             groupExternalIDs = GetTableMappingsIntoHashTable("groups", "external_id", False, dbConnection, Nothing)
         Catch ex As Exception
-            RaiseLoggedEvent("Error on UpdateUserGroups " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error on UpdateUserGroups " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If dbConnection IsNot Nothing Then
                 If dbConnection.State <> Data.ConnectionState.Closed Then
@@ -415,7 +415,7 @@ Partial Public Class EvmeriaAPACSDataManager
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to get User Groups " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get User Groups " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If dbConnection IsNot Nothing Then
                 If dbConnection.State <> Data.ConnectionState.Closed Then

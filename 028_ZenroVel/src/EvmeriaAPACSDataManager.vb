@@ -139,7 +139,7 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
         If bResult Then
             bResult = MyBase.SendXPressEntryActivitiesToDM(sender)
         Else
-            RaiseLoggedEvent("Error on begin session in SendXPressEntryActivitiesToDM: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error on begin session in SendXPressEntryActivitiesToDM: " & sErr, LOG_TYPE.ERROR)
         End If
         Return bResult
     End Function
@@ -478,7 +478,7 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
                     ' back pages already delivered.
                     If bResult AndAlso lstMappedActivities.Count > 0 AndAlso m_bActivitiesFromDM Then
                         RaiseActivitiesAdded(lstMappedActivities)
-                        RaiseLoggedEvent("Activities Added", LOG_TYPE.NOTIFY)
+                        RaiseLoggedEvent("Activities Added", LOG_TYPE.WARNING)
                     End If
 
                     lstMappedActivities.Clear()
@@ -493,7 +493,7 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
 
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Error In Evmeria UpdateActivities:" & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Evmeria UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -507,7 +507,7 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
     End Function
 
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.NOTIFY)
+        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.WARNING)
 
         Dim bResult As Boolean = False
 
@@ -526,16 +526,16 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
             End If
 
             If bResult Then
-                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.NOTIFY)
+                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.WARNING)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ERROR)
             End If
 
         Else
-            RaiseLoggedEvent("Occupancy Sync not enabled:  " & Now.ToLongTimeString(), LOG_TYPE.ERR_NOTIFY)
+            RaiseLoggedEvent("Occupancy Sync not enabled:  " & Now.ToLongTimeString(), LOG_TYPE.WARNING)
         End If
 
-        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.NOTIFY)
+        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.WARNING)
 
         Return bResult
     End Function

@@ -75,7 +75,7 @@ Public Class frmRS2DataManager
                     ' and is dropped. The untrimmed text is what gets added.
                     If oDBReader.Item(display_text_name).ToString().Trim(chrIgnoreChars) <> "" OrElse bAllowBlankEntries Then
                         If bIsListIdField Then
-                            cbo.Items.Add(New ListItemWithID(oDBReader.Item(display_text_name).ToString(), oDBReader.Item(id_name)))
+                            cbo.Items.Add(New ItemWithID(oDBReader.Item(display_text_name).ToString(), oDBReader.Item(id_name)))
                         Else
                             cbo.items.add(New ItemWithID(oDBReader.Item(display_text_name).ToString(), oDBReader.Item(id_name)))
                         End If

@@ -44,12 +44,12 @@ Partial Public Class FeenicsDataManager
 
                     bResult = True
                 Else
-                    RaiseLoggedEvent("Failed to Update Readers : ", Logging.LOG_TYPE.SEVERE)
+                    RaiseLoggedEvent("Failed to Update Readers : ", Logging.LOG_TYPE.CRITICAL)
                 End If
 
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Update Readers : " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update Readers : " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         End Try
 
         ' Readers and doors mapped before a failure are still raised as updated. Only the
@@ -244,7 +244,7 @@ Partial Public Class FeenicsDataManager
 
                     Else
                         bSuccess = False
-                        RaiseLoggedEvent("Failed to Update Users : ", Logging.LOG_TYPE.SEVERE)
+                        RaiseLoggedEvent("Failed to Update Users : ", Logging.LOG_TYPE.CRITICAL)
                     End If
 
                 End If
@@ -252,7 +252,7 @@ Partial Public Class FeenicsDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Update Users : " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update Users : " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         Finally
             If bConnmyCon IsNot Nothing Then
                 If bConnmyCon.State <> ConnectionState.Closed Then
@@ -335,12 +335,12 @@ Partial Public Class FeenicsDataManager
                     End If
                 Else
                     bResult = False
-                    RaiseLoggedEvent("Failed to Update Timezones : ", Logging.LOG_TYPE.SEVERE)
+                    RaiseLoggedEvent("Failed to Update Timezones : ", Logging.LOG_TYPE.CRITICAL)
                 End If
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Update Timezones : " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update Timezones : " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         End Try
 
         If lstTimezones.Count > 0 Then RaiseTimezonesUpdated(lstTimezones)
@@ -411,7 +411,7 @@ Partial Public Class FeenicsDataManager
                     End If
                 Else
                     bResult = False
-                    RaiseLoggedEvent("Failed to Update User Groups : ", Logging.LOG_TYPE.SEVERE)
+                    RaiseLoggedEvent("Failed to Update User Groups : ", Logging.LOG_TYPE.CRITICAL)
                 End If
             End If
 
@@ -428,7 +428,7 @@ Partial Public Class FeenicsDataManager
 
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Update User Groups " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update User Groups " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         Finally
             If bConnmyCon IsNot Nothing Then
                 If bConnmyCon.State <> ConnectionState.Closed Then
@@ -470,12 +470,12 @@ Partial Public Class FeenicsDataManager
                     End If
                 Else
                     bResult = False
-                    RaiseLoggedEvent("Failed to Update Holidays : ", Logging.LOG_TYPE.SEVERE)
+                    RaiseLoggedEvent("Failed to Update Holidays : ", Logging.LOG_TYPE.CRITICAL)
                 End If
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Update Holidays : " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update Holidays : " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         End Try
 
         If lstHolidays.Count > 0 Then RaiseHolidaysUpdated(lstHolidays)
@@ -511,11 +511,11 @@ Partial Public Class FeenicsDataManager
                 End If
             Else
                 bResult = False
-                RaiseLoggedEvent("Failed to Update Zones : ", Logging.LOG_TYPE.SEVERE)
+                RaiseLoggedEvent("Failed to Update Zones : ", Logging.LOG_TYPE.CRITICAL)
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Failed to Update Zones : " & ex.Message, Logging.LOG_TYPE.SEVERE)
+            RaiseLoggedEvent("Failed to Update Zones : " & ex.Message, Logging.LOG_TYPE.CRITICAL)
         End Try
 
         If lstZones.Count > 0 Then RaiseZonesUpdated(lstZones)

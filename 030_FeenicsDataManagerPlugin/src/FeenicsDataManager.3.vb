@@ -512,7 +512,7 @@ Partial Public Class FeenicsDataManager
             'Log exceptions
             GuData = Nothing
             ' Failures are logged as warnings and the row is dropped.
-            Me.RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, Logging.LOG_TYPE.WARN)
+            Me.RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, Logging.LOG_TYPE.WARNING)
             Return Nothing
         End Try
     End Function

@@ -56,7 +56,7 @@ Partial Public Class FeenicsDataManager
             If TypeOf (obj) Is BadgeActivityData Then
                 'need to get the door with specific workating that can send to Feenics Event Server
                 sQ = "SELECT * FROM doors WHERE id=" & obj.door_id
-                RaiseLoggedEvent("DB Query: " & sQ, LOG_TYPE.HIGH_VERBOSE)
+                RaiseLoggedEvent("DB Query: " & sQ, LOG_TYPE.VERBOSE)
 
                 Dim rows As System.Data.DataRowCollection = g_dbConn.GetDataRowsBySQL(sQ, conn, trans, "")
                 If rows Is Nothing Then
@@ -246,14 +246,14 @@ Partial Public Class FeenicsDataManager
                                      "CardFormatInfo: " & cardFormatData.ToString() & vbCrLf &
                                      "ReaderInfo: " & readerInfo.ToString() & vbCrLf &
                                      "PersonInfo: " & userInfo.ToString() & vbCrLf &
-                                     "ActivityDate: " & timestamp & vbCrLf, LOG_TYPE.HIGH_VERBOSE)
+                                     "ActivityDate: " & timestamp & vbCrLf, LOG_TYPE.VERBOSE)
                 End If
 
                 ' AsyncContext.Run blocks this thread until PostEventData finishes. A False result
                 ' is treated as a connection problem and returns RETRY.
                 If AsyncContext.Run(Function() ImportManager.PostEventData(eventData, eventTypeMoniker, controllerData, cardFormatData, readerInfo, userInfo, timestamp)) = True Then
                     lRet = ACTIVITY_RESULT.ACCEPTED
-                    RaiseLoggedEvent("Sending Activity Successfully Finished", LOG_TYPE.LOW_VERBOSE)
+                    RaiseLoggedEvent("Sending Activity Successfully Finished", LOG_TYPE.VERBOSE)
                 Else
                     sErr = "Error - Can not connect to feenics server "
                     lRet = ACTIVITY_RESULT.RETRY
@@ -293,7 +293,7 @@ Partial Public Class FeenicsDataManager
     Public Overrides Sub StartWatchingTables()
 
         If (Not m_bActivitiesFromDM) AndAlso (Not m_bPullOccupancy) Then
-            RaiseLoggedEvent("Feenics DM eeds to pull Occupancy or Activites to watch tables", LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Feenics DM eeds to pull Occupancy or Activites to watch tables", LOG_TYPE.INFORMATION)
             Return
         End If
         Dim sLocStatusMsg As String = ""
@@ -301,7 +301,7 @@ Partial Public Class FeenicsDataManager
         ' When GetStatus fails, this returns before software events are enabled and before the
         ' listener exists.
         If Not GetStatus(sLocStatusMsg) Then
-            RaiseLoggedEvent("Exiting StartWatchingTables", LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Exiting StartWatchingTables", LOG_TYPE.INFORMATION)
             Return
         End If
 
@@ -360,7 +360,7 @@ Partial Public Class FeenicsDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Occured paring Event data from feenics!!" & ex.Message, LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Error Occured paring Event data from feenics!!" & ex.Message, LOG_TYPE.INFORMATION)
         End Try
 
         If operationEventListType <> -1 Then
@@ -400,7 +400,7 @@ Partial Public Class FeenicsDataManager
     End Function
 
     Public Function ParseSingleEventRow(obj As Object, lst As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-        RaiseLoggedEvent("In Process Events!!", LOG_TYPE.LOW_VERBOSE)
+        RaiseLoggedEvent("In Process Events!!", LOG_TYPE.VERBOSE)
 
         Dim bRet As Boolean = True
 
@@ -419,7 +419,7 @@ Partial Public Class FeenicsDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in Events!!" & ex.Message, LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Error Occured in Events!!" & ex.Message, LOG_TYPE.INFORMATION)
         End Try
 
 
@@ -438,7 +438,7 @@ Partial Public Class FeenicsDataManager
             eventJsonObject = JObject.Parse(Convert.FromBase64String(eventMessage.EventDataBsonBase64).FromBson(Of Object)().ToString())
             Return eventJsonObject
         Catch ex As Exception
-            RaiseLoggedEvent("Error Occured in converting Event bytes data to EventMessageData : " & ex.Message, LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Error Occured in converting Event bytes data to EventMessageData : " & ex.Message, LOG_TYPE.INFORMATION)
         End Try
         Return eventJsonObject
     End Function
@@ -541,7 +541,7 @@ Partial Public Class FeenicsDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in process event data!!" & ex.Message, LOG_TYPE.NORMAL)
+            RaiseLoggedEvent("Error Occured in process event data!!" & ex.Message, LOG_TYPE.INFORMATION)
         End Try
 
     End Sub

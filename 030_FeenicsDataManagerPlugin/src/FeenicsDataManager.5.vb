@@ -59,7 +59,7 @@ Partial Public Class FeenicsDataManager
         Catch ex As Exception
             ' Errors are logged and not rethrown, so lstOut keeps whatever was added before the
             ' failure.
-            RaiseLoggedEvent("Error in Feenics Event Parsing:" & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in Feenics Event Parsing:" & ex.Message, Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -82,7 +82,7 @@ Partial Public Class FeenicsDataManager
                 ' Get the image of the user
                 Try
                     Dim image As ImageInfo
-                    RaiseLoggedEvent("FeenicsUpdateUserImage for : " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.FEENICS_INFOMATIONAL)
+                    RaiseLoggedEvent("FeenicsUpdateUserImage for : " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.INFORMATION)
                     ' AsyncContext.Run blocks this thread until GetImage finishes, so pictures are
                     ' fetched one user at a time.
                     image = AsyncContext.Run(Function() GetImage(personInfo))
@@ -99,7 +99,7 @@ Partial Public Class FeenicsDataManager
 
                     ' A FailedOutcomeException from the image fetch counts as "no picture", so any
                     ' stored picture for this user's external id is removed.
-                    RaiseLoggedEvent("No Image found for user " & personInfo.CommonName, Logging.LOG_TYPE.INFO)
+                    RaiseLoggedEvent("No Image found for user " & personInfo.CommonName, Logging.LOG_TYPE.INFORMATION)
                     Dim lstPicturesToDelete As New List(Of BaseData)
                     Dim delPicture As New PictureData
                     delPicture.external_id = u.external_id
@@ -108,10 +108,10 @@ Partial Public Class FeenicsDataManager
 
                 End Try
             Else
-                RaiseLoggedEvent("Download pictures is disabled", Logging.LOG_TYPE.INFO)
+                RaiseLoggedEvent("Download pictures is disabled", Logging.LOG_TYPE.INFORMATION)
             End If
 
-            RaiseLoggedEvent("FeenicsUpdateBadges for : " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.FEENICS_INFOMATIONAL)
+            RaiseLoggedEvent("FeenicsUpdateBadges for : " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.INFORMATION)
             Dim strbadgeType As String = ""
             Dim badgeAssignmentsList = personInfo.ObjectLinks.ToList()
 
@@ -154,13 +154,13 @@ Partial Public Class FeenicsDataManager
                             Next
                         End If
                     Else
-                        RaiseLoggedEvent("Failed to Update Groups for user: " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to Update Groups for user: " & u.first_name & " " & u.last_name, Logging.LOG_TYPE.ERROR)
                     End If
                 End If
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Feenics parsing user data:" & ex.Message, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in Feenics parsing user data:" & ex.Message, Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 

@@ -41,10 +41,10 @@ Partial Public Class FeenicsDataManager
             If m_bOverlyVerboseAPIData Then
                 If result IsNot Nothing Then
                     For Each obj In result
-                        RaiseLoggedEvent("Feenics API Resutlt for " & lists.ToString() & " - " & obj.ToString(), LOG_TYPE.API_CALL)
+                        RaiseLoggedEvent("Feenics API Resutlt for " & lists.ToString() & " - " & obj.ToString(), LOG_TYPE.VERBOSE)
                     Next
                 Else
-                    RaiseLoggedEvent("Feenics API Resutlt for " & lists.ToString() & " - No Result", LOG_TYPE.API_CALL)
+                    RaiseLoggedEvent("Feenics API Resutlt for " & lists.ToString() & " - No Result", LOG_TYPE.VERBOSE)
                 End If
             End If
             Return result
@@ -77,12 +77,12 @@ Partial Public Class FeenicsDataManager
                         Else
                             ' The warning does not name the controller, and the loop goes on
                             ' to the remaining controllers.
-                            RaiseLoggedEvent("Failed to get Local Areas : ", LOG_TYPE.WARNING_MSG)
+                            RaiseLoggedEvent("Failed to get Local Areas : ", LOG_TYPE.WARNING)
                         End If
                     End If
                 Next
             Else
-                RaiseLoggedEvent("Failed to get Local Areas - No controllers found", LOG_TYPE.WARNING_MSG)
+                RaiseLoggedEvent("Failed to get Local Areas - No controllers found", LOG_TYPE.WARNING)
             End If
         End If
         ' This is always a list and never Nothing. It is empty when no controllers or areas

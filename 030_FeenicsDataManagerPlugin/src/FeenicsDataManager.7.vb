@@ -28,10 +28,10 @@ Partial Public Class FeenicsDataManager
         If m_bOverlyVerboseAPIData Then
             If controllers IsNot Nothing Then
                 For Each resultObj In controllers
-                    RaiseLoggedEvent("Feenics API Resutlt for All Controllers - " & resultObj.ToString, LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("Feenics API Resutlt for All Controllers - " & resultObj.ToString, LOG_TYPE.DEBUG)
                 Next
             Else
-                RaiseLoggedEvent("Feenics API Resutlt for All Controllers- No Result", LOG_TYPE.TRACE)
+                RaiseLoggedEvent("Feenics API Resutlt for All Controllers- No Result", LOG_TYPE.DEBUG)
             End If
         End If
 
@@ -47,9 +47,9 @@ Partial Public Class FeenicsDataManager
 
         If m_bOverlyVerboseAPIData Then
             If singleImage IsNot Nothing Then
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - " & singleImage.ToString, LOG_TYPE.TRACE)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - " & singleImage.ToString, LOG_TYPE.DEBUG)
             Else
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - No Result", LOG_TYPE.TRACE)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - No Result", LOG_TYPE.DEBUG)
             End If
         End If
 
@@ -75,10 +75,10 @@ Partial Public Class FeenicsDataManager
         If m_bOverlyVerboseAPIData Then
             If events IsNot Nothing Then
                 For Each resultObj In events
-                    RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - " & resultObj.ToString, LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - " & resultObj.ToString, LOG_TYPE.DEBUG)
                 Next
             Else
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - No Result", LOG_TYPE.TRACE)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - No Result", LOG_TYPE.DEBUG)
             End If
         End If
 
@@ -112,7 +112,7 @@ Partial Public Class FeenicsDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error in PostEventData - " & " Can not connect to feenics server " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in PostEventData - " & " Can not connect to feenics server " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bResult = False
         End Try
 

@@ -134,7 +134,7 @@ Partial Public Class FeenicsDataManager
             Return results.Item1
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to login to Feenics" & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to login to Feenics" & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bolRet
@@ -145,27 +145,27 @@ Partial Public Class FeenicsDataManager
         'Must implement
 
         Dim bolRet As Boolean = True
-        RaiseLoggedEvent("Occupancy Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Occupancy Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         ' When occupancy pull is off this still returns True, so a disabled sync does not count as
         ' a failure.
         If m_bPullOccupancy = True Then
             bolRet = UpdateUsersOccupancy()
             If bolRet = True Then
-                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " + Now.ToLongTimeString(), LOG_TYPE.INFO)
+                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " + Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " + Now.ToLongTimeString(), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " + Now.ToLongTimeString(), LOG_TYPE.ERROR)
 
             End If
 
         Else
-            RaiseLoggedEvent("XPE Occupancy Sync Not Enabled: " + Now.ToLongTimeString(), LOG_TYPE.INFO)
+            RaiseLoggedEvent("XPE Occupancy Sync Not Enabled: " + Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         End If
 
 
-        RaiseLoggedEvent("Occupancy Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Occupancy Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
 
         Return bolRet
@@ -176,7 +176,7 @@ Partial Public Class FeenicsDataManager
 
         Dim bolRet As Boolean = False
 
-        RaiseLoggedEvent("Activity Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Activity Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         ' With activity pulls disabled this returns False.
         If m_bActivitiesFromDM Then
@@ -185,7 +185,7 @@ Partial Public Class FeenicsDataManager
         End If
 
 
-        RaiseLoggedEvent("Activity Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Activity Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Return bolRet
 
@@ -231,7 +231,7 @@ Partial Public Class FeenicsDataManager
                         ' delivered if a later page throws.
                         If bolRet AndAlso activities.Count > 0 AndAlso m_bActivitiesFromDM Then
                             RaiseActivitiesAdded(activities)
-                            RaiseLoggedEvent("Activities Added", LOG_TYPE.INFO)
+                            RaiseLoggedEvent("Activities Added", LOG_TYPE.INFORMATION)
                         End If
                         activities.Clear()
                     End If
@@ -241,7 +241,7 @@ Partial Public Class FeenicsDataManager
 
         Catch ex As Exception
             bolRet = False
-            RaiseLoggedEvent("Error in Feenics UpdateActivities:" & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in Feenics UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
 
         Finally
             If Not db Is Nothing Then
@@ -261,7 +261,7 @@ Partial Public Class FeenicsDataManager
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
         'Must implement
 
-        RaiseLoggedEvent("Partial Table Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Dim bolRet As Boolean = True
         ' Each step runs only if every earlier one succeeded. Readers and time zones are stored
@@ -282,7 +282,7 @@ Partial Public Class FeenicsDataManager
         If bolRet Then bolRet = UpdateHolidays()
 
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Return bolRet
 
@@ -291,7 +291,7 @@ Partial Public Class FeenicsDataManager
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         'Must implement
         'UpdateTables is also used to initialize the datamanager
-        RaiseLoggedEvent("Full Table Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Begin:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Dim activities As New List(Of BaseData)
         Dim sErr As String = ""
@@ -308,7 +308,7 @@ Partial Public Class FeenicsDataManager
         If bolRet Then bolRet = UpdateZones()
         If bolRet Then bolRet = UpdateHolidays()
 
-        RaiseLoggedEvent("Full Table Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Finish:  " + Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Return bolRet
     End Function
@@ -373,7 +373,7 @@ Partial Public Class FeenicsDataManager
 
     Private Function UpdateUsersOccupancy() As Boolean
 
-        RaiseLoggedEvent("FeenicsUpdateUsersOccupancy", LOG_TYPE.FUNC_ENTER)
+        RaiseLoggedEvent("FeenicsUpdateUsersOccupancy", LOG_TYPE.DEBUG)
 
         Dim bolRet As Boolean = True
 
@@ -420,7 +420,7 @@ Partial Public Class FeenicsDataManager
                 End If
             Else
                 bolRet = False
-                RaiseLoggedEvent("Failed to Update User Occupancy : ", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to Update User Occupancy : ", LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
@@ -445,7 +445,7 @@ Partial Public Class FeenicsDataManager
     Private Function UpdateGroupsAndReaderGroups() As Boolean
 
 
-        RaiseLoggedEvent("FeenicsUpdateGroupsAndReaderGroups", LOG_TYPE.FUNC_ENTER)
+        RaiseLoggedEvent("FeenicsUpdateGroupsAndReaderGroups", LOG_TYPE.DEBUG)
 
         Dim groupsList As New List(Of BaseData)
         Dim groupsReadersList As New List(Of BaseData)
@@ -497,13 +497,13 @@ Partial Public Class FeenicsDataManager
                     End If
                 Else
                     bolSuccess = False
-                    RaiseLoggedEvent("Failed to Update Groups : ", LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to Update Groups : ", LOG_TYPE.ERROR)
 
                 End If
             End If
         Catch ex As Exception
             bolSuccess = False
-            RaiseLoggedEvent("Failed to Update Groups : " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Update Groups : " + ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not db Is Nothing Then
                 If db.State <> ConnectionState.Closed Then
@@ -535,7 +535,7 @@ Partial Public Class FeenicsDataManager
     End Function
 
     Private Function UpdateBadgeTypes() As Boolean
-        RaiseLoggedEvent("FeenicsUpdateBadgeTypes", LOG_TYPE.FUNC_ENTER)
+        RaiseLoggedEvent("FeenicsUpdateBadgeTypes", LOG_TYPE.DEBUG)
 
 
         Dim badgeTypesList As New List(Of BaseData)
@@ -560,12 +560,12 @@ Partial Public Class FeenicsDataManager
                     ' result reports every stored badge type as removed.
                     falg = True
                 Else
-                    RaiseLoggedEvent("Failed to Update Badge Types : ", LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to Update Badge Types : ", LOG_TYPE.ERROR)
 
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Update Badge Types : " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Update Badge Types : " + ex.Message, LOG_TYPE.ERROR)
         End Try
 
 

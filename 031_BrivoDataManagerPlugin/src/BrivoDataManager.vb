@@ -164,7 +164,7 @@ Public Class BrivoDataManager
     Public Overrides Function UpdatePartialTables(ByVal sender As Object) As Boolean
         Dim bRet As Boolean = False
         Dim sErr As String = ""
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Try
 
             bRet = UpdateRefreshToken(sErr)
@@ -199,20 +199,20 @@ Public Class BrivoDataManager
 
         Catch Ex As Exception
             sErr = GetExceptionText(Ex)
-            RaiseLoggedEvent("Error In Partial Update:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Partial Update:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             bRet = False
         End Try
         If Not bRet Then
-            RaiseLoggedEvent("Partial Table Update Finished with error" & vbCrLf & sErr & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Partial Table Update Finished with error" & vbCrLf & sErr & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Else
-            RaiseLoggedEvent("Partial Table Update Finished.  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("Partial Table Update Finished.  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         End If
         Return bRet
     End Function
 
 
     Public Overrides Function UpdateTables(ByVal sender As Object) As Boolean
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Dim bRet As Boolean = True
         Dim sErr As String = ""
         Try
@@ -239,7 +239,7 @@ Public Class BrivoDataManager
             End If
 
             If Not bRet Then
-                RaiseLoggedEvent("Error Connecting " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Connecting " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End If
 
         Catch Ex As Exception
@@ -247,9 +247,9 @@ Public Class BrivoDataManager
             sErr = GetExceptionText(Ex)
         End Try
         If Not bRet Then
-            RaiseLoggedEvent("Full Table Update Finished with error" & vbCrLf & sErr & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Full Table Update Finished with error" & vbCrLf & sErr & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Else
-            RaiseLoggedEvent("Full Table Update Finished:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("Full Table Update Finished:  " & Now().ToLongTimeString(), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         End If
         Return bRet
 
@@ -273,7 +273,7 @@ Public Class BrivoDataManager
         Dim bRet As Boolean = CheckEventSubscriptions()
 
         If Not bRet Then
-            RaiseLoggedEvent("Event Subscription Had Failed! Restarting...", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Event Subscription Had Failed! Restarting...", LOG_TYPE.ERROR)
             StartWatchingTables()
         End If
 
@@ -580,7 +580,7 @@ Public Class BrivoDataManager
             restRequest.RequestFormat = RestSharp.DataFormat.Json
 
             If m_bVerboseData Then
-                RaiseLoggedEvent("Getting API Data for Table: " & sTable & IIf(String.IsNullOrWhiteSpace(sFilter), "", " Filter: " & sFilter) & " O:" & iOffset & " P:" & iPageSize, LOG_TYPE.EVENT_VERBOSE)
+                RaiseLoggedEvent("Getting API Data for Table: " & sTable & IIf(String.IsNullOrWhiteSpace(sFilter), "", " Filter: " & sFilter) & " O:" & iOffset & " P:" & iPageSize, LOG_TYPE.VERBOSE)
             End If
 
             Dim restResp As RestSharp.RestResponse = restClient.Execute(restRequest)
@@ -588,9 +588,9 @@ Public Class BrivoDataManager
             If restResp.ResponseStatus = RestSharp.ResponseStatus.Completed And (restResp.StatusCode = System.Net.HttpStatusCode.OK Or restResp.StatusCode = System.Net.HttpStatusCode.Created) Then
                 If m_bVerboseData Then
                     If restResp.Content IsNot Nothing AndAlso TypeOf (restResp.Content) Is String Then
-                        RaiseLoggedEvent("API Data: " & restResp.Content, LOG_TYPE.EVENT_VERBOSE)
+                        RaiseLoggedEvent("API Data: " & restResp.Content, LOG_TYPE.VERBOSE)
                     Else
-                        RaiseLoggedEvent("API Data: Non String Content", LOG_TYPE.EVENT_VERBOSE)
+                        RaiseLoggedEvent("API Data: Non String Content", LOG_TYPE.VERBOSE)
                     End If
                 End If
                 baRet = restResp.RawBytes
@@ -671,7 +671,7 @@ Public Class BrivoDataManager
             bOK = True
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Mapping GroupsUserData Related Data: " & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Mapping GroupsUserData Related Data: " & GetExceptionText(ex), LOG_TYPE.ERROR)
             bOK = False
         Finally
             If dbConn IsNot Nothing Then
@@ -757,7 +757,7 @@ Public Class BrivoDataManager
                         Dim pd As PictureData = Nothing
                         Dim baImage() As Byte = Nothing
 
-                        RaiseLoggedEvent("Getting User Photo: users/" & sExtID & "/photo", Logging.LOG_TYPE.EVENT_VERBOSE)
+                        RaiseLoggedEvent("Getting User Photo: users/" & sExtID & "/photo", Logging.LOG_TYPE.VERBOSE)
                         bOK = GetAPIRawData("users/" & sExtID & "/photo", 0, 0, "", sErr, baImage)
                         If bOK Then
                             If baImage IsNot Nothing Then
@@ -768,7 +768,7 @@ Public Class BrivoDataManager
                                 colImageResults.Add(pd)
                             End If
                         ElseIf baImage Is Nothing Then
-                            RaiseLoggedEvent("Photo Retrieval Error. Blank Error Message " & sErr, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Photo Retrieval Error. Blank Error Message " & sErr, Logging.LOG_TYPE.ERROR)
                             bOK = True
                             bOK = True
                         End If
@@ -783,7 +783,7 @@ Public Class BrivoDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Mapping Users Related Data: " & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Mapping Users Related Data: " & GetExceptionText(ex), LOG_TYPE.ERROR)
             bOK = False
         Finally
             If dbConn IsNot Nothing Then
@@ -810,7 +810,7 @@ Public Class BrivoDataManager
                 RaisePicturesUpdated(colImageResults)
             End If
         Else
-            RaiseLoggedEvent("Error In UpdateUsersRelatedData: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In UpdateUsersRelatedData: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bOK
 
@@ -852,7 +852,7 @@ Public Class BrivoDataManager
             Next
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Building Readers And Doors: " & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Building Readers And Doors: " & GetExceptionText(ex), LOG_TYPE.ERROR)
             bOK = False
         Finally
             If dbConn IsNot Nothing Then
@@ -900,7 +900,7 @@ Public Class BrivoDataManager
 
                     If dt Is Nothing Then
                         bOK = False
-                        RaiseLoggedEvent("Error getting access points for group " & sXpeID & vbCrLf & sErr, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error getting access points for group " & sXpeID & vbCrLf & sErr, LOG_TYPE.ERROR)
                         Exit For
                     End If
 
@@ -914,12 +914,12 @@ Public Class BrivoDataManager
                 Next
 
             Else
-                RaiseLoggedEvent("Could not Get Groups or Readers from the DB", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Could not Get Groups or Readers from the DB", LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             bOK = False
-            RaiseLoggedEvent("Error in UpdateGroupsReadersTable: " & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in UpdateGroupsReadersTable: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
 
         If bOK AndAlso lsRet IsNot Nothing Then
@@ -956,7 +956,7 @@ Public Class BrivoDataManager
 
                     If Not bOK OrElse by Is Nothing Then
                         bOK = False
-                        RaiseLoggedEvent("Error getting details for schedule " & sXpeID & vbCrLf & sErr, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error getting details for schedule " & sXpeID & vbCrLf & sErr, LOG_TYPE.ERROR)
                         Exit For
                     End If
 
@@ -970,12 +970,12 @@ Public Class BrivoDataManager
                 Next
 
             Else
-                RaiseLoggedEvent("Could not Get Timezones from the DB", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Could not Get Timezones from the DB", LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             bOK = False
-            RaiseLoggedEvent("Error in UpdateTimezoneIntervals: " & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in UpdateTimezoneIntervals: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
 
         If bOK AndAlso lsRet IsNot Nothing Then
@@ -1064,7 +1064,7 @@ Public Class BrivoDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in UpdateGenericTable: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in UpdateGenericTable: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.ERROR)
         Finally
             If dbConn IsNot Nothing Then
                 If dbConn.State = ConnectionState.Open Then
@@ -1490,7 +1490,7 @@ Public Class BrivoDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Brivo Event Raw Data: " & content, LOG_TYPE.EVENT_VERBOSE)
+        RaiseLoggedEvent("Brivo Event Raw Data: " & content, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub StopWebService()
@@ -1541,7 +1541,7 @@ Public Class BrivoDataManager
         Dim dt As DataTable = GetAPIData("event-subscriptions", "", sErr)
 
         If dt Is Nothing Then
-            RaiseLoggedEvent("Error Getting Event Subscriptions List :" & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Getting Event Subscriptions List :" & sErr, Logging.LOG_TYPE.ERROR)
             sErr = "Error Getting Event Subscriptions List :" & sErr
             Return False
         Else
@@ -1572,7 +1572,7 @@ Public Class BrivoDataManager
         Dim bRet As Boolean = CreateEventServer(sErr)
 
         If Not bRet Then
-            RaiseLoggedEvent("Error Creating Event Server for Watching Tables", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Creating Event Server for Watching Tables", LOG_TYPE.ERROR)
             Return
         End If
 
@@ -1595,7 +1595,7 @@ Public Class BrivoDataManager
         bOK = RemoveEventSubscriptions(sErr)
 
         If Not bOK Then
-            RaiseLoggedEvent("Error Removing Old Event Subscriptions: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Removing Old Event Subscriptions: " & sErr, Logging.LOG_TYPE.ERROR)
             Return False
         End If
 
@@ -1618,19 +1618,19 @@ Public Class BrivoDataManager
                 sUri = "event-subscriptions/" & lId
                 bOK = RunApiRESTCommand(sUri, RestSharp.Method.PUT, jsonSub.ToString, sRet, sErr)
                 If bOK Then
-                    RaiseLoggedEvent("Event Subscription Updated: " & jsonSub.ToString, Logging.LOG_TYPE.INFO)
-                    RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.EVENT_VERBOSE)
+                    RaiseLoggedEvent("Event Subscription Updated: " & jsonSub.ToString, Logging.LOG_TYPE.INFORMATION)
+                    RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.VERBOSE)
                 Else
-                    RaiseLoggedEvent("Error updating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error updating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             Else
                 sUri = "event-subscriptions"
                 bOK = RunApiRESTCommand(sUri, RestSharp.Method.POST, jsonSub.ToString, sRet, sErr)
                 If bOK Then
-                    RaiseLoggedEvent("Event Subscription Created: " & jsonSub.ToString, Logging.LOG_TYPE.INFO)
-                    RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.EVENT_VERBOSE)
+                    RaiseLoggedEvent("Event Subscription Created: " & jsonSub.ToString, Logging.LOG_TYPE.INFORMATION)
+                    RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.VERBOSE)
                 Else
-                    RaiseLoggedEvent("Error creating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error creating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             End If
 
@@ -1655,19 +1655,19 @@ Public Class BrivoDataManager
                     sUri = "event-subscriptions/" & lId
                     bOK = RunApiRESTCommand(sUri, RestSharp.Method.PUT, jsonSub.ToString, sRet, sErr)
                     If bOK Then
-                        RaiseLoggedEvent("Event Subscription Updated: " & jsonSub.ToString, Logging.LOG_TYPE.INFO)
-                        RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.EVENT_VERBOSE)
+                        RaiseLoggedEvent("Event Subscription Updated: " & jsonSub.ToString, Logging.LOG_TYPE.INFORMATION)
+                        RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.VERBOSE)
                     Else
-                        RaiseLoggedEvent("Error updating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error updating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 Else
                     sUri = "event-subscriptions"
                     bOK = RunApiRESTCommand(sUri, RestSharp.Method.POST, jsonSub.ToString, sRet, sErr)
                     If bOK Then
-                        RaiseLoggedEvent("Event Subscription Created: " & jsonSub.ToString, Logging.LOG_TYPE.INFO)
-                        RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.EVENT_VERBOSE)
+                        RaiseLoggedEvent("Event Subscription Created: " & jsonSub.ToString, Logging.LOG_TYPE.INFORMATION)
+                        RaiseLoggedEvent("Event Subscription Ret: " & sRet, Logging.LOG_TYPE.VERBOSE)
                     Else
-                        RaiseLoggedEvent("Error creating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error creating event subscription:" & jsonSub.ToString & vbCrLf & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 End If
             Next

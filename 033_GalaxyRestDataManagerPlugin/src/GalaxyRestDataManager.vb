@@ -284,7 +284,7 @@ Public Class GalaxyRestDataManager
                   ' delivered.
                   If activities.Count > 0 AndAlso m_bActivitiesFromDM Then
                      RaiseActivitiesAdded(activities)
-                     RaiseLoggedEvent("Activities Added", LOG_TYPE.DEBUG_DETAIL)
+                     RaiseLoggedEvent("Activities Added", LOG_TYPE.VERBOSE)
                   End If
                End If
                activities.Clear()
@@ -297,7 +297,7 @@ Public Class GalaxyRestDataManager
 
       Catch ex As Exception
          bRead = False
-         RaiseLoggedEvent("Error In Galaxy Rest UpdateActivities:" + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error In Galaxy Rest UpdateActivities:" + ex.Message, LOG_TYPE.ERROR)
       Finally
          If Not conn Is Nothing Then
             If conn.State <> ConnectionState.Closed Then
@@ -328,7 +328,7 @@ Public Class GalaxyRestDataManager
          Return nReturnError
       End If
       'get all reader related information:
-      RaiseLoggedEvent("Sending Activity", LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Sending Activity", LOG_TYPE.VERBOSE)
 
       Dim objReaderId As String = CStr(obj.reader_id)
       Dim sSql As String = ""
@@ -395,7 +395,7 @@ Public Class GalaxyRestDataManager
             Dim row As DataRow = userRows(0)
             If String.IsNullOrEmpty(row("external_id")) Then
                sErr = "User external id is empty : " & obj.user_id & ":" & sErr
-               RaiseLoggedEvent(sErr, LOG_TYPE.ERRORS)
+               RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_INVALID_DATA
             End If
             ' users.external_id holds the Galaxy PersonID set by MapUser. It must be numeric to
@@ -468,10 +468,10 @@ Public Class GalaxyRestDataManager
             nUserId = 0
             nCardId = 0
             sErr = "Add Activity - Unknown Card:" & sErr
-            RaiseLoggedEvent(sErr, LOG_TYPE.INTEGRATED_CHANGES)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ACTIONS)
          End If
 
-         RaiseLoggedEvent("Sending Galaxy Rest Activity. " & vbCrLf & vbCrLf & "ReaderId: " & nReaderId & vbCrLf & "PersonId: " & nUserId & vbCrLf & "CardId: " & nCardId & vbCrLf & "EventTypeCode: " & strEventType & vbCrLf & "SequenceNumber: " & sequenceNumber & vbCrLf & "ActivityDateTime: " & activityDateTime & vbCrLf, LOG_TYPE.INTEGRATED_CHANGES)
+         RaiseLoggedEvent("Sending Galaxy Rest Activity. " & vbCrLf & vbCrLf & "ReaderId: " & nReaderId & vbCrLf & "PersonId: " & nUserId & vbCrLf & "CardId: " & nCardId & vbCrLf & "EventTypeCode: " & strEventType & vbCrLf & "SequenceNumber: " & sequenceNumber & vbCrLf & "ActivityDateTime: " & activityDateTime & vbCrLf, LOG_TYPE.ACTIONS)
 
          Dim postData As New GalaxyRestPostData() With {
                                  .ReaderId = nReaderId,
@@ -489,7 +489,7 @@ Public Class GalaxyRestDataManager
          ' ACTIVITY_FAILED_FOR_DUPLICATE_DATA.
          If m_bUseEnableCardholderAPI Then
             If obj.entry_granted Then
-               RaiseLoggedEvent("Sending Galaxy Rest Activity for Enable Cardholder. " & vbCrLf & vbCrLf & "CardId: " & nCardId & vbCrLf & "Disabled Status: False " & vbCrLf & "PersonId: " & nUserId & vbCrLf & "ActivityDateTime: " & activityDateTime & vbCrLf, LOG_TYPE.INTEGRATED_CHANGES)
+               RaiseLoggedEvent("Sending Galaxy Rest Activity for Enable Cardholder. " & vbCrLf & vbCrLf & "CardId: " & nCardId & vbCrLf & "Disabled Status: False " & vbCrLf & "PersonId: " & nUserId & vbCrLf & "ActivityDateTime: " & activityDateTime & vbCrLf, LOG_TYPE.ACTIONS)
                Dim postDataCardStatus As New GalaxyRestPostCardStatus() With {
                       .CardId = nCardId,
                       .DisabledStatus = False,
@@ -504,7 +504,7 @@ Public Class GalaxyRestDataManager
                Dim oObj As Object = updateUserCardStatus(postDataCardStatus, sErr)
                If Not oObj Is Nothing AndAlso TypeOf oObj Is JObject Then
                   Dim result As JObject = JObject.Parse(oObj.ToString())
-                  RaiseLoggedEvent("User Card Status Updated", LOG_TYPE.INTEGRATED_CHANGES)
+                  RaiseLoggedEvent("User Card Status Updated", LOG_TYPE.ACTIONS)
                End If
             Else
                nReturnError = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_DUPLICATE_DATA 'Granted Deny for disabling 
@@ -516,9 +516,9 @@ Public Class GalaxyRestDataManager
          ' ACTIVITY_FAILED_FOR_DUPLICATE_DATA.
          sErr = "Error on AddActivity " & GetExceptionText(ex)
          nReturnError = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_DUPLICATE_DATA
-         RaiseLoggedEvent("Send Activity Failed " & vbCrLf & ex.ToString(), LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Send Activity Failed " & vbCrLf & ex.ToString(), LOG_TYPE.ERROR)
       End Try
-      RaiseLoggedEvent("Integrated Event Send Activity", LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Integrated Event Send Activity", LOG_TYPE.VERBOSE)
       Return nReturnError
    End Function
 
@@ -581,19 +581,19 @@ Public Class GalaxyRestDataManager
       If Not jsonResponse Is Nothing Then
          If CDbl(jsonResponse) = 201 Then
             'Activity Inserted
-            RaiseLoggedEvent("Send Activity Success ", LOG_TYPE.INTEGRATED_CHANGES)
+            RaiseLoggedEvent("Send Activity Success ", LOG_TYPE.ACTIONS)
             bRet = 0 'OK
          ElseIf CDbl(jsonResponse) = 404 Then
             'Access Denied
-            RaiseLoggedEvent("Send Activity Failed - Validation Error ", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Send Activity Failed - Validation Error ", LOG_TYPE.ERROR)
             bRet = 2 ''ACTIVITY_FAILED_FOR_DUPLICATE_DATA
          ElseIf CDbl(jsonResponse) = 409 Then
             'API maximum connection limit error
-            RaiseLoggedEvent("Send Activity Failed - API Max Limit Error ", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Send Activity Failed - API Max Limit Error ", LOG_TYPE.ERROR)
             bRet = -1  'ACTIVITY_FAILED_FOR_DATA_ERROR
          ElseIf CDbl(jsonResponse) = 500 Then
             'Internal Server Error 
-            RaiseLoggedEvent("Send Activity Failed - " & sErr, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Send Activity Failed - " & sErr, LOG_TYPE.ERROR)
             ' sErr holds the server's Message from the failed post. A 500 whose message says
             ' "Duplicate event" is reported as duplicate data, not as a data error.
             If Not String.IsNullOrEmpty(sErr) AndAlso sErr.Contains("Duplicate event") Then
@@ -603,7 +603,7 @@ Public Class GalaxyRestDataManager
             End If
          ElseIf CDbl(jsonResponse) = 401 Then
             'Unauthorized
-            RaiseLoggedEvent("Send Activity Failed - Unauthorized ", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Send Activity Failed - Unauthorized ", LOG_TYPE.ERROR)
          End If
 
       End If
@@ -614,17 +614,17 @@ Public Class GalaxyRestDataManager
    ''' Returns True when occupancy pulling is off.
    ''' </summary>
    Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-      RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Dim bUsersOccupancy As Boolean = True
       If m_bPullOccupancy Then
          bUsersOccupancy = UpdateUsersOccupancy()
          If bUsersOccupancy Then
-            RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+            RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
          Else
-            RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ERROR)
          End If
       End If
-      RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Return bUsersOccupancy
    End Function
 
@@ -689,7 +689,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bUsersOccupancy = False
-         RaiseLoggedEvent("Error on Updating Users Occupancy:  " & ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error on Updating Users Occupancy:  " & ex.Message, LOG_TYPE.ERROR)
       Finally
          If Not conn Is Nothing Then
             If conn.State <> ConnectionState.Closed Then
@@ -708,7 +708,7 @@ Public Class GalaxyRestDataManager
    ''' intervals read the local timezones table.
    ''' </summary>
    Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-      RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Dim sErr As String = ""
 
       Dim bSuccess As Boolean = GetStatus(sErr)
@@ -751,7 +751,7 @@ Public Class GalaxyRestDataManager
          bSuccess = UpdateHolidays(htAllClusters)
       End If
 
-      RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Return bSuccess
    End Function
    ''' <summary>
@@ -760,7 +760,7 @@ Public Class GalaxyRestDataManager
    ''' <param name="sender"></param>
    ''' <returns></returns>
    Public Overrides Function UpdateTables(sender As Object) As Boolean
-      RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
       Dim sErr As String = ""
       Dim bSuccess As Boolean = GetStatus(sErr)
@@ -811,7 +811,7 @@ Public Class GalaxyRestDataManager
          bSuccess = UpdateGroupReadersZonesTimeZones(htAllClusters)
       End If
 
-      RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Return bSuccess
 
    End Function
@@ -821,7 +821,7 @@ Public Class GalaxyRestDataManager
    ''' Each cluster-based list fetches the cluster table itself.
    ''' </summary>
    Public Overrides Function UpdateSingleTable(sender As Object, listName As modDataManagerEnums.LISTS, bPartial As Boolean, ByRef sErr As String, Optional ByRef oPreviousSyncData As Object = Nothing) As Boolean
-      RaiseLoggedEvent("Single Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Single Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Dim bSuccess As Boolean = GetStatus(sErr)
       If bSuccess Then
          bSuccess = False
@@ -830,7 +830,7 @@ Public Class GalaxyRestDataManager
                If m_bPullCompanies Then
                   bSuccess = UpdateCompanies()
                Else
-                  RaiseLoggedEvent("Pulling companies is disabled", LOG_TYPE.DEBUG_DETAIL)
+                  RaiseLoggedEvent("Pulling companies is disabled", LOG_TYPE.VERBOSE)
                End If
             Case modDataManagerEnums.LISTS.ACTIVITIES
                bSuccess = UpdateActivities(sender)
@@ -874,7 +874,7 @@ Public Class GalaxyRestDataManager
          End Select
       End If
 
-      RaiseLoggedEvent("Single Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG_DETAIL)
+      RaiseLoggedEvent("Single Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
       Return bSuccess
    End Function
 
@@ -892,7 +892,7 @@ Public Class GalaxyRestDataManager
          ' stays False with no log entry.
          If Not result Is Nothing Then
             If TypeOf result Is Integer Then
-               RaiseLoggedEvent("GetStatus JSON Response .", LOG_TYPE.INTEGRATED_CHANGES)
+               RaiseLoggedEvent("GetStatus JSON Response .", LOG_TYPE.ACTIONS)
                bSuccess = False
             ElseIf TypeOf result Is JObject Then
                Dim jsonResult As JObject = CType(result, JObject)
@@ -903,19 +903,19 @@ Public Class GalaxyRestDataManager
                      m_iCustomerID = jsonResult("CustomerID")
                      m_sTokenGuid = jsonResult("TokenGuid")
                   Else
-                     RaiseLoggedEvent("Missing keys in GetStatus JSON response.", LOG_TYPE.ERRORS)
+                     RaiseLoggedEvent("Missing keys in GetStatus JSON response.", LOG_TYPE.ERROR)
                      bSuccess = False
                   End If
                End If
             Else
-               RaiseLoggedEvent("GetStatus JSON Response is of an unexpected type.", LOG_TYPE.ERRORS)
+               RaiseLoggedEvent("GetStatus JSON Response is of an unexpected type.", LOG_TYPE.ERROR)
                bSuccess = False
             End If
          End If
 
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Error on Login:  " & ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error on Login:  " & ex.Message, LOG_TYPE.ERROR)
       End Try
       Return bSuccess
    End Function
@@ -945,7 +945,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get companies " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get companies " + ex.Message, LOG_TYPE.ERROR)
       End Try
       ' Removed records are raised before updated ones.
       If bSuccess Then
@@ -984,7 +984,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get Badge Types " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get Badge Types " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim badgeTypesDeleted As List(Of BaseData) = GetDeletedRecords("badge_types", badgeTypeDataList)
@@ -1028,7 +1028,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get Zones " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get Zones " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim zonesDeleted As List(Of BaseData) = GetDeletedRecords("zones", zoneDataList)
@@ -1073,7 +1073,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get Groups " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get Groups " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim groupsDeleted As List(Of BaseData) = GetDeletedRecords("groups", groupDataList)
@@ -1124,9 +1124,9 @@ Public Class GalaxyRestDataManager
       Catch ex As Exception
          bSuccess = False
          If m_bCreateDoors Then
-            RaiseLoggedEvent("Failed to Get Reader/Door Data " + ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Failed to Get Reader/Door Data " + ex.Message, LOG_TYPE.ERROR)
          Else
-            RaiseLoggedEvent("Failed to Get Reader Data " + ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Failed to Get Reader Data " + ex.Message, LOG_TYPE.ERROR)
          End If
       End Try
       If bSuccess Then
@@ -1186,7 +1186,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get Time Zones " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get Time Zones " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim timezonesDeleted As List(Of BaseData) = GetDeletedRecords("timezones", timezoneDataList)
@@ -1240,7 +1240,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get TimeZone Intervals " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get TimeZone Intervals " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim timezonesDeleted As List(Of BaseData) = GetDeletedRecords("timezone_intervals", timezoneDataList)
@@ -1289,7 +1289,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to get Holidays " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to get Holidays " + ex.Message, LOG_TYPE.ERROR)
       End Try
       If bSuccess Then
          Dim holidaysDeleted As List(Of BaseData) = GetDeletedRecords("holidays", holidayDataList)
@@ -1340,7 +1340,7 @@ Public Class GalaxyRestDataManager
          htBadgeTypes = GetTableMappingsIntoHashTable("badge_types", , , conn)
          htGroup = GetTableMappingsIntoHashTable("groups", , , conn)
       Catch ex As Exception
-         RaiseLoggedEvent("Error on UpdateUsersBadgesAndPictures " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error on UpdateUsersBadgesAndPictures " + ex.Message, LOG_TYPE.ERROR)
       Finally
          If Not conn Is Nothing Then
             If conn.State <> ConnectionState.Closed Then
@@ -1462,7 +1462,7 @@ Public Class GalaxyRestDataManager
 
                If usersListProcessed.Count > 0 Then
                   RaiseUsersUpdated(usersListProcessed)
-                  RaiseLoggedEvent("Users added : " & iTotalPulledCount, LOG_TYPE.DEBUG_DETAIL)
+                  RaiseLoggedEvent("Users added : " & iTotalPulledCount, LOG_TYPE.VERBOSE)
                End If
 
                If badgesListProcessed.Count > 0 Then
@@ -1520,7 +1520,7 @@ Public Class GalaxyRestDataManager
 
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to Get Users Data " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to Get Users Data " + ex.Message, LOG_TYPE.ERROR)
       End Try
       Return bSuccess
    End Function
@@ -1547,7 +1547,7 @@ Public Class GalaxyRestDataManager
          htTimezones = GetTableMappingsIntoHashTable("timezones", , , conn)
          htZone = GetTableMappingsIntoHashTable("zones", , , conn)
       Catch ex As Exception
-         RaiseLoggedEvent("Error on UpdateGroupReadersZonesTimeZones " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error on UpdateGroupReadersZonesTimeZones " + ex.Message, LOG_TYPE.ERROR)
       Finally
          If Not conn Is Nothing Then
             If conn.State <> ConnectionState.Closed Then
@@ -1618,7 +1618,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          bSuccess = False
-         RaiseLoggedEvent("Failed to Get Reader Groups: " + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Failed to Get Reader Groups: " + ex.Message, LOG_TYPE.ERROR)
       End Try
       Return bSuccess
    End Function
@@ -2060,7 +2060,7 @@ Public Class GalaxyRestDataManager
          End If
       Catch ex As Exception
          badgeData = Nothing
-         RaiseLoggedEvent("Error Occured in User Badge mapping!!" + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error Occured in User Badge mapping!!" + ex.Message, LOG_TYPE.ERROR)
       End Try
       Return badgeData
    End Function
@@ -2137,7 +2137,7 @@ Public Class GalaxyRestDataManager
 
       Catch ex As Exception
          listGroupUserData = Nothing
-         RaiseLoggedEvent("Error Occured in Groups Users mapping!!" + ex.Message, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent("Error Occured in Groups Users mapping!!" + ex.Message, LOG_TYPE.ERROR)
       End Try
       Return listGroupUserData
    End Function
@@ -2513,7 +2513,7 @@ Public Class GalaxyRestDataManager
                   End If
                End If
             Else
-               RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.DEBUG_DETAIL)
+               RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.VERBOSE)
             End If
             ' Same CardID:PersonID key that MapBadgeData gives badges.
             Dim badgeExternalId As String = CStr(jsonObject("CardId")) & ":" & sPersonExternalId
@@ -2539,7 +2539,7 @@ Public Class GalaxyRestDataManager
                      End If
 
                   Catch ex As Exception
-                     RaiseLoggedEvent("Error on mapping ActivityData - Timestamp parse error", LOG_TYPE.DEBUG_DETAIL)
+                     RaiseLoggedEvent("Error on mapping ActivityData - Timestamp parse error", LOG_TYPE.VERBOSE)
                   End Try
                End If
             End If
@@ -2600,12 +2600,12 @@ Public Class GalaxyRestDataManager
    ''' </summary>
    Private Function PostGalaxyRestAPIData(sAPIRoute As String, sJsonBody As String, ByRef sError As String) As Object
       performDelay()
-      RaiseLoggedEvent("sAPIPostRoute: " & sAPIRoute, LOG_TYPE.INTEGRATED_CHANGES)
+      RaiseLoggedEvent("sAPIPostRoute: " & sAPIRoute, LOG_TYPE.ACTIONS)
       ' The signon body holds the password, so it is not logged.
       If sAPIRoute = "/user/signon" Then
-         RaiseLoggedEvent("sAPIPostData: [credentials not logged]", LOG_TYPE.INTEGRATED_CHANGES)
+         RaiseLoggedEvent("sAPIPostData: [credentials not logged]", LOG_TYPE.ACTIONS)
       Else
-         RaiseLoggedEvent("sAPIPostData: " & sJsonBody, LOG_TYPE.INTEGRATED_CHANGES)
+         RaiseLoggedEvent("sAPIPostData: " & sJsonBody, LOG_TYPE.ACTIONS)
       End If
       Dim stopWatch = New Stopwatch()
       stopWatch.Start()
@@ -2622,13 +2622,13 @@ Public Class GalaxyRestDataManager
       request.AddJsonBody(sJsonBody)
 
       If m_bOverlyVerboseAPIData Then
-         RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.INTEGRATED_CHANGES)
+         RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.ACTIONS)
       End If
       Dim response As IRestResponse = restClient.Execute(request)
 
       If response.IsSuccessful Then
          If (m_bOverlyVerboseAPIData) Then
-            RaiseLoggedEvent("Api Post Success in (" & stopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.INTEGRATED_CHANGES)
+            RaiseLoggedEvent("Api Post Success in (" & stopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.ACTIONS)
          End If
          If response.StatusCode = HttpStatusCode.OK Then
             Dim jsonObj As Object = New Object
@@ -2643,13 +2643,13 @@ Public Class GalaxyRestDataManager
                End If
                Return jsonObj
             Else
-               RaiseLoggedEvent("PostGalaxyRestAPIData StatusCode " & CStr(CInt(response.StatusCode)) & vbCrLf & response.Content, LOG_TYPE.INTEGRATED_CHANGES)
+               RaiseLoggedEvent("PostGalaxyRestAPIData StatusCode " & CStr(CInt(response.StatusCode)) & vbCrLf & response.Content, LOG_TYPE.ACTIONS)
                Return Nothing
             End If
          ElseIf response.StatusCode = HttpStatusCode.Created Then
             Return response.StatusCode
          ElseIf response.StatusCode = HttpStatusCode.NotFound Then
-            RaiseLoggedEvent("StatusDescription: " & response.StatusDescription, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("StatusDescription: " & response.StatusDescription, LOG_TYPE.ERROR)
             Return response.StatusCode
          Else
             Return Nothing
@@ -2657,7 +2657,7 @@ Public Class GalaxyRestDataManager
       Else
          If Not response.Content Is Nothing AndAlso Not String.IsNullOrEmpty(response.Content) Then
             If response.StatusCode = HttpStatusCode.NotFound Then
-               RaiseLoggedEvent("StatusDescription: " & response.StatusDescription, LOG_TYPE.ERRORS)
+               RaiseLoggedEvent("StatusDescription: " & response.StatusDescription, LOG_TYPE.ERROR)
                Return response.StatusCode
             Else
                Dim sMessage As String = response.StatusDescription
@@ -2669,11 +2669,11 @@ Public Class GalaxyRestDataManager
                   sMessage = CType(JToken.Parse(response.Content), JObject)("Message")
                End If
 
-               RaiseLoggedEvent("PostGalaxyRestAPIError -  StatusCode : " & CStr(CInt(response.StatusCode)) & " -  Message : " & sMessage, LOG_TYPE.ERRORS)
+               RaiseLoggedEvent("PostGalaxyRestAPIError -  StatusCode : " & CStr(CInt(response.StatusCode)) & " -  Message : " & sMessage, LOG_TYPE.ERROR)
                sError = sMessage
             End If
          Else
-            RaiseLoggedEvent("API Error : Empty Response Content", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("API Error : Empty Response Content", LOG_TYPE.ERROR)
             sError = "Empty Response Content"
          End If
          Return response.StatusCode
@@ -2688,7 +2688,7 @@ Public Class GalaxyRestDataManager
    Private Function GetGalaxyRestAPIData(sAPIRoute As String, Optional queryParams As Dictionary(Of String, Object) = Nothing) As Object
       performDelay()
       If m_bOverlyVerboseAPIData Then
-         RaiseLoggedEvent("API Query for " & sAPIRoute & vbCrLf, LOG_TYPE.INTEGRATED_CHANGES)
+         RaiseLoggedEvent("API Query for " & sAPIRoute & vbCrLf, LOG_TYPE.ACTIONS)
       End If
       Dim stopWatch As Stopwatch = New Stopwatch()
       stopWatch.Start()
@@ -2710,7 +2710,7 @@ Public Class GalaxyRestDataManager
          Next
 
          If m_bOverlyVerboseAPIData Then
-            RaiseLoggedEvent("API Query Params for " & sAPIRoute & vbCrLf & sbLog.ToString(), LOG_TYPE.INTEGRATED_CHANGES)
+            RaiseLoggedEvent("API Query Params for " & sAPIRoute & vbCrLf & sbLog.ToString(), LOG_TYPE.ACTIONS)
          End If
       End If
 
@@ -2718,7 +2718,7 @@ Public Class GalaxyRestDataManager
 
       If response.IsSuccessful Then
          If (m_bOverlyVerboseAPIData) Then
-            RaiseLoggedEvent("Api Success in (" & stopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content & vbCrLf, LOG_TYPE.INTEGRATED_CHANGES)
+            RaiseLoggedEvent("Api Success in (" & stopWatch.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content & vbCrLf, LOG_TYPE.ACTIONS)
          End If
          Dim jsonToken As JToken = JToken.Parse(response.Content)
          Dim jsonObj As Object = New Object
@@ -2733,7 +2733,7 @@ Public Class GalaxyRestDataManager
          Dim sErr As String = "Error Getting API Data: " & response.StatusDescription & " : " & response.StatusDescription
          If Not String.IsNullOrEmpty(response.ErrorMessage) Then sErr &= vbCrLf & response.ErrorMessage
          If Not response.ErrorException Is Nothing Then sErr &= vbCrLf & GetExceptionText(response.ErrorException)
-         RaiseLoggedEvent(sErr, LOG_TYPE.ERRORS)
+         RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
          Return Nothing
       End If
 

@@ -175,7 +175,7 @@ Public Class frmGalaxyRestDataManager
         Catch ex As Exception
             ' Failures are only logged, and the form stays open with whatever controls were filled
             ' so far.
-            DatabaseLogger.AddToDatabaseLog("Error in loading settings form : " + ex.Message, LOG_TYPE.INFO, LOG_SOURCE.IMPORT)
+            DatabaseLogger.AddToDatabaseLog("Error in loading settings form : " + ex.Message, LOG_TYPE.INFORMATION, LOG_SOURCE.DATA_MANAGER)
         End Try
 
     End Sub

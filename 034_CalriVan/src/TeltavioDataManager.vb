@@ -118,7 +118,7 @@ Public Class TeltavioDataManager
         Next
         Dim sDBErr As String = ""
         If Not UpdateUDFs(sDBErr, lstUDFs, Nothing, Nothing, Nothing) Then
-            RaiseLoggedEvent(String.Concat("Failed update UDFs: ", sDBErr), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Concat("Failed update UDFs: ", sDBErr), LOG_TYPE.ERROR)
         End If
     End Sub
 
@@ -232,7 +232,7 @@ Public Class TeltavioDataManager
         If (bSuccess) Then
             RaiseLoggedEvent("Successfully Updated Occupancy: " + Now.ToLongTimeString, LOG_TYPE.WARNING)
         Else
-            RaiseLoggedEvent("Failed to Update Occupancy: " + Now.ToLongTimeString, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Update Occupancy: " + Now.ToLongTimeString, LOG_TYPE.ERROR)
         End If
         Return bSuccess
     End Function
@@ -273,7 +273,7 @@ Public Class TeltavioDataManager
         If bSuccess Then
             RaiseLoggedEvent("Partial Table Update Success", LOG_TYPE.WARNING)
         Else
-            RaiseLoggedEvent("Partial Table Update Failed", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Partial Table Update Failed", LOG_TYPE.ERROR)
         End If
         RaiseLoggedEvent("Partial Table Update Finish: " + Now.ToLongTimeString, LOG_TYPE.WARNING)
         Return bSuccess
@@ -309,7 +309,7 @@ Public Class TeltavioDataManager
         If bSuccess Then
             RaiseLoggedEvent("Full Table Update Success", LOG_TYPE.WARNING)
         Else
-            RaiseLoggedEvent("Full Table Update Failed", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Full Table Update Failed", LOG_TYPE.ERROR)
         End If
         RaiseLoggedEvent("Full Table Update Finish: " + Now.ToLongTimeString, LOG_TYPE.WARNING)
         Return bSuccess
@@ -566,19 +566,19 @@ Public Class TeltavioDataManager
                                 ' raised below.
                                 iErrorCount += 1
                                 If userRdr Is Nothing Then
-                                    RaiseLoggedEvent("DataReader Is nothing: " + ex.Message + vbNewLine + ". Exiting Function", LOG_TYPE.ERR)
+                                    RaiseLoggedEvent("DataReader Is nothing: " + ex.Message + vbNewLine + ". Exiting Function", LOG_TYPE.ERROR)
                                     bSuccess = False
                                     Exit While
                                 End If
 
                                 If iErrorCount > 5 Then
                                     bSuccess = False
-                                    RaiseLoggedEvent("Error Count Exceeded: " + ex.Message + vbNewLine + ". Exiting Function", LOG_TYPE.ERR)
+                                    RaiseLoggedEvent("Error Count Exceeded: " + ex.Message + vbNewLine + ". Exiting Function", LOG_TYPE.ERROR)
                                     Exit While
                                 End If
 
                                 Dim sErrorMsg As String = "Failed to retrieve user: " + ex.Message + vbNewLine + "Error: " + ex.Message
-                                RaiseLoggedEvent(sErrorMsg, LOG_TYPE.ERR)
+                                RaiseLoggedEvent(sErrorMsg, LOG_TYPE.ERROR)
                             End Try
                         End While
                     End If
@@ -673,7 +673,7 @@ Public Class TeltavioDataManager
                 RaiseGroupsUsersRemoved(lDeletedGroupsUsers)
             End If
         Catch excError As Exception
-            RaiseLoggedEvent("Failed to get Users, Pictures, Badges, And User Groups: " + excError.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Users, Pictures, Badges, And User Groups: " + excError.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbTeltavio IsNot Nothing Then
@@ -736,16 +736,16 @@ Public Class TeltavioDataManager
                     End If
                     bSuccess = True
                 Else
-                    RaiseLoggedEvent("0 Timezones returned", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("0 Timezones returned", LOG_TYPE.INFORMATION)
                     ' Zero schedules counts as success, and no removals are checked.
                     bSuccess = True
                 End If
             Else
-                RaiseLoggedEvent("Failed to retrieve Schedules from Director: " + sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to retrieve Schedules from Director: " + sErr, LOG_TYPE.ERROR)
                 bSuccess = False
             End If
         Catch excError As Exception
-            RaiseLoggedEvent("Failed to get Timezones: " + excError.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to get Timezones: " + excError.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbConnection IsNot Nothing Then
@@ -787,7 +787,7 @@ Public Class TeltavioDataManager
             ' Only field type 4 passes, which the log text calls a dropdown. Any other type
             ' returns Nothing and fails the companies step.
             If iFieldType <> 4 Then
-                RaiseLoggedEvent("Could Not get teltavio companies.  Field specified in settings Is Not a dropdown field.", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Could Not get teltavio companies.  Field specified in settings Is Not a dropdown field.", LOG_TYPE.ERROR)
                 Return Nothing
             End If
 
@@ -860,17 +860,17 @@ Public Class TeltavioDataManager
                                 End If
                             Next
                         Else
-                            RaiseLoggedEvent("0 Pictures to pull for external ids: " + sTeltavioExternalIds, LOG_TYPE.INFO)
+                            RaiseLoggedEvent("0 Pictures to pull for external ids: " + sTeltavioExternalIds, LOG_TYPE.INFORMATION)
                         End If
 
                     Else
-                        RaiseLoggedEvent("Error getting Teltavio pictures from partial sync: " + sErr, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error getting Teltavio pictures from partial sync: " + sErr, LOG_TYPE.ERROR)
                     End If
                 Else
-                    RaiseLoggedEvent("All users have picture", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("All users have picture", LOG_TYPE.INFORMATION)
                 End If
             Else
-                RaiseLoggedEvent("Failed to get users with no picture: " + sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get users with no picture: " + sErr, LOG_TYPE.ERROR)
             End If
         End If
         Return lPictureUdata
@@ -1249,7 +1249,7 @@ Public Class TeltavioDataManager
                     Next
                     If index = -1 Then
                         RaiseLoggedEvent("Exited from schedule intervals improperly, no start time left in list" + vbCrLf +
-                                         "Schedule Number-" + iScheduleNumber.ToString(), LOG_TYPE.ERR)
+                                         "Schedule Number-" + iScheduleNumber.ToString(), LOG_TYPE.ERROR)
                         Exit While
                     End If
                     ' Scans forward from the start and wraps past the end of the list, so a start
@@ -1267,7 +1267,7 @@ Public Class TeltavioDataManager
                     If stEnd Is Nothing Then
                         RaiseLoggedEvent("Exited from schedule intervals improperly, no end time correlating with the start time. " + vbCrLf +
                                          "Schedule Number-" + iScheduleNumber.ToString() + vbCrLf +
-                                         "StartTime- " + CStr(stStart.dtTime), LOG_TYPE.ERR)
+                                         "StartTime- " + CStr(stStart.dtTime), LOG_TYPE.ERROR)
                         Exit While
                     End If
                     Dim iLast As Integer = CType(stEnd.dow, Integer)
@@ -1410,11 +1410,11 @@ Public Class TeltavioDataManager
                     baData.user_id = NullToInteger(dtFindUser.Rows(0)("id"), -1)
                     baData.user_name = NullToString(dtFindUser.Rows(0)("name"), "")
                 Else
-                    RaiseLoggedEvent("Could not find user to map badge activity to.  External User id = " & dr("UserNumber"), LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Could not find user to map badge activity to.  External User id = " & dr("UserNumber"), LOG_TYPE.ERROR)
                 End If
 
             Else
-                RaiseLoggedEvent("Failed to map badge activity to user: " + sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to map badge activity to user: " + sErr, LOG_TYPE.ERROR)
             End If
             Dim dActivityTime As Double = NullToDouble(dr("EventDT"), 0.0)
             baData.timestamp = DateTime.SpecifyKind(New DateTime(1899, 12, 30).AddDays(dActivityTime), DateTimeKind.Unspecified)
@@ -1449,10 +1449,10 @@ Public Class TeltavioDataManager
                         Case Else
                     End Select
                 Else
-                    RaiseLoggedEvent("Error Updating Badge Activities: " + vbNewLine + dtDoorLookup.Rows.Count.ToString + " doors with the same external id.  External door id = " & dr("DoorNumber"), LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error Updating Badge Activities: " + vbNewLine + dtDoorLookup.Rows.Count.ToString + " doors with the same external id.  External door id = " & dr("DoorNumber"), LOG_TYPE.ERROR)
                 End If
             Else
-                RaiseLoggedEvent("Error Updating Badge Activities: " + vbNewLine + "Failed to get door from external Event.  External door id = " & dr("DoorNumber") & vbNewLine & "Error: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Updating Badge Activities: " + vbNewLine + "Failed to get door from external Event.  External door id = " & dr("DoorNumber") & vbNewLine & "Error: " & sErr, LOG_TYPE.ERROR)
             End If
         End If
         Return baData

@@ -350,7 +350,7 @@ Public Class BluvisionDataManager
     ''' </summary>
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim bRet = True
-        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         If bRet Then
             bRet = UpdateBadges()
@@ -364,7 +364,7 @@ Public Class BluvisionDataManager
             bRet = UpdateZones()
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return bRet
     End Function
 
@@ -444,7 +444,7 @@ Public Class BluvisionDataManager
             End If
         Catch ex As Exception
             bResult = False
-            RaiseLoggedEvent("Error in ProcessSoftwareEvent: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in ProcessSoftwareEvent: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If blRet IsNot Nothing Then
@@ -564,7 +564,7 @@ Public Class BluvisionDataManager
                             bGetNewShardIterator = True
                             m_sNextShardIterator = ""
                             grr = Nothing
-                            RaiseLoggedEvent("AWS Throughput Error: " & GetExceptionText(pe, 25), LOG_TYPE.ERR)
+                            RaiseLoggedEvent("AWS Throughput Error: " & GetExceptionText(pe, 25), LOG_TYPE.ERROR)
                         Catch ex As Exception
                             m_sNextShardIterator = ""
                             grr = Nothing
@@ -596,7 +596,7 @@ Public Class BluvisionDataManager
                                 If bOK Then
                                     RaiseLoggedEvent("Data Inserted: " & sObj, LOG_TYPE.VERBOSE)
                                 Else
-                                    RaiseLoggedEvent("Failed to insert Data into Event Queue: " & sObj, LOG_TYPE.ERR)
+                                    RaiseLoggedEvent("Failed to insert Data into Event Queue: " & sObj, LOG_TYPE.ERROR)
                                 End If
                             Next
                         End If
@@ -614,11 +614,11 @@ Public Class BluvisionDataManager
                         End If
 
                     Catch tpe As ProvisionedThroughputExceededException
-                        RaiseLoggedEvent("AWS Throughput Error2: " & GetExceptionText(tpe, 25), LOG_TYPE.ERR)
+                        RaiseLoggedEvent("AWS Throughput Error2: " & GetExceptionText(tpe, 25), LOG_TYPE.ERROR)
                         bGetNewShardIterator = True
                         m_sNextShardIterator = ""
                     Catch ex As Exception
-                        RaiseLoggedEvent("Failed to get Event Data: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to get Event Data: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
                     End Try
 
@@ -627,7 +627,7 @@ Public Class BluvisionDataManager
                 End While
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to start AWS Event Thread: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to start AWS Event Thread: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
 
@@ -644,7 +644,7 @@ Public Class BluvisionDataManager
         Dim storageClient As BlobContainerClient = New BlobContainerClient(m_sStorageConnectionString, m_sBlobContainerName)
         ' Create an EventProcessorClient instance to process events in the Event Hub
         eventClient = New EventProcessorClient(storageClient, m_sConsumerGroup, m_sEventHubNamespaceConString, m_sEventHubName)
-        RaiseLoggedEvent("Registering EventProcessor...", LOG_TYPE.INFO)
+        RaiseLoggedEvent("Registering EventProcessor...", LOG_TYPE.INFORMATION)
 
         ' Register handlers for processing events and handling errors
         AddHandler eventClient.ProcessEventAsync, AddressOf ProcessEventHandler
@@ -665,7 +665,7 @@ Public Class BluvisionDataManager
     ''' takes precedence over the occupancy list. With neither flag set, nothing is stored.
     ''' </summary>
     Private Async Function ProcessEventHandler(eventargs As ProcessEventArgs) As Task
-        RaiseLoggedEvent(String.Format("\tRecevied event: {0}", System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray())), LOG_TYPE.SUPER_VERBOSE)
+        RaiseLoggedEvent(String.Format("\tRecevied event: {0}", System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray())), LOG_TYPE.VERBOSE)
         Dim bRet As Boolean = True
         Dim sErr = ""
 
@@ -676,7 +676,7 @@ Public Class BluvisionDataManager
         End If
 
         If Not bRet Then
-            RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERROR)
         End If
 
 
@@ -689,7 +689,7 @@ Public Class BluvisionDataManager
     ''' Errors are only logged; the processor keeps running.
     ''' </summary>
     Private Function ProcessErrorAsync(eventargs As ProcessErrorEventArgs) As Task
-        RaiseLoggedEvent($"\tPartition '{eventargs.PartitionId}': an unhandled exception was encountered. This was not expected to happen: " & eventargs.Exception.Message, LOG_TYPE.ERR)
+        RaiseLoggedEvent($"\tPartition '{eventargs.PartitionId}': an unhandled exception was encountered. This was not expected to happen: " & eventargs.Exception.Message, LOG_TYPE.ERROR)
         Return Task.CompletedTask
     End Function
 
@@ -794,7 +794,7 @@ Public Class BluvisionDataManager
                     RaiseBadgesRemoved(lstDeleted)
                 End If
             Else
-                RaiseLoggedEvent("Failed to pull badges: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to pull badges: " & sErr, LOG_TYPE.ERROR)
                 bRet = False
             End If
         End If
@@ -866,7 +866,7 @@ Public Class BluvisionDataManager
                     End If
                 End If
             Else
-                RaiseLoggedEvent("Failed to pull readers: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to pull readers: " & sErr, LOG_TYPE.ERROR)
                 bRet = False
             End If
         End If
@@ -918,7 +918,7 @@ Public Class BluvisionDataManager
                 RaiseZonesRemoved(lstDeleted)
             End If
         Else
-            RaiseLoggedEvent("Failed to pull zones: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to pull zones: " & sErr, LOG_TYPE.ERROR)
             bRet = False
         End If
         Return bRet

@@ -64,7 +64,7 @@ Public Class frmDBInfo
         btnCreateSQLServerDb.Visible = True
 
         cboDBType.Items.Clear()
-        cboDBType.Items.Add(New ItemWithID("SQL Server", DB_TYPES.SQL_SERVER))
+        cboDBType.Items.Add(New ItemWithID("SQL Server", DB_TYPES.SQLSERVER))
         cboDBType.Items.Add(New ItemWithID("SQLite Database", DB_TYPES.SQLITE))
 
 
@@ -76,7 +76,7 @@ Public Class frmDBInfo
             txtDbConnectionString.Text = cStartupImportData.HideDBPassword(m_sConnString)
             ItemWithID.SetComboEntry(cboDBType, m_iConnType, False)
         Else
-            m_iConnType = DB_TYPES.SQL_SERVER
+            m_iConnType = DB_TYPES.SQLSERVER
             ' With nothing passed in, the dialog starts on SQL Server (local)\SQLEXPRESS with
             ' integrated security and the database XPressEntry.
             Dim sConnection As String = BuildSQLServerConnectionString("(local)", "SQLEXPRESS", "", "XPressEntry", True, "", "")
@@ -114,7 +114,7 @@ Public Class frmDBInfo
                 grbSQLite.Show()
                 BuildSQLiteConnectionString()
 
-            ElseIf wrapper.ID = DB_TYPES.SQL_SERVER Then
+            ElseIf wrapper.ID = DB_TYPES.SQLSERVER Then
                 ' The SQL Server group is shown only for the SQL Server type. Its fields are then
                 ' filled from defaults or from the existing string.
                 grbSQLServer.Show()
@@ -290,7 +290,7 @@ Public Class frmDBInfo
     Private Sub btnTestConnection_Click(sender As Object, e As EventArgs) Handles btnTestConnection.Click
         Dim wrapper As ItemWithID = cboDBType.SelectedItem
         If wrapper IsNot Nothing Then
-            If wrapper.ID = DB_TYPES.SQL_SERVER Then
+            If wrapper.ID = DB_TYPES.SQLSERVER Then
                 SetSQLServerConnString()
             End If
         End If

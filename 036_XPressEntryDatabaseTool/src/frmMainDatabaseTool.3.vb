@@ -214,10 +214,10 @@ Partial Public Class frmMainDatabaseTool
         If htGlobalsTable Is Nothing = True Then
             btnCheckConnection.Enabled = False
             txtOutput.Text = "Config File does not exist"
-            SetGlobalConnString("", DB_TYPES.NONE)
+            SetGlobalConnString("", DB_TYPES.UNSPECIFIED)
         Else
             SetGlobalConnString(htGlobalsTable.Item("ConnectionString"), htGlobalsTable.Item("ConnectionType"))
-            If g_iConnType = DB_TYPES.NONE Then
+            If g_iConnType = DB_TYPES.UNSPECIFIED Then
                 btnCheckConnection.Enabled = False
                 txtOutput.Text = "Config File exists. DB Info not Set" & vbCrLf & "Type:" & cDb.GetDbConnNameType(g_iConnType) & vbCrLf & "Conn String:" & cStartupImportData.HideDBPassword(g_sConn)
             Else

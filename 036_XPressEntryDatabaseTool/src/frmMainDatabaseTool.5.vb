@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Net.Mail
 Imports System.Reflection
-Imports DbConnection = Ralvaria.DatabaseSync.modDatabase.DbConnection
+Imports DbConnection = System.Data.Common.DbConnection
 Imports SMTPConfig = Ralvaria.Models.SMTPConfig
 Imports System.Security.Principal
 Imports Ralvaria.DatabaseSync

@@ -266,16 +266,16 @@ Public Class S2DataManager
     ''' m_bPullOccupancy is set.
     ''' </summary>
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Dim sErr As String = ""
         If CheckLogin(m_sOccupancySyncSession, sErr) Then
             If m_bPullOccupancy Then
                 UpdateOccupancyFromS2(m_sOccupancySyncSession, False)
             End If
         Else
-            RaiseLoggedEvent("Failed to log in: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to log in: " & sErr, LOG_TYPE.ERROR)
         End If
-        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Return True
     End Function
 
@@ -284,16 +284,16 @@ Public Class S2DataManager
     ''' same per-partition cursor.
     ''' </summary>
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
-        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Dim sErr As String = ""
         If CheckLogin(m_sActivitySyncSession, sErr) Then
             If m_bActivitiesFromDM Then
                 UpdateOccupancyFromS2(m_sActivitySyncSession, True)
             End If
         Else
-            RaiseLoggedEvent("Failed to log in: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to log in: " & sErr, LOG_TYPE.ERROR)
         End If
-        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Return True
     End Function
 
@@ -306,7 +306,7 @@ Public Class S2DataManager
         Dim sErr As String = ""
         Dim bStatus As Boolean = True
 
-        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         bStatus = CheckLogin(m_sPartialSyncSession, sErr)
         If bStatus Then bStatus = UpdateReadersAndDoors(m_sPartialSyncSession)
@@ -321,14 +321,14 @@ Public Class S2DataManager
         ' users and badges that are missing from the result.
         If bStatus Then bStatus = UpdateUsersBadgesUserGroups(m_sPartialSyncSession, htExternalUserByPartition, True)
         If bStatus Then bStatus = UpdatePictures(m_sPartialSyncSession, htExternalUserByPartition, True)
-        RaiseLoggedEvent("Partial Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Partial Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Return bStatus
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim sErr As String = ""
         Dim bStatus As Boolean = True
-        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         bStatus = CheckLogin(m_sFullSyncSession, sErr)
         If bStatus Then bStatus = UpdateReadersAndDoors(m_sFullSyncSession)
         If Not m_bMusterOnly Then
@@ -342,7 +342,7 @@ Public Class S2DataManager
         ' are removed afterwards.
         If bStatus Then bStatus = UpdateUsersBadgesUserGroups(m_sFullSyncSession, htExternalUserByPartition)
         If bStatus Then bStatus = UpdatePictures(m_sFullSyncSession, htExternalUserByPartition)
-        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
 
         Return bStatus
     End Function
@@ -421,7 +421,7 @@ Public Class S2DataManager
 
         Catch ex As Exception
             sErr = ex.Message
-            RaiseLoggedEvent("Error in UpdateSingleTable:" & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in UpdateSingleTable:" & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
             success = False
         Finally
             If dbConn IsNot Nothing Then
@@ -457,7 +457,7 @@ Public Class S2DataManager
                         ' SwitchPartition logs its own failure; the partition is then skipped.
                         bSuccess = LoopableUpdateDoorsAndReaders(sSession, sErr, dbConn, lReadersToCreate, lDoorsToCreate, sPartition)
                         If Not bSuccess Then
-                            RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
                     End If
@@ -489,7 +489,7 @@ Public Class S2DataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update readers and doors: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update readers and doors: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbConn IsNot Nothing Then
@@ -519,7 +519,7 @@ Public Class S2DataManager
                     If bSuccess Then
                         bSuccess = LoopableUpdateGroups(sSession, sErr, lGroupsToCreate, sPartition)
                         If Not bSuccess Then
-                            RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
                     End If
@@ -540,7 +540,7 @@ Public Class S2DataManager
                 RaiseGroupsUpdated(lGroupsToCreate)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update groups: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update groups: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         End Try
         Return bSuccess
@@ -569,7 +569,7 @@ Public Class S2DataManager
                     If bSuccess Then
                         bSuccess = LoopableUpdateTimezones(sSession, sErr, dbConn, lNewTimeZones, lNewTimeZoneIntervals)
                         If Not bSuccess Then
-                            RaiseLoggedEvent("Failed to get Timezones from partition: " & sPartition, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get Timezones from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
                     End If
@@ -579,7 +579,7 @@ Public Class S2DataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update Timezones: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update Timezones: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbConn IsNot Nothing Then
@@ -675,7 +675,7 @@ Public Class S2DataManager
                     If bSuccess Then
                         bSuccess = GetAccessLevelReaders(sSession, dbConn, sErr, lAllGroupsReaders, htReaders, htTimezones)
                         If Not bSuccess Then
-                            RaiseLoggedEvent("Failed to get data from partition: " & sPartitionId, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get data from partition: " & sPartitionId, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
                     End If
@@ -702,7 +702,7 @@ Public Class S2DataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update groups_readers: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update groups_readers: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbConn IsNot Nothing Then
@@ -741,7 +741,7 @@ Public Class S2DataManager
         Dim lGroupUsersToCreate As New List(Of BaseData)
         Dim lGroupUsersToDelete As New List(Of BaseData)
         Dim dbConn As DbConnection = Nothing
-        RaiseLoggedEvent("Beginning Users Sync", Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Beginning Users Sync", Logging.LOG_TYPE.ACTIONS)
         ' Taken before the first request, so persons changed while the pass runs fall inside the
         ' next partial window rather than between two windows.
         Dim dtTimeStamp As DateTime = DateTime.Now
@@ -758,7 +758,7 @@ Public Class S2DataManager
                             htExternalUserByPartition(sPartition) = lUsersInThisPartition
                         End If
                         If Not bSuccess Then
-                            RaiseLoggedEvent("Failed to get data from partition: " & sPartition, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get data from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
                     End If
@@ -814,7 +814,7 @@ Public Class S2DataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update Users, Badges, and User Groups: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update Users, Badges, and User Groups: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbConn IsNot Nothing Then
@@ -839,7 +839,7 @@ Public Class S2DataManager
         ' Passed to HttpGet with each direct picture request so the file fetch carries the
         ' session.
         Dim sSessionIdString As String = ".sessionId=" & sSession
-        RaiseLoggedEvent("Beginning Pictures Sync.  This may take some time.", Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Beginning Pictures Sync.  This may take some time.", Logging.LOG_TYPE.ACTIONS)
         Try
             Dim iCount As Integer = 0
             If htExternalUsersByPartition IsNot Nothing Then
@@ -855,11 +855,11 @@ Public Class S2DataManager
                                     ' iCount runs across partitions, while N is this partition's
                                     ' count.
                                     If iCount Mod 100 = 0 Then
-                                        RaiseLoggedEvent(String.Format("Downloaded Pictures for {0}/{1} Users", iCount, lUsers.Count), Logging.LOG_TYPE.API_MESSAGE)
+                                        RaiseLoggedEvent(String.Format("Downloaded Pictures for {0}/{1} Users", iCount, lUsers.Count), Logging.LOG_TYPE.VERBOSE)
                                     End If
                                     iCount += 1
                                     If String.IsNullOrEmpty(i.Name) Then
-                                        RaiseLoggedEvent("S2 User ID " & i.ID & " has no picture", Logging.LOG_TYPE.API_MESSAGE)
+                                        RaiseLoggedEvent("S2 User ID " & i.ID & " has no picture", Logging.LOG_TYPE.VERBOSE)
                                     Else
                                         If m_bLargePicture Then
                                             ' With no server address the person is skipped, and
@@ -878,14 +878,14 @@ Public Class S2DataManager
                                                     Dim picData As String = modHTTPFunctions.HttpGet(m_sURL & sPathGetPicture & i.Name, -1, "", "", sSessionIdString)
                                                     If String.IsNullOrEmpty(picData) Then
                                                         If iTry = 0 Then
-                                                            RaiseLoggedEvent("Returned Empty Image for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Trying again... ", Logging.LOG_TYPE.ERR)
+                                                            RaiseLoggedEvent("Returned Empty Image for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Trying again... ", Logging.LOG_TYPE.ERROR)
                                                             Continue For
                                                         Else
-                                                            RaiseLoggedEvent("Returned Empty Image on second try for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Skipping image.", Logging.LOG_TYPE.ERR)
+                                                            RaiseLoggedEvent("Returned Empty Image on second try for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Skipping image.", Logging.LOG_TYPE.ERROR)
                                                             Exit For
                                                         End If
                                                     ElseIf picData.ToLower.Contains("error") Then
-                                                        RaiseLoggedEvent("Error Retrieving Image for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Error: " & picData, Logging.LOG_TYPE.ERR)
+                                                        RaiseLoggedEvent("Error Retrieving Image for S2 ID: " & i.ID & vbNewLine & "Image path: " & i.Name & vbNewLine & "Error: " & picData, Logging.LOG_TYPE.ERROR)
                                                         Exit For
                                                     Else
                                                         ' The body must be base64 text. The String overload
@@ -922,7 +922,7 @@ Public Class S2DataManager
                                                 End If
                                             Else
                                                 bSuccess = False
-                                                RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERR)
+                                                RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERROR)
                                             End If
                                         End If
 
@@ -944,7 +944,7 @@ Public Class S2DataManager
                 Next
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update pictures: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update pictures: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
             bSuccess = False
         End Try
         Return bSuccess
@@ -959,7 +959,7 @@ Public Class S2DataManager
         Dim lData As New List(Of BaseData)
         Dim dbConn As DbConnection = Nothing
         Dim sErr As String = ""
-        RaiseLoggedEvent("Beginning Occupancy Sync.  This may take some time.", Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Beginning Occupancy Sync.  This may take some time.", Logging.LOG_TYPE.ACTIONS)
         Dim bSuccess As Boolean = False
         Try
             If m_lsSystemPartitionIDs.Count > 0 Then
@@ -975,7 +975,7 @@ Public Class S2DataManager
                         ' A failed partition keeps its old cursor and is read again from there
                         ' next time.
                         If Not LoopableUpdateOccupancy(sSession, sErr, dbConn, iLastLogThisPartition, lData, bActivities) Then
-                            RaiseLoggedEvent("Failed to get Occupancy information from partition: " & sPartitionId, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to get Occupancy information from partition: " & sPartitionId, Logging.LOG_TYPE.ERROR)
                         Else
                             If iLastLogThisPartition > 0 AndAlso iLastLogThisPartition > iInitialLogThisPartition Then
                                 m_htLastLogPerPartition(sPartitionId) = iLastLogThisPartition
@@ -994,7 +994,7 @@ Public Class S2DataManager
                     iInitialLogThisPartition = iLastLogThisPartition
                 End If
                 If Not LoopableUpdateOccupancy(sSession, sErr, dbConn, iLastLogThisPartition, lData, bActivities) Then
-                    RaiseLoggedEvent("Failed to get Occupancy information", Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to get Occupancy information", Logging.LOG_TYPE.ERROR)
                 Else
                     If iLastLogThisPartition > 0 AndAlso iLastLogThisPartition > iInitialLogThisPartition Then
                         m_htLastLogPerPartition("1") = iLastLogThisPartition
@@ -1018,7 +1018,7 @@ Public Class S2DataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(String.Format("Failed to update Occupancy: {0}", GetExceptionText(ex)), LOG_TYPE.ERR)
+            RaiseLoggedEvent(String.Format("Failed to update Occupancy: {0}", GetExceptionText(ex)), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1090,11 +1090,11 @@ Public Class S2DataManager
                 Else
                     iTotalCount = iNextKey
                 End If
-                RaiseLoggedEvent(String.Format("Downloaded {0} users", iTotalCount), Logging.LOG_TYPE.API_MESSAGE)
+                RaiseLoggedEvent(String.Format("Downloaded {0} users", iTotalCount), Logging.LOG_TYPE.VERBOSE)
                 lXMLPartialUserDocs.Add(xmlResponse)
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERROR)
                 ' A failed page abandons the whole partition before anything from earlier pages is
                 ' raised.
                 Return False
@@ -1110,7 +1110,7 @@ Public Class S2DataManager
                         Dim personFirst As String = person("FIRSTNAME").InnerText
                         Dim personLast As String = person("LASTNAME").InnerText
                         Dim msg As String = String.Format("Person-{0} {1} does not have an ID. S2 should be configured to require person IDs and/or Auto Generate them. ", personFirst, personLast)
-                        RaiseLoggedEvent(msg, Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent(msg, Logging.LOG_TYPE.ERROR)
                         Continue For
                     End If
                     If liwiExternalUser IsNot Nothing Then
@@ -1164,11 +1164,11 @@ Public Class S2DataManager
                     Else
                         iTotalCount = iNextKey
                     End If
-                    RaiseLoggedEvent(String.Format("Downloaded {0} users", iTotalCount), Logging.LOG_TYPE.API_MESSAGE)
+                    RaiseLoggedEvent(String.Format("Downloaded {0} users", iTotalCount), Logging.LOG_TYPE.VERBOSE)
                     lXMLUserDocDeletedUsers.Add(xmlResponse)
                 Else
                     bSuccess = False
-                    RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error Retrieving Users: " & sErr, Logging.LOG_TYPE.ERROR)
                     Return False
                 End If
             End While
@@ -1191,7 +1191,7 @@ Public Class S2DataManager
         End If
 
 
-        RaiseLoggedEvent("Beginning Badges and Access Level Sync", Logging.LOG_TYPE.SYNC_START_STOP)
+        RaiseLoggedEvent("Beginning Badges and Access Level Sync", Logging.LOG_TYPE.ACTIONS)
 
         ' A new connection is opened here for the badge and membership lookups; it replaces the
         ' conn argument.
@@ -1248,7 +1248,7 @@ Public Class S2DataManager
                             ' Logs progress every 100 persons, out of the users mapped in this
                             ' partition.
                             If (iCount Mod 100 = 0) Then
-                                RaiseLoggedEvent(String.Format("Downloaded badges and access levels for {0}/{1} Users", iCount, lRet.Count), Logging.LOG_TYPE.API_MESSAGE)
+                                RaiseLoggedEvent(String.Format("Downloaded badges and access levels for {0}/{1} Users", iCount, lRet.Count), Logging.LOG_TYPE.VERBOSE)
                             End If
                         End If
                     Next
@@ -1314,7 +1314,7 @@ Public Class S2DataManager
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving Readers: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving Readers: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End While
@@ -1339,14 +1339,14 @@ Public Class S2DataManager
             If xmlResponse Is Nothing Then
                 bSuccess = False
             Else
-                RaiseLoggedEvent("Received Response from XML Group Command", Logging.LOG_TYPE.DB_DATA)
+                RaiseLoggedEvent("Received Response from XML Group Command", Logging.LOG_TYPE.DATABASE)
             End If
 
             If bSuccess AndAlso ErrorCheckAndGetSession(xmlResponse, sErr) <> "" Then
-                RaiseLoggedEvent("Group Response has no Errors", Logging.LOG_TYPE.DB_DATA)
+                RaiseLoggedEvent("Group Response has no Errors", Logging.LOG_TYPE.DATABASE)
                 Dim xmlGroups As XmlNodeList = xmlResponse.GetElementsByTagName("ACCESSLEVEL")
                 If xmlGroups IsNot Nothing AndAlso xmlGroups.Count > 0 Then
-                    RaiseLoggedEvent("Group response Node list count: " & CType(xmlGroups.Count, String), Logging.LOG_TYPE.DB_DATA)
+                    RaiseLoggedEvent("Group response Node list count: " & CType(xmlGroups.Count, String), Logging.LOG_TYPE.DATABASE)
                     For Each xmlElGroup As XmlElement In xmlGroups
                         Dim iALG As Integer = -1
                         ' The inner text must parse as a positive key. Anything else, including
@@ -1362,10 +1362,10 @@ Public Class S2DataManager
                                 bSuccess = False
                             End If
                             If bSuccess AndAlso ErrorCheckAndGetSession(xmlALGResponse, sErr) <> "" Then
-                                RaiseLoggedEvent("Individual Group Get success" & CType(xmlGroups.Count, String), Logging.LOG_TYPE.DB_DATA)
+                                RaiseLoggedEvent("Individual Group Get success" & CType(xmlGroups.Count, String), Logging.LOG_TYPE.DATABASE)
                                 Dim xmlDetails As XmlNodeList = xmlALGResponse.GetElementsByTagName("DETAILS")
                                 If xmlDetails IsNot Nothing AndAlso xmlDetails.Count > 0 Then
-                                    RaiseLoggedEvent("Individual Group Node List Count: " & CType(xmlDetails.Count, String), Logging.LOG_TYPE.DB_DATA)
+                                    RaiseLoggedEvent("Individual Group Node List Count: " & CType(xmlDetails.Count, String), Logging.LOG_TYPE.DATABASE)
                                     For Each xmlEl As XmlElement In xmlDetails
                                         ' Every DETAILS row becomes its own record with the level
                                         ' key as external_id. One level can therefore give several
@@ -1378,21 +1378,21 @@ Public Class S2DataManager
                                 End If
                             Else
                                 bSuccess = False
-                                RaiseLoggedEvent("Error Retrieving AccessLevels: " & sErr, Logging.LOG_TYPE.ERR)
+                                RaiseLoggedEvent("Error Retrieving AccessLevels: " & sErr, Logging.LOG_TYPE.ERROR)
                             End If
                         End If
                     Next
                 End If
                 Dim nlNextKey As XmlNodeList = xmlResponse.GetElementsByTagName("NEXTKEY")
                 If nlNextKey IsNot Nothing AndAlso nlNextKey.Count > 0 Then
-                    RaiseLoggedEvent("Hit Next Key", Logging.LOG_TYPE.DB_DATA)
+                    RaiseLoggedEvent("Hit Next Key", Logging.LOG_TYPE.DATABASE)
                     Integer.TryParse(nlNextKey(0).InnerText, iNexKey)
                 Else
                     iNexKey = -1
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving Groups: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving Groups: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End While
@@ -1441,7 +1441,7 @@ Public Class S2DataManager
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving TimeSpecs: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving TimeSpecs: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End While
@@ -1465,7 +1465,7 @@ Public Class S2DataManager
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving TimeSpecs: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving TimeSpecs: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End While
@@ -1589,7 +1589,7 @@ Public Class S2DataManager
                 Else
                     ' One failing group makes the result False, but the remaining groups are still
                     ' expanded.
-                    RaiseLoggedEvent("Failed to get Access Level Group: " & CType(iAccessLevelGroup, String) & " " & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to get Access Level Group: " & CType(iAccessLevelGroup, String) & " " & sErr, Logging.LOG_TYPE.ERROR)
                     bSuccess = False
                 End If
             Next
@@ -1636,7 +1636,7 @@ Public Class S2DataManager
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Retrieving Occupancy Data: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving Occupancy Data: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
         End While
@@ -1664,7 +1664,7 @@ Public Class S2DataManager
             End If
         Else
             bSuccess = False
-            RaiseLoggedEvent("Error checking API version: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error checking API version: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return sVersion
     End Function
@@ -1686,7 +1686,7 @@ Public Class S2DataManager
             bSuccess = True
         Else
             bSuccess = False
-            RaiseLoggedEvent("Error Switching Partition: " & sPartitionID & " : " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Switching Partition: " & sPartitionID & " : " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bSuccess
     End Function
@@ -1720,7 +1720,7 @@ Public Class S2DataManager
             End If
 
             If Not bSuccess Then
-                RaiseLoggedEvent("Error Retrieving " & sXPETableName & ": " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving " & sXPETableName & ": " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
 
@@ -1765,7 +1765,7 @@ Public Class S2DataManager
                 End If
             End If
             If Not bSuccess Then
-                RaiseLoggedEvent("Error Retrieving reader groups:" & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Retrieving reader groups:" & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
             Dim xmlGroupReaders As XmlNodeList = xmlResponse.GetElementsByTagName("READERGROUP")
@@ -2019,7 +2019,7 @@ Public Class S2DataManager
                     End If
                 End If
                 If Not bSuccess Then
-                    RaiseLoggedEvent("Failed to log in: " & sErr, Logging.LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to log in: " & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             Catch ex As Exception
                 sErr = GetExceptionText(ex)
@@ -2116,7 +2116,7 @@ Public Class S2DataManager
                            WHERE d.deleted_at IS NULL AND r.deleted_at IS NULL AND rIN.deleted_at IS NULL
                            AND rOUT.deleted_at IS NULL AND r.id = " & obj.reader_id
         End If
-        RaiseLoggedEvent("DB Query: " & sSQL, Logging.LOG_TYPE.DB_DATA)
+        RaiseLoggedEvent("DB Query: " & sSQL, Logging.LOG_TYPE.DATABASE)
         Dim dr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
         If dr Is Nothing Then
             Return CType(-2, ACTIVITY_RESULT) 'DATABASE ERROR
@@ -2331,7 +2331,7 @@ Public Class S2DataManager
         If bSuccess Then
             bSuccess = MyBase.SendXPressEntryActivitiesToDM(m_sActivitySendSession)
         Else
-            RaiseLoggedEvent("Error on Login in SendXPressEntryActivitiesToDM: " & sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error on Login in SendXPressEntryActivitiesToDM: " & sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bSuccess
     End Function
@@ -2465,7 +2465,7 @@ Public Class S2DataManager
             xmlDoc.AppendChild(xmlCommandTop)
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to create XML Command: " & GetExceptionText(ex) & vbNewLine & "Command: " & sCommandName, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to create XML Command: " & GetExceptionText(ex) & vbNewLine & "Command: " & sCommandName, Logging.LOG_TYPE.ERROR)
         End Try
         Return xmlDoc
     End Function
@@ -2528,7 +2528,7 @@ Public Class S2DataManager
                 If xmlDoc.GetElementsByTagName("PASSWORD").Count > 0 Then
                     sLogRequest = "(login request not logged)"
                 End If
-                RaiseLoggedEvent("Path: " & sFullPath & vbNewLine & "Request: " & sLogRequest & vbNewLine & "Response: " & sRet, Logging.LOG_TYPE.DB_DATA)
+                RaiseLoggedEvent("Path: " & sFullPath & vbNewLine & "Request: " & sLogRequest & vbNewLine & "Response: " & sRet, Logging.LOG_TYPE.DATABASE)
                 If sRet.Length = 0 Then
                     sErr = "No Reponse from Server"
                 Else
@@ -2553,7 +2553,7 @@ Public Class S2DataManager
                         End If
                     End If
                 End If
-                RaiseLoggedEvent(sErrMsg, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErrMsg, Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
             ' Appended after a space, so any message set earlier is kept.
@@ -2918,7 +2918,7 @@ Public Class S2DataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Map Group: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Map Group: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
         Return lRet
     End Function
@@ -2940,7 +2940,7 @@ Public Class S2DataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Map Group: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Map Group: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
         Return lRet
     End Function
@@ -3126,7 +3126,7 @@ Public Class S2DataManager
                     Next
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to set Custom field for user: " & CType(u.id, String) & ". " & sCurrentCustomField & " field may not exist. Please Check AMAG database view columns to verify that field exists", Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to set Custom field for user: " & CType(u.id, String) & ". " & sCurrentCustomField & " field may not exist. Please Check AMAG database view columns to verify that field exists", Logging.LOG_TYPE.ERROR)
             End Try
             u.htCustomFields = hsh
         End If
@@ -3218,7 +3218,7 @@ Public Class S2DataManager
             Catch ex As Exception
                 RaiseLoggedEvent("Failed to save image to database: " & ex.Message & vbNewLine &
                                  "S2 User ID- " & sExternalUserId & vbNewLine &
-                                 "Picture data- " & sPic, Logging.LOG_TYPE.ERR)
+                                 "Picture data- " & sPic, Logging.LOG_TYPE.ERROR)
                 pic = Nothing
             End Try
         End If
@@ -3275,7 +3275,7 @@ Public Class S2DataManager
 
             Integer.TryParse(xmlActivity("LOGID").InnerText, iLastLogID)
             If ad.zone_end_id < 1 Then
-                RaiseLoggedEvent("Event id " & iLastLogID & " thrown out.  End zone not mapped", Logging.LOG_TYPE.API_MESSAGE)
+                RaiseLoggedEvent("Event id " & iLastLogID & " thrown out.  End zone not mapped", Logging.LOG_TYPE.VERBOSE)
                 Return Nothing
             End If
         End If
@@ -3316,7 +3316,7 @@ Public Class S2DataManager
                 End If
             End If
             If ad.current_zone_id < 1 Then
-                RaiseLoggedEvent("Event id " & iLastLogID & " thrown out.  End zone not mapped", Logging.LOG_TYPE.API_MESSAGE)
+                RaiseLoggedEvent("Event id " & iLastLogID & " thrown out.  End zone not mapped", Logging.LOG_TYPE.VERBOSE)
                 Return Nothing
             End If
         End If
@@ -3377,7 +3377,7 @@ Public Class S2DataManager
             vBuf = HTTPGetRelative("/random", sFreedomIP, iFreedomPort, m_iPostWiegandTimeout)
             ' we expect a response like: 'abcdefdf
             '  (no 'r=' of 'random=' ... JUST THE RANDOM BYTES)
-            RaiseLoggedEvent("Response: " & vBuf, Logging.LOG_TYPE.DB_DATA)
+            RaiseLoggedEvent("Response: " & vBuf, Logging.LOG_TYPE.DATABASE)
             If InStr(vBuf, "Error") > 0 Then
                 sRandomNumber = "0"
             Else
@@ -3391,7 +3391,7 @@ Public Class S2DataManager
             ' Note: One exception is "The operation has timed out" If so, we need to let it go with a failure. Exhibits behavior of unattained end event. or rouge badge #.
 
             ' handle some basic error messages, just so we can pass that info up to the user at the DM level
-            RaiseLoggedEvent("Exception: " & ex.Message, Logging.LOG_TYPE.DB_DATA)
+            RaiseLoggedEvent("Exception: " & ex.Message, Logging.LOG_TYPE.DATABASE)
 
         End Try
         Return bReturn
@@ -3428,14 +3428,14 @@ Public Class S2DataManager
         sEncrypted = EncryptDataString(sPostData, sFreedomKey)
         If sEncrypted = "" Then
             sResponse = "Failed to encrypt data."
-            RaiseLoggedEvent(sResponse, Logging.LOG_TYPE.DB_DATA)
+            RaiseLoggedEvent(sResponse, Logging.LOG_TYPE.DATABASE)
             iResp = FreedomResponse.ENCRYPTION_ERROR
             Return iResp
         End If
-        RaiseLoggedEvent("Decrypted: " & DecryptDataString(sEncrypted, sFreedomKey), Logging.LOG_TYPE.DB_DATA)
+        RaiseLoggedEvent("Decrypted: " & DecryptDataString(sEncrypted, sFreedomKey), Logging.LOG_TYPE.DATABASE)
 
         ' prefix the encrypted string with 'auth', which the remote device uses to known it is an encrypted string
-        RaiseLoggedEvent("Encrypted Wiegand data:" & vbNewLine & sEncrypted, Logging.LOG_TYPE.DB_DATA)
+        RaiseLoggedEvent("Encrypted Wiegand data:" & vbNewLine & sEncrypted, Logging.LOG_TYPE.DATABASE)
 
         sPostData = "auth=" & sEncrypted
 
@@ -3573,7 +3573,7 @@ Public Class S2DataManager
         iResult = PostWiegand(sResp, sFreedomKey, sFreedomIp, iFreedomPort, sDirection, sHexData)
         '-------------------
         If iResult = FreedomResponse.SUCCESS Then
-            RaiseLoggedEvent("Full Response " & sResp, Logging.LOG_TYPE.DB_DATA)
+            RaiseLoggedEvent("Full Response " & sResp, Logging.LOG_TYPE.DATABASE)
             If bFreedomRelaySense Then
                 If sResp.Contains("relay=1,") Then
                     bAccessGrantedFromPush = True
@@ -3590,7 +3590,7 @@ Public Class S2DataManager
                 End If
             End If
             If bAccessGrantedFromPush <> bAccessGranted Then
-                RaiseLoggedEvent("Handheld Result does not match Panel result. Handheld=" & bAccessGranted.ToString & " Panel=" & bAccessGrantedFromPush.ToString, Logging.LOG_TYPE.SYNC_START_STOP)
+                RaiseLoggedEvent("Handheld Result does not match Panel result. Handheld=" & bAccessGranted.ToString & " Panel=" & bAccessGrantedFromPush.ToString, Logging.LOG_TYPE.ACTIONS)
             End If
             bSuccess = modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_SEND_SUCCESS_PARSING_SUPPORTED
         ElseIf iResult = FreedomResponse.TIMEOUT_ERROR Then

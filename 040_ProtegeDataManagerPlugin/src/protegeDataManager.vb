@@ -219,17 +219,17 @@ Public Class protegeDataManager
             bRet = ServiceInstance().GetVersion(lg, sVersion, lErrorCode, sErrorXML)
 
             If bRet Then
-                RaiseLoggedEvent("Protege Version:  " & sVersion, LOG_TYPE.INFO)
+                RaiseLoggedEvent("Protege Version:  " & sVersion, LOG_TYPE.INFORMATION)
             Else
                 If lErrorCode <> -1 Then
                     sErrorXML = sErrorXML & vbNewLine & "Error Text= " & GetErrorTextFromCode(lErrorCode)
                 End If
-                RaiseLoggedEvent("Failed to log on.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to log on.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
 
@@ -364,7 +364,7 @@ Public Class protegeDataManager
     ''' the status check or the pull fails.
     ''' </summary>
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Occupancy Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Dim sErrorXML As String = ""
         If m_bPullOccupancy Then
             Dim bStatusOK As Boolean = GetStatus(sErrorXML)
@@ -374,7 +374,7 @@ Public Class protegeDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return True
     End Function
 
@@ -383,7 +383,7 @@ Public Class protegeDataManager
     ''' True regardless of outcome.
     ''' </summary>
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
-        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         Dim sErrorXML As String = ""
 
@@ -396,7 +396,7 @@ Public Class protegeDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return True
     End Function
 
@@ -407,7 +407,7 @@ Public Class protegeDataManager
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
         Dim sErrorXML As String = ""
         Dim bStatusOK As Boolean = True
-        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         bStatusOK = GetStatus(sErrorXML)
 
@@ -442,14 +442,14 @@ Public Class protegeDataManager
         End If
 
 
-        RaiseLoggedEvent("Partial Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Partial Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return bStatusOK
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim sErrorXML As String = ""
         Dim bStatusOK As Boolean = False
-        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Begin: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
 
         bStatusOK = GetStatus(sErrorXML)
         Dim logon As Logon = CreateLogon()
@@ -479,7 +479,7 @@ Public Class protegeDataManager
         End If
 
 
-        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFO)
+        RaiseLoggedEvent("Full Table Update Finish: " & Now.ToLongTimeString, LOG_TYPE.INFORMATION)
         Return bStatusOK
     End Function
 
@@ -548,7 +548,7 @@ Public Class protegeDataManager
                             Dim bRecordStatus As Boolean = False
 
                             If iNum Mod 100 = 0 Then
-                                RaiseLoggedEvent("Pulled " & iNum & "/" & deviceNames.RecordData.Length & " " & TableID.ToString, LOG_TYPE.INFO)
+                                RaiseLoggedEvent("Pulled " & iNum & "/" & deviceNames.RecordData.Length & " " & TableID.ToString, LOG_TYPE.INFORMATION)
                             End If
                             iNum = iNum + 1
 
@@ -565,27 +565,27 @@ Public Class protegeDataManager
                                 If Not xEl Is Nothing Then
                                     htData(device.ID) = xEl
                                     If m_bDebugPrintXML Then
-                                        RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR_MSG)
+                                        RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR)
                                     End If
                                 End If
                             Else
                                 'Try again, sometimes deleted events have failed in the past
                                 Threading.Thread.Sleep(50)
                                 RaiseLoggedEvent("Attempt 1, trying again: Failed to find record. Table- " & sTableName & ". External ID- " & device.ID &
-                                                 vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.DEBUG_INFO)
+                                                 vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.DEBUG)
                                 bRecordStatus = ServiceInstance().GetRecord(logon, TableID, iSiteID, device.ID, sRecord, lErr, sErrorXML)
                                 If bRecordStatus Then
                                     Dim xEl As XElement = XElement.Parse(sRecord)
                                     If Not xEl Is Nothing Then
                                         htData(device.ID) = xEl
                                         If m_bDebugPrintXML Then
-                                            RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR_MSG)
+                                            RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR)
                                         End If
                                     End If
                                 Else
                                     'Failed for a second time
                                     RaiseLoggedEvent("Failed to find record after 2 attempts. Table- " & sTableName & ". External ID- " & device.ID &
-                                                     vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.ERR)
+                                                     vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.ERROR)
                                 End If
                                 'End if did not return a record the second try  
                             End If
@@ -597,7 +597,7 @@ Public Class protegeDataManager
                         Next
                     Catch ex As Exception
                         bRet = False
-                        RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
                     End Try
                 End If
             Else
@@ -634,16 +634,16 @@ Public Class protegeDataManager
                 'Success
                 Dim iTotal As Integer = devices.RecordData.Length
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " " & sTableName, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " " & sTableName, LOG_TYPE.DEBUG)
             Else
                 'Fail
 
-                RaiseLoggedEvent("Failed to download " & sTableName & ".  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML & vbNewLine & "Error Code Text= " & GetErrorTextFromCode(lErrorCode), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to download " & sTableName & ".  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML & vbNewLine & "Error Code Text= " & GetErrorTextFromCode(lErrorCode), LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return devices
@@ -681,18 +681,18 @@ Public Class protegeDataManager
 
                 Dim iTotal As Integer = deviceNames.RecordData.Length
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " " & sTableName, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " " & sTableName, LOG_TYPE.DEBUG)
             Else
                 'Fail
 
-                RaiseLoggedEvent("Failed to download " & sTableName & ".  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML & vbNewLine & "Error Code Text= " & GetErrorTextFromCode(lErrorCode), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to download " & sTableName & ".  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML & vbNewLine & "Error Code Text= " & GetErrorTextFromCode(lErrorCode), LOG_TYPE.ERROR)
                 ' A failed listing stops paging for the caller.
                 bMoreData = False
             End If
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return deviceNames
@@ -732,7 +732,7 @@ Public Class protegeDataManager
                                 Dim bRecordStatus As Boolean = False
 
                                 If iNum Mod 100 = 0 Then
-                                    RaiseLoggedEvent("Pulled " & iNum & "/" & deviceNames.RecordData.Length & " " & TableID.ToString, LOG_TYPE.INFO)
+                                    RaiseLoggedEvent("Pulled " & iNum & "/" & deviceNames.RecordData.Length & " " & TableID.ToString, LOG_TYPE.INFORMATION)
                                 End If
                                 iNum += 1
 
@@ -752,7 +752,7 @@ Public Class protegeDataManager
                                         End If
                                         htData(device.ID) = xEl
                                         If m_bDebugPrintXML Then
-                                            RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR_MSG)
+                                            RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR)
                                         End If
                                     End If
                                 Else
@@ -760,7 +760,7 @@ Public Class protegeDataManager
                                     Threading.Thread.Sleep(100)
                                     ' Same single retry as FindDataFromProtege, after 100 ms.
                                     RaiseLoggedEvent("Attempt 1, trying again: Failed to get record. Table- " & sTableName & ". External ID- " & device.ID &
-                                                 vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.DEBUG_INFO)
+                                                 vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.DEBUG)
                                     bRecordStatus = ServiceInstance().GetRecord(logon, TableID, iSiteID, device.ID, sRecord, lErr, sErrorXML)
                                     If bRecordStatus Then
                                         Dim xEl As XElement = XElement.Parse(sRecord)
@@ -770,13 +770,13 @@ Public Class protegeDataManager
                                             End If
                                             htData(device.ID) = xEl
                                             If m_bDebugPrintXML Then
-                                                RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR_MSG)
+                                                RaiseLoggedEvent("Full XML DOWNLOAD: " & vbNewLine & sRecord, LOG_TYPE.ERROR)
                                             End If
                                         End If
                                     Else
                                         'Failed for a second time
                                         RaiseLoggedEvent("Failed to get record after 2 attempts. Table- " & sTableName & ". External ID- " & device.ID &
-                                                         vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.ERR)
+                                                         vbNewLine & "Error- " & sErrorXML & ". Error Code text- " & GetErrorTextFromCode(lErr), LOG_TYPE.ERROR)
                                     End If
                                     'End if did not return a record the second try  
                                 End If
@@ -788,7 +788,7 @@ Public Class protegeDataManager
                             Next
                         Catch ex As Exception
                             bRet = False
-                            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
                         End Try
                     End If
                 Else
@@ -816,15 +816,15 @@ Public Class protegeDataManager
             If bRet Then
                 'Success
 
-                RaiseLoggedEvent("Downloaded picture", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded picture", LOG_TYPE.DEBUG)
             Else
                 'Fail
 
-                RaiseLoggedEvent("Failed to download picture.  Error Code: " & lErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to download picture.  Error Code: " & lErr, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return imageRet
@@ -920,19 +920,19 @@ Public Class protegeDataManager
                 Dim iTotal As Integer = deviceNames.RecordData.Length
 
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " Users", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " Users", LOG_TYPE.DEBUG)
             Else
                 'Fail
                 If lErrorCode <> -1 Then
                     sErrorXML = sErrorXML & vbNewLine & "Error Text= " & GetErrorTextFromCode(lErrorCode)
                 End If
                 sErr = "Failed to download users.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             sErr = "Failed to download users.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML
-            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Gettings Status: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return deviceNames
@@ -969,19 +969,19 @@ Public Class protegeDataManager
                 Dim iTotal As Integer = deviceNames.RecordData.Length
 
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG)
             Else
                 'Fail
                 If lErrorCode <> -1 Then
                     sErrorXML = sErrorXML & vbNewLine & "Error Text= " & GetErrorTextFromCode(lErrorCode)
                 End If
                 sErr = "Failed to download users.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             sErr = "Error Gettings Status: " & ex.Message
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         End Try
 
         Return deviceNames
@@ -1016,19 +1016,19 @@ Public Class protegeDataManager
                 Dim iTotal As Integer = deviceNames.RecordData.Length
 
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG)
             Else
                 'Fail
                 If lErrorCode <> -1 Then
                     sErrorXML = sErrorXML & vbNewLine & "Error Text= " & GetErrorTextFromCode(lErrorCode)
                 End If
                 sErr = "Failed to download users.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             sErr = "Error Gettings Status: " & ex.Message
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         End Try
 
         Return deviceNames
@@ -1062,7 +1062,7 @@ Public Class protegeDataManager
                 iRequestTimeout = report.Key
                 bRet = ServiceInstance().GetLatestEvents(logon, sXMLFilter, lRecordGroupTable, iRequestTimeout, iNumRecords, iRequestCounter, iLastEventID, sLastEventID, sEventDataXML, sErrorXML, lTotalRecords, lNumRecords, lStartRecordID, lError)
                 If Not bRet Then
-                    RaiseLoggedEvent("Failed to get Latest Events with Error Code: " & lError & ". Report ID: " & iRequestTimeout, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to get Latest Events with Error Code: " & lError & ". Report ID: " & iRequestTimeout, LOG_TYPE.ERROR)
                 Else
                     htData = New Hashtable
 
@@ -1081,7 +1081,7 @@ Public Class protegeDataManager
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to get Latest Events: " & ex.Message, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get Latest Events: " & ex.Message, LOG_TYPE.ERROR)
             End Try
 
         Next
@@ -1116,19 +1116,19 @@ Public Class protegeDataManager
                 Dim iTotal As Integer = deviceNames.RecordData.Length
 
 
-                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Downloaded " & iTotal & " Record Groups", LOG_TYPE.DEBUG)
             Else
                 'Fail
                 If lErrorCode <> -1 Then
                     sErrorXML = sErrorXML & vbNewLine & "Error Text= " & GetErrorTextFromCode(lErrorCode)
                 End If
                 sErr = "Failed to download users.  Error Code: " & lErrorCode & vbNewLine & "Error XML: " & sErrorXML
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             sErr = "Error Gettings Status: " & ex.Message
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         End Try
 
         Return deviceNames
@@ -1287,11 +1287,11 @@ Public Class protegeDataManager
 
         'Access Levels Classes to XElements, these create a readers 
         If m_bDebugPrintXML Then
-            RaiseLoggedEvent("Entered Groups Readers. Group ID- " & iGroupID, LOG_TYPE.ERROR_MSG)
+            RaiseLoggedEvent("Entered Groups Readers. Group ID- " & iGroupID, LOG_TYPE.ERROR)
             If Not htDoorGroup Is Nothing Then
-                RaiseLoggedEvent("Door Group Hash is not nothing.  Count= " & htDoorGroup.Count, LOG_TYPE.ERROR_MSG)
+                RaiseLoggedEvent("Door Group Hash is not nothing.  Count= " & htDoorGroup.Count, LOG_TYPE.ERROR)
             Else
-                RaiseLoggedEvent("Door Group Hash is nothing", LOG_TYPE.ERROR_MSG)
+                RaiseLoggedEvent("Door Group Hash is nothing", LOG_TYPE.ERROR)
             End If
         End If
 
@@ -1299,7 +1299,7 @@ Public Class protegeDataManager
         Dim sErr As String = ""
         If Not xEl Is Nothing Then
             If m_bDebugPrintXML Then
-                RaiseLoggedEvent("Groups readers, Element exists", LOG_TYPE.ERROR_MSG)
+                RaiseLoggedEvent("Groups readers, Element exists", LOG_TYPE.ERROR)
             End If
 
             'Enumerate XElements Here
@@ -1310,7 +1310,7 @@ Public Class protegeDataManager
             ' example 4_17.
             If bIncludeAllReaders Then
                 If m_bDebugPrintXML Then
-                    RaiseLoggedEvent("Groups readers- is all doors", LOG_TYPE.ERROR_MSG)
+                    RaiseLoggedEvent("Groups readers- is all doors", LOG_TYPE.ERROR)
                 End If
                 Dim sSQL As String = "SELECT id FROM readers WHERE external_id IS NOT NULL AND deleted_at IS NULL"
                 Dim dtData As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
@@ -1332,7 +1332,7 @@ Public Class protegeDataManager
                 End If
             Else
                 If m_bDebugPrintXML Then
-                    RaiseLoggedEvent("Groups readers- individual doors", LOG_TYPE.ERROR_MSG)
+                    RaiseLoggedEvent("Groups readers- individual doors", LOG_TYPE.ERROR)
                 End If
 
                 'Access Level -> Doors Class (XElement)
@@ -1343,7 +1343,7 @@ Public Class protegeDataManager
                     Dim explicitReaderData As IEnumerable(Of XElement) = explicitReaders(0).Descendants("AccessLevelDoorGroupDataData")
                     If Not explicitReaderData Is Nothing AndAlso explicitReaderData.Count > 0 Then
                         If m_bDebugPrintXML Then
-                            RaiseLoggedEvent("Groups readers- Found " & explicitReaderData.Count & " doors", LOG_TYPE.ERROR_MSG)
+                            RaiseLoggedEvent("Groups readers- Found " & explicitReaderData.Count & " doors", LOG_TYPE.ERROR)
                         End If
                         ' Each explicitly listed door resolves through the local doors table to
                         ' its entry and exit reader IDs. Doors not found locally are skipped.
@@ -1418,7 +1418,7 @@ Public Class protegeDataManager
                     Dim allReaderData As IEnumerable(Of XElement) = allReaders(0).Descendants("AccessLevelDoorGroupGroupDataData")
                     If Not allReaderData Is Nothing AndAlso allReaderData.Count > 0 Then
                         If m_bDebugPrintXML Then
-                            RaiseLoggedEvent("Groups readers- Found " & allReaderData.Count & " Access Level Group Doors", LOG_TYPE.ERROR_MSG)
+                            RaiseLoggedEvent("Groups readers- Found " & allReaderData.Count & " Access Level Group Doors", LOG_TYPE.ERROR)
                         End If
 
                         For Each xAccessLevel As XElement In allReaderData
@@ -1432,7 +1432,7 @@ Public Class protegeDataManager
 
                                 If Not lDoorIDs Is Nothing Then
                                     If m_bDebugPrintXML Then
-                                        RaiseLoggedEvent("Groups readers- Found " & lDoorIDs.Count & " Doors In Access Level Doors in Access Level", LOG_TYPE.ERROR_MSG)
+                                        RaiseLoggedEvent("Groups readers- Found " & lDoorIDs.Count & " Doors In Access Level Doors in Access Level", LOG_TYPE.ERROR)
                                     End If
 
                                     For Each DoorSchedule As KeyValuePair(Of Integer, Integer) In lDoorIDs
@@ -1510,13 +1510,13 @@ Public Class protegeDataManager
                                     Next
 
                                     If m_bDebugPrintXML Then
-                                        RaiseLoggedEvent("Groups readers- Completed Access Level Doors in Access Level", LOG_TYPE.ERROR_MSG)
+                                        RaiseLoggedEvent("Groups readers- Completed Access Level Doors in Access Level", LOG_TYPE.ERROR)
                                     End If
                                 End If
                             End If
                         Next
                         If m_bDebugPrintXML Then
-                            RaiseLoggedEvent("Groups readers- Completed ALL Access Level Doors data", LOG_TYPE.ERROR_MSG)
+                            RaiseLoggedEvent("Groups readers- Completed ALL Access Level Doors data", LOG_TYPE.ERROR)
                         End If
                     End If
                 End If
@@ -1914,7 +1914,7 @@ Public Class protegeDataManager
                 eventData = New cEventData(xEl)
             Catch ex As Exception
                 If ex.Message.Contains(INVALID_TIMESTAMP_ERROR_MSG) Then
-                    RaiseLoggedEvent("Failed to parse event data. " & ex.Message, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to parse event data. " & ex.Message, LOG_TYPE.ERROR)
                 End If
                 Return Nothing
             End Try
@@ -2004,15 +2004,15 @@ Public Class protegeDataManager
                     End If
 
                 Else
-                    RaiseLoggedEvent("Door not found. External Door ID: " & eventData.sDoorID, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Door not found. External Door ID: " & eventData.sDoorID, LOG_TYPE.ERROR)
                     Return Nothing
                 End If
             Else
-                RaiseLoggedEvent("User not found. External User ID: " & eventData.sUserID, LOG_TYPE.ERR)
+                RaiseLoggedEvent("User not found. External User ID: " & eventData.sUserID, LOG_TYPE.ERROR)
                 Return Nothing
             End If
         Else
-            RaiseLoggedEvent("Empty XML Provided", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Empty XML Provided", LOG_TYPE.ERROR)
         End If
 
         Return ba
@@ -2094,7 +2094,7 @@ Public Class protegeDataManager
                 eventData = New cEventData(xEl)
             Catch ex As Exception
                 If ex.Message.Contains(INVALID_TIMESTAMP_ERROR_MSG) Then
-                    RaiseLoggedEvent("Failed to parse event data. " & ex.Message, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to parse event data. " & ex.Message, LOG_TYPE.ERROR)
                 End If
                 Return Nothing
             End Try
@@ -2151,12 +2151,12 @@ Public Class protegeDataManager
                     uiz.last_seen_reader_id = modGeneral.NullToInteger(dtDoor.Rows(0).Item("reader_exit_id"), -1)
                 End If
             Else
-                RaiseLoggedEvent("Door not found. External Door ID: " & eventData.sDoorID, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Door not found. External Door ID: " & eventData.sDoorID, LOG_TYPE.ERROR)
                 Return Nothing
             End If
 
         Else
-            RaiseLoggedEvent("Empty XML Provided", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Empty XML Provided", LOG_TYPE.ERROR)
         End If
 
         Return uiz
@@ -2290,7 +2290,7 @@ Public Class protegeDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -2399,7 +2399,7 @@ Public Class protegeDataManager
                     Next
                 Catch ex As Exception
                     bRet = False
-                    RaiseLoggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.ERROR)
                 Finally
                     If Not conn Is Nothing Then
                         If conn.State = ConnectionState.Open Then
@@ -2583,7 +2583,7 @@ Public Class protegeDataManager
                         ' An exception ends the access-level paging. bRet is then False, so no
                         ' deletion runs for any of the group tables.
                         bRet = False
-                        RaiseLoggedEvent("Failed to update Groups: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to update Groups: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                         Exit While
                     Finally
                         If Not conn Is Nothing Then
@@ -2707,7 +2707,7 @@ Public Class protegeDataManager
                         End If
                     Catch ex As Exception
                         bRet = False
-                        RaiseLoggedEvent("Failed to update Groups: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to update Groups: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                         Exit While
                     Finally
                         If Not conn Is Nothing Then
@@ -2870,7 +2870,7 @@ Public Class protegeDataManager
                         Next
                     Catch ex As Exception
                         bRet = False
-                        RaiseLoggedEvent("Failed to update Badges and Groups Users: " & ex.Message, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to update Badges and Groups Users: " & ex.Message, LOG_TYPE.ERROR)
                     Finally
                         If Not conn Is Nothing Then
                             If conn.State = ConnectionState.Open Then
@@ -3105,7 +3105,7 @@ Public Class protegeDataManager
                         Next
                     Catch ex As Exception
                         bRet = False
-                        RaiseLoggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to update readers: " & ex.Message, LOG_TYPE.ERROR)
                     Finally
                         If Not conn Is Nothing Then
                             If conn.State = ConnectionState.Open Then
@@ -3319,7 +3319,7 @@ Public Class protegeDataManager
             Dim sEventXML As String = BuildXMLString(sDoorName, obj.timestamp.ToLocalTime, iCode, sUserID, sUserName, sDoor, sReaderName, sGroupID, sGroupName, ictrlID)
 
             If m_bDebugPrintXML Then
-                RaiseLoggedEvent("Adding Activity. Site ID=" & ictrlID & ": " & vbNewLine & sEventXML, LOG_TYPE.ERROR_MSG)
+                RaiseLoggedEvent("Adding Activity. Site ID=" & ictrlID & ": " & vbNewLine & sEventXML, LOG_TYPE.ERROR)
             End If
 
             Try
@@ -3336,7 +3336,7 @@ Public Class protegeDataManager
                 sErr = "Failed to Add Event: " & sErr & vbNewLine & "Error Code: " & GetErrorTextFromCode(iErrorCode)
             Else
                 arRet = modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS
-                RaiseLoggedEvent("Successfully added Event. New Event ID- " & iNewID, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Successfully added Event. New Event ID- " & iNewID, LOG_TYPE.DEBUG)
             End If
         End If
 
@@ -3424,7 +3424,7 @@ Public Class protegeDataManager
                                        "AND (b.external_id IS NOT NULL AND b.external_id <> '')"
 
 
-            RaiseLoggedEvent("DB Query for deleted records: " & sSQLDelete, LOG_TYPE.ERROR_MSG)
+            RaiseLoggedEvent("DB Query for deleted records: " & sSQLDelete, LOG_TYPE.ERROR)
 
             Dim hsBadges As New HashSet(Of String)
             Dim dtRecords As DataTable = g_dbConn.GetDataTableBySQL(sSQLDelete, conn, Nothing, sErr1)
@@ -3451,7 +3451,7 @@ Public Class protegeDataManager
                 Next
 
             Else
-                RaiseLoggedEvent("Failed to get deleted badges: " & sErr1, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get deleted badges: " & sErr1, LOG_TYPE.ERROR)
             End If
         End If
 
@@ -3482,7 +3482,7 @@ Public Class protegeDataManager
                                        "AND gu.deleted_at IS NULL"
 
 
-            RaiseLoggedEvent("DB Query for deleted records: " & sSQLDelete, LOG_TYPE.ERROR_MSG)
+            RaiseLoggedEvent("DB Query for deleted records: " & sSQLDelete, LOG_TYPE.ERROR)
 
             Dim hsGroupsUsers As New HashSet(Of String)
             Dim dtRecords As DataTable = g_dbConn.GetDataTableBySQL(sSQLDelete, conn, Nothing, sErr1)
@@ -3509,7 +3509,7 @@ Public Class protegeDataManager
                 Next
 
             Else
-                RaiseLoggedEvent("Failed to get deleted badges: " & sErr1, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to get deleted badges: " & sErr1, LOG_TYPE.ERROR)
             End If
         End If
 

@@ -8,7 +8,7 @@ Public Class DataManagerMessageQueueHandler
     Inherits QueuedService
 
     Private _dataManager As cBaseDataManager = Nothing
-    Sub New(messageQueueName As String, bList As Boolean, dbObject As Database, log As WriteLogDelegate, dataManager As cBaseDataManager)
+    Sub New(messageQueueName As String, bList As Boolean, dbObject As cDb, log As WriteLogDelegate, dataManager As cBaseDataManager)
         MyBase.New(messageQueueName, bList, dbObject, log, {GetType(String)})
         _dataManager = dataManager
     End Sub
@@ -53,7 +53,7 @@ Public Class DataManagerMessageQueueHandler
         ' Once appSpecific passes the configured retry count, the message is acknowledged as
         ' succeeded without processing, so it is not retried forever.
         If appSpecific > _dataManager.NumberMessageQueueRetries Then
-            _logger.Invoke("Retried this message 3 times already Done Processing", LOG_TYPE.Warning_Missing, LOG_SOURCE.DataManager)
+            _logger.Invoke("Retried this message 3 times already Done Processing", LOG_TYPE.WARNING, LOG_SOURCE.DATA_MANAGER)
             'nope ack it
             Return MessageProcessingResult.MESSAGE_SUCCEEDED
         End If

@@ -191,7 +191,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
     ''' Apart from dm_guid, each setting falls back to a default when its key is absent. After that,
     ''' table states and the UDF mapping are loaded from g_dbConn.
     ''' </summary>
-    Public Overridable Sub SetSettings(ByVal ht As System.Collections.Hashtable, ByVal dbConn As Database) Implements IDataManager.SetSettings
+    Public Overridable Sub SetSettings(ByVal ht As System.Collections.Hashtable, ByVal dbConn As cDb) Implements IDataManager.SetSettings
         Dim sErr As String
 
         g_dbConn = dbConn

@@ -28,7 +28,7 @@ Partial Public MustInherit Class cBaseDataManager
         Dim sErr As String = ""
         Dim retVal As Boolean = True
 
-        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", LOG_TYPE.LOG_SOFTWARE_EVENTS_SECONDARY)
+        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", LOG_TYPE.DEBUG)
 
         Dim conn As System.Data.Common.DbConnection = Nothing
         Dim trans As System.Data.Common.DbTransaction = Nothing
@@ -84,7 +84,7 @@ Partial Public MustInherit Class cBaseDataManager
                 End Try
 
                 If blk Is Nothing Then
-                    RaiseLoggedEvent("Error when Sending Activities: " & sErr, LOG_TYPE.LOG_ERR)
+                    RaiseLoggedEvent("Error when Sending Activities: " & sErr, LOG_TYPE.ERROR)
                     ' Finally still runs on this Return, so the transaction is rolled back and the
                     ' connection closed.
                     Return False
@@ -107,56 +107,56 @@ Partial Public MustInherit Class cBaseDataManager
                         Dim iActivityCreatedByXpeid As Integer = NullToInteger(row.Item("id"), -1)
 
                         Select Case iActivityType
-                            Case ActivityType.ALARMS
+                            Case ActivityType.ALARM_ACTIVITY
                                 If lstActivityIDsAlarm.ContainsKey(iActivityid) Then
                                     lstActivityIDsAlarm.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsAlarm.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.MUSTER
+                            Case ActivityType.MUSTER_ACTIVITY
                                 If lstActivityIDsUser.ContainsKey(iActivityid) Then
                                     lstActivityIDsUser.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsUser.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.VERIFY
+                            Case ActivityType.VERIFY_ACTIVITY
                                 If lstActivityIDsVerify.ContainsKey(iActivityid) Then
                                     lstActivityIDsVerify.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsVerify.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.BADGES
+                            Case ActivityType.BADGE_ACTIVITY
                                 If lstActivityIDsBadge.ContainsKey(iActivityid) Then
                                     lstActivityIDsBadge.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsBadge.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.Users_IMG
+                            Case ActivityType.USER_ROW_UPDATE
                                 If lstActivityIDsUserImg.ContainsKey(iActivityid) Then
                                     lstActivityIDsUserImg.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsUserImg.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.Badge_IMG
+                            Case ActivityType.BADGE_ROW_UPDATE
                                 If lstActivityIDsBadgeImg.ContainsKey(iActivityid) Then
                                     lstActivityIDsBadgeImg.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsBadgeImg.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.Picture
+                            Case ActivityType.PICTURE_ROW_UPDATE
                                 If lstActivityIDsPicture.ContainsKey(iActivityid) Then
                                     lstActivityIDsPicture.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
                                     lstActivityIDsPicture.Add(iActivityid, New List(Of Integer) From {iActivityCreatedByXpeid})
                                 End If
 
-                            Case ActivityType.User_Group
+                            Case ActivityType.GROUP_USER_ROW_UPDATE
                                 If lstActivityIDsGroup.ContainsKey(iActivityid) Then
                                     lstActivityIDsGroup.Item(iActivityid).Add(iActivityCreatedByXpeid)
                                 Else
@@ -171,37 +171,37 @@ Partial Public MustInherit Class cBaseDataManager
                     ' verify follow, and badges come last because they are matched against the
                     ' muster and verify results.
                     If lstActivityIDsUserImg.Count > 0 Then
-                        LstUserImgAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.Users_IMG, lstActivityIDsUserImg, Nothing, Nothing, conn, trans)
+                        LstUserImgAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.USER_ROW_UPDATE, lstActivityIDsUserImg, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim lstGroupAct As List(Of BaseData) = Nothing
                     If lstActivityIDsGroup.Count > 0 Then
-                        lstGroupAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.User_Group, lstActivityIDsGroup, Nothing, Nothing, conn, trans)
+                        lstGroupAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.GROUP_USER_ROW_UPDATE, lstActivityIDsGroup, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim LstBadgeImgAct As List(Of BaseData) = Nothing
                     If lstActivityIDsBadgeImg.Count > 0 Then
-                        LstBadgeImgAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.Badge_IMG, lstActivityIDsBadgeImg, Nothing, Nothing, conn, trans)
+                        LstBadgeImgAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.BADGE_ROW_UPDATE, lstActivityIDsBadgeImg, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim LstPictureAct As List(Of BaseData) = Nothing
                     If lstActivityIDsPicture.Count > 0 Then
-                        LstPictureAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.Picture, lstActivityIDsPicture, Nothing, Nothing, conn, trans)
+                        LstPictureAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.PICTURE_ROW_UPDATE, lstActivityIDsPicture, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim lstAlarmAct As List(Of BaseData) = Nothing
                     If lstActivityIDsAlarm.Count > 0 Then
-                        lstAlarmAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.ALARMS, lstActivityIDsAlarm, Nothing, Nothing, conn, trans)
+                        lstAlarmAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.ALARM_ACTIVITY, lstActivityIDsAlarm, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim lstUserAct As List(Of BaseData) = Nothing
                     If lstActivityIDsUser.Count > 0 Then
-                        lstUserAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.MUSTER, lstActivityIDsUser, Nothing, Nothing, conn, trans)
+                        lstUserAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.MUSTER_ACTIVITY, lstActivityIDsUser, Nothing, Nothing, conn, trans)
                     End If
 
                     Dim lstVerifyAct As List(Of BaseData) = Nothing
                     If lstActivityIDsVerify.Count > 0 Then
-                        lstVerifyAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.VERIFY, lstActivityIDsVerify, Nothing, Nothing, conn, trans)
+                        lstVerifyAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.VERIFY_ACTIVITY, lstActivityIDsVerify, Nothing, Nothing, conn, trans)
                         'the badge activities are matched against these as well
                         For Each i In lstVerifyAct
                             lstUserAct.Add(i)
@@ -214,7 +214,7 @@ Partial Public MustInherit Class cBaseDataManager
                         ' The combined muster and verify results are passed in. A badge activity
                         ' with the same user, reader, badge number and timestamp as one of them is
                         ' not added.
-                        lstBadgeAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.BADGES, lstActivityIDsBadge, lstUserAct, Nothing, conn, trans)
+                        lstBadgeAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.BADGE_ACTIVITY, lstActivityIDsBadge, lstUserAct, Nothing, conn, trans)
                     End If
 
                     'Collect the ids of all processed rows
@@ -328,7 +328,7 @@ Partial Public MustInherit Class cBaseDataManager
 
         End While
 
-        RaiseLoggedEvent("Done with SendXPressEntryActivitiesToDM", LOG_TYPE.LOG_SOFTWARE_EVENTS_SECONDARY)
+        RaiseLoggedEvent("Done with SendXPressEntryActivitiesToDM", LOG_TYPE.DEBUG)
 
         ' False is returned only when activities to DMs are disabled or a batch query gave no rows
         ' collection.
@@ -355,7 +355,7 @@ Partial Public MustInherit Class cBaseDataManager
         End If
 
         Select Case iType
-            Case ActivityType.BADGES
+            Case ActivityType.BADGE_ACTIVITY
                 ' Badge activities that already carry an external_id are excluded, so they are not
                 ' sent again.
                 sSQL = "SELECT * from badge_activities LEFT OUTER JOIN badges on badge_activities.badge_id = badges.id " &
@@ -363,29 +363,29 @@ Partial Public MustInherit Class cBaseDataManager
                             " AND badge_activities.id IN (" & sIDList & ") " &
                             " ORDER BY badge_activities.updated_at ASC"
 
-            Case ActivityType.VERIFY
+            Case ActivityType.VERIFY_ACTIVITY
                 sSQL = "SELECT * from verify_activities " &
                 " WHERE  verify_activities.deleted_at IS NULL " &
                 " AND verify_activities.id IN (" & sIDList & ") " &
                  " ORDER BY verify_activities.updated_at ASC"
-            Case ActivityType.MUSTER
+            Case ActivityType.MUSTER_ACTIVITY
                 ' Only muster activities not yet tied to a muster and not deleted are read.
                 sSQL = "SELECT m1.*, 1 FROM muster_activities m1" &
                     " LEFT JOIN users ON users.id = m1.user_id" &
                     " WHERE m1.muster_id IS NULL" &
                     " AND m1.deleted_at IS NULL AND m1.id IN (" & sIDList & ")"
 
-            Case ActivityType.ALARMS
+            Case ActivityType.ALARM_ACTIVITY
                 sSQL = "SELECT * FROM alarm_activities" &
                     " WHERE deleted_at IS NULL" &
                  " AND id IN (" & sIDList & ") ORDER BY alarm_activities.updated_at ASC"
-            Case ActivityType.Users_IMG
+            Case ActivityType.USER_ROW_UPDATE
                 sSQL = "SELECT * FROM users WHERE id IN (" & sIDList & ")"
-            Case ActivityType.Badge_IMG
+            Case ActivityType.BADGE_ROW_UPDATE
                 sSQL = "SELECT * FROM badges WHERE id IN (" & sIDList & ")"
-            Case ActivityType.Picture
+            Case ActivityType.PICTURE_ROW_UPDATE
                 sSQL = "SELECT * FROM pictures WHERE id IN (" & sIDList & ")"
-            Case ActivityType.User_Group
+            Case ActivityType.GROUP_USER_ROW_UPDATE
                 sSQL = "SELECT * FROM groups_users WHERE id IN (" & sIDList & ")"
         End Select
 
@@ -394,7 +394,7 @@ Partial Public MustInherit Class cBaseDataManager
         Dim lstDataErrActivities As New List(Of BaseData)
         Dim bHaveTypeOfRecordNotFound As Boolean = False
 
-        RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.DEBUG)
         Try
             'Get the activities
             blk = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
@@ -421,27 +421,27 @@ Partial Public MustInherit Class cBaseDataManager
 
                     'Get the data objects
                     Select Case iType
-                        Case ActivityType.BADGES
+                        Case ActivityType.BADGE_ACTIVITY
                             act = New BadgeActivityData(row)
-                        Case ActivityType.MUSTER
+                        Case ActivityType.MUSTER_ACTIVITY
                             act = New MusterActivityData(row)
-                        Case ActivityType.VERIFY
+                        Case ActivityType.VERIFY_ACTIVITY
                             act = New VerifyActivityData(row)
-                        Case ActivityType.ALARMS
+                        Case ActivityType.ALARM_ACTIVITY
                             act = New AlarmActivityData(row)
-                        Case ActivityType.Users_IMG
+                        Case ActivityType.USER_ROW_UPDATE
                             act = New UserData(row)
                             bIgnoreAddActivityStep = False
                             bIsUpdateOp = True
-                        Case ActivityType.User_Group
+                        Case ActivityType.GROUP_USER_ROW_UPDATE
                             act = New GroupUserData(row)
                             bIgnoreAddActivityStep = False
                             bIsUpdateOp = True
-                        Case ActivityType.Badge_IMG
+                        Case ActivityType.BADGE_ROW_UPDATE
                             act = New BadgeData(row)
                             bIgnoreAddActivityStep = False
                             bIsUpdateOp = True
-                        Case ActivityType.Picture
+                        Case ActivityType.PICTURE_ROW_UPDATE
                             act = New PictureData(row)
                             bIgnoreAddActivityStep = False
                             bIsUpdateOp = True
@@ -451,7 +451,7 @@ Partial Public MustInherit Class cBaseDataManager
                     If Not lstMusterActs Is Nothing Then
                         For Each actUser As MusterActivityData In lstMusterActs
                             Select Case iType
-                                Case ActivityType.BADGES, ActivityType.MUSTER, ActivityType.VERIFY
+                                Case ActivityType.BADGE_ACTIVITY, ActivityType.MUSTER_ACTIVITY, ActivityType.VERIFY_ACTIVITY
                                     With CType(act, ActivityData)
                                         If actUser.user_id = .user_id AndAlso actUser.reader_id = .reader_id AndAlso actUser.badge_no = .badge_no AndAlso actUser.timestamp = .timestamp Then
                                             bIgnoreAddActivityStep = False
@@ -475,7 +475,7 @@ Partial Public MustInherit Class cBaseDataManager
                     ElseIf bIsUpdateOp Then
                         iResult = ModifyExternalRecord(act, sender, sErr, conn, trans)
                         If iResult <> ACTIVITY_RESULT.SUCCESS Then
-                            RaiseLoggedEvent("Error in ModifyExternalRecord: " & sErr, LOG_TYPE.LOG_ERR)
+                            RaiseLoggedEvent("Error in ModifyExternalRecord: " & sErr, LOG_TYPE.ERROR)
                         End If
                     End If
 
@@ -486,11 +486,11 @@ Partial Public MustInherit Class cBaseDataManager
                         Case -2, -1
                             'Connection/Communication Failure
                             'Activity not marked processed
-                            RaiseLoggedEvent("Connection Error in AddActivity with ID " & row.Item("id") & ". Retry in SendXPressEntryActivitiesToDM: " & sErr, LOG_TYPE.LOG_ERR)
+                            RaiseLoggedEvent("Connection Error in AddActivity with ID " & row.Item("id") & ". Retry in SendXPressEntryActivitiesToDM: " & sErr, LOG_TYPE.ERROR)
                         Case 1, 2
                             'Ignore this error. Invalid data issue
                             'mark "processed"
-                            RaiseLoggedEvent("Data / Other Error in AddActivity with ID " & row.Item("id") & ": " & sErr, LOG_TYPE.LOG_ERR)
+                            RaiseLoggedEvent("Data / Other Error in AddActivity with ID " & row.Item("id") & ": " & sErr, LOG_TYPE.ERROR)
                             lstDataErrActivities.Add(act)
                         Case 0
                             'Succesfully added activity into table
@@ -504,12 +504,12 @@ Partial Public MustInherit Class cBaseDataManager
 
                 If Not bHaveTypeOfRecordNotFound AndAlso lstActivities.Count > 0 Then
                     'we successfully processed all activities
-                    RaiseLoggedEvent(lstActivities.Count & " activities successfully processed!", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent(lstActivities.Count & " activities successfully processed!", LOG_TYPE.DEBUG)
                 End If
 
                 If lstDataErrActivities.Count > 0 Then
                     'Some Data errors occured with Activities; these are marked processed as well.
-                    RaiseLoggedEvent(lstDataErrActivities.Count & " activities with data / other errors marked processed.", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent(lstDataErrActivities.Count & " activities with data / other errors marked processed.", LOG_TYPE.DEBUG)
                     ' Data-error activities are merged into the result so the caller marks them
                     ' processed as well.
                     lstActivities.AddRange(lstDataErrActivities)
@@ -518,7 +518,7 @@ Partial Public MustInherit Class cBaseDataManager
             End If 'If blk.Count = 0 Then
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & ex.Message & vbCrLf & sErr, LOG_TYPE.LOG_ERR)
+            RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & ex.Message & vbCrLf & sErr, LOG_TYPE.ERROR)
         End Try
 
         SendXPEActivitiesOfTypeToDM = lstActivities
@@ -533,7 +533,7 @@ Partial Public MustInherit Class cBaseDataManager
         'update activities_for_data_managers with processed =1
         Dim sErr As String = ""
 
-        RaiseLoggedEvent("XPE Activities Sent for DM " & lst.Count, LOG_TYPE.LOG_DB_INFO)
+        RaiseLoggedEvent("XPE Activities Sent for DM " & lst.Count, LOG_TYPE.DATABASE)
 
         Try
 
@@ -549,7 +549,7 @@ Partial Public MustInherit Class cBaseDataManager
             sIDList = sIDList.TrimEnd(",")
             g_dbConn.ExecuteNonQuery("UPDATE activities_for_data_managers set processed=1,updated_at=NOW() WHERE id IN (" & sIDList & ")", sErr, conn, trans)
         Catch ex As Exception
-            RaiseLoggedEvent("Error in XPEActivitiesForDMSentHandler: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERR)
+            RaiseLoggedEvent("Error in XPEActivitiesForDMSentHandler: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             ' Rethrown so the caller's Catch rolls back the whole batch.
             Throw ex
         End Try
@@ -645,7 +645,7 @@ Partial Public MustInherit Class cBaseDataManager
 
         ' The same message is logged for both queue and database failures.
         If Not retVal Then
-            RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.LOG_ERR)
+            RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
         End If
 
         InsertSoftwareEventObject = retVal
@@ -673,11 +673,11 @@ Partial Public MustInherit Class cBaseDataManager
                 retVal = True
 
             Catch ex As Exception
-                RaiseLoggedEvent("Error in Message Queue Insert: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERR)
+                RaiseLoggedEvent("Error in Message Queue Insert: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 retVal = False
             End Try
         Else
-            RaiseLoggedEvent("Message Queue object is null", LOG_TYPE.LOG_ERR)
+            RaiseLoggedEvent("Message Queue object is null", LOG_TYPE.ERROR)
             retVal = False
         End If
         InsertSoftwareEventObjectIntoMessageQueue = retVal

@@ -40,11 +40,11 @@ Partial Public MustInherit Class cBaseDataManager
                     bResult = True
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error in Message Queue Insert: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_STATE)
+                RaiseLoggedEvent("Error in Message Queue Insert: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 bResult = False
             End Try
         Else
-            RaiseLoggedEvent("Message Queue object is null", LOG_TYPE.ERROR_STATE)
+            RaiseLoggedEvent("Message Queue object is null", LOG_TYPE.ERROR)
             bResult = False
         End If
 
@@ -71,7 +71,7 @@ Partial Public MustInherit Class cBaseDataManager
                 ' inserted and the result stays False.
                 If TypeOf serializedevent Is String AndAlso serializedevent.Trim = "" Then
                     sErr = ""
-                    RaiseLoggedEvent("Failed to serialize Object: " & sErr, LOG_TYPE.ERROR_STATE)
+                    RaiseLoggedEvent("Failed to serialize Object: " & sErr, LOG_TYPE.ERROR)
                 Else
                     Dim lstColumns As New List(Of String)
                     Dim lstValues As New List(Of Object)
@@ -83,9 +83,9 @@ Partial Public MustInherit Class cBaseDataManager
                     lstColumns.Add("remove_event")
                     lstValues.Add(bRemoveEvent)
                     lstColumns.Add("created_at")
-                    lstValues.Add(Database.UtcNowForDBInsert)
+                    lstValues.Add(cDb.UtcNowForDBInsert)
                     lstColumns.Add("updated_at")
-                    lstValues.Add(Database.UtcNowForDBInsert)
+                    lstValues.Add(cDb.UtcNowForDBInsert)
                     lstColumns.Add("external_id")
                     lstValues.Add(sUniqueExternalID)
 
@@ -94,17 +94,17 @@ Partial Public MustInherit Class cBaseDataManager
                     ' the debug log.
                     bResult = g_dbConn.InsertRecord(lstColumns, lstValues, "software_event_queue", Nothing, Nothing, Nothing, sErr, True, newRecordId)
                     If Not bResult Then
-                        RaiseLoggedEvent("Failed to Queue Software Event.  Serialized Data: " & serializedevent, LOG_TYPE.ERROR_STATE)
+                        RaiseLoggedEvent("Failed to Queue Software Event.  Serialized Data: " & serializedevent, LOG_TYPE.ERROR)
                     Else
-                        RaiseLoggedEvent("Software Event inserted: ID = " & newRecordId, LOG_TYPE.LOGIC_DEBUG)
+                        RaiseLoggedEvent("Software Event inserted: ID = " & newRecordId, LOG_TYPE.DEBUG)
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to Serialize event to Base 64", LOG_TYPE.ERROR_STATE)
+                RaiseLoggedEvent("Failed to Serialize event to Base 64", LOG_TYPE.ERROR)
                 bResult = False
             End Try
         Else
-            RaiseLoggedEvent("Software Event Management object is null", LOG_TYPE.ERROR_STATE)
+            RaiseLoggedEvent("Software Event Management object is null", LOG_TYPE.ERROR)
             bResult = False
         End If
         Return bResult
@@ -512,7 +512,7 @@ Partial Public MustInherit Class cBaseDataManager
                         ' A -1 result is logged and the loop carries on, so the remaining rows in
                         ' the transaction are still committed.
                         If g_dbConn.ExecuteNonQuery(s, sErr, conn, trans) = -1 Then
-                            RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR_STATE)
+                            RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR)
                         End If
                     Else
                         Dim lstColumns As New List(Of String)
@@ -537,18 +537,18 @@ Partial Public MustInherit Class cBaseDataManager
                             lstColumns.Add("serialized_data_mapped")
                             lstValues.Add(serializedeventobject)
                         Catch ex As Exception
-                            RaiseLoggedEvent("Failed to serialize the processed data: " & ex.Message & vbCrLf & "Software_event_queue id " & iSeqID & " is being marked as processed.", LOG_TYPE.WARNING_STATE)
+                            RaiseLoggedEvent("Failed to serialize the processed data: " & ex.Message & vbCrLf & "Software_event_queue id " & iSeqID & " is being marked as processed.", LOG_TYPE.WARNING)
                         End Try
 
                         lstColumns.Add("processed")
                         lstValues.Add(True)
                         lstColumns.Add("updated_at")
-                        lstValues.Add(Database.UtcNowForDBInsert)
+                        lstValues.Add(cDb.UtcNowForDBInsert)
 
                         ' Only the columns added above are written. When serialization failed,
                         ' serialized_data_mapped is left as it was.
                         If g_dbConn.UpdateRecord(lstColumns, lstValues, "software_event_queue", g_dbConn.ConnectionString, " WHERE id = " & iSeqID, 0, conn, trans, sErr, False) = -1 Then
-                            RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR_STATE)
+                            RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR)
                         End If
                     End If
                 Next
@@ -568,12 +568,12 @@ Partial Public MustInherit Class cBaseDataManager
                     lstColumns.Add("last_error")
                     lstValues.Add(sError)
                     lstColumns.Add("updated_at")
-                    lstValues.Add(Database.UtcNowForDBInsert)
+                    lstValues.Add(cDb.UtcNowForDBInsert)
 
                     If g_dbConn.UpdateRecord(lstColumns, lstValues, "software_event_queue", g_dbConn.ConnectionString, " WHERE id = " & iSeqID, 0, conn, trans, sErr, False) = -1 Then
-                        RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR_STATE)
+                        RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR)
                     ElseIf iRetryCount >= m_iSoftwareRetryCount Then
-                        RaiseLoggedEvent("Retry Count exceeded max retry count for id " & iSeqID, LOG_TYPE.ERROR_STATE)
+                        RaiseLoggedEvent("Retry Count exceeded max retry count for id " & iSeqID, LOG_TYPE.ERROR)
                     End If
                 Next
 
@@ -582,7 +582,7 @@ Partial Public MustInherit Class cBaseDataManager
                 trans.Commit()
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error ProcessingSoftwareEvent: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_STATE)
+            RaiseLoggedEvent("Error ProcessingSoftwareEvent: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Finally
             If trans IsNot Nothing Then
 

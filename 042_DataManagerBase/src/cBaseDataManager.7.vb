@@ -150,7 +150,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 			End Select
 
 			If Not String.IsNullOrEmpty(sPath) Then
-				DatabaseLogger.AddToDatabaseLog("Assembly Path to Resolve: " & sPath, LOG_TYPE.LOG_INFO, LOG_SOURCE.Data_Manager)
+				DatabaseLogger.AddToDatabaseLog("Assembly Path to Resolve: " & sPath, LOG_TYPE.INFORMATION, LOG_SOURCE.Data_Manager)
 
 				' A missing file is not an error here; the resolver returns Nothing and the load
 				' fails as it would without this handler.
@@ -363,7 +363,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		' On a failed query the error is logged and an empty table is returned.
 		Dim dRows = g_dbConn.GetDataRowsBySQL(sSql, conn, trans, sErr)	'bd-1031: add transaction to query
 		If dRows Is Nothing Then
-			RaiseLoggedEvent("Error Getting Lookup Table for " & sTable & "(" & sKeyName & ")" & vbCrLf & sErr, LOG_TYPE.LOG_ERROR)
+			RaiseLoggedEvent("Error Getting Lookup Table for " & sTable & "(" & sKeyName & ")" & vbCrLf & sErr, LOG_TYPE.ERROR)
 		Else
 			For Each drRow As DataRow In dRows
 				' A null key is stored under "" and a null id as -1. With duplicate keys the last
@@ -428,17 +428,17 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	End Function
 
 	Public Overridable Function UpdateActivities(sender As Object) As Boolean
-		RaiseLoggedEvent("UNIMPLEMENTED UpdateActivities FUNCTION CALLED", LOG_TYPE.LOG_ERROR)
+		RaiseLoggedEvent("UNIMPLEMENTED UpdateActivities FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
 	Public Overridable Function UpdatePartialTables(sender As Object) As Boolean
-		RaiseLoggedEvent("UNIMPLEMENTED UpdatePartialTables FUNCTION CALLED", LOG_TYPE.LOG_ERROR)
+		RaiseLoggedEvent("UNIMPLEMENTED UpdatePartialTables FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
 	Public Overridable Function UpdateTables(sender As Object) As Boolean
-		RaiseLoggedEvent("UNIMPLEMENTED UpdateTables FUNCTION CALLED", LOG_TYPE.LOG_ERROR)
+		RaiseLoggedEvent("UNIMPLEMENTED UpdateTables FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
@@ -446,7 +446,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		Dim bRet As Boolean = False
 		' With no custom tables the result is False.
 		If m_lstCustomSyncTables Is Nothing OrElse m_lstCustomSyncTables.Count = 0 Then
-			RaiseLoggedEvent("NO CUSTOM TABLES SPECIFIED", LOG_TYPE.LOG_ERROR)
+			RaiseLoggedEvent("NO CUSTOM TABLES SPECIFIED", LOG_TYPE.ERROR)
 		Else
 			Dim sErr As String = ""
 			' Shared across all tables and passed ByRef, so each table's sync can pass data on to
@@ -455,19 +455,19 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 			For Each tbl As CustomSyncTable In m_lstCustomSyncTables
 				bRet = UpdateSingleTable(sender, tbl.iDMTable, tbl.bPartial, sErr, oPreviousSyncData)
 				If Not bRet Then
-					RaiseLoggedEvent("Custom Table Error In " & tbl.iDMTable.ToString() & " " & sErr, LOG_TYPE.LOG_ERROR)
+					RaiseLoggedEvent("Custom Table Error In " & tbl.iDMTable.ToString() & " " & sErr, LOG_TYPE.ERROR)
 					' Stops at the first failing table. The return value is the result of the last
 					' table attempted.
 					Exit For
 				End If
 			Next
 		End If
-		RaiseLoggedEvent("Custom Sync Finished Running Now : " & Now.ToLongTimeString(), LOG_TYPE.LOG_ALWAYS)
+		RaiseLoggedEvent("Custom Sync Finished Running Now : " & Now.ToLongTimeString(), LOG_TYPE.ACTIONS)
 		Return bRet
 	End Function
 
 	Public Overridable Function UpdateOccupancy(sender As Object) As Boolean
-		RaiseLoggedEvent("UpdateOccupancy is not implemented by the data manager", LOG_TYPE.LOG_ERROR)
+		RaiseLoggedEvent("UpdateOccupancy is not implemented by the data manager", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
@@ -488,7 +488,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		If bCheckDeletedAt Then
 			sSql &= "AND deleted_at IS NULL "
 		End If
-		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.LOG_DEBUG)
+		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.DEBUG)
 		Dim ht As New HashSet(Of String)
 		Dim drs = g_dbConn.GetDataRowsBySQL(sSql, conn)
 		If drs IsNot Nothing Then
@@ -543,7 +543,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		If bCheckDeletedAt Then
 			sSql &= " AND deleted_at IS NULL "
 		End If
-		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.LOG_DEBUG)
+		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.DEBUG)
 		Dim ht As New HashSet(Of String)
 		Dim drs = g_dbConn.GetDataRowsBySQL(sSql, conn)
 		If drs IsNot Nothing Then
@@ -589,7 +589,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		If bCheckDeletedAt Then
 			sSql &= " AND deleted_at IS NULL "
 		End If
-		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.LOG_DEBUG)
+		RaiseLoggedEvent("DB Query for deleted records: " & sSql, LOG_TYPE.DEBUG)
 		Dim ht As New HashSet(Of String)
 		Dim drs = g_dbConn.GetDataRowsBySQL(sSql, conn)
 		If drs IsNot Nothing Then

@@ -25,7 +25,7 @@ Partial Public MustInherit Class cBaseDataManager
   Public Overridable Function UpdateUDFs(ByRef sErr As String, ByVal lDMSpecificFields As List(Of String), Optional ByVal conn As Common.DbConnection = Nothing, Optional ByVal trans As Common.DbTransaction = Nothing, Optional ByVal AdditionalUDFFunction As UpdateExtraUDFs = Nothing) As Boolean Implements IDataManager.UpdateUDFs
     Dim bRet As Boolean = True
 
-    RaiseLoggedEvent("Updating UDFs", LOG_TYPE.INFORMATIONAL_DEBUG)
+    RaiseLoggedEvent("Updating UDFs", LOG_TYPE.DEBUG)
     'Here we want to get a list of fields specific to the datamanager by talking to the datamanager as they can be different for Gallagher vs others.
     'GetDataTableBySQL says get all the UDFs that were added by the datamanager and haven't been deleted.
     Dim lUdfRecords As New List(Of BaseData)
@@ -79,7 +79,7 @@ Partial Public MustInherit Class cBaseDataManager
           Next
         Else
           ' A failed extra-UDF call is logged but does not make the function return False.
-          RaiseLoggedEvent("Failed to get Extra UDFs: " & sErr, LOG_TYPE.MAJOR_ERROR)
+          RaiseLoggedEvent("Failed to get Extra UDFs: " & sErr, LOG_TYPE.CRITICAL)
         End If
       End If
       If lUdfRecords.Count > 0 Then
@@ -222,7 +222,7 @@ Partial Public MustInherit Class cBaseDataManager
       If TypeOf (conn) Is SqlClient.SqlConnection Then
         sDBConStringType = "System.Data.SqlClient"
       End If
-      Dim db As New Database(conn.ConnectionString, sDBConStringType)
+      Dim db As New cDb(conn.ConnectionString, sDBConStringType)
 
       Dim sQuery As String = "SELECT users.id,users.id as user_id, users.external_id, current_zone_id, current_zone_timestamp, last_seen_reader_id, last_seen_timestamp, users.updated_at " &
                                       " from users left join user_occupancy on user_occupancy.id=users.id" &
@@ -322,7 +322,7 @@ Partial Public MustInherit Class cBaseDataManager
             If dmLast.current_zone_timestamp.HasValue = False And dmLast.current_zone_id > 0 Then
               'If they have passed us no timestamp then either don't listen to the zone_id and let the date stamp dictate or set the timestamp to now.
               bSaveLocation = True
-              dmLast.current_zone_timestamp = Database.UtcNowForDBInsert()
+              dmLast.current_zone_timestamp = cDb.UtcNowForDBInsert()
             End If
             If dmLast.last_seen_timestamp.HasValue = False Then
               If dmLast.current_zone_timestamp.HasValue Then
@@ -344,7 +344,7 @@ Partial Public MustInherit Class cBaseDataManager
             ' the entry is still added if an earlier step set bSaveLocation, carrying the stored
             ' zone.
             If dmLast.ignore_occupancy_update Then
-              dmLast.current_zone_id = NullToInt(last("current_zone_id"), -1)
+              dmLast.current_zone_id = NullToInteger(last("current_zone_id"), -1)
               dmLast.current_zone_timestamp = dbLastZoneUpdate
             End If
             'Determine which is more recent, and save that location  
@@ -545,7 +545,7 @@ Partial Public MustInherit Class cBaseDataManager
           sRet = Encoding.UTF8.GetString(ret)
         Else
           ' A failed unprotect returns "" and logs an error rather than throwing.
-          dmInstance.RaiseLoggedEvent("Could not load protected password", LOG_TYPE.MAJOR_ERROR)
+          dmInstance.RaiseLoggedEvent("Could not load protected password", LOG_TYPE.CRITICAL)
           sRet = ""
         End If
       End If

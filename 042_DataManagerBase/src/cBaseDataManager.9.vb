@@ -16,7 +16,7 @@ Partial Public MustInherit Class cBaseDataManager
     ''' Renames the source prefix on external_id in every LISTS table inside one transaction, so
     ''' either every table changes or none does.
     ''' </summary>
-    Public Shared Async Function UpdateDataManagerPrefix(sOldPrefix As String, sNewPrefix As String, db As Database, Optional msgForm As Form = Nothing, Optional cancelToken As System.Threading.CancellationTokenSource = Nothing, Optional lstDMs As List(Of Hashtable) = Nothing) As Task(Of UpdatePrefixResult)
+    Public Shared Async Function UpdateDataManagerPrefix(sOldPrefix As String, sNewPrefix As String, db As cDb, Optional msgForm As Form = Nothing, Optional cancelToken As System.Threading.CancellationTokenSource = Nothing, Optional lstDMs As List(Of Hashtable) = Nothing) As Task(Of UpdatePrefixResult)
         Dim bSuccess As Boolean = False
         Dim x = New UpdatePrefixResult()
         Dim bShowProgress As Boolean = (msgForm IsNot Nothing)
@@ -152,7 +152,7 @@ Partial Public MustInherit Class cBaseDataManager
     Public Delegate Function UpdateExtraUDFs(ByRef sErr As String) As List(Of BaseData)
 
     'Deletes externally sourced badge activities older than the given interval.
-    Public Shared Function ClearExternalBadgeActivities(dmGUID As Guid, m_interval As Integer, db As Database, sPrefix As String, ByRef sErr As String) As Integer
+    Public Shared Function ClearExternalBadgeActivities(dmGUID As Guid, m_interval As Integer, db As cDb, sPrefix As String, ByRef sErr As String) As Integer
         Dim id As Integer = 0
         Dim conn As DbConnection = Nothing
         Try

@@ -11,7 +11,7 @@ Partial Public MustInherit Class cBaseDataManager
 #End Region
 
     'A guid used to identify this data manager
-    Protected g_dbConn As Database
+    Protected g_dbConn As cDb
 
     'Hashtable holding settings (applies to each private implmentation)
     Protected m_htSettings As Hashtable

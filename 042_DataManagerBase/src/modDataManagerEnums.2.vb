@@ -183,7 +183,7 @@ Public Interface IDataManager
 
 
     Function GetSettings() As Hashtable
-    Sub SetSettings(ByVal ht As Hashtable, ByVal dbConn As Ralvaria.Utilities.Database)
+    Sub SetSettings(ByVal ht As Hashtable, ByVal dbConn As Ralvaria.Utilities.cDb)
     ''' <summary>
     ''' The value is passed as Object, but TableStateChanged carries a String, so it has to be
     ''' converted before the event is raised.

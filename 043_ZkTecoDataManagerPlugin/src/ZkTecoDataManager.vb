@@ -264,14 +264,14 @@ Public Class ZkTecoDataManager
     ''' Local activities are sent before new server events are fetched.
     ''' </summary>
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         If m_bActivitiesToDM Then
             SendXPressEntryActivitiesToDM(sender)
         End If
         If m_bActivitiesFromDM Then
             GetActivitiesFromDM(m_sLastDMActivity)
         End If
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Return True
     End Function
 
@@ -280,7 +280,7 @@ Public Class ZkTecoDataManager
     ''' door result does not affect bRet, so readers still run if the door read failed.
     ''' </summary>
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Dim bRet As Boolean = GetStatus("")
         Dim lstUsers As New List(Of BaseData)
         Dim lstPictures As New List(Of BaseData)
@@ -302,7 +302,7 @@ Public Class ZkTecoDataManager
                 bRet = UpdateGroupsReaders()
             End If
         End If
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Return bRet
     End Function
 
@@ -313,12 +313,12 @@ Public Class ZkTecoDataManager
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim bRet As Boolean = True
         Dim usersAndBadgesRemoved As New List(Of BaseData)
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         bRet = UpdatePartialTables(Me)
         If bRet Then
             bRet = UpdateUsersAndBadges(usersAndBadgesRemoved, False)
         End If
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Return bRet
     End Function
 
@@ -369,7 +369,7 @@ Public Class ZkTecoDataManager
         Catch ex As Exception
             bRet = False
             sErr = ex.Message
-            Logging.DatabaseLogger.AddToDatabaseLog(ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERR, LOG_SOURCE.API)
+            Logging.DatabaseLogger.AddToDatabaseLog(ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, LOG_SOURCE.API)
         End Try
         Return bRet
     End Function
@@ -412,7 +412,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in fetching groups:  " + ex.Message, LOG_TYPE.APPLICATION)
+            RaiseLoggedEvent("Error in fetching groups:  " + ex.Message, LOG_TYPE.ACTIONS)
         End Try
         Return bRet
     End Function
@@ -437,7 +437,7 @@ Public Class ZkTecoDataManager
                 End Using
             End Using
         Catch ex As Exception
-            RaiseLoggedEvent("Error in fetching doors : " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in fetching doors : " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -489,7 +489,7 @@ Public Class ZkTecoDataManager
         Catch ex As Exception
             bRet = False
             'send the error
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in Update Readers : " & ex.Message, LOG_TYPE.ERR, LOG_SOURCE.API)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in Update Readers : " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.API)
         End Try
         If bRet Then
             Dim lstDeleted As List(Of BaseData) = GetDeletedRecords("readers", lstReaders, True, Nothing)
@@ -557,7 +557,7 @@ Public Class ZkTecoDataManager
                 End Using
                 bRet = True
             Catch ex As Exception
-                Logging.DatabaseLogger.AddToDatabaseLog("Error in fetching groups_readers : " & ex.Message, LOG_TYPE.ERR, LOG_SOURCE.API)
+                Logging.DatabaseLogger.AddToDatabaseLog("Error in fetching groups_readers : " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.API)
                 bRet = False
             Finally
                 If dr IsNot Nothing Then
@@ -690,11 +690,11 @@ Public Class ZkTecoDataManager
                             iPageSize = 0
                         End If
                     Else
-                        RaiseLoggedEvent("userRecords is nothing for page  : " & iPageNumber, LOG_TYPE.APPLICATION)
+                        RaiseLoggedEvent("userRecords is nothing for page  : " & iPageNumber, LOG_TYPE.ACTIONS)
                         iPageSize = 0
                     End If
                 Else
-                    RaiseLoggedEvent("userRecords is nothing for page  : " & iPageNumber, LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("userRecords is nothing for page  : " & iPageNumber, LOG_TYPE.ACTIONS)
                     iPageSize = 0
                 End If
                 If lstUsers.Count > 0 Then
@@ -705,7 +705,7 @@ Public Class ZkTecoDataManager
                         lstMainUsers.Add(newuser)
                     Next
                     RaiseUsersUpdated(lstUsers, Nothing)
-                    RaiseLoggedEvent("Users added : " & lstUsers.Count, LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("Users added : " & lstUsers.Count, LOG_TYPE.ACTIONS)
                     lstUsers.Clear()
                 End If
 
@@ -717,7 +717,7 @@ Public Class ZkTecoDataManager
                         lstPictureData.Add(newpic)
                     Next
                     RaisePicturesUpdated(lstPictureDataInner)
-                    RaiseLoggedEvent("Pictures added : " & lstPictureDataInner.Count, LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("Pictures added : " & lstPictureDataInner.Count, LOG_TYPE.ACTIONS)
                     lstPictureDataInner.Clear()
                 End If
 
@@ -729,7 +729,7 @@ Public Class ZkTecoDataManager
                         lstBadges.Add(newbadge)
                     Next
                     RaiseBadgesUpdated(lstBadgesInner)
-                    RaiseLoggedEvent("Badges added : " & lstBadgesInner.Count, LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("Badges added : " & lstBadgesInner.Count, LOG_TYPE.ACTIONS)
                     lstBadgesInner.Clear()
                 End If
 
@@ -742,12 +742,12 @@ Public Class ZkTecoDataManager
                     Next
 
                     RaiseGroupsUsersUpdated(lstGroupsUsersInner)
-                    RaiseLoggedEvent("GroupsUsers added : " & lstGroupsUsersInner.Count, LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("GroupsUsers added : " & lstGroupsUsersInner.Count, LOG_TYPE.ACTIONS)
                     lstGroupsUsersInner.Clear()
                 End If
 
             Loop
-            RaiseLoggedEvent("TOTAL NO OF USERS FETCHED : " & lstMainUsers.Count, LOG_TYPE.APPLICATION)
+            RaiseLoggedEvent("TOTAL NO OF USERS FETCHED : " & lstMainUsers.Count, LOG_TYPE.ACTIONS)
             ' Removal runs only when at least one person passed the filter, so an empty or fully
             ' filtered fetch never removes every user, badge, picture or group-user.
             If bRet AndAlso userRecordsFetched > 0 Then
@@ -770,7 +770,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -811,7 +811,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in GetActivities from Data Manager : " & ex.Message, LOG_TYPE.ERR, LOG_SOURCE.API)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in GetActivities from Data Manager : " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.API)
         End Try
 
         Return bRet
@@ -844,11 +844,11 @@ Public Class ZkTecoDataManager
             'Raise Activity events
             If bRet AndAlso lstActivities.Count > 0 AndAlso m_bActivitiesFromDM Then
                 RaiseActivitiesAdded(lstActivities)
-                RaiseLoggedEvent("Activities Added", LOG_TYPE.APPLICATION)
+                RaiseLoggedEvent("Activities Added", LOG_TYPE.ACTIONS)
             End If
         Catch ex As Exception
             bRet = False
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in mapping message : " & ex.Message, LOG_TYPE.ERR, LOG_SOURCE.API)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in mapping message : " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.API)
         End Try
         lstActivities.Clear()
 
@@ -880,7 +880,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error In UpdateActivities:" & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -898,7 +898,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error In Mapping Activities:" & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error In Mapping Activities:" & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -938,7 +938,7 @@ Public Class ZkTecoDataManager
         dr = g_dbConn.GetDataTableBySQL(sSQLExternalId, conn, Nothing, "")
         If dr IsNot Nothing AndAlso dr.Rows.Count > 0 Then
             bDuplicate = True
-            RaiseLoggedEvent("ZkTeco Event Already Existing in badge_activities:  ", LOG_TYPE.APPLICATION)
+            RaiseLoggedEvent("ZkTeco Event Already Existing in badge_activities:  ", LOG_TYPE.ACTIONS)
             Return bDuplicate
         End If
 
@@ -1009,7 +1009,7 @@ Public Class ZkTecoDataManager
                         RaiseLoggedEvent("Map Activity: Card " & activityData.badge_no & " Ignore Empty Area", LOG_TYPE.DEBUG)
                     End If
                 Else
-                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.APPLICATION)
+                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.ACTIONS)
                 End If
                 activityData.badge_no = sCardNumber
 
@@ -1072,7 +1072,7 @@ Public Class ZkTecoDataManager
     ''' </summary>
     Public Overrides Function AddActivity(ByVal activityData As ActivityData, sender As Object, ByRef sErr As String,
                     Optional conn As Common.DbConnection = Nothing, Optional trans As Common.DbTransaction = Nothing) As ACTIVITY_RESULT
-        RaiseLoggedEvent("Sending Activity", LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent("Sending Activity", LOG_TYPE.ACTIONS)
 
         Dim stRet As ACTIVITY_RESULT
 
@@ -1545,12 +1545,12 @@ Public Class ZkTecoDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr &= vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                 Return Nothing
 
             End If
         Catch ex As Exception
-            RaiseLoggedEvent($"Error in GetAPIDataAsObject : {ex.Message}", LOG_TYPE.ERR)
+            RaiseLoggedEvent($"Error in GetAPIDataAsObject : {ex.Message}", LOG_TYPE.ERROR)
             Return Nothing
 
         End Try
@@ -1664,7 +1664,7 @@ Public Class ZkTecoDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in fetching areas : " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in fetching areas : " + ex.Message, LOG_TYPE.ERROR)
         End Try
         Return lst
     End Function
@@ -1685,7 +1685,7 @@ Public Class ZkTecoDataManager
                 m_sRegistryCode = sResult.Split("="c)(1)
                 RaiseTableStateChangedFromDataManager(m_sDeviceSerialNo, m_sRegistryCode)
             Else
-                RaiseLoggedEvent($"Error in register device with SN {m_sDeviceSerialNo}: " & sResult, LOG_TYPE.ERR)
+                RaiseLoggedEvent($"Error in register device with SN {m_sDeviceSerialNo}: " & sResult, LOG_TYPE.ERROR)
                 m_sRegistryCode = ""
             End If
 
@@ -1694,7 +1694,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -1722,7 +1722,7 @@ Public Class ZkTecoDataManager
             End SyncLock
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Exception in HeartBeat - " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in HeartBeat - " + ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -1748,7 +1748,7 @@ Public Class ZkTecoDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bRet
@@ -1788,7 +1788,7 @@ Public Class ZkTecoDataManager
         For Each val As Byte In bytes
             strValue = strValue & "\x" & val.ToString("X2")
         Next
-        RaiseLoggedEvent(strValue, LOG_TYPE.APPLICATION)
+        RaiseLoggedEvent(strValue, LOG_TYPE.ACTIONS)
         Return strValue
     End Function
 
@@ -1803,7 +1803,7 @@ Public Class ZkTecoDataManager
         Try
             'Check if we have a valid registry code for this device
             If String.IsNullOrEmpty(m_sDeviceSerialNo) Then
-                RaiseLoggedEvent("Device Serial Number is not set. Please check setup data manager form.", LOG_TYPE.ERR)
+                RaiseLoggedEvent("Device Serial Number is not set. Please check setup data manager form.", LOG_TYPE.ERROR)
 
                 Return False
             End If
@@ -1825,7 +1825,7 @@ Public Class ZkTecoDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in Device Registration - " + ex.Message, LOG_TYPE.ERROR)
 
         End Try
         Return token.sig
@@ -1885,11 +1885,11 @@ Public Class ZkTecoDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr &= vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                 Return False
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in GetAPIDataAsObject : " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in GetAPIDataAsObject : " & ex.Message, LOG_TYPE.ERROR)
             Return False
 
         End Try
@@ -1940,7 +1940,7 @@ Public Class ZkTecoDataManager
             If response.ErrorException IsNot Nothing Then
                 sErr &= vbCrLf & GetExceptionText(response.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             Return Nothing
 
         End If

@@ -193,7 +193,7 @@ Public Class frmZkTecoDataManager
             CreateOrLoadTestConnect()
 
         Catch ex As Exception
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in loading settings form : " & ex.Message, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.Client)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in loading settings form : " & ex.Message, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.DATA_MANAGER)
 
         End Try
     End Sub
@@ -276,7 +276,7 @@ Public Class frmZkTecoDataManager
             End If
 
         Catch ex As Exception
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in Build Options HashTable : " + ex.Message, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.Client)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in Build Options HashTable : " + ex.Message, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.DATA_MANAGER)
         End Try
 
     End Sub

@@ -403,7 +403,7 @@ Public Class PremiSysDataManager
             If UpdateUsersOccupancy() Then
                 RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.ERRORS)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.ERROR)
             End If
         End If
         RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
@@ -526,11 +526,11 @@ Public Class PremiSysDataManager
                         If Not dr Is Nothing Then
                             lstExternalDoors.Add(dr)
                         Else
-                            RaiseLoggedEvent("Cannot fetch Door : " & record.Key, LOG_TYPE.ERRORS)
+                            RaiseLoggedEvent("Cannot fetch Door : " & record.Key, LOG_TYPE.ERROR)
                         End If
                     Next
                 Else
-                    RaiseLoggedEvent("No doors have been fetched from PremiSys ", LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("No doors have been fetched from PremiSys ", LOG_TYPE.ERROR)
                 End If
 
                 Dim dictPremiSysData As Dictionary(Of Short, String) = _queryApi.ReaderEnumerate(m_sUserName, m_sPassword)
@@ -545,10 +545,10 @@ Public Class PremiSysDataManager
                         End If
                     Next
                 Else
-                    RaiseLoggedEvent("No Reader have been fetched from PremiSys ", LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("No Reader have been fetched from PremiSys ", LOG_TYPE.ERROR)
                 End If
             Else
-                RaiseLoggedEvent("Query API not instantiated ", LOG_TYPE.ERRORS)
+                RaiseLoggedEvent("Query API not instantiated ", LOG_TYPE.ERROR)
             End If
 
             'fire event
@@ -564,7 +564,7 @@ Public Class PremiSysDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in getting Readers " & ex.ToString, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error in getting Readers " & ex.ToString, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -608,7 +608,7 @@ Public Class PremiSysDataManager
                     Dim doorsDictionary As Dictionary(Of Short, String) = _queryApi.DoorEnumerate(m_sUserName, m_sPassword)
                     If Not doorsDictionary Is Nothing AndAlso doorsDictionary.Count > 0 Then
                         For Each record As KeyValuePair(Of Short, String) In doorsDictionary
-                            RaiseLoggedEvent("Door to be fetched  : Key " & record.Key & " ,value : " & record.Value, LOG_TYPE.DEBUG_INFO)
+                            RaiseLoggedEvent("Door to be fetched  : Key " & record.Key & " ,value : " & record.Value, LOG_TYPE.DEBUG)
                             Dim dr As DoorData
                             Dim door As Door = _queryApi.DoorRead(m_sUserName, m_sPassword, record.Key)
                             If Not door Is Nothing Then
@@ -617,15 +617,15 @@ Public Class PremiSysDataManager
                                     lstOut.Add(dr)
                                 End If
                             Else
-                                RaiseLoggedEvent("Cannot fetch Door : " & record.Key, LOG_TYPE.ERRORS)
+                                RaiseLoggedEvent("Cannot fetch Door : " & record.Key, LOG_TYPE.ERROR)
                             End If
 
                         Next
                     Else
-                        RaiseLoggedEvent("No doors have been fetched from PremiSys ", LOG_TYPE.ERRORS)
+                        RaiseLoggedEvent("No doors have been fetched from PremiSys ", LOG_TYPE.ERROR)
                     End If
                 Else
-                    RaiseLoggedEvent("Query API not instantiated ", LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("Query API not instantiated ", LOG_TYPE.ERROR)
                 End If
             End If
 
@@ -642,7 +642,7 @@ Public Class PremiSysDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in getting Doors " & ex.ToString, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error in getting Doors " & ex.ToString, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -746,7 +746,7 @@ Public Class PremiSysDataManager
                 End If
             Next
         Else
-            RaiseLoggedEvent("Error in getting Access Groups ", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error in getting Access Groups ", LOG_TYPE.ERROR)
         End If
 
         If bRet Then
@@ -910,7 +910,7 @@ Public Class PremiSysDataManager
             End If
         End Try
 
-        RaiseLoggedEvent("Retrieving cardholder pictures and badges", Logging.LOG_TYPE.DEBUG_INFO)
+        RaiseLoggedEvent("Retrieving cardholder pictures and badges", Logging.LOG_TYPE.DEBUG)
 
         If bPartial Then
             Dim connectionString As String = m_sPremiSysConnectionString
@@ -975,7 +975,7 @@ Public Class PremiSysDataManager
                 For Each cardholder In lstCardHolders
                     'fetch the whole dataset as API method give partial  data
                     Dim cardholderDataSet As DataSet = _dataAPI.RetrieveFullCardHolderDataByCardHolderId(m_sUserName, m_sPassword, cardholder.CardHolderID)
-                    RaiseLoggedEvent("Retrieving cardholder info for id : " & cardholder.CardHolderID, LOG_TYPE.DEBUG_INFO)
+                    RaiseLoggedEvent("Retrieving cardholder info for id : " & cardholder.CardHolderID, LOG_TYPE.DEBUG)
 
                     If cardholderDataSet.Tables.Contains("Cardholders") Then
                         Dim cardholderTable As DataTable = cardholderDataSet.Tables("Cardholders")
@@ -985,9 +985,9 @@ Public Class PremiSysDataManager
                             If m_bEnableDebugLogging Then
                                 For i As Integer = 0 To row.ItemArray.Length - 1
                                     If Not IsDBNull(row.ItemArray(i)) Then
-                                        RaiseLoggedEvent(cardholderTable.Columns(i).ColumnName + " : " + row.ItemArray(i).ToString, Logging.LOG_TYPE.DEBUG_INFO)
+                                        RaiseLoggedEvent(cardholderTable.Columns(i).ColumnName + " : " + row.ItemArray(i).ToString, Logging.LOG_TYPE.DEBUG)
                                     Else
-                                        RaiseLoggedEvent(cardholderTable.Columns(i).ColumnName + " : NULL", Logging.LOG_TYPE.DEBUG_INFO)
+                                        RaiseLoggedEvent(cardholderTable.Columns(i).ColumnName + " : NULL", Logging.LOG_TYPE.DEBUG)
                                     End If
                                 Next
                             End If
@@ -1008,7 +1008,7 @@ Public Class PremiSysDataManager
                             Dim bd As BadgeData = MapBadgeData(badgeRow, de)
                             If Not bd Is Nothing Then
                                 lstBadges.Add(bd)
-                                RaiseLoggedEvent("Badge added for cardholder id : " & cardholder.CardHolderID, Logging.LOG_TYPE.DEBUG_INFO)
+                                RaiseLoggedEvent("Badge added for cardholder id : " & cardholder.CardHolderID, Logging.LOG_TYPE.DEBUG)
 
                                 'user group data for user_id and badge_id
                                 Dim grpList As List(Of IDAccessGroup) = _dataAPI.EnumerateAccessGroupsPerCardHolder(m_sUserName, m_sPassword, Integer.Parse(de.Key), Integer.Parse(bd.badge_no))
@@ -1019,7 +1019,7 @@ Public Class PremiSysDataManager
                                     End If
                                 Next
                             Else
-                                RaiseLoggedEvent("Error in mapping badges for id : " & cardholder.CardHolderID, Logging.LOG_TYPE.DEBUG_INFO)
+                                RaiseLoggedEvent("Error in mapping badges for id : " & cardholder.CardHolderID, Logging.LOG_TYPE.DEBUG)
                             End If
                             MaxUpdatedAtDate = Cdb.UtcNowForDBInsert()
                         Next
@@ -1068,7 +1068,7 @@ Public Class PremiSysDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Exception in UpdateBadgesAndPhotos : " + ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Exception in UpdateBadgesAndPhotos : " + ex.Message, LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -1084,20 +1084,20 @@ Public Class PremiSysDataManager
                 premiSysTimezoneAccessObjectsDictionary = _queryApi.EnumerateTypeObjects(m_sUserName, m_sPassword, timezoneAccessObjectType)
                 If Not premiSysTimezoneAccessObjectsDictionary Is Nothing AndAlso premiSysTimezoneAccessObjectsDictionary.Count > 0 Then
                     For Each premiSysTimezoneAccessObject As KeyValuePair(Of Short, String) In premiSysTimezoneAccessObjectsDictionary
-                        RaiseLoggedEvent("Timezone to be fetched  : Key " & premiSysTimezoneAccessObject.Key & " ,value : " & premiSysTimezoneAccessObject.Value, LOG_TYPE.DEBUG_INFO)
+                        RaiseLoggedEvent("Timezone to be fetched  : Key " & premiSysTimezoneAccessObject.Key & " ,value : " & premiSysTimezoneAccessObject.Value, LOG_TYPE.DEBUG)
                         Dim timezone = MapTimezoneData(premiSysTimezoneAccessObject)
                         If Not timezone Is Nothing Then
                             lstOut.Add(timezone)
                         End If
                     Next
                 Else
-                    RaiseLoggedEvent("Cannot fetch Timezone", LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("Cannot fetch Timezone", LOG_TYPE.ERROR)
                 End If
 
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Exception in getting Timezone Data : " & ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Exception in getting Timezone Data : " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If bRet Then
@@ -1140,7 +1140,7 @@ Public Class PremiSysDataManager
                     If Not premiSysTimezoneIntervalDictionary Is Nothing AndAlso premiSysTimezoneIntervalDictionary.Count > 0 Then
                         For Each premiSysTimezoneIntervalAccessObject As KeyValuePair(Of Short, String) In premiSysTimezoneIntervalDictionary
                             Try
-                                RaiseLoggedEvent("Timezone Interval to be fetched  : Key " & premiSysTimezoneIntervalAccessObject.Key & " ,value : " & premiSysTimezoneIntervalAccessObject.Value, LOG_TYPE.DEBUG_INFO)
+                                RaiseLoggedEvent("Timezone Interval to be fetched  : Key " & premiSysTimezoneIntervalAccessObject.Key & " ,value : " & premiSysTimezoneIntervalAccessObject.Value, LOG_TYPE.DEBUG)
                                 Dim timezoneInterval = _queryApi.TimeZoneIntervalRead(m_sUserName, m_sPassword, premiSysTimezoneIntervalAccessObject.Key)
                                 If Not timezoneInterval Is Nothing Then
                                     If timezoneInterval.Enable Then
@@ -1150,19 +1150,19 @@ Public Class PremiSysDataManager
                                         timezoneIntervalCount = timezoneIntervalCount + 1
                                     End If
                                 Else
-                                    RaiseLoggedEvent("Cannot fetch Interval for Timezone : " & premiSysTimezoneIntervalAccessObject.Key, LOG_TYPE.ERRORS)
+                                    RaiseLoggedEvent("Cannot fetch Interval for Timezone : " & premiSysTimezoneIntervalAccessObject.Key, LOG_TYPE.ERROR)
                                 End If
                             Catch ex As Exception
-                                RaiseLoggedEvent("Cannot fetch Interval for Timezone : " & premiSysTimezoneIntervalAccessObject.Key, LOG_TYPE.ERRORS)
+                                RaiseLoggedEvent("Cannot fetch Interval for Timezone : " & premiSysTimezoneIntervalAccessObject.Key, LOG_TYPE.ERROR)
                             End Try
                         Next   'intervals loop
                     Else
-                        RaiseLoggedEvent("Cannot fetch TimezoneIntervals", LOG_TYPE.ERRORS)
+                        RaiseLoggedEvent("Cannot fetch TimezoneIntervals", LOG_TYPE.ERROR)
                     End If
                 Next 'timezone
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in getting Timezone Interval Data : " & ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Exception in getting Timezone Interval Data : " & ex.Message, LOG_TYPE.ERROR)
         End Try
         If bRet Then
             Dim lstDeleted As List(Of BaseData) = GetDeletedRecords("timezone_intervals", lstOut, True)
@@ -1216,7 +1216,7 @@ Public Class PremiSysDataManager
                 dr = Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Door Mapping : " & ex.ToString, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error in Door Mapping : " & ex.ToString, LOG_TYPE.ERROR)
         End Try
 
         Return dr
@@ -1290,7 +1290,7 @@ Public Class PremiSysDataManager
                 ph.picture = dr("photo")
             ElseIf (Not IsDBNull(dr("PhotoShare"))) Then
                 If (String.IsNullOrEmpty(m_photolocation)) Then
-                    RaiseLoggedEvent("Specify photo location to fetch image for user " & ht.Value, Logging.LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent("Specify photo location to fetch image for user " & ht.Value, Logging.LOG_TYPE.ERROR)
                     ph = Nothing
                 Else
                     ph.external_id = ht.Key
@@ -1302,11 +1302,11 @@ Public Class PremiSysDataManager
                     ph.picture = ConvertImageToByteArray(fullPhotoPath)
                 End If
             Else
-                RaiseLoggedEvent("Picture info is null for user id : " & ht.Value, Logging.LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Picture info is null for user id : " & ht.Value, Logging.LOG_TYPE.DEBUG)
                 ph = Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in fetching employee pic : " & ht.Value & " - " & ex.Message, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error in fetching employee pic : " & ht.Value & " - " & ex.Message, LOG_TYPE.ERROR)
             ph = Nothing
         End Try
 
@@ -1413,12 +1413,12 @@ Public Class PremiSysDataManager
     Public Overrides Sub StartWatchingTables()
         Dim sErr As String = ""
         If Not GetStatus(sErr) Then
-            RaiseLoggedEvent("Error on connection : " & sErr, Logging.LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error on connection : " & sErr, Logging.LOG_TYPE.ERROR)
             Exit Sub
         End If
 
         If Not (m_bActivitiesFromDM Or m_bPullOccupancy) Then
-            RaiseLoggedEvent("PremiSys DM Needs to Pull Occupancy or Activites to Watch Tables", Logging.LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("PremiSys DM Needs to Pull Occupancy or Activites to Watch Tables", Logging.LOG_TYPE.ERROR)
             Exit Sub
         End If
 
@@ -1444,12 +1444,12 @@ Public Class PremiSysDataManager
             End If
             If Not _transactionApi Is Nothing Then
                 _transactionApi.Subscribe(m_sUserName, m_sPassword)
-                RaiseLoggedEvent("Starting Event Subscription to " & m_sServerIP, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Starting Event Subscription to " & m_sServerIP, LOG_TYPE.DEBUG)
                 AddHandler _transactionApi.Callback.TransactionEvent, AddressOf Callback_TransactionEvent
-                RaiseLoggedEvent("Event Subscription Created and Attempting to Connect to Server", LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Event Subscription Created and Attempting to Connect to Server", LOG_TYPE.DEBUG)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Subscribing Events:" & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error Subscribing Events:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1461,10 +1461,10 @@ Public Class PremiSysDataManager
 
             If Not _transactionApi Is Nothing Then
                 _transactionApi.Unsubscribe()
-                RaiseLoggedEvent("Stopped Event Subscription to " & m_sServerIP, LOG_TYPE.DEBUG_INFO)
+                RaiseLoggedEvent("Stopped Event Subscription to " & m_sServerIP, LOG_TYPE.DEBUG)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Stopping Event Subscription:" & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+            RaiseLoggedEvent("Error Stopping Event Subscription:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1618,7 +1618,7 @@ Public Class PremiSysDataManager
             Return False
         End If
 
-        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", Logging.LOG_TYPE.RECORD_DETAILS)
+        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", Logging.LOG_TYPE.DEBUG)
 
         Dim sErr As String = ""
         Dim recCount As Integer = 1
@@ -1634,7 +1634,7 @@ Public Class PremiSysDataManager
             Dim lstOut As New List(Of BaseData)
             Dim conn As DbConnection = Nothing
             Dim trans As DbTransaction = Nothing
-            RaiseLoggedEvent("DB Query:  " & sSQLActivities, LOG_TYPE.DEBUG_INFO)
+            RaiseLoggedEvent("DB Query:  " & sSQLActivities, LOG_TYPE.DEBUG)
             Try
                 conn = g_dbConn.CreateDbConnection("")
                 conn.Open()
@@ -1649,7 +1649,7 @@ Public Class PremiSysDataManager
                     Dim adBadge As ActivityData = New BadgeActivityData(dr)
                     Dim AddActResult As ACTIVITY_RESULT = AddActivity(adBadge, sender, sErr, conn, trans)
                     If AddActResult <> ACTIVITY_RESULT.success Then
-                        RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & sErr, Logging.LOG_TYPE.ERRORS)
+                        RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & sErr, Logging.LOG_TYPE.ERROR)
                     End If
 
                     adBadge.external_id = dr("id")
@@ -1658,7 +1658,7 @@ Public Class PremiSysDataManager
                 Next
 
             Catch ex As Exception
-                RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & vbCrLf & ex.Message, Logging.LOG_TYPE.ERRORS)
+                RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & vbCrLf & ex.Message, Logging.LOG_TYPE.ERROR)
                 recCount = 0
             Finally
                 If Not conn Is Nothing Then
@@ -1763,7 +1763,7 @@ Public Class PremiSysDataManager
                 Dim sOut As String = ""
                 RaiseLoggedEvent("Sending Identicard Activity Via API: " & vbCrLf & "hostname:port : " & m_sServerIP & ":" & m_sQueryPort & vbCrLf & "username : " & m_sUserName _
                                  & vbCrLf & sOut & "badge: " & idUser & vbCrLf & "ACR_ID: " & sReaderID & vbCrLf &
-                          "timestamp: " & obj.timestamp & vbCrLf & "transCode: " & lTransactionCode & vbCrLf & "transType: " & lTransactionType, LOG_TYPE.DEBUG_INFO)
+                          "timestamp: " & obj.timestamp & vbCrLf & "transCode: " & lTransactionCode & vbCrLf & "transType: " & lTransactionType, LOG_TYPE.DEBUG)
 
                 Try
                     Dim client As RalvariaActivityServiceClient = IdenticardAPIInstance(bRet, sErr)
@@ -1921,7 +1921,7 @@ Public Class PremiSysDataManager
         Catch ex As Exception
             bRet = False
             sErr = ex.Message
-            DatabaseLogger.AddToDatabaseLog(ex.Message, LOG_TYPE.ERRORS, LOG_SOURCE.ThirdPartyAPI)
+            DatabaseLogger.AddToDatabaseLog(ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
         End Try
         Return bRet
     End Function

@@ -115,7 +115,7 @@ Public Class DSXDataManager
 #Region "Activitiy Update Functions"
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
         Dim sErr As String = ""
-        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         If ConnectToLogDb(sErr) Then
             If m_bActivitiesToDM = True Then
@@ -125,30 +125,30 @@ Public Class DSXDataManager
 
         If m_bActivitiesFromDM = True Then
             If UpdateGenericTable(AddressOf GetDSXActivities, "badge_activities", Nothing, AddressOf DSXMapActivity, AddressOf RaiseActivitiesAdded, Nothing) Then
-                RaiseLoggedEvent("Successfully Updated XPE Badge Activity: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Successfully Updated XPE Badge Activity: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to Update XPE Badge Activity: " & Now.ToLongTimeString(), LOG_TYPE.CRITICAL)
             End If
         End If
 
-        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Activity Update Finish: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         Return True
     End Function
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
         Dim sErr As String = ""
-        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Activity Update Begin: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
         ConnectToLogDb(sErr)
 
         If m_bPullOccupancy = True Then
             If UpdateGenericTable(AddressOf GetDSXActivities, "badge_activities", Nothing, AddressOf DSXMapUserLastZone, AddressOf RaiseUsersLastZoneUpdated, Nothing) Then
-                RaiseLoggedEvent("Successfully Updated XPE User Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Successfully Updated XPE User Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to Update XPE User Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to Update XPE User Occupancy: " & Now.ToLongTimeString(), LOG_TYPE.CRITICAL)
             End If
         End If
 
-        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Occupancy Update Finish: " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         Return True
     End Function
@@ -161,7 +161,7 @@ Public Class DSXDataManager
         Dim sErr As String = ""
         Dim bRet As Boolean = True
 
-        RaiseLoggedEvent("Partial Table Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Partial Table Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
         bRet = GetStatus(sErr)
 
         'priorities - companies, users, groups, readers('doors'), timezones, holidays
@@ -223,7 +223,7 @@ Public Class DSXDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Partial Table Update Finish: " & " " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Partial Table Update Finish: " & " " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         Return bRet
     End Function
@@ -231,7 +231,7 @@ Public Class DSXDataManager
         Dim sErr As String = ""
         Dim bRet As Boolean = True
 
-        RaiseLoggedEvent("Full Table Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Full Table Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
         bRet = GetStatus(sErr)
 
         'priorities - companies, users, groups, readers('doors'), timezones, holidays
@@ -299,7 +299,7 @@ Public Class DSXDataManager
             End If
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish: " & " " & Now.ToLongTimeString(), LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Full Table Update Finish: " & " " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 
         Return bRet
     End Function
@@ -481,7 +481,7 @@ Public Class DSXDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to update " & sXPETableName & ": " & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then conn.Close()
@@ -512,7 +512,7 @@ Public Class DSXDataManager
 #Region "Get Companies Data"
 
     Private Function GetDSXCompanies() As DataTable
-        RaiseLoggedEvent("Downloading Companies", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Companies", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
         Dim dTable As New DataTable
@@ -524,18 +524,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT ID, LocGrp, Company, Name, Contact, Phone, Fax, Notes FROM [dbo].[COMPANY]"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, Err)
 
             If dTable Is Nothing Then
-                RaiseLoggedEvent("Failed to get Companies: " & Err, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Companies: " & Err, LOG_TYPE.CRITICAL)
             Else
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Companies", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Companies", LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get DSX Companies: " & vbNewLine & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get DSX Companies: " & vbNewLine & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -575,7 +575,7 @@ Public Class DSXDataManager
         Dim medicalConnection As DbConnection = Nothing
         Dim dTable As New DataTable
         Dim htCompanies As New Hashtable
-        RaiseLoggedEvent("Downloading Users", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Users", LOG_TYPE.INFORMATION)
 
         Try
             'Get the single threaded connection to the database to get the BI data
@@ -590,12 +590,12 @@ Public Class DSXDataManager
                 " udf.UdfText AS 'udf_text', phone.Phone AS 'phone', company.ID AS 'company_external_id' " & _
             " FROM [dbo].[Names] name LEFT JOIN [dbo].[Images] image ON name.ID = image.NameID LEFT JOIN [dbo].UDF udf ON name.ID = udf.NameID LEFT JOIN [dbo].PHONE phone ON name.ID = phone.NameID LEFT JOIN [dbo].COMPANY company ON name.Company = company.Company"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, dbConn, Nothing, sErr)
 
             If Not dTable Is Nothing Then
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Users", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Users", LOG_TYPE.INFORMATION)
 
                 Dim user As UserData = Nothing
 
@@ -617,7 +617,7 @@ Public Class DSXDataManager
                     End If
                 End If
             Else
-                RaiseLoggedEvent("Failed to get Users: " & sErr, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Users: " & sErr, LOG_TYPE.CRITICAL)
 
             End If
 
@@ -626,7 +626,7 @@ Public Class DSXDataManager
             Dim detailEx As String = ""
 
             If ex.InnerException IsNot Nothing Then detailEx = ex.InnerException.ToString
-            RaiseLoggedEvent("Failed to Get Users: " & vbNewLine & ex.Message & vbNewLine & detailEx, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to Get Users: " & vbNewLine & ex.Message & vbNewLine & detailEx, LOG_TYPE.CRITICAL)
 
         End Try
 
@@ -668,7 +668,7 @@ Public Class DSXDataManager
         Dim medicalConnection As DbConnection = Nothing
         Dim htUsers As New Hashtable
         Dim sTemp As String = "Downloading Pictures"
-        RaiseLoggedEvent(sTemp, LOG_TYPE.ltINFO)
+        RaiseLoggedEvent(sTemp, LOG_TYPE.INFORMATION)
 
         Try
             'Get cardholder to user mapping
@@ -682,7 +682,7 @@ Public Class DSXDataManager
             Dim sSQL As String = ""
             sSQL = "SELECT ID, NameID, ImgType, FileName FROM [dbo].[Images]"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             If Not bPartial Then
                 activityCount = DSXConn.ExecuteScalarQuery("SELECT COUNT(*) FROM [dbo].[Images]", "", dbConn, Nothing, sErr)
@@ -703,7 +703,7 @@ Public Class DSXDataManager
                                 If Not picture Is Nothing Then lst.Add(picture)
 
                                 If imageCount Mod m_iImagesPerQuery = 0 Then
-                                    RaiseLoggedEvent("Downloaded " & imageCount & "/" & activityCount & " images", LOG_TYPE.ltINFO)
+                                    RaiseLoggedEvent("Downloaded " & imageCount & "/" & activityCount & " images", LOG_TYPE.INFORMATION)
                                     If lst.Count > 0 Then
                                         RaisePicturesUpdated(lst)
                                         lst.Clear()
@@ -716,19 +716,19 @@ Public Class DSXDataManager
                                 errorCount = errorCount + 1
 
                                 If dr Is Nothing Then
-                                    RaiseLoggedEvent("DataReader Is nothing: " & ex.Message & vbNewLine & ". Exiting Function", LOG_TYPE.ltCritical)
+                                    RaiseLoggedEvent("DataReader Is nothing: " & ex.Message & vbNewLine & ". Exiting Function", LOG_TYPE.CRITICAL)
                                     bRet = False
                                     Exit While
                                 Else
                                     If errorCount > 5 Then
                                         bRet = False
-                                        RaiseLoggedEvent("Error Count Exceeded: " & ex.Message & vbNewLine & ". Exiting Function", LOG_TYPE.ltCritical)
+                                        RaiseLoggedEvent("Error Count Exceeded: " & ex.Message & vbNewLine & ". Exiting Function", LOG_TYPE.CRITICAL)
                                         Exit While
                                     End If
                                 End If
 
                                 Dim err As String = "Failed to retrieve images: " & ex.Message & vbNewLine & "Error: " & ex.Message
-                                RaiseLoggedEvent(err, LOG_TYPE.ltCritical)
+                                RaiseLoggedEvent(err, LOG_TYPE.CRITICAL)
 
                             End Try
                         End While
@@ -744,7 +744,7 @@ Public Class DSXDataManager
             Dim detailEx As String = ""
 
             If ex.InnerException IsNot Nothing Then detailEx = ex.InnerException.ToString
-            RaiseLoggedEvent("Failed to Get Images: " & vbNewLine & ex.Message & vbNewLine & detailEx, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to Get Images: " & vbNewLine & ex.Message & vbNewLine & detailEx, LOG_TYPE.CRITICAL)
 
         End Try
 
@@ -762,7 +762,7 @@ Public Class DSXDataManager
                     Dim fullImagePath As String = m_userImageDirectoryPath + NullToString(dr("FileName"), "")
 
                     If Not File.Exists(fullImagePath) Then
-                        RaiseLoggedEvent("Image file not exists: " & fullImagePath, LOG_TYPE.ltCritical)
+                        RaiseLoggedEvent("Image file not exists: " & fullImagePath, LOG_TYPE.CRITICAL)
                         Return oPicture
                     End If
 
@@ -780,7 +780,7 @@ Public Class DSXDataManager
                     End If
 
                 Catch ex As Exception
-                    RaiseLoggedEvent("Failed to get image from cardholder: " & ex.Message & " Cardholder External ID-" & NullToString(dr("NameID"), ""), LOG_TYPE.ltCritical)
+                    RaiseLoggedEvent("Failed to get image from cardholder: " & ex.Message & " Cardholder External ID-" & NullToString(dr("NameID"), ""), LOG_TYPE.CRITICAL)
                 End Try
             End If
         End If
@@ -793,7 +793,7 @@ Public Class DSXDataManager
 #Region "Get Badge Data"
 
     Private Function UpdateBadges(Optional bPartial As Boolean = False) As Boolean
-        RaiseLoggedEvent("Downloading Badges", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Badges", LOG_TYPE.INFORMATION)
         Dim bRet = True
         Dim sErr As String = ""
         Dim lst As New List(Of BaseData)
@@ -811,7 +811,7 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT c.ID, c.NameID, c.Pin, c.LocGrp, c.Code, c.StartDate, c.StopDate, c.Status, c.CardNum FROM [dbo].[CARDS] c"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             medicalConnection = DSXConn.CreateDbConnection
             medicalConnection.Open()
@@ -820,9 +820,9 @@ Public Class DSXDataManager
 
             If dTable Is Nothing Then
                 bRet = False
-                RaiseLoggedEvent("Failed to get Badges: " & sErr, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Badges: " & sErr, LOG_TYPE.CRITICAL)
             Else
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Badges", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Badges", LOG_TYPE.INFORMATION)
 
                 Dim badge As BadgeData = Nothing
                 Dim dbProcessCount = 0
@@ -831,7 +831,7 @@ Public Class DSXDataManager
 
                     dbProcessCount += 1
                     If dbProcessCount Mod 1000 = 0 Then
-                        RaiseLoggedEvent($"Mapped {dbProcessCount}/{dTable.Rows.Count} badges to users", LOG_TYPE.ltVerbose)
+                        RaiseLoggedEvent($"Mapped {dbProcessCount}/{dTable.Rows.Count} badges to users", LOG_TYPE.VERBOSE)
                     End If
 
                     If Not badge Is Nothing Then lst.Add(badge)
@@ -841,7 +841,7 @@ Public Class DSXDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Badges: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to Get Badges: " & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If Not medicalConnection Is Nothing Then
                 If medicalConnection.State <> ConnectionState.Closed Then
@@ -899,7 +899,7 @@ Public Class DSXDataManager
 #Region "Get Zone Data"
 
     Private Function GetDSXZones() As DataTable
-        RaiseLoggedEvent("Downloading Zones", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Zones", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
         Dim dTable As New DataTable
@@ -911,18 +911,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT ID, Loc, Name FROM [dbo].[LOC]"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, Err)
 
             If dTable Is Nothing Then
-                RaiseLoggedEvent("Failed to get Groups: " & Err, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Groups: " & Err, LOG_TYPE.CRITICAL)
             Else
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Zones", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Zones", LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get DSX Zones: " & vbNewLine & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get DSX Zones: " & vbNewLine & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -948,7 +948,7 @@ Public Class DSXDataManager
 
 #Region "Group Data Functions"
     Private Function GetDSXGroups() As DataTable
-        RaiseLoggedEvent("Downloading Groups", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Groups", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
         Dim dTable As New DataTable
@@ -960,18 +960,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT acl.ID, acl.LocGrp, acl.Name, acl.IsMaster FROM [dbo].[AclGrpName] acl"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, Err)
 
             If dTable Is Nothing Then
-                RaiseLoggedEvent("Failed to get Groups: " & Err, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Groups: " & Err, LOG_TYPE.CRITICAL)
             Else
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Groups", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Groups", LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get DSX Groups: " & vbNewLine & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get DSX Groups: " & vbNewLine & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -985,7 +985,7 @@ Public Class DSXDataManager
 
 #Region "Get Readers as Doors Data"
     Private Function GetDSXReaders() As DataTable
-        RaiseLoggedEvent("Downloading Readers", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Readers", LOG_TYPE.INFORMATION)
 
         Dim dTable As DataTable = Nothing
         Dim expError As String = ""
@@ -998,18 +998,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT dev.ID, dev.Loc, dev.Device, dev.Name, dev.TNA FROM [dbo].[DEV] dev"
 
-            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent("SQL: " & sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
 
             If Not dTable Is Nothing Then
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Readers", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Readers", LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to download readers: " & expError, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to download readers: " & expError, LOG_TYPE.CRITICAL)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Readers: " & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1021,7 +1021,7 @@ Public Class DSXDataManager
     End Function
 
     Private Function UpdateDSXDoors() As Boolean
-        RaiseLoggedEvent("Downloading Readers for Doors", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Readers for Doors", LOG_TYPE.INFORMATION)
         Dim bRet As Boolean = True
         Dim dTable As DataTable = Nothing
         Dim conn As DbConnection = Nothing
@@ -1056,7 +1056,7 @@ Public Class DSXDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Readers for Doors: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Readers for Doors: " & ex.Message, LOG_TYPE.CRITICAL)
         End Try
 
         Return bRet
@@ -1065,7 +1065,7 @@ Public Class DSXDataManager
 
 #Region "Get Timezone Data"
     Private Function GetDSXTimeZones() As DataTable
-        RaiseLoggedEvent("Downloading Timezones", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Timezones", LOG_TYPE.INFORMATION)
 
         Dim dTable As DataTable = Nothing
         Dim expError As String = ""
@@ -1078,18 +1078,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT ID, Loc, TZ, Name, Notes FROM [dbo].[TZ]"
 
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
 
             If Not dTable Is Nothing Then
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Timezones", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Timezones", LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get Timezones: " & expError, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get Timezones: " & expError, LOG_TYPE.CRITICAL)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Timezones: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Timezones: " & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1103,7 +1103,7 @@ Public Class DSXDataManager
 
 #Region "Get TimeZone Interval Data"
     Private Function GetDSXTimeZoneIntervals() As Boolean
-        RaiseLoggedEvent("Downloading Timezone Intervals", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Timezone Intervals", LOG_TYPE.INFORMATION)
 
         Dim bRet As Boolean = True
         Dim lstTimeZoneIntervals As New List(Of Ralvaria.Models.BaseData)
@@ -1118,7 +1118,7 @@ Public Class DSXDataManager
             downConnection = DSXConn.CreateDbConnection("")
             downConnection.Open()
             Dim sSQL As String = "SELECT ID, Loc, TZ, Name, SunStart, SunStop, MonStart, MonStop, TueStart, TueStop, WedStart, WedStop, ThuStart, ThuStop, FriStart, FriStop, SatStart, SatStop FROM [dbo].[TZ]"
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
 
             htTimeZones = GetTableMappingsIntoHashTable("timezones", "external_id", False, medicalConnection, Nothing)
@@ -1148,7 +1148,7 @@ Public Class DSXDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Timezone Intervals: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Timezone Intervals: " & ex.Message, LOG_TYPE.CRITICAL)
             bRet = False
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1164,7 +1164,7 @@ Public Class DSXDataManager
 
     Private Function GetDSXHolidays() As DataTable
 
-        RaiseLoggedEvent("Downloading Holidays", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading Holidays", LOG_TYPE.INFORMATION)
 
         Dim dTable As DataTable = Nothing
         Dim expError As String = ""
@@ -1177,18 +1177,18 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT ID, Loc, HolDate, Type, Name, Notes, ReOccurring FROM [dbo].[HOL]"
 
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
 
             If Not dTable Is Nothing Then
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Holidays", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Holidays", LOG_TYPE.INFORMATION)
             Else
-                RaiseLoggedEvent("Failed to get TimHolidaysezones: " & expError, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed to get TimHolidaysezones: " & expError, LOG_TYPE.CRITICAL)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Holidays: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Holidays: " & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1202,7 +1202,7 @@ Public Class DSXDataManager
 
 #Region "Get Group Readers Data"
     Private Function GetDSXGroupsReaders() As Boolean
-        RaiseLoggedEvent("Downloading GroupsReaders", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading GroupsReaders", LOG_TYPE.INFORMATION)
 
         Dim bRet As Boolean = True
         Dim lstGroupsReaders As New List(Of Ralvaria.Models.BaseData)
@@ -1221,7 +1221,7 @@ Public Class DSXDataManager
 
             Dim sSQL As String = "SELECT [ID], [AclGrpNameID], [Loc], [Dev], [Tz1], [Tz2], [Tz3], [Tz4] FROM [dbo].AclGrp"
 
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
 
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
             htGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, medicalConnection, Nothing)
@@ -1255,7 +1255,7 @@ Public Class DSXDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get GroupsReaders: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get GroupsReaders: " & ex.Message, LOG_TYPE.CRITICAL)
             bRet = False
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1265,7 +1265,7 @@ Public Class DSXDataManager
     End Function
 
     Private Function GetDSXGroupsUsers() As Boolean
-        RaiseLoggedEvent("Downloading GroupsUser", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading GroupsUser", LOG_TYPE.INFORMATION)
 
         Dim bRet As Boolean = True
         Dim lstGroupsUsers As New List(Of Ralvaria.Models.BaseData)
@@ -1282,7 +1282,7 @@ Public Class DSXDataManager
             downConnection.Open()
 
             Dim sSQL As String = "SELECT DISTINCT cards.NameID, cards.LocGrp, names.FName, names.LName, acl.ID As GroupId, acl.Name, cards.AclGrpComboID FROM [dbo].CARDS cards LEFT JOIN [dbo].AclGrpCombo combo On combo.ComboID = cards.AclGrpComboID LEFT JOIN [dbo].AclGrpName acl ON acl.ID = combo.AclGrpNameID LEFT JOIN [dbo].NAMES names ON names.ID = NameID WHERE AclGrpComboID !=0"
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
             htGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, medicalConnection, Nothing)
             htUsers = GetTableMappingsIntoHashTable("users", "external_id", False, medicalConnection, Nothing)
@@ -1317,7 +1317,7 @@ Public Class DSXDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get GroupsUser: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get GroupsUser: " & ex.Message, LOG_TYPE.CRITICAL)
             bRet = False
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1328,7 +1328,7 @@ Public Class DSXDataManager
 
     End Function
     Private Function GetDSXGroupsZones() As Boolean
-        RaiseLoggedEvent("Downloading GroupsZones", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading GroupsZones", LOG_TYPE.INFORMATION)
         Dim bRet As Boolean = True
         Dim lstGroupsZones As New List(Of Ralvaria.Models.BaseData)
         Dim htGroups As New Hashtable
@@ -1344,7 +1344,7 @@ Public Class DSXDataManager
             downConnection.Open()
 
             Dim sSQL As String = "SELECT acl.ID As GroupId, loc.ID As ZoneId FROM [dbo].[AclGrpName] acl LEFT JOIN [dbo].[Loc] loc On loc.LocGrp = acl.LocGrp"
-            RaiseLoggedEvent(sSQL, LOG_TYPE.ltDebug)
+            RaiseLoggedEvent(sSQL, LOG_TYPE.DEBUG)
             dTable = DSXConn.GetDataTableBySQL(sSQL, downConnection, Nothing, expError)
             htGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, medicalConnection, Nothing)
             htZones = GetTableMappingsIntoHashTable("zones", "external_id", False, medicalConnection, Nothing)
@@ -1379,7 +1379,7 @@ Public Class DSXDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get GroupsZones: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get GroupsZones: " & ex.Message, LOG_TYPE.CRITICAL)
             bRet = False
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1393,7 +1393,7 @@ Public Class DSXDataManager
 
 #Region "Get Activities Data"
     Private Function GetDSXActivities() As DataTable
-        RaiseLoggedEvent("Downloading DSX Activities", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Downloading DSX Activities", LOG_TYPE.INFORMATION)
         Dim dTable As DataTable = Nothing
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
@@ -1412,14 +1412,14 @@ Public Class DSXDataManager
             dTable = DSXLogConn.GetDataTableBySQL(sSQL, downConnection, Nothing, Err)
 
             If dTable Is Nothing Then
-                RaiseLoggedEvent("Failed To Get Activities: " & Err, LOG_TYPE.ltCritical)
+                RaiseLoggedEvent("Failed To Get Activities: " & Err, LOG_TYPE.CRITICAL)
                 Return Nothing
             Else
-                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Activities", LOG_TYPE.ltINFO)
+                RaiseLoggedEvent("Downloaded " & dTable.Rows.Count & " Activities", LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to get Activities: " & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Failed to get Activities: " & ex.Message, LOG_TYPE.CRITICAL)
 
         Finally
             If downConnection.State <> ConnectionState.Closed Then downConnection.Close()
@@ -1561,7 +1561,7 @@ Public Class DSXDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Error Occured in Timezone Interval mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
 
         End Try
 
@@ -1618,7 +1618,7 @@ Public Class DSXDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error Occured In Group Readers mapping!!" & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Error Occured In Group Readers mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
 
         End Try
         Return lstGroupsReaders
@@ -1640,7 +1640,7 @@ Public Class DSXDataManager
                 groupUser.external_data = NullToString(dr("LocGrp"), "")
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Occured In Groups Users mapping!!" & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Error Occured In Groups Users mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return groupUser
     End Function
@@ -1662,7 +1662,7 @@ Public Class DSXDataManager
 
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Occured In Group Zones mapping!!" & ex.Message, LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Error Occured In Group Zones mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return groupZone
     End Function
@@ -1766,7 +1766,7 @@ Public Class DSXDataManager
                     badgeActivity.notes = ""
             End Select
         Else
-            RaiseLoggedEvent("Activity ignored.  No Door associated with the reader", LOG_TYPE.ltVerbose)
+            RaiseLoggedEvent("Activity ignored.  No Door associated with the reader", LOG_TYPE.VERBOSE)
             Return Nothing
         End If
         Return badgeActivity
@@ -1820,7 +1820,7 @@ Public Class DSXDataManager
                 userLastZoneData.last_seen_reader_id = NullToInteger(dTbl1.Rows(0)("external_entry_reader_id"), -1)
             End If
         Else
-            RaiseLoggedEvent("Activity ignored in User Last Zone Mapping.  No Door associated with the reader", LOG_TYPE.ltVerbose)
+            RaiseLoggedEvent("Activity ignored in User Last Zone Mapping.  No Door associated with the reader", LOG_TYPE.VERBOSE)
             Return Nothing
         End If
 
@@ -1855,7 +1855,7 @@ Public Class DSXDataManager
 
 #Region "Authenticate User For Webservice"
     Public Overrides Function AddActivity(ByVal activityData As ActivityData, sender As Object, ByRef sErr As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
-        RaiseLoggedEvent("Sending Activity", LOG_TYPE.ltINFO)
+        RaiseLoggedEvent("Sending Activity", LOG_TYPE.INFORMATION)
         If TypeOf (activityData) Is AlarmActivityData Then Return modXPEModelDataTypes.ACTIVITY_RESULT.RES_DO_NOT_RETRY 'Ignore alarms but take activity off retry list
         Dim reader_id As String = activityData.reader_id
         Dim card_no As String = activityData.badge_no
@@ -1879,7 +1879,7 @@ Public Class DSXDataManager
             If TypeOf (activityData) Is BadgeActivityData Then
                 'Convert our exit/entry reader into the DSX single reader ID
                 sSQL = "SELECT * FROM doors WHERE id=" & activityData.door_id
-                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.ltDebug)
+                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.DEBUG)
                 Dim doorTbl As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, "")
 
                 If doorTbl Is Nothing Then
@@ -1954,7 +1954,7 @@ Public Class DSXDataManager
                 first_name = NullToString(userTbl(0)("first_name"), "")
                 last_name = NullToString(userTbl(0)("last_name"), "")
             Else
-                RaiseLoggedEvent("Invalid user ID: " & activityData.user_id, LOG_TYPE.ltDebug)
+                RaiseLoggedEvent("Invalid user ID: " & activityData.user_id, LOG_TYPE.DEBUG)
             End If
 
             Dim command As String = ""
@@ -2006,7 +2006,7 @@ Public Class DSXDataManager
                                     timestamp.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") + "', " + dsxLocation + ", " + command + ", " + reader_external_id + ", " +
                                     algnTbl + ", '" + algnFld + "', " + card_no + ", '" + last_name.Replace("'", "''") + "', '" + first_name.Replace("'", "''") + "', '" + algnFctr + "', '" + algnFct + "' )"
 
-            RaiseLoggedEvent("sSQLEventUpdate: " & sSQLEventUpdate, LOG_TYPE.ltVerbose)
+            RaiseLoggedEvent("sSQLEventUpdate: " & sSQLEventUpdate, LOG_TYPE.VERBOSE)
 
             If ConnectToLogDb(sErr) Then
                 Return PostDataToDSX(sSQLEventUpdate, sErr)
@@ -2017,7 +2017,7 @@ Public Class DSXDataManager
         Catch ex As Exception
             sErr = "Failed to send activity due to error: " & vbNewLine & GetExceptionText(ex, 25)
             AddActivity = modXPEModelDataTypes.ACTIVITY_RESULT.RES_DO_NOT_RETRY
-            RaiseLoggedEvent("Send Activity Failed", LOG_TYPE.ltCritical)
+            RaiseLoggedEvent("Send Activity Failed", LOG_TYPE.CRITICAL)
         End Try
 
     End Function
@@ -2046,12 +2046,12 @@ Public Class DSXDataManager
             'This writes the event to DSX - this will also mean the reader will flash
             If iRecords <= 0 Then
                 sErr = "Error - Failed to insert activity to table - [AcsLog].[dbo].[EvnLog]: " & vbNewLine & sErr
-                RaiseLoggedEvent("Event post Error " & vbNewLine & sErr, LOG_TYPE.ltDebug)
+                RaiseLoggedEvent("Event post Error " & vbNewLine & sErr, LOG_TYPE.DEBUG)
                 bRet = modXPEModelDataTypes.ACTIVITY_RESULT.RES_TRY_LATER
             Else
                 sErr = ""
                 bRet = modXPEModelDataTypes.ACTIVITY_RESULT.RES_SUCCESS
-                RaiseLoggedEvent("Event post success ", LOG_TYPE.ltDebug)
+                RaiseLoggedEvent("Event post success ", LOG_TYPE.DEBUG)
             End If
 
         Catch ex As Exception

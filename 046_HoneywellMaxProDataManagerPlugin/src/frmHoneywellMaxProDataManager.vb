@@ -153,7 +153,7 @@ Public Class frmHoneywellMaxProDataManager
             End If
 
         Catch ex As Exception
-            DatabaseLogger.AddToDatabaseLog("Error in loading form : " + ex.Message, LOG_TYPE.WARNING, LOG_SOURCE.UI)
+            DatabaseLogger.AddToDatabaseLog("Error in loading form : " + ex.Message, LOG_TYPE.WARNING, LOG_SOURCE.DESKTOP)
         End Try
     End Sub
 

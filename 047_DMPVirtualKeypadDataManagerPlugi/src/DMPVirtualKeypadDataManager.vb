@@ -213,7 +213,7 @@ Public Class DMPVirtualKeypadDataManager
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
 
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DIAGNOSTIC_MSG)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.DEBUG)
         ' With no account numbers configured there is no panel to sync, so the update stops
         ' before logging in.
         If m_lstPanelAccounts.Count = 0 Then
@@ -256,7 +256,7 @@ Public Class DMPVirtualKeypadDataManager
             bRet = UpdateBadgesAndGroupsUsers(lstDoors, lstUsers, lstGroups)
         End If
 
-        RaiseLoggedEvent("Full Table Update Finished", LOG_TYPE.DIAGNOSTIC_MSG)
+        RaiseLoggedEvent("Full Table Update Finished", LOG_TYPE.DEBUG)
         Return bRet
 
     End Function
@@ -267,7 +267,7 @@ Public Class DMPVirtualKeypadDataManager
         Dim bRet As Boolean = True
         Dim lstPictures As New List(Of BaseData)
 
-        RaiseLoggedEvent("Virtual Keypad Update Users", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Users", LOG_TYPE.INFORMATION)
         Dim sErr As String
 
         Dim jResult As JObject = AsyncContext.Run(Function()
@@ -305,7 +305,7 @@ Public Class DMPVirtualKeypadDataManager
                         If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                             RaiseUsersRemoved(lstDeleted)
                         End If
-                        RaiseLoggedEvent("Virtual Keypad Users Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+                        RaiseLoggedEvent("Virtual Keypad Users Updated", LOG_TYPE.DEBUG)
                     Else
                         RaiseLoggedEvent("Virtual Keypad Users Update Failed", LOG_TYPE.ERROR)
                     End If
@@ -316,7 +316,7 @@ Public Class DMPVirtualKeypadDataManager
             ' The picture pass runs whenever the person request returned a result, even if the
             ' user pass failed or returned a non-OK status. In that case lstUsers may be
             ' empty.
-            RaiseLoggedEvent("Virtual Keypad Update Pictures", LOG_TYPE.SERVICE_INFO)
+            RaiseLoggedEvent("Virtual Keypad Update Pictures", LOG_TYPE.INFORMATION)
 
             ' The client is switched to its photo mode before downloading. Users without a
             ' photo_uuid are skipped, and a photo that comes back empty is not counted as a
@@ -351,7 +351,7 @@ Public Class DMPVirtualKeypadDataManager
                 If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                     RaisePicturesRemoved(lstDeleted)
                 End If
-                RaiseLoggedEvent("Virtual Keypad Pictures Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+                RaiseLoggedEvent("Virtual Keypad Pictures Updated", LOG_TYPE.DEBUG)
             Else
                 RaiseLoggedEvent("Virtual Keypad Pictures Update Failed", LOG_TYPE.ERROR)
             End If
@@ -369,7 +369,7 @@ Public Class DMPVirtualKeypadDataManager
 
         Dim lstBadges As New List(Of BaseData)
         Dim lstGroupsUsers As New List(Of BaseData)
-        RaiseLoggedEvent("Virtual Keypad Update Badges", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Badges", LOG_TYPE.INFORMATION)
 
         Dim jCredentialsResult As New JObject
         Dim jUserSecurityCodeResult As New JObject
@@ -423,12 +423,12 @@ Public Class DMPVirtualKeypadDataManager
                 If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                     RaiseBadgesRemoved(lstDeleted)
                 End If
-                RaiseLoggedEvent("Virtual Keypad Badges Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+                RaiseLoggedEvent("Virtual Keypad Badges Updated", LOG_TYPE.DEBUG)
             Else
                 RaiseLoggedEvent("Virtual Keypad Badges Update Failed", LOG_TYPE.ERROR)
             End If
 
-            RaiseLoggedEvent("Virtual Keypad Update Groups Users", LOG_TYPE.SERVICE_INFO)
+            RaiseLoggedEvent("Virtual Keypad Update Groups Users", LOG_TYPE.INFORMATION)
 
             For Each sKey In htgroupsUsers.Keys
                 Dim groupusersdata = MapGroupUser(sKey, htgroupsUsers(sKey), lstGroupData, sErr)
@@ -447,7 +447,7 @@ Public Class DMPVirtualKeypadDataManager
                 If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                     RaiseGroupsUsersRemoved(lstDeleted)
                 End If
-                RaiseLoggedEvent("Virtual Keypad Groups Users Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+                RaiseLoggedEvent("Virtual Keypad Groups Users Updated", LOG_TYPE.DEBUG)
             Else
                 RaiseLoggedEvent("Virtual Keypad Groups Users Update Failed", LOG_TYPE.ERROR)
             End If
@@ -463,7 +463,7 @@ Public Class DMPVirtualKeypadDataManager
 
         Dim lstDoors As New List(Of BaseData)
         Dim lstZones As New List(Of BaseData)
-        RaiseLoggedEvent("Virtual Keypad Update Doors and Readers", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Doors and Readers", LOG_TYPE.INFORMATION)
 
         Dim jResults As New JObject
 
@@ -480,7 +480,7 @@ Public Class DMPVirtualKeypadDataManager
         Dim jDoors As JArray = jResults("response")("value")
 
 
-        RaiseLoggedEvent("Virtual Keypad Update Readers", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Readers", LOG_TYPE.INFORMATION)
 
         ' Records whose site_door_number is "0" are skipped in all three passes below, so
         ' readers, zones and doors always come from the same set of records.
@@ -507,12 +507,12 @@ Public Class DMPVirtualKeypadDataManager
             If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                 RaiseReadersRemoved(lstDeleted)
             End If
-            RaiseLoggedEvent("Virtual Keypad Readers Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+            RaiseLoggedEvent("Virtual Keypad Readers Updated", LOG_TYPE.DEBUG)
         Else
             RaiseLoggedEvent("Virtual Keypad Readers Update Failed", LOG_TYPE.ERROR)
         End If
 
-        RaiseLoggedEvent("Virtual Keypad Update Zones", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Zones", LOG_TYPE.INFORMATION)
 
         For Each jDoor As JObject In jDoors
 
@@ -538,12 +538,12 @@ Public Class DMPVirtualKeypadDataManager
             If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                 RaiseZonesRemoved(lstDeleted)
             End If
-            RaiseLoggedEvent("Virtual Keypad Zones Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+            RaiseLoggedEvent("Virtual Keypad Zones Updated", LOG_TYPE.DEBUG)
         Else
             RaiseLoggedEvent("Virtual Keypad Zones Update Failed", LOG_TYPE.ERROR)
         End If
 
-        RaiseLoggedEvent("Virtual Keypad Update Doors", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Doors", LOG_TYPE.INFORMATION)
 
         For Each jDoor As JObject In jDoors
             If jDoor("site_door_number").ToString() <> "0" Then
@@ -570,7 +570,7 @@ Public Class DMPVirtualKeypadDataManager
             If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                 RaiseDoorsRemoved(lstDeleted)
             End If
-            RaiseLoggedEvent("Virtual Keypad Doors Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+            RaiseLoggedEvent("Virtual Keypad Doors Updated", LOG_TYPE.DEBUG)
         Else
             RaiseLoggedEvent("Virtual Keypad Doors Update Failed", LOG_TYPE.ERROR)
         End If
@@ -585,7 +585,7 @@ Public Class DMPVirtualKeypadDataManager
         Dim sErr As String = ""
         Dim lstGroupsReaders As New List(Of BaseData)
 
-        RaiseLoggedEvent("Virtual Keypad Update Groups", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Groups", LOG_TYPE.INFORMATION)
 
         Dim jResult As New JObject
 
@@ -623,12 +623,12 @@ Public Class DMPVirtualKeypadDataManager
             If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                 RaiseGroupsRemoved(lstDeleted)
             End If
-            RaiseLoggedEvent("Virtual Keypad Groups Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+            RaiseLoggedEvent("Virtual Keypad Groups Updated", LOG_TYPE.DEBUG)
         Else
             RaiseLoggedEvent("Virtual Keypad Groups Update Failed", LOG_TYPE.ERROR)
         End If
 
-        RaiseLoggedEvent("Virtual Keypad Update Groups Readers", LOG_TYPE.SERVICE_INFO)
+        RaiseLoggedEvent("Virtual Keypad Update Groups Readers", LOG_TYPE.INFORMATION)
 
         For Each jGroup As JObject In jGroups
 
@@ -651,7 +651,7 @@ Public Class DMPVirtualKeypadDataManager
             If lstDeleted IsNot Nothing AndAlso lstDeleted.Count > 0 Then
                 RaiseGroupsReadersRemoved(lstDeleted)
             End If
-            RaiseLoggedEvent("Virtual Keypad Groups Readers Updated", LOG_TYPE.DIAGNOSTIC_MSG)
+            RaiseLoggedEvent("Virtual Keypad Groups Readers Updated", LOG_TYPE.DEBUG)
         Else
             RaiseLoggedEvent("Virtual Keypad Groups Readers Update Failed", LOG_TYPE.ERROR)
         End If

@@ -111,7 +111,7 @@ Partial Public Class PaxtonDataManager
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             End Try
             ' Runs after the Try, so the client is disposed whether or not the sync threw.
             CloseAndDisposeClient(c)
@@ -164,7 +164,7 @@ Partial Public Class PaxtonDataManager
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             End Try
             CloseAndDisposeClient(c)
         End If
@@ -226,7 +226,7 @@ Partial Public Class PaxtonDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Partial Sync: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in Partial Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
         CloseAndDisposeClient(c)
         Return bSuccess
@@ -282,7 +282,7 @@ Partial Public Class PaxtonDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Full Sync: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in Full Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
         CloseAndDisposeClient(c)
         Return bSuccess

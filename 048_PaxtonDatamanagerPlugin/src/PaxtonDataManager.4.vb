@@ -18,7 +18,7 @@ Partial Public Class PaxtonDataManager
     ''' LastErrorMessage.
     ''' </summary>
     Private Function UpdateGenericTable(c As OemClient, sTable As String, getFunct As getFunctDelegate, mapFunct As mapFunctDelegate, updateFunct As updateFunctDelegate, removeFunct As removeFunctDelegate) As Boolean
-        RaiseLoggedEvent("Updating " & sTable, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating " & sTable, LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim sErr = ""
         Dim lBaseData As New List(Of BaseData)
@@ -49,7 +49,7 @@ Partial Public Class PaxtonDataManager
             sErr = GetExceptionText(ex, 25)
             bSuccess = False
         End Try
-        If Not bSuccess Then RaiseLoggedEvent("Failed to update " & sTable & ": " & sErr, LOG_TYPE.LOG_ERROR)
+        If Not bSuccess Then RaiseLoggedEvent("Failed to update " & sTable & ": " & sErr, LOG_TYPE.ERROR)
         Return bSuccess
     End Function
 
@@ -58,7 +58,7 @@ Partial Public Class PaxtonDataManager
     ''' lUsers is created when Nothing. Deletions are only checked on a full sync.
     ''' </summary>
     Private Function UpdateUsers(c As OemClient, bPartial As Boolean, ByRef lUsers As List(Of BaseData)) As Boolean
-        RaiseLoggedEvent("Updating Users", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating Users", LOG_TYPE.DEBUG)
 
         Dim bSuccess = True
         Dim lBaseDataExists As New List(Of BaseData)
@@ -100,7 +100,7 @@ Partial Public Class PaxtonDataManager
                     ' For 1,234 users, chunks go out at 500 and 1,000, and the last 234 after the
                     ' loop.
                     If iCount Mod 500 = 0 Then
-                        RaiseLoggedEvent("Downloaded " & iCount & " users", LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("Downloaded " & iCount & " users", LOG_TYPE.DEBUG)
                         If lUsers.Count > 0 Then
                             RaiseUsersUpdated(lUsers, Nothing)
                             lUsers.Clear()
@@ -134,7 +134,7 @@ Partial Public Class PaxtonDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error Updating users: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Updating users: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
@@ -145,7 +145,7 @@ Partial Public Class PaxtonDataManager
     ''' touching anything.
     ''' </summary>
     Private Function UpdateBadges(c As OemClient, bPartial As Boolean, lUsers As List(Of BaseData)) As Boolean
-        RaiseLoggedEvent("Updating Badges", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating Badges", LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim lBadges As New List(Of BaseData)
         Dim lBadgeDeleted As List(Of BaseData) = Nothing
@@ -193,15 +193,15 @@ Partial Public Class PaxtonDataManager
                 Else
                     'Consider it an error if zero tables are returned.
                     bSuccess = False
-                    RaiseLoggedEvent("Error Querying Cards. 0 Tables Returned: " & c.LastErrorMessage, LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Querying Cards. 0 Tables Returned: " & c.LastErrorMessage, LOG_TYPE.ERROR)
                 End If
             Else
                 bSuccess = False
-                RaiseLoggedEvent("Error Querying Cards: " & c.LastErrorMessage, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Querying Cards: " & c.LastErrorMessage, LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error Updating Badges: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Updating Badges: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
 
@@ -215,7 +215,7 @@ Partial Public Class PaxtonDataManager
     ''' runs and the error is logged at the end.
     ''' </summary>
     Private Function UpdateDoors(c As OemClient) As Boolean
-        RaiseLoggedEvent("Updating Doors", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating Doors", LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim sErr = ""
         Dim lBaseData As New List(Of BaseData)
@@ -297,7 +297,7 @@ Partial Public Class PaxtonDataManager
             bSuccess = False
             sErr = GetExceptionText(ex, 25)
         End Try
-        If Not bSuccess Then RaiseLoggedEvent("Error Updating doors: " & sErr, LOG_TYPE.LOG_ERROR)
+        If Not bSuccess Then RaiseLoggedEvent("Error Updating doors: " & sErr, LOG_TYPE.ERROR)
 
 
         Return bSuccess
@@ -308,7 +308,7 @@ Partial Public Class PaxtonDataManager
     ''' result from ViewTimezones changes nothing and still reports success.
     ''' </summary>
     Private Function UpdateTimeZones(c As OemClient) As Boolean
-        RaiseLoggedEvent("Updating Timezones", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating Timezones", LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim lBaseData As New List(Of BaseData)
         Dim lBaseDataDeleted As List(Of BaseData) = Nothing
@@ -360,7 +360,7 @@ Partial Public Class PaxtonDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error Updating timezones: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Updating timezones: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
@@ -370,7 +370,7 @@ Partial Public Class PaxtonDataManager
     ''' users and can only remove their memberships, and lUsers must not be Nothing then.
     ''' </summary>
     Private Function UpdateGroupsUsers(c As OemClient, bPartial As Boolean, lUsers As List(Of BaseData)) As Boolean
-        RaiseLoggedEvent("Updating GroupsUsers", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating GroupsUsers", LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim sErr = ""
         Dim lBaseData As New List(Of BaseData)
@@ -409,7 +409,7 @@ Partial Public Class PaxtonDataManager
             If dtUsers IsNot Nothing Then
                 For Each dr As DataRow In dtUsers.Rows
                     iTotal += 1
-                    If iTotal Mod 500 = 0 Then RaiseLoggedEvent(String.Format("Mapped groups for {0}/{1} users", iTotal, dtUsers.Rows.Count), LOG_TYPE.LOG_DEBUG)
+                    If iTotal Mod 500 = 0 Then RaiseLoggedEvent(String.Format("Mapped groups for {0}/{1} users", iTotal, dtUsers.Rows.Count), LOG_TYPE.DEBUG)
 
                     ' Users whose external_data is not a positive integer are skipped.
                     Dim iUserExternalID = NullToInteger(dr("external_data"), -1)
@@ -424,7 +424,7 @@ Partial Public Class PaxtonDataManager
                         If model IsNot Nothing Then
                             lBaseData.Add(model)
                         Else
-                            RaiseLoggedEvent("Failed to map Group for user id:" & iUserID, LOG_TYPE.LOG_VERBOSE)
+                            RaiseLoggedEvent("Failed to map Group for user id:" & iUserID, LOG_TYPE.VERBOSE)
                         End If
                     Next
                 Next
@@ -444,7 +444,7 @@ Partial Public Class PaxtonDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error Updating groups_users: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Updating groups_users: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
@@ -455,7 +455,7 @@ Partial Public Class PaxtonDataManager
     ''' and timezones must be synced first.
     ''' </summary>
     Private Function UpdateGroupsReaders(c As OemClient) As Boolean
-        RaiseLoggedEvent("Updating GroupsReaders", LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Updating GroupsReaders", LOG_TYPE.DEBUG)
         Dim bSuccess = True
         Dim lBaseData As New List(Of BaseData)
         Dim lBaseDataDeleted As List(Of BaseData) = Nothing
@@ -506,7 +506,7 @@ Partial Public Class PaxtonDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Error Updating groups_readers: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error Updating groups_readers: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
@@ -547,12 +547,12 @@ Partial Public Class PaxtonDataManager
     Private Function GetZones(c As OemClient) As DataSet
         ' Both views must share one column layout. UNION also drops rows present in both.
         Dim s = "SELECT * FROM [Net2].[sdk].[Areas] UNION SELECT * FROM [Net2].[sdk].[AreasEx]"
-        RaiseLoggedEvent("Zones Query: " & s, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Zones Query: " & s, LOG_TYPE.DEBUG)
         Return c.QueryDb(s)
     End Function
     Private Function GetReaders(c As OemClient) As DataSet
         Dim s = "SELECT * FROM [Net2].[sdk].[PeripheralNames] WHERE PeripheralType = " & READERTYPE
-        RaiseLoggedEvent("Readers Query: " & s, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Readers Query: " & s, LOG_TYPE.DEBUG)
         Return c.QueryDb(s)
     End Function
     Private Function GetDoors(c As OemClient) As DataSet
@@ -562,7 +562,7 @@ Partial Public Class PaxtonDataManager
         Dim s = "SELECT d.ID, p.PeripheralID, d.Address, p.PeripheralName, ag.ToAreaID, p.SubAddress FROM [Net2].[sdk].[Devices] d 
                                              LEFT JOIN [Net2].[sdk].[PeripheralNames] p ON d.address = p.SerialNumber AND (p.PeripheralType = 1 or p.PeripheralType=0)
                                              LEFT JOIN [Net2].[sdk].[AreaGateways] ag ON ag.PeripheralID = p.PeripheralID"
-        RaiseLoggedEvent("Doors Query: " & s, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Doors Query: " & s, LOG_TYPE.DEBUG)
         Return c.QueryDb(s)
     End Function
     Private Function GetTimezones(c As OemClient) As ITimezones
@@ -570,7 +570,7 @@ Partial Public Class PaxtonDataManager
     End Function
     Private Function GetGroups(c As OemClient) As DataSet
         Dim s = "SELECT * FROM [Net2].[sdk].[AccessLevels] "
-        RaiseLoggedEvent("Groups Query: " & s, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Groups Query: " & s, LOG_TYPE.DEBUG)
         Return c.QueryDb(s)
     End Function
     Private Function GetGroupsUsers(c As OemClient, iAccessExternal As Integer) As IAccessLevelDetails
@@ -586,7 +586,7 @@ Partial Public Class PaxtonDataManager
         ' text with the current culture's format. Returns Nothing, not an empty list, when the
         ' query fails.
         Dim sQuery As String = "SELECT * FROM [Net2].[sdk].[EventsEx] WHERE EventTypeID IN(15,20,22,26,27,30,110) AND EventTime > '" & Date.Now.AddDays(-1) & "' AND EventID > " & m_iLastActivityID
-        RaiseLoggedEvent("Events Query: " & sQuery, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Events Query: " & sQuery, LOG_TYPE.DEBUG)
         Dim ds As DataSet = c.QueryDb(sQuery)
         ' Exactly one table counts as success.
         If ds IsNot Nothing AndAlso ds.Tables.Count = 1 Then
@@ -596,7 +596,7 @@ Partial Public Class PaxtonDataManager
                 lAccess.Add(New cPaxtonSerializableActivity(dr))
             Next
         Else
-            RaiseLoggedEvent("Failed to pull activities from Query", LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to pull activities from Query", LOG_TYPE.ERROR)
         End If
         Return lAccess
     End Function
@@ -611,7 +611,7 @@ Partial Public Class PaxtonDataManager
                 lAccess.Add(New cPaxtonSerializableActivity(kvp.Value))
             Next
         Else
-            RaiseLoggedEvent("Failed to get activities from Events", LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to get activities from Events", LOG_TYPE.ERROR)
         End If
         Return lAccess
     End Function
@@ -632,7 +632,7 @@ Partial Public Class PaxtonDataManager
             pic.external_id = iUser
             pic.employee_no = iUser
             pic.picture = ImageToByteArray(pic2)
-            RaiseLoggedEvent("This is the picture: " & ppp.Size.ToString, LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("This is the picture: " & ppp.Size.ToString, LOG_TYPE.DEBUG)
         End If
 
         Return pic
@@ -775,7 +775,7 @@ Partial Public Class PaxtonDataManager
         Dim sMSG = "Map Activity- 
                      EventID: " & ev.iEventID & vbCrLf & "EventType: " & ev.iEventTypeEnumerated & vbCrLf & "Timestamp: " & ev.dtEventDateTime & vbCrLf & "User: " & ev.sUserName & vbCrLf & "User ID: " & ev.iUserID & vbCrLf & "Card Number: " & ev.iCardNumber &
                      vbCrLf & "Device Name: " & ev.sDeviceName & vbCrLf & "Address: " & ev.iAddress
-        RaiseLoggedEvent(sMSG, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent(sMSG, LOG_TYPE.DEBUG)
 
         If ev.iUserID < 1 Then  'For some reason some systems are getting 0 id events
             Return Nothing
@@ -837,12 +837,12 @@ Partial Public Class PaxtonDataManager
             End If
 
             If act.zone_end_id < 1 Then
-                RaiseLoggedEvent("Event door has no end zone. Skipping.  Device name: " & ev.sDeviceName, LOG_TYPE.LOG_VERBOSE)
+                RaiseLoggedEvent("Event door has no end zone. Skipping.  Device name: " & ev.sDeviceName, LOG_TYPE.VERBOSE)
                 Return Nothing
 
             End If
         Else
-            RaiseLoggedEvent("Event door not mapped: " & ev.sDeviceName & " Error: " & sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Event door not mapped: " & ev.sDeviceName & " Error: " & sErr, LOG_TYPE.ERROR)
             Return Nothing
         End If
 
@@ -861,7 +861,7 @@ Partial Public Class PaxtonDataManager
             act.user_id = NullToInteger(dt(0)("user_id"), -1)
             act.user_name = NullToString(dt(0)("last_name"), "") & ", " & NullToString(dt(0)("first_name"), "")
         Else
-            RaiseLoggedEvent("Failed to map Event User: " & ev.sUserName & " (" & ev.iUserID & ") Error: " & sErr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to map Event User: " & ev.sUserName & " (" & ev.iUserID & ") Error: " & sErr, LOG_TYPE.ERROR)
             Return Nothing
         End If
 
@@ -880,7 +880,7 @@ Partial Public Class PaxtonDataManager
         Dim sMSG = "Map UserLastZone- 
                      EventID: " & ev.iEventID & vbCrLf & "EventType: " & ev.iEventTypeEnumerated & vbCrLf & "Timestamp: " & ev.dtEventDateTime & vbCrLf & "User: " & ev.sUserName & vbCrLf & "User ID: " & ev.iUserID & vbCrLf & "Card Number: " & ev.iCardNumber &
                      vbCrLf & "Device Name: " & ev.sDeviceName & vbCrLf & "Address: " & ev.iAddress
-        RaiseLoggedEvent(sMSG, LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent(sMSG, LOG_TYPE.DEBUG)
 
         If ev.iUserID < 1 Then  'For some reason some systems are getting 0 id events
             Return Nothing
@@ -929,12 +929,12 @@ Partial Public Class PaxtonDataManager
             End If
 
             If ulz.current_zone_id < 1 Then
-                RaiseLoggedEvent("Event door has no end zone. Skipping.  Device name: " & ev.sDeviceName, LOG_TYPE.LOG_VERBOSE)
+                RaiseLoggedEvent("Event door has no end zone. Skipping.  Device name: " & ev.sDeviceName, LOG_TYPE.VERBOSE)
                 Return Nothing
 
             End If
         Else
-            RaiseLoggedEvent("Event door not mapped: " & ev.sDeviceName & " Error: " & serr, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Event door not mapped: " & ev.sDeviceName & " Error: " & serr, LOG_TYPE.ERROR)
             Return Nothing
         End If
 
@@ -949,11 +949,11 @@ Partial Public Class PaxtonDataManager
     ''' and True is returned.
     ''' </summary>
     Private Function ReconnectWatchingServer()
-        RaiseLoggedEvent("Reconnecting Watching Server", LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Reconnecting Watching Server", LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean = True
         Try
             If m_WatcherClient IsNot Nothing Then
-                RaiseLoggedEvent("Disposing of Watcher Client", LOG_TYPE.LOG_DIAGNOSTIC)
+                RaiseLoggedEvent("Disposing of Watcher Client", LOG_TYPE.DEBUG)
                 RemoveHandler m_WatcherClient.Net2AccessEvent, AddressOf AccessEvent
                 RemoveHandler m_WatcherClient.Net2ServerDisconnected, AddressOf ServerDisconnect
                 RemoveHandler m_WatcherClient.Net2ServerReconnected, AddressOf ServerReconnect
@@ -971,10 +971,10 @@ Partial Public Class PaxtonDataManager
                         Integer.TryParse(sDoor, iAddress)
                         If iAddress > -1 Then
                             If Not m_WatcherClient.MonitorAcu(CInt(iAddress)) Then
-                                RaiseLoggedEvent("Failed to start monitoring ACU: " & iAddress & " Error: " & m_WatcherClient.LastErrorMessage, LOG_TYPE.LOG_ERROR)
+                                RaiseLoggedEvent("Failed to start monitoring ACU: " & iAddress & " Error: " & m_WatcherClient.LastErrorMessage, LOG_TYPE.ERROR)
                                 bSuccess = False
                             Else
-                                RaiseLoggedEvent("Successfully started monitoring ACU: " & iAddress, LOG_TYPE.LOG_VERBOSE)
+                                RaiseLoggedEvent("Successfully started monitoring ACU: " & iAddress, LOG_TYPE.VERBOSE)
                             End If
                         End If
                     Next
@@ -984,7 +984,7 @@ Partial Public Class PaxtonDataManager
                     AddHandler m_WatcherClient.Net2ServerDisconnected, AddressOf ServerDisconnect
                     AddHandler m_WatcherClient.Net2ServerReconnected, AddressOf ServerReconnect
                 Else
-                    RaiseLoggedEvent("Watcher Log in failed: " & bLogin, LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Watcher Log in failed: " & bLogin, LOG_TYPE.ERROR)
                     bSuccess = False
                 End If
 
@@ -992,17 +992,17 @@ Partial Public Class PaxtonDataManager
 
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("Failed to Reconnect Watching Server: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to Reconnect Watching Server: " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bSuccess
     End Function
     Private Sub ServerDisconnect(ByVal sender As Object, ByVal e As Net2OemDisconnectedEventArgs)
-        RaiseLoggedEvent("Server Disconnect", LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Server Disconnect", LOG_TYPE.DEBUG)
 
     End Sub
     Private Sub ServerReconnect(ByVal sender As Object, ByVal e As Net2OemReconnectedEventArgs)
-        RaiseLoggedEvent("Server Reconnect", LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Server Reconnect", LOG_TYPE.DEBUG)
         ' The watcher thread rebuilds the client and re-registers the ACUs on its next pass. A
         ' disconnect alone is only logged.
         m_bReconnectServer = True
@@ -1015,7 +1015,7 @@ Partial Public Class PaxtonDataManager
     Private Sub AccessEvent(ByVal sender As Object, ByVal e As IEventView)
 
         Dim sErr = ""
-        RaiseLoggedEvent("Access Event Recieved", LOG_TYPE.LOG_DIAGNOSTIC)
+        RaiseLoggedEvent("Access Event Recieved", LOG_TYPE.DEBUG)
         If e IsNot Nothing Then
             Dim ev As cPaxtonSerializableActivity = New cPaxtonSerializableActivity(e)
             If m_bEnableMSMQ Then
@@ -1032,7 +1032,7 @@ Partial Public Class PaxtonDataManager
     Private Sub DoorStatusChangedEvent(ByVal sender As Object, ByVal e As IEventView)
 
         Dim sErr = ""
-        RaiseLoggedEvent("What does this do???" & vbCrLf & sender.ToString & vbCrLf & "Device Name: " & e.DeviceName & vbCrLf & "Details: " & e.Details & vbCrLf & "Event Description: " & e.EventDescription & vbCrLf & "ACU Status: " & CInt(e.AcuStatus) & vbCrLf & "Address: " & e.Address & vbCrLf & "Event Type: " & CInt(e.EventType), LOG_TYPE.LOG_VERBOSE)
+        RaiseLoggedEvent("What does this do???" & vbCrLf & sender.ToString & vbCrLf & "Device Name: " & e.DeviceName & vbCrLf & "Details: " & e.Details & vbCrLf & "Event Description: " & e.EventDescription & vbCrLf & "ACU Status: " & CInt(e.AcuStatus) & vbCrLf & "Address: " & e.Address & vbCrLf & "Event Type: " & CInt(e.EventType), LOG_TYPE.VERBOSE)
 
     End Sub
 

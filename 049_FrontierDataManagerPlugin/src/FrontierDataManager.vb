@@ -209,7 +209,7 @@ Public Class FrontierDataManager
 
 
         Dim sPostData = JsonConvert.SerializeObject(oTrans)
-        RaiseLoggedEvent("Sending Activity to Frontier: " & vbCrLf & sPostData, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+        RaiseLoggedEvent("Sending Activity to Frontier: " & vbCrLf & sPostData, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
         'Do the post
         Dim aRet As Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT = Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.FAIL_TO_POST
@@ -230,7 +230,7 @@ Public Class FrontierDataManager
         Dim sLastVersion As String
         Dim bNewLastVersion As Boolean = False
 
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
         '3.6.70221 - Dynamic Activity Cutoff Parameter
         sLastVersion = htLastVersions(sAPIModel & "_last_version")
@@ -296,7 +296,7 @@ Public Class FrontierDataManager
             RaiseActivitiesAdded(lstBadgeActives)
         End If
 
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
         Return True
     End Function
@@ -318,12 +318,12 @@ Public Class FrontierDataManager
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
 
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Dim sErr As String = ""
 
         Dim bRet As Boolean = RunPartialupdate(True, sErr)
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Return True
 
     End Function
@@ -349,7 +349,7 @@ Public Class FrontierDataManager
         Dim lstDeletedGroupReaders As New List(Of BaseData)
         Dim lstDeletedGroupUsers As New List(Of BaseData)
 
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
         bRet = RunPartialupdate(False, errText)
 
@@ -357,7 +357,7 @@ Public Class FrontierDataManager
             bRet = UpdateUsers(False, errText)
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_INFO)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Return True
     End Function
 
@@ -428,7 +428,7 @@ Public Class FrontierDataManager
             'Grab the details on these
             bRet = True
             For i As Integer = 0 To jArray.Count - 1 Step m_iDetailProcessingSize
-                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 Dim currentLines = jArray.Skip(i).Take(m_iDetailProcessingSize)
 
                 'Record the Current Version while we pull off the index, they come descending
@@ -543,7 +543,7 @@ Public Class FrontierDataManager
                     lstGroupReaderReaders.Add(New ReaderData(drr))
                 Next
             Else
-                RaiseLoggedEvent("Database Lookup Failed Getting Readers for Mapping. " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_CRITICAL)
+                RaiseLoggedEvent("Database Lookup Failed Getting Readers for Mapping. " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL)
                 Return False
             End If
 
@@ -552,7 +552,7 @@ Public Class FrontierDataManager
                 Dim lstGroupFamily As New List(Of Models.BaseData)
                 Dim lstGroupFamilyUsers As New List(Of Models.BaseData)
                 Dim bNeedsUpdate As Boolean = False
-                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 'Get Current 100
                 Dim currentLines = jArray.Skip(i).Take(m_iDetailProcessingSize)
 
@@ -665,7 +665,7 @@ Public Class FrontierDataManager
             bRet = True
             For i As Integer = 0 To jArray.Count - 1 Step m_iDetailProcessingSize
                 Dim lstGroupFamily As New List(Of Models.BaseData)
-                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                RaiseLoggedEvent("Getting Details for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 'Get Current 100
                 Dim currentLines = jArray.Skip(i).Take(m_iDetailProcessingSize)
 
@@ -737,7 +737,7 @@ Public Class FrontierDataManager
 
                 'Spend the extra time to pull the Picture
                 If m_bGetPictures Then
-                    RaiseLoggedEvent("Getting Photos for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                    RaiseLoggedEvent("Getting Photos for " & sAPIModel & " " & i & "-" & Math.Min(jArray.Count, i + m_iDetailProcessingSize) & "/" & jArray.Count, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     lstPictures = GetPictures(rc, jArrDetails)
                 End If
 
@@ -1043,20 +1043,20 @@ Public Class FrontierDataManager
                     jObj = Newtonsoft.Json.Linq.JObject.Parse(rr.Content)
 
                     If m_bOverlyVerboseAPIData Then
-                        RaiseLoggedEvent("Detail Response: " & rr.Content, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                        RaiseLoggedEvent("Detail Response: " & rr.Content, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                     End If
                     For Each r As JObject In jObj("results")
                         results.Add(r)
                     Next
                 Else
-                    RaiseLoggedEvent("ERROR GETTING DETAIL FOR QUERY: " & rr.ErrorMessage, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_CRITICAL)
+                    RaiseLoggedEvent("ERROR GETTING DETAIL FOR QUERY: " & rr.ErrorMessage, Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL)
                 End If
             Next
             If bNeedsLogin Then
 
                 Dim sErr As String = ""
                 If LoginToFrontierAPI(sErr) = False Then
-                    RaiseLoggedEvent("LOGIN FAILURE DURING DETAIL QUERY", Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_CRITICAL)
+                    RaiseLoggedEvent("LOGIN FAILURE DURING DETAIL QUERY", Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL)
                     Return Nothing
                 End If
                 j = j - m_iConcurrentThreads
@@ -1088,7 +1088,7 @@ Public Class FrontierDataManager
             rcRequest.AddParameter("useSync", "true") ' GETS needs them like this.
             rcRequest.AddParameter("syncToken", sAdditionalParams)
 
-            RaiseLoggedEvent("Making API POST Query: " & rc.BuildUri(rcRequest).PathAndQuery, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+            RaiseLoggedEvent("Making API POST Query: " & rc.BuildUri(rcRequest).PathAndQuery, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim rr As IRestResponse = rc.Execute(rcRequest)
 
             If rr.IsSuccessful = True Then
@@ -1141,12 +1141,12 @@ Public Class FrontierDataManager
         Dim bMoreDataToGet As Boolean = True
         Do While bMoreDataToGet = True
             bMoreDataToGet = False
-            RaiseLoggedEvent("Making API Query: " & rc.BuildUri(rcRequest).PathAndQuery, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+            RaiseLoggedEvent("Making API Query: " & rc.BuildUri(rcRequest).PathAndQuery, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             Dim rr As IRestResponse = rc.Execute(rcRequest)
             If rr.IsSuccessful = False AndAlso rr.StatusCode = HttpStatusCode.Unauthorized Then
                 Dim sErr As String = ""
                 If LoginToFrontierAPI(sErr) = False Then
-                    RaiseLoggedEvent("LOGIN FAILURE DURING QUERY", Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_CRITICAL)
+                    RaiseLoggedEvent("LOGIN FAILURE DURING QUERY", Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL)
                     Return Nothing
                 End If
                 bMoreDataToGet = True
@@ -1159,10 +1159,10 @@ Public Class FrontierDataManager
                 rcRequest.AddOrUpdateParameter("syncToken", sPartialSyncToken)
 
                 If m_bOverlyVerboseAPIData Then
-                    RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & rr.Content, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                    RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & rr.Content, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 End If
                 Dim results As JArray = jObj("results")
-                RaiseLoggedEvent("results:" & results.Count & ", moreData:" & bMoreDataToGet & ", syncToken:" & sPartialSyncToken, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_DEBUG)
+                RaiseLoggedEvent("results:" & results.Count & ", moreData:" & bMoreDataToGet & ", syncToken:" & sPartialSyncToken, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
                 jArr.Merge(results)
 
             Else
@@ -1176,7 +1176,7 @@ Public Class FrontierDataManager
                     sError += vbCrLf & Ralvaria.Utilities.modGeneral.GetExceptionText(rr.ErrorException, 25)
                 End If
 
-                RaiseLoggedEvent(sError, Ralvaria.Utilities.Logging.LOG_TYPE.CONNECT_CRITICAL)
+                RaiseLoggedEvent(sError, Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL)
 
                 bMoreDataToGet = False
             End If

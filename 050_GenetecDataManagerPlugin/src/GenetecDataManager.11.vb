@@ -102,7 +102,7 @@ Partial Public Class GenetecDataManager
                         bUpdatedSuccesssfully = True
                         bketUpdateDone = True
                     End If
-                    RaiseLoggedEvent("Downloading Next " & If(bketUpdateDone, cqea.Data.Rows.Count, m_iPageSize) & " Genetec " & tEntityType.ToString & " records.", Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+                    RaiseLoggedEvent("Downloading Next " & If(bketUpdateDone, cqea.Data.Rows.Count, m_iPageSize) & " Genetec " & tEntityType.ToString & " records.", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
                     For Each dr As DataRow In cqea.Data.Rows
 
@@ -279,7 +279,7 @@ Partial Public Class GenetecDataManager
         Catch ex As Exception
             If _trans IsNot Nothing Then _trans.Rollback()
             bUpdatedSuccesssfully = False
-            RaiseLoggedEvent("Error : " & GetExceptionText(ex), Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error : " & GetExceptionText(ex), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If _trans IsNot Nothing Then _trans.Dispose() : _trans = Nothing
             If _conn IsNot Nothing Then

@@ -48,7 +48,7 @@ Partial Public Class GenetecDataManager
                         End If
                     Catch ex1 As Exception
                         bAllWorked = False
-                        RaiseLoggedEvent("Error : " & GetExceptionText(ex1, 25), LOG_TYPE.ERROR_MESSAGE)
+                        RaiseLoggedEvent("Error : " & GetExceptionText(ex1, 25), LOG_TYPE.ERROR)
                     End Try
                 Next
             End If
@@ -79,7 +79,7 @@ Partial Public Class GenetecDataManager
 
                     Catch ex2 As Exception
                         bAllWorked = False
-                        RaiseLoggedEvent("Error : " & GetExceptionText(ex2, 25), LOG_TYPE.ERROR_MESSAGE)
+                        RaiseLoggedEvent("Error : " & GetExceptionText(ex2, 25), LOG_TYPE.ERROR)
                     End Try
                 Next
 
@@ -100,7 +100,7 @@ Partial Public Class GenetecDataManager
         Catch ex As Exception
             bRet = False
             bAllWorked = False
-            RaiseLoggedEvent("Error : " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_MESSAGE)
+            RaiseLoggedEvent("Error : " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
         ' Only an exception outside the row loops returns False. Failures on single schedules
@@ -137,7 +137,7 @@ Partial Public Class GenetecDataManager
 
     Private Function UpdateUsers(ByRef sErr As String) As Boolean
         Dim bRet As Boolean = True
-        RaiseLoggedEvent("Start Update Users:  " & Now.ToLongTimeString, LOG_TYPE.DATABASE_MESSAGE)
+        RaiseLoggedEvent("Start Update Users:  " & Now.ToLongTimeString, LOG_TYPE.DATABASE)
 
         Try
             Dim customFieldService As Genetec.Sdk.Entities.CustomFields.ICustomFieldService = CType(_sdk.GetEntity(Genetec.Sdk.Entities.SystemConfiguration.SystemConfigurationGuid), Genetec.Sdk.Entities.SystemConfiguration).CustomFieldService
@@ -149,16 +149,16 @@ Partial Public Class GenetecDataManager
             report.EntityTypeFilter.Add(Genetec.Sdk.EntityType.Credential)
             report.DownloadAllRelatedData = m_bDownloadRelatedData
 
-            RaiseLoggedEvent("Running Query for All Users:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG_MESSAGE)
+            RaiseLoggedEvent("Running Query for All Users:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
             Dim result As Genetec.Sdk.QueryCompletedEventArgs = report.Query()
-            RaiseLoggedEvent("Query Done for All Users:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG_MESSAGE)
+            RaiseLoggedEvent("Query Done for All Users:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
             Dim lstAllUsers As New List(Of Guid)
             If result.Success Then
                 ' A null data set, a timeout or a query error is only logged. bRet stays True,
                 ' and sErr is set only when an exception is thrown.
                 If result.Data Is Nothing Then
-                    RaiseLoggedEvent("Error Looking Up Users. Result.Data is NULL", LOG_TYPE.ERROR_MESSAGE)
+                    RaiseLoggedEvent("Error Looking Up Users. Result.Data is NULL", LOG_TYPE.ERROR)
                 Else
                     For Each row As DataRow In result.Data.Rows
                         lstAllUsers.Add(CType(row(0), Guid))
@@ -167,16 +167,16 @@ Partial Public Class GenetecDataManager
                     bRet = GenetecUpdateUsersFromList(lstAllUsers, customFieldService)
                 End If
             ElseIf result.TimedOut Then
-                RaiseLoggedEvent("Error Looking Up Users. Result Timed out", LOG_TYPE.ERROR_MESSAGE)
+                RaiseLoggedEvent("Error Looking Up Users. Result Timed out", LOG_TYPE.ERROR)
             Else
-                RaiseLoggedEvent("Error Looking Up Users:" & result.Error.ToString & " Severity: " & result.ErrorSeverity.ToString, LOG_TYPE.ERROR_MESSAGE)
+                RaiseLoggedEvent("Error Looking Up Users:" & result.Error.ToString & " Severity: " & result.ErrorSeverity.ToString, LOG_TYPE.ERROR)
             End If
 
         Catch ex As Exception
             bRet = False
             sErr = GetExceptionText(ex)
         End Try
-        RaiseLoggedEvent("End Update Users:  " & Now.ToLongTimeString, LOG_TYPE.DATABASE_MESSAGE)
+        RaiseLoggedEvent("End Update Users:  " & Now.ToLongTimeString, LOG_TYPE.DATABASE)
 
         Return bRet
     End Function
@@ -201,12 +201,12 @@ Partial Public Class GenetecDataManager
             dtStart = dtMinSyncTime
         End If
 
-        RaiseLoggedEvent("Pulling activities since: " & dtStart.ToString, LOG_TYPE.DEBUG_MESSAGE)
+        RaiseLoggedEvent("Pulling activities since: " & dtStart.ToString, LOG_TYPE.DEBUG)
 
         Try
             Dim mySysConfig = CType(_sdk.GetEntity(Genetec.Sdk.Entities.SystemConfiguration.SystemConfigurationGuid), Genetec.Sdk.Entities.SystemConfiguration)
             If mySysConfig Is Nothing Then
-                RaiseLoggedEvent("System configuration returned as null with GUID: " & Genetec.Sdk.Entities.SystemConfiguration.SystemConfigurationGuid.ToString, LOG_TYPE.ERROR_MESSAGE)
+                RaiseLoggedEvent("System configuration returned as null with GUID: " & Genetec.Sdk.Entities.SystemConfiguration.SystemConfigurationGuid.ToString, LOG_TYPE.ERROR)
                 Return False
             End If
 
@@ -220,14 +220,14 @@ Partial Public Class GenetecDataManager
             Dim sErr As String = ""
             Dim dtDoors As DataTable = g_dbConn.GetDataTableBySQL(lookupSQL, Nothing, Nothing, sErr)
             If dtDoors Is Nothing Then ' There was an error
-                RaiseLoggedEvent("Error in querying XPE database: " & sErr, LOG_TYPE.ERROR_MESSAGE)
+                RaiseLoggedEvent("Error in querying XPE database: " & sErr, LOG_TYPE.ERROR)
                 Return False
             End If
 
             ' With no imported doors the query would have no door filter, so the update stops
             ' and returns False.
             If dtDoors.Rows.Count <= 0 Then
-                RaiseLoggedEvent("No Genetec doors found in XPE db", LOG_TYPE.DEBUG_MESSAGE)
+                RaiseLoggedEvent("No Genetec doors found in XPE db", LOG_TYPE.DEBUG)
                 Return False
             End If
 
@@ -253,7 +253,7 @@ Partial Public Class GenetecDataManager
                     Dim trans As Data.Common.DbTransaction = Nothing
 
                     If result.Error = Genetec.Sdk.ReportError.PartialResult Then
-                        RaiseLoggedEvent("Partial result on activity query, run Security Desk query for possible errors", LOG_TYPE.DATABASE_MESSAGE)
+                        RaiseLoggedEvent("Partial result on activity query, run Security Desk query for possible errors", LOG_TYPE.DATABASE)
                     End If
 
                     Try
@@ -273,7 +273,7 @@ Partial Public Class GenetecDataManager
 
                         bRet = True
                     Catch ex As Exception
-                        RaiseLoggedEvent("Failed to update Historical Activities: " & GetExceptionText(ex), LOG_TYPE.ERROR_MESSAGE)
+                        RaiseLoggedEvent("Failed to update Historical Activities: " & GetExceptionText(ex), LOG_TYPE.ERROR)
                         bRet = False
                     Finally
                         If trans IsNot Nothing Then
@@ -312,19 +312,19 @@ Partial Public Class GenetecDataManager
                     Dim strSev As String = result.ErrorSeverity.ToString
 
                     If result.TimedOut = True Then
-                        RaiseLoggedEvent("Request for activities timed out. Current timeout is 3 minutes.", LOG_TYPE.ERROR_MESSAGE)
+                        RaiseLoggedEvent("Request for activities timed out. Current timeout is 3 minutes.", LOG_TYPE.ERROR)
                     End If
                     If Not String.IsNullOrEmpty(strErrType) AndAlso strErrType <> "None" Then
-                        RaiseLoggedEvent("Error in report query with severity (" & strSev & "): " & strErrType, LOG_TYPE.ERROR_MESSAGE)
+                        RaiseLoggedEvent("Error in report query with severity (" & strSev & "): " & strErrType, LOG_TYPE.ERROR)
                     End If
                 End If
             Else
-                RaiseLoggedEvent("Result is nothing", LOG_TYPE.ERROR_MESSAGE)
+                RaiseLoggedEvent("Result is nothing", LOG_TYPE.ERROR)
             End If
         Catch ex As System.Security.SecurityException
-            RaiseLoggedEvent("Security exception caught in Genetec SDK: " & GetExceptionText(ex), LOG_TYPE.ERROR_MESSAGE)
+            RaiseLoggedEvent("Security exception caught in Genetec SDK: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         Catch ex As Exception
-            RaiseLoggedEvent("Error in activity / occupancy update: " & GetExceptionText(ex), LOG_TYPE.ERROR_MESSAGE)
+            RaiseLoggedEvent("Error in activity / occupancy update: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
 
         Return bRet

@@ -66,7 +66,7 @@ Partial Public Class GenetecDataManager
                 Next
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error Refreshing Custom Events: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.LOG_SEV_ERROR_MAJOR)
+            RaiseLoggedEvent("Error Refreshing Custom Events: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
         End Try
     End Sub
 
@@ -189,7 +189,7 @@ Partial Public Class GenetecDataManager
 
                 Dim geneCFormat As Genetec.Sdk.Credentials.CredentialFormat = geneCredential.Format
                 If geneCFormat Is Nothing Then
-                    RaiseLoggedEvent("Credential format is null for credential " & geneCredential.Guid.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Credential format is null for credential " & geneCredential.Guid.ToString, LOG_TYPE.DEBUG)
                     Return Nothing
                 End If
 
@@ -197,7 +197,7 @@ Partial Public Class GenetecDataManager
                 sRaw = geneCFormat.RawData
 
                 If String.IsNullOrEmpty(sRaw) Then
-                    RaiseLoggedEvent("Credential has no raw data for card " & geneCredential.Guid.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Credential has no raw data for card " & geneCredential.Guid.ToString, LOG_TYPE.DEBUG)
                     Return Nothing
                 End If
 
@@ -241,7 +241,7 @@ Partial Public Class GenetecDataManager
                     dn.badge_no = geneLP.RawData
                     dn.raw_badge_data = geneLP.RawData
                 Else
-                    RaiseLoggedEvent("Unrecognized credential format: " & geneCFormat.GetType.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Unrecognized credential format: " & geneCFormat.GetType.ToString, LOG_TYPE.DEBUG)
                 End If
 
                 If currentLoopList IsNot Nothing AndAlso currentLoopList.Count > 0 Then
@@ -324,7 +324,7 @@ Partial Public Class GenetecDataManager
             Else
                 sErrorMessage = ex.Message
             End If
-            RaiseLoggedEvent("Error Mapping Badge: " & dn.badge_no & ": " & sErrorMessage, LOG_TYPE.LOG_SEV_ERROR_MAJOR)
+            RaiseLoggedEvent("Error Mapping Badge: " & dn.badge_no & ": " & sErrorMessage, LOG_TYPE.CRITICAL)
             dn = Nothing
 
         End Try
@@ -366,7 +366,7 @@ Partial Public Class GenetecDataManager
                         iEntityType = _sdk.GetEntityType(cur)
                     Catch ex As Exception
                         If ex.Message = "" Then
-                            RaiseLoggedEvent("Found Access Rule that Genetec User does not have access to. Skipping Guid- " & cur.ToString, LOG_TYPE.LOG_DEBUG)
+                            RaiseLoggedEvent("Found Access Rule that Genetec User does not have access to. Skipping Guid- " & cur.ToString, LOG_TYPE.DEBUG)
                             Continue For
                         Else
                             Throw ex
@@ -411,7 +411,7 @@ Partial Public Class GenetecDataManager
             cg2 = _sdk.GetEntity(group)
         Catch ex As Exception
             If ex.Message.Contains("sufficient privileges") Then
-                RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & group.ToString, LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & group.ToString, LOG_TYPE.DEBUG)
                 Exit Sub
             Else
                 Throw ex
@@ -431,7 +431,7 @@ Partial Public Class GenetecDataManager
                     iMemberEntityType = _sdk.GetEntity(iMemberGuid).EntityType
                 Catch ex As Exception
                     If ex.Message = "" Then
-                        RaiseLoggedEvent("Found Cardholder or Group that Genetec User does not have access to. Skipping Guid- " & iMemberGuid.ToString, LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("Found Cardholder or Group that Genetec User does not have access to. Skipping Guid- " & iMemberGuid.ToString, LOG_TYPE.DEBUG)
                         Continue For
                     Else
                         Throw ex
@@ -445,7 +445,7 @@ Partial Public Class GenetecDataManager
             Next
 
         Catch MissMeth As MissingMethodException
-            RaiseLoggedEvent("Please check your Genetec SDK version: " & MissMeth.Message, LOG_TYPE.LOG_SEV_ERROR_MAJOR)
+            RaiseLoggedEvent("Please check your Genetec SDK version: " & MissMeth.Message, LOG_TYPE.CRITICAL)
         End Try
 
     End Sub
@@ -457,7 +457,7 @@ Partial Public Class GenetecDataManager
             cg2 = _sdk.GetEntity(group)
         Catch ex As Exception
             If ex.Message.Contains("sufficient privileges") Then
-                RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & group.ToString, LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & group.ToString, LOG_TYPE.DEBUG)
                 Exit Sub
             Else
                 Throw ex
@@ -466,7 +466,7 @@ Partial Public Class GenetecDataManager
 
         If cg2.Name = "All cardholders" AndAlso cg2.Members.Count = 0 Then
 
-            RaiseLoggedEvent("All Cardholders group found, adding all users to rule: " & ar.Name, LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("All Cardholders group found, adding all users to rule: " & ar.Name, LOG_TYPE.DEBUG)
 
             Dim sErr As String = ""
             Dim sSQL As String = "SELECT id, external_id FROM users WHERE external_id IS NOT NULL AND external_id LIKE '" & GetExternalIDPrefix() & "%' and deleted_at is null"
@@ -497,7 +497,7 @@ Partial Public Class GenetecDataManager
                     iMemberEntityType = _sdk.GetEntityType(iMemberGuid)
                 Catch ex As Exception
                     If ex.Message = "" Then
-                        RaiseLoggedEvent("Found Cardholder or Group that Genetec User does not have access to. Skipping Guid- " & iMemberGuid.ToString, LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("Found Cardholder or Group that Genetec User does not have access to. Skipping Guid- " & iMemberGuid.ToString, LOG_TYPE.DEBUG)
                         Continue For
                     Else
                         Throw ex

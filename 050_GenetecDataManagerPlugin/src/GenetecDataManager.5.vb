@@ -113,7 +113,7 @@ Partial Public Class GenetecDataManager
                         ' and any other failure stops the mapping.
                         If ex.Message = "" Then
                             'This is happening due to sharing of user by partition. Explicit access is not given to the partion so these users are not available
-                            RaiseLoggedEvent("Found Group User that Genetec User does not have access to. Skipping Guid- " & ag.ToString, LOG_TYPE.NOTICE)
+                            RaiseLoggedEvent("Found Group User that Genetec User does not have access to. Skipping Guid- " & ag.ToString, LOG_TYPE.WARNING)
                             Continue For
                         Else
                             Throw ex
@@ -186,7 +186,7 @@ Partial Public Class GenetecDataManager
             Catch ex As Exception
                 ' A failure here is logged and Nothing is returned, so callers get no timezone for
                 ' this schedule.
-                RaiseLoggedEvent("Error mapping timezone " & geneSchedule.Name & " - " & ex.Message, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping timezone " & geneSchedule.Name & " - " & ex.Message, LOG_TYPE.ERROR)
             End Try
         End If
 
@@ -345,7 +345,7 @@ Partial Public Class GenetecDataManager
 
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error mapping timezone interval" & geneSchedule.Name & "-" & ex.Message, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error mapping timezone interval" & geneSchedule.Name & "-" & ex.Message, LOG_TYPE.ERROR)
             End Try
         End If
 
@@ -400,7 +400,7 @@ Partial Public Class GenetecDataManager
                     ' is rethrown.
                     If ex.Message.Contains("sufficient privileges") Then
                         'This is happening due to sharing of user by partition. Explicit access is not given to the partion so these users are not available
-                        RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & geneAccessPoint.Door.ToString, LOG_TYPE.NOTICE)
+                        RaiseLoggedEvent("Found Access Point that Genetec User does not have access to. Skipping Guid- " & geneAccessPoint.Door.ToString, LOG_TYPE.WARNING)
                         Return Nothing
                     End If
                     Throw ex
@@ -448,7 +448,7 @@ Partial Public Class GenetecDataManager
                             ' already mapped.
                             If ex.Message.Contains("sufficient privileges") Then
                                 'This is happening due to sharing of user by partition. Explicit access is not given to the partion so these users are not available
-                                RaiseLoggedEvent("Found Door Side that Genetec User does not have access to. Skipping Guid- " & iDoorSide.ToString, LOG_TYPE.NOTICE)
+                                RaiseLoggedEvent("Found Door Side that Genetec User does not have access to. Skipping Guid- " & iDoorSide.ToString, LOG_TYPE.WARNING)
                                 Return Nothing
                             End If
                             Throw ex

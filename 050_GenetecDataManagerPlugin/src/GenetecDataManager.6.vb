@@ -25,7 +25,7 @@ Partial Public Class GenetecDataManager
 #Region "Mappers"
     Private Function GenetecMapUser(c As Genetec.Sdk.Entities.Cardholder, cfs2 As Genetec.Sdk.Entities.CustomFields.ICustomFieldService) As UserData
         If c Is Nothing Then
-            RaiseLoggedEvent("Failed to map Cardholder.  Cardholder is nothing.", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to map Cardholder.  Cardholder is nothing.", LOG_TYPE.ERROR)
             Return Nothing
         End If
         Dim u As New UserData
@@ -106,7 +106,7 @@ Partial Public Class GenetecDataManager
                 u.htCustomFields = htCustomFields
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to set Custom field for user: " & u.first_name & " " & u.last_name, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to set Custom field for user: " & u.first_name & " " & u.last_name, LOG_TYPE.ERROR)
         End Try
 
         ' For visitors, Arrival and Departure replace any start/end dates taken from the
@@ -284,7 +284,7 @@ Partial Public Class GenetecDataManager
             Else
                 ' Only a failed query is logged. A credential or cardholder that is not in the
                 ' database is silently skipped.
-                If dt Is Nothing Then RaiseLoggedEvent("Failed to get User from DB: " & sErr, LOG_TYPE.ERR) 'no users
+                If dt Is Nothing Then RaiseLoggedEvent("Failed to get User from DB: " & sErr, LOG_TYPE.ERROR) 'no users
 
                 Return Nothing 'no activity found
             End If
@@ -387,14 +387,14 @@ Partial Public Class GenetecDataManager
     End Sub
 
     Private Sub SDKLoggedOn(sender As Object, e As LoggedOnEventArgs)
-        RaiseLoggedEvent("Genetec SDK Logged On", LOG_TYPE.INFO)
+        RaiseLoggedEvent("Genetec SDK Logged On", LOG_TYPE.INFORMATION)
         If m_bWatchingTables Then
             StartEventListener()
         End If
     End Sub
 
     Private Sub SDKLoggedOff(sender As Object, e As LoggedOffEventArgs)
-        RaiseLoggedEvent("Genetec SDK Logged Off", LOG_TYPE.INFO)
+        RaiseLoggedEvent("Genetec SDK Logged Off", LOG_TYPE.INFORMATION)
         ' The listener is stopped on every logoff, manual or not. SDKLoggedOn restarts it only
         ' when m_bWatchingTables is set.
         StopEventListener()
@@ -420,17 +420,17 @@ Partial Public Class GenetecDataManager
             End If
         End If
         If Not String.IsNullOrEmpty(e.FormattedErrorMessage) Then
-            RaiseLoggedEvent("Genetec SDK Logon Failed Error Message:" & e.FormattedErrorMessage, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Genetec SDK Logon Failed Error Message:" & e.FormattedErrorMessage, LOG_TYPE.ERROR)
         End If
-        RaiseLoggedEvent("Genetec SDK Logon Failed:" & e.FailureCode.ToString() & vbCrLf & e.ServerName.ToString(), LOG_TYPE.ERR)
+        RaiseLoggedEvent("Genetec SDK Logon Failed:" & e.FailureCode.ToString() & vbCrLf & e.ServerName.ToString(), LOG_TYPE.ERROR)
     End Sub
 
     Private Sub SDKUnhandledException(sender As Object, e As UnhandledExceptionEventArgs)
         Try
             ' TryCast gives Nothing when the exception object is not an Exception.
-            RaiseLoggedEvent("Genetec SDK UnhandledException:" & GetExceptionText(TryCast(e.ExceptionObject, Exception), 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Genetec SDK UnhandledException:" & GetExceptionText(TryCast(e.ExceptionObject, Exception), 25), LOG_TYPE.ERROR)
         Catch ex As Exception
-            RaiseLoggedEvent("Genetec SDK UnhandledException Error in cast:" & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Genetec SDK UnhandledException Error in cast:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -497,7 +497,7 @@ Partial Public Class GenetecDataManager
         If m_bEnableMSMQ AndAlso lstEvents.Count > 0 Then
             ' On a queue failure the whole batch is logged once and dropped.
             If Not InsertSoftwareEventObjectsIntoMessageQueue(lstEvents, sErr, False) Then
-                RaiseLoggedEvent("Failed to insert software event into queue- " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                 Return
             End If
         Else
@@ -505,7 +505,7 @@ Partial Public Class GenetecDataManager
                 ' The removal flag is the inverse of bAddOrUpdate. Failures are logged per event
                 ' and the rest continue.
                 If Not InsertSoftwareEventObjectIntoDatabase(oEvent, LISTS.BADGES, Not bAddOrUpdate, sErr, "", False) Then
-                    RaiseLoggedEvent("Failed to insert software event into database- " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to insert software event into database- " & sErr, LOG_TYPE.ERROR)
                 End If
             Next
         End If
@@ -523,11 +523,11 @@ Partial Public Class GenetecDataManager
             ' database instead.
             If m_bEnableMSMQ Then
                 If Not InsertSoftwareEventObjectIntoMessageQueue(New GenetecMSMQEvent(oActivity, LISTS.ACTIVITIES, False), sErr, False) Then
-                    RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERROR)
                     Return
                 End If
             ElseIf Not InsertSoftwareEventObjectIntoDatabase(oActivity, LISTS.ACTIVITIES, False, sErr, e.SourceGuid.ToString(), False) Then
-                RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to insert activity into event queue.  Error- " & sErr, LOG_TYPE.ERROR)
             End If
         End If
     End Sub

@@ -35,15 +35,15 @@ Partial Public Class GenetecDataManager
                     If bd IsNot Nothing Then lBaseData.Add(bd)
 
                 Case modDataManagerEnums.LISTS.CARDHOLD
-                    RaiseLoggedEvent("Cardholder Event with GUID: " & se.guid.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Cardholder Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = GenetecProcessCardholderSoftwareEvent(obj, lBaseData, conn, trans)
 
                 Case modDataManagerEnums.LISTS.CREDENTIAL
-                    RaiseLoggedEvent("Credential Event with GUID: " & se.guid.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Credential Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = HandleCardSoftwareEvent(obj, lBaseData, conn, trans)
 
                 Case modDataManagerEnums.LISTS.ACCESS_LEVEL
-                    RaiseLoggedEvent("Access Rule Event with GUID: " & se.guid.ToString, LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("Access Rule Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = HandleAccessRuleEvent(obj, lBaseData, conn, trans)
 
             End Select
@@ -51,7 +51,7 @@ Partial Public Class GenetecDataManager
             ' Any handler exception becomes a False result with the full exception text in sErr.
             ' The caller then rolls back.
             bRet = False
-            RaiseLoggedEvent("Failed to process software event: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to process software event: " & ex.Message, LOG_TYPE.ERROR)
             sErr = GetExceptionText(ex)
         End Try
 
@@ -153,7 +153,7 @@ Partial Public Class GenetecDataManager
                     ' A failed row update is only logged. The loop continues and the remaining
                     ' updates are still committed.
                     If g_dbConn.ExecuteNonQuery(sQuery, sErr, conn, trans) = -1 Then
-                        RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.ERROR)
                     End If
                 Else
                     Dim lFields As New List(Of String)
@@ -176,7 +176,7 @@ Partial Public Class GenetecDataManager
                         lValues.Add(sSerialData)
 
                     Catch ex As Exception
-                        RaiseLoggedEvent("Failed to serialize the processed data: " & ex.Message & vbCrLf & "Software_event_queue id " & id & " is being marked as processed.", LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("Failed to serialize the processed data: " & ex.Message & vbCrLf & "Software_event_queue id " & id & " is being marked as processed.", LOG_TYPE.DEBUG)
                     End Try
 
                     lFields.Add("processed")
@@ -184,7 +184,7 @@ Partial Public Class GenetecDataManager
                     lFields.Add("updated_at")
                     lValues.Add(cDb.UtcNowForDBInsert())
                     If g_dbConn.UpdateRecord(lFields, lValues, "software_event_queue", g_dbConn.ConnectionString, " WHERE id = " & id, , conn, trans, sErr) = -1 Then
-                        RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.ERROR)
                     End If
                 End If
             Next
@@ -206,12 +206,12 @@ Partial Public Class GenetecDataManager
                 lValues.Add(cDb.UtcNowForDBInsert())
 
                 If g_dbConn.UpdateRecord(lFields, lValues, "software_event_queue", g_dbConn.ConnectionString(), " WHERE id = " & id, , conn, trans, sErr) = -1 Then
-                    RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.ERROR)
                 Else
                     ' Once the count reaches the limit, the select above no longer returns this
                     ' row.
                     If iRetryCount >= m_iSoftwareRetryCount Then
-                        RaiseLoggedEvent("Retry Count exceeded max retry count for id " & id, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Retry Count exceeded max retry count for id " & id, LOG_TYPE.ERROR)
                     End If
                 End If
             Next
@@ -219,7 +219,7 @@ Partial Public Class GenetecDataManager
             trans.Commit()
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error ProcessingSoftwareEvent: " & GetExceptionText(ex), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error ProcessingSoftwareEvent: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         Finally
             If trans IsNot Nothing Then
                 trans.Dispose()
@@ -285,7 +285,7 @@ Partial Public Class GenetecDataManager
             End Using
 
         Catch ex As Exception
-            RaiseLoggedEvent("ERROR DESERIALIZING: " & GetExceptionText(ex), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("ERROR DESERIALIZING: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
 
         ' Returns Nothing after a logged failure. The caller treats Nothing as a deserialization
@@ -305,7 +305,7 @@ Partial Public Class GenetecDataManager
             End Using
 
         Catch ex As Exception
-            RaiseLoggedEvent("ERROR DESERIALIZING: " & GetExceptionText(ex), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("ERROR DESERIALIZING: " & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
 
         Return gMSMQe
@@ -348,7 +348,7 @@ Partial Public Class GenetecDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to process software event: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to process software event: " & ex.Message, LOG_TYPE.ERROR)
             sErr = GetExceptionText(ex)
             If trans IsNot Nothing Then
                 trans.Rollback()

@@ -199,9 +199,9 @@ Partial Public Class GenetecDataManager
                                 doorName = NullToString(readerrow("name"), "")
                                 'If the reader is the door's entry reader we send an enter event
                                 'else if the reader is the door's exit reader we send an exit event
-                                If NullToInt(readerrow("external_entry_reader"), -1) = 1 Then
+                                If NullToInteger(readerrow("external_entry_reader"), -1) = 1 Then
                                     entry_exit = "R1" 'Genetec Door Enter Event
-                                ElseIf NullToInt(readerrow("external_exit_reader"), -1) = 1 Then
+                                ElseIf NullToInteger(readerrow("external_exit_reader"), -1) = 1 Then
                                     entry_exit = "R2" 'Genetec Door Exit Event
                                 Else
                                     ' Rows that are neither the entry nor the exit reader only
@@ -524,9 +524,9 @@ Partial Public Class GenetecDataManager
         Dim bRet As Boolean
         Dim sErr As String = ""
 
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         If Not GetStatus(sErr) Then
-            RaiseLoggedEvent("Error connecting in UpdateActivities: " & sErr, Logging.LOG_TYPE.LOCALERR)
+            RaiseLoggedEvent("Error connecting in UpdateActivities: " & sErr, Logging.LOG_TYPE.ERROR)
             Return False
         End If
 
@@ -539,9 +539,9 @@ Partial Public Class GenetecDataManager
         End If
 
         If bRet Then
-            RaiseLoggedEvent("Activity Update Finish Success:  " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Activity Update Finish Success:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Else
-            RaiseLoggedEvent("Activity Update Finish Failure:  " & Now.ToLongTimeString & ":" & sErr, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Activity Update Finish Failure:  " & Now.ToLongTimeString & ":" & sErr, Logging.LOG_TYPE.INFORMATION)
         End If
 
         Return bRet
@@ -550,10 +550,10 @@ Partial Public Class GenetecDataManager
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
         Dim bReturn As Boolean
         Dim sErr As String = ""
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
 
         If Not GetStatus(sErr) Then
-            RaiseLoggedEvent("Error connecting in UpdatePartialTables: " & sErr, Logging.LOG_TYPE.LOCALERR)
+            RaiseLoggedEvent("Error connecting in UpdatePartialTables: " & sErr, Logging.LOG_TYPE.ERROR)
             Return False
         End If
 
@@ -562,9 +562,9 @@ Partial Public Class GenetecDataManager
         bReturn = RunPartialUpdateAsync(False).GetAwaiter().GetResult()
 
         If bReturn Then
-            RaiseLoggedEvent("Partial Table Update Finish Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Partial Table Update Finish Success: " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Else
-            RaiseLoggedEvent("Partial Table Update Finish Failure: " & Now.ToLongTimeString & vbCrLf & sErr, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Partial Table Update Finish Failure: " & Now.ToLongTimeString & vbCrLf & sErr, Logging.LOG_TYPE.INFORMATION)
         End If
 
         Return bReturn
@@ -573,9 +573,9 @@ Partial Public Class GenetecDataManager
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim bReturn As Boolean
         Dim sErr As String = ""
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         If Not GetStatus(sErr) Then
-            RaiseLoggedEvent("Error connecting in UpdateTables: " & sErr, Logging.LOG_TYPE.LOCALERR)
+            RaiseLoggedEvent("Error connecting in UpdateTables: " & sErr, Logging.LOG_TYPE.ERROR)
             Return False
         End If
 
@@ -599,15 +599,15 @@ Partial Public Class GenetecDataManager
                 If iRet > -1 Then
                     RaiseLoggedEvent("Removed " & iRet & " old software Events", Logging.LOG_TYPE.DEBUG)
                 Else
-                    RaiseLoggedEvent("Failed to remove old software events. There are " & iOldRecords & " events that are passed the due date to remove.  Error: " & sErr, Logging.LOG_TYPE.LOCALERR)
+                    RaiseLoggedEvent("Failed to remove old software events. There are " & iOldRecords & " events that are passed the due date to remove.  Error: " & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             End If
         End If
 
         If bReturn Then
-            RaiseLoggedEvent("Full Table Update Finish Success:  " & Now.ToLongTimeString, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Full Table Update Finish Success:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Else
-            RaiseLoggedEvent("Full Table Update Finish Failure: " & Now.ToLongTimeString & vbCrLf & sErr, Logging.LOG_TYPE.GENERIC)
+            RaiseLoggedEvent("Full Table Update Finish Failure: " & Now.ToLongTimeString & vbCrLf & sErr, Logging.LOG_TYPE.INFORMATION)
         End If
 
         Return bReturn

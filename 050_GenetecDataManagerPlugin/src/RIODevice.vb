@@ -94,7 +94,7 @@ Public Class RIODevice
                 bSuccess = True
             Catch ex As Exception
                 bSuccess = False
-                m_logDelegate.Invoke("Failed to stop the Auth Thread- " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR_MSG)
+                m_logDelegate.Invoke("Failed to stop the Auth Thread- " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             End Try
         Else
             'already stopped
@@ -128,7 +128,7 @@ Public Class RIODevice
                 SetRIODevicesOnline()
                 PostRIODropOfflineTimer()
             Else
-                m_logDelegate.Invoke("Rio auth failed from Auth Thread " & sErr, Logging.LOG_TYPE.ERROR_MSG)
+                m_logDelegate.Invoke("Rio auth failed from Auth Thread " & sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             ''check every second
@@ -163,7 +163,7 @@ Public Class RIODevice
                     Dim unavailableDoorList As New List(Of String)
                     If AllDoorsOnline = False Then
                         If m_cXPEClient Is Nothing Then
-                            m_logDelegate.Invoke("Error updating Door status. Please add XPE Client Login in Data Manager Settings", Logging.LOG_TYPE.ERROR_MSG)
+                            m_logDelegate.Invoke("Error updating Door status. Please add XPE Client Login in Data Manager Settings", Logging.LOG_TYPE.ERROR)
                             Exit Sub
                         End If
                         Dim handhelds As List(Of ReaderData) = m_cXPEClient.GetAllHandhelds(sErr) 'returns only handhelds that are on the system (not just client license assigned)
@@ -198,15 +198,15 @@ Public Class RIODevice
                             content = response.Content
                         End If
                         If content <> "OK" Then
-                            m_logDelegate.Invoke("Error in setting door " & door.name & If(bOnline = True, " online", " offline") & " with response: " & response.StatusCode & " " & content, Logging.LOG_TYPE.ERROR_MSG)
+                            m_logDelegate.Invoke("Error in setting door " & door.name & If(bOnline = True, " online", " offline") & " with response: " & response.StatusCode & " " & content, Logging.LOG_TYPE.ERROR)
                         End If
                     Next
                 Else
-                    m_logDelegate.Invoke("Failed to get doors to update rio status: " & sErr, Logging.LOG_TYPE.ERROR_MSG)
+                    m_logDelegate.Invoke("Failed to get doors to update rio status: " & sErr, Logging.LOG_TYPE.ERROR)
                 End If
             End If
         Catch ex As Exception
-            m_logDelegate.Invoke("Exception in set RIO devices online: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR_MSG)
+            m_logDelegate.Invoke("Exception in set RIO devices online: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -265,7 +265,7 @@ Public Class RIODevice
             If response.ResponseStatus = ResponseStatus.Completed Then
                 If response.Content = "Login successful" Then
                     m_sRioCookie = response.Cookies(0).Value
-                    If bLogSuccess Then m_logDelegate("RIO Auth Successful", Logging.LOG_TYPE.GENERAL_INFO)
+                    If bLogSuccess Then m_logDelegate("RIO Auth Successful", Logging.LOG_TYPE.INFORMATION)
                     bSuccess = True
                 Else
                     sErr = "RIO Auth Failed: " & response.Content.ToString
@@ -327,7 +327,7 @@ Public Class RIODevice
         offline.AppendChild(granted)
 
         Dim sXML As String = xmlreq.OuterXml
-        m_logDelegate("RIO POST DATA: " & sXML, Logging.LOG_TYPE.DEBUG_MSG)
+        m_logDelegate("RIO POST DATA: " & sXML, Logging.LOG_TYPE.DEBUG)
         Dim data As Byte() = Encoding.Default.GetBytes(xmlreq.OuterXml)
 
         Dim rioXpressEntryAddress As String = "https://" & Server

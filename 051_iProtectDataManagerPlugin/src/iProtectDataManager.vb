@@ -99,9 +99,9 @@ Public Class iProtectDataManager
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
 
-        Me.RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         GetActivitiesFromDM(m_sLastDMActivity)
-        Me.RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         Return True
 
     End Function
@@ -196,7 +196,7 @@ Public Class iProtectDataManager
 
         Catch ex As Exception
             bSuccess = False
-            Me.RaiseLoggedEvent("Error in Pacom UpdateActivities:" & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error in Pacom UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -209,7 +209,7 @@ Public Class iProtectDataManager
 
         If bSuccess AndAlso lstActivities.Count > 0 Then
             Me.RaiseActivitiesAdded(lstActivities)
-            Me.RaiseLoggedEvent("Activities Added", LOG_TYPE.LOG_DETAILED)
+            Me.RaiseLoggedEvent("Activities Added", LOG_TYPE.VERBOSE)
 
             If iLastIdFromDM > m_iLastActivityID Then
                 m_iLastActivityID = iLastIdFromDM
@@ -411,12 +411,12 @@ Public Class iProtectDataManager
 
 
             Else
-                Me.RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.LOG_DETAILED)
+                Me.RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.VERBOSE)
             End If
 
         Catch ex As Exception
             bdActivity = Nothing
-            Me.RaiseLoggedEvent("Error Occured in Activity mapping!!" & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error Occured in Activity mapping!!" & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bdActivity
@@ -428,7 +428,7 @@ Public Class iProtectDataManager
     ''' True.
     ''' </summary>
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        Me.RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Dim sErr As String = ""
         Dim htZones As Hashtable = GetTableMappingsIntoHashTable("zones", "external_id", False, Nothing, Nothing)
@@ -452,9 +452,9 @@ Public Class iProtectDataManager
                 Dim dt As DataTable = Me.XMLSQLQuery(lsColumns, "ACCESSKEYVIEW", Nothing, sErr, "AREANR=" & ToSqlLiteral(zone.external_id), sInnerJoin)
 
                 If dt Is Nothing Then
-                    Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+                    Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
                 Else
-                    Me.RaiseLoggedEvent("Success making XMLSQL Query " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseLoggedEvent("Success making XMLSQL Query " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
                     For Each drLastZone As DataRow In dt.Rows
                         Dim bd As BaseData = MapUserLastZoneData(drLastZone)
                         If Not bd Is Nothing Then
@@ -467,7 +467,7 @@ Public Class iProtectDataManager
 
         If Not lstUserLastZoneValues Is Nothing Then
             Me.RaiseUsersLastZoneUpdated(lstUserLastZoneValues, False)
-            Me.RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+            Me.RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         End If
 
         Return True
@@ -481,7 +481,7 @@ Public Class iProtectDataManager
     ''' True.
     ''' </summary>
     Public Overrides Function UpdatePartialTables(ByVal sender As Object) As Boolean
-        Me.RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Dim htGroups As Hashtable = Nothing
         Dim htZones As Hashtable = Nothing
@@ -524,7 +524,7 @@ Public Class iProtectDataManager
 
         If bSuccess Then bSuccess = UpdateHolidays(sErr)
 
-        Me.RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Return True
     End Function
@@ -541,7 +541,7 @@ Public Class iProtectDataManager
         Dim lstUsers As New List(Of BaseData)
         Dim lstBadgeTypes As New List(Of BaseData)
 
-        Me.RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         ' UpdatePartialTables always returns True, so the steps below always run.
         If bSuccess Then bSuccess = UpdatePartialTables(sender)
@@ -553,7 +553,7 @@ Public Class iProtectDataManager
         If bSuccess Then bSuccess = UpdateBadgeTypes(lstBadgeTypes, sErr)
         If bSuccess Then bSuccess = UpdateBadges(sErr, lstBadgeTypes, lstUsers)
 
-        Me.RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAILED)
+        Me.RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Return True
 
@@ -729,7 +729,7 @@ Public Class iProtectDataManager
             Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "PERSON", "PERSONID", sErr, Nothing, Nothing, iCurrentPage)
 
             If Not dt Is Nothing Then
-                Me.RaiseLoggedEvent("Success making XMLSQL Query on PERSON " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+                Me.RaiseLoggedEvent("Success making XMLSQL Query on PERSON " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
                 iNumRows = dt.Rows.Count
                 For Each dr As DataRow In dt.Rows
                     Dim ud As UserData = Me.MapUsers(dr)
@@ -747,7 +747,7 @@ Public Class iProtectDataManager
 
             Else
                 iNumRows = -1
-                Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+                Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
 
             End If
 
@@ -790,7 +790,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "AREA", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -811,7 +811,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
 
         End If
 
@@ -892,15 +892,15 @@ Public Class iProtectDataManager
 
                 Else
                     iCardCount = -1
-                    Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+                    Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
                     bSuccess = False
                 End If
 
             Loop While iCardCount >= m_iPageSize
-            Me.RaiseLoggedEvent("Retrieved " & iBadgeCount & " BADGES", LOG_TYPE.LOG_DETAILED)
+            Me.RaiseLoggedEvent("Retrieved " & iBadgeCount & " BADGES", LOG_TYPE.VERBOSE)
         Catch ex As Exception
             bSuccess = False
-            Me.RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Failed to Get Badges " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If bSuccess Then
@@ -962,7 +962,7 @@ Public Class iProtectDataManager
             End If
         Catch ex As Exception
             ba = Nothing
-            Me.RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.ERROR)
         End Try
         Return ba
 
@@ -979,7 +979,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "CARDCLASS", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Badge Types " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Badge Types " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1001,7 +1001,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bSuccess
@@ -1033,7 +1033,7 @@ Public Class iProtectDataManager
             Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "READER", Nothing, sErr)
 
             If Not dt Is Nothing Then
-                Me.RaiseLoggedEvent("Success making XMLSQL Query on Readers and Door " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+                Me.RaiseLoggedEvent("Success making XMLSQL Query on Readers and Door " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
 
                 For Each dr As DataRow In dt.Rows
 
@@ -1070,7 +1070,7 @@ Public Class iProtectDataManager
                 bSuccess = True
 
             Else
-                Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+                Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
 
                 bSuccess = False
 
@@ -1093,7 +1093,7 @@ Public Class iProtectDataManager
 
             bSuccess = False
 
-            Me.RaiseLoggedEvent("Failed to Get Readers " & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Failed to Get Readers " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
 
@@ -1171,7 +1171,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lsColumns, sDMTable, Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1193,7 +1193,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
         Return bSuccess
     End Function
@@ -1231,7 +1231,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "RDRGROUPRDR", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Reader groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Reader groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1254,7 +1254,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bSuccess
@@ -1304,7 +1304,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "AREAKEYGROUP", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Zone groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Zone groups " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1324,7 +1324,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bSuccess
@@ -1386,7 +1386,7 @@ Public Class iProtectDataManager
 
         If Not dt Is Nothing Then
 
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on User Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on User Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1400,7 +1400,7 @@ Public Class iProtectDataManager
 
         Else
 
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
 
@@ -1465,7 +1465,7 @@ Public Class iProtectDataManager
                         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "PERSON", Nothing, sErr, "PERSONID = " & ToSqlLiteral(user.external_id))
 
                         If Not dt Is Nothing Then
-                            Me.RaiseLoggedEvent("Success making XMLSQL Query on User picture " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+                            Me.RaiseLoggedEvent("Success making XMLSQL Query on User picture " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
 
                             ' An empty result makes Rows(0) throw. The Catch ends the loop, and
                             ' the pictures gathered so far are still raised below.
@@ -1479,7 +1479,7 @@ Public Class iProtectDataManager
             End If
         Catch ex As Exception
             bSuccess = False
-            Me.RaiseLoggedEvent("Failed to Get Pictures Data " & ex.Message, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Failed to Get Pictures Data " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -1555,7 +1555,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "TIMEZONE", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Time Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Time Zones " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1578,7 +1578,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bSuccess
@@ -1624,7 +1624,7 @@ Public Class iProtectDataManager
                 If Not tz Is Nothing Then
                     Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "TIMEZONE", Nothing, sErr, "TIMEZONEID = " & ToSqlLiteral(tz.external_id))
                     If Not dt Is Nothing Then
-                        Me.RaiseLoggedEvent("Success making XMLSQL Query on Time Zone Intervals " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+                        Me.RaiseLoggedEvent("Success making XMLSQL Query on Time Zone Intervals " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
                         bSuccess = True
                         If Not dt.Rows(0) Is Nothing Then
                             Dim timezone_intervals_data As List(Of BaseData) = Me.MapTimeZoneIntervalData(dt.Rows(0), itZones)
@@ -1633,7 +1633,7 @@ Public Class iProtectDataManager
                             End If
                         End If
                     Else
-                        Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+                        Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
                     End If
                 End If
             Next
@@ -1682,8 +1682,8 @@ Public Class iProtectDataManager
                 'GET DAYS
                 Dim iStart, iEnd As Integer
 
-                iStart = NullToInt(dr("START" & j), -1)
-                iEnd = NullToInt(dr("END" & j), -1)
+                iStart = NullToInteger(dr("START" & j), -1)
+                iEnd = NullToInteger(dr("END" & j), -1)
 
                 If iStart <> -1 AndAlso iEnd <> -1 Then
                     tzi.start_time = New DateTime(1970, 1, 1) + weekMinuteToDayAndTimespan(iStart, iDay)
@@ -1771,7 +1771,7 @@ Public Class iProtectDataManager
         Dim dt As DataTable = Me.XMLSQLQuery(lstColumns, "HOLIDAY", Nothing, sErr)
 
         If Not dt Is Nothing Then
-            Me.RaiseLoggedEvent("Success making XMLSQL Query on Holidays " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("Success making XMLSQL Query on Holidays " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
             bSuccess = True
 
             For Each dr As DataRow In dt.Rows
@@ -1792,7 +1792,7 @@ Public Class iProtectDataManager
             End If
 
         Else
-            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bSuccess
@@ -1976,7 +1976,7 @@ Public Class iProtectDataManager
 
             ' The full query text is logged at debug level. This includes any WHERE values built
             ' from external ids.
-            Me.RaiseLoggedEvent("XMLQUERY: " & strsql, LOG_TYPE.LOG_DEBUG)
+            Me.RaiseLoggedEvent("XMLQUERY: " & strsql, LOG_TYPE.DEBUG)
 
             request.AddParameter("application/xml", xmlQueryBody, ParameterType.RequestBody)
             Dim response As IRestResponse = client.Execute(request)
@@ -2011,7 +2011,7 @@ Public Class iProtectDataManager
                     End Using
 
                     sErr = NullToString(dt.Rows(0).Item("DESCRIPTION"), "")
-                    Me.RaiseLoggedEvent("ERROR making XMLSQL Query on " & sTable & ":" & sErr, LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseLoggedEvent("ERROR making XMLSQL Query on " & sTable & ":" & sErr, LOG_TYPE.DEBUG)
 
 
 
@@ -2032,7 +2032,7 @@ Public Class iProtectDataManager
                     Using sr As StringReader = New StringReader(response.Content.Replace("<ROWSET>", "").Replace("</ROWSET>", ""))
                         MyData.ReadXml(sr)
                     End Using
-                    Me.RaiseLoggedEvent("Success making XMLSQL Query on " & sTable & ":" & CType(MyData.Rows.Count, String) & " records returned", LOG_TYPE.LOG_DEBUG)
+                    Me.RaiseLoggedEvent("Success making XMLSQL Query on " & sTable & ":" & CType(MyData.Rows.Count, String) & " records returned", LOG_TYPE.DEBUG)
 
                 End If
             Else
@@ -2044,7 +2044,7 @@ Public Class iProtectDataManager
         Catch ex As Exception
 
             sErr = "Exception in XMLSQLQuery: " & modGeneral.GetExceptionText(ex, 25)
-            Me.RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERRORS)
+            Me.RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
             MyData = Nothing
         End Try
 

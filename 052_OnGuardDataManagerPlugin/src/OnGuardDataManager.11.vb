@@ -136,7 +136,7 @@ Partial Public Class OnGuardDataManager
                             End If
                         End If
 
-                        RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.DETAIL)
+                        RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
                         Dim enum_Options As EnumerationOptions = New EnumerationOptions()
 
                         ' Rewindable False makes the collection forward-only, so it can be
@@ -200,7 +200,7 @@ Partial Public Class OnGuardDataManager
                                 End If
                             End If
 
-                            RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.DETAIL)
+                            RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
 
                             enum_Options.BlockSize = 30000
                             enum_Options.Rewindable = False
@@ -306,7 +306,7 @@ Partial Public Class OnGuardDataManager
                         End If
                     End If
 
-                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.DETAIL)
+                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
 
                     Dim enum_Options As EnumerationOptions = New EnumerationOptions()
 
@@ -353,7 +353,7 @@ Partial Public Class OnGuardDataManager
                             sQuery &= " WHERE " & strSegmentIDs
                         End If
                     End If
-                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.DETAIL)
+                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
                     enum_Options.BlockSize = 30000
 
 

@@ -131,7 +131,7 @@ Partial Public Class OnGuardDataManager
 							For Each dr As Object In dtBadges.Rows
 								lstBadges.Add(OnGuardMapBadge(dr, htUserIDs, htBadgeTypeId, htBadgeStatus, "", False))
 								' Logs progress on badge 1, 5001, 10001 and so on.
-								If lstBadges.Count Mod 5000 = 1 Then RaiseLoggedEvent("Mapping Lnl_Badge " & lstBadges.Count, Logging.LOG_TYPE.BASIC)
+								If lstBadges.Count Mod 5000 = 1 Then RaiseLoggedEvent("Mapping Lnl_Badge " & lstBadges.Count, Logging.LOG_TYPE.INFORMATION)
 							Next
 						End If
 					Next
@@ -143,7 +143,7 @@ Partial Public Class OnGuardDataManager
 			End If
 
 		Catch ex As Exception
-			RaiseLoggedEvent("UpdateBadges Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+			RaiseLoggedEvent("UpdateBadges Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 		Finally
 			If Not connTempTables Is Nothing Then
 				If connTempTables.State = ConnectionState.Open Then
@@ -211,7 +211,7 @@ Partial Public Class OnGuardDataManager
 
 		Dim bContinue As Boolean = True
 		Dim strQuery As String = "SELECT * FROM Lnl_Badge"
-		RaiseLoggedEvent("Management Query: " & strQuery, Logging.LOG_TYPE.TRACE)
+		RaiseLoggedEvent("Management Query: " & strQuery, Logging.LOG_TYPE.DEBUG)
 
 		Dim sNiceError As String = ""
 
@@ -279,7 +279,7 @@ Partial Public Class OnGuardDataManager
 				' which skips deletion detection entirely.
 				Dim cScope As ManagementScope = TestScopeConnect(sNiceError)
 				If cScope Is Nothing Then
-					RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sNiceError, Logging.LOG_TYPE.ERR)
+					RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sNiceError, Logging.LOG_TYPE.ERROR)
 					Return False
 				Else
 					searcherObj = New ManagementObjectSearcher(cScope, New ObjectQuery(strQuery))
@@ -288,16 +288,16 @@ Partial Public Class OnGuardDataManager
 						bLargeDataContinue = True
 						managementObjects.Add(mngObj)
 						badgeCount = badgeCount + 1
-						If badgeCount Mod 200 = 1 Then RaiseLoggedEvent("Lnl_Badge " & badgeCount, Logging.LOG_TYPE.BASIC)
+						If badgeCount Mod 200 = 1 Then RaiseLoggedEvent("Lnl_Badge " & badgeCount, Logging.LOG_TYPE.INFORMATION)
 					Next
 				End If
 
-				RaiseLoggedEvent("Lnl_Badge " & badgeCount, Logging.LOG_TYPE.BASIC)
+				RaiseLoggedEvent("Lnl_Badge " & badgeCount, Logging.LOG_TYPE.INFORMATION)
 
 				dLargeDataStart += m_LargeDataStepSize
 
 
-				RaiseLoggedEvent("Large Badge Data Set.  There are " & lstBadges.Count & "Badge Records.", Logging.LOG_TYPE.BASIC)
+				RaiseLoggedEvent("Large Badge Data Set.  There are " & lstBadges.Count & "Badge Records.", Logging.LOG_TYPE.INFORMATION)
 				dataMngrObjs.Dispose()
 				dataMngrObjs = Nothing
 
@@ -308,7 +308,7 @@ Partial Public Class OnGuardDataManager
 					failLoop = 0
 				Else
 					failLoop = failLoop + 1
-					RaiseLoggedEvent("Large Badge Data Set.  No Data Returned: " & failLoop, Logging.LOG_TYPE.BASIC)
+					RaiseLoggedEvent("Large Badge Data Set.  No Data Returned: " & failLoop, Logging.LOG_TYPE.INFORMATION)
 					If Not (m_bLargeUserData) Then
 						Exit Do
 					Else
@@ -334,7 +334,7 @@ Partial Public Class OnGuardDataManager
 						Dim pdr = New BaseData()
 						pdr.external_id = pd.external_id
 						lstBadgesUpdated.Add(pdr)
-						If lstBadges.Count Mod 1000 = 1 Then RaiseLoggedEvent("Mapping Lnl_Badge " & lstBadges.Count, Logging.LOG_TYPE.BASIC)
+						If lstBadges.Count Mod 1000 = 1 Then RaiseLoggedEvent("Mapping Lnl_Badge " & lstBadges.Count, Logging.LOG_TYPE.INFORMATION)
 					End If
 				Next
 
@@ -355,7 +355,7 @@ Partial Public Class OnGuardDataManager
 			Loop
 
 		Catch ex As Exception
-			RaiseLoggedEvent("UpdateBadgesDataConduIT Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+			RaiseLoggedEvent("UpdateBadgesDataConduIT Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 			bContinue = False
 		Finally
 			If Not connTempTables Is Nothing Then
@@ -397,7 +397,7 @@ Partial Public Class OnGuardDataManager
 		Dim lstBadgeTypesRemoved As New List(Of BaseData)
 		Dim lstBadgeTypes As New List(Of BaseData)
 		Dim strQuery As String = "SELECT * FROM Lnl_BadgeType"
-		RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.TRACE)
+		RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.DEBUG)
 		Dim drBadgeTypes As DataRowCollection
 
 		Try
@@ -429,7 +429,7 @@ Partial Public Class OnGuardDataManager
 			' An empty source table returns before deletion detection runs. This means no
 			' badge types are reported as removed and no updates are raised.
 			If lstBadgeTypes.Count = 0 Then
-				RaiseLoggedEvent("No Results Found in Lenel. Doing Nothing. ", Logging.LOG_TYPE.ERR)
+				RaiseLoggedEvent("No Results Found in Lenel. Doing Nothing. ", Logging.LOG_TYPE.ERROR)
 				Return False
 			End If
 
@@ -437,7 +437,7 @@ Partial Public Class OnGuardDataManager
 
 		Catch ex As Exception
 			bContinue = False
-			RaiseLoggedEvent("Error in UpdateBadgeTypes: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+			RaiseLoggedEvent("Error in UpdateBadgeTypes: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 		End Try
 
 		' New ids
@@ -463,7 +463,7 @@ Partial Public Class OnGuardDataManager
 		Try
 			' Build off int to watchlist name
 			Dim strQuery As String = "SELECT * FROM Lnl_WATCH_LISTS"
-			RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.TRACE)
+			RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.DEBUG)
 			Dim drWatchList As DataRowCollection
 
 			drWatchList = g_dbConn.GetDataRowsBySQL(strQuery, connTempTables, Nothing, "")
@@ -480,7 +480,7 @@ Partial Public Class OnGuardDataManager
 			lstWatchListsRemoved = Me.GetDeletedRecords("watch_lists", lstWatchLists, True, connTempTables)
 
 		Catch ex As Exception
-			RaiseLoggedEvent("UpdateWatchLists Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+			RaiseLoggedEvent("UpdateWatchLists Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 			bContinue = False
 		End Try
 
@@ -504,7 +504,7 @@ Partial Public Class OnGuardDataManager
 
 		Try
 			Dim strQuery As String = "SELECT * FROM Lnl_COMPANIES"
-			RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.TRACE)
+			RaiseLoggedEvent("DB Query:  " & strQuery, Logging.LOG_TYPE.DEBUG)
 			Dim drCompanies As DataRowCollection
 
 			drCompanies = g_dbConn.GetDataRowsBySQL(strQuery, connTempTables, Nothing, "")
@@ -521,7 +521,7 @@ Partial Public Class OnGuardDataManager
 			lstCompaniesRemoved = Me.GetDeletedRecords("companies", lstCompanies, True, connTempTables)
 
 		Catch ex As Exception
-			RaiseLoggedEvent("Exception: " & ex.Message, Logging.LOG_TYPE.ERR)
+			RaiseLoggedEvent("Exception: " & ex.Message, Logging.LOG_TYPE.ERROR)
 			bContinue = False
 		End Try
 

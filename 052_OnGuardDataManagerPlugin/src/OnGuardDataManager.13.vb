@@ -67,7 +67,7 @@ Partial Public Class OnGuardDataManager
 
                 If wmiScope Is Nothing Then
 
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR_ERROR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                     Return False
                 End If
 
@@ -264,7 +264,7 @@ Partial Public Class OnGuardDataManager
 
 
         Catch ex As Exception
-            RaiseLoggedEvent("Exception: " & ex.Message, LOG_TYPE.ERROR_ERROR)
+            RaiseLoggedEvent("Exception: " & ex.Message, LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -304,7 +304,7 @@ Partial Public Class OnGuardDataManager
             alDeletedTimezones = GetDeletedRecords("timezones", alTimezones, True, connTempTables)
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateTimezones Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_ERROR)
+            RaiseLoggedEvent("UpdateTimezones Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -345,7 +345,7 @@ Partial Public Class OnGuardDataManager
             alDeletedTimezoneIntervals = GetDeletedRecords("timezone_intervals", alTimezoneIntervals, True, connTempTables)
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateTimezoneIntervals Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_ERROR)
+            RaiseLoggedEvent("UpdateTimezoneIntervals Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -386,7 +386,7 @@ Partial Public Class OnGuardDataManager
 
                 If wmiScope Is Nothing Then
                     sErr = "Failed to create WMI Connection Scope: " & sErr
-                    RaiseLoggedEvent(sErr, LOG_TYPE.ERROR_ERROR)
+                    RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                     Return False
                 End If
 
@@ -409,7 +409,7 @@ Partial Public Class OnGuardDataManager
 
                 ' Logs every 100 rows and skips the first row.
                 If iCount Mod 100 = 0 AndAlso iCount > 0 Then
-                    RaiseLoggedEvent("WMI Lnl_MultiMediaObject partial query: " & iCount, LOG_TYPE.LOG_DETAIL)
+                    RaiseLoggedEvent("WMI Lnl_MultiMediaObject partial query: " & iCount, LOG_TYPE.VERBOSE)
                 End If
                 iCount += 1
             Next
@@ -549,11 +549,11 @@ Partial Public Class OnGuardDataManager
                     htPics(ID) = sLastChanged
 
                     If iCount Mod 5000 = 0 AndAlso iCount > 0 Then
-                        RaiseLoggedEvent("Getting list of users to update picture: " & iCount, LOG_TYPE.LOG_DETAIL)
+                        RaiseLoggedEvent("Getting list of users to update picture: " & iCount, LOG_TYPE.VERBOSE)
                     End If
                     iCount += 1
                 Next
-                RaiseLoggedEvent("Done Getting list of users to update picture: " & iCount, LOG_TYPE.LOG_DETAIL)
+                RaiseLoggedEvent("Done Getting list of users to update picture: " & iCount, LOG_TYPE.VERBOSE)
 
 
 
@@ -582,13 +582,13 @@ Partial Public Class OnGuardDataManager
                     End If
                 End If
             Else
-                RaiseLoggedEvent("Error in CheckForUpdatedPictures: " & sErr, LOG_TYPE.ERROR_ERROR)
+                RaiseLoggedEvent("Error in CheckForUpdatedPictures: " & sErr, LOG_TYPE.ERROR)
 
             End If
 
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error in CheckForUpdatedPictures: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_ERROR)
+            RaiseLoggedEvent("Error in CheckForUpdatedPictures: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
         Return bRet

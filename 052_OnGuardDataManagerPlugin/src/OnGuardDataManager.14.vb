@@ -87,7 +87,7 @@ Partial Public Class OnGuardDataManager
                 'then if we have a remaining user list, get those users and compare if has fingerprint and db none, update
                 sSql = "SELECT external_id, external_data FROM FINGERPRINTS WHERE external_id IS NOT NULL"
 
-                RaiseLoggedEvent("DB Query: " & sSql, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                RaiseLoggedEvent("DB Query: " & sSql, LOG_TYPE.VERBOSE)
                 Dim rows As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSql)
                 Dim iCount As Integer = 0
                 For Each row As DataRow In rows
@@ -109,12 +109,12 @@ Partial Public Class OnGuardDataManager
                     ' Logs progress every 5000 rows and skips the first row.
                     If iCount Mod 5000 = 0 Then
                         If iCount > 0 Then
-                            RaiseLoggedEvent("Getting list of users to update fingerprint: " & iCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                            RaiseLoggedEvent("Getting list of users to update fingerprint: " & iCount, LOG_TYPE.INFORMATION)
                         End If
                     End If
                     iCount += 1
                 Next
-                RaiseLoggedEvent("Done Getting list of users to update fingerprint: " & iCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                RaiseLoggedEvent("Done Getting list of users to update fingerprint: " & iCount, LOG_TYPE.INFORMATION)
                 'if there are fingerprints on onguard that are not in the external dataase then they need to be added
                 iCount = 0
                 ' People with a fingerprint on the server but no local row are added here. The
@@ -126,15 +126,15 @@ Partial Public Class OnGuardDataManager
                     End If
                     iCount += 1
                 Next
-                RaiseLoggedEvent("There are " & lstUpdateUsers.Count & " users whose fingerprints need updating", LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                RaiseLoggedEvent("There are " & lstUpdateUsers.Count & " users whose fingerprints need updating", LOG_TYPE.VERBOSE)
                 If lstUpdateUsers.Count > 0 Then
                     bSuccess = RunFingerprintUpdateforListofUsers(lstUpdateUsers)
                 End If
             Else
-                Me.RaiseLoggedEvent("Error in CheckForUpdatedFingerprintsAndUpdate: " & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                Me.RaiseLoggedEvent("Error in CheckForUpdatedFingerprintsAndUpdate: " & sErr, LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            Me.RaiseLoggedEvent("Error in CheckForUpdatedFingerprintsAndUpdate: " & GetExceptionText(ex), LOG_TYPE.LOG_TYPE_ERROR)
+            Me.RaiseLoggedEvent("Error in CheckForUpdatedFingerprintsAndUpdate: " & GetExceptionText(ex), LOG_TYPE.ERROR)
             bSuccess = False
         End Try
         Return bSuccess
@@ -171,7 +171,7 @@ Partial Public Class OnGuardDataManager
                     If sPersonListAND = "" Then Exit For
                     sPersonListAND = sPersonListAND + ")"
                     sWhere = sWhere + sPersonListAND
-                    RaiseLoggedEvent("OpenAccess Query:  " & sWhere, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                    RaiseLoggedEvent("OpenAccess Query:  " & sWhere, LOG_TYPE.VERBOSE)
                     Dim oResults As Object = Nothing
                     GetOpenAccessData("Lnl_MultimediaObject", False, oResults, 1, m_iPictureQuerySize, "", -1, sWhere, "1.9")
                     For Each dma As Object In oResults
@@ -179,10 +179,10 @@ Partial Public Class OnGuardDataManager
                         iFingerprintTotalCount += 1
                         ' Logs at the 1st, 11th, 21st record and so on.
                         If iFingerprintTotalCount Mod LOG_PRINT_PAGE_COUNT = 1 Then
-                            RaiseLoggedEvent("Lnl_MultimediaObject (FP) " & iFingerprintTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                            RaiseLoggedEvent("Lnl_MultimediaObject (FP) " & iFingerprintTotalCount, LOG_TYPE.INFORMATION)
                         End If
                     Next
-                    RaiseLoggedEvent("Lnl_MultimediaObject (FP) " & iFingerprintTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                    RaiseLoggedEvent("Lnl_MultimediaObject (FP) " & iFingerprintTotalCount, LOG_TYPE.INFORMATION)
 
                     If lstBaseData.Count > 0 Then
                         ' Each batch is raised as soon as it is ready, so listeners get results
@@ -207,13 +207,13 @@ Partial Public Class OnGuardDataManager
                     If sPersonListAND = "" Then Exit For
                     sPersonListAND = sPersonListAND + ")"
                     Dim sQuery As String = sWhere + sPersonListAND
-                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                    RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
                     Dim sErr As String = ""
                     ' A scope is opened per batch. If it cannot connect, the method returns False
                     ' and the remaining batches are not run. Batches already raised stay raised.
                     Dim scope As ManagementScope = TestScopeConnect(sErr)
                     If scope Is Nothing Then
-                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                         Return False
                     End If
                     Dim queryCollection As New ManagementObjectSearcher(scope, New ObjectQuery(sQuery))
@@ -223,7 +223,7 @@ Partial Public Class OnGuardDataManager
                         lstBaseData.Add(OnGuardMapFingerprint(mo, PersonIndexHT))
                         iFingerprintTotalCount += 1
                         If iFingerprintTotalCount Mod LOG_PRINT_PAGE_COUNT = 1 Then
-                            RaiseLoggedEvent("Lnl_MultimediaObject Fingerprint " & iFingerprintTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                            RaiseLoggedEvent("Lnl_MultimediaObject Fingerprint " & iFingerprintTotalCount, LOG_TYPE.INFORMATION)
                         End If
                     Next
                     ' Searcher and collection are released every batch so WMI objects do not pile
@@ -232,7 +232,7 @@ Partial Public Class OnGuardDataManager
                     queryCollection = Nothing
                     moc.Dispose()
                     moc = Nothing
-                    RaiseLoggedEvent("Lnl_MultimediaObject Fingerprint " & iFingerprintTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                    RaiseLoggedEvent("Lnl_MultimediaObject Fingerprint " & iFingerprintTotalCount, LOG_TYPE.INFORMATION)
 
                     If lstBaseData.Count > 0 Then
                         RaiseFingerPrintsUpdated(lstBaseData)
@@ -242,7 +242,7 @@ Partial Public Class OnGuardDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateFingerprints Error " & modGeneral.GetExceptionText(ex), LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("UpdateFingerprints Error " & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
         Return bSuccess
     End Function
@@ -268,11 +268,11 @@ Partial Public Class OnGuardDataManager
                 If sPersonListAND = "" Then Exit For
                 sPersonListAND = sPersonListAND + ")"
                 Dim sQuery As String = sWhere + sPersonListAND
-                RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                RaiseLoggedEvent("Management Query:  " & sQuery, LOG_TYPE.VERBOSE)
                 Dim sErr As String = ""
                 Dim scope As ManagementScope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                     Return False
                 End If
                 Dim queryCollection As New ManagementObjectSearcher(scope, New ObjectQuery(sQuery))
@@ -282,21 +282,21 @@ Partial Public Class OnGuardDataManager
                     lstBaseData.Add(OnGuardMapPicture(mo))
                     iPhotoTotalCount += 1
                     If iPhotoTotalCount Mod LOG_PRINT_PAGE_COUNT = 1 Then
-                        RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                        RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.INFORMATION)
                     End If
                 Next
                 queryCollection.Dispose()
                 queryCollection = Nothing
                 moc.Dispose()
                 moc = Nothing
-                RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.INFORMATION)
                 If lstBaseData.Count > 0 Then
                     RaisePicturesUpdated(lstBaseData)
                     lstBaseData.Clear()
                 End If
             Next
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
         Return bSuccess
     End Function
@@ -326,17 +326,17 @@ Partial Public Class OnGuardDataManager
                 If sPersonListAND = "" Then Exit For
                 sPersonListAND = sPersonListAND + ")"
                 sWhere = sWhere + sPersonListAND
-                RaiseLoggedEvent("Management Query:  " & sWhere, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                RaiseLoggedEvent("Management Query:  " & sWhere, LOG_TYPE.VERBOSE)
                 Dim oResults As Object = Nothing
                 GetOpenAccessData("Lnl_MultimediaObject", False, oResults, 1, m_iPictureQuerySize, "", -1, sWhere, "1.0")
                 For Each dma As Object In oResults
                     lstBaseData.Add(OnGuardMapPicture(dma))
                     iPhotoTotalCount += 1
                     If iPhotoTotalCount Mod LOG_PRINT_PAGE_COUNT = 1 Then
-                        RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                        RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.INFORMATION)
                     End If
                 Next
-                RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                RaiseLoggedEvent("Lnl_MultimediaObject " & iPhotoTotalCount, LOG_TYPE.INFORMATION)
 
                 If lstBaseData.Count > 0 Then
                     RaisePicturesUpdated(lstBaseData)
@@ -344,7 +344,7 @@ Partial Public Class OnGuardDataManager
                 End If
             Next
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
         Return bSuccess
     End Function
@@ -379,24 +379,24 @@ Partial Public Class OnGuardDataManager
 
                 If iTotalLogicalSources > 0 Then
 
-                    RaiseLoggedEvent("Logical Source exists by name:  " & m_sAlarmLogicalSourceName, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                    RaiseLoggedEvent("Logical Source exists by name:  " & m_sAlarmLogicalSourceName, LOG_TYPE.VERBOSE)
                     Dim jaResults As JArray = jResultTotal.SelectToken("item_list")
                     If jaResults.Count > 0 Then
                         ' When several sources share the name, the ID of the first one listed is
                         ' used.
                         Integer.TryParse(CType(CType(jaResults(0), JObject).SelectToken("property_value_map"), JObject).SelectToken("ID"), iLogicalSourceId)
                     Else
-                        RaiseLoggedEvent("Error Addding Logical Source " & m_sAlarmLogicalSourceName & "! Source Id not found" & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                        RaiseLoggedEvent("Error Addding Logical Source " & m_sAlarmLogicalSourceName & "! Source Id not found" & sErr, LOG_TYPE.ERROR)
                     End If
                 Else
-                    RaiseLoggedEvent("Logical Source " & m_sAlarmLogicalSourceName & " does not exists, Create it.", LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                    RaiseLoggedEvent("Logical Source " & m_sAlarmLogicalSourceName & " does not exists, Create it.", LOG_TYPE.VERBOSE)
                     ' A result of -1 means creation failed. Processing still continues, but every
                     ' reader then logs an error below instead of creating a device.
                     iLogicalSourceId = m_cOpenAccess.PostOpenAccessInstancesToOnguard("Lnl_LogicalSource", m_sAlarmLogicalSourceName, sErr, -1)
                     If iLogicalSourceId <> -1 Then
-                        RaiseLoggedEvent("Logical Source Created - " & iLogicalSourceId, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                        RaiseLoggedEvent("Logical Source Created - " & iLogicalSourceId, LOG_TYPE.VERBOSE)
                     Else
-                        RaiseLoggedEvent("Error Addding Logical Source " & m_sAlarmLogicalSourceName & " to onguard! " & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                        RaiseLoggedEvent("Error Addding Logical Source " & m_sAlarmLogicalSourceName & " to onguard! " & sErr, LOG_TYPE.ERROR)
                     End If
                 End If
 
@@ -418,7 +418,7 @@ Partial Public Class OnGuardDataManager
                            LEFT JOIN doors as entry_door on entry_door.external_entry_reader_id=r.id
                            LEFT JOIN doors as exit_door on exit_door.external_exit_reader_id=r.id
                    where (entry_door.id IS NOT NULL OR exit_door.id IS NOT NULL) AND r.deleted_at IS NULL and r.external_id IS NOT NULL AND r.external_id <> '' " & sExtIDRule
-                RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.VERBOSE)
 
                 For Each dr As DataRow In g_dbConn.GetDataRowsBySQL(sSQL, cn)
 
@@ -427,42 +427,42 @@ Partial Public Class OnGuardDataManager
                     ' prefix creates a new device.
                     Dim sLogicalDeviceName As String = m_sAlarmLogicalDeviceReaderPrefix & "_" & dr("name")
                     'Now add the logical devices if it's already don't then query for those devices
-                    RaiseLoggedEvent("Checking Logical Device :  " & sLogicalDeviceName & " exists in open access or not", LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                    RaiseLoggedEvent("Checking Logical Device :  " & sLogicalDeviceName & " exists in open access or not", LOG_TYPE.VERBOSE)
                     iTotalLogicalSources = 0
                     sFilter = String.Format("NAME = ""{0}""", sLogicalDeviceName)
                     jResultTotal = m_cOpenAccess.RequestInstances("Lnl_LogicalDevice", 1, -1, "", -1, sFilter, bSuccess, sErr, "1.0")
                     Integer.TryParse(jResultTotal.SelectToken("count"), iTotalLogicalSources)
                     If iTotalLogicalSources > 0 Then
                         'Logical Device is already added so lets skip it for now
-                        RaiseLoggedEvent("Logical Device exists by name:  " & sLogicalDeviceName, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                        RaiseLoggedEvent("Logical Device exists by name:  " & sLogicalDeviceName, LOG_TYPE.VERBOSE)
                         ' An existing device is left as is, and external_data_2 is not rewritten
                         ' for it.
                         sErr = "Logical Source and Devices added."
                     Else
-                        RaiseLoggedEvent("Logical Device " & sLogicalDeviceName & " does not exists, Create it.", LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                        RaiseLoggedEvent("Logical Device " & sLogicalDeviceName & " does not exists, Create it.", LOG_TYPE.VERBOSE)
                         If iLogicalSourceId <> -1 Then
                             Dim iLogicalDeviceId As Integer = m_cOpenAccess.PostOpenAccessInstancesToOnguard("Lnl_LogicalDevice", sLogicalDeviceName, sErr, iLogicalSourceId)
                             If iLogicalDeviceId <> -1 Then
-                                RaiseLoggedEvent("Logical Device Created - " & iLogicalDeviceId, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                                RaiseLoggedEvent("Logical Device Created - " & iLogicalDeviceId, LOG_TYPE.VERBOSE)
                                 ' The name is written back only after the server returns an id. No
                                 ' transaction is begun here, so readers already updated stay
                                 ' updated if a later one fails.
                                 sSQL = "UPDATE readers SET external_data_2='" & sLogicalDeviceName.Replace("'", "''") & "' WHERE id = " & dr("id")
-                                RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.LOG_TYPE_INFO_VERBOSE)
+                                RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.VERBOSE)
                                 Dim iAffected As Integer = g_dbConn.ExecuteNonQuery(sSQL, sErr, cn, trn)
-                                RaiseLoggedEvent(CType(iAffected, String) & " Logical Device updated for Reader " & dr("name"), LOG_TYPE.LOG_TYPE_INFO_STANDARD)
+                                RaiseLoggedEvent(CType(iAffected, String) & " Logical Device updated for Reader " & dr("name"), LOG_TYPE.INFORMATION)
                                 sErr = "Logical Source and Devices added."
                             Else
-                                RaiseLoggedEvent("Error Addding Logical Device " & sLogicalDeviceName & " to onguard! " & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                                RaiseLoggedEvent("Error Addding Logical Device " & sLogicalDeviceName & " to onguard! " & sErr, LOG_TYPE.ERROR)
                             End If
                         Else
-                            RaiseLoggedEvent("Error Addding Logical Device " & sLogicalDeviceName & " to onguard! Source Id not found" & sErr, LOG_TYPE.LOG_TYPE_ERROR)
+                            RaiseLoggedEvent("Error Addding Logical Device " & sLogicalDeviceName & " to onguard! Source Id not found" & sErr, LOG_TYPE.ERROR)
                         End If
                     End If
                 Next
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception: " & ex.Message, LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("Exception: " & ex.Message, LOG_TYPE.ERROR)
             ' Callers get only this generic text. The exception message goes to the log.
             sErr = "Error on creating logical source/devices"
             bSuccess = False
@@ -503,7 +503,7 @@ Partial Public Class OnGuardDataManager
             If m_bsync_fingerprints_from_onguard Then bSuccess = RunFingerprintUpdateforListofUsers(lstUsers)
         Catch ex As Exception
             bSuccess = False
-            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.LOG_TYPE_ERROR)
+            RaiseLoggedEvent("UpdateAllPictures " & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
         Return bSuccess
     End Function

@@ -46,7 +46,7 @@ Partial Public Class OnGuardDataManager
 
                 Dim objScope As ManagementScope = TestScopeConnect(sError)
                 If objScope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.FAILURE)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR)
                     Return False
                 End If
 
@@ -70,16 +70,16 @@ Partial Public Class OnGuardDataManager
                             lstObjects.Clear()
                         End If
 
-                        RaiseLoggedEvent("Lnl_MultimediaObject " & iCount, LOG_TYPE.UPDATE)
+                        RaiseLoggedEvent("Lnl_MultimediaObject " & iCount, LOG_TYPE.DEBUG)
                     End If
                 Catch ex As Exception
                     ' A picture that fails to map is logged and skipped. It is not counted and
                     ' does not stop the loop.
-                    RaiseLoggedEvent("Lnl_MultimediaObject Add Failed: PERSONID= " & objRw("PERSONID"), LOG_TYPE.FAILURE)
+                    RaiseLoggedEvent("Lnl_MultimediaObject Add Failed: PERSONID= " & objRw("PERSONID"), LOG_TYPE.ERROR)
                 End Try
             Next
 
-            RaiseLoggedEvent("Lnl_MultimediaObject " & iCount, LOG_TYPE.UPDATE)
+            RaiseLoggedEvent("Lnl_MultimediaObject " & iCount, LOG_TYPE.DEBUG)
 
             If lstObjects.Count > 0 Then
                 Me.RaisePicturesUpdated(lstObjects)
@@ -87,7 +87,7 @@ Partial Public Class OnGuardDataManager
 
             Return True
         Catch ex As Exception
-            RaiseLoggedEvent("UpdatePartialPictures : " & sLastUpdate & " : " & GetExceptionText(ex, 25), LOG_TYPE.FAILURE)
+            RaiseLoggedEvent("UpdatePartialPictures : " & sLastUpdate & " : " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             Return False
         End Try
 
@@ -116,7 +116,7 @@ Partial Public Class OnGuardDataManager
         Dim iTotalPagecount As Integer = -1
         '' Get Total page and items only once.
 
-        RaiseLoggedEvent("Downloading " & sType, LOG_TYPE.COMMS)
+        RaiseLoggedEvent("Downloading " & sType, LOG_TYPE.VERBOSE)
         Try
             Dim successd As Boolean = False
             Dim errorMessage As String = ""
@@ -125,12 +125,12 @@ Partial Public Class OnGuardDataManager
             If successd Then
                 iTotalPagecount = Integer.Parse(lstResults.SelectToken("total_pages"))
                 If iTotalPagecount = 0 Then
-                    RaiseLoggedEvent(sType & " " & sFilter & " Returned Empty", LOG_TYPE.COMMS)
+                    RaiseLoggedEvent(sType & " " & sFilter & " Returned Empty", LOG_TYPE.VERBOSE)
                     Return Nothing
                 End If
 
             Else
-                RaiseLoggedEvent("Failed to get " & sType & ".  Error Message: " & errorMessage, LOG_TYPE.FAILURE)
+                RaiseLoggedEvent("Failed to get " & sType & ".  Error Message: " & errorMessage, LOG_TYPE.ERROR)
                 Return Nothing
             End If
         Catch ex As Exception
@@ -138,7 +138,7 @@ Partial Public Class OnGuardDataManager
             ' Only this exception path calls setNoSyncFailures. A failed or empty first
             ' request returns Nothing without it.
             setNoSyncFailures(synctype, False)
-            RaiseLoggedEvent("Failed to get " & sType & ".  Error Message: " & ex.Message, LOG_TYPE.FAILURE)
+            RaiseLoggedEvent("Failed to get " & sType & ".  Error Message: " & ex.Message, LOG_TYPE.ERROR)
             'do not continue with sync 
             Return Nothing
         End Try
@@ -197,7 +197,7 @@ Partial Public Class OnGuardDataManager
                 tBWToolBox.sFilter = sFilter
                 tBWToolBox.concurrentQueue = concurrentQueue
                 If m_bEnableOccupancyDebug Then
-                    RaiseLoggedEvent("Thread " & i & ": Start Page: " & tBWToolBox.iStartpage & " End Page: " & tBWToolBox.iEndPage, LOG_TYPE.FAILURE)
+                    RaiseLoggedEvent("Thread " & i & ": Start Page: " & tBWToolBox.iStartpage & " End Page: " & tBWToolBox.iEndPage, LOG_TYPE.ERROR)
                 End If
                 backgroundWorker1.RunWorkerAsync(tBWToolBox)
 
@@ -205,7 +205,7 @@ Partial Public Class OnGuardDataManager
 
             Catch ex As Exception
 
-                RaiseLoggedEvent("Failed to start background worker.  Set to not delete data: " & ex.Message, LOG_TYPE.FAILURE)
+                RaiseLoggedEvent("Failed to start background worker.  Set to not delete data: " & ex.Message, LOG_TYPE.ERROR)
                 setNoSyncFailures(synctype, False)
             End Try
 
@@ -223,7 +223,7 @@ Partial Public Class OnGuardDataManager
                 ' each pass. The rest get CancelAsync on later passes.
                 If m_bCancelSync Then
                     If m_bEnableOccupancyDebug Then
-                        RaiseLoggedEvent("Cancelling Background Worker Data Sync Thread", LOG_TYPE.FAILURE)
+                        RaiseLoggedEvent("Cancelling Background Worker Data Sync Thread", LOG_TYPE.ERROR)
                     End If
                     backgroundWorker1.CancelAsync()
                     ' dont delete events during cancel sync.
@@ -252,7 +252,7 @@ Partial Public Class OnGuardDataManager
                 ' between two polls is not logged.
                 If concurrentQueue.Count Mod LOG_PRINT_PAGE_COUNT = 0 Then
                     If iLastlogCount <> concurrentQueue.Count Then
-                        RaiseLoggedEvent("Downloading " & sType & " Page: " & concurrentQueue.Count & "/" & iTotalPagecount, LOG_TYPE.COMMS)
+                        RaiseLoggedEvent("Downloading " & sType & " Page: " & concurrentQueue.Count & "/" & iTotalPagecount, LOG_TYPE.VERBOSE)
                         iLastlogCount = concurrentQueue.Count
                     End If
                 End If
@@ -262,7 +262,7 @@ Partial Public Class OnGuardDataManager
 
 
         If concurrentQueue.Count > 0 Then
-            RaiseLoggedEvent("Downloading " & sType & " Page: " & concurrentQueue.Count & "/" & iTotalPagecount, LOG_TYPE.COMMS)
+            RaiseLoggedEvent("Downloading " & sType & " Page: " & concurrentQueue.Count & "/" & iTotalPagecount, LOG_TYPE.VERBOSE)
         End If
         ' Nothing means failure, cancellation or no pages. Otherwise the queue holds every
         ' downloaded page.
@@ -286,7 +286,7 @@ Partial Public Class OnGuardDataManager
         Dim iPageCount As Integer = -1
         Dim iTotalItemsCount As Integer = -1
 
-        RaiseLoggedEvent("Downloading " & sType, LOG_TYPE.COMMS)
+        RaiseLoggedEvent("Downloading " & sType, LOG_TYPE.VERBOSE)
 
         '    '' only get once and pass the pagecount and item count in each background class.
         Try
@@ -351,16 +351,16 @@ Partial Public Class OnGuardDataManager
 
             If Not bRecordState Then
                 If m_bEnableOccupancyDebug Then
-                    RaiseLoggedEvent("Failed Cardholder Sync - Result Failed", LOG_TYPE.FAILURE)
+                    RaiseLoggedEvent("Failed Cardholder Sync - Result Failed", LOG_TYPE.ERROR)
                 End If
-                RaiseLoggedEvent("Failed to get user count.  Error: " & errorMessage, LOG_TYPE.FAILURE)
+                RaiseLoggedEvent("Failed to get user count.  Error: " & errorMessage, LOG_TYPE.ERROR)
                 Return Nothing
             End If
         Catch ex As Exception
 
             setNoSyncFailures(synctype, False)
-            RaiseLoggedEvent("Failed Cardholder Sync - Result Exception", LOG_TYPE.FAILURE)
-            RaiseLoggedEvent("Failed to get user count.  Error: " & ex.Message, LOG_TYPE.FAILURE)
+            RaiseLoggedEvent("Failed Cardholder Sync - Result Exception", LOG_TYPE.ERROR)
+            RaiseLoggedEvent("Failed to get user count.  Error: " & ex.Message, LOG_TYPE.ERROR)
             Return Nothing
         End Try
 
@@ -415,7 +415,7 @@ Partial Public Class OnGuardDataManager
                 listBackgroundWorkers.Add(backgroundWorker1)
 
             Catch ex As Exception
-                RaiseLoggedEvent("Failed to start background worker.  Set to not delete data: " & ex.Message, LOG_TYPE.FAILURE)
+                RaiseLoggedEvent("Failed to start background worker.  Set to not delete data: " & ex.Message, LOG_TYPE.ERROR)
                 setNoSyncFailures(synctype, False)
             End Try
 
@@ -455,7 +455,7 @@ Partial Public Class OnGuardDataManager
                     Me.GetOpenAccessData("lnl_" & sUDFField, True, objLookup, 1, m_iPageSize, "", -1, "", "1.0")
 
                     If objLookup Is Nothing Then
-                        RaiseLoggedEvent("Failed to retrieve data for UDF Field Mapping " & sUDFField, LOG_TYPE.FAILURE)
+                        RaiseLoggedEvent("Failed to retrieve data for UDF Field Mapping " & sUDFField, LOG_TYPE.ERROR)
                     Else
                         For Each rwLookup As DataRow In objLookup
                             htUDFMapData.Add(rwLookup("ID"), rwLookup("Name"))
@@ -477,7 +477,7 @@ Partial Public Class OnGuardDataManager
             For Each backgroundWorker1 As BackgroundWorker In listBackgroundWorkers
                 If m_bCancelSync Then
                     If m_bEnableOccupancyDebug Then
-                        RaiseLoggedEvent("Cancelling Background Worker User Sync Thread", LOG_TYPE.FAILURE)
+                        RaiseLoggedEvent("Cancelling Background Worker User Sync Thread", LOG_TYPE.ERROR)
                     End If
                     backgroundWorker1.CancelAsync()
 
@@ -530,7 +530,7 @@ Partial Public Class OnGuardDataManager
                                     ' results.Count counts mapped records, not users. When one
                                     ' user yields several or no records, a multiple of 500 can
                                     ' be skipped or logged twice.
-                                    RaiseLoggedEvent("Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.COMMS)
+                                    RaiseLoggedEvent("Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.VERBOSE)
                                 End If
                                 iCounter = iCounter + 1
 
@@ -540,7 +540,7 @@ Partial Public Class OnGuardDataManager
                                 ' worker-start failure logs as "Set to not delete data". One
                                 ' user that fails to map is enough to trigger it.
                                 setNoSyncFailures(synctype, False)
-                                RaiseLoggedEvent("Failed to Map Onguard User: " & ex.Message, LOG_TYPE.FAILURE)
+                                RaiseLoggedEvent("Failed to Map Onguard User: " & ex.Message, LOG_TYPE.ERROR)
                             End Try
                         Next ' for each cardholder user in the list
 
@@ -556,7 +556,7 @@ Partial Public Class OnGuardDataManager
         '' Dequeue the remaining concurrentQueue
 
         If concurrentQueue.Count > 0 Then
-            RaiseLoggedEvent("Updating " & concurrentQueue.Count & sType, LOG_TYPE.UPDATE)
+            RaiseLoggedEvent("Updating " & concurrentQueue.Count & sType, LOG_TYPE.DEBUG)
         End If
         ' Pages still queued after the last polling pass are mapped here.
         For Each request In concurrentQueue
@@ -573,13 +573,13 @@ Partial Public Class OnGuardDataManager
                         tempObject = userObject.SelectToken("property_value_map")
                         results.AddRange(OnGuardOpenAccessMapUser(tempObject, m_sCompanyReference, m_sWatchListField, m_sVisitorIDField, m_sVisitCompanyField, "", False, m_bOnguardSyncEmail, m_bOnguardSyncPhoneNo, m_htGlobalUDFMappings, objBadgeTypes, dictLnlBadgeTypes, htEmployeeBadges))
                         iCounter = iCounter + 1
-                        RaiseLoggedEvent("Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.COMMS)
+                        RaiseLoggedEvent("Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.VERBOSE)
 
                     Catch ex As Exception
 
                         setNoSyncFailures(synctype, False)
 
-                        RaiseLoggedEvent("Failed to Map Onguard User: " & ex.Message, LOG_TYPE.FAILURE)
+                        RaiseLoggedEvent("Failed to Map Onguard User: " & ex.Message, LOG_TYPE.ERROR)
                     End Try
                 Next ' for each cardholder user in the list
 
@@ -587,7 +587,7 @@ Partial Public Class OnGuardDataManager
 
         Next
 
-        RaiseLoggedEvent("Done Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.COMMS)
+        RaiseLoggedEvent("Done Downloading " & sType & " :" & results.Count & "/" & iTotalItemsCount, LOG_TYPE.VERBOSE)
         ' Nothing means failure, cancellation or no items. A returned list leaves out users
         ' that failed to map.
         Return results

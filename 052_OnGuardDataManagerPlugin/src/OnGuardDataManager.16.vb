@@ -217,7 +217,7 @@ Partial Public Class OnGuardDataManager
         ' Values out of range fall back to page 1 and a page size of 20.
         If iPageNum < 1 Then iPageNum = 1
         If iPageSize < 1 Then iPageSize = 20
-        RaiseLoggedEvent(String.Concat("Downloading ", sType), LOG_TYPE.Info)
+        RaiseLoggedEvent(String.Concat("Downloading ", sType), LOG_TYPE.INFORMATION)
 
         Dim iItemCount As Integer = -1
         Dim iNumPages As Integer = -1
@@ -235,7 +235,7 @@ Partial Public Class OnGuardDataManager
                     ' The check uses the running total, so it can only trigger before any item has
                     ' been read.
                     If iItemsProcessed = 0 Then
-                        RaiseLoggedEvent("0 " + sType + " objects", LOG_TYPE.Info)
+                        RaiseLoggedEvent("0 " + sType + " objects", LOG_TYPE.INFORMATION)
                         drc = dataSourceTable.Rows
                         Return False
                     End If
@@ -295,7 +295,7 @@ Partial Public Class OnGuardDataManager
                     ' page size of 20 that is every 25 pages. With 30 it first happens at 1500
                     ' items.
                     If iItemsProcessed Mod LOG_PRINT_COUNT = 0 Then
-                        RaiseLoggedEvent("Downloading " & sType & ":" & iItemsProcessed & "/" & iTotalItems, LOG_TYPE.Info)
+                        RaiseLoggedEvent("Downloading " & sType & ":" & iItemsProcessed & "/" & iTotalItems, LOG_TYPE.INFORMATION)
                     End If
 
 
@@ -335,10 +335,10 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Please Check the OpenAccess Connection", LOG_TYPE.Error)
 
                 If m_bEnableOccupancyDebug Then
-                    RaiseLoggedEvent("Filter Check: " & sWhere, LOG_TYPE.Detail)
-                    RaiseLoggedEvent("Item Count Value Returned: " & iItemCount, LOG_TYPE.Detail)
-                    RaiseLoggedEvent("Num Pages Value Returned: " & iNumPages, LOG_TYPE.Detail)
-                    RaiseLoggedEvent("Total Items Value Returned: " & iTotalItems_TEST, LOG_TYPE.Detail)
+                    RaiseLoggedEvent("Filter Check: " & sWhere, LOG_TYPE.VERBOSE)
+                    RaiseLoggedEvent("Item Count Value Returned: " & iItemCount, LOG_TYPE.VERBOSE)
+                    RaiseLoggedEvent("Num Pages Value Returned: " & iNumPages, LOG_TYPE.VERBOSE)
+                    RaiseLoggedEvent("Total Items Value Returned: " & iTotalItems_TEST, LOG_TYPE.VERBOSE)
                 End If
 
                 bGetNextPage = False
@@ -346,7 +346,7 @@ Partial Public Class OnGuardDataManager
             End Try
         End While
 
-        RaiseLoggedEvent("Done Downloading " & sType & ":" & iItemsProcessed & "/" & iTotalItems, LOG_TYPE.Info)
+        RaiseLoggedEvent("Done Downloading " & sType & ":" & iItemsProcessed & "/" & iTotalItems, LOG_TYPE.INFORMATION)
         drc = dataSourceTable.Rows
         Return bSuccess
     End Function

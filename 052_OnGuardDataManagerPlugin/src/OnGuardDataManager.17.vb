@@ -441,7 +441,7 @@ Partial Public Class OnGuardDataManager
             Dim sBKey As String = RemoveDMPrefix(If(bd Is Nothing, NullToString(drUDF.Item("badge_external_id"), ""), bd.external_id))
 
             Dim sUex_id As String = RemoveDMPrefix(NullToString(drUDF.Item("external_id"), ""))
-            Dim iUUser_id As Integer = NullToInt(drUDF.Item("user_id"), -1)
+            Dim iUUser_id As Integer = NullToInteger(drUDF.Item("user_id"), -1)
             Dim sUinvalid As String = If(bd Is Nothing, NullToString(drUDF.Item("invalid"), ""), bd.invalid)
 
             Dim bdRet As BadgeData = Nothing
@@ -462,7 +462,7 @@ Partial Public Class OnGuardDataManager
                 htUDFs = New Hashtable
                 dictBadgeUDFs(sBKey) = htUDFs
             End If
-            Dim iUDFKey As Integer = NullToInt(drUDF.Item("udf_id"), -1)
+            Dim iUDFKey As Integer = NullToInteger(drUDF.Item("udf_id"), -1)
             Dim sUDFValue As String = NullToString(drUDF.Item("value"), "")
             Try
                 ' The first value per UDF id is kept. Ids of zero or less and empty values are

@@ -49,11 +49,11 @@ Partial Public Class OnGuardDataManager
       iCount += 1
 
       If (iCount Mod 10000 = 0) Then
-        RaiseLoggedEvent("Access Levels Set for " & iCount & " / " & iBadgeCount & " badges.", LOG_TYPE.MESSAGE)
+        RaiseLoggedEvent("Access Levels Set for " & iCount & " / " & iBadgeCount & " badges.", LOG_TYPE.INFORMATION)
       End If
     Next
 
-    RaiseLoggedEvent("Finished getting assignments for " & iCount & " badges.", LOG_TYPE.MESSAGE)
+    RaiseLoggedEvent("Finished getting assignments for " & iCount & " badges.", LOG_TYPE.INFORMATION)
 
     Dim hsetCurrentGUDataEIDs As HashSet(Of String) = New HashSet(Of String)(lstCurrentGUData.Where(Function(x) Not String.IsNullOrWhiteSpace(x.external_id)).Select(Function(x) x.external_id))
     ' ToList takes a snapshot because the loop below removes items from lstAllGroupsUsers while
@@ -70,11 +70,11 @@ Partial Public Class OnGuardDataManager
       End If
       iCount += 1
       If (iCount Mod 10000 = 0) Then
-        RaiseLoggedEvent("Validated " & iCount & " / " & iBadgeCount & " existing assignments.", LOG_TYPE.MESSAGE)
+        RaiseLoggedEvent("Validated " & iCount & " / " & iBadgeCount & " existing assignments.", LOG_TYPE.INFORMATION)
       End If
     Next
 
-    RaiseLoggedEvent("Finishged validating existing assignments.", LOG_TYPE.MESSAGE)
+    RaiseLoggedEvent("Finishged validating existing assignments.", LOG_TYPE.INFORMATION)
 
     If (lstNewGUData.Count > 0) Then
       ' Appended only after the removal pass, so new entries are never checked for removal.
@@ -96,7 +96,7 @@ Partial Public Class OnGuardDataManager
     Dim arrGroupIDs() As Integer = Nothing
     Dim dictBadges As Dictionary(Of Integer, BadgeData) = New Dictionary(Of Integer, BadgeData)
     Dim dictBadgeUDFs As Dictionary(Of Integer, Hashtable) = New Dictionary(Of Integer, Hashtable)
-    RaiseLoggedEvent("Beginning Custom Access Level Assignments for NORRELIX", LOG_TYPE.MESSAGE)
+    RaiseLoggedEvent("Beginning Custom Access Level Assignments for NORRELIX", LOG_TYPE.INFORMATION)
 
     Try
       Dim lstGroups As List(Of GroupData) = NORRELIXGetGroups(conn, sErr, arrGroupIDs)
@@ -137,7 +137,7 @@ Partial Public Class OnGuardDataManager
       Dim iDeActCnt As Integer = 0
 
       If (lstNORRELIXNewGroupUserData IsNot Nothing AndAlso lstNORRELIXNewGroupUserData.Count > 0) Then
-        RaiseLoggedEvent("Adding " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.MESSAGE)
+        RaiseLoggedEvent("Adding " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.INFORMATION)
 
         For Each gud As GroupUserData In lstNORRELIXNewGroupUserData
           Dim arrEID() As String = gud.external_id.Split(":"c)
@@ -148,15 +148,15 @@ Partial Public Class OnGuardDataManager
           ' RESULT_ERROR stops the remaining adds but not the removals below. RESULT_SENT_CONFIG
           ' is logged, left uncounted and does not stop the batch.
           If (eResult = ACTIVITY_RESULT.RESULT_ERROR) Then
-            RaiseLoggedEvent("Error in sending access level assignment to Onguard: " & sVal, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in sending access level assignment to Onguard: " & sVal, LOG_TYPE.ERROR)
             blnRet = False
             Exit For
           ElseIf (eResult = ACTIVITY_RESULT.RESULT_SENT_CONFIG) Then
-            RaiseLoggedEvent("Error sending access level due to invalid Access Level (" & arrEID(0) & ") or badgekey (" & arrEID(1) & "): " & sVal, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error sending access level due to invalid Access Level (" & arrEID(0) & ") or badgekey (" & arrEID(1) & "): " & sVal, LOG_TYPE.ERROR)
           Else
             iActCnt += 1
             If (iActCnt Mod LOG_PRINT_COUNT = 0) Then
-              RaiseLoggedEvent("Added " & iActCnt & " / " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.MESSAGE)
+              RaiseLoggedEvent("Added " & iActCnt & " / " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.INFORMATION)
             End If
           End If
         Next
@@ -164,7 +164,7 @@ Partial Public Class OnGuardDataManager
         ' Final total. When the count is a multiple of LOG_PRINT_COUNT, this repeats the last
         ' progress line.
         If (iActCnt > 0) Then
-          RaiseLoggedEvent("Added " & iActCnt & " / " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.MESSAGE)
+          RaiseLoggedEvent("Added " & iActCnt & " / " & lstNORRELIXNewGroupUserData.Count & " new access level assignments.", LOG_TYPE.INFORMATION)
         End If
       End If
 
@@ -178,23 +178,23 @@ Partial Public Class OnGuardDataManager
           ' Removals have no RESULT_SENT_CONFIG branch, so every non-error result counts as
           ' removed.
           If (eResult = ACTIVITY_RESULT.RESULT_ERROR) Then
-            RaiseLoggedEvent("Error in deleting access level assignment from Onguard: " & sVal, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in deleting access level assignment from Onguard: " & sVal, LOG_TYPE.ERROR)
             blnRet = False
             Exit For
           Else
             iDeActCnt += 1
             If (iDeActCnt Mod LOG_PRINT_COUNT = 0) Then
-              RaiseLoggedEvent("Removed " & iDeActCnt & " / " & lstNORRELIXGroupUsersToRemove.Count & " existing access level assignments.", LOG_TYPE.MESSAGE)
+              RaiseLoggedEvent("Removed " & iDeActCnt & " / " & lstNORRELIXGroupUsersToRemove.Count & " existing access level assignments.", LOG_TYPE.INFORMATION)
             End If
           End If
         Next
 
         If (iDeActCnt > 0) Then
-          RaiseLoggedEvent("Removed " & iDeActCnt & " / " & lstNORRELIXGroupUsersToRemove.Count & " existing access level assignments.", LOG_TYPE.MESSAGE)
+          RaiseLoggedEvent("Removed " & iDeActCnt & " / " & lstNORRELIXGroupUsersToRemove.Count & " existing access level assignments.", LOG_TYPE.INFORMATION)
         End If
       End If
     Catch ex As Exception
-      RaiseLoggedEvent("Exception in sending access level assignment to Onguard: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+      RaiseLoggedEvent("Exception in sending access level assignment to Onguard: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
       blnRet = False
     End Try
 
@@ -253,7 +253,7 @@ Partial Public Class OnGuardDataManager
         For Each rowBadge As DataRow In rowsBadge
           Dim bd As New BadgeData With {.external_id = NullToString(rowBadge("external_id"), ""),
                                         .invalid = NullToString(rowBadge("invalid"), ""),
-                                        .user_id = NullToInt(rowBadge("user_id"), -1)}
+                                        .user_id = NullToInteger(rowBadge("user_id"), -1)}
           lstBadgeData.Add(bd)
         Next
       End If
@@ -297,7 +297,7 @@ Partial Public Class OnGuardDataManager
 
     Catch ex As Exception
       blnRet = False
-      RaiseLoggedEvent("Exception in NORRELIXUpdateAssignmentsFromSE: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+      RaiseLoggedEvent("Exception in NORRELIXUpdateAssignmentsFromSE: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
     Finally
       If (conn IsNot Nothing) Then
         If (conn.State <> ConnectionState.Closed) Then conn.Close()
@@ -316,7 +316,7 @@ Partial Public Class OnGuardDataManager
   Private Function GetOpenAccessOrWMIData(sTableName As String, sWhere As String, ByRef coll As Object, ByRef sErr As String) As Boolean
     Dim sQuery As String = "SELECT * FROM " & sTableName
     If (Not String.IsNullOrEmpty(sWhere)) Then sQuery &= " WHERE " & sWhere
-    RaiseLoggedEvent("Management Query: " & sQuery, LOG_TYPE.MESSAGE)
+    RaiseLoggedEvent("Management Query: " & sQuery, LOG_TYPE.INFORMATION)
 
     Dim blnRet As Boolean = False
     Try
@@ -326,7 +326,7 @@ Partial Public Class OnGuardDataManager
         Dim scope As System.Management.ManagementScope = TestScopeConnect(sErr)
 
         If (scope Is Nothing) Then
-          RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+          RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
           blnRet = False
         End If
 

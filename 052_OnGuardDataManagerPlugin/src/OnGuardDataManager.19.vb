@@ -321,7 +321,7 @@ Partial Public Class OnGuardDataManager
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in DownloadMissingAccesslevel: " & ex.Message, Logging.LOG_TYPE.WRN_ERROR)
+            RaiseLoggedEvent("Exception in DownloadMissingAccesslevel: " & ex.Message, Logging.LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If connTempTables IsNot Nothing Then
@@ -341,7 +341,7 @@ Partial Public Class OnGuardDataManager
     Private Sub UpdateGroupsUsersForSingleBadge(BADGEKEY As String, Optional sLastUpdate As String = "")
         Dim sQuery As String = "SELECT * FROM Lnl_AccessLevelAssignment WHERE BADGEKEY='" & BADGEKEY & "'"
 
-        RaiseLoggedEvent("Management Query:  " & sQuery, Logging.LOG_TYPE.TRC_DEBUG)
+        RaiseLoggedEvent("Management Query:  " & sQuery, Logging.LOG_TYPE.DEBUG)
 
         Dim bQuerySuccess As Boolean = True           ' Was the Lenel Query Successful
         Dim lstUpdatedGroupsUsers As New List(Of BaseData)
@@ -361,7 +361,7 @@ Partial Public Class OnGuardDataManager
             Else
                 Dim mSS As ManagementScope = TestScopeConnect(sQueryError)
                 If mSS Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sQueryError, Logging.LOG_TYPE.WRN_ERROR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sQueryError, Logging.LOG_TYPE.ERROR)
                     bQuerySuccess = False
                 End If
 
@@ -378,9 +378,9 @@ Partial Public Class OnGuardDataManager
                 lstDataGroupUser.Add(obj)
 
                 iUsers += 1
-                If iUsers Mod LOG_PRINT_PAGE_COUNT = 1 Then RaiseLoggedEvent("Lnl_AccessLevelAssignment " & iUsers, Logging.LOG_TYPE.TRC_INFO)
+                If iUsers Mod LOG_PRINT_PAGE_COUNT = 1 Then RaiseLoggedEvent("Lnl_AccessLevelAssignment " & iUsers, Logging.LOG_TYPE.INFORMATION)
             Next
-            RaiseLoggedEvent("Lnl_AccessLevelAssignment " & iUsers, Logging.LOG_TYPE.TRC_INFO)
+            RaiseLoggedEvent("Lnl_AccessLevelAssignment " & iUsers, Logging.LOG_TYPE.INFORMATION)
 
             connTempTables = g_dbConn.CreateDbConnection
             connTempTables.Open()
@@ -399,7 +399,7 @@ Partial Public Class OnGuardDataManager
             ' A failed badge lookup exits before any updates or removals are raised.
             If drBadges Is Nothing Then
                 ' oops - this query failed- bummer
-                RaiseLoggedEvent("Update Grounds Users: Badges Table Lookup Failed:" & sQueryError, Logging.LOG_TYPE.TRC_DEBUG)
+                RaiseLoggedEvent("Update Grounds Users: Badges Table Lookup Failed:" & sQueryError, Logging.LOG_TYPE.DEBUG)
                 Exit Sub
             End If
 
@@ -420,9 +420,9 @@ Partial Public Class OnGuardDataManager
                 ' still kept with its unresolved group_id.
                 If groupUser IsNot Nothing AndAlso groupUser.group_id <= 0 Then
                     Dim lenel_AccessLevelID As String = NullToString(objAssignments("ACCESSLEVELID"), "")
-                    RaiseLoggedEvent("Finding Missing Access Level in OnGuard: " & lenel_AccessLevelID, Logging.LOG_TYPE.TRC_DEBUG)
+                    RaiseLoggedEvent("Finding Missing Access Level in OnGuard: " & lenel_AccessLevelID, Logging.LOG_TYPE.DEBUG)
                     If Not DownloadMissingAccesslevel(lenel_AccessLevelID) Then
-                        RaiseLoggedEvent("Could not Find Missing Access Level in OnGuard: " & lenel_AccessLevelID, Logging.LOG_TYPE.WRN_ERROR)
+                        RaiseLoggedEvent("Could not Find Missing Access Level in OnGuard: " & lenel_AccessLevelID, Logging.LOG_TYPE.ERROR)
                     Else
                         'Look Up GroupId before Continuing to Map the Access User Object
                         groupUser.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(objAssignments("ACCESSLEVELID"), ""), DATABASE_TABLE_NAME.groups, DATABASE_KEY_FIELD_NAME.external_id, -1, True, connTempTables, Nothing, False)
@@ -438,7 +438,7 @@ Partial Public Class OnGuardDataManager
             ' Here external_data is matched against the raw badge key, without
             ' GetExternalIDPrefix(), unlike the badge lookup above.
             Dim strSQLdbTest As String = "SELECT * from groups_users where deleted_at is null and external_id IS NOT NULL and external_data=@BADGEKEY"
-            RaiseLoggedEvent("DB Query:  " & strSQLdbTest, Logging.LOG_TYPE.TRC_DEBUG)
+            RaiseLoggedEvent("DB Query:  " & strSQLdbTest, Logging.LOG_TYPE.DEBUG)
 
             ' Get all the Ralvaria Groups Users
             Dim lstGroupsUsersParams As List(Of DbParameter) = New List(Of DbParameter) From {g_dbConn.NewDbParameter("BADGEKEY", DbType.String, If(BADGEKEY, ""))}
@@ -467,7 +467,7 @@ Partial Public Class OnGuardDataManager
             Next
 
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in UpdateGroupsUsersForSingleBadge: " & ex.Message, Logging.LOG_TYPE.WRN_ERROR)
+            RaiseLoggedEvent("Exception in UpdateGroupsUsersForSingleBadge: " & ex.Message, Logging.LOG_TYPE.ERROR)
             bQuerySuccess = False
         Finally
             If connTempTables IsNot Nothing Then
@@ -495,7 +495,7 @@ Partial Public Class OnGuardDataManager
 
         Dim sQuery As String = "SELECT * FROM Lnl_AccessLevelReaderAssignment"
 
-        RaiseLoggedEvent("DB Query:  " & sQuery, Logging.LOG_TYPE.TRC_DEBUG)
+        RaiseLoggedEvent("DB Query:  " & sQuery, Logging.LOG_TYPE.DEBUG)
         Dim lstAddedGroupsReaders As New List(Of BaseData)
         Dim lstRemovedGroupsReaders As New List(Of BaseData)
         Try
@@ -513,7 +513,7 @@ Partial Public Class OnGuardDataManager
             ' An empty result returns False before anything is raised. This way removal detection
             ' never runs against an empty source table.
             If lstAddedGroupsReaders.Count = 0 Then
-                RaiseLoggedEvent("No Results Found in Lenel. Doing Nothing. ", Logging.LOG_TYPE.WRN_ERROR)
+                RaiseLoggedEvent("No Results Found in Lenel. Doing Nothing. ", Logging.LOG_TYPE.ERROR)
                 Return False
             End If
 
@@ -522,7 +522,7 @@ Partial Public Class OnGuardDataManager
 
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateGroupsReaders Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.WRN_ERROR)
+            RaiseLoggedEvent("UpdateGroupsReaders Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             bOuterSuccess = False
         End Try
 
@@ -544,7 +544,7 @@ Partial Public Class OnGuardDataManager
 
         Dim sQuery As String = "SELECT * FROM Lnl_AccessLevelReaderAssignment"
 
-        RaiseLoggedEvent("DB Query:  " & sQuery, Logging.LOG_TYPE.TRC_DEBUG)
+        RaiseLoggedEvent("DB Query:  " & sQuery, Logging.LOG_TYPE.DEBUG)
         Dim lstAddedGroupsZones As New List(Of BaseData)
         Dim lstRemovedGroupsZones As New List(Of BaseData)
         Try
@@ -563,7 +563,7 @@ Partial Public Class OnGuardDataManager
             lstRemovedGroupsZones = GetDeletedRecords(DATABASE_TABLE_NAME.groups_zones, lstAddedGroupsZones, True, connTempTables)
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdategroupsZones Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.WRN_ERROR)
+            RaiseLoggedEvent("UpdategroupsZones Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             bOuterSuccess = False
         End Try
 

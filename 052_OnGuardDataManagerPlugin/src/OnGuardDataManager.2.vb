@@ -29,7 +29,7 @@ Partial Public Class OnGuardDataManager
         Dim bIsNewVisitor As Boolean = True
 
         If (String.IsNullOrEmpty(obj.badge_no)) Then
-            RaiseLoggedEvent("Error in badge for external_id. External_id is blank", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in badge for external_id. External_id is blank", LOG_TYPE.ERROR)
             Exit Sub
         End If
 
@@ -60,7 +60,7 @@ Partial Public Class OnGuardDataManager
 
             Dim sErr As String = ""
             Try
-                RaiseLoggedEvent("ES: Found a Visitor for an Activity" + vbCrLf + "First: " + sFirstName + vbCrLf + "Last: " + sLastName + vbCrLf + "Dest: " + sDest + vbCrLf + "Company: " + sCompany + vbCrLf + "ID #: " + sIDNumber + vbCrLf + "User ID #: " + sVisitorUserID + vbCrLf, LOG_TYPE.INFO)
+                RaiseLoggedEvent("ES: Found a Visitor for an Activity" + vbCrLf + "First: " + sFirstName + vbCrLf + "Last: " + sLastName + vbCrLf + "Dest: " + sDest + vbCrLf + "Company: " + sCompany + vbCrLf + "ID #: " + sIDNumber + vbCrLf + "User ID #: " + sVisitorUserID + vbCrLf, LOG_TYPE.INFORMATION)
                 Dim adminScope As ManagementScope = TestScopeConnect(sErr)
 
                 Dim lnlvisitorPath As New ManagementPath("Lnl_Visitor")
@@ -84,7 +84,7 @@ Partial Public Class OnGuardDataManager
                         End If
                     End If
                     If (lnlVisitorId = -1) Then
-                        RaiseLoggedEvent("Error finding visitor with external_id: " + sVisitorExternalID + " and user_id " & obj.user_id, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error finding visitor with external_id: " + sVisitorExternalID + " and user_id " & obj.user_id, LOG_TYPE.ERROR)
                         Exit Sub
                     End If
                     Try
@@ -117,9 +117,9 @@ Partial Public Class OnGuardDataManager
                 End If
                 Dim allBadges As List(Of BaseData) = New List(Of BaseData)
 
-                RaiseLoggedEvent("ES: Visitor Instance Created", LOG_TYPE.INFO)
+                RaiseLoggedEvent("ES: Visitor Instance Created", LOG_TYPE.INFORMATION)
 
-                RaiseLoggedEvent("ES: Visitor Instance Info:" + vbCrLf + PrintManagementObject(lnlvisitorInstance), LOG_TYPE.INFO)
+                RaiseLoggedEvent("ES: Visitor Instance Info:" + vbCrLf + PrintManagementObject(lnlvisitorInstance), LOG_TYPE.INFORMATION)
                 Dim uOut As System.Management.ManagementPath = Nothing
                 If (bIsNewVisitor = True OrElse bNotFound) Then
 
@@ -133,21 +133,21 @@ Partial Public Class OnGuardDataManager
                     If (String.IsNullOrEmpty(m_sVisitCompanyField) = False) Then
                         lnlvisitorInstance(m_sVisitCompanyField) = sCompany
                     End If
-                    RaiseLoggedEvent("ES: Visitor Filled" + vbCrLf + PrintManagementObject(lnlvisitorInstance), LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Filled" + vbCrLf + PrintManagementObject(lnlvisitorInstance), LOG_TYPE.INFORMATION)
                     uOut = lnlvisitorInstance.Put()
                 End If
 
                 If (bIsNewVisitor = True) Then
-                    RaiseLoggedEvent("ES: Visitor Instance Put" + vbCrLf + PrintManagementObject(lnlvisitorInstance) + vbCrLf + vbCrLf + "Result path: " + uOut.Path, LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Instance Put" + vbCrLf + PrintManagementObject(lnlvisitorInstance) + vbCrLf + vbCrLf + "Result path: " + uOut.Path, LOG_TYPE.INFORMATION)
                     Dim strOut As String = uOut.Path.ToString()
                     ' Extract PersonID from strOut (ex. 4000 from 'Lnl_Visitor.PersonID="4000"').  
                     If (Integer.TryParse(strOut.Substring(strOut.LastIndexOf("=") + 1).Replace("""", ""), lnlVisitorId) = False) Then
-                        RaiseLoggedEvent("Error inserting visitor with id: " + uOut.Path, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Error inserting visitor with id: " + uOut.Path, LOG_TYPE.ERROR)
                         Exit Sub
                     End If
 
                     Dim nRows As Integer = g_dbConn.ExecuteNonQuery("UPDATE users set updated_at=NOW(), external_id='" & GetExternalIDPrefix() & lnlVisitorId & "' WHERE id=" & obj.user_id, sErr, Nothing, Nothing)
-                    RaiseLoggedEvent("ES: Visitor Local Update Result " & nRows, LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Local Update Result " & nRows, LOG_TYPE.INFORMATION)
                     Dim sSQL As String = "SELECT * from activity_attachments where activity_attachments.activity_type=1 AND activity_attachments.activity_id = " & obj.id & " ORDER BY id ASC LIMIT 1"
 
                     Dim rows As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, Nothing, Nothing, "")
@@ -163,13 +163,13 @@ Partial Public Class OnGuardDataManager
                         Dim mediaPutOptions As New PutOptions()
                         mediaPutOptions.Type = PutType.CreateOnly
                         lnlPhotoinstance.Put(mediaPutOptions)
-                        RaiseLoggedEvent("ES: Image Creation", LOG_TYPE.INFO)
+                        RaiseLoggedEvent("ES: Image Creation", LOG_TYPE.INFORMATION)
                     End If
 
                 End If
                 If (String.IsNullOrEmpty(m_sVisitHostID) = False) Then
 
-                    RaiseLoggedEvent("ES: Visitor Host Found.", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Host Found.", LOG_TYPE.INFORMATION)
 
                     Dim visitPath As New ManagementPath("Lnl_Visit")
                     Dim optionsVisit As New ObjectGetOptions()
@@ -190,7 +190,7 @@ Partial Public Class OnGuardDataManager
 
                     lnlvisitInstance.InvokeMethod("SignVisitIn", outParams, Nothing)
                 Else 'No Visit Host, we should rewrite the badge
-                    RaiseLoggedEvent("ES: Visitor Badge Removal and Creation Started.", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Badge Removal and Creation Started.", LOG_TYPE.INFORMATION)
 
                     Dim lnlBadgeInstanceOld As ManagementObject = Nothing
                     Dim lnlBadgeSearcher As New ManagementObjectSearcher(adminScope, New ObjectQuery("SELECT * FROM Lnl_Badge where id=" & obj.badge_no))
@@ -203,7 +203,7 @@ Partial Public Class OnGuardDataManager
                     End If
 
                     If (lnlBadgeInstanceOld Is Nothing) Then
-                        RaiseLoggedEvent("could not find old visitor badge in onguard with ID:" + obj.badge_no, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("could not find old visitor badge in onguard with ID:" + obj.badge_no, LOG_TYPE.ERROR)
                         Exit Sub
                     End If
                     Dim query As String = "SELECT * FROM Lnl_AccessLevelAssignment WHERE BADGEKEY='" & lnlBadgeInstanceOld("BADGEKEY") & "'"
@@ -234,9 +234,9 @@ Partial Public Class OnGuardDataManager
 
                     Dim nRows As Integer = g_dbConn.ExecuteNonQuery("UPDATE badges set deleted_at=NOW(), updated_at=NOW() WHERE external_id='" & GetExternalIDPrefix() & lnlBadgeInstanceOld("BADGEKEY") & "'", sErr, Nothing, Nothing)
                     lnlBadgeInstanceOld.Delete()
-                    RaiseLoggedEvent("ES: Visitor Badge Old Removed.", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Badge Old Removed.", LOG_TYPE.INFORMATION)
                     Dim outp As ManagementPath = lnlBadgeInstanceNew.Put()
-                    RaiseLoggedEvent("ES: Visitor Badge New Created.", LOG_TYPE.INFO)
+                    RaiseLoggedEvent("ES: Visitor Badge New Created.", LOG_TYPE.INFORMATION)
                     Dim outParams As ManagementBaseObject = Nothing
                     outParams = Nothing
                     outParams = lnlBadgeInstanceNew.GetMethodParameters("AssignAccessLevel")
@@ -265,11 +265,11 @@ Partial Public Class OnGuardDataManager
                         allBadges.Add(badgeData)
                         RaiseBadgesUpdated(allBadges)
                         UpdateGroupsUsersForSingleBadge(badgeData.external_id, "")
-                        RaiseLoggedEvent("ES: Visitor Badge Done.", LOG_TYPE.INFO)
+                        RaiseLoggedEvent("ES: Visitor Badge Done.", LOG_TYPE.INFORMATION)
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error Adding OnGuard Visitor:" & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Adding OnGuard Visitor:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             End Try
 
         End If
@@ -281,8 +281,8 @@ Partial Public Class OnGuardDataManager
         Dim eventDate As Date = Now
         Dim eventOutDate As Date = Now
         Dim sMsg As String = ""
-        Dim bIsLoggedIn As Boolean = NullToBool(dr("login_processed"), False)
-        Dim bIsLoggedOut As Boolean = NullToBool(dr("logout_processed"), False)
+        Dim bIsLoggedIn As Boolean = NullToBoolean(dr("login_processed"), False)
+        Dim bIsLoggedOut As Boolean = NullToBoolean(dr("logout_processed"), False)
 
         Dim sReaderID As String = NullToString(dr("reader_id"), "")
         Dim sReaderName As String = NullToString(dr("reader_name"), "")
@@ -295,7 +295,7 @@ Partial Public Class OnGuardDataManager
             If rows Is Nothing OrElse rows.Count <> 1 Then
 
                 sErr = "Could not Find Door for id " & nDoorID
-                RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
                 Return False
             End If
             sDoorName = NullToString(rows(0)("name"), "")
@@ -308,7 +308,7 @@ Partial Public Class OnGuardDataManager
         Dim nReaderID As Long
         If Not Long.TryParse(sReaderID, nReaderID) Then
             sErr = "Badge Activity reader not found."
-            RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
             Return False
         End If
         sSQL = "SELECT * from readers where id=" & nReaderID
@@ -316,7 +316,7 @@ Partial Public Class OnGuardDataManager
         If rows1 Is Nothing OrElse rows1.Count <> 1 Then
 
             sErr = "Badge Activity reader not found."
-            RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error sending activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
             Return False
         End If
 
@@ -326,7 +326,7 @@ Partial Public Class OnGuardDataManager
         End If
         If sSource = "" Then
             sErr = "No Panel Associated with reader"
-            RaiseLoggedEvent("Error sending reader activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error sending reader activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
             Return False
         End If
         Dim sUserName As String = "Unknown User"
@@ -354,7 +354,7 @@ Partial Public Class OnGuardDataManager
             End If
             bRet = True
         Catch ex As Exception
-            RaiseLoggedEvent("Onguard AddReaderActivity Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Onguard AddReaderActivity Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bRet = False
         End Try
         Return bRet

@@ -230,11 +230,11 @@ Partial Public Class OnGuardDataManager
             ' The unique external id is only used by the database path. The queued event does not
             ' carry it.
             If Not InsertSoftwareEventObjectIntoMessageQueue(New OnguardMSMQEvent(obj, lType, bRemoveEvent), sErr, False) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
             End If
         Else
             If Not InsertSoftwareEventObjectIntoDatabase(obj, lType, bRemoveEvent, sErr, sUniqueExternalID, False) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
             End If
         End If
     End Sub
@@ -256,7 +256,7 @@ Partial Public Class OnGuardDataManager
             MyBase.StartWatchingTables() 'raise baseclass events
 
             'Setup  table triggers
-            RaiseLoggedEvent($"OnGuard Manager starting watching tables : {Now.ToLongTimeString}", LOG_TYPE.LOG_SILENT) 'use silent log
+            RaiseLoggedEvent($"OnGuard Manager starting watching tables : {Now.ToLongTimeString}", LOG_TYPE.DEBUG) 'use silent log
 
             Dim m_sWMIError As String = ""
 #Region "WatchForChanges"
@@ -274,7 +274,7 @@ Partial Public Class OnGuardDataManager
                     Dim sError As String = ""
                     Try
                         sError = m_cOpenAccessWatcher.SignIn(m_sWMILogin, m_sWMIPassword, m_sDirectoryID).sDisplayErr 'SignIn 
-                        RaiseLoggedEvent($"Open Access: {sError}", LOG_TYPE.LOG_INFO)
+                        RaiseLoggedEvent($"Open Access: {sError}", LOG_TYPE.INFORMATION)
                     Catch ex As Exception
                         m_sWMIError = ex.Message
                     End Try
@@ -399,7 +399,7 @@ Partial Public Class OnGuardDataManager
 
                 ' Without a scope no watcher is created, and the method returns after logging.
                 If caucsScope Is Nothing Then
-                    RaiseLoggedEvent($"Failed to create WMI Connection Scope: {m_sWMIError}", LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent($"Failed to create WMI Connection Scope: {m_sWMIError}", LOG_TYPE.ERROR)
                     Return
                 Else 'create the watchers
                     If m_bAsyncTableWatcher = True Then
@@ -486,7 +486,7 @@ Partial Public Class OnGuardDataManager
                 End If
             End If
         Else
-            RaiseLoggedEvent($"OnGuard Software Event subscription is disabled : {Now.ToLongTimeString}", LOG_TYPE.LOG_SILENT) 'use silent log
+            RaiseLoggedEvent($"OnGuard Software Event subscription is disabled : {Now.ToLongTimeString}", LOG_TYPE.DEBUG) 'use silent log
 
         End If
     End Sub

@@ -59,7 +59,7 @@ Partial Public Class OnGuardDataManager
         Next
         ' Drops the comma left after the last entry.
         sList = sList.TrimEnd(","c)
-        RaiseLoggedEvent("OnGuard Event Users Removed: " & sList, LOG_TYPE.WARNING_MSG)
+        RaiseLoggedEvent("OnGuard Event Users Removed: " & sList, LOG_TYPE.WARNING)
     End Sub
 
     Private Sub WatcherEventFoundHandler(e As ManagementBaseObject, sType As String)
@@ -67,11 +67,11 @@ Partial Public Class OnGuardDataManager
         strLog = "Watched Event for " & sType & vbCrLf
 
         strLog = strLog & PrintManagementObject(e)
-        RaiseLoggedEvent(strLog, LOG_TYPE.WARNING_MSG)
+        RaiseLoggedEvent(strLog, LOG_TYPE.WARNING)
     End Sub
 
     Public Overrides Sub StopWatchingTables()
-        RaiseLoggedEvent("OnGuard Manager stopping watching tables : " & Now.ToLongTimeString, LOG_TYPE.VERBOSE_MSG)
+        RaiseLoggedEvent("OnGuard Manager stopping watching tables : " & Now.ToLongTimeString, LOG_TYPE.VERBOSE)
         If m_bUseOpenAccess Then
             ' The cancel flag is set before anything is stopped or signed out.
             m_bCancelSync = True
@@ -178,7 +178,7 @@ Partial Public Class OnGuardDataManager
                         user = OnGuardMapActivity(obj, Nothing, conn, trans)
                         trans.Commit()
                     Catch ex As Exception
-                        RaiseLoggedEvent("Failed to map OnGuardActivity from AsyncWatcherEventArrived: " & ex.Message, LOG_TYPE.ERROR_MSG)
+                        RaiseLoggedEvent("Failed to map OnGuardActivity from AsyncWatcherEventArrived: " & ex.Message, LOG_TYPE.ERROR)
                     Finally
                         If Not trans Is Nothing Then
                             trans.Dispose()
@@ -386,7 +386,7 @@ Partial Public Class OnGuardDataManager
                                         Dim sOAViewName = "lnl_" + sKey
                                         GetOpenAccessData(sOAViewName, True, lstResults, 1, m_iPageSize, "", -1, "", "1.0")
                                         If lstResults Is Nothing Then
-                                            RaiseLoggedEvent("Failed to retrieve data for UDF Field Mapping " + sKey, LOG_TYPE.ERROR_MSG)
+                                            RaiseLoggedEvent("Failed to retrieve data for UDF Field Mapping " + sKey, LOG_TYPE.ERROR)
                                             Continue For
                                         End If
 
@@ -485,7 +485,7 @@ Partial Public Class OnGuardDataManager
                                 '--------------------------------------------------------------------------------------------------------------
                                 'We pass in ourselves to obtain what Previous-User was assigned to a particular Badge.
                                 bRet = SRSUpdateAssignmentsFromSE(lst, Nothing, userBefore, Nothing, Nothing)
-                                If Not bRet Then RaiseLoggedEvent("Error in custom assignment for access levels in software event: " & sErr, LOG_TYPE.ERROR_MSG)
+                                If Not bRet Then RaiseLoggedEvent("Error in custom assignment for access levels in software event: " & sErr, LOG_TYPE.ERROR)
                             End If
 
 

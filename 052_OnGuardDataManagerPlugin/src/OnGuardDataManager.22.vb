@@ -311,7 +311,7 @@ Partial Public Class OnGuardDataManager
 
         ' We work out the zone using the reader - first we try to find a cached mapping
         Area.reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sReaderID, "readers", "external_id", -1, True, conn, trans, False)
-        RaiseLoggedEvent("OnguardMapActivity: Card Number " & Area.badge_no, LOG_TYPE.DEBUG_VERBOSE)
+        RaiseLoggedEvent("OnguardMapActivity: Card Number " & Area.badge_no, LOG_TYPE.VERBOSE)
         ' With no cached mapping, the reader's area is looked up once per activity. An empty
         ' result or "-1" means the reader enters no area.
         If (htReaderZoneMapping Is Nothing) Then
@@ -366,7 +366,7 @@ Partial Public Class OnGuardDataManager
                     Area.zone_end_id = -1
                     ' Added for AP-483
                     Area.ignore_occupancy_update = True
-                    RaiseLoggedEvent("OnguardMapActivity: Card " & Area.badge_no & " Ignore Empty Area ", LOG_TYPE.DEBUG_VERBOSE)
+                    RaiseLoggedEvent("OnguardMapActivity: Card " & Area.badge_no & " Ignore Empty Area ", LOG_TYPE.VERBOSE)
                 End If
             End If
         Else
@@ -377,9 +377,9 @@ Partial Public Class OnGuardDataManager
         ' or duplicate checks return earlier and are not traced.
         If (m_bEnableOccupancyDebug) Then
             If Area IsNot Nothing Then
-                RaiseLoggedEvent(Area.PrintFieldValues(), LOG_TYPE.TRACE)
+                RaiseLoggedEvent(Area.PrintFieldValues(), LOG_TYPE.DEBUG)
             End If
-            RaiseLoggedEvent("readerID " & sReaderID, LOG_TYPE.TRACE)
+            RaiseLoggedEvent("readerID " & sReaderID, LOG_TYPE.DEBUG)
         End If
 
         Return Area

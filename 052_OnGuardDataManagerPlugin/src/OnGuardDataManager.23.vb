@@ -515,7 +515,7 @@ Partial Public Class OnGuardDataManager
             point.employee_no = NullToString(queryOBJ("PERSONID"), "")
         Catch ex As Exception
             ' On failure the partly filled record is still returned after logging.
-            Me.RaiseLoggedEvent("Failed to Map Picture: " & ex.StackTrace, LOG_TYPE.ERR)
+            Me.RaiseLoggedEvent("Failed to Map Picture: " & ex.StackTrace, LOG_TYPE.ERROR)
         End Try
         Return point
     End Function

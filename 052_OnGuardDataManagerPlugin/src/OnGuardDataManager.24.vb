@@ -347,7 +347,7 @@ Partial Public Class OnGuardDataManager
         Catch ex As Exception
             ' A failure here skips the remaining fields, and the collected custom fields are not
             ' assigned to the user.
-            RaiseLoggedEvent("Failed to set Custom field for user: " & user.first_name & " " & user.last_name, LOG_TYPE.WARNING_NO_ALERT)
+            RaiseLoggedEvent("Failed to set Custom field for user: " & user.first_name & " " & user.last_name, LOG_TYPE.WARNING)
         End Try
 
         Return user

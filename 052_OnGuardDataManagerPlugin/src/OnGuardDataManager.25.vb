@@ -310,7 +310,7 @@ Partial Public Class OnGuardDataManager
                                     Catch ex As Exception
                                         ' A failure on one field is logged, and the loop
                                         ' continues with the next field.
-                                        RaiseLoggedEvent($"Failed to set Custom field for user: {u.id}. {onGuardFieldName} field may not exist. Please Check Ongaurd Form Field name and restart OpenAccess Services", Logging.LOG_TYPE.LOG_CRITICAL)
+                                        RaiseLoggedEvent($"Failed to set Custom field for user: {u.id}. {onGuardFieldName} field may not exist. Please Check Ongaurd Form Field name and restart OpenAccess Services", Logging.LOG_TYPE.CRITICAL)
                                     End Try
                                 End If
                             End If
@@ -318,7 +318,7 @@ Partial Public Class OnGuardDataManager
                             Try
                                 SetUserCustomField(GetType(UserData), u, sDMFieldName, NullToString(jObj($"{sSoftwareEventExt}{onGuardFieldName}")))
                             Catch ex As Exception
-                                RaiseLoggedEvent($"Failed to set Custom field for user: {u.id}. {onGuardFieldName} field may not exist. Please Check Ongaurd Form Field name and restart OpenAccess Services", Logging.LOG_TYPE.LOG_CRITICAL)
+                                RaiseLoggedEvent($"Failed to set Custom field for user: {u.id}. {onGuardFieldName} field may not exist. Please Check Ongaurd Form Field name and restart OpenAccess Services", Logging.LOG_TYPE.CRITICAL)
                             End Try
                         End If
                     End If
@@ -338,7 +338,7 @@ Partial Public Class OnGuardDataManager
                 Next
             End If
         Catch ex As Exception
-            RaiseLoggedEvent($"Failed to set Custom field for user: {u.first_name} {u.last_name}", Logging.LOG_TYPE.LOG_CRITICAL)
+            RaiseLoggedEvent($"Failed to set Custom field for user: {u.first_name} {u.last_name}", Logging.LOG_TYPE.CRITICAL)
         End Try
         Return lstData
     End Function

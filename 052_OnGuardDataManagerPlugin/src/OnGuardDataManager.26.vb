@@ -79,10 +79,10 @@ Partial Public Class OnGuardDataManager
         ' The response body is read only when occupancy debug is on.
         If m_bEnableOccupancyDebug Then
             Dim reader As New StreamReader(response.GetResponseStream())
-            RaiseLoggedEvent("TALNETO URL: " & sUrl, LOG_TYPE.ERR)
-            RaiseLoggedEvent("TALNETO BODY: " & json.ToString, LOG_TYPE.ERR)
-            RaiseLoggedEvent("TALNETO SENT: " & sEmployeeNumber & ": " & bSucess, LOG_TYPE.ERR)
-            RaiseLoggedEvent("TALNETO RESPONSE: " & reader.ReadToEnd(), LOG_TYPE.ERR)
+            RaiseLoggedEvent("TALNETO URL: " & sUrl, LOG_TYPE.ERROR)
+            RaiseLoggedEvent("TALNETO BODY: " & json.ToString, LOG_TYPE.ERROR)
+            RaiseLoggedEvent("TALNETO SENT: " & sEmployeeNumber & ": " & bSucess, LOG_TYPE.ERROR)
+            RaiseLoggedEvent("TALNETO RESPONSE: " & reader.ReadToEnd(), LOG_TYPE.ERROR)
         End If
         Return bSucess
     End Function
@@ -237,10 +237,10 @@ Partial Public Class OnGuardDataManager
             Dim iPort As Integer = 0
 
             'Can not throw exception in this thread.
-            RaiseLoggedEvent("Starting Watcher Thread " & m_lType.ToString, LOG_TYPE.SUMMARY)
+            RaiseLoggedEvent("Starting Watcher Thread " & m_lType.ToString, LOG_TYPE.INFORMATION)
 
             If iPort <> 0 AndAlso m_scope Is Nothing Then
-                RaiseLoggedEvent("Restarting Watcher Thread ", LOG_TYPE.RESTART)
+                RaiseLoggedEvent("Restarting Watcher Thread ", LOG_TYPE.DEBUG)
             End If
             'create new scope
             Dim sError As String = ""
@@ -271,7 +271,7 @@ Partial Public Class OnGuardDataManager
             End If
             Try
                 If m_scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR)
                 End If
 
                 ' Access events are queried as their own class. Other types use the instance event
@@ -299,7 +299,7 @@ Partial Public Class OnGuardDataManager
                 watcher.Start()
             Catch ex As Exception
 
-                RaiseLoggedEvent("Error Starting Watcher Thread: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Starting Watcher Thread: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             End Try
 
         End Sub
@@ -328,7 +328,7 @@ Partial Public Class OnGuardDataManager
 
                 ' A failed insert drops the event after logging; it is not retried.
                 If Not m_ParentOnGuardManager.InsertSoftwareEventObjectIntoDatabase(mboTargetInstance, m_lType, bIsDeleted, sError, "", False) Then
-                    RaiseLoggedEvent("Failed to insert into software event queue.  Dropping event: " & sError, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to insert into software event queue.  Dropping event: " & sError, LOG_TYPE.ERROR)
                 End If
 
             Catch ex As Exception
@@ -339,13 +339,13 @@ Partial Public Class OnGuardDataManager
                     iTimedOutCounter += 1
                 ElseIf ex.Message = "Access Denied " Then
                     m_scope = Nothing
-                    RaiseLoggedEvent("Access Denied in Watcher Thread for " & m_sWatchType & " : " & ex.Message, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Access Denied in Watcher Thread for " & m_sWatchType & " : " & ex.Message, LOG_TYPE.ERROR)
                 ElseIf ex.Message.Contains("0x80010108") Then
                     m_scope = Nothing
-                    RaiseLoggedEvent("Bad Connection in Watcher Thread for " & m_sWatchType & " : " & ex.Message, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Bad Connection in Watcher Thread for " & m_sWatchType & " : " & ex.Message, LOG_TYPE.ERROR)
                 Else
                     m_scope = Nothing
-                    RaiseLoggedEvent("Exception in Watcher Thread for " & m_sWatchType & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Exception in Watcher Thread for " & m_sWatchType & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 End If
             End Try
         End Sub
@@ -364,7 +364,7 @@ Partial Public Class OnGuardDataManager
                 ' watcher's lifetime, because the count is never reset. After that, each stop is
                 ' only logged. A failed restart also uses up one attempt.
                 If iStoppedCount >= 9 Then
-                    RaiseLoggedEvent(" " & m_sWatchType & " Watcher stopped repeatedly : " & vbCrLf & e.Status.ToString, LOG_TYPE.ERR)
+                    RaiseLoggedEvent(" " & m_sWatchType & " Watcher stopped repeatedly : " & vbCrLf & e.Status.ToString, LOG_TYPE.ERROR)
                     Exit Sub
                 End If
                 iStoppedCount += 1

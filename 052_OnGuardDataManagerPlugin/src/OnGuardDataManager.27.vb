@@ -62,7 +62,7 @@ Partial Public Class OnGuardDataManager
                     ' = 7)".
                     If (sSegmentFilter.Length > 4) Then sSegmentFilter = sSegmentFilter.Substring(0, sSegmentFilter.Length - 4)
                 End If
-                If m_scope Is Nothing Then RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, Logging.LOG_TYPE.ERR)
+                If m_scope Is Nothing Then RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, Logging.LOG_TYPE.ERROR)
                 ' The 5-second timeout makes WaitForNextEvent return regularly, so the stop flag
                 ' gets checked.
                 options.Timeout = New TimeSpan(0, 0, 5)
@@ -108,7 +108,7 @@ Partial Public Class OnGuardDataManager
                         End If
                         ' A failed insert is logged and the event is not retried.
                         If (Not m_ParentOnGuardManager.InsertSoftwareEventObjectIntoDatabase(o, m_lType, bRemoveEvent, sErr, "", False)) Then
-                            RaiseLoggedEvent("Failed to insert software event.  Event dropped: " & sErr, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Failed to insert software event.  Event dropped: " & sErr, Logging.LOG_TYPE.ERROR)
                         End If
 
                     Catch ex As Exception
@@ -119,13 +119,13 @@ Partial Public Class OnGuardDataManager
                             iTimeoutCount += 1
                         ElseIf ex.Message = "Access Denied " Then
                             m_scope = Nothing
-                            RaiseLoggedEvent("Access Denied in Watcher Thread for " & m_sWatchType & " : " & ex.Message, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Access Denied in Watcher Thread for " & m_sWatchType & " : " & ex.Message, Logging.LOG_TYPE.ERROR)
                         ElseIf ex.Message.Contains("0x80010108") Then
                             m_scope = Nothing
-                            RaiseLoggedEvent("Bad Connection in Watcher Thread for " & m_sWatchType & " : " & ex.Message, Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Bad Connection in Watcher Thread for " & m_sWatchType & " : " & ex.Message, Logging.LOG_TYPE.ERROR)
                         Else
                             m_scope = Nothing
-                            RaiseLoggedEvent("Exception in Watcher Thread for " & m_sWatchType & vbCrLf & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+                            RaiseLoggedEvent("Exception in Watcher Thread for " & m_sWatchType & vbCrLf & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
                         End If
                     End Try
 

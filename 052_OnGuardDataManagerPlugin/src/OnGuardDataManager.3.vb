@@ -37,7 +37,7 @@ Partial Public Class OnGuardDataManager
             If TypeOf obj IsNot AlarmActivityData Then
 
                 If String.IsNullOrEmpty(obj.badge_no) Then
-                    RaiseLoggedEvent("Error sending activity to OnGuard. Empty badge number from activity", LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error sending activity to OnGuard. Empty badge number from activity", LOG_TYPE.ERROR)
                     Return ACTIVITY_RESULT.ACT_NO_EXPORT
                 End If
 
@@ -139,13 +139,13 @@ Partial Public Class OnGuardDataManager
                 sOnguardLogicalSourceName = m_sAlarmLogicalSourceName
                 If sOnguardLogicalSourceName = "" Then
                     sErr = "Empty Logical Source name during activity send"
-                    RaiseLoggedEvent("Error sending Panic Alert Alarm Activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error sending Panic Alert Alarm Activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
                     Return ACTIVITY_RESULT.ACT_NO_EXPORT
                 End If
 
                 If sOnguardLogicalDeviceName = "" Then
                     sErr = "No Logical Device Associated with reader"
-                    RaiseLoggedEvent("Error sending  Panic Alert Alarm Activity to OnGuard: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error sending  Panic Alert Alarm Activity to OnGuard: " & sErr, LOG_TYPE.ERROR)
                     Return ACTIVITY_RESULT.ACT_NO_EXPORT
                 End If
 
@@ -153,7 +153,7 @@ Partial Public Class OnGuardDataManager
                 ' into another result.
                 Dim AlarmRet As Integer = m_cOpenAccess.PostOpenAccessAlarmActivityToOnguard(sOnguardLogicalSourceName, sOnguardLogicalDeviceName, sActivityTime, sDesc, sErr)
                 If AlarmRet <> ACTIVITY_RESULT.ACT_SENT Then
-                    RaiseLoggedEvent("Error Posting OpenAccess Panic Alert:" & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Error Posting OpenAccess Panic Alert:" & sErr, LOG_TYPE.ERROR)
                 End If
                 Return AlarmRet
             End If
@@ -173,13 +173,13 @@ Partial Public Class OnGuardDataManager
                     ' is posted.
                     Dim sRestrictedChk = ParseURL(obj.full_text, "sjpass_is_restricted")
                     If m_bEnableOccupancyDebug Then
-                        RaiseLoggedEvent("bRET Value: " & bEntry, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("bRET Value: " & bEntry, LOG_TYPE.ERROR)
 
                     End If
                     If sRestrictedChk <> "" Then
                         'check if we need to Add a subActivity
                         If m_bEnableOccupancyDebug Then
-                            RaiseLoggedEvent("badge: " & obj.badge_no & " is restricted=" & sRestrictedChk, LOG_TYPE.ERR)
+                            RaiseLoggedEvent("badge: " & obj.badge_no & " is restricted=" & sRestrictedChk, LOG_TYPE.ERROR)
                         End If
                         PostSJPassActivity(sRestrictedChk, obj.user_id)
                     End If
@@ -235,7 +235,7 @@ Partial Public Class OnGuardDataManager
         Try
             Dim scope As ManagementScope = TestScopeConnect(sErr)
             If scope Is Nothing Then
-                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 Return False
             End If
 
@@ -249,7 +249,7 @@ Partial Public Class OnGuardDataManager
             oParams = oSensor.GetMethodParameters("SendIncomingEvent")
 
         Catch ex As Exception
-            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             sErr = ex.Message
             Return False
         End Try
@@ -322,7 +322,7 @@ Partial Public Class OnGuardDataManager
         Try
             Dim scope As ManagementScope = TestScopeConnect(sErr)
             If scope Is Nothing Then
-                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 Return ACTIVITY_RESULT.ACT_NOT_CONNECTED
             End If
 
@@ -334,7 +334,7 @@ Partial Public Class OnGuardDataManager
             oParams = oSensor.GetMethodParameters("SendIncomingEvent")
 
         Catch ex As Exception
-            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             sErr = ex.Message
             Return ACTIVITY_RESULT.ACT_ERR
         End Try

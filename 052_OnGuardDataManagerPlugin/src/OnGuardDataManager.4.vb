@@ -291,7 +291,7 @@ Partial Public Class OnGuardDataManager
             ' The count is logged only when every selected row was uploaded. After a failure, only
             ' the error is logged, so the log never shows a partial count.
             If bSuccess AndAlso rows.Count > 0 Then
-                RaiseLoggedEvent(rows.Count & " uploaded to OnGuard", LOG_TYPE.INFO)
+                RaiseLoggedEvent(rows.Count & " uploaded to OnGuard", LOG_TYPE.INFORMATION)
             End If
 
         Catch ex As Exception

@@ -60,7 +60,7 @@ Partial Public Class OnGuardDataManager
             Exit Sub
         End If
 
-        RaiseLoggedEvent("Entering SendXPELoginActivitiesToDM", LOG_TYPE.Informative)
+        RaiseLoggedEvent("Entering SendXPELoginActivitiesToDM", LOG_TYPE.INFORMATION)
         Dim iRowCount As Integer = 1
         ' Works in pages of 100 and stops after a short page or an error. For example, 250 pending
         ' rows are read as 100, 100 and 50.
@@ -118,11 +118,11 @@ Partial Public Class OnGuardDataManager
                     ' logged_out_at is filled.
                     sSQL = "UPDATE reader_activities set login_processed=1,updated_at=NOW() WHERE logged_in_at IS NOT NULL AND login_processed = 0 AND id IN (" & ids & ")"
                     Dim iUpdated As Integer = g_dbConn.ExecuteNonQuery(sSQL, sErr, tDbConn, tDBTrans)
-                    RaiseLoggedEvent(iUpdated & " Login Activities Processed", LOG_TYPE.Informative)
+                    RaiseLoggedEvent(iUpdated & " Login Activities Processed", LOG_TYPE.INFORMATION)
 
                     sSQL = "UPDATE reader_activities set logout_processed=1,updated_at=NOW() WHERE logged_out_at IS NOT NULL AND logout_processed = 0 AND id IN (" & ids & ")"
                     iUpdated = g_dbConn.ExecuteNonQuery(sSQL, sErr, tDbConn, tDBTrans)
-                    RaiseLoggedEvent(iUpdated & " Logout Activities Processed", LOG_TYPE.Informative)
+                    RaiseLoggedEvent(iUpdated & " Logout Activities Processed", LOG_TYPE.INFORMATION)
 
                 End If
 
@@ -272,7 +272,7 @@ Partial Public Class OnGuardDataManager
 
         bInFunction = True
 
-        RaiseLoggedEvent("Entering ProcessUpdatedUserImagesTimer ", LOG_TYPE.Informative)
+        RaiseLoggedEvent("Entering ProcessUpdatedUserImagesTimer ", LOG_TYPE.INFORMATION)
 
         Dim sSql As String
         Dim sErr As String
@@ -353,7 +353,7 @@ Partial Public Class OnGuardDataManager
         ' run comes from new additions.
         If Not bSuccess Then StartUsersUpdateTimer(30)
 
-        RaiseLoggedEvent("Done with ProcessUpdatedUserImagesTimer ", LOG_TYPE.Informative)
+        RaiseLoggedEvent("Done with ProcessUpdatedUserImagesTimer ", LOG_TYPE.INFORMATION)
 
 
         bInFunction = False

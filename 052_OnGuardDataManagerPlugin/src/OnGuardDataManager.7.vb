@@ -64,7 +64,7 @@ Partial Public Class OnGuardDataManager
                     RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                     scope = TestScopeConnect(sErr)
                     If scope Is Nothing Then
-                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                         ' A failed scope here, or in the watch list block, ends the sync before
                         ' any transaction is open, so nothing is written.
                         Return False
@@ -100,7 +100,7 @@ Partial Public Class OnGuardDataManager
                     RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                     scope = TestScopeConnect(sErr)
                     If scope Is Nothing Then
-                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                         Return False
                     End If
 
@@ -127,7 +127,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -151,7 +151,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -175,7 +175,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -209,7 +209,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -269,7 +269,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query: " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -296,7 +296,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -324,7 +324,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -360,7 +360,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -389,7 +389,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("DB Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -415,7 +415,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("DB Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -440,7 +440,7 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("DB Query:  " & sSQLQuery, LOG_TYPE.VERBOSE) 'log our SQL.
                 scope = TestScopeConnect(sErr)
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
                 End If
 
                 ' Create a ManagementObjectSearcher object
@@ -776,7 +776,7 @@ Partial Public Class OnGuardDataManager
             bStatus = False
 
             sErr = GetExceptionText(ex, 25)
-            RaiseLoggedEvent(sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
         Finally
             ' This always runs, including after the early Return False exits inside the write
             ' loops. It commits or rolls back depending on bStatus at that moment.

@@ -56,12 +56,12 @@ Partial Public Class OnGuardDataManager
                 ' Progress is logged on items 1, 51, 101 and so on. The line after the loop logs
                 ' the final count, which is "0/0" for an empty list.
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_Panel " & iUpsertCount & "/" & lstLnl_Panel.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_Panel " & iUpsertCount & "/" & lstLnl_Panel.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_Panel " & iUpsertCount & "/" & lstLnl_Panel.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_Panel " & iUpsertCount & "/" & lstLnl_Panel.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>
@@ -105,12 +105,12 @@ Partial Public Class OnGuardDataManager
 
                 iUpsertCount += 1
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_Reader " & iUpsertCount & "/" & lstLnl_Reader.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_Reader " & iUpsertCount & "/" & lstLnl_Reader.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_Reader " & iUpsertCount & "/" & lstLnl_Reader.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_Reader " & iUpsertCount & "/" & lstLnl_Reader.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>
@@ -168,12 +168,12 @@ Partial Public Class OnGuardDataManager
 
                 iUpsertCount += 1
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_TimezoneInterval " & iUpsertCount & "/" & lstLnl_TimezoneInterval.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_TimezoneInterval " & iUpsertCount & "/" & lstLnl_TimezoneInterval.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_TimezoneInterval " & iUpsertCount & "/" & lstLnl_TimezoneInterval.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_TimezoneInterval " & iUpsertCount & "/" & lstLnl_TimezoneInterval.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>
@@ -216,12 +216,12 @@ Partial Public Class OnGuardDataManager
 
                 iUpsertCount += 1
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_Timezone " & iUpsertCount & "/" & lstLnl_Timezone.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_Timezone " & iUpsertCount & "/" & lstLnl_Timezone.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_Timezone " & iUpsertCount & "/" & lstLnl_Timezone.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_Timezone " & iUpsertCount & "/" & lstLnl_Timezone.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>
@@ -264,12 +264,12 @@ Partial Public Class OnGuardDataManager
 
                 iUpsertCount += 1
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_AccessLevel " & iUpsertCount & "/" & lstLnl_AccessLevel.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_AccessLevel " & iUpsertCount & "/" & lstLnl_AccessLevel.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_AccessLevel " & iUpsertCount & "/" & lstLnl_AccessLevel.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_AccessLevel " & iUpsertCount & "/" & lstLnl_AccessLevel.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>
@@ -317,12 +317,12 @@ Partial Public Class OnGuardDataManager
 
                 iUpsertCount += 1
                 If iUpsertCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("DB Insert of Lnl_AccessLevelReaderAssignment " & iUpsertCount & "/" & lstLnl_AccessLevelReaderAssignment.Count, Logging.LOG_TYPE.TRACE)
+                    RaiseLoggedEvent("DB Insert of Lnl_AccessLevelReaderAssignment " & iUpsertCount & "/" & lstLnl_AccessLevelReaderAssignment.Count, Logging.LOG_TYPE.DEBUG)
                 End If
             End If
         Next
 
-        RaiseLoggedEvent("DB Insert of Lnl_AccessLevelReaderAssignment " & iUpsertCount & "/" & lstLnl_AccessLevelReaderAssignment.Count, Logging.LOG_TYPE.TRACE)
+        RaiseLoggedEvent("DB Insert of Lnl_AccessLevelReaderAssignment " & iUpsertCount & "/" & lstLnl_AccessLevelReaderAssignment.Count, Logging.LOG_TYPE.DEBUG)
         Return bSuccess
     End Function
     ''' <summary>

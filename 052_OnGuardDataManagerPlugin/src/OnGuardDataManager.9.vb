@@ -30,7 +30,7 @@ Partial Public Class OnGuardDataManager
         ' Null and empty values in the column are never selected, so they are never deleted
         ' here.
         Dim sSourceSQL = "SELECT " & sColumnName & " from " & sTable & " WHERE " & sColumnName & " is not null AND " & sColumnName & " <> '' "
-        RaiseLoggedEvent("DB Query for deleted records: " & sSourceSQL, LOG_TYPE.LOG_DATABASE_SQL)
+        RaiseLoggedEvent("DB Query for deleted records: " & sSourceSQL, LOG_TYPE.DATABASE)
         Dim lstAllSourceData = New HashSet(Of String)
         Dim sourcerows = g_dbConn.GetDataRowsBySQL(sSourceSQL, conn, trans, sErr)
         ' If the query returns Nothing, no rows are deleted and 0 is returned.
@@ -100,12 +100,12 @@ Partial Public Class OnGuardDataManager
                     bReturn = CreateOnGuardTempTables(DataManagerBase.modDataManagerEnums.LISTS.READERS, connTempTables, sErr)
                 End If
                 If Not bReturn Then
-                    RaiseLoggedEvent("Error Creating Temp Tables for Readers Partial Sync: " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Creating Temp Tables for Readers Partial Sync: " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.ERROR)
                 End If
                 If bReturn Then
                     bReturn = SyncOnGuardTempTables(DataManagerBase.modDataManagerEnums.LISTS.READERS, connTempTables, sErr)
                     If Not bReturn Then
-                        RaiseLoggedEvent("Error Synchronizing Temp Tables for Readers Partial Sync: " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Error Synchronizing Temp Tables for Readers Partial Sync: " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.ERROR)
                     End If
                 End If
             End If
@@ -178,12 +178,12 @@ Partial Public Class OnGuardDataManager
                         ' case returns True without changes.
                         If m_bsync_fingerprints_from_onguard Then
                             Dim sSql = "SELECT external_id from users where deleted_at IS NULL and external_id IS NOT NULL"
-                            RaiseLoggedEvent("SQL Query: " & sSql, LOG_TYPE.LOG_DATABASE_SQL)
+                            RaiseLoggedEvent("SQL Query: " & sSql, LOG_TYPE.DATABASE)
                             Dim rows = g_dbConn.GetDataRowsBySQL(sSql, sErr:=sErr)
                             For Each r As DataRow In rows
                                 lstExistingLoginKeys.Add(RemoveDMPrefix(NullToString(r("external_id"), "")))
                             Next
-                            RaiseLoggedEvent("There are " & lstExistingLoginKeys.Count & " Users from OnGuard", LOG_TYPE.LOG_DATABASE_SQL)
+                            RaiseLoggedEvent("There are " & lstExistingLoginKeys.Count & " Users from OnGuard", LOG_TYPE.DATABASE)
                             bReturn = CheckForUpdatedFingerprintsAndUpdate(lstExistingLoginKeys, sErr)
                         End If
                 End Select
@@ -191,7 +191,7 @@ Partial Public Class OnGuardDataManager
 
         Catch ex As Exception
             sErr = ex.Message
-            RaiseLoggedEvent("Error in UpdateSingleTable:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in UpdateSingleTable:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bReturn = False
         Finally
             If connTempTables IsNot Nothing Then
@@ -242,7 +242,7 @@ Partial Public Class OnGuardDataManager
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
         Dim connTempTables As DbConnection = Nothing
         Dim bReturn As Boolean = True
-        RaiseLoggedEvent("Partial Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Partial Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Try
             ' The callee opens the connection and hands it back by reference so this Finally
@@ -251,7 +251,7 @@ Partial Public Class OnGuardDataManager
             bReturn = PartialTableUpdates(connTempTables, DataManagerBase.modDataManagerEnums.LISTS.READERS)
 
         Catch ex As Exception
-            RaiseLoggedEvent("UpdatePartialTables Error : " & " " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("UpdatePartialTables Error : " & " " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Finally
             If connTempTables IsNot Nothing Then
                 If connTempTables.State = ConnectionState.Open Then
@@ -263,9 +263,9 @@ Partial Public Class OnGuardDataManager
         End Try
 
         If bReturn Then
-            RaiseLoggedEvent("Partial Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAIL)
+            RaiseLoggedEvent("Partial Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         Else
-            RaiseLoggedEvent("Partial Update Finish with Error:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAIL)
+            RaiseLoggedEvent("Partial Update Finish with Error:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         End If
         Return bReturn
 
@@ -291,13 +291,13 @@ Partial Public Class OnGuardDataManager
             End If
 
             If Not bReturn Then
-                RaiseLoggedEvent("Error Creating Temp Tables : " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Creating Temp Tables : " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.ERROR)
             End If
 
             If bReturn Then
                 bReturn = SyncOnGuardTempTables(lstType, connTempTables, sErr)
                 If Not bReturn Then
-                    RaiseLoggedEvent("Error Synchronizing Temp Tables : " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Synchronizing Temp Tables : " & " " & sErr & Now.ToLongTimeString(), LOG_TYPE.ERROR)
                 End If
             End If
 
@@ -341,7 +341,7 @@ Partial Public Class OnGuardDataManager
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in PartialTableUpdates: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in PartialTableUpdates: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bReturn = False
         End Try
         Return bReturn
@@ -350,7 +350,7 @@ Partial Public Class OnGuardDataManager
         m_bRunningFullSync = True
         Dim connTempTables As DbConnection = Nothing
         Dim bReturn As Boolean = True
-        RaiseLoggedEvent("Full OnGuard Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Full OnGuard Update Begin: " & " " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
 
         Try
 
@@ -359,7 +359,7 @@ Partial Public Class OnGuardDataManager
                     ' Sign-in counts as successful only when the display message is exactly
                     ' "Open Access Connection Success". Any other text stops the full sync.
                     If Not m_cOpenAccess.SignIn(m_sWMILogin, m_sWMIPassword, m_sDirectoryID).sDisplayErr.Equals("Open Access Connection Success") Then
-                        RaiseLoggedEvent("Cannot Connect to OpenAccess", LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Cannot Connect to OpenAccess", LOG_TYPE.ERROR)
                         Return False
                     End If
                 End If
@@ -402,7 +402,7 @@ Partial Public Class OnGuardDataManager
                 bReturn = UpdateGroupsUsers(SyncTypes.FullSync)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent(ex.ToString, LOG_TYPE.LOG_WORKSTATION_VERBOSE)
+            RaiseLoggedEvent(ex.ToString, LOG_TYPE.VERBOSE)
         Finally
             If connTempTables IsNot Nothing Then
                 If connTempTables.State = ConnectionState.Open Then
@@ -418,12 +418,12 @@ Partial Public Class OnGuardDataManager
         ' have the DM prefix removed.
         If m_bUseNewPicturesFunction = True Or m_bsync_fingerprints_from_onguard Then
             Dim sSql = "SELECT external_id from users where deleted_at IS NULL and external_id IS NOT NULL"
-            RaiseLoggedEvent("SQL Query: " & sSql, LOG_TYPE.LOG_DATABASE_SQL)
+            RaiseLoggedEvent("SQL Query: " & sSql, LOG_TYPE.DATABASE)
             Dim rows = g_dbConn.GetDataRowsBySQL(sSql, sErr:=sErr)
             For Each r As DataRow In rows
                 lstExistingLoginKeys.Add(RemoveDMPrefix(NullToString(r("external_id"), "")))
             Next
-            RaiseLoggedEvent("There are " & lstExistingLoginKeys.Count & " Users from OnGuard", LOG_TYPE.LOG_DATABASE_SQL)
+            RaiseLoggedEvent("There are " & lstExistingLoginKeys.Count & " Users from OnGuard", LOG_TYPE.DATABASE)
         End If
         If m_bUseNewPicturesFunction Then
             If bReturn Then
@@ -477,15 +477,15 @@ Partial Public Class OnGuardDataManager
                 ' -1 from ExecuteNonQuery is treated as failure, and the earlier count is
                 ' logged to show how many events were left.
                 If iret > -1 Then
-                    RaiseLoggedEvent("Removed " & iret & " old software Events", LOG_TYPE.LOG_DATABASE_SQL)
+                    RaiseLoggedEvent("Removed " & iret & " old software Events", LOG_TYPE.DATABASE)
                 Else
-                    RaiseLoggedEvent("Failed to remove old software events. There are " & iCount & " events that are passd the due date to remove.  Error: " & sErr, LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Failed to remove old software events. There are " & iCount & " events that are passd the due date to remove.  Error: " & sErr, LOG_TYPE.ERROR)
                 End If
             End If
         End If
         m_bRunningFullSync = False
         StartUsersUpdateTimer(7)
-        RaiseLoggedEvent("Full OnGuard Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.LOG_DETAIL)
+        RaiseLoggedEvent("Full OnGuard Update Finish:  " & Now.ToLongTimeString(), LOG_TYPE.VERBOSE)
         Return bReturn
     End Function
 
@@ -566,7 +566,7 @@ Partial Public Class OnGuardDataManager
                     Else
                         sErr = sOATest
                     End If
-                    RaiseLoggedEvent("Open Access: " & sOATest, LOG_TYPE.LOG_DETAIL)
+                    RaiseLoggedEvent("Open Access: " & sOATest, LOG_TYPE.VERBOSE)
                 End If
             Catch ex As Exception
                 sErr = ex.Message & " Check Remote Computer Name and/or OpenAccess Port Settings"

@@ -83,7 +83,7 @@ Partial Public Class OnGuardDataManager
                 End If
                 Return dt(0)(sField)
             Catch ex As Exception
-                RaiseLoggedEvent("GetLastExternalData Error: " & ex.Message, Logging.LOG_TYPE.LT_ERROR)
+                RaiseLoggedEvent("GetLastExternalData Error: " & ex.Message, Logging.LOG_TYPE.ERROR)
                 Return ""
             End Try
         End If
@@ -188,7 +188,7 @@ Partial Public Class OnGuardDataManager
 
             Dim connectionScope As System.Management.ManagementScope = TestScopeConnect(sErr)
             If connectionScope Is Nothing Then
-                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, Logging.LOG_TYPE.LT_ERROR)
+                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             End If
 
@@ -230,7 +230,7 @@ Partial Public Class OnGuardDataManager
             ' SignVisitIn is invoked only after the visit has been stored by the Put above.
             lVisitInst.InvokeMethod("SignVisitIn", methodParams, Nothing)
         Catch ex As Exception
-            RaiseLoggedEvent("UpdateOnGuardvisitor Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.LT_ERROR)
+            RaiseLoggedEvent("UpdateOnGuardvisitor Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             sErr = ex.Message
             Return False
         End Try

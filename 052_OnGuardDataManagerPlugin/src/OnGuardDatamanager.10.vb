@@ -151,12 +151,12 @@ Partial Public Class OnGuardDataManager
             Else
 
                 Dim sWMIQuery As String = "SELECT * FROM Lnl_BadgeLastLocation WHERE " & strWQL_OccupancyfromLnl_BadgeLastLocation
-                RaiseLoggedEvent("Management Query:  " & sWMIQuery, LOG_TYPE.DEBUG_DETAILED)
+                RaiseLoggedEvent("Management Query:  " & sWMIQuery, LOG_TYPE.VERBOSE)
 
                 Dim scope As System.Management.ManagementScope = TestScopeConnect(sWmiError)
 
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sWmiError, LOG_TYPE.ERROR_)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sWmiError, LOG_TYPE.ERROR)
                     ' Leaving here raises no zone update.
                     Return False
                 End If
@@ -305,7 +305,7 @@ Partial Public Class OnGuardDataManager
                 Next
 
             Catch ex As Exception
-                RaiseLoggedEvent("Error when mapping Lnl_BadgeLastLocation " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_)
+                RaiseLoggedEvent("Error when mapping Lnl_BadgeLastLocation " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 bOut = False
             Finally
                 If Not conn Is Nothing Then
@@ -318,7 +318,7 @@ Partial Public Class OnGuardDataManager
 
             End Try
         Catch ex As Exception
-            RaiseLoggedEvent("Error in OnGuard UpdateOccupancy:  " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR_)
+            RaiseLoggedEvent("Error in OnGuard UpdateOccupancy:  " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             bOut = False
 
         End Try
@@ -404,7 +404,7 @@ Partial Public Class OnGuardDataManager
             Catch ex As Exception
                 ' If sLastUpdate is not a DMTF string, parsing fails here and the query runs with
                 ' no TIME condition at all.
-                RaiseLoggedEvent("DownloadOnGuardActivities Error:  " & ex.ToString, LOG_TYPE.DEBUG_DETAILED)
+                RaiseLoggedEvent("DownloadOnGuardActivities Error:  " & ex.ToString, LOG_TYPE.VERBOSE)
             End Try
 
         End If
@@ -434,12 +434,12 @@ Partial Public Class OnGuardDataManager
                 GetOpenAccessData("lnl_loggedEvent", True, mc, 1, m_iPageSize, "", -1, strWQL_Activites, "1.0")
             Else
                 Dim sWMIQuery As String = "SELECT * FROM Lnl_LoggedEvent WHERE " & strWQL_Activites
-                RaiseLoggedEvent("Management Query:  " & sWMIQuery, LOG_TYPE.DEBUG_DETAILED)
+                RaiseLoggedEvent("Management Query:  " & sWMIQuery, LOG_TYPE.VERBOSE)
 
                 Dim scope As System.Management.ManagementScope = TestScopeConnect(sError)
 
                 If scope Is Nothing Then
-                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR_)
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR)
                     bOut = False
                     ' The Finally block still runs, and nothing is raised.
                     Exit Sub
@@ -452,7 +452,7 @@ Partial Public Class OnGuardDataManager
             ' A null result means nothing was returned, so the run ends without touching the last
             ' activity time.
             If mc Is Nothing Then
-                RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.DEBUG_DETAILED)
+                RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.VERBOSE)
                 RaiseLoggedEvent("No Activities to Sync", LOG_TYPE.DEBUG)
 
                 Exit Sub
@@ -463,14 +463,14 @@ Partial Public Class OnGuardDataManager
                 mclstLnl_LoggedEvent.Add(mo)
                 iCount += 1
                 If iCount Mod 50 = 1 Then
-                    RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.DEBUG_DETAILED)
+                    RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.VERBOSE)
                 End If
             Next
             ' With no events, no connection is opened and the last activity time stays unchanged.
             If iCount = 0 Then
                 Exit Sub
             End If
-            RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.DEBUG_DETAILED)
+            RaiseLoggedEvent("Lnl_LoggedEvent " & iCount, LOG_TYPE.VERBOSE)
             conn = g_dbConn.CreateDbConnection("")
             conn.Open()
 
@@ -510,7 +510,7 @@ Partial Public Class OnGuardDataManager
 
         Catch ex As Exception
             bOut = False
-            RaiseLoggedEvent("Error in OnGuard UpdateActivities:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR_)
+            RaiseLoggedEvent("Error in OnGuard UpdateActivities:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
         Finally
             If Not conn Is Nothing Then
@@ -552,7 +552,7 @@ Partial Public Class OnGuardDataManager
         Dim scope As System.Management.ManagementScope = TestScopeConnect(sError)
 
         If scope Is Nothing Then
-            RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR_)
+            RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sError, LOG_TYPE.ERROR)
 
             Return iOut
         End If

@@ -232,7 +232,7 @@ Partial Public Class OpenOptionsDataManager
     ''' fetches everything.
     ''' </summary>
     Private Function UpdateGroupsReaders(Optional ByRef sErr As String = "", Optional ByVal lGRData As List(Of Ralvaria.Models.BaseData) = Nothing) As Boolean
-        RaiseLoggedEvent("Begin Updating Groups Readers", LOG_TYPE.info)
+        RaiseLoggedEvent("Begin Updating Groups Readers", LOG_TYPE.INFORMATION)
 
         Dim blnReturn = True
         Dim blnPartialFetch = False
@@ -267,7 +267,7 @@ Partial Public Class OpenOptionsDataManager
         Dim timer As Stopwatch = New Stopwatch()
         timer.Start()
 
-        RaiseLoggedEvent(lGDWPullBySQL, LOG_TYPE.debug_detailed)
+        RaiseLoggedEvent(lGDWPullBySQL, LOG_TYPE.VERBOSE)
 
         Try
             ' sErr is passed ByRef, so a query error text can reach the failure log even
@@ -369,7 +369,7 @@ Partial Public Class OpenOptionsDataManager
         End Try
 
         If blnReturn Then
-            RaiseLoggedEvent("End Update Groups Readers.  Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.info)
+            RaiseLoggedEvent("End Update Groups Readers.  Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.INFORMATION)
         Else
             RaiseLoggedEvent("End Update Groups Readers.  Failure-  " & sErr & vbCrLf & "Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.error)
         End If
@@ -386,7 +386,7 @@ Partial Public Class OpenOptionsDataManager
     ''' </summary>
     Public Function UpdateGroupsUsers(Optional ByRef sErr As String = "",
                                      Optional ByVal lUData As List(Of BaseData) = Nothing) As Boolean
-        RaiseLoggedEvent("Begin Updating Groups Users", LOG_TYPE.info)
+        RaiseLoggedEvent("Begin Updating Groups Users", LOG_TYPE.INFORMATION)
 
         Dim blnReturn = True
         Dim blnPartialFetch As Boolean = False
@@ -589,7 +589,7 @@ Partial Public Class OpenOptionsDataManager
         End If
 
         If blnReturn Then
-            RaiseLoggedEvent("End Update Groups Users.  Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.info)
+            RaiseLoggedEvent("End Update Groups Users.  Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.INFORMATION)
         Else
             RaiseLoggedEvent("End Update Groups Users- Failure-  " & sErr & vbCrLf & "Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.error)
         End If
@@ -604,7 +604,7 @@ Partial Public Class OpenOptionsDataManager
     Private Function UpdatePictures(Optional ByRef sErr As String = "",
                                    Optional ByVal lUData As List(Of BaseData) = Nothing) As Boolean
 
-        RaiseLoggedEvent("Begin Updating Pictures", LOG_TYPE.info)
+        RaiseLoggedEvent("Begin Updating Pictures", LOG_TYPE.INFORMATION)
 
         Dim blnReturn = True
 
@@ -645,13 +645,13 @@ Partial Public Class OpenOptionsDataManager
         Dim total = GenericMultiThreadedGet(sPULL_DATA_BY_SQL, New DoWorkEventHandler(AddressOf bw_DoWorkPictures), "pictures", New DelegateRecordsUpdated(AddressOf RaisePicturesUpdated), New DelegateRecordDeleted(AddressOf RaisePicturesRemoved), timer)
 
         timer.Stop()
-        RaiseLoggedEvent(timer.ElapsedMilliseconds & " Milliseconds to get " & total & " pictures", LOG_TYPE.info)
+        RaiseLoggedEvent(timer.ElapsedMilliseconds & " Milliseconds to get " & total & " pictures", LOG_TYPE.INFORMATION)
 
 
         ' blnReturn is never set to False in this method, so after the early exit it always
         ' returns True and logs the success message.
         If blnReturn Then
-            RaiseLoggedEvent("End Update Pictures- Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.info)
+            RaiseLoggedEvent("End Update Pictures- Milliseconds elasped: " & timer.ElapsedMilliseconds, LOG_TYPE.INFORMATION)
         Else
             RaiseLoggedEvent("End Update Pictures- Failure-  " & sErr & vbCrLf & "Milliseconds elasped:  " & timer.ElapsedMilliseconds, LOG_TYPE.error)
         End If

@@ -170,7 +170,7 @@ Partial Public Class OpenOptionsDataManager
     Private Sub EventCallback(o As Object)
         ' Callbacks that carry anything other than a DNAFusionEvent are ignored.
         If TypeOf (o) Is DNAFusionEvent Then
-            RaiseLoggedEvent($"Event From Server", LOG_TYPE.INFO)
+            RaiseLoggedEvent($"Event From Server", LOG_TYPE.INFORMATION)
             Dim ev As DNAFusionEvent = CType(o, DNAFusionEvent)
 
             ' The raw object is passed on to the mapper. If it maps to Nothing, nothing is
@@ -187,7 +187,7 @@ Partial Public Class OpenOptionsDataManager
     End Sub
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
-        RaiseLoggedEvent($"Activity Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Activity Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         If m_bActivitiesToDM Then
             SendXPressEntryActivitiesToDM(sender)
@@ -206,13 +206,13 @@ Partial Public Class OpenOptionsDataManager
             End If
 
             If bSuccess Then
-                RaiseLoggedEvent($"Successfully Updated XPE Users Last Zones: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+                RaiseLoggedEvent($"Successfully Updated XPE Users Last Zones: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
             Else
                 RaiseLoggedEvent($"Failed to Update XPE Users Last Zones: {Now.ToLongTimeString}", LOG_TYPE.CRITICAL)
             End If
         End If
 
-        RaiseLoggedEvent($"Activity Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Activity Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         Return True
     End Function
@@ -220,13 +220,13 @@ Partial Public Class OpenOptionsDataManager
         Dim bSuccess As Boolean = True
         Dim tLastSync As DateTime
 
-        RaiseLoggedEvent($"Partial Table Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Partial Table Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         ' Taken before any pull starts, so the stored sync time is never later than the data
         ' that was actually read.
         tLastSync = System.DateTime.Now
 
-        RaiseLoggedEvent($"Getting latest controllers", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Getting latest controllers", LOG_TYPE.INFORMATION)
 
         FillSites()
         FillControllers()
@@ -279,7 +279,7 @@ Partial Public Class OpenOptionsDataManager
             RaiseTableStateChangedFromDataManager("last_sync", m_dtlastSync)
         End If
 
-        RaiseLoggedEvent($"Partial Table Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Partial Table Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         Return bSuccess
     End Function
@@ -287,11 +287,11 @@ Partial Public Class OpenOptionsDataManager
         Dim bSuccess As Boolean = True
         Dim tLastSync As DateTime
 
-        RaiseLoggedEvent($"Full Table Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Full Table Update Begin: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         tLastSync = System.DateTime.Now
 
-        RaiseLoggedEvent($"Getting latest controllers", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Getting latest controllers", LOG_TYPE.INFORMATION)
 
         FillSites()
         FillControllers()
@@ -351,7 +351,7 @@ Partial Public Class OpenOptionsDataManager
             RaiseTableStateChangedFromDataManager("last_sync", m_dtlastSync)
         End If
 
-        RaiseLoggedEvent($"Full Table Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFO)
+        RaiseLoggedEvent($"Full Table Update Finish: {Now.ToLongTimeString}", LOG_TYPE.INFORMATION)
 
         Return bSuccess
     End Function

@@ -49,7 +49,7 @@ Public Class ProwatchDataChangeSubscription
             signalRDataChangeHubConn.InvokeAsync("Subscribe", subscriptionFilter).ConfigureAwait(False).GetAwaiter().GetResult()
             Subscribe = True
         Catch ex As Exception
-            RaiseLoggedEvent("Error Subscribing Data Changes: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.TYPE_ERROR)
+            RaiseLoggedEvent("Error Subscribing Data Changes: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             Subscribe = False
         End Try
     End Function
@@ -71,7 +71,7 @@ Public Class ProwatchDataChangeSubscription
     End Sub
 
     Private Sub RetrySignalRDataConnection()
-        RaiseLoggedEvent("Retrying SignalR Data Changes Connection", Logging.LOG_TYPE.MSG_SERVER)
+        RaiseLoggedEvent("Retrying SignalR Data Changes Connection", Logging.LOG_TYPE.INFORMATION)
         Close()
         Thread.Sleep(2000)
         Subscribe()
@@ -122,12 +122,12 @@ Public Class ProwatchEventSubscription
                 EventSrvProxy.Item("wrkstName") = CType(m_sSignalREventsWorkstation, JToken)
             End If
             EventSrvProxy.On(Of PwEvent)("onProwatchEvent", AddressOf ProwatchEventHandler)
-            RaiseLoggedEvent("SignalR Events Connection Created and Attempting to Connect to Server", Logging.LOG_TYPE.MSG_SERVER)
+            RaiseLoggedEvent("SignalR Events Connection Created and Attempting to Connect to Server", Logging.LOG_TYPE.INFORMATION)
             ' Waits for the continuation as well as the start, so a failed start has already gone
             ' through its logging and retry before this returns.
             signalREventHubConn.Start.ContinueWith(AddressOf OnSignalREventsConnectionStart).Wait()
         Catch ex As Exception
-            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.TYPE_ERROR)
+            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Sub StopSignalREventsSubscription()
@@ -138,7 +138,7 @@ Public Class ProwatchEventSubscription
         End If
         Try
             If Not IsNothing(EventSrvProxy) Then
-                RaiseLoggedEvent("SignalR Event Subscription Stopped", Logging.LOG_TYPE.MSG_INFO)
+                RaiseLoggedEvent("SignalR Event Subscription Stopped", Logging.LOG_TYPE.INFORMATION)
                 EventSrvProxy.Invoke("unsubscribe")
                 EventSrvProxy = Nothing
             End If
@@ -172,11 +172,11 @@ Public Class ProwatchEventSubscription
             If Not IsNothing(EventSrvProxy) Then
                 ' Subscribes only after the start task finishes without a fault.
                 EventSrvProxy.Invoke("subscribe")
-                RaiseLoggedEvent("SignalR Event Subscription Started", Logging.LOG_TYPE.MSG_INFO)
+                RaiseLoggedEvent("SignalR Event Subscription Started", Logging.LOG_TYPE.INFORMATION)
             End If
         Else
             If (Not IsNothing(task.Exception)) Then
-                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), Logging.LOG_TYPE.TYPE_ERROR)
+                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), Logging.LOG_TYPE.ERROR)
             End If
             RetrySignalREventConnection()
         End If
@@ -184,16 +184,16 @@ Public Class ProwatchEventSubscription
     'General Connection Error Handling
     Private Sub SignalREventsConnectionErrorHandler(ex As Exception)
         'SignalR Exception occurred
-        RaiseLoggedEvent("Error On Event Connection: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.TYPE_ERROR)
+        RaiseLoggedEvent("Error On Event Connection: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         'Try to restart subscription to PW Service events
         Try
             RetrySignalREventConnection()
         Catch ex1 As Exception
-            RaiseLoggedEvent("Error Restarting Event Connection: " & modGeneral.GetExceptionText(ex1, 25), Logging.LOG_TYPE.TYPE_ERROR)
+            RaiseLoggedEvent("Error Restarting Event Connection: " & modGeneral.GetExceptionText(ex1, 25), Logging.LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Sub RetrySignalREventConnection()
-        RaiseLoggedEvent("Retrying SignalR Events Connection", Logging.LOG_TYPE.MSG_SERVER)
+        RaiseLoggedEvent("Retrying SignalR Events Connection", Logging.LOG_TYPE.INFORMATION)
         StopSignalREventsSubscription()
         ' A 2-second pause between stop and restart keeps retries from running back to back.
         Thread.Sleep(2000)

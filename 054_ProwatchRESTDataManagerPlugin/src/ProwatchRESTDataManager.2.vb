@@ -117,7 +117,7 @@ Partial Public Class ProwatchRESTDataManager
     ''' </summary>
     Private Sub AddMissingOrUpdatedBadge(lstBadges As List(Of BaseData), ByRef lstOut As List(Of BaseData), conn As DbConnection, trans As DbTransaction, bRemoveDeleted As Boolean)
         Dim lstRet As List(Of BaseData) = New List(Of BaseData)
-        RaiseLoggedEvent("Downloading Missing/Updated Cards info for " & lstBadges.Count & " Cards", LOG_TYPE.LOG_EXTENDED_INFO)
+        RaiseLoggedEvent("Downloading Missing/Updated Cards info for " & lstBadges.Count & " Cards", LOG_TYPE.VERBOSE)
         For Each badge In lstBadges
 
             Dim url As String = "/badges/cards/" & badge.external_id
@@ -153,7 +153,7 @@ Partial Public Class ProwatchRESTDataManager
         Dim lstDeletedGroupsUsers As New List(Of BaseData)
         Dim lstDeletedBadge As New List(Of BaseData)
         Dim lstDeletedUsers As New List(Of BaseData)
-        RaiseLoggedEvent("Downloading Missing Cardholder info for " & lstUserIDs.Count & " Users", LOG_TYPE.LOG_EXTENDED_INFO)
+        RaiseLoggedEvent("Downloading Missing Cardholder info for " & lstUserIDs.Count & " Users", LOG_TYPE.VERBOSE)
 
         ' A connection is opened only to read the company mapping and is closed again. On failure
         ' htCompanies stays Nothing and bRet becomes False, which blocks the removal step.
@@ -163,7 +163,7 @@ Partial Public Class ProwatchRESTDataManager
             htCompanies = GetTableMappingsIntoHashTable("companies", "external_id", False, conn)
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 ' The connection is closed and disposed only when it is not already closed.
@@ -179,7 +179,7 @@ Partial Public Class ProwatchRESTDataManager
         For Each BadgeID In lstUserIDs
             iCount += 1
 
-            RaiseLoggedEvent("Getting Cardholder info for BadgeID: " & BadgeID & " " & iCount & "/" & lstUserIDs.Count, LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("Getting Cardholder info for BadgeID: " & BadgeID & " " & iCount & "/" & lstUserIDs.Count, LOG_TYPE.DEBUG)
             Dim url As String = "/badges/" & BadgeID & "/true"
             Dim arr As JArray = GetAPIDataAsArray(url)
             If arr IsNot Nothing AndAlso arr.Count > 0 Then
@@ -239,7 +239,7 @@ Partial Public Class ProwatchRESTDataManager
                     Next
                 End If
             Else
-                RaiseLoggedEvent("Error Result: No Badges Found", LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Result: No Badges Found", LOG_TYPE.ERROR)
                 bRet = False
             End If
         Next
@@ -340,13 +340,13 @@ Partial Public Class ProwatchRESTDataManager
             Dim dtReader As DataTable = g_dbConn.GetDataTableBySQL("SELECT * from readers where deleted_at IS NULL AND (external_data = @hardware_id) ", pReader, conn, trans, sErr)
 
             If dtReader Is Nothing Then
-                RaiseLoggedEvent("Error Pulling Reader for Event: " & sErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Pulling Reader for Event: " & sErr, LOG_TYPE.ERROR)
                 sErr = "Error Pulling Reader for Event: " & sErr
                 Return False
             ElseIf dtReader.Rows.Count = 0 Then
                 ' A missing reader is reported as handled. The function returns True with sErr
                 ' set, so the event is not treated as a failure.
-                RaiseLoggedEvent("No Reader Found for Event" & vbCrLf & EventHelper.EventToString(event1), LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("No Reader Found for Event" & vbCrLf & EventHelper.EventToString(event1), LOG_TYPE.DEBUG)
                 sErr = "No Reader Found for Event" & vbCrLf & EventHelper.EventToString(event1)
                 Return True
             ElseIf dtReader.Rows.Count > 1 Then
@@ -367,7 +367,7 @@ Partial Public Class ProwatchRESTDataManager
             Dim dtDoor As DataTable = g_dbConn.GetDataTableBySQL("SELECT * from doors where 
 deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data IS NOT NULL AND paired_external_data=@hardware_id))", pDoor, conn, trans, sErr)
             If dtDoor Is Nothing Then
-                RaiseLoggedEvent("Error Pulling Door for Event: " & sErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error Pulling Door for Event: " & sErr, LOG_TYPE.ERROR)
                 Return False
             ElseIf dtDoor.Rows.Count = 0 Then
                 Dim pDoorReader As New List(Of DbParameter) From {
@@ -376,18 +376,18 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 }
                 dtDoor = g_dbConn.GetDataTableBySQL("SELECT * from doors where deleted_at IS NULL AND (external_entry_reader_id=@entry_reader_id OR external_exit_reader_id=@exit_reader_id)", pDoorReader, conn, trans, sErr)
                 If dtDoor Is Nothing Then
-                    RaiseLoggedEvent("Error Pulling Door based on external reader_id for Event: " & sErr, LOG_TYPE.LOG_ERROR)
+                    RaiseLoggedEvent("Error Pulling Door based on external reader_id for Event: " & sErr, LOG_TYPE.ERROR)
                     Return False
                 ElseIf dtDoor.Rows.Count = 0 Then
                     ' With no door, the activity or occupancy is still written but flagged to skip
                     ' the occupancy update. The log line is only emitted when occupancy is not
                     ' being pulled.
                     If m_bPullOccupancy = False Then
-                        RaiseLoggedEvent("Can't Retrieve Door for Event: " & sErr, LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("Can't Retrieve Door for Event: " & sErr, LOG_TYPE.DEBUG)
                     End If
                     bIgnoreOccupancy = True
                 Else
-                    RaiseLoggedEvent("External Reader is Mapped to Local Door", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("External Reader is Mapped to Local Door", LOG_TYPE.DEBUG)
                     'dtDoor.Rows.Count should be 1
                 End If
             ElseIf dtDoor.Rows.Count > 1 Then
@@ -498,11 +498,11 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 sLogText &= "Zone: " & ulz.current_zone_id & vbCrLf
             End If
 
-            RaiseLoggedEvent(sLogText, LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent(sLogText, LOG_TYPE.DEBUG)
 
         Catch ex As Exception
             RunSoftwareEventforProwatch = False
-            RaiseLoggedEvent("Error in RunSoftwareEventForProwatch: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error in RunSoftwareEventForProwatch: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
     End Function
 
@@ -532,7 +532,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 End If
             Catch ex As Exception
                 RunAuditLogEventForProwatch = False
-                RaiseLoggedEvent("Error in RunAuditLogEventForProwatch" & vbCrLf & GetExceptionText(ex), LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error in RunAuditLogEventForProwatch" & vbCrLf & GetExceptionText(ex), LOG_TYPE.ERROR)
             End Try
         End If
 

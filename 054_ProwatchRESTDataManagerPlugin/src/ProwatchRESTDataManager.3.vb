@@ -21,23 +21,23 @@ Partial Public Class ProwatchRESTDataManager
     Private Sub OnProwatchEvent(p As HoneywellAccess.ProWatch.PWDataModel.DataContracts.PwEvent)
         Dim strErr As String = ""
         If Not m_lstEventTypes.Contains(p.EventCode.ToString) Then
-            RaiseLoggedEvent("Prowatch Event Code Skipped: " & p.EventCode & vbCrLf & EventHelper.EventToString(p) & vbCrLf, LOG_TYPE.LOG_INFO)
+            RaiseLoggedEvent("Prowatch Event Code Skipped: " & p.EventCode & vbCrLf & EventHelper.EventToString(p) & vbCrLf, LOG_TYPE.INFORMATION)
             Return
         End If
-        RaiseLoggedEvent("Prowatch Event Received: " & vbCrLf & EventHelper.EventToString(p) & vbCrLf, LOG_TYPE.LOG_DEBUG)
+        RaiseLoggedEvent("Prowatch Event Received: " & vbCrLf & EventHelper.EventToString(p) & vbCrLf, LOG_TYPE.DEBUG)
         If m_bEnableMSMQ Then
             If Not InsertSoftwareEventObjectIntoMessageQueue(p, strErr, False) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.ERROR)
             End If
         Else
             If Not InsertSoftwareEventObjectIntoDatabase(p, modDataManagerEnums.LISTS.none, False, strErr, "", False) Then
-                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.ERROR)
             End If
         End If
     End Sub
 
     Private Sub OnProwatchBroadcast(p As String)
-        RaiseLoggedEvent("Prowatch Broadcast Received: " & vbCrLf & p, LOG_TYPE.LOG_INFO)
+        RaiseLoggedEvent("Prowatch Broadcast Received: " & vbCrLf & p, LOG_TYPE.INFORMATION)
     End Sub
 
     ''' <summary>
@@ -92,7 +92,7 @@ Partial Public Class ProwatchRESTDataManager
             ' here for reader matching.
             If lstXPEReaders Is Nothing Then
                 lstXPEReaders = New List(Of BaseData)
-                RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", LOG_TYPE.LOG_INFO)
+                RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", LOG_TYPE.INFORMATION)
                 Dim lstReaderRows As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", conn, Nothing, strErr)
                 If lstReaderRows IsNot Nothing AndAlso lstReaderRows.Count > 0 Then
                     For Each r As DataRow In lstReaderRows
@@ -103,7 +103,7 @@ Partial Public Class ProwatchRESTDataManager
 
         Catch ex As Exception
             blnResult = False
-            RaiseLoggedEvent("Failed to Get readers for zone mapping " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to Get readers for zone mapping " & ex.Message, LOG_TYPE.ERROR)
             ' If readers cannot be loaded, nothing is fetched or raised for zones or doors.
             Return False
         End Try
@@ -192,7 +192,7 @@ Partial Public Class ProwatchRESTDataManager
                                     For Each logdevID As String In dicLogDevs.Keys
                                         Dim logDevJOJB As JObject = logDevsHashTable(logdevID)
                                         If m_bDebugLogDevInfo Then
-                                            RaiseLoggedEvent("AreaLogDev: " & PrintAreaLogDev(logDevJOJB), LOG_TYPE.LOG_INFO)
+                                            RaiseLoggedEvent("AreaLogDev: " & PrintAreaLogDev(logDevJOJB), LOG_TYPE.INFORMATION)
                                         End If
                                         Dim pdoor As DoorData = MapDoorData(logDevJOJB)
                                         If pdoor IsNot Nothing Then
@@ -224,7 +224,7 @@ Partial Public Class ProwatchRESTDataManager
                                             Next
 
                                             If door Is Nothing Then
-                                                RaiseLoggedEvent("Can't Find Door for Logical Device: " & vbCrLf & PrintAreaLogDev(principle), LOG_TYPE.LOG_INFO)
+                                                RaiseLoggedEvent("Can't Find Door for Logical Device: " & vbCrLf & PrintAreaLogDev(principle), LOG_TYPE.INFORMATION)
                                             Else
                                                 Dim logDevID As String = door.external_data
                                                 ' A device shared by more than one area is visited
@@ -519,7 +519,7 @@ Partial Public Class ProwatchRESTDataManager
             ' against empty reader and timezone tables, removals are skipped, and updates are
             ' still raised.
             blnResult = False
-            RaiseLoggedEvent("Failed to Get Timezone/Reader hashtables " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Failed to Get Timezone/Reader hashtables " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then

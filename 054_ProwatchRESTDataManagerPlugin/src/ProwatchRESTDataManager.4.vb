@@ -311,16 +311,16 @@ Partial Public Class ProwatchRESTDataManager
                     iPageNo = iPageNo + 1
                     If lstUserData.Count > 0 Then
                         RaiseUsersUpdated(lstUserData, Nothing)
-                        RaiseLoggedEvent("Users added : " & iTotalUsers, LOG_TYPE.AUDIT)
+                        RaiseLoggedEvent("Users added : " & iTotalUsers, LOG_TYPE.ACTIONS)
                     End If
 
                     If lstBadgeData.Count > 0 Then
                         RaiseBadgesUpdated(lstBadgeData)
-                        RaiseLoggedEvent("Badges added : " & iTotalUsers, LOG_TYPE.AUDIT)
+                        RaiseLoggedEvent("Badges added : " & iTotalUsers, LOG_TYPE.ACTIONS)
                     End If
                     If lstUserData.Count > 0 Then
                         RaiseGroupsUsersUpdated(lstUserGroupData)
-                        RaiseLoggedEvent("UserGroups added : " & iTotalUsers, LOG_TYPE.AUDIT)
+                        RaiseLoggedEvent("UserGroups added : " & iTotalUsers, LOG_TYPE.ACTIONS)
                     End If
                     ' Only id and external_id are kept across pages. The removal check needs
                     ' no more, and the full per-page lists are cleared at the end of each
@@ -482,7 +482,7 @@ Partial Public Class ProwatchRESTDataManager
                     iPageNo = iPageNo + 1
                     If lstTmpPictureData.Count > 0 Then
                         RaisePicturesUpdated(lstTmpPictureData)
-                        RaiseLoggedEvent("Total Pictures added : " & iTotalRecords, LOG_TYPE.AUDIT)
+                        RaiseLoggedEvent("Total Pictures added : " & iTotalRecords, LOG_TYPE.ACTIONS)
                     End If
                     For Each data As BaseData In lstTmpPictureData
                         Dim oData As New BaseData

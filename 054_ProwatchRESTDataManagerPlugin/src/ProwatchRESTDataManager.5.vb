@@ -107,7 +107,7 @@ Partial Public Class ProwatchRESTDataManager
                 tzItemNew.external_id = Me.GetExternalIDPrefix() & NullToString(jsonObject("TimeZoneID")) & "_" & token
                 ' When the parsed time has no kind, ToUniversalTime treats it as local time.
                 If jsonObject.ContainsKey("StartTime") Then tzItemNew.start_time = NullToDate(jsonObject("StartTime")).ToUniversalTime
-                If jsonObject.ContainsKey("StopTime") Then tzItemNew.stop_time = NullToDate(jsonObject("StopTime")).ToUniversalTime
+                If jsonObject.ContainsKey("StopTime") Then tzItemNew.end_time = NullToDate(jsonObject("StopTime")).ToUniversalTime
                 If jsonObject.ContainsKey("Monday") Then tzItemNew.monday = NullToBoolean(jsonObject("Monday"))
                 If jsonObject.ContainsKey("Tuesday") Then tzItemNew.tuesday = NullToBoolean(jsonObject("Tuesday"))
                 If jsonObject.ContainsKey("Wednesday") Then tzItemNew.wednesday = NullToBoolean(jsonObject("Wednesday"))
@@ -217,7 +217,7 @@ Partial Public Class ProwatchRESTDataManager
                                             If jobjBadgeType IsNot Nothing Then
                                                 htCustomFields(udfId) = jobjBadgeType("Description")
                                             Else
-                                                RaiseLoggedEvent("BadgeType Value Not Found for " & NullToString(userJsonObject("BadgeID")), LOG_TYPE.DETAIL_ERROR)
+                                                RaiseLoggedEvent("BadgeType Value Not Found for " & NullToString(userJsonObject("BadgeID")), LOG_TYPE.ERROR)
                                             End If
                                         Else 'not badgetypes, do the normal thing. we negotiate this bug for now. 28681 will resolve bt
                                             ' A UDF found again among the user's properties
@@ -236,7 +236,7 @@ Partial Public Class ProwatchRESTDataManager
                                         If jobjBadgeType IsNot Nothing Then
                                             fieldInfo.SetValue(tcaUser, NullToString(jobjBadgeType("Description")))
                                         Else
-                                            RaiseLoggedEvent("BadgeType Value Not Found for " & NullToString(userJsonObject("BadgeID")), LOG_TYPE.DETAIL_ERROR)
+                                            RaiseLoggedEvent("BadgeType Value Not Found for " & NullToString(userJsonObject("BadgeID")), LOG_TYPE.ERROR)
                                         End If
                                     Else 'not badgetypes, do the normal thing. we negotiate this bug for now. 28681 will resolve bt
                                         fieldInfo.SetValue(tcaUser, jprop.Value)
@@ -256,7 +256,7 @@ Partial Public Class ProwatchRESTDataManager
             Catch ex As Exception
                 'this is exactly what we were concerned about. if our custom field collides with a database property
                 'end now before we assign the proper value to it
-                RaiseLoggedEvent("Failed to set Custom field for user: " & tcaUser.id & ". " & realFieldName & " field may not exist. Please Check AMAG database view columns to verify that field exists", LOG_TYPE.DETAIL_ERROR)
+                RaiseLoggedEvent("Failed to set Custom field for user: " & tcaUser.id & ". " & realFieldName & " field may not exist. Please Check AMAG database view columns to verify that field exists", LOG_TYPE.ERROR)
             End Try
             ' The user is returned even after a custom-field failure. Fields set before the
             ' failure are kept, but htCustomFields is not attached because its assignment was

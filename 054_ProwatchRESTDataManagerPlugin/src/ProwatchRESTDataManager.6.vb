@@ -19,7 +19,7 @@ Partial Public Class ProwatchRESTDataManager
     Private Sub FillBadgeTypesLookupDictionary(ByVal conn As DbConnection,
                                       ByVal trans As DbTransaction)
 
-        RaiseLoggedEvent("Filling Badge Types Lookup Table", LOG_TYPE.DEBUG_MESSAGE)
+        RaiseLoggedEvent("Filling Badge Types Lookup Table", LOG_TYPE.DEBUG)
         Dim ht As Hashtable = GetTableMappingsIntoHashTable("badge_types", "external_id", False, conn, trans)
         m_dicBadgeTypes.Clear()
         For Each sKey As String In ht.Keys
@@ -130,7 +130,7 @@ Partial Public Class ProwatchRESTDataManager
 
         If response.IsSuccessful Then
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_MESSAGE)
+                RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             End If
             Return Newtonsoft.Json.Linq.JObject.Parse(response.Content)
 
@@ -138,7 +138,7 @@ Partial Public Class ProwatchRESTDataManager
             Dim sError As String = "Error Getting API Data: " & response.StatusCode & " : " & response.StatusDescription
             If Not String.IsNullOrEmpty(response.ErrorMessage) Then sError &= vbCrLf & response.ErrorMessage
             If response.ErrorException IsNot Nothing Then sError &= vbCrLf & GetExceptionText(response.ErrorException, 25)
-            RaiseLoggedEvent(sError, LOG_TYPE.Critical_Error)
+            RaiseLoggedEvent(sError, LOG_TYPE.CRITICAL)
             Return Nothing
         End If
 
@@ -156,19 +156,19 @@ Partial Public Class ProwatchRESTDataManager
         authenticator = New HttpBasicAuthenticator(m_slogin, m_sPassword)
         authenticator.Authenticate(apiClient, apiRequest)
 
-        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG_MESSAGE)
+        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         Dim sError As String = ""
         Dim response As IRestResponse = apiClient.Execute(apiRequest)
         Try
 
             If response.IsSuccessful AndAlso response.Content IsNot Nothing Then
                 If m_bOverlyVerboseAPIData Then
-                    RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_MESSAGE)
+                    RaiseLoggedEvent("Api Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
                 End If
 
                 ' Check for null or empty content before parsing
                 If String.IsNullOrWhiteSpace(response.Content) OrElse response.Content.Trim().ToLower() = "null" Then
-                    RaiseLoggedEvent("API returned null or empty content", LOG_TYPE.WARNING_MESSAGE)
+                    RaiseLoggedEvent("API returned null or empty content", LOG_TYPE.WARNING)
                     Return New Newtonsoft.Json.Linq.JArray() ' Return empty array instead of parsing null
                 End If
 
@@ -178,12 +178,12 @@ Partial Public Class ProwatchRESTDataManager
                 sError = "Error Getting API Data: " & response.StatusCode & " : " & response.StatusDescription
                 If Not String.IsNullOrEmpty(response.ErrorMessage) Then sError &= vbCrLf & response.ErrorMessage
                 If response.ErrorException IsNot Nothing Then sError &= vbCrLf & GetExceptionText(response.ErrorException, 25)
-                RaiseLoggedEvent(sError, LOG_TYPE.Critical_Error)
+                RaiseLoggedEvent(sError, LOG_TYPE.CRITICAL)
                 Return Nothing
             End If
         Catch ex As Exception
             If response IsNot Nothing AndAlso response.IsSuccessful Then sError = "Content:" & NullToString(response.Content, "")
-            RaiseLoggedEvent("Error in GetAPIDataAsArray " & sAPIRoute & vbCrLf & sError & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.Critical_Error)
+            RaiseLoggedEvent("Error in GetAPIDataAsArray " & sAPIRoute & vbCrLf & sError & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
 
         End Try
         Return Nothing
@@ -200,7 +200,7 @@ Partial Public Class ProwatchRESTDataManager
         authenticator = New HttpBasicAuthenticator(m_slogin, m_sPassword)
         authenticator.Authenticate(apiClient, apiRequest)
 
-        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG_MESSAGE)
+        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
 
         Dim response As IRestResponse = apiClient.Execute(apiRequest)
         If response.IsSuccessful Then
@@ -209,7 +209,7 @@ Partial Public Class ProwatchRESTDataManager
             Dim sError As String = "Error Getting API Data: " & response.StatusCode & " : " & response.StatusDescription
             If Not String.IsNullOrEmpty(response.ErrorMessage) Then sError &= vbCrLf & response.ErrorMessage
             If response.ErrorException IsNot Nothing Then sError &= vbCrLf & GetExceptionText(response.ErrorException, 25)
-            RaiseLoggedEvent(sError, LOG_TYPE.Critical_Error)
+            RaiseLoggedEvent(sError, LOG_TYPE.CRITICAL)
             Return Nothing
         End If
 
@@ -229,14 +229,14 @@ Partial Public Class ProwatchRESTDataManager
         apiRequest.AddJsonBody(sJsonBody)
 
 
-        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG_MESSAGE)
+        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
 
         Dim response As IRestResponse = apiClient.Execute(apiRequest)
         Dim ResultStatus As ACTIVITY_RESULT = ACTIVITY_RESULT.FAIL
         If response.IsSuccessful Then
             ResultStatus = ACTIVITY_RESULT.SUCCESS
             If m_bOverlyVerboseAPIData Then
-                RaiseLoggedEvent("Api Post Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_MESSAGE)
+                RaiseLoggedEvent("Api Post Success in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             End If
 
         Else
@@ -244,7 +244,7 @@ Partial Public Class ProwatchRESTDataManager
             Dim sError As String = "Error Posting API Data: " & response.StatusCode & " : " & response.StatusDescription
             If Not String.IsNullOrEmpty(response.ErrorMessage) Then sError &= vbCrLf & response.ErrorMessage
             If response.ErrorException IsNot Nothing Then sError &= vbCrLf & GetExceptionText(response.ErrorException, 25)
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Post Error in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG_MESSAGE)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Post Error in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             sErr = sError
 
         End If
@@ -254,7 +254,7 @@ Partial Public Class ProwatchRESTDataManager
     Private Function GetFilterStringForBadgesAndUsers() As String
         Dim filterString = ""
         If m_bOnlyActiveBadges Then
-            RaiseLoggedEvent("Filtering Active Badges Only", LOG_TYPE.DEBUG_MESSAGE)
+            RaiseLoggedEvent("Filtering Active Badges Only", LOG_TYPE.DEBUG)
 
             ' Create proper OData filter syntax
             Dim badgeStatusFilter As String = "BadgeStatus/Description eq 'ACTIVE'"
@@ -264,7 +264,7 @@ Partial Public Class ProwatchRESTDataManager
         ' Use $filter= which allows filtering in SelectMany collections
         ' $select has the same limitation as $expand regarding SelectMany collections
         If m_bOnlyActiveCards Then
-            RaiseLoggedEvent("Filtering Active Cards Only", LOG_TYPE.DEBUG_MESSAGE)
+            RaiseLoggedEvent("Filtering Active Cards Only", LOG_TYPE.DEBUG)
 
             ' Create proper OData filter syntax  
             Dim activeCardFilter As String = "Cards/any(c: cast(c/CardStatus, 'Edm.String') eq '0')"
@@ -277,7 +277,7 @@ Partial Public Class ProwatchRESTDataManager
 
         ' Add LastName filtering if specified
         If Not String.IsNullOrEmpty(m_sLastNameFilter) Then
-            RaiseLoggedEvent("Filtering Last Name Starts With " & m_sLastNameFilter, LOG_TYPE.DEBUG_MESSAGE)
+            RaiseLoggedEvent("Filtering Last Name Starts With " & m_sLastNameFilter, LOG_TYPE.DEBUG)
 
             ' Create LastName starts-with filter
             Dim lastNameFilter As String = String.Format("startswith(LastName,'{0}')", m_sLastNameFilter.Replace("'", "''"))
@@ -296,7 +296,7 @@ Partial Public Class ProwatchRESTDataManager
 
             For Each codeValue As String In aryCompanyCodes
                 If Not String.IsNullOrWhiteSpace(codeValue) Then
-                    RaiseLoggedEvent("Adding Company Code filter for: " & codeValue, LOG_TYPE.DEBUG_MESSAGE)
+                    RaiseLoggedEvent("Adding Company Code filter for: " & codeValue, LOG_TYPE.DEBUG)
                     companyFilters.Add(String.Format("Cards/any(c: c/Company/Description eq '{0}')", codeValue.Trim.Replace("'", "''")))
                 End If
             Next

@@ -384,7 +384,7 @@ Partial Public Class ProwatchRESTDataManager
         Dim lstFields As List(Of String) = New List(Of String)
 
         Try
-            RaiseLoggedEvent("Grabbing Badges Data to get Custom Fields ", Logging.LOG_TYPE.INFO)
+            RaiseLoggedEvent("Grabbing Badges Data to get Custom Fields ", Logging.LOG_TYPE.INFORMATION)
             Select Case iList
                 Case LISTS.BADGE_HOLDERS
                     ' Only the first returned object is inspected, and its top-level property
@@ -402,7 +402,7 @@ Partial Public Class ProwatchRESTDataManager
                             End If
                         Next
                     Else
-                        Logging.DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : No badges found ", Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.GENERAL)
+                        Logging.DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : No badges found ", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
                     End If
 
                     'Add Custom Field Names
@@ -424,7 +424,7 @@ Partial Public Class ProwatchRESTDataManager
                     Return New List(Of String)
             End Select
         Catch ex As Exception
-            Logging.DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : " & ex.Message, Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.GENERAL)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error in GetTableDataFields : " & ex.Message, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
             ' On failure the caller still gets a list, possibly partial or empty, never Nothing.
             GetTableDataFields = lstFields
         End Try
@@ -447,7 +447,7 @@ Partial Public Class ProwatchRESTDataManager
         End If
 
         If Not lRet Then
-            RaiseLoggedEvent("Error Processing Software Event:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Processing Software Event:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End If
         Return lRet
 
@@ -475,10 +475,10 @@ Partial Public Class ProwatchRESTDataManager
             End If
 
             If Not bRet Then
-                RaiseLoggedEvent("Error Processing Software Event: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error Processing Software Event: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Exception in ProcessSoftwareEvent: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in ProcessSoftwareEvent: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         Finally
             ' The connection is closed and disposed even when processing throws.
             If Not conn Is Nothing Then
@@ -501,7 +501,7 @@ Partial Public Class ProwatchRESTDataManager
         If (m_bPullOccupancy) Then
             UpdateOccupancy = UpdateOccupancyFromPW(sErr)
             If Not UpdateOccupancy Then
-                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error updating PW DTU occupancy: " & sErr, Logging.LOG_TYPE.ERROR)
             End If
         End If
     End Function

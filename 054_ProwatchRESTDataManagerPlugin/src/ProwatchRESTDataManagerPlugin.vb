@@ -196,7 +196,7 @@ Partial Public Class ProwatchRESTDataManager
     ''' before zones because UpdateZones is given the devices list that UpdateReaders fills.
     ''' </summary>
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
         Dim bResult As Boolean = True
         Dim dts As New List(Of BaseData)
@@ -231,7 +231,7 @@ Partial Public Class ProwatchRESTDataManager
         End If
 
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
         Return True ' fail to return false if connection cannot be established as expected when the data manager isn't communicating.
     End Function
@@ -243,7 +243,7 @@ Partial Public Class ProwatchRESTDataManager
         Dim dts As New List(Of BaseData)
         Dim devices As New List(Of Ralvaria.Models.BaseData)
 
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
         If bResult Then
             bResult = UpdateReaders(devices)
@@ -277,7 +277,7 @@ Partial Public Class ProwatchRESTDataManager
             bResult = UpdatePictures(False)
         End If
 
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.TRACE)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.DEBUG)
 
         Return True ' fail to return false if connection cannot be established as expected when the data manager isn't communicating.
     End Function
@@ -551,7 +551,7 @@ Partial Public Class ProwatchRESTDataManager
                         End If
                     Next
                 Catch ex As Exception
-                    RaiseLoggedEvent("Error Mapping Zones for Badges " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.EMERGENCY)
+                    RaiseLoggedEvent("Error Mapping Zones for Badges " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
                     bResult = False
                 End Try
                 If bResult And badgeUpdates.Count > 0 Then
@@ -574,7 +574,7 @@ Partial Public Class ProwatchRESTDataManager
     ''' </summary>
     Public Overrides Sub StartWatchingTables()
         If Not m_bActivitiesFromDM And Not m_bPullOccupancy Then
-            RaiseLoggedEvent("Prowatch DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.EMERGENCY)
+            RaiseLoggedEvent("Prowatch DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.CRITICAL)
             Return
         End If
 
@@ -600,7 +600,7 @@ Partial Public Class ProwatchRESTDataManager
                 End If
 
                 Dim sURL As String = sProtocol & m_sServerIP & ":" & m_sSignalREventsPort & "/pwevents"
-                RaiseLoggedEvent("Starting up SignalR Event Subscription at " & sURL, LOG_TYPE.TRACE)
+                RaiseLoggedEvent("Starting up SignalR Event Subscription at " & sURL, LOG_TYPE.DEBUG)
 
                 eventSubscription = New ProwatchEventSubscription(sURL, m_sSignalREventsUser, m_sSignalREventsWorkstation,
                                                                   New ProwatchEventSubscription.RaiseLoggedEventDelegate(AddressOf RaiseLoggedEvent), m_bTraceSignalREvents)
@@ -610,7 +610,7 @@ Partial Public Class ProwatchRESTDataManager
             Catch ex As Exception
                 ' A startup failure is only logged, and table watching goes on without live
                 ' events.
-                RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.EMERGENCY)
+                RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
             End Try
         End If
     End Sub
@@ -643,7 +643,7 @@ Partial Public Class ProwatchRESTDataManager
                 AddHandler dataChangeSubscription.OnAuditLogDataChange, AddressOf OnAuditLogDataChange
                 dataChangeSubscription.Subscribe()
             Catch ex As Exception
-                RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.EMERGENCY)
+                RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
             End Try
         End If
     End Sub
@@ -677,15 +677,15 @@ Partial Public Class ProwatchRESTDataManager
             Try
                 If m_bEnableMSMQ Then
                     If Not InsertSoftwareEventObjectIntoMessageQueue(AuditLogObj, sErr, False) Then
-                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.EMERGENCY)
+                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.CRITICAL)
                     End If
                 Else
                     If Not InsertSoftwareEventObjectIntoDatabase(AuditLogObj, LISTS.software_events, False, sErr, "", False) Then
-                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.EMERGENCY)
+                        RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.CRITICAL)
                     End If
                 End If
             Catch ex As Exception
-                RaiseLoggedEvent("Error during insert software event into queue- " & GetExceptionText(ex, 25), LOG_TYPE.EMERGENCY)
+                RaiseLoggedEvent("Error during insert software event into queue- " & GetExceptionText(ex, 25), LOG_TYPE.CRITICAL)
             End Try
         Next
     End Sub

@@ -210,7 +210,7 @@ Partial Public Class SiPassIntegratedDataManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function UpdateActivities(ByVal sender As Object) As Boolean
-        RaiseLoggedEvent("Activity Sync Not Implemented:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("Activity Sync Not Implemented:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Return True 'Do nothing
     End Function
     ''' <summary>
@@ -220,7 +220,7 @@ Partial Public Class SiPassIntegratedDataManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function UpdatePartialTables(ByVal sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Sync Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("Partial Sync Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Dim bRet As Boolean = RenewMSSession()
         If bRet Then
             bRet = RenewHRSession()
@@ -243,14 +243,14 @@ Partial Public Class SiPassIntegratedDataManager
                     bRet = UpdateGroupReaders()
                 End If
                 If Not bRet Then
-                    RaiseLoggedEvent("Partial Sync Update Failed:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+                    RaiseLoggedEvent("Partial Sync Update Failed:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
                 End If
-                RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
             Else
-                RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
             End If
         Else
-            RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+            RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
         End If
         Return bRet
     End Function
@@ -261,7 +261,7 @@ Partial Public Class SiPassIntegratedDataManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function UpdateTables(ByVal sender As Object) As Boolean
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Dim bRet As Boolean = True
         bRet = RenewMSSession()
         If bRet Then
@@ -275,12 +275,12 @@ Partial Public Class SiPassIntegratedDataManager
                 If bRet AndAlso m_bDownloadPictures Then
                     bRet = UpdatePictures(lstMainUsers)
                 End If
-                RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
             Else
-                RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
             End If
         Else
-            RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+            RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
         End If
         Return bRet
     End Function
@@ -291,25 +291,25 @@ Partial Public Class SiPassIntegratedDataManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function UpdateOccupancy(ByVal sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Dim sErr = ""
         If m_bPullOccupancy Then
             If RenewMSSession() Then
                 If RenewHRSession() Then
                     If UpdateUsersOccupancy(sErr) Then
-                        RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+                        RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
                     Else
-                        RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.ERR)
+                        RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, Logging.LOG_TYPE.ERROR)
                     End If
                 Else
-                    RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+                    RaiseLoggedEvent("Session Renewal Failed for HR API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
                 End If
             Else
-                RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Session Renewal Failed for Management API in Full Sync at :  " & Now.ToLongTimeString & " - Please restart API services", Logging.LOG_TYPE.ACTIONS)
             End If
 
         End If
-        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, Logging.LOG_TYPE.ACTIONS)
         Return True
     End Function
     Private Function checkDuplicateMessage(ByVal message As JObject, ByVal conn As DbConnection) As Boolean
@@ -332,7 +332,7 @@ Partial Public Class SiPassIntegratedDataManager
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 ' duplicate record
                 bRet = True
-                RaiseLoggedEvent("SiPass Event Already Existing in badge_activities:  ", Logging.LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("SiPass Event Already Existing in badge_activities:  ", Logging.LOG_TYPE.ACTIONS)
             Else
                 ' Case: 445
                 Dim activityids As Integer = g_dbConn.ExecuteScalarQuery("SELECT id from badge_activities where badge_no='" & BadgeNo.Replace("'", "''") & "' AND timestamp='" & NullToDate(ts1).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'", "", conn, Nothing, "")
@@ -485,12 +485,12 @@ Partial Public Class SiPassIntegratedDataManager
                         Next
                     End If
                 Else
-                    RaiseLoggedEvent("Failed to Download Zones.  Size- " & m_iPageSize & " Offset- " & iPage, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to Download Zones.  Size- " & m_iPageSize & " Offset- " & iPage, LOG_TYPE.ERROR)
                     bRet = False
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Download Zones.  Size- " & m_iPageSize & " Offset- " & iPage & " message- " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Download Zones.  Size- " & m_iPageSize & " Offset- " & iPage & " message- " & ex.Message, LOG_TYPE.ERROR)
             bRet = False
         End Try
         ' If not a partial sync then make sure that all the links and data are current 
@@ -520,7 +520,7 @@ Partial Public Class SiPassIntegratedDataManager
             htGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, dbConn, Nothing)
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
@@ -537,7 +537,7 @@ Partial Public Class SiPassIntegratedDataManager
             Dim tempresponse = GetAPIData(sEndpoint, APIType.HRAPI)
             If Not tempresponse Is Nothing Then
                 totalcount = modGeneral.NullToInteger(tempresponse("TotalCount"), -1)
-                RaiseLoggedEvent("TOTAL NO OF USERS FROM SIPASS : " & totalcount, LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("TOTAL NO OF USERS FROM SIPASS : " & totalcount, LOG_TYPE.ACTIONS)
             End If
             ' Fetch the workgrouptokens
             Dim htworkgrouptoken As New Dictionary(Of String, Integer)
@@ -630,7 +630,7 @@ Partial Public Class SiPassIntegratedDataManager
 
                             End If
                         Next
-                        RaiseLoggedEvent("TOTAL NO OF USERS FETCHED : " & iSize, LOG_TYPE.MONITOR)
+                        RaiseLoggedEvent("TOTAL NO OF USERS FETCHED : " & iSize, LOG_TYPE.ACTIONS)
                         'Once all the records has been retrieved then update the flags
                         totalcount = totalcount - m_iPageSize
                         stindex = stindex + m_iPageSize
@@ -647,7 +647,7 @@ Partial Public Class SiPassIntegratedDataManager
                                 lstMainUsers.Add(basedata)
                             Next
                             RaiseUsersUpdated(lstUsers1, Nothing)
-                            RaiseLoggedEvent("Users added : " & lstUsers1.Count, LOG_TYPE.MONITOR)
+                            RaiseLoggedEvent("Users added : " & lstUsers1.Count, LOG_TYPE.ACTIONS)
                         End If
                         If lstBadges1.Count > 0 Then
                             For Each mBaseData As BaseData In lstBadges1
@@ -657,7 +657,7 @@ Partial Public Class SiPassIntegratedDataManager
                                 lstBadges.Add(badgedata)
                             Next
                             RaiseBadgesUpdated(lstBadges1)
-                            RaiseLoggedEvent("Badges added : " & lstBadges1.Count, LOG_TYPE.MONITOR)
+                            RaiseLoggedEvent("Badges added : " & lstBadges1.Count, LOG_TYPE.ACTIONS)
                         End If
                         If lstGroupUsers1.Count > 0 Then
                             For Each mBaseData As BaseData In lstGroupUsers1
@@ -667,7 +667,7 @@ Partial Public Class SiPassIntegratedDataManager
                                 lstGroupUsers.Add(GroupUserdata)
                             Next
                             RaiseGroupsUsersUpdated(lstGroupUsers1)
-                            RaiseLoggedEvent("GroupsUsers added : " & lstGroupUsers1.Count, LOG_TYPE.MONITOR)
+                            RaiseLoggedEvent("GroupsUsers added : " & lstGroupUsers1.Count, LOG_TYPE.ACTIONS)
                         End If
                         ' After update clear these items from the old lists
                         lstUsers1.Clear()
@@ -675,12 +675,12 @@ Partial Public Class SiPassIntegratedDataManager
                         lstGroupUsers1.Clear()
                     Else
                         'no userinfo
-                        RaiseLoggedEvent("userRecords is nothing or 0 from start index  : " & stindex, LOG_TYPE.ERR)
+                        RaiseLoggedEvent("userRecords is nothing or 0 from start index  : " & stindex, LOG_TYPE.ERROR)
                         totalcount = 0
                         bRet = False
                     End If
                 Else
-                    RaiseLoggedEvent("userJsonResponse is nothing from start index  : " & stindex, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("userJsonResponse is nothing from start index  : " & stindex, LOG_TYPE.ERROR)
                     'no users update event
                     bRet = False
                 End If
@@ -689,7 +689,7 @@ Partial Public Class SiPassIntegratedDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Users Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         'clear out deleted records
@@ -725,7 +725,7 @@ Partial Public Class SiPassIntegratedDataManager
             dtMaps = g_dbConn.GetDataTableBySQL(sqlQuery, dbConn)
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get user Mapping " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get user Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
@@ -749,11 +749,11 @@ Partial Public Class SiPassIntegratedDataManager
             Next
             If Not lstPictures Is Nothing AndAlso lstPictures.Count > 0 Then
                 RaisePicturesUpdated(lstPictures)
-                RaiseLoggedEvent("Pictures added : " & lstPictures.Count, LOG_TYPE.MONITOR)
+                RaiseLoggedEvent("Pictures added : " & lstPictures.Count, LOG_TYPE.ACTIONS)
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Picture Data " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Picture Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
         'clear out deleted records
         If bRet AndAlso Not bPartial AndAlso m_bDeleteDataOnFullSync Then
@@ -783,7 +783,7 @@ Partial Public Class SiPassIntegratedDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get AccessGroup Data " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get AccessGroup Data " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If lstGroups.Count > 0 Then
@@ -879,13 +879,13 @@ Partial Public Class SiPassIntegratedDataManager
                         totalcount = 0
                     End If
                 Else
-                    RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " startindex- " & iStart, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " startindex- " & iStart, LOG_TYPE.ERROR)
                     bRet = False
                 End If
 
             End While
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " startindex- " & iStart & " message- " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Download Readers.  Size- " & m_iPageSize & " startindex- " & iStart & " message- " & ex.Message, LOG_TYPE.ERROR)
             bRet = False
         End Try
 
@@ -928,7 +928,7 @@ Partial Public Class SiPassIntegratedDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get readers and groups Mapping from XPE " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get readers and groups Mapping from XPE " & ex.Message, LOG_TYPE.ERROR)
 
         Finally
             If Not dbConn Is Nothing Then
@@ -969,7 +969,7 @@ Partial Public Class SiPassIntegratedDataManager
             Next
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get readergroups from API " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get readergroups from API " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         If lstGroupReaders.Count > 0 Then
@@ -1059,7 +1059,7 @@ Partial Public Class SiPassIntegratedDataManager
                             If Not userlastzone Is Nothing Then lstUserLastZones.Add(userlastzone)
                         End If
                     Else
-                        DatabaseLogger.AddToDatabaseLog("Trace Details missing for user : " & user.Key, LOG_TYPE.ERR)
+                        DatabaseLogger.AddToDatabaseLog("Trace Details missing for user : " & user.Key, LOG_TYPE.ERROR)
                     End If
                 End If
                 If iCount > (iBatchSize - 1) AndAlso lstUserLastZones.Count > 1 Then
@@ -1069,7 +1069,7 @@ Partial Public Class SiPassIntegratedDataManager
                     bRet = True
                 End If
             Catch ex As Exception
-                DatabaseLogger.AddToDatabaseLog("Error in fetching Occupancy for user : " & user.Key & " : " & ex.Message, LOG_TYPE.ERR)
+                DatabaseLogger.AddToDatabaseLog("Error in fetching Occupancy for user : " & user.Key & " : " & ex.Message, LOG_TYPE.ERROR)
             End Try
         Next
         If lstUserLastZones.Count > 0 Then
@@ -1305,7 +1305,7 @@ Partial Public Class SiPassIntegratedDataManager
     ''' <remarks></remarks>
     Private Function APIAuthenticate(ByVal sAPIRoute As String, sParam As String, sMethod As Method, ByVal api As APIType, ByRef sErr As String) As Boolean
         Dim bRet As Boolean = True
-        RaiseLoggedEvent("sAPIPostRoute: " & sAPIRoute, Logging.LOG_TYPE.FUNCTION)
+        RaiseLoggedEvent("sAPIPostRoute: " & sAPIRoute, Logging.LOG_TYPE.DEBUG)
 
         Dim timer = New Stopwatch
         timer.Start()
@@ -1321,9 +1321,9 @@ Partial Public Class SiPassIntegratedDataManager
         If sMethod.Equals(Method.POST) Then
             request.Method = Method.POST
             request.AddJsonBody(sParam)
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Request for new login at " & Now & " : " & sAPIRoute, LOG_TYPE.FUNCTION)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Request for new login at " & Now & " : " & sAPIRoute, LOG_TYPE.DEBUG)
         Else
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Request for session renewal at " & Now & ": " & sAPIRoute, LOG_TYPE.FUNCTION)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Request for session renewal at " & Now & ": " & sAPIRoute, LOG_TYPE.DEBUG)
             request.Method = Method.GET
             request.AddHeader("Authorization", sParam)
         End If
@@ -1331,10 +1331,10 @@ Partial Public Class SiPassIntegratedDataManager
         request.AddHeader("Content-Type", "Application/json")
         request.AddHeader("Accept-Language", "English")
 
-        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.FUNCTION)
+        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
         Dim response As IRestResponse = restClient.Execute(request)
         If response.IsSuccessful Then
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Response for session renewal at " & Now & ": " & response.Content, LOG_TYPE.FUNCTION)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Response for session renewal at " & Now & ": " & response.Content, LOG_TYPE.DEBUG)
             bRet = True
             If sMethod = Method.GET AndAlso api = APIType.ManagementAPI Then
                 'Management API Renewal sends back data in different fomrat
@@ -1373,7 +1373,7 @@ Partial Public Class SiPassIntegratedDataManager
             If response.ErrorException IsNot Nothing Then
                 sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bRet
     End Function
@@ -1409,7 +1409,7 @@ Partial Public Class SiPassIntegratedDataManager
             If response.ErrorException IsNot Nothing Then
                 sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
             lstJObject = Nothing
         End If
         Return lstJObject
@@ -1435,11 +1435,11 @@ Partial Public Class SiPassIntegratedDataManager
 
             Dim response As IRestResponse = restClient.Execute(request)
             If response.IsSuccessful Then
-                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success : " & vbCrLf & response.Content, LOG_TYPE.FUNCTION)
+                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success : " & vbCrLf & response.Content, LOG_TYPE.DEBUG)
                 Try
                     JObject = JObject.Parse(response.Content)
                 Catch ex As Exception
-                    RaiseLoggedEvent("Cannot Parse Json" & vbCrLf & response.Content, LOG_TYPE.WARN)
+                    RaiseLoggedEvent("Cannot Parse Json" & vbCrLf & response.Content, LOG_TYPE.WARNING)
                 End Try
                 Return JObject
             Else
@@ -1450,7 +1450,7 @@ Partial Public Class SiPassIntegratedDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
             End If
             Return Nothing
         Catch ex As Exception
@@ -1478,7 +1478,7 @@ Partial Public Class SiPassIntegratedDataManager
 
             Dim response As IRestResponse = restClient.Execute(request)
             If response.IsSuccessful Then
-                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success : " & vbCrLf & response.Content, LOG_TYPE.FUNCTION)
+                If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Success : " & vbCrLf & response.Content, LOG_TYPE.DEBUG)
 
                 Return response.Content
             Else
@@ -1489,7 +1489,7 @@ Partial Public Class SiPassIntegratedDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
             End If
             Return Nothing
         Catch ex As Exception
@@ -1517,7 +1517,7 @@ Partial Public Class SiPassIntegratedDataManager
 
         Dim response As IRestResponse = restClient.Execute(request)
         If response.IsSuccessful Then
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Delete Call Success :" & vbCrLf & response.Content, LOG_TYPE.FUNCTION)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("Api Delete Call Success :" & vbCrLf & response.Content, LOG_TYPE.DEBUG)
             bRet = True
         Else
             bRet = False
@@ -1529,7 +1529,7 @@ Partial Public Class SiPassIntegratedDataManager
             If response.ErrorException IsNot Nothing Then
                 sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
         End If
         Return bRet
     End Function
@@ -1560,11 +1560,11 @@ Partial Public Class SiPassIntegratedDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
                 Return Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in calling Picture API", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in calling Picture API", LOG_TYPE.ERROR)
         End Try
         Return Nothing
     End Function
@@ -1596,11 +1596,11 @@ Partial Public Class SiPassIntegratedDataManager
                 If response.ErrorException IsNot Nothing Then
                     sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
                 End If
-                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+                RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
                 Return Nothing
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in calling Session Timeout", LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in calling Session Timeout", LOG_TYPE.ERROR)
         End Try
         Return Nothing
     End Function
@@ -1630,14 +1630,14 @@ Partial Public Class SiPassIntegratedDataManager
             If response.ErrorException IsNot Nothing Then
                 sErr = sErr & vbCrLf & GetExceptionText(response.ErrorException, 25)
             End If
-            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERR)
+            RaiseLoggedEvent(sErr, Logging.LOG_TYPE.ERROR)
             Return bRet
         End If
     End Function
     Public Overrides Sub StartWatchingTables()
         Dim sErr As String = ""
         If Not (m_bActivitiesFromDM Or m_bPullOccupancy) Then
-            RaiseLoggedEvent("SiPass DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.ERR)
+            RaiseLoggedEvent("SiPass DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.ERROR)
             Return
         End If
         If GetStatus(sErr) Then
@@ -1691,7 +1691,7 @@ Partial Public Class SiPassIntegratedDataManager
             End If
             ' Start the connection
             Dim _sAPIBaseEventRoute As String = msgUrlMS
-            RaiseLoggedEvent("Starting SignalR Connection to MS API" & _sAPIBaseEventRoute, LOG_TYPE.FUNCTION)
+            RaiseLoggedEvent("Starting SignalR Connection to MS API" & _sAPIBaseEventRoute, LOG_TYPE.DEBUG)
             ''System management api
             hubConnMS = New HubConnection(_sAPIBaseEventRoute)
             hubConnMS.Headers.Add("Authorization", m_sMSAPIToken)
@@ -1706,14 +1706,14 @@ Partial Public Class SiPassIntegratedDataManager
                 EventSrvProxyMS.JsonSerializer.NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore
                 AddHandler EventSrvProxyMS.JsonSerializer.Error, AddressOf JsonSerializerError
 
-                RaiseLoggedEvent("SignalR Connection Created to Management API and Attempting to Connect to Server", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Connection Created to Management API and Attempting to Connect to Server", LOG_TYPE.DEBUG)
                 hubConnMS.Start.ContinueWith(AddressOf OnConnectionStartMS).Wait()
             End If
 
             'HRAPI
             Dim _HRAPIBaseEventRoute As String = msgUrl
             Dim additionalHeaders As New Dictionary(Of String, String)
-            RaiseLoggedEvent("Starting SignalR Connection to HR API " & _HRAPIBaseEventRoute, LOG_TYPE.FUNCTION)
+            RaiseLoggedEvent("Starting SignalR Connection to HR API " & _HRAPIBaseEventRoute, LOG_TYPE.DEBUG)
             hubConnHR = New HubConnection(_HRAPIBaseEventRoute)
             hubConnHR.Headers.Add("Authorization", My.Settings.HRAPIToken)
             AddHandler hubConnHR.Error, AddressOf ConnectionError
@@ -1727,12 +1727,12 @@ Partial Public Class SiPassIntegratedDataManager
                 EventSrvProxy.JsonSerializer.NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore
                 AddHandler EventSrvProxy.JsonSerializer.Error, AddressOf JsonSerializerError
 
-                RaiseLoggedEvent("SignalR Connection Created to HR API and Attempting to Connect to Server", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Connection Created to HR API and Attempting to Connect to Server", LOG_TYPE.DEBUG)
                 hubConnHR.Start.ContinueWith(AddressOf OnConnectionStart).Wait()
             End If
 
         Catch ex As Exception
-            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Starting up SignalR:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
 
     End Sub
@@ -1741,11 +1741,11 @@ Partial Public Class SiPassIntegratedDataManager
         If Not task.IsFaulted Then
             If EventSrvProxy IsNot Nothing Then
                 EventSrvProxy.On(Of String)("acceptMessage", AddressOf OnEventHandler)
-                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.DEBUG)
             End If
         Else
             If task.Exception IsNot Nothing Then
-                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.ERROR)
             End If
         End If
     End Sub
@@ -1753,27 +1753,27 @@ Partial Public Class SiPassIntegratedDataManager
         If Not task.IsFaulted Then
             If EventSrvProxyMS IsNot Nothing Then
                 EventSrvProxyMS.On(Of String)("acceptMessage", AddressOf OnMSEventHandler)
-                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Event Subscription Started", LOG_TYPE.DEBUG)
             End If
         Else
             If task.Exception IsNot Nothing Then
-                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.ERR)
+                RaiseLoggedEvent("Error in OnConnectionStart:" & GetExceptionText(task.Exception, 25), LOG_TYPE.ERROR)
             End If
         End If
     End Sub
 
     Private Sub ConnectionError(ByVal ex As Exception)
         Try
-            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Catch tmrex As Exception
-            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & tmrex.ToString(), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & tmrex.ToString(), LOG_TYPE.ERROR)
         End Try
     End Sub
     Private Sub ConnectionErrorMS(ByVal ex As Exception)
         Try
-            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error On Event Connection: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Catch tmrex As Exception
-            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & tmrex.ToString(), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error On Event Connection : Retry Connection Error" & tmrex.ToString(), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -1783,28 +1783,28 @@ Partial Public Class SiPassIntegratedDataManager
 
         Try
             If Not EventSrvProxy Is Nothing Then
-                RaiseLoggedEvent("SignalR Event for HR API Subscription Stopped", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Event for HR API Subscription Stopped", LOG_TYPE.DEBUG)
                 EventSrvProxy.Invoke("unsubscribe")
                 EventSrvProxy = Nothing
             End If
             If Not EventSrvProxyMS Is Nothing Then
-                RaiseLoggedEvent("SignalR Event for MS API Subscription Stopped", LOG_TYPE.FUNCTION)
+                RaiseLoggedEvent("SignalR Event for MS API Subscription Stopped", LOG_TYPE.DEBUG)
                 EventSrvProxyMS.Invoke("unsubscribe")
                 EventSrvProxyMS = Nothing
             End If
         Catch tmrex As Exception
-            RaiseLoggedEvent("Error On StopSignalRSubscription : " & tmrex.ToString(), LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error On StopSignalRSubscription : " & tmrex.ToString(), LOG_TYPE.ERROR)
         End Try
 
         CloseSignalRConn()
     End Sub
 
     Private Sub JsonSerializerError(sender As Object, e As Newtonsoft.Json.Serialization.ErrorEventArgs)
-        RaiseLoggedEvent("Error On Event Connection: JSON serializer error: {0}" & e.CurrentObject.ToString(), LOG_TYPE.ERR)
+        RaiseLoggedEvent("Error On Event Connection: JSON serializer error: {0}" & e.CurrentObject.ToString(), LOG_TYPE.ERROR)
     End Sub
     Private Sub RetrySoftwareEventConnection()
         If m_bSoftwareEventsEnabled Then
-            RaiseLoggedEvent("Retrying SignalR connection", LOG_TYPE.FUNCTION)
+            RaiseLoggedEvent("Retrying SignalR connection", LOG_TYPE.DEBUG)
             StopSignalRSubscription()
             'Allow to recover
             Threading.Thread.Sleep(2000)
@@ -1856,14 +1856,14 @@ Partial Public Class SiPassIntegratedDataManager
         Try
             jeventResponse = JObject.Parse(obj)
         Catch jsonex As Exception
-            RaiseLoggedEvent("Exception in DeserializeSoftwareEventObject : " & jsonex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Exception in DeserializeSoftwareEventObject : " & jsonex.Message, LOG_TYPE.ERROR)
         End Try
         Return jeventResponse
     End Function
     Private Sub OnEventHandler(SiPassEventPostData As JToken)
         Try
             Dim sErr As String = ""
-            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("SiPass HR API Event Received:  " & SiPassEventPostData.ToString, LOG_TYPE.FUNCTION)
+            If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("SiPass HR API Event Received:  " & SiPassEventPostData.ToString, LOG_TYPE.DEBUG)
             Dim jsonPostObj As JObject = JObject.Parse(CStr(SiPassEventPostData))
             If jsonPostObj.ContainsKey("H") Then
                 ' heartbeat though json shows the s, didnt get any sample
@@ -1872,15 +1872,15 @@ Partial Public Class SiPassIntegratedDataManager
 
             If m_bEnableMSMQ Then
                 If Not InsertSoftwareEventObjectIntoMessageQueue(jsonPostObj, sErr, False) Then
-                    RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                 End If
             Else
                 If Not InsertSoftwareEventObjectIntoDatabase(jsonPostObj, LISTS.Badge_Activities, False, sErr, "", False) Then
-                    RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERR)
+                    RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                 End If
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Event Handler:  " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in Event Handler:  " & ex.Message, LOG_TYPE.ERROR)
         End Try
     End Sub
     Public Overrides Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lstOut As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
@@ -1908,16 +1908,16 @@ Partial Public Class SiPassIntegratedDataManager
             bRet = True
         End If
         If Not bRet Then
-            RaiseLoggedEvent("Error Processing Software Event:" & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error Processing Software Event:" & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bRet
     End Function
     Public Overrides Function ProcessSoftwareEvent(ByVal obj As Object, ByVal lType As LISTS, ByRef lBaseData As List(Of BaseData), ByVal bRemoveEvent As Boolean, ByRef sErr As String) As Boolean
-        RaiseLoggedEvent("ProcessSoftwareEvent", LOG_TYPE.MONITOR)
+        RaiseLoggedEvent("ProcessSoftwareEvent", LOG_TYPE.ACTIONS)
         Dim bRet As Boolean = True
         If obj Is Nothing Then
-            RaiseLoggedEvent("Error ProcessSoftwareEvent : " & sErr, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error ProcessSoftwareEvent : " & sErr, LOG_TYPE.ERROR)
             Return True
         End If
         Dim jsonInsert As JObject = JObject.Parse(obj.ToString)
@@ -1948,7 +1948,7 @@ Partial Public Class SiPassIntegratedDataManager
                 bRet = ProcessMessage(jsonInsert, lBaseData, bRet, sErr, dbConn, dbTrans)
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Failed to map SiPass Software event: " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to map SiPass Software event: " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbTrans Is Nothing Then
                 dbTrans.Dispose()
@@ -1968,7 +1968,7 @@ Partial Public Class SiPassIntegratedDataManager
         Return bRet
     End Function
     Private Sub OnMSEventHandler(SiPassEventPostData As JToken)
-        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("SiPass Management API Event Received:  " & SiPassEventPostData.ToString, LOG_TYPE.FUNCTION)
+        If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("SiPass Management API Event Received:  " & SiPassEventPostData.ToString, LOG_TYPE.DEBUG)
         Try
             Dim sErr As String = ""
             Dim objToken As JToken = JToken.Parse(CStr(SiPassEventPostData))
@@ -1984,11 +1984,11 @@ Partial Public Class SiPassIntegratedDataManager
                         End If
                         If m_bEnableMSMQ Then
                             If Not InsertSoftwareEventObjectIntoMessageQueue(jArElement, sErr, False) Then
-                                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERR)
+                                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                             End If
                         Else
                             If Not InsertSoftwareEventObjectIntoDatabase(jArElement, LISTS.Badge_Activities, False, sErr, "", False) Then
-                                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERR)
+                                RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                             End If
                         End If
                     Next
@@ -1996,7 +1996,7 @@ Partial Public Class SiPassIntegratedDataManager
 
             End If
         Catch ex As Exception
-            RaiseLoggedEvent("Error in Event Handler:  " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in Event Handler:  " & ex.Message, LOG_TYPE.ERROR)
         End Try
     End Sub
     Public Overrides Sub ProcessSoftwareEvents()
@@ -2015,7 +2015,7 @@ Partial Public Class SiPassIntegratedDataManager
             htGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, conn, Nothing)
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -2026,7 +2026,7 @@ Partial Public Class SiPassIntegratedDataManager
             End If
         End Try
         Try
-            Dim insertDelFlag As EventTypes = modGeneral.NullToInt(jObject("type"), -1)
+            Dim insertDelFlag As EventTypes = modGeneral.NullToInteger(jObject("type"), -1)
             If type = HRSubscriptionTypes.EmployeeEvents Then
                 If insertDelFlag = EventTypes.Insert OrElse insertDelFlag = EventTypes.Modify Then
                     Dim userid As String = modGeneral.NullToString(jObject("Id"), "")
@@ -2114,9 +2114,9 @@ Partial Public Class SiPassIntegratedDataManager
                 If insertDelFlag = EventTypes.Delete Then
                     'Delete flag event processing
                     Dim delbadgeData As New BadgeData
-                    Dim delemployeeid As Integer = modGeneral.NullToInt(jObject("employeeId"), -1)
+                    Dim delemployeeid As Integer = modGeneral.NullToInteger(jObject("employeeId"), -1)
                     If jObject.ContainsKey("old") Then
-                        Dim delcardnumber As Integer = modGeneral.NullToInt(DirectCast(jObject("old"), JObject)("CardNumber"), -1)
+                        Dim delcardnumber As Integer = modGeneral.NullToInteger(DirectCast(jObject("old"), JObject)("CardNumber"), -1)
                         If delemployeeid > 0 AndAlso delcardnumber > 0 Then
                             delbadgeData.external_id = delemployeeid & "_" & delcardnumber
                             delbadgeData.deleted_at = cDb.UtcNowForDBInsert()
@@ -2131,9 +2131,9 @@ Partial Public Class SiPassIntegratedDataManager
                 If insertDelFlag = EventTypes.Delete Then
                     'Delete flag event processing
                     Dim delgroupuser As New GroupUserData
-                    Dim delemployeeid As Integer = modGeneral.NullToInt(jObject("objectId"), -1)
+                    Dim delemployeeid As Integer = modGeneral.NullToInteger(jObject("objectId"), -1)
                     If jObject.ContainsKey("old") Then
-                        Dim delcardnumber As Integer = modGeneral.NullToInt(DirectCast(jObject("old"), JObject)("resourceId"), -1)
+                        Dim delcardnumber As Integer = modGeneral.NullToInteger(DirectCast(jObject("old"), JObject)("resourceId"), -1)
                         If delemployeeid > 0 AndAlso delcardnumber > 0 Then
                             delgroupuser.external_id = delemployeeid & "_" & delcardnumber
                             delgroupuser.deleted_at = cDb.UtcNowForDBInsert()
@@ -2147,7 +2147,7 @@ Partial Public Class SiPassIntegratedDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error in processing Event " & ex.Message, LOG_TYPE.ERR)
+            RaiseLoggedEvent("Error in processing Event " & ex.Message, LOG_TYPE.ERROR)
         End Try
 
         Return bRet

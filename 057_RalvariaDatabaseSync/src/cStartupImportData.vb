@@ -230,7 +230,7 @@ Public Class cStartupImportData
             sourceConn.Open()
             sourceTrans = sourceConn.BeginTransaction()
 
-            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " opened", LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " opened", LOG_TYPE.DEBUG)
 
             For Each drTable As DataRow In Me.DataRowMappings
 
@@ -260,11 +260,11 @@ Public Class cStartupImportData
                 End If
             Next
 
-            RaiseLoggedEvent("Import Finished" & Now().ToString(), LOG_TYPE.LOG_DEBUG)
+            RaiseLoggedEvent("Import Finished" & Now().ToString(), LOG_TYPE.DEBUG)
 
             success = True
         Catch ex As Exception
-            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " failed: " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " failed: " & ex.Message, LOG_TYPE.ERROR)
         Finally
             ' Transactions are committed only when some step reported imported data. Otherwise
             ' they are disposed with their connections uncommitted, so their changes are
@@ -371,7 +371,7 @@ Public Class cStartupImportData
                 Return False
             End If
 
-            Dim bTableIsExport As Boolean = NullToBool(dr.Item("is_export"), False)
+            Dim bTableIsExport As Boolean = NullToBoolean(dr.Item("is_export"), False)
 
             ' For an import the external database is the source and the local database the
             ' destination. For an export the roles swap.
@@ -398,7 +398,7 @@ Public Class cStartupImportData
 
             Dim iRecordsChanged As Integer = 0
 
-            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " opened", LOG_TYPE.LOG_INFO)
+            RaiseLoggedEvent("Connection:" & HideDBPassword(Me.SourceConnectionString) & " opened", LOG_TYPE.INFORMATION)
 
             'loop through table details
             success = ImportExportGenericTable(dr, bDataImported, bTransactionCommitted, sourceConn, sourceTrans, destConn, destTrans, iRecordsChanged, lstUpdatedRecords)
@@ -406,7 +406,7 @@ Public Class cStartupImportData
 
         Catch ex As Exception
 
-            RaiseLoggedEvent("Error during import : " & ex.Message, LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("Error during import : " & ex.Message, LOG_TYPE.ERROR)
             success = False
         Finally
             ' The destination side is committed and closed before the source side. Both commits
@@ -489,13 +489,13 @@ Public Class cStartupImportData
             End If
 
             If dicPictureImportInfo.Item("txtPictureFileTypes") <> "" Then
-                RaiseLoggedEvent("File Type Is taken from table for a picture export. Setting Ignored.", LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("File Type Is taken from table for a picture export. Setting Ignored.", LOG_TYPE.DEBUG)
             End If
             If dicPictureImportInfo.Item("txtPictureFileRootFolder") <> "" Then
-                RaiseLoggedEvent("Picture Folder Is taken from external_data for a picture export. Setting Ignored.", LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Picture Folder Is taken from external_data for a picture export. Setting Ignored.", LOG_TYPE.DEBUG)
             End If
             If tableMap.getSize() > 0 Then
-                RaiseLoggedEvent("Field mapping Not valid for a picture export. Setting Ignored.", LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Field mapping Not valid for a picture export. Setting Ignored.", LOG_TYPE.DEBUG)
             End If
 
         ElseIf bImportingPicFromFiles Then
@@ -503,11 +503,11 @@ Public Class cStartupImportData
             ' destinations. A missing one stops the table before any file is read.
             tableMap.DestinationMappingExists("external_id")
             If Not tableMap.DestinationMappingExists("external_id") Then
-                RaiseLoggedEvent("Error on field mapping for " & sTableName & ": external_id (unique id for file naming) field required for picture imports/exports", LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error on field mapping for " & sTableName & ": external_id (unique id for file naming) field required for picture imports/exports", LOG_TYPE.ERROR)
                 Return False
             End If
             If Not tableMap.DestinationMappingExists("external_data") Then
-                RaiseLoggedEvent("Error on field mapping for " & sTableName & ": external_data (path for file name) field required for picture imports/exports", LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent("Error on field mapping for " & sTableName & ": external_data (path for file name) field required for picture imports/exports", LOG_TYPE.ERROR)
                 Return False
             End If
         End If
@@ -541,11 +541,11 @@ Public Class cStartupImportData
         Dim sMapping As String = drTable("mapping")
         Dim sPreSQL As String = drTable("pre_sql")
         Dim sPostSQL As String = drTable("post_sql")
-        Dim bQueryWithDataReader As Boolean = NullToBool(drTable("query_with_datareader"), False)
-        Dim bCheckForUpdatedAt As Boolean = NullToBool(drTable("check_data_for_updated_at"), True)
-        Dim bDeleteMissingRecords As Boolean = NullToBool(drTable("delete_missing_records"), False) 'deletes records from central db that aren't in import
-        Dim bIsExport As Boolean = NullToBool(drTable("is_export"), False)
-        Dim bIsPicture As Boolean = NullToBool(drTable("is_picture"), False) 'pictures table without extra data
+        Dim bQueryWithDataReader As Boolean = NullToBoolean(drTable("query_with_datareader"), False)
+        Dim bCheckForUpdatedAt As Boolean = NullToBoolean(drTable("check_data_for_updated_at"), True)
+        Dim bDeleteMissingRecords As Boolean = NullToBoolean(drTable("delete_missing_records"), False) 'deletes records from central db that aren't in import
+        Dim bIsExport As Boolean = NullToBoolean(drTable("is_export"), False)
+        Dim bIsPicture As Boolean = NullToBoolean(drTable("is_picture"), False) 'pictures table without extra data
         Dim sExternalID As String = ""
         Dim sTableIDPrefix As String = NullToString(drTable("table_id_prefix"), "")
         If drTable.Table.Columns.Contains("external_id_field") Then
@@ -595,16 +595,16 @@ Public Class cStartupImportData
             ' aborts the table before any data is read.
             If sPreSQL <> "" Then
                 If bIsPictureExport Then
-                    RaiseLoggedEvent("PreSQL is not valid for a picture export. Ignored.", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent("PreSQL is not valid for a picture export. Ignored.", LOG_TYPE.DEBUG)
                 Else
-                    RaiseLoggedEvent(sTableName & " PreSQL Running . . .", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent(sTableName & " PreSQL Running . . .", LOG_TYPE.DEBUG)
                     iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery(sPreSQL, sErr, destConnection, destTransaction)
                     If iCreateFieldsResult < 0 Then
-                        RaiseLoggedEvent("Error on PreSQL for " & sTableName & vbCrLf & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Error on PreSQL for " & sTableName & vbCrLf & sErr, LOG_TYPE.ERROR)
                         Return False
                     Else
                         bDataImported = True
-                        RaiseLoggedEvent(sTableName & " PreSQL Run Successfully. " & iCreateFieldsResult & " records changed", LOG_TYPE.LOG_WARNING)
+                        RaiseLoggedEvent(sTableName & " PreSQL Run Successfully. " & iCreateFieldsResult & " records changed", LOG_TYPE.WARNING)
                     End If
                 End If
             End If
@@ -612,7 +612,7 @@ Public Class cStartupImportData
             ' An empty import SQL returns True after PreSQL has already run. Picture tables
             ' continue, because their query or file list is produced further down.
             If String.IsNullOrWhiteSpace(sImportSQL) AndAlso Not (bIsPicture Or bIsPictureExport) Then
-                RaiseLoggedEvent("No " & sTableName & " Import SQL Available.  Skipping", LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("No " & sTableName & " Import SQL Available.  Skipping", LOG_TYPE.DEBUG)
                 Return True
             End If
             If bIsPicture Or bIsPictureExport Then
@@ -620,7 +620,7 @@ Public Class cStartupImportData
                     Return False
                 End If
             ElseIf Not tableMap.DestinationMappingExists(sExternalID) Then
-                RaiseLoggedEvent("Warning: Without an external_id field in the mapping, future updates will always result in a new record.", LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Warning: Without an external_id field in the mapping, future updates will always result in a new record.", LOG_TYPE.DEBUG)
             End If
 
             Dim reader As Common.DbDataReader = Nothing
@@ -633,21 +633,21 @@ Public Class cStartupImportData
                 ' the default and the import continues.
                 If Not bIsPicture Then
                     If Not UpdateImportSQLWithLimitingReplacements(sImportSQL, sLimitingSQL, sLimitingDefault, sLimitingField, destConnection, destTransaction, sErr) Then
-                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.ERROR)
                     End If
                     If Not UpdateImportSQLWithLimitingReplacements(sImportSQL, sLimitingSQL2, sLimitingDefault2, sLimitingField2, destConnection, destTransaction, sErr) Then
-                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.ERROR)
                     End If
                     If Not UpdateImportSQLWithLimitingReplacements(sImportSQL, sLimitingSQL3, sLimitingDefault3, sLimitingField3, destConnection, destTransaction, sErr) Then
-                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent("Error when setting replacement text in select statement: " & sErr, LOG_TYPE.ERROR)
                     End If
                 End If
 
-                RaiseLoggedEvent("Retrieving External data for " & sTableName, LOG_TYPE.LOG_DEBUG)
+                RaiseLoggedEvent("Retrieving External data for " & sTableName, LOG_TYPE.DEBUG)
 
                 Dim ds As DataSet = Nothing
                 If Not bIsPicture Then
-                    RaiseLoggedEvent("Query for " & sTableName & ":" & vbCrLf & sImportSQL, LOG_TYPE.LOG_INFO)
+                    RaiseLoggedEvent("Query for " & sTableName & ":" & vbCrLf & sImportSQL, LOG_TYPE.INFORMATION)
                 End If
                 ' Picture imports from files read rows from the folder, not from SQL. This is why
                 ' the limiting replacements above are skipped for them.
@@ -665,7 +665,7 @@ Public Class cStartupImportData
                 ' delete-missing steps still run, and the table can still end with success = True.
                 If (ds Is Nothing OrElse ds.Tables.Count = 0) Then
                     If reader Is Nothing Then
-                        RaiseLoggedEvent(sTableName & " DataSet Fill Failed: " & IIf(sErr = "", "No Data Available.", sErr), LOG_TYPE.LOG_ERROR)
+                        RaiseLoggedEvent(sTableName & " DataSet Fill Failed: " & IIf(sErr = "", "No Data Available.", sErr), LOG_TYPE.ERROR)
                         GoTo RunPostSQL
                     End If
                 End If
@@ -717,7 +717,7 @@ Public Class cStartupImportData
                         ' A single failing row aborts the table with False. Rows already written
                         ' stay in the open transaction.
                         If Not cSynchronizeGeneric.SynchronizeGeneric(reader, sTableName, sExternalID, tableMap, bCheckForUpdatedAt, destConnection, destTransaction, row_records_changed, sErr, bDestAssignable, bSourceAssignable, bIsPicture, bIsPictureExport, bContinue, iUpdatedRowID, bIsExport, Me.OverwriteDestinationIDs, sTableIDPrefix, sActualExternalID, m_ThumbnailSize, m_ThumbnailQuality, m_LocalDBConn, Nothing) Then
-                            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                             Return False
                         End If
 
@@ -736,13 +736,13 @@ Public Class cStartupImportData
                         ' last count logged, so the summary line below prints only when the final
                         ' row was not logged already.
                         If iTotalRecordsImported Mod iEveryXRecords = 0 Then
-                            RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & "/UNKNOWN imported", LOG_TYPE.LOG_DEBUG)
+                            RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & "/UNKNOWN imported", LOG_TYPE.DEBUG)
                             iTotalRows = iTotalRecordsImported
                         End If
                     End While
 
                     If iTotalRows <> iTotalRecordsImported Then
-                        RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & " imported", LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & " imported", LOG_TYPE.DEBUG)
                     End If
 
                 Else 'regular dataset
@@ -751,7 +751,7 @@ Public Class cStartupImportData
                         Dim iUpdatedRowID As Integer = -1
 
                         If Not cSynchronizeGeneric.SynchronizeGeneric(dr, sTableName, sExternalID, tableMap, bCheckForUpdatedAt, destConnection, destTransaction, row_records_changed, sErr, bDestAssignable, bSourceAssignable, bIsPicture, bIsPictureExport, bContinue, iUpdatedRowID, bIsExport, Me.OverwriteDestinationIDs, sTableIDPrefix, sActualExternalID, m_ThumbnailSize, m_ThumbnailQuality, m_LocalDBConn, Nothing) Then
-                            RaiseLoggedEvent(sErr, LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent(sErr, LOG_TYPE.ERROR)
                             Return False
                         End If
 
@@ -767,7 +767,7 @@ Public Class cStartupImportData
                         ' Also logs the last row, so the final count always appears even when it
                         ' is not a multiple of the interval.
                         If iTotalRecordsImported Mod iEveryXRecords = 0 Or iTotalRecordsImported = dt.Rows.Count Then
-                            RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & "/" & dt.Rows.Count & " imported", LOG_TYPE.LOG_DEBUG)
+                            RaiseLoggedEvent(sTableName & " " & CStr(iTotalRecordsImported) & "/" & dt.Rows.Count & " imported", LOG_TYPE.DEBUG)
                         End If
                     Next
                 End If
@@ -776,9 +776,9 @@ Public Class cStartupImportData
                 ' drives the caller's commit.
                 If iTotalRecordsImported > 0 Then bDataImported = True
                 If records_changed > 0 Then
-                    RaiseLoggedEvent(sTableName & "  imported. " & records_changed & " Records Changed", LOG_TYPE.LOG_WARNING)
+                    RaiseLoggedEvent(sTableName & "  imported. " & records_changed & " Records Changed", LOG_TYPE.WARNING)
                 Else
-                    RaiseLoggedEvent(sTableName & "  imported. " & records_changed & " Records Changed", LOG_TYPE.LOG_DEBUG)
+                    RaiseLoggedEvent(sTableName & "  imported. " & records_changed & " Records Changed", LOG_TYPE.DEBUG)
                 End If
 
                 ' Set only by a SQL import into "pictures" that changed rows. Any other run on
@@ -799,17 +799,17 @@ Public Class cStartupImportData
 RunPostSQL:
                 If sPostSQL <> "" Then
                     If bIsPictureExport Then
-                        RaiseLoggedEvent("PostSQL is not valid for a picture export. Ignored.", LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("PostSQL is not valid for a picture export. Ignored.", LOG_TYPE.DEBUG)
                     Else
-                        RaiseLoggedEvent(sTableName & " PostSQL Running : " & sPostSQL, LOG_TYPE.LOG_INFO)
+                        RaiseLoggedEvent(sTableName & " PostSQL Running : " & sPostSQL, LOG_TYPE.INFORMATION)
 
                         iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery(sPostSQL, sErr, destConnection, destTransaction)
 
                         If iCreateFieldsResult < 0 Then
-                            RaiseLoggedEvent("Error on PostSQL for Items. " & vbCrLf & sErr, LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent("Error on PostSQL for Items. " & vbCrLf & sErr, LOG_TYPE.ERROR)
                             Return False
                         Else
-                            RaiseLoggedEvent(sTableName & " PostSQL Run Successfully. " & iCreateFieldsResult & " records changed", LOG_TYPE.LOG_DEBUG)
+                            RaiseLoggedEvent(sTableName & " PostSQL Run Successfully. " & iCreateFieldsResult & " records changed", LOG_TYPE.DEBUG)
                         End If
                     End If
                 End If
@@ -818,7 +818,7 @@ RunPostSQL:
                 ' and restores deleted rows that are present again. Exports are never affected.
                 If bDeleteMissingRecords AndAlso Not bIsExport Then
                     If Not tableMap.DestinationMappingExists(sExternalID) Then
-                        RaiseLoggedEvent("WARNING: Can't remove deleted records from table if import doesn't have an field named [" & sExternalID & "]", LOG_TYPE.LOG_DEBUG)
+                        RaiseLoggedEvent("WARNING: Can't remove deleted records from table if import doesn't have an field named [" & sExternalID & "]", LOG_TYPE.DEBUG)
                     Else
                         Dim sCmd As String = ""
                         If TypeOf (destConnection) Is SQLite.SQLiteConnection Then
@@ -832,7 +832,7 @@ RunPostSQL:
                         iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery(sCmd, sErr, destConnection, destTransaction)
                         If iCreateFieldsResult < 0 Then
                             success = False
-                            RaiseLoggedEvent("temp_deleted_missing Table Creation Failed: " & sErr, LOG_TYPE.LOG_ERROR)
+                            RaiseLoggedEvent("temp_deleted_missing Table Creation Failed: " & sErr, LOG_TYPE.ERROR)
                         Else
                             success = True
                         End If
@@ -845,7 +845,7 @@ RunPostSQL:
                             ' first.
                             iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery("DELETE FROM temp_deleted_missing", sErr, destConnection, destTransaction)
                             If iCreateFieldsResult < 0 Then
-                                RaiseLoggedEvent("Error Clearing temp_deleted_missing during " & sTableName & " : " & sErr, LOG_TYPE.LOG_ERROR)
+                                RaiseLoggedEvent("Error Clearing temp_deleted_missing during " & sTableName & " : " & sErr, LOG_TYPE.ERROR)
                                 Return False
                             End If
                             If TypeOf (destConnection) Is SqlClient.SqlConnection Then
@@ -875,7 +875,7 @@ RunPostSQL:
                                     iCreateFieldsResult = delparamcmd.ExecuteNonQuery()
 
                                     If iCreateFieldsResult < 0 Then
-                                        RaiseLoggedEvent("Error adding record to temp_deleted_missing during " & sTableName & " : " & sErr, LOG_TYPE.LOG_ERROR)
+                                        RaiseLoggedEvent("Error adding record to temp_deleted_missing during " & sTableName & " : " & sErr, LOG_TYPE.ERROR)
                                         Return False
                                     End If
                                 Next
@@ -892,11 +892,11 @@ RunPostSQL:
 
                                 iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery(sUpdate, sErr, destConnection, destTransaction)
                                 If iCreateFieldsResult < 0 Then
-                                    RaiseLoggedEvent("Error Marking " & sTableName & " records as deleted: " & sErr, LOG_TYPE.LOG_ERROR)
+                                    RaiseLoggedEvent("Error Marking " & sTableName & " records as deleted: " & sErr, LOG_TYPE.ERROR)
                                     Return False
                                 Else
                                     bDataImported = True
-                                    RaiseLoggedEvent(iCreateFieldsResult & " records from " & sTableName & " marked as deleted", LOG_TYPE.LOG_WARNING)
+                                    RaiseLoggedEvent(iCreateFieldsResult & " records from " & sTableName & " marked as deleted", LOG_TYPE.WARNING)
                                 End If
                             End If
 
@@ -914,7 +914,7 @@ RunPostSQL:
                             iCreateFieldsResult = m_LocalDBConn.ExecuteNonQuery(sUpdate2, sErr, destConnection, destTransaction)
                             If iCreateFieldsResult > 0 Then
                                 bDataImported = True
-                                RaiseLoggedEvent(iCreateFieldsResult & " records from " & sTableName & " marked as undeleted", LOG_TYPE.LOG_WARNING)
+                                RaiseLoggedEvent(iCreateFieldsResult & " records from " & sTableName & " marked as undeleted", LOG_TYPE.WARNING)
                             End If
                         End If
                     End If
@@ -924,7 +924,7 @@ RunPostSQL:
                 ' own does not make the table return False.
                 success = True
             Catch ex As Exception
-                RaiseLoggedEvent(sTableName & " DataSet Fill Failed: " & m_LocalDBConn.GetExceptionText(ex, 5), LOG_TYPE.LOG_ERROR)
+                RaiseLoggedEvent(sTableName & " DataSet Fill Failed: " & modGeneral.GetExceptionText(ex, 5), LOG_TYPE.ERROR)
             Finally
                 If reader IsNot Nothing Then
                     If Not reader.IsClosed Then
@@ -939,7 +939,7 @@ RunPostSQL:
             End Try
 
         Catch ex As Exception
-            RaiseLoggedEvent("ImportExportGenericTable Failed: " & m_LocalDBConn.GetExceptionText(ex, 5), LOG_TYPE.LOG_ERROR)
+            RaiseLoggedEvent("ImportExportGenericTable Failed: " & modGeneral.GetExceptionText(ex, 5), LOG_TYPE.ERROR)
         End Try
 
         Return success

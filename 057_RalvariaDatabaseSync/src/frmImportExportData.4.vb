@@ -59,7 +59,7 @@ Partial Public Class frmImportExportData
                 LoadMappings(rLibraries(0)("mapping"))
                 ' This must be set before the picture parameters are loaded, because the error
                 ' below is only shown when pictures are on.
-                chkImportingPictures.Checked = NullToBool(rLibraries(0)("is_picture"), False)
+                chkImportingPictures.Checked = NullToBoolean(rLibraries(0)("is_picture"), False)
                 Dim sPictureImportParams As String = rLibraries(0)("picture_import_params")
                 Dim sError As String = ""
                 LoadPictureImportControls(sPictureImportParams, sError)

@@ -26,7 +26,7 @@ Module modAuditTrail
   Public Function AddAuditTriggerForTable(sTable As String, sAuditTable As String, ByRef sErr As String,
                                    Optional bInsert As Boolean = True, Optional bUpdate As Boolean = True, Optional bDelete As Boolean = True) As Boolean
     Dim sSQL As String = ""
-    If (g_iConnType = DB_TYPES.SQLITE_EMBEDDED) Then
+    If (g_iConnType = DB_TYPES.SQLITE) Then
       sSQL = "PRAGMA table_info('" & Replace(sTable, "'", "''") & "')"
     ElseIf (g_iConnType = DB_TYPES.SQLSERVER) Then
       sSQL = "EXEC sp_columns @table_name = N'" & Replace(sTable, "'", "''") & "',  
@@ -110,7 +110,7 @@ Module modAuditTrail
 
   Private Function GetSelectText(sTable As String, dtColumns As DataTable, sOldOrNew As String) As String
     Dim sRet As String
-    If (g_iConnType = DB_TYPES.SQLITE_EMBEDDED) Then
+    If (g_iConnType = DB_TYPES.SQLITE) Then
       ' SQLite reads the row back by rowid, while SQL Server evaluates the expression against the
       ' inserted or deleted row in the FROM clause.
       sRet = "(SELECT " & AuditJsonListText(dtColumns, sOldOrNew) & " FROM " & sTable & " WHERE rowid=" & sOldOrNew & ".rowid)"
@@ -146,7 +146,7 @@ Module modAuditTrail
       sJoin = "inserted NEW"
     End If
     Dim sSQL As String = ""
-    If (g_iConnType = DB_TYPES.SQLITE_EMBEDDED) Then
+    If (g_iConnType = DB_TYPES.SQLITE) Then
       sSQL = "INSERT INTO " & sAuditTableName & "(table_name,action,data_old,data_new,created_at) " & 'Add table name and operation (constants)
         "VALUES(" & AddSqliteQuote(sTable) & "," & AddSqliteQuote(sOp) & "," & 'Insert constants into table
         sOld & "," & sNew & ",NOW());"
@@ -177,7 +177,7 @@ Module modAuditTrail
     If (g_iConnType = DB_TYPES.SQLSERVER) Then
       sSQL = "CREATE TRIGGER [dbo]." & sName & " ON [dbo]." & sTable & " " & sBeforeAfter & " " & sOp &
         " AS BEGIN " & AuditUpdateText(sTable, sOp, dtColumns, "audit_trail") & " END;"
-    ElseIf (g_iConnType = DB_TYPES.SQLITE_EMBEDDED) Then
+    ElseIf (g_iConnType = DB_TYPES.SQLITE) Then
       sSQL = "CREATE TRIGGER " & sName & " " & sBeforeAfter & " " & sOp & " ON " & sTable &
        " BEGIN " & AuditUpdateText(sTable, sOp, dtColumns, "audit_trail") & " END;"
     Else

@@ -63,7 +63,7 @@ Public Module modStartupImportHelpers
 	End Function
 
 	Public Sub ScheduleTimerError(sender As Object, e As Schedule.ExceptionEventArgs)
-		modDatabase.AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), ERRORS, GENERAL)
+		modDatabase.AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), [ERROR], Logging.LOG_SOURCE.SYSTEM)
 	End Sub
 
 	Public Sub SetupStartupImport(bStartupAction As Boolean, h As cStartupImportData.LoggedEventEventHandler, hIR As cStartupImportData.ImportsRunEventHandler, raoueh As cStartupImportData.RecordsAddedOrUpdatedEventHandler)
@@ -140,7 +140,7 @@ Public Module modStartupImportHelpers
 								Next
 							End If
 						Catch ex As Exception
-							modDatabase.AddToAppSpecificDatabaseLog("Failed to add Startup Import Job: " & vbCrLf & GetExceptionText(ex, 25), ERRORS, STARTUP_IMPORT)
+							modDatabase.AddToAppSpecificDatabaseLog("Failed to add Startup Import Job: " & vbCrLf & GetExceptionText(ex, 25), [ERROR], SERVICE)
 						End Try
 
 						If icalDates IsNot Nothing Then
@@ -156,7 +156,7 @@ Public Module modStartupImportHelpers
 							End If
 						End If
 					Catch ex As Exception
-						modDatabase.AddToAppSpecificDatabaseLog("Error running Startup Import: " & GetExceptionText(ex, 25), ERRORS, STARTUP_IMPORT)
+						modDatabase.AddToAppSpecificDatabaseLog("Error running Startup Import: " & GetExceptionText(ex, 25), [ERROR], SERVICE)
 					End Try
 				End If
 			End If
@@ -176,7 +176,7 @@ Public Module modStartupImportHelpers
 
 		Try
 			bCurrentlyRunning = True
-			modDatabase.AddToAppSpecificDatabaseLog("Running Import: ", INFO, STARTUP_IMPORT)
+			modDatabase.AddToAppSpecificDatabaseLog("Running Import: ", INFORMATION, SERVICE)
 
 			If oStartupImport Is Nothing Then
 				oStartupImport = BuildStartupImportObjectFromSettings(iid)
@@ -186,7 +186,7 @@ Public Module modStartupImportHelpers
 
 			oStartupImport.RunFullImport()
 
-			modDatabase.AddToAppSpecificDatabaseLog("Finished Running Import: ", INFO, STARTUP_IMPORT)
+			modDatabase.AddToAppSpecificDatabaseLog("Finished Running Import: ", INFORMATION, SERVICE)
 
 			' last_run_at is written only after RunFullImport returns without throwing, so a
 			' failed run keeps its old timestamp.
@@ -194,7 +194,7 @@ Public Module modStartupImportHelpers
 			Dim sErr As String = ""
 			modDatabase.ExecuteNonQuery(sSQL, sErr, Nothing, Nothing, 0)
 		Catch ex As Exception
-			modDatabase.AddToAppSpecificDatabaseLog("Error running Import: " & GetExceptionText(ex, 25), ERRORS, STARTUP_IMPORT)
+			modDatabase.AddToAppSpecificDatabaseLog("Error running Import: " & GetExceptionText(ex, 25), [ERROR], SERVICE)
 		Finally
 			' Cleared in Finally so a failed import does not block every later run.
 			bCurrentlyRunning = False
@@ -351,7 +351,7 @@ Public Module modStartupImportHelpers
 					If tableMap.getDestination(iColIndex) <> sExternalIDFieldName Then
 						' Picture columns on SQL Server are compared through CONVERT(VARBINARY)
 						' rather than a plain <>.
-						If modDatabase.alPictureFields.Contains(tableMap.getDestination(iColIndex)) AndAlso conn IsNot Nothing AndAlso TypeOf conn Is System.Data.SqlClient.SqlConnection Then
+						If cSynchronizeGeneric.alPictureFields.Contains(tableMap.getDestination(iColIndex)) AndAlso conn IsNot Nothing AndAlso TypeOf conn Is System.Data.SqlClient.SqlConnection Then
 							sWhereAdd = sWhereAdd & " OR (" &
 										tableMap.getDestination(iColIndex) & " IS NULL AND @" & tableMap.getDestination(iColIndex) & " IS NOT NULL)  OR (" &
 										tableMap.getDestination(iColIndex) & " IS NOT NULL AND @" & tableMap.getDestination(iColIndex) & " IS NULL)  OR (" &
@@ -493,7 +493,7 @@ Public Module modStartupImportHelpers
 				' updated_at is stamped on both insert and update.
 				If bContainsUpdatedAt Then
 					sColumns.Add("updated_at")
-					sValues.Add(modDatabase.UtcNowForDBInsert())
+					sValues.Add(cDb.UtcNowForDBInsert())
 				End If
 			End If
 
@@ -577,7 +577,7 @@ Public Module modStartupImportHelpers
 				If bIsExport Then
 					'convert any date fields to DBNULL if it's blank.
 					For iColCounter As Integer = 0 To sColumns.Count - 1
-						If modDatabase.alDateTimeFields.Contains(sColumns(iColCounter)) Then
+						If cSynchronizeGeneric.alDateTimeFields.Contains(sColumns(iColCounter)) Then
 							' For exports, blank date values become DBNull; parseable ones become
 							' DateTimeKind.Unspecified so no time zone is attached.
 							If sValues(iColCounter) Is DBNull.Value OrElse String.IsNullOrEmpty(sValues(iColCounter)) Then
@@ -614,7 +614,7 @@ Public Module modStartupImportHelpers
 
 					If bContainsCreatedAt Then
 						sColumns.Add("created_at")
-						sValues.Add(modDatabase.UtcNowForDBInsert())
+						sValues.Add(cDb.UtcNowForDBInsert())
 					End If
 
 					' Unless bUseImportedIDs is set, the id column is dropped so the database
@@ -625,10 +625,10 @@ Public Module modStartupImportHelpers
 						sValues.RemoveAt(ipos)
 					End If
 
-					bSaved = modDatabase.InsertRecordDynamic(sColumns, sValues, sTableName, modDatabase.g_sConn, iNumChanged, conn, trans, sErr, False, iInsertedID)
+					bSaved = cSynchronizeGeneric.InsertRecordDynamic(New cDb(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType)), sColumns, sValues, sTableName, modDatabase.g_sConn, iNumChanged, conn, trans, sErr, False, iInsertedID)
 				ElseIf bDoUpdate Then
 
-					bSaved = modDatabase.UpdateRecordDynamic(sColumns, sValues, sTableName, modDatabase.g_sConn, sSelectWhere, iNumChanged, bCheckDataChanged, conn, trans, sErr, False)
+					bSaved = cSynchronizeGeneric.UpdateRecordDynamic(New cDb(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType)), sColumns, sValues, sTableName, modDatabase.g_sConn, sSelectWhere, iNumChanged, bCheckDataChanged, conn, trans, sErr, False)
 				Else
 					bSaved = True 'fake it - it's the same record and didn't need saving
 					iNumChanged = 0

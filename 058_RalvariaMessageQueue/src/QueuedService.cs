@@ -196,7 +196,7 @@ namespace Ralvaria.MessageQueue
 				}
 				catch (Exception ex)
 				{
-					_logger("Error sending message: " + ex, LOG_TYPE.ERROR);
+					_logger("Error sending message: " + ex, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 					Transaction.Abort();
 				}
 			}
@@ -235,7 +235,7 @@ namespace Ralvaria.MessageQueue
 				}
 				catch (Exception ex)
 				{
-					_logger("Error sending messages: " + ex, LOG_TYPE.ERROR);
+					_logger("Error sending messages: " + ex, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 					Transaction.Abort();
 				}
 			}
@@ -296,7 +296,7 @@ namespace Ralvaria.MessageQueue
 			}
 			catch (InvalidOperationException ex)
 			{
-				_logger("Failed to create MSMQ Message Queue -- check to ensure MSMQ is installed, that the queue has been created, and/or that the application user has the correct permissions to create a queue " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.INTERNAL);
+				_logger("Failed to create MSMQ Message Queue -- check to ensure MSMQ is installed, that the queue has been created, and/or that the application user has the correct permissions to create a queue " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 				throw;
 			}
 			_initialized = true;
@@ -327,7 +327,7 @@ namespace Ralvaria.MessageQueue
 					// BeginPeek, so the peek loop does not restart on this path.
 					if (Msg == null)
 					{
-						_logger("Null message in queue -- aborting...", LOG_TYPE.WARNING, LOG_SOURCE.INTERNAL);
+						_logger("Null message in queue -- aborting...", LOG_TYPE.WARNING, LOG_SOURCE.SERVICE);
 						Transaction.Commit();
 						return;
 					}
@@ -340,7 +340,7 @@ namespace Ralvaria.MessageQueue
 				}
 				catch (Exception ex)
 				{
-					_logger("Error Processing Queued message: " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.INTERNAL);
+					_logger("Error Processing Queued message: " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 					Trace.TraceError("Error queuing message: " + ex);
 					eResult = MessageProcessingResult.Failed;
 				}
@@ -407,7 +407,7 @@ namespace Ralvaria.MessageQueue
 			// dereference below is caught and reported as Failed.
 			if (_dbObject == null)
 			{
-				_logger("Message Queue Data Found but No Database Available. Waiting 5 seconds and retrying", LOG_TYPE.ERROR, LOG_SOURCE.INTERNAL);
+				_logger("Message Queue Data Found but No Database Available. Waiting 5 seconds and retrying", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 				Thread.Sleep(5000);
 			}
 
@@ -473,13 +473,13 @@ namespace Ralvaria.MessageQueue
 					}
 					else
 					{
-						_logger("Database Connection Failed: " + sbErrorMessage, LOG_TYPE.ERROR, LOG_SOURCE.INTERNAL);
+						_logger("Database Connection Failed: " + sbErrorMessage, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 						eResult = MessageProcessingResult.Failed;
 					}
 				}
 				catch (Exception ex)
 				{
-					_logger("Error Processing Queued message: " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.INTERNAL);
+					_logger("Error Processing Queued message: " + ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 					Trace.TraceError("Error queuing message: " + ex);
 					eResult = MessageProcessingResult.Failed;
 				}

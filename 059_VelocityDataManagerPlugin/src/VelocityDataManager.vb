@@ -631,7 +631,7 @@ Public Class VelocityDataManager
         If [event].TransactionType = 0 Then
             Try
                 If m_bEnableMSMQ Then
-                    RaiseLoggedEvent("SoftwareEventHandler Object:" & CStr([event].UID1), LOG_TYPE.DEM)
+                    RaiseLoggedEvent("SoftwareEventHandler Object:" & CStr([event].UID1), LOG_TYPE.VERBOSE)
                     ' The event is wrapped in a serializable VelocitySWEvent.
                     ' ProcessTransactionEvent can then recover it by type after it goes
                     ' through the message queue or the database.
@@ -866,7 +866,7 @@ Public Class VelocityDataManager
         Try
             'This next section fills up the custom fields hashtable
             If m_htCustomFieldsWithVelocityIDs IsNot Nothing AndAlso m_htCustomFieldsWithVelocityIDs.Count > 0 Then
-                RaiseLoggedEvent("Pulling UDFS for External User- " & uData.external_id, LOG_TYPE.DEM)
+                RaiseLoggedEvent("Pulling UDFS for External User- " & uData.external_id, LOG_TYPE.VERBOSE)
                 ' The key is the local field name and the value is the server's UDF ID.
                 ' Integer.TryParse writes 0 when the ID text is not numeric.
                 For Each key As String In m_htCustomFieldsWithVelocityIDs.Keys
@@ -1172,7 +1172,7 @@ Public Class VelocityDataManager
                 ' A partial pass with no changed users returns early. A filter with no queries
                 ' is never sent, and Finally still closes dbConn.
                 If lUsers Is Nothing OrElse lUsers.Count = 0 Then
-                    RaiseLoggedEvent("No users to pull credentials from", LOG_TYPE.DEM)
+                    RaiseLoggedEvent("No users to pull credentials from", LOG_TYPE.VERBOSE)
                     Return True
                 End If
                 enumCredentials = GetVelocityCredentialsPartial(vs, lUsers)

@@ -26,10 +26,10 @@ Partial Module modDatabaseXPE
     Public Function CurrentUserIsDBOwner(ByRef sErr As String) As Integer
         Dim iRet As Integer = -1
 
-        If g_iConnType = DB_TYPES.DB_SQLLITE Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             sErr = "SQLite Database. Check Passes"
             iRet = 1
-        ElseIf g_iConnType = DB_TYPES.DB_MSSQLSMODB Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
             Dim oDB As New cDb(g_sConn, cDb.GetDbConnNameType(g_iConnType))
             iRet = oDB.ExecuteScalarQuery("SELECT IS_ROLEMEMBER('db_owner')", "", Nothing, Nothing, sErr)
             If iRet = 1 Then
@@ -247,7 +247,7 @@ Partial Module modDatabaseXPE
 
                         ' The first failing index or a cancellation stops the loop and fails the
                         ' run.
-                        For Each diIndex As DBIndexInfo In g_lstTablesIndexes
+                        For Each diIndex As cDb.DBIndexInfo In g_lstTablesIndexes
                             If g_bMigrationCancelled Then
                                 sErr = "Migration Cancelled before Index " & diIndex.Name
                                 bStatus = False : Exit For
@@ -261,20 +261,20 @@ Partial Module modDatabaseXPE
 
                         If bStatus Then
                             Dim sCreateView As String = ""
-                            If g_iConnType = DB_TYPES.DB_SQLLITE Then
+                            If g_iConnType = DB_TYPES.SQLITE Then
                                 ' Each granted, non-deleted entry is paired with its exit through
                                 ' paired_activity_id. An open visit counts total_seconds up to
                                 ' now, while the displayed timestamps are converted to local time.
                                 ' For example, in at 10:00:00 and out at 10:30:00 gives 1800. A
                                 ' NULL entry_granted shows as 'Null'.
                                 sCreateView = "CREATE VIEW badge_activity_collater AS SELECT activity_in.badge_no as badge_no_in,activity_out.badge_no as badge_no_out,activity_in.user_id AS user_id, activity_in.zone_end_id AS zone_entered_id, activity_out.zone_start_id AS zone_exited_id, activity_in.reader_id AS reader_entered_id, activity_out.reader_id AS reader_exited_id, datetime(activity_in.timestamp,'localtime') AS timestamp_entered, datetime(activity_out.timestamp,'localtime') AS timestamp_exited, activity_in.id AS badge_activity_id_entered, activity_out.id AS badge_activity_id_exited,CASE WHEN activity_out.entry_granted IS NULL THEN 'Null' WHEN activity_out.entry_granted THEN 'Granted' ELSE 'DENIED' END as out_entry_granted, CASE WHEN activity_in.entry_granted IS NULL THEN 'Null' WHEN activity_in.entry_granted THEN 'Granted' ELSE 'DENIED' END as in_entry_granted,              (CASE WHEN activity_out.timestamp IS NULL THEN strftime('%s', 'now') ELSE strftime('%s', activity_out.timestamp) END - strftime('%s', activity_in.timestamp))  as total_seconds,  companies.id AS company_id   from badge_activities activity_in  left join badge_activities activity_out on               activity_out.id = activity_in.paired_activity_id left join users on users.id = activity_in.user_id  left join companies on users.company_id = companies.id where activity_in.entry_granted AND activity_in.deleted_at IS NULL order by activity_in.timestamp"
-                            ElseIf g_iConnType = DB_TYPES.DB_MYSQL Then
+                            ElseIf g_iConnType = DB_TYPES.MYSQL Then
                                 ' This variant pairs an entry with the next later activity of the
                                 ' same user whose start zone equals the entry's end zone, rather
                                 ' than using paired_activity_id.
                                 sCreateView = "CREATE ALGORITHM=UNDEFINED DEFINER=`root`@`localhost` SQL SECURITY DEFINER VIEW `badge_activity_collater` AS select `badge_in`.`user_id` AS `user_id`,`badge_in`.`zone_end_id` AS `zone_entered_id`,`badge_out`.`zone_start_id` AS `zone_exited_id`,`badge_in`.`timestamp` AS `timestamp_entered`,`badge_out`.`timestamp` AS `timestamp_exited`,`badge_in`.`id` AS `badge_activity_id_entered`,`badge_out`.`id` AS `badge_activity_id_exited`,(unix_timestamp(if(isnull(`badge_out`.`timestamp`),now(),`badge_out`.`timestamp`)) - unix_timestamp(`badge_in`.`timestamp`)) AS `total_seconds`,`companies`.`id` AS `company_id` from (((`badge_activities` `badge_in` left join `badge_activities` `badge_out` on(((`badge_in`.`user_id` = `badge_out`.`user_id`) and (`badge_in`.`timestamp` < `badge_out`.`timestamp`) and (`badge_out`.`id` = (select `badge_inner`.`id` AS `id` from `badge_activities` `badge_inner` where ((`badge_inner`.`timestamp` > `badge_in`.`timestamp`) and (`badge_inner`.`user_id` = `badge_in`.`user_id`)) order by `badge_inner`.`timestamp` limit 1)) and (`badge_in`.`zone_end_id` = `badge_out`.`zone_start_id`) and (`badge_out`.`deleted_at` IS NULL)))) left join `users` on((`users`.`id` = `badge_in`.`user_id`))) left join `companies` on((`users`.`company_id` = `companies`.`id`))) where (`badge_in`.`deleted_at` IS NULL) order by `badge_in`.`timestamp`"
                             End If
-                            If g_iConnType = DB_TYPES.DB_SQLLITE Then
+                            If g_iConnType = DB_TYPES.SQLITE Then
                                 SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_1156_Creating_View_for_Badge_Activities"), True)
                                 'Compare Table Schema and drop if necessary
                                 'Actually compare before the last ")" in case changes to unique key .e.g. 
@@ -286,11 +286,11 @@ Partial Module modDatabaseXPE
                                 If sSchema <> "" AndAlso sSchema.Substring(0, sSchema.LastIndexOf(")") - 1) <> sCreateView.Substring(0, sCreateView.LastIndexOf(")") - 1) Then
                                     ExecuteNonQuery("DROP VIEW IF EXISTS badge_activity_collater", "", conn, trans)
                                 End If
-                                If g_iConnType = DB_TYPES.DB_SQLLITE Then
+                                If g_iConnType = DB_TYPES.SQLITE Then
                                     ' With IF NOT EXISTS, creation does nothing when the existing
                                     ' view matched and was kept.
                                     sCreateView = sCreateView.Replace("CREATE VIEW", "CREATE VIEW IF NOT EXISTS")
-                                ElseIf g_iConnType = DB_TYPES.DB_MYSQL Then
+                                ElseIf g_iConnType = DB_TYPES.MYSQL Then
                                     sCreateView = sCreateView.Replace("CREATE ", "CREATE OR REPLACE ")
                                 End If
                                 ' Only a negative result counts as failure.
@@ -332,7 +332,7 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             sErr = modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_1204_Error_during_CreateDatabaseTables_") & vbCrLf & modGeneral.GetExceptionText(ex)
-            AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.LOG_TYPE_ERROR)
+            AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             bStatus = False
         Finally
             ' Covers exception paths that left the connection open.

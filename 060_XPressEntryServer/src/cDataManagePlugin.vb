@@ -45,7 +45,7 @@ Public Class cDataManagePlugin
                 myAssembly = Assembly.Load(name)
                 lstAssemblies.Add(myAssembly)
             Catch ex As Exception
-                DatabaseLogger.AddToDatabaseLog("Error Loading Assembly: " & sAssemblyName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                DatabaseLogger.AddToDatabaseLog("Error Loading Assembly: " & sAssemblyName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 If Environment.UserInteractive Then Console.WriteLine("Error Loading Assembly: " & sAssemblyName & " " & modGeneral.GetExceptionText(ex, 25))
             End Try
         Next
@@ -75,10 +75,10 @@ Public Class cDataManagePlugin
                         sbMsg.AppendLine("Loader Exception: " & myAssembly.FullName & " " & modGeneral.GetExceptionText(rfl, 25))
                     Next
                 End If
-                DatabaseLogger.AddToDatabaseLog(sbMsg.ToString, LOG_TYPE.ERR)
+                DatabaseLogger.AddToDatabaseLog(sbMsg.ToString, LOG_TYPE.ERROR)
                 If Environment.UserInteractive Then Console.WriteLine(sbMsg.ToString)
             Catch ex As Exception
-                DatabaseLogger.AddToDatabaseLog("Error Loading DLL Information: " & myAssembly.FullName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                DatabaseLogger.AddToDatabaseLog("Error Loading DLL Information: " & myAssembly.FullName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 If Environment.UserInteractive Then Console.WriteLine("Error Loading DLL Information: " & myAssembly.FullName & " " & modGeneral.GetExceptionText(ex, 25))
             End Try
         Next
@@ -95,7 +95,7 @@ Public Class cDataManagePlugin
                     lstFinalTypes.Add(type)
                 End If
             Catch ex As Exception
-                DatabaseLogger.AddToDatabaseLog("Error Finding Assembly Codebase: " & sName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERR)
+                DatabaseLogger.AddToDatabaseLog("Error Finding Assembly Codebase: " & sName & " " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 If Environment.UserInteractive Then Console.WriteLine("Error Finding Assembly Codebase: " & sName & " " & modGeneral.GetExceptionText(ex, 25))
             End Try
         Next
@@ -107,7 +107,7 @@ Public Class cDataManagePlugin
         Dim sThisAppPath As String = modGeneral.GetApplicationExecutablePath()
         Dim lstPaths As New List(Of String)
         lstPaths.Add(sThisAppPath)
-        DatabaseLogger.AddToDatabaseLog("Loading Data Managers from: '" & sThisAppPath & "'", LOG_TYPE.DebugInfo, LOG_SOURCE.XPRESSSERVER)
+        DatabaseLogger.AddToDatabaseLog("Loading Data Managers from: '" & sThisAppPath & "'", LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
 
         If Debugger.IsAttached Then
             If My.Application.Info.AssemblyName.Equals("XPressEntryDataManagerTestApp") Then
@@ -129,7 +129,7 @@ Public Class cDataManagePlugin
                 If Environment.UserInteractive Then Console.WriteLine("DM Type Found: " & iType.ToString)
             Next
         End SyncLock
-        DatabaseLogger.AddToDatabaseLog(sbMsg.ToString(), LOG_TYPE.DebugInfo)
+        DatabaseLogger.AddToDatabaseLog(sbMsg.ToString(), LOG_TYPE.DEBUG)
     End Sub
 
 

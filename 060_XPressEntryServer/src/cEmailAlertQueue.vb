@@ -187,7 +187,7 @@ Public Class cEmailAlertQueue
             End Try
 
             If Not bOK Then
-                AddToAppSpecificDatabaseLog(sError, Ralvaria.Utilities.Logging.LOG_TYPE.log_error, Ralvaria.Utilities.Logging.LOG_SOURCE.none)
+                AddToAppSpecificDatabaseLog(sError, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.UNKNOWN)
             End If
             Return bOK
         End Function

@@ -174,23 +174,23 @@ Partial Public Class cProgramSettings
         Dim iDBType As DB_TYPES = g_iConnType
         If (conn IsNot Nothing) Then
             If (TypeOf conn Is SqlClient.SqlConnection) Then
-                iDBType = DB_TYPES.DB_TYPE_MSSQL
+                iDBType = DB_TYPES.SQLSERVER
             ElseIf (TypeOf conn Is SQLite.SQLiteConnection) Then
-                iDBType = DB_TYPES.DB_TYPE_SQLITE
+                iDBType = DB_TYPES.SQLITE
             End If
         End If
 
         Select Case iDBType
-            Case DB_TYPES.DB_TYPE_MYSQL
+            Case DB_TYPES.MYSQL
                 sNow = "UTC_TIMESTAMP()"
 
-            Case DB_TYPES.DB_TYPE_MSSQL
+            Case DB_TYPES.SQLSERVER
                 ' The time is taken on this machine and embedded as a literal. FFF drops trailing
                 ' zeros, so 14:05:09.120 becomes "14:05:09.12".
                 Dim dtNow As DateTime = DateTime.UtcNow
                 sNow = "'" + Format(dtNow, "yyyy-MM-dd HH:mm:ss.FFF") + "'"
 
-            Case DB_TYPES.DB_TYPE_SQLITE
+            Case DB_TYPES.SQLITE
                 ' %f gives seconds with three decimals. RTRIM removes trailing zeros, so "09.120"
                 ' becomes "09.12", matching the SQL Server form.
                 sNow = "RTRIM(STRFTIME('%Y-%m-%d %H:%M:%f', 'now'),'0')"

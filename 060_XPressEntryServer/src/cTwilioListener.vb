@@ -89,7 +89,7 @@ Public Class cTwilioListener
             Dim trans As DbTransaction = Nothing
             Dim lstToReturn As List(Of SMSMessage) = New List(Of SMSMessage)
             Try
-                conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+                conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                 conn.Open()
                 trans = conn.BeginTransaction()
                 Dim iCount As Integer = 0

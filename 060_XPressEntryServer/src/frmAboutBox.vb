@@ -318,7 +318,7 @@ Public NotInheritable Class frmAboutBox
             End If
         Else
             sReturn = "Response from server in unknown format. Check logs for details"
-            Logging.DatabaseLogger.AddToDatabaseLog("Error downloading update: " & UseThisHttpGet, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.Server)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error downloading update: " & UseThisHttpGet, Logging.LOG_TYPE.Error, Logging.LOG_SOURCE.DESKTOP)
             Return False
         End If
 

@@ -120,40 +120,40 @@ Public Class frmBiometricSettings
                 cboBioAlgorithm.Items.Add(New ItemWithID(al.ToString().Replace("_", " "), CInt(al)))
             Next
 
-            ItemWithID.SetComboEntry(cboBioExtractorType, NullToInt(profileObj.bio_extractor_type, -1), False)
-            ItemWithID.SetComboEntry(cboBioMatcherType, NullToInt(profileObj.bio_matcher_type, -1), False)
-            ItemWithID.SetComboEntry(cboBioAlgorithm, NullToInt(profileObj.bio_algorithm, -1), False)
+            ItemWithID.SetComboEntry(cboBioExtractorType, NullToInteger(profileObj.bio_extractor_type, -1), False)
+            ItemWithID.SetComboEntry(cboBioMatcherType, NullToInteger(profileObj.bio_matcher_type, -1), False)
+            ItemWithID.SetComboEntry(cboBioAlgorithm, NullToInteger(profileObj.bio_algorithm, -1), False)
             ' SelectedIndex throws for anything outside -1 to Items.Count - 1, and the empty catch
             ' then keeps the earlier selection.
             Try
-                cboBioMatchTo.SelectedIndex = NullToInt(profileObj.bio_match_to_index, -1)
+                cboBioMatchTo.SelectedIndex = NullToInteger(profileObj.bio_match_to_index, -1)
             Catch ex As Exception
 
             End Try
             Try
-                cboBioSensor.SelectedIndex = NullToInt(profileObj.bio_sensor_index, -1)
+                cboBioSensor.SelectedIndex = NullToInteger(profileObj.bio_sensor_index, -1)
             Catch ex As Exception
 
             End Try
             Try
                 ' This runs after SetComboEntry on the same combo, so the saved index decides the
                 ' final selection.
-                cboBioMatcherType.SelectedIndex = NullToInt(profileObj.bio_match_type_index, -1)
+                cboBioMatcherType.SelectedIndex = NullToInteger(profileObj.bio_match_type_index, -1)
             Catch ex As Exception
 
             End Try
             Try
-                cboBioTemplateType.SelectedIndex = NullToInt(profileObj.bio_template_type_index, -1)
+                cboBioTemplateType.SelectedIndex = NullToInteger(profileObj.bio_template_type_index, -1)
             Catch ex As Exception
 
             End Try
             Try
-                cboBioCredential.SelectedIndex = NullToInt(profileObj.bio_credential_index, -1)
+                cboBioCredential.SelectedIndex = NullToInteger(profileObj.bio_credential_index, -1)
             Catch ex As Exception
 
             End Try
             Try
-                cboBioEngine.SelectedIndex = NullToInt(profileObj.bio_engine_index, -1)
+                cboBioEngine.SelectedIndex = NullToInteger(profileObj.bio_engine_index, -1)
             Catch ex As Exception
 
             End Try

@@ -497,7 +497,7 @@ Public Class frmClientSettings
         values.Add(sEnabledMusterSites)
         values.Add(sEnabledMusterDashboards)
         values.Add(sEnabledMusterDashboardColumns)
-        values.Add(HelperFunctions.UtcNowForDBInsert)
+        values.Add(cDb.UtcNowForDBInsert)
 
 
         Dim sDBError As String = ""

@@ -25,7 +25,7 @@ Public Class frmDMAddRemove
         Catch ex As Exception
             ' If this throws, lstDM keeps its previous value, which is Nothing on the first load.
             ' In that case only NONE is offered.
-            AddToAppSpecificDatabaseLog("Error Loading DataManager List: " & vbCrLf & sError & vbCrLf & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERR)
+            AddToAppSpecificDatabaseLog("Error Loading DataManager List: " & vbCrLf & sError & vbCrLf & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         End Try
 
         If lstDM IsNot Nothing Then

@@ -157,7 +157,7 @@ Public Class frmImportUsers
 
         Dim selCmd As Data.Common.DbCommand = Nothing
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.Unknown)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction
             Dim sSQL As String = "SELECT id from users  "
@@ -183,7 +183,7 @@ Public Class frmImportUsers
             Next
 
 
-            ClearDynamicCommands()
+            Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
             For n As Integer = 0 To nCount - 1
                 dr = dt.Rows(n)
                 Dim sFields As New List(Of String)
@@ -471,7 +471,7 @@ Done:
 
         Dim dt As New DataTable
         Try
-            cn = NewDBConnection(g_sConn, DB_TYPES.Unknown)
+            cn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             cn.Open()
             cmd1 = NewDbCommand("SELECT * FROM " & sTable, cn)
             dr = cmd1.ExecuteReader

@@ -60,7 +60,7 @@ Public Class frmLogging
             ' only written to the database log.
             m_cXPEService.RunActivityAndLogPurge(nudMaxLogAge.Value, nudMaxLogSize.Value)
         Catch ex As Exception
-            Logging.DatabaseLogger.AddToDatabaseLog("Error purging logs and activities: " & ex.Message, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DATAMANAGER)
+            Logging.DatabaseLogger.AddToDatabaseLog("Error purging logs and activities: " & ex.Message, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DATA_MANAGER)
         End Try
 
     End Sub

@@ -89,7 +89,7 @@ SkipNodeCheck:
                     End If
                     sLastNodeName = tnSelectedNode.Text
                 Catch ex As Exception
-                    AddToAppSpecificDatabaseLog("UpdateDisplay:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVER)
+                    AddToAppSpecificDatabaseLog("UpdateDisplay:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
                 Finally
                     If dbConn IsNot Nothing Then
                         If dbConn.State = ConnectionState.Open Then

@@ -71,7 +71,7 @@ Partial Public Class frmMain
             If TypeOf conn Is SQLiteConnection Then
                 tb = DB_TYPES.SQLITE
             ElseIf TypeOf conn Is SqlClient.SqlConnection Then
-                tb = DB_TYPES.SQL_SERVER
+                tb = DB_TYPES.SQLSERVER
             End If
         End If
 
@@ -93,7 +93,7 @@ Partial Public Class frmMain
         ' without them is still listed with those columns null. Newest entries come first, so the
         ' limit keeps the most recent arrivals.
         s_sql = "SELECT users.id, users.id as user_id," &
-                If(tb = DB_TYPES.SQL_SERVER, " (select TOP 1 badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC) as badge_no,", " (select badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC LIMIT 1) as badge_no,") &
+                If(tb = DB_TYPES.SQLSERVER, " (select TOP 1 badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC) as badge_no,", " (select badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC LIMIT 1) as badge_no,") &
                     GetSQLForFullName() & " as name, current_zone_timestamp, last_seen_timestamp, zones.name as current_zone, " &
                     " companies.name as company_name  " &
                     "  from users  " &

@@ -191,7 +191,7 @@ Partial Public Class frmMain
 
         ' Every new alarm is shown as a warning-level message prefixed with PANIC ALERT, whether
         ' or not the alarms form is open.
-        OpenErrorMsg(("PANIC ALERT " & alarmData.description), Logging.LOG_TYPE.ERR_WARNING)
+        OpenErrorMsg(("PANIC ALERT " & alarmData.description), Logging.LOG_TYPE.WARNING)
         UpdateAlarmsCount()
 
     End Sub
@@ -222,7 +222,7 @@ Partial Public Class frmMain
 
         ' One read-only connection is opened for the whole batch and shared by every grid insert.
         ' It is closed only after the grid has been trimmed.
-        Dim objConn = modDatabase.NewDBConnection(modDatabase.g_sConn & modXpressEntry.ReadOnlyString, DB_TYPES.NIL)
+        Dim objConn = modDatabase.NewDBConnection(modDatabase.g_sConn & modXpressEntry.ReadOnlyString, DB_TYPES.UNSPECIFIED)
         objConn.Open()
         Dim iRow As Integer = 0
         For Each activity In lstInfo
@@ -338,7 +338,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        OpenErrorMsg(smsg, Logging.LOG_TYPE.ERR_ERROR)
+        OpenErrorMsg(smsg, Logging.LOG_TYPE.ERROR)
 
     End Sub
 
@@ -413,13 +413,13 @@ Partial Public Class frmMain
         ' Sync types other than these four change no flag, but the status labels are still
         ' repainted.
         Select Case st
-            Case modXPEModelDataTypes.SyncType.FULL
+            Case modXPEModelDataTypes.SyncType.FullSync
                 m_bFullSyncRunning = bRunning
-            Case modXPEModelDataTypes.SyncType.Partial
+            Case modXPEModelDataTypes.SyncType.PartialDataSync
                 m_bPartialSyncRunning = bRunning
-            Case modXPEModelDataTypes.SyncType.ZoneOCCs
+            Case modXPEModelDataTypes.SyncType.OccupancySync
                 m_bOccupancySyncRunning = bRunning
-            Case modXPEModelDataTypes.SyncType.Activities
+            Case modXPEModelDataTypes.SyncType.DMActivitySync
                 m_bActivitySyncRunning = bRunning
         End Select
 

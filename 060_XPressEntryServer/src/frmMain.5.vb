@@ -94,7 +94,7 @@ Partial Public Class frmMain
 
             If conn Is Nothing Then
                 bCreatedConnection = True
-                conn = NewDBConnection(g_sConn & ReadOnlyString, DB_TYPES.NONE)
+                conn = NewDBConnection(g_sConn & ReadOnlyString, DB_TYPES.UNSPECIFIED)
                 conn.Open()
             End If
 
@@ -348,7 +348,7 @@ Partial Public Class frmMain
 
         Catch ex As Exception
             ' Errors are logged but not shown to the user.
-            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), LOG_TYPE.ERROR_LOG, LOG_SOURCE.SERVER)
+            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
         End Try
     End Sub
 
@@ -395,12 +395,12 @@ Partial Public Class frmMain
                     "r.name as reader, d.name as door, datetime(timestamp, 'localtime') as timestamp, m.acknowledged as acknowledged" &
                     " FROM messages m LEFT JOIN readers r ON m.reader_id=r.id LEFT JOIN doors d ON m.door_id=d.id LEFT JOIN users u ON m.user_id=u.id" & sFilterWhere &
                     " ORDER BY timestamp DESC"
-            ElseIf g_iConnType = DB_TYPES.MYSQL_SERVER Then
+            ElseIf g_iConnType = DB_TYPES.MYSQL Then
                 sSQL = "SELECT *, CONCAT(last_name,', ',first_name, if(mi='' or mi IS NULL,'', CONCAT(' ', mi))) AS FullName," &
                     " r.name as 'Reader', d.name as 'Door', timestamp, acknowledged" &
                     " FROM ((messages m LEFT JOIN readers r ON m.reader_id=r.id) LEFT JOIN doors d ON m.door_id=d.id) LEFT JOIN users u ON m.user_id=u.id" & sFilterWhere &
                     " ORDER BY timestamp DESC"
-            ElseIf g_iConnType = DB_TYPES.POSTGRESQL_SERVER Then
+            ElseIf g_iConnType = DB_TYPES.POSTGRESQL Then
                 sSQL = "SELECT " & sCaseClause &
                     " *, last_name || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS FullName," &
                     "r.name as 'Reader', d.name as 'Door', timestamp, acknowledged" &

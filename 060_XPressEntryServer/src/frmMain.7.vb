@@ -178,7 +178,7 @@ Partial Public Class frmMain
                 End If
                 cboAHUsers.Focus()
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog(GetLocalizedResource("frmMain_8650_Error_loading_users_for_Activity_History_filter_") & GetExceptionText(ex), LOG_TYPE.ERROR_)
+                AddToAppSpecificDatabaseLog(GetLocalizedResource("frmMain_8650_Error_loading_users_for_Activity_History_filter_") & GetExceptionText(ex), LOG_TYPE.ERROR)
             End Try
             pnlAHFilterUser.Height = cboAHUsers.Bottom + 2
         Else
@@ -471,7 +471,7 @@ Partial Public Class frmMain
                                                sErr)
             Catch ex As Exception
                 ' Failures are only logged and are not shown to the user.
-                AddToAppSpecificDatabaseLog("ExitUserToolStripMenuItem_Click: " & ex.Message, LOG_TYPE.ERROR_)
+                AddToAppSpecificDatabaseLog("ExitUserToolStripMenuItem_Click: " & ex.Message, LOG_TYPE.ERROR)
             End Try
         End If
     End Sub

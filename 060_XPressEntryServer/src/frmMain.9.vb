@@ -39,7 +39,7 @@ Partial Public Class frmMain
 
                 Dim DBBackup As DbConnection = Nothing
                 Try
-                    DBBackup = NewDBConnection(g_sConn, DB_TYPES.AUTOSELECT)
+                    DBBackup = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                     DBBackup.Open()
                     Using DbCommandAttach = NewDbCommand(sqlAttachQuery, DBBackup)
                         DbCommandAttach.CommandText = sqlAttachQuery
@@ -69,7 +69,7 @@ Partial Public Class frmMain
                 Dim path As String = exportFile + ".sql"
 
                 Using writer As StreamWriter = New StreamWriter(path)
-                    Using Db = NewDBConnection(g_sConn, DB_TYPES.AUTOSELECT)
+                    Using Db = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                         ' This relies on the connection from AUTOSELECT being a SqlConnection in
                         ' this branch. Otherwise the implicit cast throws.
                         Dim sqlConnection1 As SqlClient.SqlConnection = Db
@@ -415,10 +415,10 @@ Partial Public Class frmMain
     ''' </summary>
     ''' <param name="sMsg"></param>
     ''' <param name="logType"></param>
-    Private Sub OpenErrorMsg(Optional ByVal sMsg As String = "", Optional ByVal logType As Ralvaria.Utilities.Logging.LOG_TYPE = Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR)
+    Private Sub OpenErrorMsg(Optional ByVal sMsg As String = "", Optional ByVal logType As Ralvaria.Utilities.Logging.LOG_TYPE = Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         ' A panic alarm opens the panel with the marker text stripped. Other non-error types only
         ' update the text and never open the panel.
-        If logType = Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ALARM AndAlso Not String.IsNullOrEmpty(sMsg) AndAlso sMsg.Contains("PANIC ALERT") Then
+        If logType = Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL AndAlso Not String.IsNullOrEmpty(sMsg) AndAlso sMsg.Contains("PANIC ALERT") Then
             lblErrorHeader.Text = GetLocalizedResource("frmMain_Alarm_Received")
             rtbErrorMessage.Text = sMsg.Replace("PANIC ALERT", "").Trim
             tsbtnShowError.Visible = True
@@ -428,12 +428,12 @@ Partial Public Class frmMain
             Return
         End If
 
-        If logType = Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR Then lblErrorHeader.Text = "ERROR"
+        If logType = Ralvaria.Utilities.Logging.LOG_TYPE.ERROR Then lblErrorHeader.Text = "ERROR"
         ' Stop any closing animation so the two timers don't resize the panel against each other.
         If tmrErrorClosing.Enabled Then tmrErrorClosing.Enabled = False
         ' An empty message keeps the existing text, so the toolbar button can reopen it.
         If Not String.IsNullOrEmpty(sMsg) Then rtbErrorMessage.Text = sMsg
-        If Not String.IsNullOrEmpty(rtbErrorMessage.Text) AndAlso logType = Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR Then
+        If Not String.IsNullOrEmpty(rtbErrorMessage.Text) AndAlso logType = Ralvaria.Utilities.Logging.LOG_TYPE.ERROR Then
             tsbtnShowError.Visible = True
             pnlErrorMessage.BringToFront()
             pnlErrorMessage.Visible = True

@@ -721,7 +721,7 @@ Public Class frmManualEnterExit
             Dim sCurrentZone As String = ""
             ' A zone_outside of 0 means the person is inside the named zone. Any other value,
             ' including null read as -1, shows "Outside".
-            If NullToInt(dr("current_zone_outside"), -1) = 0 Then
+            If NullToInteger(dr("current_zone_outside"), -1) = 0 Then
                 sCurrentZone = NullToString(dr("current_zone"), "")
             Else
                 sCurrentZone = "Outside"
@@ -843,7 +843,7 @@ Public Class frmManualEnterExit
                     lvItem.SubItems.Add(Mid("Company: " + NullToString(drUsers(i).Item("company"), ""), 1, 30))
 
                     ' The zone line is added only when the person is inside a named zone.
-                    If NullToInt(drUsers(i).Item("current_zone_outside"), -1) = 0 Then
+                    If NullToInteger(drUsers(i).Item("current_zone_outside"), -1) = 0 Then
                         lvItem.SubItems.Add(Mid("Current Zone: " + NullToString(drUsers(i).Item("current_zone"), ""), 1, 30))
                     End If
 

@@ -8,7 +8,7 @@ Public Class frmMessageSearchFilter
     Private Sub frmMessageSearchFilter_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ApplyRTL()
 
-        modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.NOT_SET)
+        modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
         ' The lists are filled before ReadInParameters, because restoring a selection only finds
         ' IDs that are already loaded.
         modDatabase.FillComboBoxFromDB(lstUserIDs, "select id," & modDatabase.GetSQLForFullName() & " as name from users", modDatabase.g_sConn, "id", "name", "DO_NOT_INCLUDE", "DO_NOT_INCLUDE", "", False, True, False, "") 'Dont want doubles
@@ -50,9 +50,9 @@ Public Class frmMessageSearchFilter
             lst.Visible = False
             lst.BeginUpdate()
             lst.Items.Clear()
-            Dim listItem As ListItemWithID = Nothing
+            Dim listItem As ItemWithID = Nothing
             For Each row As DataRow In dt.Rows
-                listItem = New ListItemWithID(row(1).ToString, row(0).ToString)
+                listItem = New ItemWithID(row(1).ToString, row(0).ToString)
                 lst.Items.Add(listItem)
             Next
             lst.EndUpdate()
@@ -146,7 +146,7 @@ Public Class frmMessageSearchFilter
 
         If lst.SelectedItems.Count > 0 Then
             Dim sValues As String = ""
-            For Each item As ListItemWithID In lst.SelectedItems
+            For Each item As ItemWithID In lst.SelectedItems
                 sValues &= "," & item.ID
             Next
             ' This is only reached with at least one selection, so there is always a leading comma

@@ -64,8 +64,8 @@ Public Class frmMusters : Implements ISubReaderProfileSettings
             iFoundMusterSite = modGeneral.NullToInteger(profileObj.mustering_group_id, -1)
 
             Me.chkAllowFinishingMuster.Checked = modGeneral.NullToBoolean(profileObj.allow_finishing_muster)
-            Me.chkMusterRemainInZone.Checked = modGeneral.NullToBool(profileObj.muster_remain_in_zone, False)
-            Me.chkEnableMissingSearch.Checked = modGeneral.NullToBool(profileObj.muster_enable_missing_search, False)
+            Me.chkMusterRemainInZone.Checked = modGeneral.NullToBoolean(profileObj.muster_remain_in_zone, False)
+            Me.chkEnableMissingSearch.Checked = modGeneral.NullToBoolean(profileObj.muster_enable_missing_search, False)
             Me.txtMusterCustomListSQL.Text = modGeneral.NullToString(profileObj.muster_custom_list_sql, "")
             Me.txtMusterCustomDetailSQL.Text = modGeneral.NullToString(profileObj.muster_custom_display_sql, "")
             Me.txtMusterCustomListAlignment.Text = modGeneral.NullToString(profileObj.muster_custom_list_alignment, "")

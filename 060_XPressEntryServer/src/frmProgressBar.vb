@@ -153,7 +153,7 @@ Public Class frmProgressBar
         Else
             If e.Error IsNot Nothing Then
                 lblTitle.Text = Me.GetLocalizedResource("frmProgressBar_188_Error")
-                AddToAppSpecificDatabaseLog(e.Error.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVER)
+                AddToAppSpecificDatabaseLog(e.Error.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
             Else
                 lblTitle.Text = Me.GetLocalizedResource("frmProgressBar_193_Success")
             End If

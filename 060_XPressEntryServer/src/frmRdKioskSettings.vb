@@ -63,8 +63,8 @@ Public Class frmRdKioskSettings
         ' The items are rebuilt on each load so that loading several profiles does not duplicate
         ' them.
         cboRPRFIDEvaluationMethod.Items.Clear()
-        cboRPRFIDEvaluationMethod.Items.Add(New Ralvaria.Forms.ItemWithID("Center of Mass", CStr(reProfileData.emEvaluationMethod.emCenterOfMass)))
-        cboRPRFIDEvaluationMethod.Items.Add(New Ralvaria.Forms.ItemWithID("Smoothing", CStr(reProfileData.emEvaluationMethod.emSmoothing)))
+        cboRPRFIDEvaluationMethod.Items.Add(New Ralvaria.Forms.ItemWithID("Center of Mass", CStr(ReaderProfileData.emEvaluationMethod.emCenterOfMass)))
+        cboRPRFIDEvaluationMethod.Items.Add(New Ralvaria.Forms.ItemWithID("Smoothing", CStr(ReaderProfileData.emEvaluationMethod.emSmoothing)))
         ' lookup the entry in the profile
         Dim iVal As Integer = profileObj.trend_evaluation_method
         ' Items are matched by ID, not by position; if no ID matches, nothing is selected after

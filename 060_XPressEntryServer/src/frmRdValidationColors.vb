@@ -219,7 +219,7 @@ Public Class frmRdValidationColors
             Next
 
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error building Invalid Color String:" & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+            AddToAppSpecificDatabaseLog("Error building Invalid Color String:" & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
         End Try
 
         Return invalidColorString

@@ -4,7 +4,7 @@ Imports System.ComponentModel
 Imports System.Text.RegularExpressions
 Imports Ralvaria.DatabaseSync
 Imports Newtonsoft.Json
-Imports modXPEFormHelpers = XPressEntry.modXPEFormHelpers
+Imports modXPEFormHelpers = XPressEntryServer.modXPEFormHelpers
 
 ''' <summary>
 ''' Reader-profile page that edits the validation tokens, anti-passback, random challenge and user
@@ -426,7 +426,7 @@ Public Class frmRdrValidations
         Dim udfObjs As New List(Of UDFData)
 
         Try
-            dbConn = modDatabase.NewDBConnection(modDatabase.g_sConn, DB_TYPES.fromDBConnection)
+            dbConn = modDatabase.NewDBConnection(modDatabase.g_sConn, DB_TYPES.UNSPECIFIED)
             dbConn.Open()
 
             dt = modDatabase.GetDataTableBySQL("SELECT * FROM udfs WHERE deleted_at IS NULL", dbConn, Nothing, "")

@@ -116,7 +116,7 @@ Public Class frmSelectFromRecentDBs
                 drSource.Item("db_type_val") = CInt(dbType)
                 drSource.Item("db_type") = dbType.ToString()
                 drSource.Item("connection_string") = sConnString
-                If (dbType = DB_TYPES.SQLLITE) Then
+                If (dbType = DB_TYPES.SQLITE) Then
                     sConnString = sConnString.Replace(";", "")
                     sConnString = sConnString.Replace("Data Source=", "")
                     Dim iPos As Integer = InStrRev(sConnString, "\")

@@ -508,7 +508,7 @@ done2:
             Try
                 g_cXPEAPIServiceClient.DumpHTTPServiceCache(cboDebugHTTPCacheTable.Text)
             Catch ex As Exception
-                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Dumping HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.Logger)
+                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Dumping HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
             End Try
         Else
             MsgBox("API Not Connected")
@@ -520,7 +520,7 @@ done2:
             Try
                 g_cXPEAPIServiceClient.ClearHTTPServiceCache()
             Catch ex As Exception
-                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Clearing HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.Logger)
+                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Clearing HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
             End Try
         Else
             MsgBox("API Not Connected")
@@ -536,7 +536,7 @@ done2:
                 End If
                 g_cXPEAPIServiceClient.SetDebugHTTPCacheForTable(sTableName, 1, chkEnableServerVersionCache.Enabled)
             Catch ex As Exception
-                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Clearing HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.Logger)
+                Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Clearing HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
             End Try
         Else
             MsgBox("API Not Connected")

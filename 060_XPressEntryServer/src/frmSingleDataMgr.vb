@@ -595,12 +595,12 @@ Public Class frmSingleDataMgr
     ''' </summary>
     Public Shared Sub PrintTableOperationResults(iCnt As Integer, thisGUID As Guid, sTable As String, sExtraInfo As String)
         If iCnt < 0 Then
-            AddToAppSpecificDatabaseLog("Error Deleting: " & sTable & " : " & sExtraInfo, LOG_TYPE.Error, LOG_SOURCE.Utility)
+            AddToAppSpecificDatabaseLog("Error Deleting: " & sTable & " : " & sExtraInfo, LOG_TYPE.Error, LOG_SOURCE.SYSTEM)
             DataManagerLoggedEventFromService(thisGUID, "Error Deleting: " & sTable & " : " & sExtraInfo, LOG_TYPE.Error)
         Else
             Dim sClearMsg As String = sTable.ToUpper & " " & iCnt & " records CLEARED"
-            AddToAppSpecificDatabaseLog(sClearMsg, LOG_TYPE.Utility, LOG_SOURCE.Utility)
-            DataManagerLoggedEventFromService(thisGUID, sClearMsg, LOG_TYPE.Utility)
+            AddToAppSpecificDatabaseLog(sClearMsg, LOG_TYPE.ACTIONS, LOG_SOURCE.SYSTEM)
+            DataManagerLoggedEventFromService(thisGUID, sClearMsg, LOG_TYPE.ACTIONS)
         End If
 
 
@@ -693,9 +693,9 @@ Public Class frmSingleDataMgr
                         txtDataManagerLiveLog.SelectionColor = Color.Red
                     ElseIf lvl = LOG_TYPE.Warning Then
                         txtDataManagerLiveLog.SelectionColor = Color.Orange
-                    ElseIf lvl = LOG_TYPE.DebugDriver Then
+                    ElseIf lvl = LOG_TYPE.VERBOSE Then
                         txtDataManagerLiveLog.SelectionColor = Color.DarkGreen
-                    ElseIf lvl = LOG_TYPE.DebugCommon Then
+                    ElseIf lvl = LOG_TYPE.DEBUG Then
                         txtDataManagerLiveLog.SelectionColor = Color.DarkBlue
                     Else
                         txtDataManagerLiveLog.SelectionColor = Color.Black

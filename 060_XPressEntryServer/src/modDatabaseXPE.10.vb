@@ -268,8 +268,8 @@ Partial Module modDatabaseXPE
             htDMMapping("dm_activity_sync_frequency") = NullToString(LoadSetting("data_manager_activity_update_frequency", ""), "").Trim
             ' The defaults are watch tables True, synchronous syncs allowed, and default role -1.
             ' They are stored as typed values in the serialized mapping.
-            htDMMapping("dm_watch_tables") = NullToBool(LoadSetting("data_manager_watch_tables", True), True)
-            htDMMapping("dm_no_synchronous_syncs") = NullToBool(LoadSetting("no_synchronous_syncs", False), False)
+            htDMMapping("dm_watch_tables") = NullToBoolean(LoadSetting("data_manager_watch_tables", True), True)
+            htDMMapping("dm_no_synchronous_syncs") = NullToBoolean(LoadSetting("no_synchronous_syncs", False), False)
             htDMMapping("dm_default_role") = NullToInteger(LoadSetting("dm_default_role", -1), -1)
             SetOldDataManagerSetting(htDMMapping, conn, trans, sErr)
         End If

@@ -178,7 +178,7 @@ Partial Module modDatabaseXPE
         dt = GetDataTableBySQL(sSQL, conn, trans, sErr)
         If dt IsNot Nothing Then
             If Not dt.Columns.Contains("deleted_at") Then
-                If g_iConnType = DB_TYPES.DB_SQL_SERVER Then
+                If g_iConnType = DB_TYPES.SQLSERVER Then
                     sSQL = "ALTER TABLE " & sTableName & " ADD deleted_at DATETIME2 "
                 Else
                     sSQL = "ALTER TABLE " & sTableName & " ADD deleted_at TICKS"
@@ -324,31 +324,31 @@ Partial Module modDatabaseXPE
         sSQL = "DROP TABLE certificates"
         iRowsAffected = ExecuteNonQuery(sSQL, sErr, conn, trans)
         If iRowsAffected < 0 Then
-            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates : " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_SOURCE_XPE)
+            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates : " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
 
         sSQL = "DROP TABLE certificates_groups"
         iRowsAffected = ExecuteNonQuery(sSQL, sErr, conn, trans)
         If iRowsAffected < 0 Then
-            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates_groups : " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_SOURCE_XPE)
+            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates_groups : " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
 
         sSQL = "DROP TABLE certificates_users"
         iRowsAffected = ExecuteNonQuery(sSQL, sErr, conn, trans)
         If iRowsAffected < 0 Then
-            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates_users : " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_SOURCE_XPE)
+            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificates_users : " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
 
         sSQL = "DROP TABLE certificate_info_1"
         iRowsAffected = ExecuteNonQuery(sSQL, sErr, conn, trans)
         If iRowsAffected < 0 Then
-            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificate_info_1 : " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_SOURCE_XPE)
+            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificate_info_1 : " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
 
         sSQL = "DROP TABLE certificate_info_2"
         iRowsAffected = ExecuteNonQuery(sSQL, sErr, conn, trans)
         If iRowsAffected < 0 Then
-            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificate_info_2 : " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.LOG_SOURCE_XPE)
+            DatabaseLogger.AddToDatabaseLog("Error during migration 289 dropping certificate_info_2 : " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
         Return True
     End Function

@@ -538,10 +538,10 @@ Partial Module modDatabaseXPE
 
                     ' On SQL Server the bytes go into the statement text as hex literals. The
                     ' prepared cmd is used only for the SQLite types.
-                    If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQL_Server Then
+                    If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
                         Dim sSqlUpdate As String = "UPDATE pictures SET thumbnail=0x" & modByteFunctions.BytesToHexString(thumbnail).ToString & ", tiny=0x" & modByteFunctions.BytesToHexString(tiny).ToString & ", picture_size=" & picture.Length & " WHERE pictures.id=" & dr.Item("picture_id")
                         bUpdated = modDatabase.ExecuteNonQuery(sSqlUpdate, sMsg, conn, trans) <> 0
-                    ElseIf modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Or modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE_Lite Then
+                    ElseIf modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Or modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Then
                         ' These indexes follow the Add order above: 0 is size, 1 thumbnail, 2
                         ' tiny, 3 id.
                         cmd.Parameters(0).Value = picture.Length

@@ -23,7 +23,7 @@ Partial Module modDatabaseXPE
             Dim oLogin As DataRow = dt.Rows(0)
             Dim ntid As String = NullToString(oLogin("ntid"), "")
             Dim sid As String = NullToString(oLogin("sid"), "")
-            Dim eEncmethod As eXPEEncryptionMethod = NullToInt(oLogin("encryption_method"), -1)
+            Dim eEncmethod As eXPEEncryptionMethod = NullToInteger(oLogin("encryption_method"), -1)
             If VerifyPass(sPassword, dt.Rows(0)("salt").ToString(), CStr(dt.Rows(0)("password")), eEncmethod) Then
                 If g_Settings IsNot Nothing Then
                     Return New LoggedInUserRoleData(oLogin, g_Settings.PasswordExpirationDays)

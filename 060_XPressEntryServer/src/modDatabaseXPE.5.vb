@@ -168,7 +168,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_picture AFTER UPDATE of picture ON external_users " &
                           " BEGIN " &
@@ -178,7 +178,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_company AFTER UPDATE of company_name ON external_users " &
@@ -188,7 +188,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_role AFTER UPDATE of user_type ON external_users " &
                           " BEGIN " &
@@ -196,7 +196,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_user_names AFTER UPDATE of first_name,last_name ON external_users " &
                           " BEGIN " &
@@ -204,7 +204,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_badge AFTER UPDATE of raw_card_scan,watch_list ON external_users " &
@@ -218,7 +218,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
 
             ' Pictures are hard-deleted, while badges and users are only soft-deleted through
@@ -231,7 +231,7 @@ Partial Module modDatabaseXPE
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
         End If
     End Sub
@@ -307,7 +307,7 @@ Partial Module modDatabaseXPE
                 " END;"
             res = ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then
-                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
             End If
 
         End If

@@ -13,7 +13,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration12(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 12", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             ' If the reader_profiles table is missing, the step returns False with nothing
             ' converted.
@@ -113,7 +113,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration13(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 13", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             ' If the pictures table is missing, the step returns False and sizes are not filled
             ' in.
@@ -143,7 +143,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration16(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 16", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             If GetTableSchema("readers", conn) = "" Then Return False
 
@@ -170,7 +170,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration17(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 17", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             If GetTableSchema("badge_activities", conn) = "" Then Return False
             CreateTableIfNecessary("badge_activities", sErr, conn, Nothing, Nothing, Nothing)
@@ -194,7 +194,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration18(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 18", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             If GetTableSchema("badge_activities", conn) = "" Then Return False
             CreateTableIfNecessary("badge_activities", sErr, conn, Nothing, Nothing, Nothing)
@@ -220,7 +220,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration20(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String)
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 20", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             If GetTableSchema("badge_activities", conn) = "" Then Return False
             CreateTableIfNecessary("badge_activities", sErr, conn, Nothing, Nothing, Nothing)
@@ -243,7 +243,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration23(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String)
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 23", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             If GetTableSchema("readers", conn) = "" Then Return False
             CreateTableIfNecessary("readers", sErr, conn, Nothing, Nothing, Nothing)
@@ -267,7 +267,7 @@ Partial Module modDatabaseXPE
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 27", True)
         Try
             ' Add picture_import_params to startup_import_tables
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
             CreateTableIfNecessary("startup_import_tables", sErr, conn, trans, Nothing, Nothing)
@@ -297,7 +297,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration28(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String)
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 28", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
 
@@ -322,7 +322,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration32(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String)
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 32", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
             CreateTableIfNecessary("readers", sErr, conn, trans, Nothing, Nothing)
@@ -346,7 +346,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration35(ByVal conn As DbConnection, trans As DbTransaction, ByRef sErr As String)
         SplashAndLogStatus($"{modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration")} 35", True)
         Try
-            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNKNOWN)
+            conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
             CreateTableIfNecessary("readers", sErr, conn, trans, Nothing, Nothing)

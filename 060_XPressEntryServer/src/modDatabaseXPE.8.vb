@@ -18,7 +18,7 @@ Partial Module modDatabaseXPE
         Try
             ' The conn and trans arguments are not used; each run opens its own connection and
             ' transaction on g_sConn.
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
 
@@ -58,7 +58,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration40(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 40", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
 
@@ -135,7 +135,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration41(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 41", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             trans = conn.BeginTransaction()
 
@@ -188,13 +188,13 @@ Partial Module modDatabaseXPE
                     Select Case i
                         Case 1
                             ' Every field found is given the TEXT type, whatever its values hold.
-                            g_Settings.NCUDF1 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TEXT)
+                            g_Settings.NCUDF1 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TextBox)
                         Case 2
-                            g_Settings.NCUDF2 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TEXT)
+                            g_Settings.NCUDF2 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TextBox)
                         Case 3
-                            g_Settings.NCUDF3 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TEXT)
+                            g_Settings.NCUDF3 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TextBox)
                         Case 4
-                            g_Settings.NCUDF4 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TEXT)
+                            g_Settings.NCUDF4 = New UDFWithType(CStr(rows(0)("udf")), UDFWithType.UDF_TYPES.TextBox)
                     End Select
                 End If
             Next
@@ -315,7 +315,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration68(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 68", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
 
             If GetTableSchema("readers", conn) = "" Then
@@ -356,7 +356,7 @@ Partial Module modDatabaseXPE
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 78", True)
         Try
 
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
 
             Dim sql As String = ""
@@ -407,7 +407,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration83(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 83", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
 
             If GetTableSchema("users", conn) = "" Then
@@ -449,7 +449,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration84ActivityAttachments(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 84", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
 
             ' Once attachments has been dropped, later runs stop here.
@@ -497,7 +497,7 @@ Partial Module modDatabaseXPE
     Private Function RunMigration85ReadersAntennaPort(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         SplashAndLogStatus(modXPEFormHelpers.GetLocalizedResource("modDatabaseXPE_2150_Running_Migration") & " 85", True)
         Try
-            conn = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
 
             ' Fix existing non boolean values 

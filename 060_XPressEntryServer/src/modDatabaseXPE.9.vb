@@ -91,7 +91,7 @@ Partial Module modDatabaseXPE
                         arrValues.Add(iSeconds)
 
                         arrFields.Add("updated_at")
-                        arrValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
+                        arrValues.Add(Ralvaria.DatabaseSync.cDb.UtcNowForDBInsert())
 
                         UpdateRecord(arrFields, arrValues, "rfid_readers", g_sConn, "WHERE id = " & NullToInteger(row("id"), -1), iRowsModified, conn, trans, sErr)
                         iRecordsModified += iRowsModified
@@ -204,17 +204,17 @@ Partial Module modDatabaseXPE
             If dt.Rows.Count > 0 Then
                 For Each row As DataRow In dt.Rows
                     If NullToString(row("name"), "") = "nc_udf1" Then
-                        g_Settings.NCUDF1 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF1 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     ElseIf NullToString(row("name"), "") = "nc_udf2" Then
-                        g_Settings.NCUDF2 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF2 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     ElseIf NullToString(row("name"), "") = "nc_udf3" Then
-                        g_Settings.NCUDF3 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF3 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     ElseIf NullToString(row("name"), "") = "nc_udf4" Then
-                        g_Settings.NCUDF4 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF4 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     ElseIf NullToString(row("name"), "") = "nc_udf5" Then
-                        g_Settings.NCUDF5 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF5 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     ElseIf NullToString(row("name"), "") = "nc_udf6" Then
-                        g_Settings.NCUDF6 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.text)
+                        g_Settings.NCUDF6 = New UDFWithType(NullToString(row("value"), "").Trim(), UDFWithType.UDF_TYPES.TextBox)
                     End If
                 Next
             End If
@@ -225,10 +225,10 @@ Partial Module modDatabaseXPE
         End If
 
         'reset these back to empty
-        g_Settings.NCUDF7 = New UDFWithType("", UDFWithType.UDF_TYPES.text)
-        g_Settings.NCUDF8 = New UDFWithType("", UDFWithType.UDF_TYPES.text)
-        g_Settings.NCUDF9 = New UDFWithType("", UDFWithType.UDF_TYPES.text)
-        g_Settings.NCUDF10 = New UDFWithType("", UDFWithType.UDF_TYPES.text)
+        g_Settings.NCUDF7 = New UDFWithType("", UDFWithType.UDF_TYPES.TextBox)
+        g_Settings.NCUDF8 = New UDFWithType("", UDFWithType.UDF_TYPES.TextBox)
+        g_Settings.NCUDF9 = New UDFWithType("", UDFWithType.UDF_TYPES.TextBox)
+        g_Settings.NCUDF10 = New UDFWithType("", UDFWithType.UDF_TYPES.TextBox)
 
         Return bRes
     End Function
@@ -335,7 +335,7 @@ Partial Module modDatabaseXPE
 
         If Not bRes Then
             ' Failures are logged as warnings, with sErr as the message.
-            DatabaseLogger.AddToDatabaseLog(sErr, Logging.LOG_TYPE.warning, Logging.LOG_SOURCE.database)
+            DatabaseLogger.AddToDatabaseLog(sErr, Logging.LOG_TYPE.warning, Logging.LOG_SOURCE.SYSTEM)
         End If
 
         Return bRes

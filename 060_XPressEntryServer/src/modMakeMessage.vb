@@ -22,8 +22,8 @@ Public Module modMakeMessage
         Dim sErr As String = ""
         ' For a non-SQLite connection type, an in-memory SQLite database is opened and given the
         ' tables below. A creation failure returns "".
-        If g_iConnType <> DB_TYPES.DB_SQLITE Then
-            Dim conn As Object = NewDBConnection("Data Source=:memory:", DB_TYPES.DB_SQLITE)
+        If g_iConnType <> DB_TYPES.SQLITE Then
+            Dim conn As Object = NewDBConnection("Data Source=:memory:", DB_TYPES.SQLITE)
             conn.open()
             Dim bSuccess As Boolean = CreateSQLiteTables(conn, sErr)
             If Not bSuccess Then

@@ -32,9 +32,9 @@ Public Module modServiceInterface
 
         If ht.Item("SelectedAppCulture") Is Nothing Then ht.Item("SelectedAppCulture") = "en-US"
         If ht.Item("ConnectionString") Is Nothing Then ht.Item("ConnectionString") = ""
-        If ht.Item("ConnectionType") Is Nothing Then ht.Item("ConnectionType") = DB_TYPES.NULL
+        If ht.Item("ConnectionType") Is Nothing Then ht.Item("ConnectionType") = DB_TYPES.UNSPECIFIED
         ' An empty ConnectionType string is treated the same as a missing one.
-        If String.IsNullOrEmpty(ht.Item("ConnectionType")) Then ht.Item("ConnectionType") = DB_TYPES.NULL
+        If String.IsNullOrEmpty(ht.Item("ConnectionType")) Then ht.Item("ConnectionType") = DB_TYPES.UNSPECIFIED
         If ht.Item("SelectedAppCulture") IsNot Nothing Then
             My.Settings.SelectedAppCulture = ht.Item("SelectedAppCulture")
         End If
@@ -52,7 +52,7 @@ Public Module modServiceInterface
         'try the global DB location first
         Dim bRet As Boolean = False
         Dim sConn As String = ""
-        Dim iDBType As DB_TYPES = DB_TYPES.NULL
+        Dim iDBType As DB_TYPES = DB_TYPES.UNSPECIFIED
         Dim ht = LoadGlobalINIValuesIntoHT(sErr, WORKSTATION_SECTION)
 
         If ht Is Nothing Then
@@ -66,7 +66,7 @@ Public Module modServiceInterface
             ' sErr.
             iDBType = ht.Item(INI_CONN_TYPE)
             sConn = ht.Item(INI_CONN_STRING)
-            If Not String.IsNullOrEmpty(sConn) AndAlso iDBType <> DB_TYPES.NULL Then
+            If Not String.IsNullOrEmpty(sConn) AndAlso iDBType <> DB_TYPES.UNSPECIFIED Then
                 modDatabase.SetGlobalConnString(sConn, iDBType)
                 bRet = True
             End If

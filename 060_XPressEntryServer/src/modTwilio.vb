@@ -60,7 +60,7 @@ Public Module modTwilio
                 Dim sPhoneCell As String = NullToString(drUser("telephone_cell"), "")
                 Dim userId As Integer = NullToInteger(drUser("user_id"), -1)
                 If SendTextMessage(sPhoneCell, g_Settings.NotifyCancelBody, g_Settings.TwilioPhoneNumber, twil, sErr) = False Then
-                    AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ALERT, Logging.LOG_SOURCE.B2BRALVARIA)
+                    AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                 Else
                     modAlerts.AddNewAlert("SMS Sent", "Successfully sent cancel text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.BADGE_SYSTEM, True, userId)
                 End If
@@ -127,7 +127,7 @@ Public Module modTwilio
                 ' Skipped users get neither a log entry nor an alert, but they still count toward
                 ' progress.
                 If Not contains AndAlso SendTextMessage(sPhoneCell, g_Settings.NotifyMusterBody, g_Settings.TwilioPhoneNumber, twil, sErr) = False Then
-                    AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ALERT, Logging.LOG_SOURCE.B2BRALVARIA)
+                    AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                 ElseIf Not contains Then
                     modAlerts.AddNewAlert("SMS Sent", "Successfully sent text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.MUSTER_START, True, userId)
                 End If

@@ -266,7 +266,7 @@ Module modXPEFormHelpers
 
     Public Sub ScheduleTimerError(sender As Object, e As Schedule.ExceptionEventArgs)
         ' Errors are logged with an "Import:" prefix.
-        modXpressEntry.AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), LOG_TYPE.MESSAGE_ERROR)
+        modXpressEntry.AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), LOG_TYPE.ERROR)
 
     End Sub
 
@@ -279,7 +279,7 @@ Module modXPEFormHelpers
                 Return g_cXPEAPIServiceClient.GetAllHandhelds(sErr)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             ' Service failures are both logged and shown through the global service state display,
             ' using state code 3 like the other wrappers in this module.
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
@@ -296,7 +296,7 @@ Module modXPEFormHelpers
                 Return g_cXPEAPIServiceClient.RFID_GetReaderState(iReaderID, sIPAddress)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -309,7 +309,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.RFID_NotifyReadersRemoval(iReaderID)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
     End Sub
@@ -320,7 +320,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.RFID_NotifyReadersDisconnect(iReaderID)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
     End Sub
@@ -331,7 +331,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.RFID_NotifyReadersToUpdatePersonel(lsBadgeNo, lsBadgesToDelete)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -348,7 +348,7 @@ Module modXPEFormHelpers
             End If
 
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -365,7 +365,7 @@ Module modXPEFormHelpers
             End If
 
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -383,7 +383,7 @@ Module modXPEFormHelpers
             End If
 
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
     End Sub
@@ -396,7 +396,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.RFID_UpdateOrCreateReaderThreadsFromDatabase(iReaderID)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -405,10 +405,10 @@ Module modXPEFormHelpers
 
         Try
             If g_cXPEAPIServiceClient IsNot Nothing Then
-                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.sendactivities)
+                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.XPEActivitySync)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -420,7 +420,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.DataManagerRestartAll()
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -433,7 +433,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.DataManagerSettingsUpdated(DMGuid, htSettings)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -441,10 +441,10 @@ Module modXPEFormHelpers
     Public Sub XPE_DataManagerActivitySync(DMGuid As Guid)
         Try
             If g_cXPEAPIServiceClient IsNot Nothing Then
-                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.activity)
+                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.DMActivitySync)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -452,10 +452,10 @@ Module modXPEFormHelpers
     Public Sub XPE_DataManagerOccupancySync(DMGuid As Guid)
         Try
             If g_cXPEAPIServiceClient IsNot Nothing Then
-                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.occupancy)
+                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.OccupancySync)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -463,10 +463,10 @@ Module modXPEFormHelpers
     Public Sub XPE_DataManagerPartialSync(DMGuid As Guid)
         Try
             If g_cXPEAPIServiceClient IsNot Nothing Then
-                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.partial)
+                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.PartialDataSync)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -474,10 +474,10 @@ Module modXPEFormHelpers
     Public Sub XPE_DataManagerFullSync(DMGuid As Guid)
         Try
             If g_cXPEAPIServiceClient IsNot Nothing Then
-                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.full)
+                g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.FullSync)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -488,7 +488,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.DataManagerRunSync(DMGuid, modXPEModelDataTypes.SyncType.custom)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try
     End Sub
@@ -518,7 +518,7 @@ Module modXPEFormHelpers
                 XPE_MusterUser = g_cXPEAPIServiceClient.MusterUser(iMusterSiteID, iStartZoneID, iMusterZoneID, dtTime, iUserID, sUsername, iBadgeID, sBadgeNo, iReaderID, sErr)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
             Return False
         End Try
@@ -534,14 +534,14 @@ Module modXPEFormHelpers
             ' The hash is serialized before sending so the service gets the current values; a
             ' serialization failure is logged and the settings are still sent.
             If Not settings.SerializeHash(sDeserializeError) Then
-                modXpressEntry.AddToAppSpecificDatabaseLog(sDeserializeError, LOG_TYPE.MESSAGE_ERROR)
+                modXpressEntry.AddToAppSpecificDatabaseLog(sDeserializeError, LOG_TYPE.ERROR)
             End If
 
             If g_cXPEAPIServiceClient IsNot Nothing Then
                 g_cXPEAPIServiceClient.XPESettingsUpdated(settings)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -555,7 +555,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.ServerActivityData(lActivityData)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
     End Sub
@@ -572,7 +572,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.XPEUDFsUpdated(lUDFs)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -586,7 +586,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.UpdateCachedVersionsResponse()
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -598,7 +598,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.RunStartupImportIfRequired()
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -610,7 +610,7 @@ Module modXPEFormHelpers
                 g_cXPEAPIServiceClient.UserLastZoneHasChanged(lst)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
     End Sub
@@ -622,7 +622,7 @@ Module modXPEFormHelpers
                 Return g_cXPEAPIServiceClient.ExitUser(iUserID, iReaderID, sReason, sErr)
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -641,7 +641,7 @@ Module modXPEFormHelpers
 
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
 
@@ -663,7 +663,7 @@ Module modXPEFormHelpers
         Catch ex As Exception
             ' The exception message is also returned to the caller through sErr.
             sErr = ex.Message
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
 
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
         End Try
@@ -681,7 +681,7 @@ Module modXPEFormHelpers
             End If
             Return Nothing
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
 
             DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
             Return Nothing
@@ -722,7 +722,7 @@ Module modXPEFormHelpers
             End If
         Catch ex As Exception
             ' Failures here go only to the database log and never to the service status display.
-            DatabaseLogger.AddToDatabaseLog("Error in XPE_RaiseRecordChanged: " & GetExceptionText(ex, 25), LOG_TYPE.MESSAGE_ERROR)
+            DatabaseLogger.AddToDatabaseLog("Error in XPE_RaiseRecordChanged: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
@@ -754,7 +754,7 @@ Module modXPEFormHelpers
                 Return Await g_cXPEAPIServiceClient.CheckAndRenewLetsEncryptCertificate()
             End If
         Catch ex As Exception
-            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.MESSAGE_ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
 
             DisplayGlobalServiceState(3, "Error With Service: " & ex.Message)
         End Try

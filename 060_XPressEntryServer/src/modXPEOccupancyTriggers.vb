@@ -8,7 +8,7 @@ Public Module modXPEOccupancyTriggers
         Dim sQuery As String
 
         ' Run the trigger create scripts now instead of leaving to SyncWorker, so it happens sychronously with 'file open' and doesn't have to pass back the SQL scripts through
-        If cDb.GetDbConnTypeFromName(db.ConnectionType) = DB_TYPES.SQLCLIENT Then
+        If cDb.GetDbConnTypeFromName(db.ConnectionType) = DB_TYPES.SQLSERVER Then
             sQuery = "IF EXISTS (SELECT * FROM sys.triggers WHERE object_id = OBJECT_ID(N'[dbo].[update_users_on_badge_activities]'))" +
                     "DROP TRIGGER [dbo].[update_users_on_badge_activities]"
             db.ExecuteNonQuery(sQuery, sErr, conn, trans)
@@ -36,7 +36,7 @@ Public Module modXPEOccupancyTriggers
         Dim sQuery As String = ""
 
         ' Run the trigger create scripts now instead of leaving to SyncWorker, so it happens sychronously with 'file open' and doesn't have to pass back the SQL scripts through
-        If cDb.GetDbConnTypeFromName(db.ConnectionType) = DB_TYPES.SQLCLIENT Then
+        If cDb.GetDbConnTypeFromName(db.ConnectionType) = DB_TYPES.SQLSERVER Then
             ' Set-based over all inserted rows. A user's zone moves only when the activity is
             ' newer than the stored timestamp, so late-arriving activities cannot move a user
             ' backwards. Rows flagged ignore_occupancy_update refresh only the last-seen fields.
@@ -78,7 +78,7 @@ Public Module modXPEOccupancyTriggers
 END   "
 
             If db.ExecuteNonQuery(sQuery, sErr, conn, trans) < 0 Then
-                wld(sErr, LOG_TYPE.ERR_ERROR_LOG, LOG_SOURCE.ALL)
+                wld(sErr, LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
             End If
 
             ' IF UPDATE(col) is true whenever the column is in the SET list, even when unchanged,
@@ -121,7 +121,7 @@ END   "
   "END "
 
             If db.ExecuteNonQuery(sQuery, sErr, conn, trans) < 0 Then
-                wld(sErr, LOG_TYPE.ERR_ERROR_LOG, LOG_SOURCE.ALL)
+                wld(sErr, LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
                 Exit Sub
             End If
 
@@ -144,7 +144,7 @@ END   "
                 " END;"
 
             If db.ExecuteNonQuery(sQuery, sErr, conn, trans) < 0 Then
-                wld(sErr, LOG_TYPE.ERR_ERROR_LOG, LOG_SOURCE.ALL)
+                wld(sErr, LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
             End If
 
             ' This fires only when current_zone_id or deleted_at appears in the SET list; the
@@ -163,7 +163,7 @@ END   "
                     "END"
 
             If db.ExecuteNonQuery(sQuery, sErr, conn, trans) < 0 Then
-                wld(sErr, LOG_TYPE.ERR_ERROR_LOG, LOG_SOURCE.ALL)
+                wld(sErr, LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
             End If
 
         End If

@@ -447,7 +447,7 @@ Partial Public Module modXpressEntry
                     AddToAppSpecificDatabaseLog("Error getting badge printer settings for door: " & iDoorID, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
                     Exit Sub
                 Else
-                    AddToAppSpecificDatabaseLog("Printing to " & NullToString(printerinfoDataRows.Rows(0)!name, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+                    AddToAppSpecificDatabaseLog("Printing to " & NullToString(printerinfoDataRows.Rows(0)!name, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
                 End If
 
                 sSerializedPrinterinfo = NullToString(printerinfoDataRows.Rows(0)!serialized_printerinfo, "")
@@ -534,7 +534,7 @@ Partial Public Module modXpressEntry
                             oBadgePrinter = New XPEBadgePrinter(g_sConn, cDb.GetDbConnNameType(g_iConnType), AddressOf AddToAppSpecificDatabaseLog, sBadgeLayout, printerSettings)
                         End If
 
-                        AddToAppSpecificDatabaseLog("Exiting XPEBadgePrinter Found for " & printerSettings.PrinterSettings.PrinterName, Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+                        AddToAppSpecificDatabaseLog("Exiting XPEBadgePrinter Found for " & printerSettings.PrinterSettings.PrinterName, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
                         Exit For
                     End If
                 Next
@@ -542,7 +542,7 @@ Partial Public Module modXpressEntry
                 If oBadgePrinter Is Nothing Then
                     oBadgePrinter = New XPEBadgePrinter(g_sConn, cDb.GetDbConnNameType(g_iConnType), AddressOf AddToAppSpecificDatabaseLog, sBadgeLayout, printerSettings)
                     lstBadgePrinters.Add(oBadgePrinter)
-                    AddToAppSpecificDatabaseLog("New XPEBadgePrinter Added for " & printerSettings.PrinterSettings.PrinterName, Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+                    AddToAppSpecificDatabaseLog("New XPEBadgePrinter Added for " & printerSettings.PrinterSettings.PrinterName, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
                 End If
 
                 oBadgePrinter.RunPrint(sSqlForPrinting)
@@ -563,7 +563,7 @@ Partial Public Module modXpressEntry
         ' On MS SQL, the start and end dates are formatted with CONVERT styles 106 and 108 as "dd
         ' mon yyyy hh:mi:ss". Other databases return the raw date columns and use || and IFNULL in
         ' place of + and ISNULL. The host name is an empty string when the user has no host.
-        If g_iConnType = modDatabase.DB_TYPES.MS_SQL Then
+        If g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             'ms sql version
             sColumns = "u.id, u.first_name, u.last_name, u.mi, u.employee_no, u.email, u.telephone, u.telephone_cell, u.address_line_1, u.address_line_2, u.address_city, u.state, u.address_zip, u.address_country, u.title, (CONVERT(VARCHAR(11), u.start_date, 106) + ' ' + CONVERT(VARCHAR(10), u.start_date, 108)) as start_date, " &
 " (CONVERT(VARCHAR(11), u.end_date, 106) + ' ' + CONVERT(VARCHAR(10), u.end_date, 108)) as end_date, " &
@@ -577,7 +577,7 @@ Partial Public Module modXpressEntry
 
         ' The column list ends in a space so that FROM joins onto it cleanly. One row is picked
         ' with TOP 1 on MS SQL and with LIMIT 1 elsewhere.
-        Return "SELECT " & IIf(g_iConnType = modDatabase.DB_TYPES.MS_SQL, "TOP 1 ", "") & sColumns & "FROM users u " _
+        Return "SELECT " & IIf(g_iConnType = modDatabase.DB_TYPES.SQLSERVER, "TOP 1 ", "") & sColumns & "FROM users u " _
             & "LEFT JOIN badges b On b.user_id = u.id " _
             & "LEFT JOIN badge_types bt On bt.id = b.badge_type_id " _
             & "LEFT JOIN companies c On c.id = u.company_id " _
@@ -585,7 +585,7 @@ Partial Public Module modXpressEntry
             & "LEFT JOIN pictures p On p.id = u.picture_id " _
             & "WHERE b.id = @badge_id " _
             & "And u.deleted_at Is NULL And b.deleted_at Is NULL " _
-            & IIf(g_iConnType <> modDatabase.DB_TYPES.MS_SQL, "LIMIT 1 ", "")
+            & IIf(g_iConnType <> modDatabase.DB_TYPES.SQLSERVER, "LIMIT 1 ", "")
 
     End Function
 

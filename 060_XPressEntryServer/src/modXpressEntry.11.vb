@@ -67,7 +67,7 @@ Partial Public Module modXpressEntry
             Dim sErr As String = ""
             Dim bSuccess As Boolean = False
 
-            AddToAppSpecificDatabaseLog("Starting Badge Printing Loop", Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+            AddToAppSpecificDatabaseLog("Starting Badge Printing Loop", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
             bRunning = True
             Threading.Thread.Sleep(300)
 
@@ -81,12 +81,12 @@ Partial Public Module modXpressEntry
                 bSuccess = m_dvBadgePrinting.Parse(m_sBadgeLayout, sErr, "XPressEntry")
 
                 If Not bSuccess Then
-                    AddToAppSpecificDatabaseLog("Error Parsing Badge Data: " & sErr, Logging.LOG_TYPE.LT_ERROR, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                    AddToAppSpecificDatabaseLog("Error Parsing Badge Data: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                     bRunning = False
                     Return
                 End If
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Error Initializing DrawingViewer: " & vbNewLine & GetExceptionText(ex, 25), Logging.LOG_TYPE.LT_ERROR, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                AddToAppSpecificDatabaseLog("Error Initializing DrawingViewer: " & vbNewLine & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                 bRunning = False
                 Return
             End Try
@@ -100,7 +100,7 @@ Partial Public Module modXpressEntry
                     ' empty query, a failed query or no rows ends the job after one attempt.
                     For iCnt As Integer = 0 To 2
                         Dim bError As Boolean = False
-                        AddToAppSpecificDatabaseLog(sPrintSettings.PrinterSettings.PrinterName & " Printing badge (Attempt " & iCnt & ") for Query: " & sBadgeQuery, Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                        AddToAppSpecificDatabaseLog(sPrintSettings.PrinterSettings.PrinterName & " Printing badge (Attempt " & iCnt & ") for Query: " & sBadgeQuery, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
                         If (Not String.IsNullOrEmpty(sBadgeQuery)) Then
                             Try
                                 Dim dtBadgeData As DataTable = GetDataTableBySQL(sBadgeQuery, Nothing, Nothing, sErr)
@@ -137,13 +137,13 @@ Partial Public Module modXpressEntry
                                             Throw New Exception("No Badge was sent to printer in time allotted.  Did we spit out a blank Badge?")
                                         End If
                                         bSuccess = True
-                                        AddToAppSpecificDatabaseLog("Ran through print.  Exiting loop.", Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                                        AddToAppSpecificDatabaseLog("Ran through print.  Exiting loop.", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
                                         Exit For
                                     Else
-                                        AddToAppSpecificDatabaseLog("No Rows Returned from Query: " & sBadgeQuery, Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                                        AddToAppSpecificDatabaseLog("No Rows Returned from Query: " & sBadgeQuery, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
                                     End If
                                 Else
-                                    AddToAppSpecificDatabaseLog("Query execution failed: " & sBadgeQuery, Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                                    AddToAppSpecificDatabaseLog("Query execution failed: " & sBadgeQuery, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
                                 End If
                             Catch ex As Exception
                                 'Possibly Network Connection failure...
@@ -152,12 +152,12 @@ Partial Public Module modXpressEntry
                                 If Not (ex.InnerException Is Nothing) Then
                                     sInnerError = sInnerError & vbNewLine & GetExceptionText(ex.InnerException, 14)
                                 End If
-                                AddToAppSpecificDatabaseLog("Error Retrieving Spitting out badge data. " & vbNewLine & m_sConnType & vbNewLine & "Query:" & sBadgeQuery & vbNewLine & "Error: " & sInnerError, Logging.LOG_TYPE.LT_ERROR, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                                AddToAppSpecificDatabaseLog("Error Retrieving Spitting out badge data. " & vbNewLine & m_sConnType & vbNewLine & "Query:" & sBadgeQuery & vbNewLine & "Error: " & sInnerError, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                             End Try
                         End If
                         If bError Then
                             If iCnt = 2 Then
-                                AddToAppSpecificDatabaseLog("We tried Printing and got errors 3 times", Logging.LOG_TYPE.LT_ERROR, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+                                AddToAppSpecificDatabaseLog("We tried Printing and got errors 3 times", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                             End If
                         Else
                             Exit For
@@ -194,7 +194,7 @@ Partial Public Module modXpressEntry
 
 
         Public Sub SetLayout()
-            AddToAppSpecificDatabaseLog("Setting Badge Layout", Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+            AddToAppSpecificDatabaseLog("Setting Badge Layout", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
         End Sub
 
         ''' <summary>
@@ -202,7 +202,7 @@ Partial Public Module modXpressEntry
         ''' </summary>
         Public Sub RunPrint(sBadgeQuery As String)
             lstPrintJobs.Add(sBadgeQuery)
-            AddToAppSpecificDatabaseLog("Running Print on DataRow", Logging.LOG_TYPE.LT_DEBUG, Logging.LOG_SOURCE.LS_BADGE_PRINT)
+            AddToAppSpecificDatabaseLog("Running Print on DataRow", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
         End Sub
 
     End Class
@@ -268,7 +268,7 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
             bStored = False
             sErr = "Error saving image to database: " & ex.Message
-            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), Logging.LOG_TYPE.LT_ERROR)
+            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         Finally
             ' This closes only a connection opened here; a caller's connection and transaction
             ' stay open.

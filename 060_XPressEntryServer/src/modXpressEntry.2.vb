@@ -179,21 +179,21 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("enable_biometric") & ",")
                 ' Null biometric indexes and sizes are written as -1 rather than as an empty
                 ' column.
-                sb.Append(NullToInt(dr("bio_match_to_index"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_engine_index"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_sensor_index"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_match_type_index"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_template_type_index"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_credential_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_match_to_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_engine_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_sensor_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_match_type_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_template_type_index"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_credential_index"), -1) & ",")
                 ' ToString turns DBNull into an empty string, so a missing key leaves an empty
                 ' column in place.
                 sb.Append(dr("bio_read_key").ToString & ",") 'Keep the commas directly after to handle if they're empty.
                 sb.Append(dr("bio_write_key").ToString & ",") 'Keep the commas directly after to handle if they're empty.
-                sb.Append(NullToInt(dr("bio_starting_page"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_application_id"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_number_of_pages"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_number_of_bytes"), -1) & ",")
-                sb.Append(NullToInt(dr("bio_match_quality"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_starting_page"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_application_id"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_number_of_pages"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_number_of_bytes"), -1) & ",")
+                sb.Append(NullToInteger(dr("bio_match_quality"), -1) & ",")
                 sb.Append(dr("bio_require_pin") & ",")
                 sb.Append(dr("bio_scramble_pin") & ",")
 

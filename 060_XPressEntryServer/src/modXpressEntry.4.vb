@@ -67,7 +67,7 @@ Partial Public Module modXpressEntry
         ' gets the next badge that will be most likely be one greater than the highest badge number eg 34->35 1234->1235
 
         ' gets the highest badge number in sqlite db wth any leading 0's removed ie:  012345, 00200600 eg 012345 --> 12345
-        If g_iConnType = DB_TYPES.MSSQL Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             oRows = GetDataRowsBySQL("SELECT CAST(badge_no AS INTEGER) as badge_no from badges where (ISNUMERIC(badge_no) = 1) AND badge_no Is Not NULL And deleted_at Is null order by CAST(badge_no AS INTEGER) DESC LIMIT 1", conn, trans, "", -1)
         Else
             ' Only use this for firebird, postgres, and maybe others
@@ -146,7 +146,7 @@ Partial Public Module modXpressEntry
         Dim oRows As DataRowCollection = GetDataRowsBySQL(sSQL, conn, trans, "", -1)
         If Not oRows Is Nothing AndAlso oRows.Count > 0 Then
             ' The result is 0 when the query returns no rows and -1 when the count is null.
-            iReturnVal = NullToInt(oRows(0)("count"), -1)
+            iReturnVal = NullToInteger(oRows(0)("count"), -1)
         End If
 
         Return iReturnVal
@@ -164,7 +164,7 @@ Partial Public Module modXpressEntry
             ' The function opens and disposes its own connection only when none is passed in. A
             ' shared connection is left in its current state.
             If Not bIsSharedConn Then
-                conn = NewDBConnection(g_sConn, DB_TYPES.UNKNOWN)
+                conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                 conn.Open()
             End If
             Dim da As DbDataAdapter = NewDbDataAdapter(SQL, conn)
@@ -230,12 +230,12 @@ Partial Public Module modXpressEntry
             If TypeOf conn Is System.Data.SQLite.SQLiteConnection Then
                 iConnType = DB_TYPES.SQLITE
             ElseIf TypeOf conn Is SqlClient.SqlConnection Then
-                iConnType = DB_TYPES.MSSQL
+                iConnType = DB_TYPES.SQLSERVER
             End If
         End If
 
         ' Using a generic syntax, attaches certain parts of the SQL regardless of DB type
-        If sOffset <> "" AndAlso iConnType = DB_TYPES.MSSQL Then
+        If sOffset <> "" AndAlso iConnType = DB_TYPES.SQLSERVER Then
             ' Must use formal ROW_NUMBER syntax for MSSQL locate desired ranged of results
             ' Example:
             'WITH results AS(SELECT ROW_NUMBER() OVER ( ORDER BY ID ASC) rowNo, *  
@@ -295,7 +295,7 @@ Partial Public Module modXpressEntry
         Try
             If Not bSharingConnection Then
                 ' We did not receive a DB connection, create a new connection
-                conn = NewDBConnection(g_sConn, DB_TYPES.UNKNOWN)
+                conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                 conn.Open()
             End If
 

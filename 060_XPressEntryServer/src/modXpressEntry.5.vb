@@ -21,7 +21,7 @@ Partial Public Module modXpressEntry
     Public Function GetActivitySQLForMainView(sWhere As String, dMoreRecentThan As Date, iRecordLimit As Integer) As String
         Dim sSQL = ""
 
-        If g_iConnType = DB_TYPES.e_DB_SQLITE Then
+        If g_iConnType = DB_TYPES.SQLITE Then
 
             ' Column names come from the first SELECT, so the NC labels from g_Settings become the
             ' grid headers. Every later branch must keep the same column count and order. UNION
@@ -91,7 +91,7 @@ Partial Public Module modXpressEntry
         " timestamp >= datetime('" & dMoreRecentThan.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "')" &
         " ORDER BY timestamp DESC LIMIT 0," & iRecordLimit
 
-        ElseIf g_iConnType = DB_TYPES.e_DB_MSSQL Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
 
             ' SQL Server shows only badge_activities and uses fixed aliases (user_name, door_name
             ' and so on) instead of the NC labels. TOP replaces LIMIT here.
@@ -188,7 +188,7 @@ Partial Public Module modXpressEntry
         col_values.Add(sDateStr)
 
         col_names.Add("updated_at")
-        col_values.Add(HelperFunctions.UtcNowForDBInsert)
+        col_values.Add(cDb.UtcNowForDBInsert)
 
         ' Only the row whose id equals iUserId is updated.
         Return UpdateRecord(col_names, col_values, "users", g_sConn, "WHERE id = " & iUserId, 0, conn, trans, sErr, False)
@@ -246,7 +246,7 @@ Partial Public Module modXpressEntry
                     sErr = sErr & vbCrLf & "Duplicate entry....drop it, but return success"
                 Else
                     ' The same instant is used for created_at and updated_at.
-                    Dim dtTime As DateTime = XPressReports.HelperFunctions.UtcNowForDBInsert
+                    Dim dtTime As DateTime = Ralvaria.Utilities.cDb.UtcNowForDBInsert
                     ' Save the event activity with DB parameters
                     Dim DbParameters As New List(Of DbParameter)
                     DbParameters.Add(NewDbParameter("event_id", DbType.Int32, iEventID))

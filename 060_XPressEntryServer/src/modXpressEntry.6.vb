@@ -191,7 +191,7 @@ Partial Public Module modXpressEntry
             Dim closeconn As Boolean = False
             If conn Is Nothing Then
                 closeconn = True
-                conn = NewDBConnection(g_sConn, DB_TYPES.DB_TYPE_DEFAULT)
+                conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                 conn.Open()
             End If
             If ExecuteNonQuery(strSQL, listParams, sErr, conn, trans) > 0 Then
@@ -261,12 +261,12 @@ Partial Public Module modXpressEntry
                 lstValues.Add(UtcNowForDBInsert)
                 Dim sErr As String = ""
                 If Not InsertRecord(lstFields, lstValues, "activity_attachments", g_sConn, 0, conn, trans, sErr, False, -1) Then
-                    AddToAppSpecificDatabaseLog("Error Inserting Attachment: " & sErr, LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SERVER)
+                    AddToAppSpecificDatabaseLog("Error Inserting Attachment: " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
                 Else
-                    AddToAppSpecificDatabaseLog("Attachment added to activity of type: " & iActivityType & " with id:" & iActivityID, LOG_TYPE.LOG_TYPE_TRACE, LOG_SOURCE.LOG_SOURCE_SERVER)
+                    AddToAppSpecificDatabaseLog("Attachment added to activity of type: " & iActivityType & " with id:" & iActivityID, LOG_TYPE.DEBUG, LOG_SOURCE.DATA_MANAGER)
                 End If
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Error Inserting Attachment: " & GetExceptionText(ex, 25), LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SERVER)
+                AddToAppSpecificDatabaseLog("Error Inserting Attachment: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
             End Try
         Next
     End Sub
@@ -390,7 +390,7 @@ Partial Public Module modXpressEntry
                     End If
                 End If
             End If
-            conn = NewDBConnection(g_sConn & ReadOnlyString(), DB_TYPES.DB_TYPE_DEFAULT)
+            conn = NewDBConnection(g_sConn & ReadOnlyString(), DB_TYPES.UNSPECIFIED)
             conn.Open()
             cmd = NewDbCommand(strSQL, conn)
             r = cmd.ExecuteReader
@@ -455,7 +455,7 @@ Partial Public Module modXpressEntry
         Dim sErr As String = ""
         Try
             If Not bOwnConn Then
-                conn = NewDBConnection(g_sConn, DB_TYPES.DB_TYPE_DEFAULT)
+                conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                 conn.Open()
             End If
             cmd = NewDbCommand("UPDATE users SET " & sFieldName & "= @" & sFieldName & " where id = @lookup_id", conn)
@@ -485,7 +485,7 @@ Partial Public Module modXpressEntry
         Dim cmd As DbCommand = Nothing
         Dim bResult As Boolean = False
         Try
-            conn = modDatabase.NewDBConnection(g_sConn, DB_TYPES.DB_TYPE_DEFAULT)
+            conn = modDatabase.NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             cmd = modDatabase.NewDbCommand("INSERT INTO fingerprints (user_id, template, " &
                                            "raw_data, template_type) VALUES(@user_id, @template, @raw_data, @template_type)", conn)

@@ -60,8 +60,8 @@ Partial Public Module modXpressEntry
 			cmd10.Parameters("@raw_data").Value = baFP
 			cmd10.Parameters("@template_type").Value = CInt(Val(sTemplateType))
 			cmd10.Parameters("@finger").Value = iFinger
-			cmd10.Parameters("@updated_at").Value = XPressReports.HelperFunctions.UtcNowForDBInsert()
-			cmd10.Parameters("@created_at").Value = XPressReports.HelperFunctions.UtcNowForDBInsert()
+			cmd10.Parameters("@updated_at").Value = Ralvaria.Utilities.cDb.UtcNowForDBInsert()
+			cmd10.Parameters("@created_at").Value = Ralvaria.Utilities.cDb.UtcNowForDBInsert()
 			cmd10.ExecuteNonQuery()
 		Catch ex As Exception
 			MsgBox("Error saving fingerprint to database: " & ex.Message)
@@ -213,14 +213,14 @@ Partial Public Module modXpressEntry
 	Public Sub ApplyMaxLogSizes(iAge As Integer, iSize As Integer)
 		If g_iConnType = DB_TYPES.SQLITE Then
 			If iAge > 0 Then
-				AddToAppSpecificDatabaseLog("Deleting Server Logs by age = " & iAge, LOG_TYPE.TRACE)
+				AddToAppSpecificDatabaseLog("Deleting Server Logs by age = " & iAge, LOG_TYPE.DEBUG)
 				Dim sSQL As String = "DELETE from server_logs WHERE created_at < datetime('now', '-" & iAge & " days')"
 				Dim sErr As String = ""
 				ExecuteNonQuery(sSQL, sErr)
 			End If
 
 			If iSize > 0 Then
-				AddToAppSpecificDatabaseLog("Deleting Server Logs by size = " & iSize, LOG_TYPE.TRACE)
+				AddToAppSpecificDatabaseLog("Deleting Server Logs by size = " & iSize, LOG_TYPE.DEBUG)
 				' SQLite allows OFFSET only after a LIMIT, so the large LIMIT means "all the
 				' rest". This keeps the newest iSize rows by created_at. With iSize = 1000, rows
 				' 1001 and later are deleted.
@@ -231,7 +231,7 @@ Partial Public Module modXpressEntry
 		Else
 			If iAge > 0 Then
 				Dim cmd_del_by_age As DbCommand = Nothing
-				AddToAppSpecificDatabaseLog("Deleting Server Logs by age = " & iAge, LOG_TYPE.TRACE)
+				AddToAppSpecificDatabaseLog("Deleting Server Logs by age = " & iAge, LOG_TYPE.DEBUG)
 				Dim conn As DbConnection = NewDBConnection(g_sConn)
 				Try
 					conn.Open()
@@ -240,7 +240,7 @@ Partial Public Module modXpressEntry
 					cmd_del_by_age.CommandTimeout = 600
 					cmd_del_by_age.ExecuteNonQuery()
 				Catch ex As Exception
-					AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & modGeneral.GetExceptionText(ex), LOG_TYPE.ERR)
+					AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
 				Finally
 					If conn IsNot Nothing Then
 						If conn.State = ConnectionState.Open Then conn.Close()
@@ -252,13 +252,13 @@ Partial Public Module modXpressEntry
 						cmd_del_by_age = Nothing
 					End If
 				End Try
-				AddToAppSpecificDatabaseLog("Done Deleting Server Logs by age = " & iAge, LOG_TYPE.TRACE)
+				AddToAppSpecificDatabaseLog("Done Deleting Server Logs by age = " & iAge, LOG_TYPE.DEBUG)
 			End If
 
 			If iSize > 0 Then
 
 				Dim cmd_del_by_size As DbCommand = Nothing
-				AddToAppSpecificDatabaseLog("Deleting Server Logs by size = " & iSize, LOG_TYPE.TRACE)
+				AddToAppSpecificDatabaseLog("Deleting Server Logs by size = " & iSize, LOG_TYPE.DEBUG)
 				Dim conn As DbConnection = NewDBConnection(g_sConn)
 				Try
 					conn.Open()
@@ -269,7 +269,7 @@ Partial Public Module modXpressEntry
 					cmd_del_by_size.CommandTimeout = 600
 					cmd_del_by_size.ExecuteNonQuery()
 				Catch ex As Exception
-					AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & modGeneral.GetExceptionText(ex), LOG_TYPE.ERR)
+					AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & modGeneral.GetExceptionText(ex), LOG_TYPE.ERROR)
 				Finally
 					If conn IsNot Nothing Then
 						If conn.State = ConnectionState.Open Then conn.Close()
@@ -333,9 +333,9 @@ Partial Public Module modXpressEntry
 			End If
 
 			fields.Add("updated_at")
-			values.Add(XPressReports.HelperFunctions.UtcNowForDBInsert())
+			values.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
 			fields.Add("created_at")
-			values.Add(XPressReports.HelperFunctions.UtcNowForDBInsert())
+			values.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
 			fields.Add("deleted_at")
 			' Clearing deleted_at restores a soft-deleted reader.
 			values.Add(DBNull.Value)
@@ -403,7 +403,7 @@ Partial Public Module modXpressEntry
 		' Doors are matched by exact name, and the first match wins.
 		Dim dRows As DataRowCollection = GetDataRowsBySQL("SELECT * FROM doors where name =@name", params)
 		If dRows IsNot Nothing AndAlso dRows.Count > 0 Then
-			iDoorID = NullToInt(dRows(0)("id"))
+			iDoorID = NullToInteger(dRows(0)("id"))
 			' A soft-deleted door with this name is restored instead of being duplicated.
 			If dRows(0)("deleted_at") IsNot DBNull.Value Then
 				Dim sql As String = "update doors set updated_at=NOW(), deleted_at=NULL WHERE id=" & iDoorID
@@ -428,10 +428,10 @@ Partial Public Module modXpressEntry
 			doorvalues.Add(iInsideZoneID)
 
 			doorfields.Add("created_at")
-			doorvalues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert())
+			doorvalues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
 
 			doorfields.Add("updated_at")
-			doorvalues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert())
+			doorvalues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
 
 			' iDoorID is passed so it receives the id of the inserted door.
 			InsertRecord(doorfields, doorvalues, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID)

@@ -45,12 +45,12 @@ Partial Public Module modXpressEntry
                                   "last_name Like '%" & sFilter & "%' OR " &
                                   "first_name Like '%" & sFilter & "%' OR " &
                                   "companies.name Like '%" & sFilter & "%'"
-                ElseIf g_iConnType = DB_TYPES.MSSQL Then
+                ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
                     sFilterQuery = "(last_name + ', ' + first_name) LIKE '%" & sFilter & "%' OR " &
                                   "(first_name + ' ' + last_name) LIKE '%" & sFilter & "%' OR " &
                                   "last_name Like '%" & sFilter & "%' OR " &
                                   "first_name Like '%" & sFilter & "%' OR companies.name Like '%" & sFilter & "%'"
-                ElseIf g_iConnType = DB_TYPES.MSSQL_ADO Then
+                ElseIf g_iConnType = DB_TYPES.OLEDB Then
                     sFilterQuery = "(last_name + ', ' + first_name) LIKE '%" & sFilter & "%' OR " &
                                    "(first_name + ' ' + last_name) LIKE '%" & sFilter & "%' OR " &
                                    "last_name Like '%" & sFilter & "%' OR " &
@@ -68,12 +68,12 @@ Partial Public Module modXpressEntry
                         sFilterQuery & " ORDER BY last_name ASC, first_name ASC"
                 Dim s As String = ""
                 rows = GetDataRowsBySQL(sql, Nothing, Nothing, s, -1)
-            ElseIf g_iConnType = DB_TYPES.MSSQL Then
+            ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
                 Dim sql As String = "SELECT users.*, last_name  + ', ' + first_name + CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' + mi END as name FROM users LEFT JOIN companies on companies.id = users.company_id " &
                        sFilterQuery & " ORDER BY last_name ASC, first_name ASC"
                 Dim s As String = ""
                 rows = GetDataRowsBySQL(sql, Nothing, Nothing, s, -1)
-            ElseIf g_iConnType = DB_TYPES.MSSQL_ADO Then
+            ElseIf g_iConnType = DB_TYPES.OLEDB Then
 
                 Dim sql As String = "SELECT users.*, last_name  + ', ' + first_name + CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' + mi END as name FROM users LEFT JOIN companies on companies.id = users.company_id " &
                sFilterQuery & " ORDER BY last_name ASC, first_name ASC"

@@ -127,7 +127,7 @@ Partial Module modXpressEntry
         sDefaultFilePath = GetApplicationExecutablePath() & "Reports\"
 
         Dim sDefaultsReportsFile As String = "DefaultXPEReportsSQLite.sql"
-        If g_iConnType = DB_TYPES.MS_SQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sDefaultsReportsFile = "DefaultXPEReportsSQLServer.sql"
         End If
 
@@ -153,7 +153,7 @@ Partial Module modXpressEntry
         Dim sConnString As String = g_sConn
 
         Dim sDataProviderName As String = "System.Data.SQLite"
-        If g_iConnType = DB_TYPES.MS_SQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sDataProviderName = "System.Data.SqlClient"
         End If
 
@@ -175,10 +175,10 @@ Partial Module modXpressEntry
             If g_xpr.InitializeXPressReports(g_sConn, sDataProviderName, g_sConn, sDataProviderName, _
                                                 False, bUpdateDefaultReportFile, sDefRepFileName,
                                                 sDefReportsFilesFileName, My.Settings.SelectedAppCulture, sErr) = False Then
-                AddToAppSpecificDatabaseLog("Error setting up XPressReports:" & sErr, LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+                AddToAppSpecificDatabaseLog("Error setting up XPressReports:" & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error setting up XPressReports:" & GetExceptionText(ex, 25), LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+            AddToAppSpecificDatabaseLog("Error setting up XPressReports:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -211,7 +211,7 @@ Partial Module modXpressEntry
 
                 Dim xprReport As XPressReports.ReportInformation = g_xpr.LoadReportByName(sReportName)
                 If xprReport Is Nothing Then
-                    AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbNewLine & "Muster ID: " & vbNewLine & iMusterID & "COULD NOT FIND MUSTER REPORT", LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+                    AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbNewLine & "Muster ID: " & vbNewLine & iMusterID & "COULD NOT FIND MUSTER REPORT", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                     Exit Sub
                 End If
 
@@ -244,18 +244,18 @@ Partial Module modXpressEntry
                     ByteArrayToFile(sOutputfile, bData, False, 0L)
 
                     If g_xpr.SendEmailReport(sEmails, sNameStamp, "A Muster Event has finished. See attached report.", sOutputfile, False, sErr) = False Then
-                        AddToAppSpecificDatabaseLog("Error Sending Finishing Muster Email: " & sErr & " Muster ID: " & iMusterID, LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+                        AddToAppSpecificDatabaseLog("Error Sending Finishing Muster Email: " & sErr & " Muster ID: " & iMusterID, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                     End If
 
                     ' The temporary PDF is deleted whether or not the e-mail was sent.
                     System.IO.File.Delete(sOutputfile)
                 Else
-                    AddToAppSpecificDatabaseLog("Error Generating Finished Muster Report: " & sErr & " Muster ID: " & iMusterID, LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+                    AddToAppSpecificDatabaseLog("Error Generating Finished Muster Report: " & sErr & " Muster ID: " & iMusterID, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 End If
             End If
         Catch ex As Exception
             ' Every error is logged here, so this sub never throws to its caller.
-            AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbNewLine & "Muster ID: " & vbNewLine & iMusterID & GetExceptionText(ex, 25), LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.SCHEDULED_PROCESSES)
+            AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbNewLine & "Muster ID: " & vbNewLine & iMusterID & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Partial Module modXpressEntry
             sFilter = sFilter & String.Format(" AND ma.muster_site_id = {0} ", iMusterSiteID)
         End If
         Dim sSQL As String = ""
-        If g_iConnType = DB_TYPES.SQLITE_V3 Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             sSQL = "SELECT ma.id as ba_id, ma.badge_no, CAST(pictures.tiny AS BLOB) as tiny, u.id, last_name  || ', ' || first_name || CASE " &
                         "WHEN (mi='' or mi IS NULL) THEN '' " &
                         "WHEN mi != '' THEN ' ' || mi " &
@@ -332,7 +332,7 @@ Partial Module modXpressEntry
                         dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") & "')" &
                         " ORDER BY timestamp DESC" &
                         " LIMIT 0," & iRecordLimit
-        ElseIf g_iConnType = DB_TYPES.MS_SQLSERVER Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
             sSQL = "SELECT TOP " & iRecordLimit & " ma.id as ba_id, ma.badge_no, pictures.tiny as tiny, u.id, last_name  || ', ' || first_name || CASE " &
                         "WHEN (mi='' or mi IS NULL) THEN '' " &
                         "WHEN mi != '' THEN ' ' || mi " &
@@ -402,7 +402,7 @@ Partial Module modXpressEntry
                 AddToAppSpecificDatabaseLog("Failed To Send Alert. " & vbNewLine &
                                            "Admin Phone Number: " & sAdmin & vbNewLine &
                                            "Message: " & aData.name & ": " & aData.description & vbNewLine & "Error: " & sErr,
-                                           LOG_TYPE.LT_ERRORS_AND_EXCEPTIONS, LOG_SOURCE.NONE)
+                                           LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
             End If
         Next
 

@@ -211,7 +211,7 @@ Partial Public Module modXpressEntry
         Dim t As String = ""
         ' Cutoff is 14 hours before the value UtcNowForDBInsert returns. A row is kept if either
         ' its entry or its exit falls on or after it.
-        Dim dt As Date = HelperFunctions.UtcNowForDBInsert().AddHours(-14)
+        Dim dt As Date = Ralvaria.Utilities.cDb.UtcNowForDBInsert().AddHours(-14)
 
         If g_iConnType = DB_TYPES.MYSQL Then
             ' badge_out is the same user's very next activity after badge_in, and it is joined
@@ -289,7 +289,7 @@ Partial Public Module modXpressEntry
             ' The CAST makes the reader return the picture as a byte array.
             sSql = "SELECT CAST(pictures.picture AS BLOB) as picture, pictures.id FROM users left join pictures on pictures.id = users.picture_id WHERE users.id=" & iEmpID & " AND picture IS NOT NULL"
             If conn Is Nothing Then
-                conn = NewDBConnection(g_sConn & ReadOnlyString(), DB_TYPES.UNKNOWN)
+                conn = NewDBConnection(g_sConn & ReadOnlyString(), DB_TYPES.UNSPECIFIED)
                 conn.Open()
             Else
                 bConnectionAlreadyOpen = True
@@ -336,7 +336,7 @@ Partial Public Module modXpressEntry
         Try
 
             sSql = "Select COUNT(id) as counter FROM companies"
-            conn = NewDBConnection(g_sConn, DB_TYPES.UNKNOWN)
+            conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             conn.Open()
             cmd = NewDbCommand(sSql, conn)
             rdr = cmd.ExecuteReader

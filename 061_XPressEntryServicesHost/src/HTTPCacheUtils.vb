@@ -44,7 +44,7 @@ Public Class SharedTableHTTPCache
     End Sub
     Public Shared Sub PrintAllCaches()
         For Each sCurTable In concurrentCache.Keys
-            WriteLogService(PrintTableCache(sCurTable), Ralvaria.Utilities.Logging.LOG_TYPE.TRACEERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+            WriteLogService(PrintTableCache(sCurTable), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
         Next
     End Sub
     Public Shared Function GetCacheSize() As Long
@@ -142,9 +142,9 @@ Public Class SharedTableHTTPCache
                 Return True
             End If
             If bPrintAllData = True Then
-                WriteLogService("Main Data:" & vbCrLf & sbCache.ToString(), Ralvaria.Utilities.Logging.LOG_TYPE.CAPTURE, Ralvaria.Utilities.Logging.LOG_SOURCE.GENERAL)
+                WriteLogService("Main Data:" & vbCrLf & sbCache.ToString(), Ralvaria.Utilities.Logging.LOG_TYPE.VERBOSE, Ralvaria.Utilities.Logging.LOG_SOURCE.SYSTEM)
 
-                WriteLogService("Merging Data:" & vbCrLf & sbCacheTwo.ToString(), Ralvaria.Utilities.Logging.LOG_TYPE.CAPTURE, Ralvaria.Utilities.Logging.LOG_SOURCE.GENERAL)
+                WriteLogService("Merging Data:" & vbCrLf & sbCacheTwo.ToString(), Ralvaria.Utilities.Logging.LOG_TYPE.VERBOSE, Ralvaria.Utilities.Logging.LOG_SOURCE.SYSTEM)
             End If
 
             Dim sAddData As String = sbCacheTwo.ToString()
@@ -197,7 +197,7 @@ Public Class SharedTableHTTPCache
             ' The count leaves out the header row.
             iNumRecords = MainRows.Count - 1
             If bPrintAllData = True Then
-                WriteLogService("Merged Data:" & vbCrLf & sNewCache, Ralvaria.Utilities.Logging.LOG_TYPE.CAPTURE, Ralvaria.Utilities.Logging.LOG_SOURCE.GENERAL)
+                WriteLogService("Merged Data:" & vbCrLf & sNewCache, Ralvaria.Utilities.Logging.LOG_TYPE.VERBOSE, Ralvaria.Utilities.Logging.LOG_SOURCE.SYSTEM)
             End If
 
         Catch ex As Exception
@@ -344,7 +344,7 @@ Public Class UsersTableHTTPCache
     End Sub
     Public Shared Sub PrintAllCaches()
         For Each sCurTable In concurrentCache.Keys
-            WriteLogService(PrintSingleCache(sCurTable), Ralvaria.Utilities.Logging.LOG_TYPE.TRACEERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+            WriteLogService(PrintSingleCache(sCurTable), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
         Next
     End Sub
     Public Shared Function GetCacheSize() As Long

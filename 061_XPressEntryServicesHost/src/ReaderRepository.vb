@@ -49,7 +49,7 @@ Public Class ReaderRepository
 
         Try
             ' Use a single connection and transaction for the entire batch
-            Using conn As DbConnection = NewDBConnection(_connectionString, DB_TYPES.UNKNOWN)
+            Using conn As DbConnection = NewDBConnection(_connectionString, DB_TYPES.UNSPECIFIED)
                 Await conn.OpenAsync()
                 ' All rows share one transaction. Commit is reached only after every statement
                 ' succeeds; otherwise disposing the transaction discards the earlier writes.

@@ -148,7 +148,7 @@ Public Class ReaderStatusManager
 
             ' Process the batch if we have updates
             If updates.Count > 0 Then
-                _logger("Batch processing " & updates.Count & " reader_status updates", Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Ralvaria.Utilities.Logging.LOG_SOURCE.Service)
+                _logger("Batch processing " & updates.Count & " reader_status updates", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.Service)
 
                 lst = Await Me._repository.BatchUpdateReaderStatusAsync(updates)
 

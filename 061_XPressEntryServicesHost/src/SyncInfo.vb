@@ -30,17 +30,17 @@ Public Class SyncInfo
         parentIDM = callingIDM
         m_thisSync = del
         Select Case Me.m_SyncType
-            Case modXPEModelDataTypes.SyncType.FULL_SYNC
+            Case modXPEModelDataTypes.SyncType.FullSync
                 m_sSyncName = "Full Sync"
-            Case modXPEModelDataTypes.SyncType.PARTIAL_SYNC
+            Case modXPEModelDataTypes.SyncType.PartialDataSync
                 m_sSyncName = "Partial Sync"
-            Case modXPEModelDataTypes.SyncType.OCCUPANCY
+            Case modXPEModelDataTypes.SyncType.OccupancySync
                 m_sSyncName = "Occupancy Sync"
-            Case modXPEModelDataTypes.SyncType.ACTIVITY
+            Case modXPEModelDataTypes.SyncType.DMActivitySync
                 m_sSyncName = "Activity Sync"
             Case modXPEModelDataTypes.SyncType.CUSTOM
                 m_sSyncName = "Custom Sync"
-            Case modXPEModelDataTypes.SyncType.PUSH_ACTIVITY
+            Case modXPEModelDataTypes.SyncType.XPEActivitySync
                 m_sSyncName = "Activity Push"
         End Select
         AddHandler SyncTimer.Error, AddressOf SyncUpdateTimerError
@@ -54,17 +54,17 @@ Public Class SyncInfo
 
     Public Shared Function GetKeyForLastSyncForSyncType(st As modXPEModelDataTypes.SyncType) As String
         Select Case st
-            Case modXPEModelDataTypes.SyncType.FULL_SYNC
+            Case modXPEModelDataTypes.SyncType.FullSync
                 Return "data_manager_full_sync_last_run"
-            Case modXPEModelDataTypes.SyncType.PARTIAL_SYNC
+            Case modXPEModelDataTypes.SyncType.PartialDataSync
                 Return "data_manager_partial_sync_last_run"
-            Case modXPEModelDataTypes.SyncType.OCCUPANCY
+            Case modXPEModelDataTypes.SyncType.OccupancySync
                 Return "data_manager_occupancy_sync_last_run"
-            Case modXPEModelDataTypes.SyncType.ACTIVITY
+            Case modXPEModelDataTypes.SyncType.DMActivitySync
                 Return "data_manager_activity_sync_last_run"
             Case modXPEModelDataTypes.SyncType.CUSTOM
                 Return "data_manager_custom_sync_last_run"
-            Case modXPEModelDataTypes.SyncType.PUSH_ACTIVITY
+            Case modXPEModelDataTypes.SyncType.XPEActivitySync
                 Return "data_manager_push_activity_last_run"
         End Select
 
@@ -191,7 +191,7 @@ Public Class SyncInfo
             SyncTimer.Start()
 
             If bRunNpWCauseMissed Then
-                RaiseLoggedEvent("Running " & m_sSyncName & " at Startup", Logging.LOG_TYPE.DIAGNOSTIC)
+                RaiseLoggedEvent("Running " & m_sSyncName & " at Startup", Logging.LOG_TYPE.DEBUG)
                 ' The catch-up run is queued on the parent rather than started here, so it follows
                 ' the same deferral rules as a deferred sync.
                 parentIDM.TryAddSkippedSync(New IndividualDataManagerWrapper.SyncRunDelegate(AddressOf RunSyncNow))

@@ -282,14 +282,14 @@ Partial Public Module modXpressEntry
 
         Public Sub SetLayout()
             Dim sBadge As String = "Setting Badge Layout"
-            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
         End Sub
 
         Public Sub RunPrint(ByVal sBadgeQuery As String)
             ' Only queues the query. The background loop runs it and prints.
             lstPrintJobs.Add(sBadgeQuery)
             Dim sBadge As String = "Running Print on DataRow"
-            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
         End Sub
 
 
@@ -297,7 +297,7 @@ Partial Public Module modXpressEntry
             Dim sErr As String = ""
             Dim bSuccess As Boolean = False
             Dim sBadge As String = "Starting Badge Printing Loop"
-            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+            AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
 
             bRunning = True
             Threading.Thread.Sleep(300)
@@ -314,14 +314,14 @@ Partial Public Module modXpressEntry
                 ' thread ends, bRunning goes False, and queued jobs are not printed.
                 bSuccess = m_dvBadgePrinting.Parse(m_sBadgeLayout, sErr, "XPressEntry")
                 If Not bSuccess Then
-                    AddToAppSpecificDatabaseLog("Error Parsing Badge Data: " & sErr, LOG_TYPE.LOG_ERROR, LOG_SOURCE.SERVER)
+                    AddToAppSpecificDatabaseLog("Error Parsing Badge Data: " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                     bRunning = False
 
                     Exit Sub
                 End If
 
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Error Initializing DrawingViewer: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.LOG_ERROR, LOG_SOURCE.SERVER)
+                AddToAppSpecificDatabaseLog("Error Initializing DrawingViewer: " & vbCrLf & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                 bRunning = False
                 Exit Sub
             End Try
@@ -338,7 +338,7 @@ Partial Public Module modXpressEntry
                     For i As Integer = 0 To 2
                         Dim bHasError As Boolean = False
 
-                        AddToAppSpecificDatabaseLog(sPrintSettings.PrinterSettings.PrinterName & " Printing badge (Attempt " & i & ") for Query: " & sQuery, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+                        AddToAppSpecificDatabaseLog(sPrintSettings.PrinterSettings.PrinterName & " Printing badge (Attempt " & i & ") for Query: " & sQuery, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
                         If Not String.IsNullOrEmpty(sQuery) Then
                             Try
                                 Dim dt As DataTable = GetDataTableBySQL(sQuery, Nothing, Nothing, sErr)
@@ -376,13 +376,13 @@ Partial Public Module modXpressEntry
                                             Throw New Exception("No Badge was sent to printer in time allotted.  Did we spit out a blank Badge?")
                                         End If
                                         bSuccess = True
-                                        AddToAppSpecificDatabaseLog("Ran through print.  Exiting loop.", LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+                                        AddToAppSpecificDatabaseLog("Ran through print.  Exiting loop.", LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
                                         Exit For
                                     Else
-                                        AddToAppSpecificDatabaseLog("No Rows Returned from Query: " & sQuery, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+                                        AddToAppSpecificDatabaseLog("No Rows Returned from Query: " & sQuery, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
                                     End If
                                 Else
-                                    AddToAppSpecificDatabaseLog("Query execution failed: " & sQuery, LOG_TYPE.DEBUGGING, LOG_SOURCE.SERVER)
+                                    AddToAppSpecificDatabaseLog("Query execution failed: " & sQuery, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
                                 End If
                             Catch ex As Exception
                                 bHasError = True
@@ -393,14 +393,14 @@ Partial Public Module modXpressEntry
                                 AddToAppSpecificDatabaseLog("Error Retrieving Spitting out badge data. " & vbCrLf & m_sConnType & vbCrLf &
                                                             "Query:" & sQuery & vbCrLf &
                                                             "Error: " & sEx,
-                                                            LOG_TYPE.LOG_ERROR, LOG_SOURCE.SERVER)
+                                                            LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                             End Try
                         End If
                         If bHasError = False Then
                             Exit For
                         Else
                             If i = 2 Then
-                                AddToAppSpecificDatabaseLog("We tried Printing and got errors 3 times", LOG_TYPE.LOG_ERROR, LOG_SOURCE.SERVER)
+                                AddToAppSpecificDatabaseLog("We tried Printing and got errors 3 times", LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                             End If
                         End If
                     Next

@@ -275,7 +275,7 @@ ORDER BY id ASC
                 End SyncLock
                 Return
             ElseIf drQueue Is Nothing Then
-                AddToAppSpecificDatabaseLog("Database Error processing Activity Queue: " & sSQL, LOG_TYPE.LT_ERROR, LOG_SOURCE.XPRESSENTRY)
+                AddToAppSpecificDatabaseLog("Database Error processing Activity Queue: " & sSQL, LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                 SyncLock m_processingLock
                     m_isProcessing = False
                 End SyncLock
@@ -338,13 +338,13 @@ ORDER BY id ASC
                             sWhereClause &= ","
                         End If
                     Else
-                        AddToAppSpecificDatabaseLog("CRITICAL IN ProcessNextActivityQueueIfPossible: Delegate not defined. Event Lost: " & sLine.Trim(), Logging.LOG_TYPE.LT_ERROR, LOG_SOURCE.XPRESSENTRY)
+                        AddToAppSpecificDatabaseLog("CRITICAL IN ProcessNextActivityQueueIfPossible: Delegate not defined. Event Lost: " & sLine.Trim(), Logging.LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                     End If
 
                 Catch ex As Exception
                     AddToAppSpecificDatabaseLog("CRITICAL IN ProcessNextActivityQueueIfPossible: " & ex.Message & vbCrLf & "Event Lost: " & sLine.Trim() & vbCrLf &
                                                 ex.StackTrace,
-                                                LOG_TYPE.LT_ERROR, LOG_SOURCE.SERVER)
+                                                LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
                 End Try
 
             Next
@@ -355,7 +355,7 @@ ORDER BY id ASC
         Catch ex As Exception
             AddToAppSpecificDatabaseLog("CRITICAL IN ProcessNextActivityQueueIfPossible: " & ex.Message & vbCrLf &
                                         ex.StackTrace,
-                                        LOG_TYPE.LT_ERROR, LOG_SOURCE.XPRESSENTRY)
+                                        LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
         Finally
 
             Try
@@ -411,7 +411,7 @@ ORDER BY id ASC
 
         Catch ex As Exception
             AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25),
-                                        LOG_TYPE.LT_ERROR, LOG_SOURCE.XPRESSENTRY)
+                                        LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
         End Try
 
         SyncLock m_processingLock
@@ -440,15 +440,15 @@ ORDER BY id ASC
 
             cmdInsert.Parameters("message").Value = sLine
             cmdInsert.Parameters("client").Value = sClient
-            cmdInsert.Parameters("updated_at").Value = modDatabase.UtcNowForDBInsert()
-            cmdInsert.Parameters("created_at").Value = modDatabase.UtcNowForDBInsert()
+            cmdInsert.Parameters("updated_at").Value = cDb.UtcNowForDBInsert()
+            cmdInsert.Parameters("created_at").Value = cDb.UtcNowForDBInsert()
             cmdInsert.ExecuteNonQuery()
 
             bReturn = True
 
         Catch ex As Exception
             AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25),
-                                        LOG_TYPE.LT_ERROR, LOG_SOURCE.XPRESSENTRY)
+                                        LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
             bReturn = False
         End Try
 

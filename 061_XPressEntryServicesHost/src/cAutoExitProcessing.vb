@@ -119,7 +119,7 @@ Public Class cAutoExitProcessing
                 conn.Open()
                 bConnIsOk = False
             End If
-            logDelegate("Exiting User " & sUserName & " to Zone " & sEndZoneName, LOG_TYPE.DEBUG, LOG_SOURCE.ADMIN)
+            logDelegate("Exiting User " & sUserName & " to Zone " & sEndZoneName, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
             Dim records As List(Of String) = New List(Of String)
             Dim vals As List(Of Object) = New List(Of Object)
             records.Add("entry_granted")
@@ -156,7 +156,7 @@ Public Class cAutoExitProcessing
                 Return Nothing
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("ExitUser: " & iUserID & vbCrLf & ex.Message, LOG_TYPE.ERR, LOG_SOURCE.ADMIN)
+            AddToAppSpecificDatabaseLog("ExitUser: " & iUserID & vbCrLf & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         Finally
             If bConnIsOk = False Then
                 If conn IsNot Nothing Then
@@ -195,7 +195,7 @@ Public Class cAutoExitProcessing
 
     Private Sub WriteLog(ByVal sMsg As String, ByVal type As Ralvaria.Utilities.Logging.LOG_TYPE)
         If m_logDelegate IsNot Nothing Then
-            m_logDelegate(sMsg, type, Ralvaria.Utilities.Logging.LOG_SOURCE.ADMIN)
+            m_logDelegate(sMsg, type, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
         End If
     End Sub
 
@@ -318,7 +318,7 @@ Public Class cAutoExitProcessing
                     Dim sReaderName As String = ""
 
                     If Not GetReaderDoorInfo(iServerReaderID, sReaderName, iDoorID, sDoorName, iEndZoneID, sZoneEndName, conn, trans, sError) Then
-                        WriteLog("Error Getting Reader Door Info: " & sError, Logging.LOG_TYPE.ERR)
+                        WriteLog("Error Getting Reader Door Info: " & sError, Logging.LOG_TYPE.ERROR)
                         bInProgress = False
                         ' Returning here still runs Finally, which closes the connection.
                         Return
@@ -418,7 +418,7 @@ Public Class cAutoExitProcessing
                     Dim iServerReaderID As Integer = FindOrCreateServerReader(conn, trans, "")
 
                     If Not GetReaderDoorInfo(iServerReaderID, sReaderName, iDoorID, sDoorName, iEndZoneID, sZoneEndName, conn, trans, sError) Then
-                        WriteLog("Error Getting Reader Door Info: " & sError, Logging.LOG_TYPE.ERR)
+                        WriteLog("Error Getting Reader Door Info: " & sError, Logging.LOG_TYPE.ERROR)
                         bInProgress = False
                         Return
                     End If
@@ -431,7 +431,7 @@ Public Class cAutoExitProcessing
                         ' Nothing here means the update changed no row or failed. sError carries
                         ' any failure text.
                         If userLastZone Is Nothing Then
-                            WriteLog("Error during Auto Exit: " & sError, Logging.LOG_TYPE.ERR)
+                            WriteLog("Error during Auto Exit: " & sError, Logging.LOG_TYPE.ERROR)
                         End If
                     Else
                         For Each row As DataRow In typerows.Rows
@@ -448,7 +448,7 @@ Public Class cAutoExitProcessing
                                     g_ExternalDataManager.InsertActivityForDataManagers(inf.id, Ralvaria.Models.modXPEModelDataTypes.ActivityType.GENERIC_ACTIVITY, inf, conn, trans)
                                 End If
                             Else
-                                WriteLog("Error during Auto Exit by Badge Type: " & sError, Logging.LOG_TYPE.ERR)
+                                WriteLog("Error during Auto Exit by Badge Type: " & sError, Logging.LOG_TYPE.ERROR)
                             End If
                         Next
                     End If
@@ -464,7 +464,7 @@ Public Class cAutoExitProcessing
         Catch ex As Exception
             ' Any exception abandons the tick. Whatever the transaction held is not committed.
             sError = GetLocalizedResource("cAutoExitProcessing_279_Error_during_AutoExit_User_") & ex.Message
-            WriteLog(sError & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR)
+            WriteLog(sError & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then

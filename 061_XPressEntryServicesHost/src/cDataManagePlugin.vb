@@ -68,7 +68,7 @@ Public Class cDataManagePlugin
                 Dim oAssembly As Assembly = Assembly.Load(assmName)
                 lstAssemblies.Add(oAssembly)
             Catch ex As Exception
-                AddToDatabaseLog($"Error Loading Assembly: {sAssName} {GetExceptionText(ex, 25)}", LOG_TYPE.ERRORS, LOG_SOURCE.SERVICE)
+                AddToDatabaseLog($"Error Loading Assembly: {sAssName} {GetExceptionText(ex, 25)}", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 If Environment.UserInteractive Then
                     Console.WriteLine($"Error Loading Assembly: {sAssName} {GetExceptionText(ex, 25)}")
                 End If
@@ -103,12 +103,12 @@ Public Class cDataManagePlugin
                         oSB.AppendLine($"Loader Exception: {oLoadedAssembly.FullName} {GetExceptionText(oEx2, 25)}")
                     Next
                 End If
-                AddToDatabaseLog(oSB.ToString(), LOG_TYPE.ERRORS, LOG_SOURCE.SERVICE)
+                AddToDatabaseLog(oSB.ToString(), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 If Environment.UserInteractive Then
                     Console.WriteLine(oSB.ToString())
                 End If
             Catch ex3 As Exception
-                AddToDatabaseLog($"Error Loading DLL Information: {oLoadedAssembly.FullName} {GetExceptionText(ex3, 25)}", LOG_TYPE.ERRORS, LOG_SOURCE.SERVICE)
+                AddToDatabaseLog($"Error Loading DLL Information: {oLoadedAssembly.FullName} {GetExceptionText(ex3, 25)}", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 If Environment.UserInteractive Then
                     Console.WriteLine($"Error Loading DLL Information: {oLoadedAssembly.FullName} {GetExceptionText(ex3, 25)}")
                 End If
@@ -129,7 +129,7 @@ Public Class cDataManagePlugin
                 End If
 
             Catch ex As Exception
-                AddToDatabaseLog($"Error Finding Assembly Codebase: {sTypeAndAssemblyName} {GetExceptionText(ex, 25)}", LOG_TYPE.ERRORS, LOG_SOURCE.SERVICE)
+                AddToDatabaseLog($"Error Finding Assembly Codebase: {sTypeAndAssemblyName} {GetExceptionText(ex, 25)}", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 If Environment.UserInteractive Then
                     Console.WriteLine($"Error Finding Assembly Codebase: {sTypeAndAssemblyName} {GetExceptionText(ex, 25)}")
                 End If
@@ -151,7 +151,7 @@ Public Class cDataManagePlugin
         Dim sAppPath = GetApplicationExecutablePath()
         Dim lstPluginPaths As New List(Of String)
         lstPluginPaths.Add(sAppPath)
-        AddToDatabaseLog($"Loading Data Managers from: '{sAppPath}'", LOG_TYPE.INFORMATION, LOG_SOURCE.DRIVER)
+        AddToDatabaseLog($"Loading Data Managers from: '{sAppPath}'", LOG_TYPE.INFORMATION, LOG_SOURCE.DATA_MANAGER)
 
         ' Build folders are only searched when a debugger is attached. Folders that don't exist
         ' are dropped by BuildAssemblyList.

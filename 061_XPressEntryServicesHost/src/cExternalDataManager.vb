@@ -139,7 +139,7 @@ Public Class cExternalDataManager
 
     Private Sub ZonesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "zones", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Zones Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Zones Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub ZonesUpdatedHandler(sender As Object, lst As List(Of BaseData))
@@ -168,7 +168,7 @@ Public Class cExternalDataManager
                     ' flags below.
                     If CType(zData.zone_outside, Integer) Then
                         'Also default to the same ZIN setting
-                        If NullToBool(drList(0)("zone_outside"), False) Then
+                        If NullToBoolean(drList(0)("zone_outside"), False) Then
                             zData.zone_outside = True
                         Else
                             zData.zone_outside = False
@@ -176,7 +176,7 @@ Public Class cExternalDataManager
                     End If
                     If CType(zData.is_muster_point, Integer) Then
                         'Also default to the same ZIN setting
-                        If NullToBool(drList(0)("is_muster_point"), False) Then
+                        If NullToBoolean(drList(0)("is_muster_point"), False) Then
                             zData.is_muster_point = True
                         Else
                             zData.is_muster_point = False
@@ -184,7 +184,7 @@ Public Class cExternalDataManager
                     End If
                     If CType(zData.is_hazard_area, Integer) Then
                         'Also default to the same ZIN setting
-                        If NullToBool(drList(0)("is_hazard_area"), False) Then
+                        If NullToBoolean(drList(0)("is_hazard_area"), False) Then
                             zData.is_hazard_area = True
                         Else
                             zData.is_hazard_area = False
@@ -193,7 +193,7 @@ Public Class cExternalDataManager
                 End If
             Next
         Catch ex As Exception
-            RaiseLoggedEvent(GetGuidForSender(sender), "Error When Filling in Zone Fields " & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+            RaiseLoggedEvent(GetGuidForSender(sender), "Error When Filling in Zone Fields " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -206,45 +206,45 @@ Public Class cExternalDataManager
 
 
         ProcessGenericUpdates(sender, "zones", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UDFsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "udfs", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "UDFs Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "UDFs Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UDFsUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "udfs", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "UDFs Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "UDFs Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub BadgeTypesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "badge_types", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Badge Types Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Badge Types Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub BadgeTypesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "badge_types", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Badge Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Badge Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub BadgesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "badges", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Badges Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Badges Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub BadgesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "badges", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Badges Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Badges Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UsersRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "users", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Users Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Users Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
 
@@ -333,11 +333,11 @@ Public Class cExternalDataManager
 
         'Sync all the user fields
         ProcessGenericUpdates(sender, "users", lst, iTotalNumChanged, lstIgnoreFields)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Users Updated (" & lst.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Users Updated (" & lst.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE)
 
         'If there are users, then update their UDFs right here
         If lst.Count > 0 Then
-            RaiseLoggedEvent(GetGuidForSender(sender), "Checking for UDF values to update", LOG_TYPE.VERBOSE_DEBUG)
+            RaiseLoggedEvent(GetGuidForSender(sender), "Checking for UDF values to update", LOG_TYPE.VERBOSE)
             Dim lstUDFs As New List(Of BaseData)
             Dim htUDFsByID As New Hashtable
 
@@ -365,7 +365,7 @@ Public Class cExternalDataManager
             iTotalNumChanged = 0
             If lstUDFs.Count > 0 Then
                 ProcessGenericUpdates(sender, "users_udfs", lstUDFs, iTotalNumChanged)
-                RaiseLoggedEvent(GetGuidForSender(sender), "Users UDFs Updated (" & lstUDFs.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE_DEBUG)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Users UDFs Updated (" & lstUDFs.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE)
             End If
 
             'Now, look for any UDFs being removed
@@ -386,7 +386,7 @@ Public Class cExternalDataManager
                         Dim lstEmptyDeletedUDFs = GetChildDeletedRecords(sender, "users", "users_udfs", lst100, lstUDFs, "user_id", True)
                         If lstEmptyDeletedUDFs.Count > 0 Then
                             lstEmptyUDFs.AddRange(lstEmptyDeletedUDFs)
-                            RaiseLoggedEvent(GetGuidForSender(sender), $"Found UDFs Removed for {i} users", LOG_TYPE.VERBOSE_DEBUG)
+                            RaiseLoggedEvent(GetGuidForSender(sender), $"Found UDFs Removed for {i} users", LOG_TYPE.VERBOSE)
                         End If
                         lst100.Clear()
                     End If
@@ -396,13 +396,13 @@ Public Class cExternalDataManager
                     Dim lstEmptyUDFs1 = GetChildDeletedRecords(sender, "users", "users_udfs", lst100, lstUDFs, "user_id", True)
                     If lstEmptyUDFs1.Count > 0 Then
                         lstEmptyUDFs.AddRange(lstEmptyUDFs1)
-                        RaiseLoggedEvent(GetGuidForSender(sender), $"Found Removed UDFs for {lst.Count} users", LOG_TYPE.VERBOSE_DEBUG)
+                        RaiseLoggedEvent(GetGuidForSender(sender), $"Found Removed UDFs for {lst.Count} users", LOG_TYPE.VERBOSE)
                     End If
                     lst100.Clear()
                 End If
 
             Catch ex As Exception
-                RaiseLoggedEvent(GetGuidForSender(sender), "Failed to get UDFs to remove for all users", LOG_TYPE.ERRORS)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Failed to get UDFs to remove for all users", LOG_TYPE.ERROR)
             Finally
                 If conn IsNot Nothing Then
                     If conn.State = ConnectionState.Open Then
@@ -418,7 +418,7 @@ Public Class cExternalDataManager
                 ' The rows to remove carry only an external_id, which is all
                 ' ProcessGenericRemovals uses.
                 ProcessGenericRemovals(sender, "users_udfs", lstEmptyUDFs)
-                RaiseLoggedEvent(GetGuidForSender(sender), "Users UDFs Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Users UDFs Removed " & lst.Count, LOG_TYPE.VERBOSE)
             End If
         End If
 
@@ -482,10 +482,10 @@ Public Class cExternalDataManager
                 RaiseRecordsAddedOrUpdated(sender, lstMapped)
             End If
         Else
-            RaiseLoggedEvent(GetGuidForSender(sender), "Error during Users Last Zone Mapping: " & sErr, LOG_TYPE.ERRORS)
+            RaiseLoggedEvent(GetGuidForSender(sender), "Error during Users Last Zone Mapping: " & sErr, LOG_TYPE.ERROR)
         End If
 
-        RaiseLoggedEvent(GetGuidForSender(sender), "Users Last Zone  Updated (" & lst.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Users Last Zone  Updated (" & lst.Count & ") from Source. " & iTotalNumChanged & " Changed", LOG_TYPE.VERBOSE)
 
     End Sub
 
@@ -534,7 +534,7 @@ Public Class cExternalDataManager
         End Try
         sIDs = sIDs.TrimEnd(",")
         ' The logged ids have no prefix, while the SQL matched prefixed ids.
-        RaiseLoggedEvent(GetGuidForSender(sender), "Pictures Removed (" & lst.Count & ") IDS: (" & sIDs & ")", LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Pictures Removed (" & lst.Count & ") IDS: (" & sIDs & ")", LOG_TYPE.VERBOSE)
 
         'Need to remove links here since the SQL queries are outside the update queue (they're done directly here), so we can't link this back to the outstanding updates
         RaiseRecordsRemoved(GetGuidForSender(sender), lst)
@@ -582,7 +582,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
         'The query is guaranteed to return a list of all pictures that have a valid size and must be verified against the database
         If sErr IsNot "" Then
-            RaiseLoggedEvent(GetGuidForSender(sender), $"PicturesUpdatedHandhler Query Error: {NullToString(sErr, "")}", LOG_TYPE.DEBUGGING)
+            RaiseLoggedEvent(GetGuidForSender(sender), $"PicturesUpdatedHandhler Query Error: {NullToString(sErr, "")}", LOG_TYPE.DEBUG)
         End If
 
         'Next, Build a hashtable of the pictures returned by the query
@@ -592,12 +592,12 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 ' The LEFT JOIN gives one row per user linked to a picture. When ids repeat, the
                 ' last row read is the one kept.
                 If htDBData.ContainsKey(dr("external_id")) Then
-                    RaiseLoggedEvent(GetGuidForSender(sender), $"User With Multiple Pictures:{NullToString(dr("external_id"), "")} ", LOG_TYPE.DEBUGGING)
+                    RaiseLoggedEvent(GetGuidForSender(sender), $"User With Multiple Pictures:{NullToString(dr("external_id"), "")} ", LOG_TYPE.DEBUG)
                 End If
                 htDBData(dr("external_id")) = dr
             Next
         Else
-            RaiseLoggedEvent(GetGuidForSender(sender), $"Failed to get pictures: {sErr}", LOG_TYPE.ERRORS)
+            RaiseLoggedEvent(GetGuidForSender(sender), $"Failed to get pictures: {sErr}", LOG_TYPE.ERROR)
         End If
 
         'Next, we can go through EVERY picture from the source and see if the picture is present with the same picture_size
@@ -642,7 +642,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 Catch ex As Exception
                     ' Errors are caught per picture, so one image that fails to convert does not
                     ' stop the others.
-                    RaiseLoggedEvent(GetGuidForSender(sender), $"Error Converting Or Adding Picture to List. User ID:{p.external_id} : {vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.VERYVERBOSE)
+                    RaiseLoggedEvent(GetGuidForSender(sender), $"Error Converting Or Adding Picture to List. User ID:{p.external_id} : {vbCrLf}{GetExceptionText(ex, 25)}", LOG_TYPE.VERBOSE)
                 End Try
             End If
         Next
@@ -662,7 +662,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 ' changed rows return through lstAdds and no event is raised inside the call.
                 ProcessGenericUpdates(sender, "pictures", lstGoodPictures, iTotalNumChanged, Nothing, conn, trans, lstAdds)
 
-                RaiseLoggedEvent(GetGuidForSender(sender), "Pictures Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Pictures Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
 
 
                 'XPE 4892
@@ -699,15 +699,15 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     Dim iNumUpdated = m_dbConn.ExecuteNonQuery(sBulkUpdate, sErr, conn, trans)
 
                     If iNumUpdated >= 0 Then
-                        RaiseLoggedEvent(GetGuidForSender(sender), $"Success Updating Pictures: {sBulkUpdate}", LOG_TYPE.DEBUGGING)
+                        RaiseLoggedEvent(GetGuidForSender(sender), $"Success Updating Pictures: {sBulkUpdate}", LOG_TYPE.DEBUG)
                     Else
-                        RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Pictures: {sBulkUpdate}{vbCrLf}{sErr}", LOG_TYPE.DEBUGGING)
+                        RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Pictures: {sBulkUpdate}{vbCrLf}{sErr}", LOG_TYPE.DEBUG)
                     End If
                 Next
 
             Catch ex As Exception
-                RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Users with Picture ID: {GetExceptionText(ex, 25)}", LOG_TYPE.DEBUGGING)
-                RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Users with Picture ID: {ex.Message}", LOG_TYPE.ERRORS)
+                RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Users with Picture ID: {GetExceptionText(ex, 25)}", LOG_TYPE.DEBUG)
+                RaiseLoggedEvent(GetGuidForSender(sender), $"Error Updating Users with Picture ID: {ex.Message}", LOG_TYPE.ERROR)
             Finally
                 If trans IsNot Nothing Then
                     trans.Commit()
@@ -740,7 +740,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Private Sub ReadersRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "readers", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Readers Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Readers Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub ReadersUpdatedHandler(sender As Object, lst As List(Of BaseData))
@@ -768,7 +768,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 End If
             Next
         Catch ex As Exception
-            RaiseLoggedEvent(GetGuidForSender(sender), "Error When Filling in Reader Doors " & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+            RaiseLoggedEvent(GetGuidForSender(sender), "Error When Filling in Reader Doors " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -785,7 +785,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
         lstFields.Add("rfid_reader_id")
         lstFields.Add("profile_id")
         ProcessGenericUpdates(sender, "readers", lst, iTotalNumChanged, lstFields)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Readers Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Readers Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 
@@ -795,13 +795,13 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Private Sub CompaniesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "companies", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Companies Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Companies Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub CompaniesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "companies", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Companies Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Companies Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 #End Region
@@ -810,124 +810,124 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Private Sub WatchListsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "watch_lists", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Watch Lists Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Watch Lists Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub WatchListsUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "watch_lists", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Watch Lists Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Watch Lists Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub DoorsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "doors", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Doors Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Doors Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub DoorsUpdatedHandler(sender As Object, lst As List(Of BaseData), lstIgnoreFields As List(Of String))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "doors", lst, iTotalNumChanged, lstIgnoreFields)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Doors Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Doors Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "groups", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "groups", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsReadersRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "groups_readers", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups_Readers Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups_Readers Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsReadersUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "groups_readers", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Reader Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Reader Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsHolidaysRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "groups_holidays", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Holidays Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Holidays Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsHolidaysUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "groups_holidays", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Holidays Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Holidays Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsUsersRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "groups_users", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Users Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Users Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsUsersUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "groups_users", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Users Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Users Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsZonesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "groups_zones", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Zones Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Zones Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub GroupsZonesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "groups_zones", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Groups Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 
     Private Sub TimezonesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "timezones", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Timezones Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Timezones Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub TimezonesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "timezones", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Timezones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Timezones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub TimezoneIntervalsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "timezone_intervals", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Timezone Intervals Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Timezone Intervals Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub TimezoneIntervalsUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "timezone_intervals", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Timezone Intervals Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Timezone Intervals Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub HolidaysRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "holidays", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Holidays Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Holidays Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub HolidaysUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "holidays", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Holidays Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Holidays Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UsersZonesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "users_zones", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Users Zones Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Users Zones Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UsersZonesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "users_zones", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Users Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Users Zones Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 #End Region
@@ -940,13 +940,13 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Private Sub FingerprintsRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "fingerprints", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Fingerprints Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Fingerprints Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub FingerprintsUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "fingerprints", lst, iTotalNumChanged, New List(Of String)({"raw_data"}))
-        RaiseLoggedEvent(GetGuidForSender(sender), "Fingerprints Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Fingerprints Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 #End Region
@@ -956,34 +956,34 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
     Private Sub VehiclesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "vehicles", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicles Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicles Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub VehiclesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "vehicles", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicles Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicles Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub VehicleTypesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "vehicle_types", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicle Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicle Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub VehicleTypesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "vehicle_types", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicle Types Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Vehicle Types Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UserVehicleTypesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "users_vehicle_types", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "User Vehicle Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "User Vehicle Types Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub UserVehicleTypesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "users_vehicle_types", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "User Vehicle Types Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "User Vehicle Types Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
 #End Region
@@ -992,13 +992,13 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Private Sub ValidationMessagesRemovedHandler(sender As Object, lst As List(Of BaseData))
         ProcessGenericRemovals(sender, "validation_messages", lst)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Validation Messages Removed " & lst.Count, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Validation Messages Removed " & lst.Count, LOG_TYPE.VERBOSE)
     End Sub
 
     Private Sub ValidationMessagesUpdatedHandler(sender As Object, lst As List(Of BaseData))
         Dim iTotalNumChanged As Integer = 0
         ProcessGenericUpdates(sender, "validation_messages", lst, iTotalNumChanged)
-        RaiseLoggedEvent(GetGuidForSender(sender), "Validation Messages Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE_DEBUG)
+        RaiseLoggedEvent(GetGuidForSender(sender), "Validation Messages Updated " & iTotalNumChanged, LOG_TYPE.VERBOSE)
     End Sub
 
 #End Region
@@ -1155,7 +1155,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 ' activities.
                 If lstMuster.Count > 0 Then
                     ProcessGenericUpdates(sender, "muster_activities", lstMuster, iNumMusterActivitiesAdded, lstMusterExclude, conn, trans, lstAdds)
-                    RaiseLoggedEvent(GetGuidForSender(sender), "Muster Activities Added " & iNumMusterActivitiesAdded, LOG_TYPE.VERBOSE_DEBUG)
+                    RaiseLoggedEvent(GetGuidForSender(sender), "Muster Activities Added " & iNumMusterActivitiesAdded, LOG_TYPE.VERBOSE)
 
                     'Muster scans give us the last zone of the user
                     For Each l In lstMuster
@@ -1196,7 +1196,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     If lstMusterBadgeActivities.Count > 0 Then
                         Dim iNumMusterScannedBadgeActivitiesAdded As Integer = 0
                         ProcessGenericUpdates(sender, "badge_activities", lstMusterBadgeActivities, iNumMusterScannedBadgeActivitiesAdded, , conn, trans, lstAdds)
-                        RaiseLoggedEvent(GetGuidForSender(sender), "Muster Badge Activities Added " & iNumMusterScannedBadgeActivitiesAdded, LOG_TYPE.VERBOSE_DEBUG)
+                        RaiseLoggedEvent(GetGuidForSender(sender), "Muster Badge Activities Added " & iNumMusterScannedBadgeActivitiesAdded, LOG_TYPE.VERBOSE)
                     End If
 
 
@@ -1204,7 +1204,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
                 'Insert any (non Muster) activities to the database here
                 ProcessGenericUpdates(sender, "badge_activities", lst, iNumBadgeActivitiesAdded, , conn, trans, lstAdds)
-                RaiseLoggedEvent(GetGuidForSender(sender), "Badge Activities Added " & iNumBadgeActivitiesAdded, LOG_TYPE.VERBOSE_DEBUG)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Badge Activities Added " & iNumBadgeActivitiesAdded, LOG_TYPE.VERBOSE)
 
                 'All Badge Activities give us the last zone of the user
                 For Each l In lst
@@ -1226,7 +1226,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 End If
 
             Catch ex As Exception
-                RaiseLoggedEvent(GetGuidForSender(sender), "Error in ActivitiesReceivedHandler: " & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Error in ActivitiesReceivedHandler: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
             Finally
                 ' conn and trans are never assigned in this handler. Each ProcessGenericUpdates
                 ' call therefore opens, commits and closes its own connection and sets them back
@@ -1313,7 +1313,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 End If
                 If kvp2.Value.Enabled Then
                     If bAddActivities Then
-                        kvp2.Value.RunSync(SyncType.Activities)
+                        kvp2.Value.RunSync(SyncType.DMActivitySync)
                     End If
                 End If
             End If
@@ -1372,7 +1372,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
     Public Sub Dispose() Implements IExternalDataManager.Dispose
         Try
-            RaiseLoggedEvent(GetGuidForSender(Nothing), "Closing Data Manager", LOG_TYPE.VERYVERBOSE)
+            RaiseLoggedEvent(GetGuidForSender(Nothing), "Closing Data Manager", LOG_TYPE.VERBOSE)
         Catch ex As Exception
 
         End Try
@@ -1480,7 +1480,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     'If disabled, set the settings, but don't RUN it
                     m_CurrentDataManagers(kvp).SetSettings(htSettings, m_dbConn)
                     ' A disabled manager stays stopped but keeps its new settings.
-                    RaiseLoggedEvent(kvp, "DataManager is Disabled", LOG_TYPE.VERBOSE_DEBUG)
+                    RaiseLoggedEvent(kvp, "DataManager is Disabled", LOG_TYPE.VERBOSE)
                 End If
                 Exit For
             End If
@@ -1609,12 +1609,12 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                         iTotalDeleted += iNum
                         lstDeletes.AddRange(l)
                     End If
-                    RaiseLoggedEvent(GetGuidForSender(sender), sTable & " Removed " & iTotalDeleted & "/" & iCount, LOG_TYPE.VERYVERBOSE)
+                    RaiseLoggedEvent(GetGuidForSender(sender), sTable & " Removed " & iTotalDeleted & "/" & iCount, LOG_TYPE.VERBOSE)
                 Next
                 bSuccess = True
             Catch ex As Exception
                 bSuccess = False
-                RaiseLoggedEvent(GetGuidForSender(sender), "Error ProcessGenericRemovals " & sTable & " Msg: " & ex.Message, LOG_TYPE.ERRORS)
+                RaiseLoggedEvent(GetGuidForSender(sender), "Error ProcessGenericRemovals " & sTable & " Msg: " & ex.Message, LOG_TYPE.ERROR)
             Finally
                 If trans IsNot Nothing Then
                     If bSuccess Then
@@ -1725,7 +1725,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 'This returns a list of data rows of the list of users and their current value in the data
                 'We need to compare this with the value send from the DM.  What is returned will be updated to the DB.
                 If drXpressEntryList Is Nothing Then
-                    RaiseLoggedEvent(GetGuidForSender(sender), "Error Retrieving XPressEntry Data for Sync Comparison: " & sTable & vbCrLf & sErr, LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent(GetGuidForSender(sender), "Error Retrieving XPressEntry Data for Sync Comparison: " & sTable & vbCrLf & sErr, LOG_TYPE.ERROR)
                     Return
                 End If
 
@@ -1898,7 +1898,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     'Map ALL DB fields to IN Memory (except ID) for syncing here
                     Dim tco As New TableMapping(lstSynchFields, lstSyncFieldsLastSync)
                     Dim lngCounter As Integer = 0
-                    Call ClearDynamicCommands()
+                    Call Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
 
                     Dim lst1000DataRows As List(Of List(Of DataRow)) = New List(Of List(Of DataRow))
                     Dim lstDataRows = New List(Of DataRow)
@@ -1932,7 +1932,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                                     Next
                                     sErr = sErr & vbCrLf & sRowErrorDetail
                                 End If
-                                RaiseLoggedEvent(GetGuidForSender(sender), "Error Synchronizing Record: " & sErr, LOG_TYPE.ERRORS)
+                                RaiseLoggedEvent(GetGuidForSender(sender), "Error Synchronizing Record: " & sErr, LOG_TYPE.ERROR)
                                 Exit For
                             Else
                                 'Update the ID for any new recods to reference them again below
@@ -1964,7 +1964,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                         ' connection. Because trans is ByRef, the caller's variable ends up
                         ' holding that new transaction, and the caller must commit or dispose that
                         ' one, not the one it passed in.
-                        RaiseLoggedEvent(GetGuidForSender(sender), sTable & " Updated " & lngCounter & "/" & lstFromDMLocal.Count, LOG_TYPE.VERYVERBOSE)
+                        RaiseLoggedEvent(GetGuidForSender(sender), sTable & " Updated " & lngCounter & "/" & lstFromDMLocal.Count, LOG_TYPE.VERBOSE)
 
                         'Commit the database update in chunks to not keep the connection open forever
                         trans.Commit()
@@ -1973,7 +1973,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
                 Catch ex As Exception
                     bSuccess = False
-                    RaiseLoggedEvent(GetGuidForSender(sender), "Error Synchronizing Table: " & sTable & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERRORS)
+                    RaiseLoggedEvent(GetGuidForSender(sender), "Error Synchronizing Table: " & sTable & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                 Finally
 
                     ' Only a connection opened by this method is committed or rolled back and
@@ -1999,7 +1999,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                                 conn = Nothing
                             End If
                         Catch exY As Exception
-                            RaiseLoggedEvent(GetGuidForSender(sender), "CRITICAL Error Synchronizing Table: " & sTable & vbCrLf & GetExceptionText(exY, 25), LOG_TYPE.ERRORS)
+                            RaiseLoggedEvent(GetGuidForSender(sender), "CRITICAL Error Synchronizing Table: " & sTable & vbCrLf & GetExceptionText(exY, 25), LOG_TYPE.ERROR)
                         End Try
                     End If
                 End Try
@@ -2014,7 +2014,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 End If
 
             Else
-                RaiseLoggedEvent(GetGuidForSender(sender), "No Data Was Changed", LOG_TYPE.DEBUGGING)
+                RaiseLoggedEvent(GetGuidForSender(sender), "No Data Was Changed", LOG_TYPE.DEBUG)
             End If
         End If
     End Sub
@@ -2346,7 +2346,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 Dim sErrInsert As String = ""
                 ' A failed queue insert is only logged.
                 If m_dbConn.ExecuteNonQuery(sSQLInsert, lstParams, sErrInsert, conn, trans) < 0 Then
-                    modServiceOnly.WriteLogService("Error Adding Activity to activities_for_data_managers:" & sErrInsert, LOG_TYPE.ERRORS, LOG_SOURCE.Service)
+                    modServiceOnly.WriteLogService("Error Adding Activity to activities_for_data_managers:" & sErrInsert, LOG_TYPE.ERROR, LOG_SOURCE.Service)
                 End If
 
             Next
@@ -2392,7 +2392,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
             If bCheckDeletedAt Then
                 sSQL = sSQL & " AND deleted_at IS NULL "
             End If
-            RaiseLoggedEvent(GetGuidForSender(sender), "DB Query for deleted records: " & sSQL, LOG_TYPE.DEBUGGING)
+            RaiseLoggedEvent(GetGuidForSender(sender), "DB Query for deleted records: " & sSQL, LOG_TYPE.DEBUG)
             Dim sErr As String = ""
             Dim hmSourceRows As New HashSet(Of String)
             Dim drList As DataRowCollection = m_dbConn.GetDataRowsBySQL(sSQL, conn, Nothing, sErr)
@@ -2474,10 +2474,10 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
             Next
 
             sPurged = sPurged.Trim
-            WriteLogService("Purged Activities:" & vbCrLf & sPurged, LOG_TYPE.DEBUGGING, LOG_SOURCE.Service)
+            WriteLogService("Purged Activities:" & vbCrLf & sPurged, LOG_TYPE.DEBUG, LOG_SOURCE.Service)
         Catch ex As Exception
             bSuccess = False
-            WriteLogService("Error deleting activities from PurgeActivities:" & ex.Message, LOG_TYPE.ERRORS, LOG_SOURCE.Service)
+            WriteLogService("Error deleting activities from PurgeActivities:" & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.Service)
         End Try
         Return bSuccess
     End Function

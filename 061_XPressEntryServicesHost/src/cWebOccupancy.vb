@@ -78,7 +78,7 @@ Public Class cWebOccupancy
 
 
         OccupancyServiceHost.Credentials.ServiceCertificate.Certificate = cert
-        RaiseLoggedEvent("Certificate for Occupancy set to " & Ralvaria.Encryption.modX509Cert.PrintCertInfo(cert), Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("Certificate for Occupancy set to " & Ralvaria.Encryption.modX509Cert.PrintCertInfo(cert), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
 
         OccupancyServiceHost.Open()
@@ -88,7 +88,7 @@ Public Class cWebOccupancy
             sEndpoints &= String.Format("{0} ({1})", endpoint.Address.ToString(), endpoint.Binding.Name) & vbCrLf
         Next
 
-        RaiseLoggedEvent("The Occupancy service is running and is listening on:" & vbCrLf & sEndpoints, Ralvaria.Utilities.Logging.LOG_TYPE.INFO)
+        RaiseLoggedEvent("The Occupancy service is running and is listening on:" & vbCrLf & sEndpoints, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
     End Sub
 
@@ -366,7 +366,7 @@ Public Class cWebOccupancy
             sHtml = sHtml.Replace("ZONE_REPLACE", modXpressEntry.g_Settings.NCZone)
             sHtml = sHtml.Replace("LIST_REPLACE", sSB.ToString)
         End If
-        RaiseLoggedEvent("GetOccupancy page=" & vbCrLf & sHtml, 16) 'Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG_)
+        RaiseLoggedEvent("GetOccupancy page=" & vbCrLf & sHtml, 16) 'Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
 
         Return New System.IO.MemoryStream(Ralvaria.Utilities.modByteFunctions.ConvertStringToByteArray(sHtml))
     End Function

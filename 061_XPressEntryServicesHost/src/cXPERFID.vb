@@ -218,9 +218,9 @@ Public Class cXPERFID
                 rfidReaderInfo.bEnabled = NullToBoolean(drReader("enabled"))
                 rfidReaderInfo.sReaderName = NullToString(drReader("name"), "")
                 rfidReaderInfo.iTypeId = CType(NullToInteger(drReader("type_id"), -1), RFID_READER_TYPES)
-                rfidReaderInfo.bOnlyKnownTags = CInt(NullToBool(drReader("only_known_badges"), False))
+                rfidReaderInfo.bOnlyKnownTags = CInt(NullToBoolean(drReader("only_known_badges"), False))
                 rfidReaderInfo.iConnectionType = NullToInteger(drReader("connection_mode"), -1) '0 if we should use tcp, 1 if using serial
-                rfidReaderInfo.bSingleTagMode = NullToBool(drReader("single_tag_mode"), False)
+                rfidReaderInfo.bSingleTagMode = NullToBoolean(drReader("single_tag_mode"), False)
                 rfidReaderInfo.iTagCollectionInterval = NullToInteger(drReader("tag_collection_interval_ms"), -1)
                 rfidReaderInfo.iWaitToSendAlertMS = NullToInteger(drReader("wait_to_send_alert_ms"), -1)
                 ' In serial mode the ip_address column holds the COM port number and port holds
@@ -322,7 +322,7 @@ Public Class cXPERFID
                         ' always marked as an Entry location.
                         newantInfo.liModes.Add(NullToInteger(drAntenna("rfid_entry_mode"), -1))
                         newantInfo.bProcessAsTrend = NullToBoolean(drAntenna("rfid_process_as_trend"))
-                        newantInfo.bProcessActivitiesTwice = NullToBool(drAntenna("enable_same_zone_entry"), False)
+                        newantInfo.bProcessActivitiesTwice = NullToBoolean(drAntenna("enable_same_zone_entry"), False)
                         newantInfo.LocationID = NullToInteger(drAntenna("door_id"), -1)
                         newantInfo.LocationType = ANTENNA_LOCATION_TYPES.Entry
                         newantInfo.bOnlyKnownTags = rfidReaderInfo.bOnlyKnownTags
@@ -773,7 +773,7 @@ Public Class cXPERFID
 
         Dim lsActivityData As New List(Of ActivityData)
         Try
-            Conn = NewDBConnection(g_sConn, DB_TYPES.NULL)
+            Conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             Conn.Open()
             Tran = Conn.BeginTransaction()
 
@@ -1024,7 +1024,7 @@ Public Class cXPERFID
 
 
         lDBFields.Add("updated_at")
-        lDBValues.Add(modDatabase.UtcNowForDBInsert)
+        lDBValues.Add(cDb.UtcNowForDBInsert)
 
         lDBFields.Add("memory")
         lDBValues.Add(baMemory)
@@ -1045,7 +1045,7 @@ Public Class cXPERFID
         ' rfid_reader_id are added only for the insert.
         If iRowsAffected = 0 Then
             lDBFields.Add("created_at")
-            lDBValues.Add(modDatabase.UtcNowForDBInsert)
+            lDBValues.Add(cDb.UtcNowForDBInsert)
             lDBFields.Add("rfid_reader_id")
             lDBValues.Add(iRFIDReaderId)
 

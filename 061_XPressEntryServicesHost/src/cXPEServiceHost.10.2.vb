@@ -56,7 +56,7 @@ Partial Public Class cXPEServiceHost
                     ' the first row is used.
                     If dt1.Rows.Count > 1 Then
                         sErr = "Found more than one user with the phone number: " & oSMS.From
-                        AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SERVICE)
+                        AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                     End If
                     iUserID = NullToInteger(dt1.Rows(0)("id"), -1)
                     sBadgeNo = NullToString(dt1.Rows(0)("badge_no"), "")
@@ -88,7 +88,7 @@ Partial Public Class cXPEServiceHost
             Next
         Catch ex As Exception
             sErr = ex.Message
-            AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SERVICE)
+            AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         Finally
             If db IsNot Nothing Then
                 If db.State = ConnectionState.Open Then
@@ -179,7 +179,7 @@ Partial Public Class cXPEServiceHost
                 Next
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunImportsForActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SYNC)
+            AddToAppSpecificDatabaseLog("Error in RunImportsForActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         Finally
             SyncLock o_iImportActivityTimerSendingLock
                 iImportActivityTimerSending = 50
@@ -198,7 +198,7 @@ Partial Public Class cXPEServiceHost
                 g_ExternalDataManager.SendActivitySync()
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunDMSendActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SYNC)
+            AddToAppSpecificDatabaseLog("Error in RunDMSendActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         Finally
             SyncLock o_iActivityTimerSendingLock
                 iActivityTimerSending = 50
@@ -218,7 +218,7 @@ Partial Public Class cXPEServiceHost
                 Next
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunStartupImportsOnFrontEndLoad:" & GetExceptionText(ex, 25), LOG_TYPE.LOG_TYPE_ERROR, LOG_SOURCE.LOG_SOURCE_SYNC)
+            AddToAppSpecificDatabaseLog("Error in RunStartupImportsOnFrontEndLoad:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -243,7 +243,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetBadgeActivityDataTable(filterType As ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer,
                                     iOffset As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryAPI.GetBadgeActivityDataTable
-        WriteLog("GetBadgeActivityDataTable", LOG_TYPE.LOG_TYPE_VERBOSE, LOG_SOURCE.LOG_SOURCE_SERVICE)
+        WriteLog("GetBadgeActivityDataTable", LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
         Dim sSQL As String = ""
 
         ' For example, ids 3, 7 and 9 become "3,7,9" inside the IN list.
@@ -279,7 +279,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function GetTempBadges(ByRef sErr As String) As DataTable Implements IXPressEntryAPI.GetTempBadges
-        WriteLog("GetTempBadges", LOG_TYPE.LOG_TYPE_VERBOSE, LOG_SOURCE.LOG_SOURCE_SERVICE)
+        WriteLog("GetTempBadges", LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
         ' Badges with no user, or whose user is deleted, come back as 'Unassigned' with user_id
         ' -1. Only live badges of a temporary type are listed.
         Dim dt As DataTable = GetDataTableBySQL("SELECT badges.id as id, badge_no,  CASE WHEN users.id IS NULL THEN 'Unassigned' ELSE " & GetSQLForFullName() & "END " &
@@ -294,7 +294,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function SetTempBadgeToUser(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.SetTempBadgeToUser
-        WriteLog("SetTempBadgeToUser: UserID:" & iUserID & " BadgeID:" & iBadgeID, LOG_TYPE.LOG_TYPE_VERBOSE, LOG_SOURCE.LOG_SOURCE_SERVICE)
+        WriteLog("SetTempBadgeToUser: UserID:" & iUserID & " BadgeID:" & iBadgeID, LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
 
         ' Only the badge id is checked. The user id goes into the update as given.
         If iBadgeID <= 0 Then
@@ -317,7 +317,7 @@ Partial Public Class cXPEServiceHost
         Dim sDate As String = "DATETIME('now')"
         ' For SQLite the timestamp is built in .NET as UTC text. FFFFFFF drops trailing zeros of
         ' the fraction.
-        If g_iConnType = DB_TYPES.DB_SQLITE Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             Dim dDate As Date = Date.UtcNow
             sDate = "'" & Format(dDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
         End If

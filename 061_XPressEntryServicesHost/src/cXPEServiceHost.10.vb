@@ -57,7 +57,7 @@ Partial Public Class cXPEServiceHost
                 bReturn = False
             Else
 
-                Dim utcnow As DateTime = HelperFunctions.UtcNowForDBInsert()
+                Dim utcnow As DateTime = cDb.UtcNowForDBInsert()
 
                 plist = New List(Of DbParameter)
                 plist.Add(modDatabase.NewDbParameter("@alarm_type", DbType.Int32, iAlarmType))
@@ -81,7 +81,7 @@ Partial Public Class cXPEServiceHost
                     sErr = "Record Inserted : " & sql
                     iInsertedActivityID = modDatabase.ExecuteScalarQuery(modDatabase.SQL_LAST_INSERTED_IDENTITY(conn), modDatabase.g_sConn, conn, trans, "")
                     If alarmAct Is Nothing Then
-                        If bReturn AndAlso g_ExternalDataManager IsNot Nothing Then g_ExternalDataManager.InsertActivityForDataManagers(iInsertedActivityID, ActivityType.ALARM, alarmAct, conn, trans)
+                        If bReturn AndAlso g_ExternalDataManager IsNot Nothing Then g_ExternalDataManager.InsertActivityForDataManagers(iInsertedActivityID, ActivityType.ALARM_ACTIVITY, alarmAct, conn, trans)
 
                         Dim plist2 As New List(Of DbParameter)
                         plist2.Add(modDatabase.NewDbParameter("activity_id", DbType.Int32, iInsertedActivityID))
@@ -124,7 +124,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetMissingMusterUsers(iMusterSiteID As Integer, sFilter As String, iLimit As Integer, ByRef sErr As String) As List(Of UserData) Implements IXPressEntryAPI.GetMissingMusterUsers
 
-        WriteLog("GetMissingMusterUsers: " & iMusterSiteID, Logging.LOG_TYPE.Trace, Logging.LOG_SOURCE.Service)
+        WriteLog("GetMissingMusterUsers: " & iMusterSiteID, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.Service)
         Dim dt As DataTable
         dt = modDatabase.GetDataTableBySQL(BuildMusterSQL(MUSTER_INFO_TYPE.MISSING_USERS, sFilter, sFilter, "", iLimit, -1, iMusterSiteID), Nothing, Nothing, sErr)
         Dim users As List(Of UserData) = Nothing
@@ -147,7 +147,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetMusterActivity(dMoreRecentThan As Date, iMusterSite As Integer, Optional sWhere As String = "", Optional iRecordLimit As Integer = 200, Optional bShowImages As Boolean = False) As DataTable Implements IXPressEntryAPI.GetMusterActivity
 
-        WriteLog("GetMusterActivity > " & dMoreRecentThan.ToString & " Muster Site:" & iMusterSite, Logging.LOG_TYPE.Trace, Logging.LOG_SOURCE.Service)
+        WriteLog("GetMusterActivity > " & dMoreRecentThan.ToString & " Muster Site:" & iMusterSite, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.Service)
 
         Dim conn As DbConnection = Nothing
         Dim cmd As DbCommand = Nothing
@@ -187,7 +187,7 @@ Partial Public Class cXPEServiceHost
 
 
     Public Function GetScannedMusterUsers(iMusterSiteID As Integer, sFilter As String, iLimit As Integer, ByRef sErr As String) As List(Of MusterActivityData) Implements IXPressEntryAPI.GetScannedMusterUsers
-        WriteLog("GetScannedMusterUsers : " & iMusterSiteID, Logging.LOG_TYPE.Trace, Logging.LOG_SOURCE.Service)
+        WriteLog("GetScannedMusterUsers : " & iMusterSiteID, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.Service)
         Dim dt As DataTable
         dt = modDatabase.GetDataTableBySQL(BuildMusterSQL(MUSTER_INFO_TYPE.SCANNED_USERS, sFilter, sFilter, "", iLimit, -1, iMusterSiteID), Nothing, Nothing, sErr)
 
@@ -238,7 +238,7 @@ Partial Public Class cXPEServiceHost
             iMusterID = iExistingMusterID
             'Check given ID exists
             If modDatabase.ExecuteScalarQuery("SELECT COUNT(*) from musters where id=" & iMusterID, "", conn, trans, sErr) <= 0 Then
-                modXpressEntry.AddToAppSpecificDatabaseLog("Error finding existing muster! " & sErr, Logging.LOG_TYPE.Error_, -1)
+                modXpressEntry.AddToAppSpecificDatabaseLog("Error finding existing muster! " & sErr, Logging.LOG_TYPE.ERROR, -1)
                 Exit Sub
             End If
         Else
@@ -258,7 +258,7 @@ Partial Public Class cXPEServiceHost
             End If
 
             If iMusterID = -1 Then
-                modXpressEntry.AddToAppSpecificDatabaseLog("ERROR SAVING MUSTER:" & vbCrLf & sErr, Logging.LOG_TYPE.Error_, -1)
+                modXpressEntry.AddToAppSpecificDatabaseLog("ERROR SAVING MUSTER:" & vbCrLf & sErr, Logging.LOG_TYPE.ERROR, -1)
                 Exit Sub
             End If
 
@@ -273,7 +273,7 @@ Partial Public Class cXPEServiceHost
             sSQL = "UPDATE muster_activities set deleted_at=NOW(), updated_at=NOW() WHERE muster_activities.muster_id=" & iMusterID & " AND muster_activities.user_id IN(SELECT DISTINCT(user_id) from muster_activities where muster_id IS NULL and deleted_at IS NULL)"
             If sWhereSite <> "" Then sSQL &= sWhereSite
             iRecords = modDatabase.ExecuteNonQuery(sSQL, sErr, conn, trans, 0)
-            If iRecords < 0 Then modXpressEntry.AddToAppSpecificDatabaseLog("Error Updating existing muster_activities to mark newly verified users " & sErr, Logging.LOG_TYPE.Error_, -1)
+            If iRecords < 0 Then modXpressEntry.AddToAppSpecificDatabaseLog("Error Updating existing muster_activities to mark newly verified users " & sErr, Logging.LOG_TYPE.ERROR, -1)
         End If
 
         Dim wheresite As String = ""
@@ -301,7 +301,7 @@ Partial Public Class cXPEServiceHost
 
 
         FindOrCreateServerReader(conn, trans, "") 'Make sure a reader record exists for the server for our activities to link to
-        Dim dNowStr As String = HelperFunctions.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
+        Dim dNowStr As String = cDb.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
 
         'Add users still in the danger zone (ie not signed OUT) to the list as well
         sSQL = "INSERT INTO muster_activities (muster_id , reader_id, badge_no, status, user_id,zone_start_id, created_at, updated_at, timestamp, deleted_at) SELECT " & iMusterID & ",user_occupancy.last_seen_reader_id, (SELECT TOP 1 badge_no from badges where badges.user_id = users.id And deleted_at Is null order by badge_no ASC), 'UNVERIFIED', 
@@ -311,7 +311,7 @@ Partial Public Class cXPEServiceHost
         If sSiteFilterUsers <> "" Then sSQL &= sSiteFilterUsers
         iRecords = modDatabase.ExecuteNonQuery(sSQL, sErr, conn, trans, 0)
 
-        If iRecords < 0 Then modXpressEntry.AddToAppSpecificDatabaseLog("Serious Error adding missing users to Muster: " & sErr, Logging.LOG_TYPE.Error_, -1)
+        If iRecords < 0 Then modXpressEntry.AddToAppSpecificDatabaseLog("Serious Error adding missing users to Muster: " & sErr, Logging.LOG_TYPE.ERROR, -1)
 
         If iMusterID <> -1 Then EmailFinishedMuster(iMusterID, iMusterSiteID)
 
@@ -368,13 +368,13 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetMusterActivities(iMusterSiteID As Integer, dMoreRecentThan As Date, iLimit As Integer, ByRef sErr As String) As List(Of MusterActivityData) Implements IXPressEntryAPI.GetMusterActivities
         Dim sWhere As String = ""
-        If modDatabase.g_iConnType = modDatabase.DB_TYPES.DB_SQLITE Then
+        If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Then
             sWhere = "timestamp >= datetime('" & dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") & "')"
         Else
             sWhere = "timestamp >= CAST('" & dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)"
         End If
 
-        WriteLog("GetMusterActivities : " & iMusterSiteID & " - " & sWhere, Logging.LOG_TYPE.Trace, Logging.LOG_SOURCE.Service)
+        WriteLog("GetMusterActivities : " & iMusterSiteID & " - " & sWhere, Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.Service)
         Dim dt As DataTable = modDatabase.GetDataTableBySQL(BuildMusterSQL(MUSTER_INFO_TYPE.SCANNED_USERS, "", "", sWhere, iLimit, -1, iMusterSiteID), Nothing, Nothing, sErr)
         Dim users As List(Of MusterActivityData) = Nothing
 
@@ -391,7 +391,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetMusterCounts(iMusterSiteID As Integer, ByRef iScannedCount As Integer, ByRef iMissingCount As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.GetMusterCounts
         Dim bReturn As Boolean = False
-        WriteLog("GetMusterCounts", Logging.LOG_TYPE.Trace, Logging.LOG_SOURCE.Service)
+        WriteLog("GetMusterCounts", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.Service)
         Try
 
             iScannedCount = GetScannedCount(iMusterSiteID)

@@ -56,8 +56,8 @@ Public Function CreateOrUpdateGuestUser(ByVal bNewRecord As Boolean, ByRef iUser
     sData.Add("state") : vData.Add(state)
     sData.Add("address_zip") : vData.Add(zip)
 
-    sData.Add("updated_at") : vData.Add(HelperFunctions.UtcNowForDBInsert)
-    sData.Add("created_at") : vData.Add(HelperFunctions.UtcNowForDBInsert)
+    sData.Add("updated_at") : vData.Add(cDb.UtcNowForDBInsert)
+    sData.Add("created_at") : vData.Add(cDb.UtcNowForDBInsert)
 
     Dim bRet As Boolean = False
     Dim iReaderImageID As Integer = -1
@@ -66,7 +66,7 @@ Public Function CreateOrUpdateGuestUser(ByVal bNewRecord As Boolean, ByRef iUser
         Dim bExisting As Boolean = DatabaseSync.modDatabase.DoRecordsExist("SELECT id FROM badges WHERE badge_no=@badge_no AND deleted_at IS NULL", existParams, conn, trans, sErr)
         If bExisting Then
             'A user exists with this badge-- don't insert.
-            AddToAppSpecificDatabaseLog("Attempted to enroll duplicate badge-" & sBadgeNo, Logging.LOG_TYPE.LOG_ERROR, Logging.LOG_SOURCE.SERVER)
+            AddToAppSpecificDatabaseLog("Attempted to enroll duplicate badge-" & sBadgeNo, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             bRet = False
         Else
             bRet = DatabaseSync.modDatabase.InsertRecord(sData, vData, "users", DatabaseSync.modDatabase.g_sConn, 0, conn, trans, sErr, False, iUserID)
@@ -131,17 +131,17 @@ Public Function CreateOrUpdateGuestUser(ByVal bNewRecord As Boolean, ByRef iUser
                 Dim sSQL As String = "INSERT INTO groups_users (created_at, updated_at, user_id, group_id) VALUES(NOW(),NOW()," & CStr(iUserID) & ",'" & CStr(iGroupID) & "')"
 
                 If DatabaseSync.modDatabase.ExecuteNonQuery(sSQL, sErr, conn, trans, 0) <= 0 Then
-                    AddToAppSpecificDatabaseLog("Error when adding guest user group:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVER)
+                    AddToAppSpecificDatabaseLog("Error when adding guest user group:" & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
                 End If
                 iRet = DatabaseSync.modDatabase.ExecuteScalarQuery(DatabaseSync.modDatabase.SQL_LAST_INSERTED_IDENTITY(conn), "", conn, trans, sErr)
             End If
         End If
 
         If g_ExternalDataManager IsNot Nothing Then
-            g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.EnrollGuestCard, Nothing, conn, trans)
-            g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.EnrollBadge, Nothing, conn, trans)
-            g_ExternalDataManager.InsertActivityForDataManagers(iRet, Models.modXPEModelDataTypes.ActivityType.EnrollGuestGroup, Nothing, conn, trans)
-            g_ExternalDataManager.InsertActivityForDataManagers(iReaderImageID, Models.modXPEModelDataTypes.ActivityType.EnrollGuestPhoto, Nothing, conn, trans)
+            g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.USER_ROW_UPDATE, Nothing, conn, trans)
+            g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.BADGE_ROW_UPDATE, Nothing, conn, trans)
+            g_ExternalDataManager.InsertActivityForDataManagers(iRet, Models.modXPEModelDataTypes.ActivityType.GROUP_USER_ROW_UPDATE, Nothing, conn, trans)
+            g_ExternalDataManager.InsertActivityForDataManagers(iReaderImageID, Models.modXPEModelDataTypes.ActivityType.PICTURE_ROW_UPDATE, Nothing, conn, trans)
         End If
         Return True
     Else
@@ -151,7 +151,7 @@ End Function
 #End Region
 
 Public Function AddVisitorToUser(iUserID As Integer, sFirstName As String, sLastName As String, iBadgeID As Integer, ByRef v As Models.VisitorData, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.AddVisitorToUser
-    WriteLog("AddVisitorToUser: iUser: " & CStr(iUserID) & ": " & sLastName & "," & sFirstName, Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("AddVisitorToUser: iUser: " & CStr(iUserID) & ": " & sLastName & "," & sFirstName, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     Dim bRet As Boolean = False
     If iUserID <= 0 Or iBadgeID <= 0 Then
         sErr = "Invalid Parameter"
@@ -176,7 +176,7 @@ Public Function AddVisitorToUser(iUserID As Integer, sFirstName As String, sLast
 End Function
 
 Public Function DeleteVisitor(iVisitorID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.DeleteVisitor
-    WriteLog("DeleteVisitor: " & CStr(iVisitorID), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("DeleteVisitor: " & CStr(iVisitorID), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     If iVisitorID <= 0 Then
         sErr = "Invalid Parameter"
         Return False
@@ -204,7 +204,7 @@ Public Function BuildReaderSetupData(iReaderID As Integer, Optional ByRef sQRDec
     Dim sError As String = ""
     If UseUserAdmin(sError) = False Then Return ""
 
-    WriteLog("BuildReaderSetupData: " & CStr(iReaderID), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("BuildReaderSetupData: " & CStr(iReaderID), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     Dim sSQL As String = "SELECT * from readers where id=" & CStr(iReaderID)
     sError = ""
     Dim rows As DataRowCollection
@@ -249,20 +249,20 @@ End Function
 #Region "HTTP Cache Admin"
 #Region "REST CACHE ADMIN"
 Public Sub ClearHTTPServiceCache() Implements IXPressEntryAPI.ClearHTTPServiceCache
-    WriteLog("Clearing HTTP Service Cache", Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("Clearing HTTP Service Cache", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     XPressEntryHTTPAPI.ClearHttpServiceCache()
 End Sub
 
 Public Sub DumpHTTPServiceCache(sTable As String) Implements IXPressEntryAPI.DumpHTTPServiceCache
-    WriteLog("Dumping HTTP Service Cache", Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("Dumping HTTP Service Cache", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     XPressEntryHTTPAPI.DumpHTTPServiceCache(sTable)
 End Sub
 
 Public Sub SetDebugHTTPCacheForTable(sTable As String, iLevel As Integer, bEnabled As Boolean) Implements IXPressEntryAPI.SetDebugHTTPCacheForTable
     If bEnabled Then
-        WriteLog("Setting DEBUG for HTTP Service Cache table " & sTable & " ", Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+        WriteLog("Setting DEBUG for HTTP Service Cache table " & sTable & " ", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     Else
-        WriteLog("Clearing DEBUG for HTTP Service Cache table " & sTable & " ", Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+        WriteLog("Clearing DEBUG for HTTP Service Cache table " & sTable & " ", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     End If
     XPressEntryHTTPAPI.SetDebugHTTPCacheForTable(sTable, iLevel, bEnabled)
 End Sub
@@ -272,7 +272,7 @@ End Sub
 
 #Region "Generic data import functions"
 Private Function FindDataObjects(tName As Models.modXPEModelDataTypes.ApplicationDataTypes, sFilters As String, iLimit As Integer, iOffset As Integer, sOrder As String, ByRef sErr As String) As System.Collections.Generic.List(Of Models.BaseData) Implements IXPressEntryAPI.FindDataObjects
-    WriteLog("IXPressEntrySDK_FindDataObjects: " & tName.ToString & " filters: " & NullToString(sFilters, "") & " LIMIT: " & CStr(iLimit) & " OFFSET: " & CStr(iOffset) & " ORDER: " & NullToString(sOrder, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("IXPressEntrySDK_FindDataObjects: " & tName.ToString & " filters: " & NullToString(sFilters, "") & " LIMIT: " & CStr(iLimit) & " OFFSET: " & CStr(iOffset) & " ORDER: " & NullToString(sOrder, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     If g_bLicenseValid = True Then
         Dim additional_fieldmapping As Models.AdditionalFieldMapping = Nothing
         If tName = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
@@ -285,7 +285,7 @@ Private Function FindDataObjects(tName As Models.modXPEModelDataTypes.Applicatio
     End If
 End Function
 Friend Function GetDataObjectCount(tName As Models.modXPEModelDataTypes.ApplicationDataTypes, sField As String, sFilters As String, ByRef sErr As String) As Integer
-    WriteLog("FindDataObjectCount: " & tName.ToString & " filters: " & NullToString(sFilters, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("FindDataObjectCount: " & tName.ToString & " filters: " & NullToString(sFilters, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     If g_bLicenseValid = True Then
         Return GetCount(Models.BaseData.GetTypeFromApplicationDataType(tName), sField, sFilters, sErr, Nothing)
     Else
@@ -295,7 +295,7 @@ Friend Function GetDataObjectCount(tName As Models.modXPEModelDataTypes.Applicat
 End Function
 
 Public Function GetDataObject(t As Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, ByRef sErr As String) As Models.BaseData Implements IXPressEntryAPI.GetDataObject
-    WriteLog("SDK GetDataObject: " & t.ToString & " id: " & NullToString(iXPressEntryID, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("SDK GetDataObject: " & t.ToString & " id: " & NullToString(iXPressEntryID, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     If g_bLicenseValid = True Then
         Dim additional_fieldmapping As Models.AdditionalFieldMapping = Nothing
         If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
@@ -315,7 +315,7 @@ Public Function GetDataObject(t As Models.modXPEModelDataTypes.ApplicationDataTy
 End Function
 
 Public Function GetDataObjectByExternalID(t As Models.modXPEModelDataTypes.ApplicationDataTypes, sExternalID As String, ByRef sErr As String) As Models.BaseData Implements IXPressEntryAPI.GetDataObjectByExternalID
-    WriteLog("GetDataObjectByExternalID: " & t.ToString & " external_id: " & NullToString(sExternalID, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("GetDataObjectByExternalID: " & t.ToString & " external_id: " & NullToString(sExternalID, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     If g_bLicenseValid = True Then
         Dim additional_fieldmapping As Models.AdditionalFieldMapping = Nothing
         If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
@@ -336,10 +336,10 @@ End Function
 
 Public Function UpdateOrCreateDataObject(ByRef o As Models.BaseData, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.UpdateOrCreateDataObject
     If o Is Nothing Then
-        WriteLog("ERROR SAVING. EMPTY INPUT OBJECT ", Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR, Logging.LOG_SOURCE.CLIENT_API)
+        WriteLog("ERROR SAVING. EMPTY INPUT OBJECT ", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         Return False
     End If
-    WriteLog("UpdateOrCreateDataObject: " & o.GetType.ToString & " id: " & CStr(o.id) & " external_id: " & NullToString(o.external_id, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.CLIENT_API)
+    WriteLog("UpdateOrCreateDataObject: " & o.GetType.ToString & " id: " & CStr(o.id) & " external_id: " & NullToString(o.external_id, ""), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
     Dim bRet As Boolean = False
     If g_bLicenseValid = True Then
         Dim iDataID As Integer = -1
@@ -359,7 +359,7 @@ Public Function UpdateOrCreateDataObject(ByRef o As Models.BaseData, ByRef sErr 
             End If
         Else
             ShowErrorMessages(sErr)
-            WriteLog("ERROR SAVING DATA: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.LOG_ERROR, Logging.LOG_SOURCE.CLIENT_API)
+            WriteLog("ERROR SAVING DATA: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         End If
     Else
         sErr = "Service Not Licensed"

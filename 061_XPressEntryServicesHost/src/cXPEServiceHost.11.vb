@@ -24,7 +24,7 @@ Partial Public Class cXPEServiceHost
 
     '************************* ZONES
     Public Function GetMusterSites(ByRef sErr As String) As List(Of MusterSiteData) Implements IXPressEntryAPI.GetMusterSites
-        WriteLog("GetMusterSites", LOG_TYPE.INFORMATION_MSG, LOG_SOURCE.XPRESSENTRY)
+        WriteLog("GetMusterSites", LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
         Dim l_ms As List(Of MusterSiteData) = Nothing
         Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * from muster_sites where deleted_at IS NULL order by name ASC", Nothing, Nothing, sErr)
         If dt IsNot Nothing Then
@@ -62,7 +62,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function GetMusters(ByRef sErr As String) As List(Of MusterData) Implements IXPressEntryAPI.GetMusters
-        WriteLog("GetMusters", LOG_TYPE.INFORMATION_MSG, LOG_SOURCE.XPRESSENTRY)
+        WriteLog("GetMusters", LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
         Dim l_m As List(Of MusterData) = Nothing
         Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * from musters order by created_at DESC", Nothing, Nothing, sErr)
         If dt IsNot Nothing Then
@@ -366,7 +366,7 @@ Partial Public Class cXPEServiceHost
 
 
     Public Function LoadEvent(iEventID As Integer, ByRef sErr As String) As EventData Implements IXPressEntryAPI.LoadEvent
-        WriteLog("LoadEvent " & iEventID, LOG_TYPE.INFORMATION_MSG, LOG_SOURCE.XPRESSENTRY)
+        WriteLog("LoadEvent " & iEventID, LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
         Dim oRow As DataRow = modDatabase.GetDataRowFromTable(iEventID, "events", "", sErr, Nothing, Nothing)
         Dim ed As EventData = Nothing
         If oRow IsNot Nothing Then
@@ -379,7 +379,7 @@ Partial Public Class cXPEServiceHost
     Private Function FillEventData(ByRef ed As EventData, ByRef sErr As String, conn As DbConnection) As EventData
         Dim iEventID As Integer = ed.id
         If iEventID = Enums.INVALID_ID Then Return Nothing
-        WriteLog("FillEventData " & iEventID, LOG_TYPE.INFORMATION_MSG, LOG_SOURCE.XPRESSENTRY)
+        WriteLog("FillEventData " & iEventID, LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
 
         Dim sWhere As String = " WHERE users.deleted_at IS NULL AND events_users.deleted_at IS NULL AND event_id=" & iEventID
         Dim dr As DataRowCollection = modDatabase.GetDataRowsBySQL("SELECT * FROM users " &

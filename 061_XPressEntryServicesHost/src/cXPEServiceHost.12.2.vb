@@ -165,7 +165,7 @@ Partial Public Class cXPEServiceHost
             If ((TypeOf r Is EventData AndAlso (fldItem.Name = "users" OrElse fldItem.Name = "groups" OrElse fldItem.Name = "zones" OrElse fldItem.Name = "companies"))) Then Continue For
             If ((TypeOf r Is VisitorData AndAlso (fldItem.Name = "picture" OrElse fldItem.Name = "badges"))) Then Continue For
             If ((TypeOf r Is PictureData AndAlso fldItem.Name = "deleted_at")) Then Continue For
-            If ((TypeOf r Is UsersNTIDsData AndAlso (fldItem.Name = "external_data" OrElse fldItem.Name = "external_id"))) Then Continue For
+            If ((TypeOf r Is LoginsNTIDsData AndAlso (fldItem.Name = "external_data" OrElse fldItem.Name = "external_id"))) Then Continue For
             '*********************************************************************************************
 
             arColumns.Add(fldItem.Name)
@@ -225,7 +225,7 @@ Partial Public Class cXPEServiceHost
             If ((TypeOf r Is EventData AndAlso (f.Name = "users" OrElse f.Name = "groups" OrElse f.Name = "zones" OrElse f.Name = "companies"))) Then Continue For
             If ((TypeOf r Is VisitorData AndAlso (f.Name = "picture" OrElse f.Name = "badges"))) Then Continue For
             If ((TypeOf r Is PictureData AndAlso f.Name = "deleted_at")) Then Continue For
-            If ((TypeOf r Is UsersNTIDsData AndAlso (f.Name = "external_data" OrElse f.Name = "external_id"))) Then Continue For
+            If ((TypeOf r Is LoginsNTIDsData AndAlso (f.Name = "external_data" OrElse f.Name = "external_id"))) Then Continue For
             '*********************************************************************************************
 
             If f.GetValue(r) Is Nothing Then
@@ -257,7 +257,7 @@ Partial Public Class cXPEServiceHost
 
                 Dim iRecordCountCollection As Integer = 0 '++ 5.0
 
-                modDatabase.ClearDynamicCommands() '++ 4.0
+                Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands() '++ 4.0
                 Dim ld_changed_fields As String = ""
 
                 bOK = SynchronizeGeneric(drAllSame, sTable, "", Ld, Not bDonotThrowErrorIfSQLCommandsCouldNotBeRetrieved, conn, trans, iCount, sErr, True, True, False, False, False, iInsertedID, False, bDonotThrowErrorIfSQLCommandsCouldNotBeRetrieved, "", g_Settings.ThumbnailSize, g_Settings.ThumbnailQuality, ld_changed_fields)
@@ -430,7 +430,7 @@ Partial Public Class cXPEServiceHost
             Dim iRecordCountCollection As Integer = 0
             Dim ld_changed_fields As String = ""
 
-            modDatabase.ClearDynamicCommands()
+            Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
 
             bOK = SynchronizeGeneric(drAllSame, sTable, "", Ld, True, conn, trans, iCount, sErr, bIdentifyByID, bIdentifyByID, False, False, False, iInsertedID, False, False, "", g_Settings.ThumbnailSize, g_Settings.ThumbnailQuality, ld_changed_fields)
             If Not bOK Then

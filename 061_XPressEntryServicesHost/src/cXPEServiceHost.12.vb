@@ -237,7 +237,7 @@ Partial Public Class cXPEServiceHost
 
 
     Public Function GetCompanies(ByRef sErr As String) As List(Of CompanyData) Implements IXPressEntryCommonAPI.GetCompanies
-        WriteLog("GetCompanies", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("GetCompanies", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim SQLWhere As String = " companies.deleted_at IS NULL "
         Dim sSQLOrderByClause As String = "name ASC"
@@ -261,7 +261,7 @@ Partial Public Class cXPEServiceHost
 
     End Function
     Public Function GetGroups(ByRef sErr As String) As List(Of GroupData) Implements IXPressEntryCommonAPI.GetGroups
-        WriteLog("GetGroups", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("GetGroups", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim SQLWhere As String = " groups.deleted_at IS NULL "
         Dim sSQLOrderByClause As String = "name ASC"
@@ -287,7 +287,7 @@ Partial Public Class cXPEServiceHost
 
     End Function
     Public Function GetGroupUsers(ByRef sErr As String) As List(Of GroupUserData) Implements IXPressEntryCommonAPI.GetGroupUsers
-        WriteLog("GetGroupUsers", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("GetGroupUsers", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim SQLWhere As String = " groups_users.deleted_at IS NULL "
         Dim sSQLOrderByClause As String = "created_at ASC"
@@ -305,7 +305,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function GetUsersForGroups(lstGroupIDs As List(Of Integer), ByRef serr As String) As List(Of UserData) Implements IXPressEntryCommonAPI.GetUsersForGroups
-        WriteLog("GetUsersForGroups", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("GetUsersForGroups", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim SQLWhere As String = " users.deleted_at IS NULL "
         Dim sSQLOrderByClause As String = "name ASC"
@@ -390,7 +390,7 @@ Partial Public Class cXPEServiceHost
             ' local time.
             sSQL = "SELECT event_activities.id,valid as Allowed, CASE WHEN users.id IS NULL or users.id = -1 THEN 'Unknown (' || badge_no || ')' ELSE user_name END as Name, users.employee_no as [Employee #], " & " CASE WHEN invalid_reason = 'DENY' and users.id IS NULL THEN 'Not Found' ELSE invalid_reason END As [Access Status]," & " strftime('%m-%d-%Y %H:%M:%S',timestamp, 'localtime') as Time, CASE WHEN readers.id IS NOT NULL THEN readers.name ELSE '' END as Reader, CASE WHEN zones.id IS NOT NULL THEN zones.name ELSE '' END as Zone  " & " FROM event_activities LEFT JOIN users on users.id = event_activities.user_id AND users.deleted_at IS NULL LEFT JOIN zones on zones.id =event_activities.zone_id AND zones.deleted_at IS NULL LEFT JOIN readers on readers.id =event_activities.reader_id AND readers.deleted_at IS NULL  " & " WHERE event_activities.deleted_at IS NULL AND " & SQLWhere & " ORDER BY timestamp DESC"
 
-        ElseIf g_iConnType = DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
 
             ' SWITCHOFFSET applies the server's current UTC offset to the stored timestamp before
             ' it is shown.
@@ -545,7 +545,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Sub EventModified(iEventID As Integer) Implements IXPressEntryCommonAPI.EventModified
-        WriteLog("EventModified", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("EventModified", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim oCurrentClient As IXPressEntryAPICallbacks = Nothing
 
@@ -576,7 +576,7 @@ Partial Public Class cXPEServiceHost
     End Sub
 
     Public Sub NewQuestionnaireActivity() Implements IXPressEntryCommonAPI.NewQuestionnaireActivity
-        WriteLog("NewQuestionnaireActivity", LOG_TYPE.INFO, LOG_SOURCE.API)
+        WriteLog("NewQuestionnaireActivity", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
     End Sub
 
@@ -585,7 +585,7 @@ Partial Public Class cXPEServiceHost
     Public Sub New()
         If Not LicenseCheckService() Then
 
-            WriteLog("XPressEntry is NOT Licensed", LOG_TYPE.ERRR, LOG_SOURCE.API)
+            WriteLog("XPressEntry is NOT Licensed", LOG_TYPE.ERROR, LOG_SOURCE.API)
             Throw New InvalidLicenseException("XPressEntry is NOT Licensed")
         End If
     End Sub
@@ -615,7 +615,7 @@ Partial Public Class cXPEServiceHost
             modDatabaseXPE.modDatabaseSplashLogCallback = AddressOf SplashAndLogStatus
         End If
         Try
-            WriteLog("Initial Server Settings: " + SettingsToString(), LOG_TYPE.INFO, LOG_SOURCE.API)
+            WriteLog("Initial Server Settings: " + SettingsToString(), LOG_TYPE.INFORMATION, LOG_SOURCE.API)
         Catch ex As Exception
 
         End Try
@@ -653,9 +653,9 @@ Partial Public Class cXPEServiceHost
 
         End If
         If bDBConnFail = True Then
-            WriteLog("Error Connecting to DB: " + sErr, LOG_TYPE.ERRR, LOG_SOURCE.API)
+            WriteLog("Error Connecting to DB: " + sErr, LOG_TYPE.ERROR, LOG_SOURCE.API)
         ElseIf (dbLocationSettingsV <> currentDbV) Then
-            WriteLog("Database Migration is Needed: " + CStr(dbLocationSettingsV) + " => " + CStr(currentDbV), LOG_TYPE.ERRR, LOG_SOURCE.API)
+            WriteLog("Database Migration is Needed: " + CStr(dbLocationSettingsV) + " => " + CStr(currentDbV), LOG_TYPE.ERROR, LOG_SOURCE.API)
             bDBConnFail = True
         End If
 

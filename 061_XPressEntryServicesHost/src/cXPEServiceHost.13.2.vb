@@ -73,12 +73,12 @@ Partial Public Class cXPEServiceHost
 
     Public Function GetPictures(lstUserIds As List(Of Integer), lstPictureIds As List(Of Integer), bPicture As Boolean, bThumbnail As Boolean, bTiny As Boolean, ByRef sErr As String) As List(Of PictureData) Implements IXPressEntryAPI.GetPictures
         If (lstUserIds Is Nothing OrElse lstUserIds.Count = 0) AndAlso (lstPictureIds Is Nothing OrElse lstPictureIds.Count = 0) Then
-            WriteLog("Empty GetPictures Query", Logging.LOG_TYPE.L_ERROR, Logging.LOG_SOURCE.General)
+            WriteLog("Empty GetPictures Query", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
             sErr = "Must Specify UserIDs or PictureIDs"
             Return Nothing
         End If
 
-        WriteLog("GetPictures for " & If(lstUserIds Is Nothing, 0, lstUserIds.Count) & " Users", Logging.LOG_TYPE.L_VERBOSE, Logging.LOG_SOURCE.General)
+        WriteLog("GetPictures for " & If(lstUserIds Is Nothing, 0, lstUserIds.Count) & " Users", Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
 
         'We want to return all of the Pictures for a particular User
         Dim sCols As String = ""
@@ -143,8 +143,8 @@ Partial Public Class cXPEServiceHost
         Return True
     End Function
 
-    Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = Logging.LOG_TYPE.L_VERBOSE)
-        RaiseEvent LetsEncryptLoggedEvent(sMsg, Logging.LOG_TYPE.L_VERBOSE) 'Send all Lets Encrypt logging to the verbose log. These can be spammy.
+    Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = Logging.LOG_TYPE.VERBOSE)
+        RaiseEvent LetsEncryptLoggedEvent(sMsg, Logging.LOG_TYPE.VERBOSE) 'Send all Lets Encrypt logging to the verbose log. These can be spammy.
     End Sub
 
     Private Sub StartLetsEncryptRenewalTimer(bStarting As Boolean)
@@ -177,18 +177,18 @@ Partial Public Class cXPEServiceHost
 
             Dim cert As X509Certificate2 = modCertificate.GetCertificate(g_Settings.SSLCertThumbprint)
             If cert Is Nothing Then
-                WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.L_ERROR, Logging.LOG_SOURCE.General)
+                WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
             Else
                 If cert.NotBefore.AddDays(g_Settings.LetsEncryptCertRenewalPeriod) < Now Then
-                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate IS in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd"), Logging.LOG_TYPE.L_VERBOSE, Logging.LOG_SOURCE.General)
+                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate IS in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd"), Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
                     bNeedsRenewal = True
                 Else
-                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate is NOT in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd") & " will renew on " & cert.NotBefore.AddDays(g_Settings.LetsEncryptCertRenewalPeriod).ToString("yyyy-MM-dd"), Logging.LOG_TYPE.L_VERBOSE, Logging.LOG_SOURCE.General)
+                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate is NOT in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd") & " will renew on " & cert.NotBefore.AddDays(g_Settings.LetsEncryptCertRenewalPeriod).ToString("yyyy-MM-dd"), Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
                     bNeedsRenewal = False
                 End If
             End If
         Catch ex As Exception
-            WriteLog("Error While Checking LetsEncrypt Cert:" & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.L_ERROR, Logging.LOG_SOURCE.General)
+            WriteLog("Error While Checking LetsEncrypt Cert:" & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
         End Try
 
         Return bNeedsRenewal
@@ -200,7 +200,7 @@ Partial Public Class cXPEServiceHost
 
         Dim bResult As Boolean = Await RenewLetsEncryptCert()
         If bResult = True Then
-            WriteLog("Successfully renewed Lets Encrypt Certificate!", Logging.LOG_TYPE.L_DEBUG, Logging.LOG_SOURCE.General)
+            WriteLog("Successfully renewed Lets Encrypt Certificate!", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.SYSTEM)
         Else
             'Let the Admin know, unless g_Settings.AdministratorEmailAddress is null.
             Ralvaria.Alerts.modAlerts.AddNewAlert("Let's Encrypt",
@@ -215,17 +215,17 @@ Partial Public Class cXPEServiceHost
 
 #Region "Interface Callback Methods"
 
-    Private Sub OnUserHistoryClicked(filterString As String) Implements IXPressEntryAPICallbacks.OnUserHistoryClicked
+    Private Sub ShowUserEventHistoryDialogIfNotVisible(filterString As String) Implements IXPressEntryAPICallbacks.OnUserHistoryClicked
         For Each cli In connectedClients.Values
             Try
                 cli.Value.OnUserHistoryClicked(filterString)
             Catch ex As Exception
-                WriteLog("Error Showing Event History of User! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.L_ERROR, Logging.LOG_SOURCE.Communication)
+                WriteLog("Error Showing Event History of User! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
             End Try
         Next
     End Sub
 
-    Private Sub OnShowErrorMessage(smsg As String) Implements IXPressEntryAPICallbacks.OnShowErrorMessage
+    Private Sub ShowErrorMessageToClients(smsg As String) Implements IXPressEntryAPICallbacks.OnShowErrorMessage
         Try
             Dim callback As IXPressEntryAPICallbacks = Nothing
             If OperationContext.Current IsNot Nothing Then
@@ -233,12 +233,12 @@ Partial Public Class cXPEServiceHost
             End If
             callback.OnShowErrorMessage(smsg)
         Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.L_ERROR, Logging.LOG_SOURCE.Communication)
+            WriteLog("Error during Show Error Message Pop Up! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         End Try
     End Sub
 
     Public Sub AlarmUpdatedCallback(lst As List(Of AlarmActivityData)) Implements IXPressEntryAPICallbacks.AlarmUpdatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_AlarmsUpdatedCallback: ", Logging.LOG_TYPE.L_VERBOSE, Logging.LOG_SOURCE.General)
+        WriteLog("IXPressEntrySDKCallbacks_AlarmsUpdatedCallback: ", Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
         For Each cli In connectedClients.Values
             Try
                 cli.Value.AlarmUpdatedCallback(lst)
@@ -261,9 +261,9 @@ Partial Public Class cXPEServiceHost
         lstFields.Add("location_lat_lng")
         lstValues.Add(sLocationLatLng)
         lstFields.Add("updated_at")
-        lstValues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
         lstFields.Add("created_at")
-        lstValues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
 
         Dim sWhere As String
         Dim iNewID As Integer
@@ -282,7 +282,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Sub ReaderLocationUpdatedCallback(readerLocationData As ReaderLocationData) Implements IXPressEntryAPICallbacks.ReaderLocationUpdatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_ReaderLocationUpdatedCallBack: ", Logging.LOG_TYPE.L_VERBOSE, Logging.LOG_SOURCE.General)
+        WriteLog("IXPressEntrySDKCallbacks_ReaderLocationUpdatedCallBack: ", Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
         For Each cli In connectedClients.Values
             Try
                 cli.Value.ReaderLocationUpdatedCallback(readerLocationData)
@@ -309,9 +309,9 @@ Partial Public Class cXPEServiceHost
         lstFields.Add("count")
         lstValues.Add(iCount)
         lstFields.Add("updated_at")
-        lstValues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
         lstFields.Add("last_timestamp")
-        lstValues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
 
         Dim sWhere As String
         Dim iNewID As Integer
@@ -323,7 +323,7 @@ Partial Public Class cXPEServiceHost
             bSuccess = UpdateRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, sWhere, iNewID, conn, trans, sErr, False)
         Else
             lstFields.Add("created_at")
-            lstValues.Add(XPressReports.HelperFunctions.UtcNowForDBInsert)
+            lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
 
             'Add it
             bSuccess = InsertRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, iNewID, conn, trans, sErr)

@@ -105,7 +105,7 @@ Partial Public Class cXPEServiceHost
         If Not lst Is Nothing Then
             Dim oConn As DbConnection = Nothing
             Try
-                oConn = NewDBConnection(g_sConn, Ralvaria.DatabaseSync.modDatabase.DB_TYPES.NOT_INITIALIZED)
+                oConn = NewDBConnection(g_sConn, Ralvaria.DatabaseSync.modDatabase.DB_TYPES.UNSPECIFIED)
                 oConn.Open()
                 Dim iServerReaderID As Integer = FindOrCreateServerReader(Nothing, Nothing, "")
 
@@ -123,7 +123,7 @@ Partial Public Class cXPEServiceHost
                         ' Either way a warning is logged and the first row is used.
                         If dt.Rows.Count > 1 Then
                             sError = "Found more than one user with the phone number: " & txtmsg.From
-                            AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.WEB_INTERFACE)
+                            AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
                         End If
                         iUserID = NullToInteger(dt.Rows(0).Item("id"), -1)
                         sBadgeNo = NullToString(dt.Rows(0).Item("badge_no"), "")
@@ -156,7 +156,7 @@ Partial Public Class cXPEServiceHost
                 ' An exception ends the rest of the batch. Activities already saved are still
                 ' raised below, because the raise sits outside the Try.
                 sError = ex.Message()
-                AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.WEB_INTERFACE)
+                AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
             Finally
                 If Not oConn Is Nothing Then
                     If oConn.State = ConnectionState.Open Then oConn.Close()
@@ -234,7 +234,7 @@ Partial Public Class cXPEServiceHost
                 Next
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunImportsForActivitySync:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.DATABASE)
+            AddToAppSpecificDatabaseLog("Error in RunImportsForActivitySync:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.SYSTEM)
         Finally
             SyncLock o_iImportActivityTimerSendingLock
                 iImportActivityTimerSending = 50
@@ -253,7 +253,7 @@ Partial Public Class cXPEServiceHost
                 g_ExternalDataManager.SendActivitySync()
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunDMSendActivitySync:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.DATABASE)
+            AddToAppSpecificDatabaseLog("Error in RunDMSendActivitySync:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.SYSTEM)
         Finally
             ' Resetting in Finally means a failed send still drops the next delay back to 50 ms.
             SyncLock o_iActivityTimerSendingLock
@@ -270,7 +270,7 @@ Partial Public Class cXPEServiceHost
                 Next
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunStartupImportsOnFrontEndLoad:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.DATABASE)
+            AddToAppSpecificDatabaseLog("Error in RunStartupImportsOnFrontEndLoad:" & GetExceptionText(ex, 25), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.SYSTEM)
         End Try
     End Sub
 
@@ -287,7 +287,7 @@ Partial Public Class cXPEServiceHost
         Return lst
     End Function
     Public Function GetBadgeActivityDataTable(filterType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer, iOffset As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryCommonAPI.GetBadgeActivityDataTable
-        WriteLog("GetBadgeActivityDataTable", Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.WEB_INTERFACE)
+        WriteLog("GetBadgeActivityDataTable", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
         Dim sFilterWhere As String = ""
 
         Dim filterIDs As String = ""
@@ -299,11 +299,11 @@ Partial Public Class cXPEServiceHost
         filterIDs = filterIDs.TrimEnd(",")
 
         Select Case filterType
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.DOOR
+            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeDoor
                 sFilterWhere = "WHERE door.id IN (" & filterIDs & ")"
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ENTRY_EXIT_READER
+            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeReader
                 sFilterWhere = "WHERE reader.id IN (" & filterIDs & ")"
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ZONE_OF_INTEREST
+            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeZone
                 ' A -1 in the id list turns the zone filter off. A zone matches on either the end
                 ' zone or z1.
                 If Not lstFilterIDS.Contains(-1) Then
@@ -324,7 +324,7 @@ Partial Public Class cXPEServiceHost
         Return dt
     End Function
     Public Function GetTempBadges(ByRef sErr As String) As DataTable Implements IXPressEntryCommonAPI.GetTempBadges
-        WriteLog("GetTempBadges", Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.WEB_INTERFACE)
+        WriteLog("GetTempBadges", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
         Dim dt As System.Data.DataTable = GetDataTableBySQL("SELECT badges.id as id, badge_no, " & _
                                                     " CASE WHEN users.id IS NULL THEN 'Unassigned' ELSE " & modDatabase.GetSQLForFullName & "END " & _
                                                     " as user_name, " & _
@@ -338,7 +338,7 @@ Partial Public Class cXPEServiceHost
         Return dt
     End Function
     Public Function SetTempBadgeToUser(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.SetTempBadgeToUser
-        WriteLog("SetTempBadgeToUser: UserID:" & iUserID & " BadgeID:" & iBadgeID, Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.WEB_INTERFACE)
+        WriteLog("SetTempBadgeToUser: UserID:" & iUserID & " BadgeID:" & iBadgeID, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
         If iBadgeID <= 0 Then
             sErr = "Invalid Parameter"
             Return False
@@ -362,7 +362,7 @@ Partial Public Class cXPEServiceHost
             ' SQLite DATETIME('now') is already UTC. Postgres gets a UTC literal built here
             ' instead.
             Dim sSQLUTCDate As String = "DATETIME('now')" 'Set as default for SQLite
-            If g_iConnType = DB_TYPES.POSTGRES Then
+            If g_iConnType = DB_TYPES.POSTGRESQL Then
                 Dim dUtcNow As DateTime = DateTime.UtcNow
                 sSQLUTCDate = "'" & Format(dUtcNow, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
             End If

@@ -94,7 +94,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function DeleteDataObjectByExternal(tName As ApplicationDataTypes, sExternalID As String, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryAPI.DeleteDataObjectByExternal 'generic call used when the underlying table is known.
-        WriteLog("DeleteDataObject: " & tName.ToString & " external_id: " & sExternalID, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+        WriteLog("DeleteDataObject: " & tName.ToString & " external_id: " & sExternalID, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
 
         Dim bRet As Boolean = False
         ' The license check comes before the login check, so an unlicensed service reports that
@@ -120,7 +120,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function DeleteDataObject(tName As ApplicationDataTypes, iXPressEntryID As Integer, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryAPI.DeleteDataObject 'generic call used when the underlying table is known.
-        WriteLog("DeleteDataObject: " & tName.ToString & " id: " & iXPressEntryID, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+        WriteLog("DeleteDataObject: " & tName.ToString & " id: " & iXPressEntryID, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
 
         Dim bRet As Boolean = False
         If g_bLicenseValid Then
@@ -174,8 +174,8 @@ Partial Public Class cXPEServiceHost
         ActivityCreatedCallback(lst.Cast(Of ActivityData).ToList())
     End Sub
 
-    Public Sub ActivityCreatedCallback(lst As List(Of ActivityData))
-        WriteLog("IXPressEntrySDKCallbacks_ActivityCreatedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+    Public Sub ActivityCreatedCallback(lst As List(Of ActivityData)) Implements IXPressEntryAPICallbacks.ActivityCreatedCallback
+        WriteLog("IXPressEntrySDKCallbacks_ActivityCreatedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
         UpdateCachedVersionsResponse()
 
         Dim dbConn As DbConnection = Nothing
@@ -223,7 +223,7 @@ Partial Public Class cXPEServiceHost
         Catch ex As Exception
             ' Enrichment stops at the first failure, but clients are still notified below with
             ' whatever names were filled in so far.
-            WriteLog("Failed to Add additional info to activity object: " & GetExceptionText(ex), LOG_TYPE.ERRORS, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+            WriteLog("Failed to Add additional info to activity object: " & GetExceptionText(ex), LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
         Finally
             If dbConn IsNot Nothing Then
                 If dbConn.State = ConnectionState.Open Then dbConn.Close()
@@ -244,8 +244,8 @@ Partial Public Class cXPEServiceHost
         RaiseEvent ActivityCreated(lst)
     End Sub
 
-    Public Sub DataObjectsChangedCallBack(lst As List(Of BaseData))
-        WriteLog("IXPressEntrySDKCallbacks_DataObjectsChangedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+    Public Sub DataObjectsChangedCallBack(lst As List(Of BaseData)) Implements IXPressEntryAPICallbacks.DataObjectsChangedCallBack
+        WriteLog("IXPressEntrySDKCallbacks_DataObjectsChangedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
 
         For Each client In connectedClients.Values
             Try
@@ -260,8 +260,8 @@ Partial Public Class cXPEServiceHost
         XPressEntryHTTPAPI.UpdateHTTPCacheWithChanges(lst)
     End Sub
 
-    Public Sub DataObjectsDeletedCallBack(lst As List(Of BaseData))
-        WriteLog("IXPressEntrySDKCallbacks_DataObjectsDeletedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+    Public Sub DataObjectsDeletedCallBack(lst As List(Of BaseData)) Implements IXPressEntryAPICallbacks.DataObjectsDeletedCallBack
+        WriteLog("IXPressEntrySDKCallbacks_DataObjectsDeletedCallBack: " & lst.Count, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
         For Each client In connectedClients.Values
             Try
                 client.Value.DataObjectsDeletedCallBack(lst)
@@ -305,7 +305,7 @@ Partial Public Class cXPEServiceHost
         Dim c As DbConnection = Nothing
 
         ' dataObj must not be Nothing: its ToString and id are used before the lookup.
-        WriteLog("GetDataObjectAndDependencies: " & dataObj.ToString(), LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE_API)
+        WriteLog("GetDataObjectAndDependencies: " & dataObj.ToString(), LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
 
         Try
             c = NewDBConnection(g_sConn)

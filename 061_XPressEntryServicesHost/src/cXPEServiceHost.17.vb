@@ -30,7 +30,7 @@ Partial Public Class cXPEServiceHost
 
                     l.salt = modDatabaseXPE.CreateSalt(modDatabaseXPE.eXPEEncryptionMethod.bcrypt, l.username)
                     l.password = modDatabaseXPE.GetCryptedPassword(l.salt, l.new_password, modDatabaseXPE.eXPEEncryptionMethod.bcrypt)
-                    l.pw_creation_date = HelperFunctions.UtcNowForDBInsert()
+                    l.pw_creation_date = cDb.UtcNowForDBInsert()
                     l.encryption_method = 1
                 Else
                     l.salt = Nothing
@@ -224,7 +224,7 @@ Partial Public Class cXPEServiceHost
 
                 Dim oMap As New TableMapping(lstFieldNames, lstFieldValues)
                 Dim iCounter As Integer = 0
-                modDatabase.ClearDynamicCommands()
+                Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
 
                 Dim lastClock As String = ""
                 bRes = modStartupImportHelpers.SynchronizeGeneric(dr, table, "", oMap, Not bIsUserLastZone, conn, trans, rows_changed, sErr, True, True, False, False, False, iInsertedID, False, bIsUserLastZone, "", modXpressEntry.g_Settings.ThumbnailSize, modXpressEntry.g_Settings.ThumbnailQuality, lastClock)
@@ -380,7 +380,7 @@ Partial Public Class cXPEServiceHost
             Dim oMap As New TableMapping(lstFieldNames, lstFieldValues)
             Dim iCounter As Integer = 0
             Dim lastClock As String = ""
-            modDatabase.ClearDynamicCommands()
+            Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
             bRes = modStartupImportHelpers.SynchronizeGeneric(dr, table, "", oMap, True, conn, trans, rows_changed, sErr, bIsUpdate, bIsUpdate, False, False, False, iInsertedID, False, False, "", modXpressEntry.g_Settings.ThumbnailSize, modXpressEntry.g_Settings.ThumbnailQuality, lastClock)
 
             If Not bRes Then

@@ -32,7 +32,7 @@ Partial Public Class cXPEServiceHost
                 tran.Commit()
             End If
         Catch ex As Exception
-            WriteLog("Error saving user occupancy: " & ex.Message, LOG_TYPE.ERR_MSG)
+            WriteLog("Error saving user occupancy: " & ex.Message, LOG_TYPE.ERROR)
             If tran IsNot Nothing Then
                 tran.Rollback()
             End If
@@ -89,7 +89,7 @@ Partial Public Class cXPEServiceHost
     Public Function GetPictures(lstUserIds As List(Of Integer), lstPictureIds As List(Of Integer), bPicture As Boolean, bThumbnail As Boolean, bTiny As Boolean, ByRef sErr As String) As List(Of PictureData) Implements IXPressEntryCommonAPI.GetPictures
         If (lstUserIds Is Nothing OrElse lstUserIds.Count = 0) AndAlso
             (lstPictureIds Is Nothing OrElse lstPictureIds.Count = 0) Then
-            WriteLog("Empty GetPictures Query", LOG_TYPE.ERR_MSG)
+            WriteLog("Empty GetPictures Query", LOG_TYPE.ERROR)
             sErr = "Must Specify UserIDs or PictureIDs"
             Return Nothing
         End If
@@ -135,8 +135,8 @@ Partial Public Class cXPEServiceHost
         End If
         Return lstPictures
     End Function
-    Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = LOG_TYPE.DEBUG_LOG)
-        LetsEncryptLoggedEvent.Invoke(sMsg, LOG_TYPE.DEBUG_LOG)
+    Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = LOG_TYPE.DEBUG)
+        LetsEncryptLoggedEvent.Invoke(sMsg, LOG_TYPE.DEBUG)
     End Sub
     Private Sub StartLetsEncryptRenewalTimer(bStarting As Boolean)
         If m_LetsEncryptScheduledTimer IsNot Nothing Then
@@ -159,7 +159,7 @@ Partial Public Class cXPEServiceHost
         Try
             Dim cert = GetCertificate(g_Settings.SSLCertThumbprint)
             If cert Is Nothing Then
-                WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERR_MSG)
+                WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERROR)
                 Return True
             End If
             If cert.Issuer = "CN=XPressEntryService" Then
@@ -175,7 +175,7 @@ Partial Public Class cXPEServiceHost
                 Return False
             End If
         Catch ex As Exception
-            WriteLog("Error While Checking LetsEncrypt Cert:" & GetExceptionText(ex), LOG_TYPE.ERR_MSG)
+            WriteLog("Error While Checking LetsEncrypt Cert:" & GetExceptionText(ex), LOG_TYPE.ERROR)
         End Try
         Return bRet
     End Function
@@ -184,11 +184,11 @@ Partial Public Class cXPEServiceHost
             Try
                 item.Value.OnUserHistoryClicked(filterString)
             Catch ex As Exception
-                WriteLog("Error Showing Event History of User! " + GetExceptionText(ex), LOG_TYPE.ERR_MSG, LOG_SOURCE.CLIENT)
+                WriteLog("Error Showing Event History of User! " + GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
             End Try
         Next
     End Sub
-    Private Sub OnShowErrorMessage(smsg As String) Implements IXPressEntryAPICallbacks.OnShowErrorMessage
+    Private Sub ShowErrorMessageToClients(smsg As String) Implements IXPressEntryAPICallbacks.OnShowErrorMessage
         Dim callback As IXPressEntryAPICallbacks = Nothing
         Try
             If OperationContext.Current IsNot Nothing Then
@@ -196,7 +196,7 @@ Partial Public Class cXPEServiceHost
             End If
             callback.OnShowErrorMessage(smsg)
         Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " + GetExceptionText(ex), LOG_TYPE.ERR_MSG, LOG_SOURCE.CLIENT)
+            WriteLog("Error during Show Error Message Pop Up! " + GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
         End Try
     End Sub
     Public Sub AlarmUpdatedCallback(lst As List(Of AlarmActivityData)) Implements IXPressEntryAPICallbacks.AlarmUpdatedCallback
@@ -216,7 +216,7 @@ Partial Public Class cXPEServiceHost
             params.Add(NewDbParameter("location_lat_lng", DbType.String, sLocationLatLng))
             params.Add(NewDbParameter("reader_id", DbType.Int32, iReaderID))
             params.Add(NewDbParameter("timestamp", DbType.DateTime2, dtTimestamp))
-            params.Add(NewDbParameter("updated_at", DbType.DateTime2, XPressReports.HelperFunctions.UtcNowForDBInsert))
+            params.Add(NewDbParameter("updated_at", DbType.DateTime2, Ralvaria.Utilities.cDb.UtcNowForDBInsert))
             sQry = vbCrLf + "UPDATE reader_locations SET location_lat_lng=@location_lat_lng, 
     timestamp=@timestamp,
     updated_at=@updated_at 
@@ -282,15 +282,15 @@ END
         lstFields.Add("poly_table") : lstVals.Add(iPolyTable)
         lstFields.Add("poly_id") : lstVals.Add(iPolyID)
         lstFields.Add("count") : lstVals.Add(iCount)
-        lstFields.Add("updated_at") : lstVals.Add(HelperFunctions.UtcNowForDBInsert())
-        lstFields.Add("last_timestamp") : lstVals.Add(HelperFunctions.UtcNowForDBInsert())
+        lstFields.Add("updated_at") : lstVals.Add(cDb.UtcNowForDBInsert())
+        lstFields.Add("last_timestamp") : lstVals.Add(cDb.UtcNowForDBInsert())
         Dim sSQL = "SELECT id FROM user_access_count WHERE " &
         "user_id=" & iUserID & " AND poly_table = " & iPolyTable & " AND poly_id = " & iPolyID
         If DoRecordsExist(sSQL, Nothing, conn, trans, sErr) Then
 
             bRet = UpdateRecord(lstFields, lstVals, "user_access_count", g_sConn, "WHERE user_id=" & iUserID & " AND poly_table = " & iPolyTable & " AND poly_id = " & iPolyID, 0, conn, trans, sErr, False)
         Else
-            lstFields.Add("created_at") : lstVals.Add(HelperFunctions.UtcNowForDBInsert())
+            lstFields.Add("created_at") : lstVals.Add(cDb.UtcNowForDBInsert())
             Dim recordID As Integer = -1
             bRet = InsertRecord(lstFields, lstVals, "user_access_count", g_sConn, 0, conn, trans, sErr, False, recordID)
         End If

@@ -11,10 +11,10 @@ Partial Public Class cXPEServiceHost
     ''' yet; a running lookup is not interrupted. Exceptions from FindDataObjects reach the
     ''' caller through Await.
     ''' </summary>
-    Public Async Function AsyncFindDataObjects(tName As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, sFilters As String, iLimit As Integer, iOffset As Integer, sOrder As String, cancellationToken As ServiceModel.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of System.Collections.Generic.List(Of Ralvaria.Models.BaseData)) Implements XPressEntry.IXPressEntryAPI.AsyncFindDataObjects
+    Public Async Function AsyncFindDataObjects(tName As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, sFilters As String, iLimit As Integer, iOffset As Integer, sOrder As String, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of System.Collections.Generic.List(Of Ralvaria.Models.BaseData)) Implements XPressEntry.IXPressEntryAPI.AsyncFindDataObjects
         Return Await System.Threading.Tasks.Task.Run(Function() Me.FindDataObjects(tName, sFilters, iLimit, iOffset, sOrder), cancellationToken)             'Convert to async
     End Function
-    Public Async Function AsyncGetDataObject(XPEType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, cancellationToken As ServiceModel.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Ralvaria.Models.BaseData) Implements XPressEntry.IXPressEntryCommonAPI.AsyncGetDataObject
+    Public Async Function AsyncGetDataObject(XPEType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Ralvaria.Models.BaseData) Implements XPressEntry.IXPressEntryCommonAPI.AsyncGetDataObject
         Return Await System.Threading.Tasks.Task.Run(Function()
                                                          Dim sLogs As String = String.Empty
                                                          Dim oRet As Ralvaria.Models.BaseData = Me.GetDataObject(XPEType, iXPressEntryID, sLogs)
@@ -25,13 +25,13 @@ Partial Public Class cXPEServiceHost
                                                              ' Logged before throwing so the service log keeps
                                                              ' the same text the client receives as the fault
                                                              ' message.
-                                                             Me.WriteLog(sLogs, LOG_TYPE.DB, LOG_SOURCE.SERVICE)
+                                                             Me.WriteLog(sLogs, LOG_TYPE.DATABASE, LOG_SOURCE.SERVICE)
                                                              Throw New FaultException(sLogs)
                                                          End If
                                                          Return oRet
                                                      End Function, cancellationToken)
     End Function
-    Public Async Function AsyncGetDataObjectCount(tName As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, sField As String, sFilters As String, cancellationToken As ServiceModel.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Integer) Implements XPressEntry.IXPressEntryAPI.AsyncGetDataObjectCount
+    Public Async Function AsyncGetDataObjectCount(tName As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, sField As String, sFilters As String, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Integer) Implements XPressEntry.IXPressEntryAPI.AsyncGetDataObjectCount
         Return Await System.Threading.Tasks.Task.Run(Function()
                                                          Dim sLogs As String = String.Empty
                                                          Dim iCount As Integer = Me.IXPressEntryAPI_GetDataObjectCount(tName, sField, sFilters, sLogs)
@@ -39,13 +39,13 @@ Partial Public Class cXPEServiceHost
                                                          ' valid result and is returned.
                                                          If iCount < 0 Then
                                                              sLogs = "Error in AsyncGetDataObjectCount " & sLogs
-                                                             Me.WriteLog(sLogs, LOG_TYPE.DB, LOG_SOURCE.SERVICE)
+                                                             Me.WriteLog(sLogs, LOG_TYPE.DATABASE, LOG_SOURCE.SERVICE)
                                                              Throw New FaultException(sLogs)
                                                          End If
                                                          Return iCount
                                                      End Function, cancellationToken)
     End Function
-    Public Async Function AsyncGetDataObjectAndDepedencies(XPEType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, bGetDeleted As Boolean, bGetDeletedDependencies As Boolean, iRecordID As Integer, cancellationToken As ServiceModel.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Ralvaria.Models.BaseData) Implements XPressEntry.IXPressEntryAPI.AsyncGetDataObjectAndDepedencies
+    Public Async Function AsyncGetDataObjectAndDepedencies(XPEType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, bGetDeleted As Boolean, bGetDeletedDependencies As Boolean, iRecordID As Integer, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Ralvaria.Models.BaseData) Implements XPressEntry.IXPressEntryAPI.AsyncGetDataObjectAndDepedencies
         Return Await System.Threading.Tasks.Task.Run(Function()
                                                          Dim sLogs As String = String.Empty
                                                          ' Builds an empty instance of the concrete type for
@@ -60,7 +60,7 @@ Partial Public Class cXPEServiceHost
                                                          ' result reports success.
                                                          If Me.GetDataObjectAndDepedencies(XPEType, bGetDeleted, bGetDeletedDependencies, oDTO, sLogs) = False Then
                                                              sLogs = "Error in AsyncGetDataObjectAndDepedencies " & sLogs
-                                                             Me.WriteLog(sLogs, LOG_TYPE.DB, LOG_SOURCE.SERVICE)
+                                                             Me.WriteLog(sLogs, LOG_TYPE.DATABASE, LOG_SOURCE.SERVICE)
                                                              Throw New FaultException(sLogs)
                                                          End If
                                                          ' This is the same instance created above, now

@@ -88,7 +88,7 @@ Partial Public Class cXPEServiceHost
 
             sTimestamp = ParseURL(sline, "timestamp")
             sActionContent = ParseURL(sline, "message_content")
-            If (iHandheldUserID = -1 Or bIsGateway) AndAlso sBadgeNo <> "" AndAlso XPressEntry.modXpressEntry.g_Settings.FillInBadBadgeScans Then
+            If (iHandheldUserID = -1 Or bIsGateway) AndAlso sBadgeNo <> "" AndAlso XPressEntryServicesHost.modXpressEntry.g_Settings.FillInBadBadgeScans Then
                 'This is handled by the server in the Gateway case
                 Dim cmd = NewDbCommand("SELECT b.* FROM badges b
                                                         INNER JOIN users u ON u.id = b.user_id
@@ -174,7 +174,7 @@ Partial Public Class cXPEServiceHost
             If iHandheldReaderID > 0 Then
                 Dim params = New List(Of DbParameter)
                 params.Add(NewDbParameter("last_sync_version", DbType.String, sline))
-                params.Add(NewDbParameter("last_synced_at", DbType.DateTime, HelperFunctions.UtcNowForDBInsert))
+                params.Add(NewDbParameter("last_synced_at", DbType.DateTime, Ralvaria.Utilities.cDb.UtcNowForDBInsert))
                 params.Add(NewDbParameter("last_ip_address", DbType.String, sClientEndpoint))
                 params.Add(NewDbParameter("reader_id", DbType.Int32, iHandheldReaderID))
                 sProgress = "UPDATE READERS set last_ip_address=@last_ip_address,last_sync_version=@last_sync_version,last_synced_at=@last_synced_at WHERE id=@reader_id"
@@ -363,7 +363,7 @@ Partial Public Class cXPEServiceHost
                                     End If
                                 Next
                                 If bRet = False Then
-                                    AddToAppSpecificDatabaseLog("Error Adding User groups for user '" & sHandheldUserName & "'. Badge no:" & sBadgeNo, LOG_TYPE.LT_ERROR, LOG_SOURCE.LS_COMMON)
+                                    AddToAppSpecificDatabaseLog("Error Adding User groups for user '" & sHandheldUserName & "'. Badge no:" & sBadgeNo, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                                 End If
                             End If
                         End If
@@ -456,12 +456,12 @@ Partial Public Class cXPEServiceHost
                         If polyTable <> -1 AndAlso polyId <> -1 AndAlso polyCount <> -1 Then
                             bSuccess = SaveUserAccessCount(iHandheldUserID, polyTable, polyId, polyCount, conn, trans, sCreateUserError)
                             If bSuccess Then
-                                WriteLog("User access count updated", LOG_TYPE.LT_DEBUG, LOG_SOURCE.LS_UTILITY)
+                                WriteLog("User access count updated", LOG_TYPE.DEBUG, LOG_SOURCE.SYSTEM)
                             Else
                                 sMessage = "USER ACCESS COUNT UPDATE Error: Record Not Saved. Error: " & sCreateUserError & " Content: " & sline
                             End If
                         Else
-                            WriteLog("USER ACCESS COUNT UPDATE: Invalid data", LOG_TYPE.LT_DEBUG, LOG_SOURCE.LS_UTILITY)
+                            WriteLog("USER ACCESS COUNT UPDATE: Invalid data", LOG_TYPE.DEBUG, LOG_SOURCE.SYSTEM)
                         End If
                     End If
                 End If
@@ -507,10 +507,10 @@ Partial Public Class cXPEServiceHost
                 bSuccess = SaveMusterActivity(iHandheldReaderID, iBadgeID, sBadgeNo, sTimestampSQL, iHandheldUserID, iDoorID, sHandheldLastName & ", " & sHandheldFirstName, iCurrentZone, iReportedZone, iMusterSiteID, oActivity, sActionContent, conn, trans, sCreateUserError)
                 If bSuccess Then
                     'Check if this is a first muster for this group
-                    If XPressEntry.modXpressEntry.IsFirstMusterActivityForSite(iMusterSiteID, conn, trans) Then
-                        If XPressEntry.modXpressEntry.g_Settings.MusterUsersInMusterZonesOnStart Then
+                    If XPressEntryServicesHost.modXpressEntry.IsFirstMusterActivityForSite(iMusterSiteID, conn, trans) Then
+                        If XPressEntryServicesHost.modXpressEntry.g_Settings.MusterUsersInMusterZonesOnStart Then
                             If AddMusterActivitiesForUsersInMusterZones(iMusterSiteID, conn, trans, iHandheldReaderID, lstActivities, sActionContent, sCreateUserError) = False Then
-                                XPressEntry.modXpressEntry.AddToAppSpecificDatabaseLog($"Failed to Add Muster Activities for current muster zone occupants: {sCreateUserError}", LOG_TYPE.LT_ERROR, LOG_SOURCE.LS_COMMON)
+                                XPressEntryServicesHost.modXpressEntry.AddToAppSpecificDatabaseLog($"Failed to Add Muster Activities for current muster zone occupants: {sCreateUserError}", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                             End If
                         End If
                     End If
@@ -568,7 +568,7 @@ Partial Public Class cXPEServiceHost
                 Else
                     sMessage = "MUSTER FINISH SENT BUT INVALID READER " & " Reader: " & GetFieldFromID(iHandheldReaderID, "readers", , , conn, trans)
                 End If
-                AddToAppSpecificDatabaseLog(sMessage, LOG_TYPE.LT_DEBUG, LOG_SOURCE.LS_COMMON)
+                AddToAppSpecificDatabaseLog(sMessage, LOG_TYPE.DEBUG, LOG_SOURCE.SYSTEM)
             Else
                 If InStr(sRequestContent.ToLower, "create_user", CompareMethod.Text) > 0 OrElse InStr(sRequestContent.ToLower, "update_user", CompareMethod.Text) Then
                     Dim sGuestSalutation = ParseURL(sline, "salutation")
@@ -638,7 +638,7 @@ Partial Public Class cXPEServiceHost
                         If iID <> -1 Then
                             iHandheldUserID = iID
                         Else
-                            AddToAppSpecificDatabaseLog("Failure on create user", LOG_TYPE.LT_ERROR, LOG_SOURCE.LS_COMMON)
+                            AddToAppSpecificDatabaseLog("Failure on create user", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                         End If
                     End If
                 ElseIf InStr(sRequestContent.ToLower, "panic_alert", CompareMethod.Text) > 0 Then
@@ -670,7 +670,7 @@ Partial Public Class cXPEServiceHost
                     ' New Reader Location structure 
                     bSuccess = SaveReaderGPSLocation(iHandheldReaderID, sActionContent, conn, trans, sCreateUserError)
                     If bSuccess Then
-                        WriteLog("Reader GPS location updated", LOG_TYPE.LT_DEBUG, LOG_SOURCE.LS_UTILITY)
+                        WriteLog("Reader GPS location updated", LOG_TYPE.DEBUG, LOG_SOURCE.SYSTEM)
                         Dim sLocationSQL As String = "SELECT * FROM reader_locations WHERE reader_id=" & iHandheldReaderID
                         ReaderLocationUpdatedCallback(New ReaderLocationData(GetDataRowFromTable(-1, "reader_locations", sLocationSQL, sCreateUserError, conn, trans)))
                     Else

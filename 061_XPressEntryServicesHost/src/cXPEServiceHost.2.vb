@@ -36,7 +36,7 @@ Partial Public Class cXPEServiceHost
     Public Function GetReadersForTreeview(ByRef sErr As String) As List(Of ReaderData) Implements IXPressEntryCommonAPI.GetReadersForTreeview
 
         Dim sSelect As String = ""
-        If g_iConnType = DB_TYPES.MSSQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sSelect = $"(SELECT TOP 1 {GetSQLForFullName()} as full_name FROM reader_activities
             INNER JOIN users on users.id=reader_activities.user_id 
         WHERE users.deleted_at IS NULL AND reader_activities.reader_id=readers.id AND logged_out_at IS NULL 
@@ -205,13 +205,13 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
             iLimit = 200 'default limit
         End If
         Dim sBadgeNo As String = ""
-        If g_iConnType = DB_TYPES.MSSQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sBadgeNo = " (select TOP 1 badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC) as badge_no,"
         Else
             sBadgeNo = " (Select badge_no from badge_activities where user_id=users.id And deleted_at IS NULL order by timestamp DESC LIMIT 1) As badge_no,"
         End If
 
-        If g_iConnType = DB_TYPES.MSSQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sSQL =
   $"SELECT TOP {iLimit} users.id, users.id As user_id,{sUDFsSQLSTring}{sBadgeNo}{GetSQLForFullName()} As name, current_zone_timestamp As current_zone_timestamp, last_seen_timestamp,last_seen_reader_id, readers.name As last_seen_reader_name, zones.name As current_zone, 
  companies.name As company_name, users.* 
@@ -313,7 +313,7 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
 
     Public Function GetZoneLastChanged() As String Implements IXPressEntryAPI.GetZoneLastChanged
         Dim sUpdatedAt As String = ""
-        If g_iConnType = DB_TYPES.MSSQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             sUpdatedAt = GetFieldFromDB("zones", "deleted_at IS NULL ORDER BY updated_at DESC ", g_sConn, "TOP 1 updated_at")
         Else
             sUpdatedAt = GetFieldFromDB("zones", "deleted_at IS NULL ORDER BY updated_at DESC LIMIT 1", g_sConn, "updated_at")

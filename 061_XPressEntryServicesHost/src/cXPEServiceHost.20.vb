@@ -40,25 +40,25 @@ Partial Public Class cXPEServiceHost
         If Not String.IsNullOrEmpty(g_Settings.LetsEncryptAccountKey) Then
             account_key = KeyFactory.FromPem(g_Settings.LetsEncryptAccountKey)
             new_account = False
-            AddLELog("Let's Encrypt Account Key Found in Settings", LOG_TYPE.Info)
+            AddLELog("Let's Encrypt Account Key Found in Settings", LOG_TYPE.INFORMATION)
         End If
         Dim account As IAccountContext = Nothing
         ' With no stored key, AcmeContext is built with Nothing and the account key comes from the
         ' context, which is persisted after the account is created.
         Dim acme As New AcmeContext(WellKnownServers.LetsEncryptV2, account_key)
         If new_account Then
-            AddLELog("Creating a new Let's Encrypt Account for " & g_Settings.LetsEncryptEmail, LOG_TYPE.Info)
+            AddLELog("Creating a new Let's Encrypt Account for " & g_Settings.LetsEncryptEmail, LOG_TYPE.INFORMATION)
             ' True agrees to the Let's Encrypt terms of service, which account creation requires.
             account = Await acme.NewAccount(g_Settings.LetsEncryptEmail, True)
-            AddLELog("Saving new Let's Encrypt Private Key to settings", LOG_TYPE.Info)
+            AddLELog("Saving new Let's Encrypt Private Key to settings", LOG_TYPE.INFORMATION)
             ' Saved right away so a later failure in this run does not lose the new account.
             g_Settings.LetsEncryptAccountKey = acme.AccountKey.ToPem
             SettingsSaved(g_Settings.AllVariables)
         Else
             Try
-                AddLELog("Looking up account with Private Key", LOG_TYPE.Info)
+                AddLELog("Looking up account with Private Key", LOG_TYPE.INFORMATION)
                 account = Await acme.Account()
-                AddLELog("Account Found!" & account.Location.ToString, LOG_TYPE.Info)
+                AddLELog("Account Found!" & account.Location.ToString, LOG_TYPE.INFORMATION)
             Catch ex As AcmeRequestException
                 ' An ACME rejection of the stored key clears it, so the next run creates a new
                 ' account; other errors keep the key for a retry.
@@ -82,17 +82,17 @@ Partial Public Class cXPEServiceHost
             Dim orders = Await account.Orders
             Dim order As IOrderContext
             Dim exOrder As IOrderContext = Nothing
-            AddLELog("Looking Up Existing Orders", LOG_TYPE.Info)
+            AddLELog("Looking Up Existing Orders", LOG_TYPE.INFORMATION)
             ' Only the last order listed is kept, and any existing order is reused instead of
             ' placing a new one.
             For Each order In Await orders.Orders
                 exOrder = order
-                AddLELog("Existing Order Found", LOG_TYPE.Info)
+                AddLELog("Existing Order Found", LOG_TYPE.INFORMATION)
             Next
             Dim domain1 As String = ""
             Dim tlsOrder As IOrderContext = Nothing
             If exOrder Is Nothing Then
-                AddLELog("Creating a New Order for " & g_Settings.LetsEncryptDomains, LOG_TYPE.Info)
+                AddLELog("Creating a New Order for " & g_Settings.LetsEncryptDomains, LOG_TYPE.INFORMATION)
                 ' Splits on commas; for "host1,host2" the order covers both names and host1
                 ' becomes the certificate common name.
                 Dim domains = g_Settings.LetsEncryptDomains.Split(","c)
@@ -104,32 +104,32 @@ Partial Public Class cXPEServiceHost
                 tlsOrder = exOrder
             End If
             Dim tlsAuthz As IEnumerable(Of IAuthorizationContext) = Nothing
-            AddLELog("Getting Order Authorizations for " & g_Settings.LetsEncryptDomains, LOG_TYPE.Info)
+            AddLELog("Getting Order Authorizations for " & g_Settings.LetsEncryptDomains, LOG_TYPE.INFORMATION)
             tlsAuthz = Await tlsOrder.Authorizations
             For Each Authz In tlsAuthz
                 Dim challenge1 = Await Authz.Http()
-                AddLELog("HTTP TOKEN: " & challenge1.Token, LOG_TYPE.Info)
-                AddLELog("HTTP   KEY: " & challenge1.KeyAuthz, LOG_TYPE.Info)
-                AddLELog("Saving Key/Token to HTTP Service", LOG_TYPE.Info)
+                AddLELog("HTTP TOKEN: " & challenge1.Token, LOG_TYPE.INFORMATION)
+                AddLELog("HTTP   KEY: " & challenge1.KeyAuthz, LOG_TYPE.INFORMATION)
+                AddLELog("Saving Key/Token to HTTP Service", LOG_TYPE.INFORMATION)
                 ' The HTTP service answers the challenge from these two settings, so they must be
                 ' set before Validate asks Let's Encrypt to fetch the token.
                 g_Settings.LetsEncryptToken = challenge1.Token
                 g_Settings.LetsEncryptKey = challenge1.KeyAuthz
-                AddLELog("Telling Let's Encrypt to Validate us.", LOG_TYPE.Info)
+                AddLELog("Telling Let's Encrypt to Validate us.", LOG_TYPE.INFORMATION)
                 Await challenge1.Validate
                 Dim timeOut As Integer = 0
                 Dim startTime = Now
                 Dim resource As Challenge
                 Dim validateCount As Integer = 0
-                AddLELog("Checking Status of Authorization", LOG_TYPE.Info)
+                AddLELog("Checking Status of Authorization", LOG_TYPE.INFORMATION)
                 resource = Await challenge1.Resource()
-                AddLELog("Status of Authorization: " & resource.Status.Value.ToString(), LOG_TYPE.Info)
+                AddLELog("Status of Authorization: " & resource.Status.Value.ToString(), LOG_TYPE.INFORMATION)
                 ' Polls once a second until the challenge reaches a final state (Valid or
                 ' Invalid); timeOut only counts polls for the log.
                 Do While resource.Status.Value <> ChallengeStatus.Valid AndAlso resource.Status.Value <> ChallengeStatus.Invalid
                     Thread.Sleep(1000)
                     timeOut += 1
-                    AddLELog(timeOut & " Checking Status of Authorization", LOG_TYPE.Info)
+                    AddLELog(timeOut & " Checking Status of Authorization", LOG_TYPE.INFORMATION)
                     resource = Await challenge1.Resource()
                     Dim StatusString = "Status of Authorization: " & resource.Status.Value.ToString()
                     If resource.Validated IsNot Nothing Then
@@ -137,7 +137,7 @@ Partial Public Class cXPEServiceHost
                     Else
                         StatusString &= " Not Validated Yet"
                     End If
-                    AddLELog(StatusString, LOG_TYPE.Info)
+                    AddLELog(StatusString, LOG_TYPE.INFORMATION)
                 Loop
 
                 ' Cleared once polling ends, whether the challenge passed or failed, so a stale
@@ -170,7 +170,7 @@ Partial Public Class cXPEServiceHost
             ' A fresh ES256 key is made for every issuance; it lives only inside the PFX and the
             ' store entry.
             Dim privateKey As IKey = KeyFactory.NewKey(KeyAlgorithm.ES256)
-            AddLELog("Downloading Certificate", LOG_TYPE.Info)
+            AddLELog("Downloading Certificate", LOG_TYPE.INFORMATION)
             Dim cert = Await tlsOrder.Generate(csr, privateKey)
             Dim pfxBuilder = cert.ToPfx(privateKey)
             Dim pfx = pfxBuilder.Build(domain1, "")
@@ -198,7 +198,7 @@ Partial Public Class cXPEServiceHost
                 ' A failed port binding is only logged; the thumbprint is still saved and the
                 ' servers still restart.
                 If modSSLCommandLineHelpers.SetupSSLForPortWithCert(g_Settings.ServerSSLPort, pfxCert1, StoreName.My, False, ErrorText) Then
-                    AddLELog("Cert Set Successfully for https port!", LOG_TYPE.Info)
+                    AddLELog("Cert Set Successfully for https port!", LOG_TYPE.INFORMATION)
                 Else
                     AddLELog("Error setting cert for port : " & vbCrLf & ErrorText, LOG_TYPE.Critical)
                 End If
@@ -211,7 +211,7 @@ Partial Public Class cXPEServiceHost
             StartHTTPSServer()
             StopWebSocketServer()
             StartWebSocketServer()
-            AddLELog("Successfully Issued Cert", LOG_TYPE.Info)
+            AddLELog("Successfully Issued Cert", LOG_TYPE.INFORMATION)
 
         Catch ex As Exception
             AddLELog("Error in Cert Issuance: " & GetExceptionText(ex), LOG_TYPE.Critical)

@@ -128,7 +128,7 @@ Partial Public Class cXPEServiceHost
             Return success
         Catch ex As Exception
             ' The failure is logged as an error and not rethrown, so the caller only sees False.
-            LetsEncryptLoggedEvent(GetExceptionText(ex, 25), Logging.LOG_TYPE.FOR_ERROR)
+            LetsEncryptLoggedEvent(GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             Return False
         End Try
     End Function

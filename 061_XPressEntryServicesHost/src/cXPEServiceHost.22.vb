@@ -26,7 +26,7 @@ Partial Public Class cXPEServiceHost
         If g_bLicenseValid Then
             Dim sMsg As String = ""
             If Not CanUserEditData(sMsg) Then
-                WriteLog("User does not have permission: " & sMsg, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+                WriteLog("User does not have permission: " & sMsg, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                 Return False
             End If
         End If
@@ -78,7 +78,7 @@ Partial Public Class cXPEServiceHost
             username = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
             Return m_ServiceAuth.GetLoginInfo(username)
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog($"Error Retrieving Role for Logged in user: '{username}'", LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+            AddToAppSpecificDatabaseLog($"Error Retrieving Role for Logged in user: '{username}'", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
             Return Nothing
         End Try
     End Function
@@ -159,16 +159,16 @@ u.id={iUserID}", Nothing, Nothing, sErr)
             StartServerAndClasses = StartXPressEntryServerAndClasses(True, sErr, AddressOf WriteLog, DB)
         End If
         If Not StartServerAndClasses Then
-            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
         End If
         Return StartServerAndClasses
     End Function
 
     Private Sub XPE_StartupImportLoggedEvent(sEvent As String, lvl As LOG_TYPE)
         Dim lvlImport As LOG_TYPE = LOG_TYPE.VERBOSE
-        If lvl = LOG_TYPE.ERR Then lvlImport = LOG_TYPE.ERR
+        If lvl = LOG_TYPE.ERROR Then lvlImport = LOG_TYPE.ERROR
         If startup_import_wld_handler IsNot Nothing Then
-            startup_import_wld_handler.Invoke("Import: " & sEvent, lvlImport, LOG_SOURCE.IMPORT)
+            startup_import_wld_handler.Invoke("Import: " & sEvent, lvlImport, LOG_SOURCE.DATA_MANAGER)
         End If
     End Sub
 
@@ -240,7 +240,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
                 ApplyMaxLogSizes(g_Settings.MaxLogAge, g_Settings.MaxLogSize)
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.DATABASE)
+            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
         Finally
             bBusy = False
         End Try
@@ -252,7 +252,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
         If numRowsAffected > 0 Then
             WriteLog("User Access Count Reset Done......... " & DateTime.Now, LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
         Else
-            WriteLog("Error on User Access Count Reset......... " & DateTime.Now, LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+            WriteLog("Error on User Access Count Reset......... " & DateTime.Now, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
         End If
     End Sub
     Private Sub StartHTTPSServer()
@@ -267,7 +267,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
                         cert = GetCertificate(g_Settings.SSLCertThumbprint)
                         If cert Is Nothing Then
                             oXPESSLServer = Nothing
-                            WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERR, LOG_SOURCE.SYSTEM)
+                            WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                             Exit Sub
                         Else
                             WriteLog("Certificate for HTTPS set to " & modX509Cert.PrintCertInfo(cert), LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
@@ -291,7 +291,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
                 StopHTTPSServer()
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.DATABASE)
+            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
             oXPESSLServer = Nothing
         End Try
 

@@ -11,7 +11,7 @@ Partial Public Class cXPEServiceHost
 
 #Region " Global Webservice Routines "
     Public Sub AlarmCreatedCallback(alarmData As Ralvaria.Models.AlarmActivityData) Implements XPressEntry.IXPressEntryAPICallbacks.AlarmCreatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_AlarmsActivityCreatedCallBack: ", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.WEBSERVICES)
+        WriteLog("IXPressEntrySDKCallbacks_AlarmsActivityCreatedCallBack: ", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.API)
 
         'pass back to web clients
         For Each kvp In connectedClients.Values
@@ -206,13 +206,13 @@ Partial Public Class cXPEServiceHost
             Dim sZone2Name As String = ""
             Dim sDoorName As String = ""
             If Not cAutoExitProcessing.GetReaderDoorInfo(iReaderID, sDoorName, nZone1ID, sZone1Name, nZone2ID, sZone2Name, Nothing, Nothing, sErr) Then
-                WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, Logging.LOG_TYPE.ERR)
+                WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             ElseIf Not g_Settings.AutoExitWithoutActivity Then
                 Dim sUserName As String = ""
                 Dim nLastReaderID As Integer = -1
                 If Not cAutoExitProcessing.GetCurrentUserInfo(iUserID, sUserName, nLastReaderID, Nothing, Nothing, sErr) Then
-                    WriteLog("ExitUser Error Getting Current User Info: " & sErr, Logging.LOG_TYPE.ERR)
+                    WriteLog("ExitUser Error Getting Current User Info: " & sErr, Logging.LOG_TYPE.ERROR)
                     Return False
                 Else
                     Dim Activity As Ralvaria.Models.ActivityData = cAutoExitProcessing.ExitUserCreateActivity(iUserID, sUserName, nLastReaderID, nZone1ID, sZone1Name, iReaderID, nZone2ID, sReason, AddressOf WriteLog, Nothing, Nothing, sErr)
@@ -262,7 +262,7 @@ Partial Public Class cXPEServiceHost
 
         ' The result is False when the door lookup finds nothing, because the zones stay -1.
         Dim b As Boolean = False
-        WriteLog("EnterExitUser Called : " & sUserName & ":" & sBadgeNo & ":Access Granted :" & bAccessGranted & ":" & dtTimestamp & ":" & sMessage, Logging.LOG_TYPE.DEBUG_DETAIL, Logging.LOG_SOURCE.WEBSERVICES)
+        WriteLog("EnterExitUser Called : " & sUserName & ":" & sBadgeNo & ":Access Granted :" & bAccessGranted & ":" & dtTimestamp & ":" & sMessage, Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.API)
 
         Dim iZoneStartID As Integer = -1
         Dim iZoneEndID As Integer = -1
@@ -368,20 +368,20 @@ Partial Public Class cXPEServiceHost
                     b = True
                 Else
                     If sMessage Is Nothing Then sMessage = ""
-                    Dim dtNow As DateTime = XPressReports.HelperFunctions.UtcNowForDBInsert
+                    Dim dtNow As DateTime = Ralvaria.Utilities.cDb.UtcNowForDBInsert
 
                     Dim lstParamsForInsert As New List(Of DbParameter)
                     lstParamsForInsert.Add(NewDbParameter("@user_id", DbType.Int32, iUserID))
                     ' Names and badge numbers over 255 characters are cut to 255, and a warning
                     ' with the full value is written to the database log.
                     If sUserName.Length > 255 Then
-                        DatabaseLogger.AddToDatabaseLog(("Badge Activity User Name too long. truncated to 255 characters from: " & sUserName), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.WEBSERVICES)
+                        DatabaseLogger.AddToDatabaseLog(("Badge Activity User Name too long. truncated to 255 characters from: " & sUserName), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
                         sUserName = sUserName.Substring(0, 255)
                     End If
                     lstParamsForInsert.Add(NewDbParameter("@user_name", DbType.String, sUserName))
                     lstParamsForInsert.Add(NewDbParameter("@badge_id", DbType.Int32, iBadgeID))
                     If sBadgeNo.Length > 255 Then
-                        DatabaseLogger.AddToDatabaseLog(("Badge Activity badge number too long. truncated to 255 characters from: " & sBadgeNo), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.WEBSERVICES)
+                        DatabaseLogger.AddToDatabaseLog(("Badge Activity badge number too long. truncated to 255 characters from: " & sBadgeNo), Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
                         sBadgeNo = sBadgeNo.Substring(0, 255)
                     End If
                     lstParamsForInsert.Add(NewDbParameter("@badge_no", DbType.String, sBadgeNo))
@@ -467,7 +467,7 @@ Partial Public Class cXPEServiceHost
                 End If
             Else
                 ' b is still False here, so invalid data returns False without throwing.
-                AddToAppSpecificDatabaseLog("Invalid Data in SaveEntryExit Activity", Logging.LOG_TYPE.ERR)
+                AddToAppSpecificDatabaseLog("Invalid Data in SaveEntryExit Activity", Logging.LOG_TYPE.ERROR)
             End If
         Catch ex As Exception
             ' Any failure after validation reaches the caller as a rethrown exception, with sErr

@@ -130,7 +130,7 @@ Partial Public Class cXPEServiceHost
                     lstForUpdate_fields.Add("deleted_at")
                     lstForUpdate_values.Add(Nothing)
                     lstForUpdate_fields.Add("updated_at")
-                    lstForUpdate_values.Add(HelperFunctions.UtcNowForDBInsert)
+                    lstForUpdate_values.Add(cDb.UtcNowForDBInsert)
 
                     lstForUpdate_fields.Add("user_id") : lstForUpdate_values.Add(badgeData.user_id)
                     lstForUpdate_fields.Add("badge_no") : lstForUpdate_values.Add(badgeData.badge_no)
@@ -205,7 +205,7 @@ Partial Public Class cXPEServiceHost
         If (g_bLicenseValid = True) Then
             Dim sErrss As String = ""
             If CanLoginEditData(sErrss) = False Then
-                WriteLog("User does not have permission: " & sErrss, LOG_TYPE.ERR)
+                WriteLog("User does not have permission: " & sErrss, LOG_TYPE.ERROR)
                 Return False
             End If
         End If
@@ -240,7 +240,7 @@ Partial Public Class cXPEServiceHost
         If (g_bLicenseValid = True) Then
             Dim sErrss As String = ""
             If CanLoginEditData(sErrss) = False Then
-                WriteLog("User does not have permission: " & sErrss, LOG_TYPE.ERR)
+                WriteLog("User does not have permission: " & sErrss, LOG_TYPE.ERROR)
                 Return False
             End If
         End If
@@ -254,7 +254,7 @@ Partial Public Class cXPEServiceHost
 
         'Put all fields in an array
         lstForUpdate_fields.Add("acknowledged") : lstForUpdate_values.Add(ackedFlag)
-        lstForUpdate_fields.Add("updated_at") : lstForUpdate_values.Add(HelperFunctions.UtcNowForDBInsert)
+        lstForUpdate_fields.Add("updated_at") : lstForUpdate_values.Add(cDb.UtcNowForDBInsert)
 
         Dim sWhere As String = " WHERE deleted_at IS NULL and acknowledged = 0 "
 
@@ -298,7 +298,7 @@ Partial Public Class cXPEServiceHost
             sUserName = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name()
             Return m_ServiceAuth.GetLoginInfo(sUserName)
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Retrieving Role for Logged in user: '" & sUserName & "'", LOG_TYPE.ERR)
+            AddToAppSpecificDatabaseLog("Error Retrieving Role for Logged in user: '" & sUserName & "'", LOG_TYPE.ERROR)
             Return Nothing
         End Try
     End Function
@@ -368,7 +368,7 @@ u.id=" & iUserID,,, sErr)
 
     Public Function StartServerAndClasses(ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.StartServerAndClasses
 
-        WriteLog("StartServerAndClasses", LOG_TYPE.INFO)
+        WriteLog("StartServerAndClasses", LOG_TYPE.INFORMATION)
 
         Dim bRes As Boolean = False
 
@@ -391,19 +391,19 @@ u.id=" & iUserID,,, sErr)
         End If
 
         If bRes = False Then
-            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERR)
+            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERROR)
         End If
 
         Return bRes
     End Function
 
     Private Sub XPE_StartupImportLoggedEvent(sEvent As String, lvl As LOG_TYPE)
-        Dim lvl2 As LOG_TYPE = LOG_TYPE.INFO
-        If (lvl = LOG_TYPE.ERR) Then
-            lvl2 = LOG_TYPE.ERR
+        Dim lvl2 As LOG_TYPE = LOG_TYPE.INFORMATION
+        If (lvl = LOG_TYPE.ERROR) Then
+            lvl2 = LOG_TYPE.ERROR
         End If
 
-        If (Not startup_import_wld_handler Is Nothing) Then startup_import_wld_handler("Import: " & sEvent, lvl2, LOG_SOURCE.UPD)
+        If (Not startup_import_wld_handler Is Nothing) Then startup_import_wld_handler("Import: " & sEvent, lvl2, LOG_SOURCE.SERVICE)
     End Sub
 
     ' HTTP And SSL Calls redirect here.  
@@ -533,7 +533,7 @@ u.id=" & iUserID,,, sErr)
         Try
             RunActivityAndLogPurge(g_Settings.MaxLogAge, g_Settings.MaxLogSize)
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.DB)
+            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
         Finally
             bPurging = False
         End Try

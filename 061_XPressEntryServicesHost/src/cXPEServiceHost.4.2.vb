@@ -143,7 +143,7 @@ END
             ' badge_no is capped at 255 characters. The full value goes to the log before it is
             ' cut.
             If sBadgeNo.Length > 255 Then
-                DatabaseLogger.AddToDatabaseLog($"Verify Activity badge number too long. truncated to 255 characters from: {sBadgeNo}", LOG_TYPE.WARN_LVL, LOG_SOURCE.SERVER)
+                DatabaseLogger.AddToDatabaseLog($"Verify Activity badge number too long. truncated to 255 characters from: {sBadgeNo}", LOG_TYPE.WARNING, LOG_SOURCE.DESKTOP)
                 sBadgeNo = sBadgeNo.Substring(0, 255)
             End If
 
@@ -176,7 +176,7 @@ END
             ' no data manager the call is skipped and it stays Nothing.
             Dim NewActivity As ActivityData = Nothing
             If bRet Then
-                g_ExternalDataManager?.InsertActivityForDataManagers(iCreatedAttachmentID, ActivityType.Verify, NewActivity, conn, trans)
+                g_ExternalDataManager?.InsertActivityForDataManagers(iCreatedAttachmentID, ActivityType.VERIFY_ACTIVITY, NewActivity, conn, trans)
             End If
 
             If g_Settings.UpdateUserCurrentZoneOnVerify Then
@@ -300,7 +300,7 @@ END
 
 #Region " delegates from data manager class "
     Public Sub UpdateSplashStatus(sMsg As String) Implements IXPressEntryCommonAPI.UpdateSplashStatus
-        WriteLog(sMsg, LOG_TYPE.INFO_LVL, LOG_SOURCE.SERVER)
+        WriteLog(sMsg, LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
     End Sub
 
     ''' <summary>
@@ -383,7 +383,7 @@ END
                 ' One unlicensed entry stops every data manager, not just that one, and disposes
                 ' any running instance.
                 If sErr <> "" Then
-                    AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.ERR_LVL, LOG_SOURCE.DATA_MANAGER)
+                    AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
                     If g_ExternalDataManager IsNot Nothing Then
                         g_ExternalDataManager.Dispose()
                         g_ExternalDataManager = Nothing
@@ -407,7 +407,7 @@ END
             Catch ex As Exception
                 ' After a creation error g_ExternalDataManager stays Nothing, and the result below
                 ' is False.
-                wld($"Error Creating External Data Manager: {GetExceptionText(ex, 25)}", LOG_TYPE.ERR_LVL, LOG_SOURCE.SERVER)
+                wld($"Error Creating External Data Manager: {GetExceptionText(ex, 25)}", LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
             End Try
         Else
             g_ExternalDataManager.SettingsList = g_Settings.DataManagerSettingsList
@@ -422,7 +422,7 @@ END
         End If
 
         If Not bRet Then
-            wld($"Error Starting External Data Manager: {sErr}", LOG_TYPE.ERR_LVL, LOG_SOURCE.DATA_MANAGER)
+            wld($"Error Starting External Data Manager: {sErr}", LOG_TYPE.ERROR, LOG_SOURCE.DATA_MANAGER)
         End If
         Return bRet
     End Function
@@ -582,7 +582,7 @@ END
     End Sub
 
     Public Sub cHTTPServer_ServerError(sError As String)
-        WriteLog($"Server Error: {sError}", LOG_TYPE.ERR_LVL, LOG_SOURCE.HANDHELD)
+        WriteLog($"Server Error: {sError}", LOG_TYPE.ERROR, LOG_SOURCE.HANDHELD)
     End Sub
 
     Public Sub cHTTPServer_UserCreated(iUserID As Int32)

@@ -49,7 +49,7 @@ Partial Public Class cXPEServiceHost
                     sSql.CommandTimeout = 600
                     sSql.ExecuteNonQuery()
                 Catch ex As Exception
-                    AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+                    AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
                 Finally
                     If cn IsNot Nothing Then
                         If cn.State = ConnectionState.Open Then
@@ -79,7 +79,7 @@ Partial Public Class cXPEServiceHost
                     sSql.CommandTimeout = 600
                     sSql.ExecuteNonQuery()
                 Catch ex As Exception
-                    AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & GetExceptionText(ex), Logging.LOG_TYPE.ERR)
+                    AddToAppSpecificDatabaseLog("Error  Deleting Server Logs by age = " & iAge & vbCrLf & GetExceptionText(ex), Logging.LOG_TYPE.ERROR)
                 Finally
                     If cn IsNot Nothing Then
                         If cn.State = ConnectionState.Open Then
@@ -104,7 +104,7 @@ Partial Public Class cXPEServiceHost
         If ExecuteNonQuery(sSQL) > 0 Then
             WriteLog("User Access Count Reset Done......... " & Date.Now)
         Else
-            WriteLog("Error on User Access Count Reset......... " & Date.Now, Logging.LOG_TYPE.ERR)
+            WriteLog("Error on User Access Count Reset......... " & Date.Now, Logging.LOG_TYPE.ERROR)
         End If
     End Sub
 
@@ -121,7 +121,7 @@ Partial Public Class cXPEServiceHost
                         ' The instance is cleared so the next start creates a new one, and no
                         ' listener is started without the certificate.
                         oXPESSLServer = Nothing
-                        WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.ERR)
+                        WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.ERROR)
                         Exit Sub
                     Else
                         WriteLog("Certificate for HTTPS set to " & PrintCertInfo(cert))
@@ -141,7 +141,7 @@ Partial Public Class cXPEServiceHost
                 StopHTTPSServer()
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XPWebService_Error)
+            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
             ' The instance is dropped so that a later start does not reuse a half-started
             ' host.
             oXPESSLServer = Nothing
@@ -158,7 +158,7 @@ Partial Public Class cXPEServiceHost
         Try
             DataObjectsChangedCallBack(LocalUsersCreated)
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in ActivityQueueLocalUsersCreated: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XPWebService_Error)
+            AddToAppSpecificDatabaseLog("Error in ActivityQueueLocalUsersCreated: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         End Try
 
         ' A separate Try, so a failing client callback does not stop the external data manager
@@ -166,7 +166,7 @@ Partial Public Class cXPEServiceHost
         Try
             If LocalUsersCreated.Count > 0 AndAlso g_ExternalDataManager IsNot Nothing Then g_ExternalDataManager.LocalUserCreated(-1)
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in ExternalDM Raise of ActivityQueueLocalUsersCreated: " & GetExceptionText(ex), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XPWebService_Error)
+            AddToAppSpecificDatabaseLog("Error in ExternalDM Raise of ActivityQueueLocalUsersCreated: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         End Try
         ' Runs whether or not the notifications above failed.
         If LocalUsersCreated.Count > 0 Then

@@ -33,7 +33,7 @@ Public Partial Class cXPEServiceHost
     End Sub
 
     Public Sub RFIDMessage(lvl As LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer) Implements IXPressEntryAPI.RFIDMessage
-        If lvl = LOG_TYPE.ERR Then
+        If lvl = LOG_TYPE.ERROR Then
             AddToAppSpecificDatabaseLog($"{sIPAndPort} : {modRFIDHelpers.GetReaderTypeName(iRFIDType)}{vbNewLine}{sMsg}", lvl, LOG_SOURCE.RFID)
         Else
             AddToAppSpecificDatabaseLog($"{sIPAndPort} : {modRFIDHelpers.GetReaderTypeName(iRFIDType)}{vbNewLine}{sMsg}", lvl, LOG_SOURCE.RFID)
@@ -52,9 +52,9 @@ Public Partial Class cXPEServiceHost
             sErrMsg = "Activity Queue Processor Doesn't Exist Somehow!"
         End If
         If bSuccess = True Then
-            WriteLog(lsEvents.Count & " Activities add to queue Success", LOG_TYPE.LogDebug, LOG_SOURCE.WS)
+            WriteLog(lsEvents.Count & " Activities add to queue Success", LOG_TYPE.DEBUG, LOG_SOURCE.API)
         Else
-            WriteLog(lsEvents.Count & " Activities add to queue ERROR: " & sErrMsg, LOG_TYPE.ERR, LOG_SOURCE.WS)
+            WriteLog(lsEvents.Count & " Activities add to queue ERROR: " & sErrMsg, LOG_TYPE.ERROR, LOG_SOURCE.API)
         End If
     End Sub
 
@@ -80,7 +80,7 @@ Public Partial Class cXPEServiceHost
         ' The stored name is the client name, a space, then the remote address.
         Dim callBackPair As New KeyValuePair(Of String, IXPressEntryAPICallbacks)(sName & sIP, icallback)
 
-        WriteLog("Subscribing Client: " & icallback.GetHashCode() & " " & sName, LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("Subscribing Client: " & icallback.GetHashCode() & " " & sName, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         ' Entries are keyed by the callback channel's hash code, and CloseThisChannelCallbacks
         ' removes them by the same key. If a key is already present, TryAdd keeps the existing
         ' entry and this one is dropped.
@@ -100,7 +100,7 @@ Public Partial Class cXPEServiceHost
             'Makes sure the client can log errors
             Dim deb = g_ExternalDataManager
         Catch ex As Exception
-            WriteLog("Error During SubscribeClient: " & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+            WriteLog("Error During SubscribeClient: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -108,7 +108,7 @@ Public Partial Class cXPEServiceHost
         ' For example, "3 Clients". The count is taken after the add or remove that triggered
         ' it.
         Dim sMsg As String = connectedClients.Count & " Clients"
-        WriteLog(sMsg, LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog(sMsg, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         Me.MessageToClients(sMsg)
     End Sub
 
@@ -143,7 +143,7 @@ Public Partial Class cXPEServiceHost
         End If
         Dim icallback = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)
 
-        WriteLog("Unsubscribing Client: " & icallback.GetHashCode(), LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("Unsubscribing Client: " & icallback.GetHashCode(), LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         ' Removing the entry here means the Closed event that follows finds nothing, so it
         ' neither removes nor broadcasts again.
         CloseThisChannelCallbacks(icallback)
@@ -151,12 +151,12 @@ Public Partial Class cXPEServiceHost
         Try
             sMsg = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Clearing Logged in user: '" & sMsg & "'", LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+            AddToAppSpecificDatabaseLog("Error Clearing Logged in user: '" & sMsg & "'", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
     Public Sub XPESettingsUpdated(proSettings As cSettingsVariables) Implements IXPressEntryAPI.XPESettingsUpdated
-        WriteLog("XPESettingsUpdated Called", LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         Dim sErr As String = ""
         Dim bok As Boolean = proSettings.DeserializeHash(sErr)
         Dim db As cDb = New cDb(g_sConn, cDb.GetDbConnNameType(g_iConnType))
@@ -218,7 +218,7 @@ Public Partial Class cXPEServiceHost
                     StartTCPIPServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting Legacy HTTP Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+                WriteLog("Error While Setting Legacy HTTP Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             End Try
 
             Try
@@ -227,7 +227,7 @@ Public Partial Class cXPEServiceHost
                     StartWebSocketServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting Websocket Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+                WriteLog("Error While Setting Websocket Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             End Try
 
             Try
@@ -236,7 +236,7 @@ Public Partial Class cXPEServiceHost
                     StartHTTPSServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting HTTPS Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+                WriteLog("Error While Setting HTTPS Port. Restart Service" & vbNewLine & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             End Try
 
             ' These timer updates are outside any Try. An exception here reaches the caller as
@@ -278,17 +278,17 @@ Public Partial Class cXPEServiceHost
     End Sub
 
     Public Sub ServerActivityData(lActivityData As List(Of ActivityData)) Implements IXPressEntryAPI.ServerActivityData
-        WriteLog("XPESettingsUpdated Called", LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         Me.ActivityCreatedCallback(lActivityData)
     End Sub
 
     Public Sub XPEUDFsUpdated(lUDFs As List(Of UDFData)) Implements IXPressEntryAPI.XPEUDFsUpdated
-        WriteLog("XPESettingsUpdated Called", LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         UDFsUpdated(lUDFs)
     End Sub
 
     Public Sub UsersHistoryClicked(sfilter As String) Implements IXPressEntryAPI.UsersHistoryClicked
-        WriteLog("UsersHistoryClicked Called", LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("UsersHistoryClicked Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         ' A failing client is ignored, so the rest of the clients and the local
         ' OnUserHistoryClicked event are still reached.
         For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
@@ -311,7 +311,7 @@ Public Partial Class cXPEServiceHost
             End If
             icallback.OnShowErrorMessage(smsg)
         Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " & GetExceptionText(ex), LOG_TYPE.ERR, LOG_SOURCE.NONE)
+            WriteLog("Error during Show Error Message Pop Up! " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
         End Try
     End Sub
 
@@ -373,9 +373,9 @@ Public Partial Class cXPEServiceHost
 
     Public Sub DataManagerLoggedEvent(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPI.DataManagerLoggedEvent
         If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, LOG_SOURCE.STODM)
+            WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, LOG_SOURCE.DATA_MANAGER)
         End If
-        If lvl = LOG_TYPE.ERR Then
+        If lvl = LOG_TYPE.ERROR Then
             ' Only ERR events raise an alert, and only when alerting on DataManager errors is
             ' not set to None.
             If g_Settings.AlertTypeOnDataManagerError <> AlertOptions.None Then
@@ -398,14 +398,14 @@ Public Partial Class cXPEServiceHost
         ' Let's Encrypt events are filtered by the DataManager log level, not a setting of
         ' their own.
         If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog("Let's Encrypt: " & sEvent, lvl, LOG_SOURCE.SRVC)
+            WriteLog("Let's Encrypt: " & sEvent, lvl, LOG_SOURCE.SERVICE)
         End If
 
         LetsEncryptCallbackToClients(sEvent, lvl)
     End Sub
 
     Public Sub ZoneOccupanciesChanged() Implements IXPressEntryAPI.ZoneOccupanciesChanged
-        WriteLog("ZoneOccupanciesChangedHandler()", LOG_TYPE.LogDebug, LOG_SOURCE.STODM)
+        WriteLog("ZoneOccupanciesChangedHandler()", LOG_TYPE.DEBUG, LOG_SOURCE.DATA_MANAGER)
         For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
             Try
                 cbPair.Value.ZoneOccupanciesChanged()
@@ -432,7 +432,7 @@ Public Partial Class cXPEServiceHost
                 sNewStatus = "Connected"
 
         End Select
-        WriteLog("UpdateUiFromDownloadLists(" & sNewStatus & "," & localId & ")", LOG_TYPE.LogDebug, LOG_SOURCE.RFID)
+        WriteLog("UpdateUiFromDownloadLists(" & sNewStatus & "," & localId & ")", LOG_TYPE.DEBUG, LOG_SOURCE.RFID)
 
         For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
             Try
@@ -445,7 +445,7 @@ Public Partial Class cXPEServiceHost
     End Sub
 
     Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String) Implements IXPressEntryAPI.UpdateUIActuateRelay
-        WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), LOG_TYPE.LogDebug, LOG_SOURCE.RFID)
+        WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), LOG_TYPE.DEBUG, LOG_SOURCE.RFID)
         For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
             Try
                 cbPair.Value.UpdateUIActuateRelay(iRFIDReaderID, bSuccess, bOn, iPort, sErr)
@@ -491,10 +491,10 @@ Public Partial Class cXPEServiceHost
         ' A Nothing reader is logged and dropped. No client is called and
         ' OnReaderStreamConnected is not raised.
         If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERR, LOG_SOURCE.SRVC)
+            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             Return
         End If
-        WriteLog("ReaderStreamConnected: " & rData.name & "-" & rData.guid, LOG_TYPE.LogDebug, LOG_SOURCE.SRVC)
+        WriteLog("ReaderStreamConnected: " & rData.name & "-" & rData.guid, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
             Try
                 cbPair.Value.ReaderStreamConnected(rData)

@@ -485,12 +485,12 @@ Partial Public Class cXPEServiceHost
                 If iTable <> -1 AndAlso iPolyID <> -1 AndAlso iCount <> -1 Then
                     bRet = SaveUserAccessCount(iUserID, iTable, iPolyID, iCount, conn, trans, sLastErr)
                     If bRet Then
-                        WriteLog("User access count updated", LOG_TYPE.LOG_INFO)
+                        WriteLog("User access count updated", LOG_TYPE.INFORMATION)
                     Else
                         sMsg = "USER ACCESS COUNT UPDATE Error: Record Not Saved. Error: " & sLastErr & " Content: " & sLine1
                     End If
                 Else
-                    WriteLog("USER ACCESS COUNT UPDATE: Invalid data", LOG_TYPE.LOG_INFO)
+                    WriteLog("USER ACCESS COUNT UPDATE: Invalid data", LOG_TYPE.INFORMATION)
                 End If
             End If
         ElseIf InStr(sRequest.ToLower, "verify", CompareMethod.Text) > 0 Then
@@ -597,7 +597,7 @@ Partial Public Class cXPEServiceHost
             Else
                 sMsg = "MUSTER FINISH SENT BUT INVALID READER " & " Reader: " & GetFieldFromID(iReaderID, "readers", "name", "", conn, trans)
             End If
-            AddToAppSpecificDatabaseLog(sMsg, LOG_TYPE.LOG_INFO)
+            AddToAppSpecificDatabaseLog(sMsg, LOG_TYPE.INFORMATION)
         Else
             If InStr(sRequest.ToLower, "create_user", CompareMethod.Text) > 0 OrElse InStr(sRequest.ToLower, "update_user", CompareMethod.Text) > 0 Then
                 Dim sSalutation As String = ParseHttpObject(nvc, "salutation")
@@ -689,7 +689,7 @@ Partial Public Class cXPEServiceHost
                     If Not iNewUserID = -1 Then
                         iUserID = iNewUserID
                     Else
-                        AddToAppSpecificDatabaseLog("Failure on create user", LOG_TYPE.LOG_ERROR)
+                        AddToAppSpecificDatabaseLog("Failure on create user", LOG_TYPE.ERROR)
                     End If
                 End If
             ElseIf InStr(sRequest.ToLower, "panic_alert", CompareMethod.Text) > 0 Then
@@ -720,7 +720,7 @@ Partial Public Class cXPEServiceHost
                 Dim locationData As ReaderLocationData = Nothing
                 bRet = SaveReaderGPSLocation(iReaderID, sLogDescription, dtActivityTime, conn, trans, locationData, sLastErr)
                 If bRet Then
-                    WriteLog("Reader GPS location updated", LOG_TYPE.LOG_INFO)
+                    WriteLog("Reader GPS location updated", LOG_TYPE.INFORMATION)
                     If Not locationData Is Nothing Then
                         lstReaderLocations.Add(locationData)
                     End If

@@ -41,11 +41,11 @@ Partial Public Class cXPEServiceHost
     Public Sub ReaderStreamDisconnected(rData As ReaderData) Implements IXPressEntryAPICallbacks.ReaderStreamDisconnected, IXPressEntryAPI.ReaderStreamDisconnected
         ' Nothing is logged and ignored, so neither clients nor handlers are notified.
         If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERR, LOG_SOURCE.FILE)
+            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             Exit Sub
         End If
 
-        WriteLog("ReaderStreamDisconnected: " & rData.name & "-" & rData.guid, LOG_TYPE.INFO, LOG_SOURCE.FILE)
+        WriteLog("ReaderStreamDisconnected: " & rData.name & "-" & rData.guid, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
 
         ' Every client is called inside its own Try so that one failed or disconnected client
         ' cannot stop the others or the local event below. Client errors are dropped without
@@ -75,7 +75,7 @@ Partial Public Class cXPEServiceHost
 
             Dim sDoorName As String = r.name
 
-            WriteLog("ReaderDoorChanged: " & sDoorName, LOG_TYPE.INFO, LOG_SOURCE.FILE)
+            WriteLog("ReaderDoorChanged: " & sDoorName, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
 
             For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
                 Try
@@ -194,7 +194,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function CancelMuster(iMusterSiteID As Integer,
                                  ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.CancelMuster
-        WriteLog("CancelMuster " & iMusterSiteID, LOG_TYPE.INFO, LOG_SOURCE.FILE)
+        WriteLog("CancelMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
 
         ' This calls the single-argument CancelMuster overload, not this interface method. The
         ' result is always True, and sErr is never set here.
@@ -206,7 +206,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
     Public Function FinishMuster(iMusterSiteID As Integer, iExistingMusterID As Integer, sMusterName As String, sMusterDescription As String, bExisting As Boolean, ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.FinishMuster
-        WriteLog("FinishMuster " & iMusterSiteID, LOG_TYPE.INFO, LOG_SOURCE.FILE)
+        WriteLog("FinishMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
 
         ' The existing muster ID is passed after bExisting in the overload's order, not in this
         ' method's parameter order.
@@ -227,7 +227,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function ResetMuster(iMusterSiteID As Integer,
                                 ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.ResetMuster
-        WriteLog("ResetMuster " & iMusterSiteID, LOG_TYPE.INFO, LOG_SOURCE.FILE)
+        WriteLog("ResetMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
 
         'clear any muster activity that has not been " finalized " because a zone manager logged in (but an admin in the office closed out the muster)
         'need to reset the users to their original zone (before they were scanned by the muster zone manager)
@@ -247,14 +247,14 @@ Partial Public Class cXPEServiceHost
         ' through the same filter, which requires deleted_at IS NULL, so once the rows are deleted
         ' no user would match and nobody would be moved back.
         If modDatabase.ExecuteNonQuery(sUserUpdateQuery, sErr, Nothing, Nothing, 0) < 0 Then
-            AddToAppSpecificDatabaseLog("Error resetting users to their original locations - Error Updating ser_occupancy: " & sErr, LOG_TYPE.ERR, LOG_SOURCE.DB)
+            AddToAppSpecificDatabaseLog("Error resetting users to their original locations - Error Updating ser_occupancy: " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
         End If
 
         Dim sUpdateQuery As String = $"UPDATE muster_activities SET deleted_at=NOW(), updated_at=NOW() WHERE {sWhere}"
         ' Failures in either statement are only logged. The function still returns True, and sErr
         ' holds the last error text.
         If modDatabase.ExecuteNonQuery(sUpdateQuery, sErr, Nothing, Nothing, 0) < 0 Then
-            AddToAppSpecificDatabaseLog("Error deleting muster activity records: " & sErr, LOG_TYPE.ERR, LOG_SOURCE.DB)
+            AddToAppSpecificDatabaseLog("Error deleting muster activity records: " & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
         End If
 
         ZoneOccupanciesChanged()
@@ -308,7 +308,7 @@ Partial Public Class cXPEServiceHost
         Try
             AddToActivityQueue(lActivities.ToList, sConn)
 
-            WriteLog("MusterUser Called", LOG_TYPE.INFO, LOG_SOURCE.FILE)
+            WriteLog("MusterUser Called", LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
             Return True
         Catch ex As Exception
 
@@ -360,7 +360,7 @@ Partial Public Class cXPEServiceHost
             Try
                 AddToActivityQueue(lActivityStrings, sConn)
 
-                WriteLog("MusterUser Called. " & lActivityStrings.Count & " activities added", LOG_TYPE.INFO, LOG_SOURCE.FILE)
+                WriteLog("MusterUser Called. " & lActivityStrings.Count & " activities added", LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
                 Return True
             Catch ex As Exception
 
@@ -411,7 +411,7 @@ Partial Public Class cXPEServiceHost
                     Dim iCurrentZoneId As Integer = modGeneral.NullToInteger(dr("current_zone_id"), -1)
 
                     'muster_site_id is actually muster zone id here
-                    bRet = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, XPressReports.HelperFunctions.UtcNowForDBInsert(), iUserID, -1, sUserName, iCurrentZoneId, iCurrentZoneId, iMusterSiteID, actNew, sMessage, conn, trans, sErr)
+                    bRet = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, Ralvaria.Utilities.cDb.UtcNowForDBInsert(), iUserID, -1, sUserName, iCurrentZoneId, iCurrentZoneId, iMusterSiteID, actNew, sMessage, conn, trans, sErr)
 
                     ' bRet is overwritten on each row, so the return value reflects the last row
                     ' saved. A failed row is only logged and is left out of lActivities.
@@ -428,7 +428,7 @@ Partial Public Class cXPEServiceHost
                                                     "Badge Number: " & sBadgeNo & vbCrLf &
                                                     "User ID: " & iUserID & vbCrLf &
                                                     "Current Zone ID: " & iCurrentZoneId,
-                                                    LOG_TYPE.ERR, LOG_SOURCE.WS)
+                                                    LOG_TYPE.ERROR, LOG_SOURCE.API)
 
                     End If
 
@@ -503,14 +503,14 @@ Partial Public Class cXPEServiceHost
             ' Truncate Message to fit the DB column size
             ' Prevents complete failure when inserting to the DB
             If (sUserName.Length > 255) Then
-                DatabaseLogger.AddToDatabaseLog($"Muster Activity User Name too long. truncated to 255 characters from: {sUserName}", LOG_TYPE.WARN, LOG_SOURCE.FILE)
+                DatabaseLogger.AddToDatabaseLog($"Muster Activity User Name too long. truncated to 255 characters from: {sUserName}", LOG_TYPE.WARNING, LOG_SOURCE.SERVICE)
                 sUserName = sUserName.Substring(0, 255)
             End If
 
             ' The badge number is cut to 255 characters, with a warning, so an oversized value
             ' does not make the whole insert fail.
             If (sBadgeNo.Length > 255) Then
-                DatabaseLogger.AddToDatabaseLog($"Muster Activity badge number too long. truncated to 255 characters from: {sBadgeNo}", LOG_TYPE.WARN, LOG_SOURCE.FILE)
+                DatabaseLogger.AddToDatabaseLog($"Muster Activity badge number too long. truncated to 255 characters from: {sBadgeNo}", LOG_TYPE.WARNING, LOG_SOURCE.SERVICE)
                 sBadgeNo = sBadgeNo.Substring(0, 255)
             End If
 

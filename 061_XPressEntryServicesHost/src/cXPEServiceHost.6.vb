@@ -24,8 +24,8 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
     ''' </summary>
     ''' <param name="alarmData">Alarm that was created</param>
     ''' <remarks></remarks>
-    Public Sub AlarmCreatedCallback(alarmData As Models.AlarmActivityData) Implements XPressEntry.IXPressEntryAPICallbacks.AlarmCreatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_AlarmsActivityCreatedCallBack: ", LOG_TYPE.DEBUGGING, LOG_SOURCE.API)
+    Public Sub AlarmCreatedCallback(alarmData As AlarmActivityData) Implements XPressEntry.IXPressEntryAPICallbacks.AlarmCreatedCallback
+        WriteLog("IXPressEntrySDKCallbacks_AlarmsActivityCreatedCallBack: ", LOG_TYPE.DEBUG, LOG_SOURCE.API)
 
         ' Each client is called inside its own Try, so one client that has dropped or fails does
         ' not stop the alert reaching the others. Failed clients stay in the dictionary.
@@ -174,7 +174,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
         If m_tmrUserAccessReset Is Nothing AndAlso modXpressEntry.g_Settings IsNot Nothing AndAlso modXpressEntry.g_Settings.EnableUserAccessCountResetTime Then
             Dim resettime As Integer = modXpressEntry.g_Settings.UserAccessCountResetTime
 
-            WriteLog("User Access Count Reset time set to " & CStr(resettime) & " hours at every day", LOG_TYPE.DEBUGGING, LOG_SOURCE.API)
+            WriteLog("User Access Count Reset time set to " & CStr(resettime) & " hours at every day", LOG_TYPE.DEBUG, LOG_SOURCE.API)
             Dim givenTime = New TimeSpan(resettime, 0, 0) 'Reset time set in settings
 
             Dim currentTime = DateTime.Now
@@ -266,7 +266,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
             Dim iZoneID As Integer = -1, sZoneName As String = ""
             Dim iDoorID As Integer = -1, sDoorName As String = "", sDoorString As String = ""
             If Not cAutoExitProcessing.GetReaderDoorInfo(iReaderID, sDoorString, iDoorID, sDoorName, iZoneID, sZoneName, Nothing, Nothing, sErr) Then
-                WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, LOG_TYPE.WARNING_LOG, LOG_SOURCE.API)
+                WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, LOG_TYPE.WARNING, LOG_SOURCE.API)
                 Return False
             End If
 
@@ -277,7 +277,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
                 Dim iCurrentZoneID As Integer = -1
 
                 If Not cAutoExitProcessing.GetCurrentUserInfo(iUserID, sCurrentZone, iCurrentZoneID, Nothing, Nothing, sErr) Then
-                    WriteLog("ExitUser Error Getting Current User Info: " & sErr, LOG_TYPE.WARNING_LOG, LOG_SOURCE.API)
+                    WriteLog("ExitUser Error Getting Current User Info: " & sErr, LOG_TYPE.WARNING, LOG_SOURCE.API)
                     Return False
                 End If
 
@@ -291,7 +291,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
                     SaveUserOccupancy(lz, Nothing, Nothing, "")
                     ' Only activities with a positive id are passed to external data managers.
                     If g_ExternalDataManager IsNot Nothing AndAlso act.id > 0 Then
-                        g_ExternalDataManager.InsertActivityForDataManagers(act.id, ActivityType.atBadge, act, Nothing, Nothing)
+                        g_ExternalDataManager.InsertActivityForDataManagers(act.id, ActivityType.BADGE_ACTIVITY, act, Nothing, Nothing)
                     End If
                     'Send updated user info message
                     UserLastZoneHasChanged(New List(Of UserLastZoneData) From {lz})
@@ -344,7 +344,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
                                               iDoorID As Integer, _
                                               dtTimestamp As DateTime, _
                                               bEntryDirection As Boolean, _
-                                              ByRef actRet As Models.BadgeActivityData, _
+                                              ByRef actRet As BadgeActivityData, _
                                               ByVal sMessage As String, _
                                               ByVal iOccupants As Integer, _
                                               ByVal sDestination As String, _
@@ -352,7 +352,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
                                               ByRef sErr As String, _
                                               ByVal sFullData As String) As Boolean Implements XPressEntry.IXPressEntryCommonAPI.EnterExitUser
         Dim bRet As Boolean = False
-        WriteLog("EnterExitUser Called : " & sUserName & ":" & sBadgeNo & ":Access Granted :" & bAccessGranted & ":" & dtTimestamp & ":" & sMessage, LOG_TYPE.USER_ACTIVITY, LOG_SOURCE.API)
+        WriteLog("EnterExitUser Called : " & sUserName & ":" & sBadgeNo & ":Access Granted :" & bAccessGranted & ":" & dtTimestamp & ":" & sMessage, LOG_TYPE.ACTIONS, LOG_SOURCE.API)
 
         Dim iDestZoneID As Integer = -1
         Dim iSrcZoneID As Integer = -1
@@ -375,14 +375,14 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
         End If
 
         ' The connection is closed by the Using block, even if the save throws.
-        Using oConn As Data.Common.DbConnection = NewDBConnection(g_sConn, DB_TYPES.NONE)
+        Using oConn As Data.Common.DbConnection = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             oConn.Open()
             bRet = SaveEntryActivity(iUserID, sUserName, iBadgeID, sBadgeNo, True, iReaderID, iDoorID, dtTimestamp, iDestZoneID, iSrcZoneID, actRet, sMessage, -1, 1, "", sCompany, oConn, Nothing, sErr, sFullData, iActID, "", -1)
 
             If bRet Then
                 ' Only a successful save with access granted sends the user location update.
                 If (bAccessGranted) Then 'Send updated user info message
-                    Dim lz As New Models.UserLastZoneData(actRet)
+                    Dim lz As New UserLastZoneData(actRet)
                     UserLastZoneHasChanged(New List(Of UserLastZoneData) From {lz})
                 End If
             End If
@@ -401,8 +401,8 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
     ''' <param name="sErr">Error string</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetMapViewSummary(ByRef mvd As Models.MapViewSummaryData, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryAPICommonAPIv2.GetMapViewSummary
-        Dim Sdata As Models.MapViewSummaryData = Nothing
+    Public Function GetMapViewSummary(ByRef mvd As MapViewSummaryData, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryAPICommonAPIv2.GetMapViewSummary
+        Dim Sdata As MapViewSummaryData = Nothing
         ' The summary is loaded by the caller's id. Only its query is run, and the result is
         ' written back into the caller's mvd.
         Sdata = GetDataObject(ApplicationDataTypes.adtMapViewSummaries, mvd.id, sErr)
@@ -427,17 +427,17 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
     ''' <param name="sErr">Error string</param>
     ''' <returns>List of map view summaries</returns>
     ''' <remarks></remarks>
-    Public Function GetMapViewSummaries(iMapViewID As Integer, ByRef sErr As String) As List(Of Models.MapViewSummaryData) Implements XPressEntry.IXPressEntryAPICommonAPIv2.GetMapViewSummaries
-        Dim lstSummaries As New List(Of Models.MapViewSummaryData)
+    Public Function GetMapViewSummaries(iMapViewID As Integer, ByRef sErr As String) As List(Of MapViewSummaryData) Implements XPressEntry.IXPressEntryAPICommonAPIv2.GetMapViewSummaries
+        Dim lstSummaries As New List(Of MapViewSummaryData)
         Try
             ' Results come back in display_order, so the list keeps the order used for display.
             Dim dt = GetDataTableBySQL("SELECT * FROM map_view_summaries WHERE map_view_id=" & CStr(iMapViewID) & " ORDER BY display_order ASC ", Nothing, Nothing, sErr)
             ' A missing table gives an empty list, not Nothing.
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
-                    Dim mvd As New Models.MapViewSummaryData(dr)
+                    Dim mvd As New MapViewSummaryData(dr)
                     ' Each row's query is turned into a count query before it runs.
-                    mvd.query_result_value = ExecuteScalarQuery(Models.MapViewSummaryData.GetCountFromSummaryQuery(mvd.query_sql), "", Nothing, Nothing, "")
+                    mvd.query_result_value = ExecuteScalarQuery(MapViewSummaryData.GetCountFromSummaryQuery(mvd.query_sql), "", Nothing, Nothing, "")
                     lstSummaries.Add(mvd)
                 Next
             End If

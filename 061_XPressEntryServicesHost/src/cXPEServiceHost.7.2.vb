@@ -76,7 +76,7 @@ Partial Public Class cXPEServiceHost
 
             ' timestamp needed to be converted to correct format
             ' In some cases it was not being written correctly (time being invalid)
-            Dim dCreateUpdatedatTimestamp = HelperFunctions.UtcNowForDBInsert
+            Dim dCreateUpdatedatTimestamp = cDb.UtcNowForDBInsert
 
             Dim params2 As List(Of DbParameter) = New List(Of DbParameter)()
             params2.Add(NewDbParameter("@alarm_type", DbType.Int32, iAlarmType))
@@ -353,7 +353,7 @@ Partial Public Class cXPEServiceHost
         Dim sServerReaderErr As String = ""
         modDatabaseXPE.FindOrCreateServerReader(conn, trans, sServerReaderErr)
 
-        Dim sCreateUpdateTimestamp = HelperFunctions.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
+        Dim sCreateUpdateTimestamp = cDb.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
 
         ' Now add all missing users to the Muster so they can easily be resolved in Custom Reports when a Muster is not found with similar info.
         sSql = $"INSERT INTO muster_activities (muster_id , reader_id, badge_no, status, user_id,zone_start_id, created_at, updated_at, timestamp, deleted_at) SELECT {iMusterID},user_occupancy.last_seen_reader_id, (SELECT TOP 1 badge_no from badges where badges.user_id = users.id And deleted_at Is null order by badge_no ASC), 'UNVERIFIED', 
@@ -429,7 +429,7 @@ Partial Public Class cXPEServiceHost
     Public Function GetMusterActivities(iMusterSiteID As Integer, dMoreRecentThan As System.DateTime, iLimit As Integer, ByRef sErr As String) As List(Of MusterActivityData) Implements IXPressEntryAPI.GetMusterActivities
 
         Dim sWhere As String = ""
-        If g_iConnType = Ralvaria.DatabaseSync.modDatabase.DB_TYPES.SQLLite Then
+        If g_iConnType = Ralvaria.DatabaseSync.modDatabase.DB_TYPES.SQLITE Then
             sWhere = "timestamp >= datetime('" + dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") + "')"
         Else
             sWhere = "timestamp >= CAST('" + dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") + "' AS DATETIME)"

@@ -75,7 +75,7 @@ Partial Public Class cXPEServiceHost
                     Next
 
                     If (sErr <> "") Then
-                        AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.HOSTING_SERVICE)
+                        AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
                         If (g_ExternalDataManager IsNot Nothing) Then
                             g_ExternalDataManager.Dispose()
                             g_ExternalDataManager = Nothing
@@ -100,7 +100,7 @@ Partial Public Class cXPEServiceHost
                 Catch ex As Exception
                     ' The exception text is logged but not put in sErr; if construction threw, the
                     ' Nothing check below reports failure.
-                    wld.Invoke("Error Creating External Data Manager: " & GetExceptionText(ex,0), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.APPLICATION)
+                    wld.Invoke("Error Creating External Data Manager: " & GetExceptionText(ex,0), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
                 End Try
             Else
                 ' An existing instance only has its settings list swapped, and Start below applies
@@ -115,7 +115,7 @@ Partial Public Class cXPEServiceHost
                 bRes = False
             End If
             If (Not bRes) Then
-                wld.Invoke("Error Starting External Data Manager: " & sErr, Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.HOSTING_SERVICE)
+                wld.Invoke("Error Starting External Data Manager: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
             End If
 
         Else
@@ -255,11 +255,11 @@ Partial Public Class cXPEServiceHost
     End Sub
 
     Sub cHTTPServer_HttpInfo(sActivity As String, lvl As Logging.LOG_TYPE)
-        WriteLog(sActivity, lvl, Logging.LOG_SOURCE.HTTP_SERVER)
+        WriteLog(sActivity, lvl, Logging.LOG_SOURCE.API)
     End Sub
 
     Sub cHTTPServer_ServerError(sError As String)
-        WriteLog("Server Error: " & sError, Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.HTTP_SERVER)
+        WriteLog("Server Error: " & sError, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
     End Sub
 
     Sub cHTTPServer_UserCreated(iUserID As Integer)
@@ -303,7 +303,7 @@ Partial Public Class cXPEServiceHost
                 Next
             End If
         Catch ex As Exception
-            WriteLog("Error Pre-Loading Readers/Profiles " & vbCrLf & GetExceptionText(ex,0), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.APPLICATION)
+            WriteLog("Error Pre-Loading Readers/Profiles " & vbCrLf & GetExceptionText(ex,0), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -343,12 +343,12 @@ Partial Public Class cXPEServiceHost
 
 
     Public Sub RFIDMessage(lvl As Logging.LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer)
-        If lvl = Logging.LOG_TYPE.ERR Then
+        If lvl = Logging.LOG_TYPE.ERROR Then
             ' The message is prefixed with the reader's address and type name so log entries can
             ' be traced to a device.
-            AddToAppSpecificDatabaseLog(sIPAndPort & " : " & GetReaderTypeName(iRFIDType) & vbCrLf & sMsg, lvl, Logging.LOG_SOURCE.HARDWAREDEVICE)
+            AddToAppSpecificDatabaseLog(sIPAndPort & " : " & GetReaderTypeName(iRFIDType) & vbCrLf & sMsg, lvl, Logging.LOG_SOURCE.RFID)
         Else
-            AddToAppSpecificDatabaseLog(sIPAndPort & " : " & GetReaderTypeName(iRFIDType) & vbCrLf & sMsg, lvl, Logging.LOG_SOURCE.HARDWAREDEVICE)
+            AddToAppSpecificDatabaseLog(sIPAndPort & " : " & GetReaderTypeName(iRFIDType) & vbCrLf & sMsg, lvl, Logging.LOG_SOURCE.RFID)
         End If
     End Sub
 
@@ -367,16 +367,16 @@ Partial Public Class cXPEServiceHost
         End If
 
         If bRes Then
-            WriteLog(lsEvents.Count & " Activities add to queue Success", Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.HTTP_SERVER)
+            WriteLog(lsEvents.Count & " Activities add to queue Success", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
         Else
-            WriteLog(lsEvents.Count & " Activities add to queue ERROR: " & sErr, Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.HTTP_SERVER)
+            WriteLog(lsEvents.Count & " Activities add to queue ERROR: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
         End If
     End Sub
 
 
-    Public Sub RunActivityAndLogPurge(Optional iAge As Integer = -1, Optional iSize As Integer = -1)
+    Public Sub RunActivityAndLogPurge(Optional iAge As Integer = -1, Optional iSize As Integer = -1) Implements IXPressEntryAPI.RunActivityAndLogPurge
         Try
-            WriteLog("Running Log Purge", Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.APPLICATION)
+            WriteLog("Running Log Purge", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.SERVICE)
             ' The default -1 skips trimming; if either value is positive both are passed on, so
             ' the other may still be -1. Activity purging below runs either way.
             If (iAge > 0 OrElse iSize > 0) Then
@@ -386,7 +386,7 @@ Partial Public Class cXPEServiceHost
                 g_ExternalDataManager.PurgeActivities()
             End If
         Catch ex As Exception
-            WriteLog("Error Running Activity and Log Purge: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.APPLICATION)
+            WriteLog("Error Running Activity and Log Purge: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -410,7 +410,7 @@ Partial Public Class cXPEServiceHost
         Dim kvp As New KeyValuePair(Of String, IXPressEntryAPICallbacks)(sName & sIP, nCallback)
 
 
-        WriteLog("Subscribing Client: " & nCallback.GetHashCode() & " " & sName, Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.APPLICATION)
+        WriteLog("Subscribing Client: " & nCallback.GetHashCode() & " " & sName, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.SERVICE)
 
         ' If the key already exists, the earlier entry stays and the result is not checked.
         connectedClients.TryAdd(nCallback.GetHashCode(), kvp)
@@ -428,7 +428,7 @@ Partial Public Class cXPEServiceHost
 
             End If
         Catch ex As Exception
-            WriteLog("Error During SubscribeClient: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.APPLICATION)
+            WriteLog("Error During SubscribeClient: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
         End Try
     End Sub
 
@@ -446,7 +446,7 @@ Partial Public Class cXPEServiceHost
     Private Sub BroadcastNumberConnectedChannels()
         ' Produces text such as "3 Clients" for both the log and the clients.
         Dim sCount As String = connectedClients.Count & " Clients"
-        WriteLog(sCount, Logging.LOG_TYPE.INFO, Logging.LOG_SOURCE.APPLICATION)
+        WriteLog(sCount, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.SERVICE)
         MessageToClients(sCount)
     End Sub
 

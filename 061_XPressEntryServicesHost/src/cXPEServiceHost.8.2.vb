@@ -27,7 +27,7 @@ Partial Public Class cXPEServiceHost
     Implements IXPressEntryAPI, IXPressEntryAPICallbacks, IXPressEntryCommonAPI
 
     Public Function GetMusterSites(ByRef sErr As String) As System.Collections.Generic.List(Of MusterSiteData) Implements IXPressEntryAPI.GetMusterSites
-        WriteLog("GetMusterSites", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.WS_API)
+        WriteLog("GetMusterSites", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.API)
         Dim lRet As List(Of MusterSiteData) = Nothing
         Dim dt As DataTable = GetDataTableBySQL("SELECT * from muster_sites where deleted_at IS NULL order by name ASC", Nothing, Nothing, sErr)
         If Not dt Is Nothing Then
@@ -67,7 +67,7 @@ Partial Public Class cXPEServiceHost
         Return lRet
     End Function
     Public Function GetMusters(ByRef sErr As String) As System.Collections.Generic.List(Of MusterData) Implements IXPressEntryAPI.GetMusters
-        WriteLog("GetMusters", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.WS_API)
+        WriteLog("GetMusters", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.API)
         Dim lRet As List(Of MusterData) = Nothing
         Dim dt As DataTable = GetDataTableBySQL("SELECT * from musters order by created_at DESC", Nothing, Nothing, sErr)
         If Not dt Is Nothing Then

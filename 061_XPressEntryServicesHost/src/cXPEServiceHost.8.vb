@@ -20,7 +20,7 @@ Partial Class cXPEServiceHost
     Public Sub UnsubscribeClient() Implements IXPressEntryAPI.UnsubscribeClient
         If Environment.UserInteractive Then Console.WriteLine(Now.ToLongTimeString & " UnsubscribeClient")
         Dim oConnection As IXPressEntryAPICallbacks = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)()
-        WriteLog("Unsubscribing Client: " & CStr(oConnection.GetHashCode()), Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("Unsubscribing Client: " & CStr(oConnection.GetHashCode()), Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         ' The callback channel is closed before the caller's identity is read. A failure reading
         ' the identity is logged and does not undo the unsubscribe.
         CloseThisChannelCallbacks(oConnection)
@@ -28,7 +28,7 @@ Partial Class cXPEServiceHost
 
         Try : sLoggedIn = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Clearing Logged in user: '" & sLoggedIn & "'", Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+            AddToAppSpecificDatabaseLog("Error Clearing Logged in user: '" & sLoggedIn & "'", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
         End Try
     End Sub
     ''' <summary>
@@ -38,7 +38,7 @@ Partial Class cXPEServiceHost
     ''' saved-settings broadcast.
     ''' </summary>
     Public Sub XPESettingsUpdated(proSettings As cSettingsVariables) Implements IXPressEntryAPI.XPESettingsUpdated, IXPressEntryCommonAPI.SettingsUpdated
-        WriteLog("XPESettingsUpdated Called", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("XPESettingsUpdated Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         Dim sHash As String = ""
         Dim HashChangeSuccess As Boolean = proSettings.DeserializeHash(sHash)
         Dim dbCon As New cDb(g_sConn, cDb.GetDbConnNameType(g_iConnType))
@@ -68,7 +68,7 @@ Partial Class cXPEServiceHost
                     StartTCPIPServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting Legacy HTTP Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+                WriteLog("Error While Setting Legacy HTTP Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             End Try
             Try
                 If bHTTPSvrSettingChanged Then
@@ -76,7 +76,7 @@ Partial Class cXPEServiceHost
                     StartWebSocketServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting Websocket Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+                WriteLog("Error While Setting Websocket Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             End Try
             Try
                 If bHTTPSSettingChanged Then
@@ -84,7 +84,7 @@ Partial Class cXPEServiceHost
                     StartHTTPSServer()
                 End If
             Catch ex As Exception
-                WriteLog("Error While Setting HTTPS Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+                WriteLog("Error While Setting HTTPS Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             End Try
             ' These timer updates are outside any Try. An exception here leaves the method before
             ' the alert, email and RFID settings below are applied.
@@ -109,15 +109,15 @@ Partial Class cXPEServiceHost
         SettingsSaved(g_Settings.AllVariables)
     End Sub
     Public Sub ServerActivityData(lActivityData As List(Of Ralvaria.Models.ActivityData)) Implements IXPressEntryAPI.ServerActivityData
-        WriteLog("ServerActivityData Called", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("ServerActivityData Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         ActivityCreatedCallback(lActivityData)
     End Sub
     Public Sub XPEUDFsUpdated(lUDFs As List(Of Ralvaria.Models.UDFData)) Implements IXPressEntryAPI.XPEUDFsUpdated
-        WriteLog("XPEUDFsUpdated Called", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("XPEUDFsUpdated Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         UDFsUpdated(lUDFs)
     End Sub
     Public Sub UsersHistoryClicked(sfilter As String) Implements IXPressEntryAPI.UsersHistoryClicked
-        WriteLog("UsersHistoryClicked Called", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("UsersHistoryClicked Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         ' Each client call is wrapped in an empty Catch so one failed callback channel cannot stop
         ' the broadcast. A failing client is not removed from connectedClients here.
         For Each Connection In connectedClients.Values
@@ -139,7 +139,7 @@ Partial Class cXPEServiceHost
             ' logs it.
             oConnection.OnShowErrorMessage(smsg)
         Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.Utility)
+            WriteLog("Error during Show Error Message Pop Up! " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
         End Try
     End Sub
     Public Sub UpdateCachedVersionsResponse() Implements IXPressEntryAPI.UpdateCachedVersionsResponse, IXPressEntryCommonAPI.UpdateCachedVersionsResponse
@@ -187,10 +187,10 @@ Partial Class cXPEServiceHost
         ' the DataManager log level. The alert below is raised for every ERR event whenever
         ' alerting is enabled, even when the log level filters it out.
         If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, Logging.LOG_SOURCE.DataManager)
+            WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, Logging.LOG_SOURCE.DATA_MANAGER)
             LoggedEventCallbackToClients(DMGuid, sEvent, lvl)
         End If
-        If lvl = Logging.LOG_TYPE.ERR AndAlso g_Settings.AlertTypeOnDataManagerError <> 0 Then modAlerts.AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", modAlerts.ALERT_SOURCE_TYPES.XPressEntry, False, -1)
+        If lvl = Logging.LOG_TYPE.ERROR AndAlso g_Settings.AlertTypeOnDataManagerError <> 0 Then modAlerts.AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", modAlerts.ALERT_SOURCE_TYPES.XPressEntry, False, -1)
     End Sub
     Public Sub LetsEncryptCallbackToClients(sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.LetsEncryptLoggedEvent
         For Each Connection In connectedClients.Values
@@ -204,12 +204,12 @@ Partial Class cXPEServiceHost
         ' Let's Encrypt events use the DataManager log level for the local log, but clients always
         ' receive them whatever the level.
         If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog("Let's Encrypt: " & sEvent, lvl, Logging.LOG_SOURCE.XpressEntry)
+            WriteLog("Let's Encrypt: " & sEvent, lvl, Logging.LOG_SOURCE.DESKTOP)
         End If
         LetsEncryptCallbackToClients(sEvent, lvl)
     End Sub
     Public Sub ZoneOccupanciesChanged() Implements IXPressEntryAPI.ZoneOccupanciesChanged
-        WriteLog("ZoneOccupanciesChangedHandler()", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.DataManager)
+        WriteLog("ZoneOccupanciesChangedHandler()", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DATA_MANAGER)
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.ZoneOccupanciesChanged()
@@ -232,7 +232,7 @@ Partial Class cXPEServiceHost
             Case ConnectionStatus.CONNECTED
                 iStatus = "Connected"
         End Select
-        WriteLog("UpdateUiFromDownloadLists(" & iStatus & "," & localId & ")", Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.RFID)
+        WriteLog("UpdateUiFromDownloadLists(" & iStatus & "," & localId & ")", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.RFID)
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.UpdateUIFromRFIDReaderChanges(iConnectionStatus, localId)
@@ -241,7 +241,7 @@ Partial Class cXPEServiceHost
         Next
     End Sub
     Public Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String) Implements IXPressEntryAPI.UpdateUIActuateRelay
-        WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.RFID)
+        WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.RFID)
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.UpdateUIActuateRelay(iRFIDReaderID, bSuccess, bOn, iPort, sErr)
@@ -284,13 +284,13 @@ Partial Class cXPEServiceHost
         ' A null reader is only logged. Neither the status manager nor the clients nor the local
         ' event hear of it.
         If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamConnected", Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+            WriteLog("Error Empty Reader Data in ReaderStreamConnected", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             Exit Sub
         End If
         ' The status manager is marked connected before clients are told, so a client that queries
         ' the status on this call sees the new state.
         If oReaderStatusManager IsNot Nothing Then oReaderStatusManager.ReaderConnected(rData.id, True, Nothing)
-        WriteLog("ReaderStreamConnected: " & rData.name & "-" & rData.guid, Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("ReaderStreamConnected: " & rData.name & "-" & rData.guid, Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         For Each Connection In connectedClients.Values
             Try
                 ' Each client is called on its own task, so a slow or dead client does not hold up
@@ -310,14 +310,14 @@ Partial Class cXPEServiceHost
     End Sub
     Public Sub ReaderStreamDisconnected(rData As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderStreamDisconnected
         If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamDisconnected", Logging.LOG_TYPE.ERR, Logging.LOG_SOURCE.XpressEntry)
+            WriteLog("Error Empty Reader Data in ReaderStreamDisconnected", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             Exit Sub
         End If
         ' The reader is marked disconnected before the broadcast, for the same reason as in
         ' ReaderStreamConnected.
         If oReaderStatusManager IsNot Nothing Then oReaderStatusManager.ReaderConnected(rData.id, False, Nothing)
 
-        WriteLog("ReaderStreamDisconnected: " & rData.name & "-" & rData.guid, Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+        WriteLog("ReaderStreamDisconnected: " & rData.name & "-" & rData.guid, Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         For Each oConnection In connectedClients.Values
             Try
                 Task.Run(Sub()
@@ -343,7 +343,7 @@ Partial Class cXPEServiceHost
             If oXPEWebSocketServer IsNot Nothing Then oXPEWebSocketServer.UpdateReaderStreamData(r)
             sReader = r.name
 
-            WriteLog("ReaderDoorChanged: " & sReader, Logging.LOG_TYPE.DB, Logging.LOG_SOURCE.XpressEntry)
+            WriteLog("ReaderDoorChanged: " & sReader, Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
             For Each oConnection In connectedClients.Values
                 Try
                     oConnection.Value.ReaderDoorChanged(r)

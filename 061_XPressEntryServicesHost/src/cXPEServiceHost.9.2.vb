@@ -181,7 +181,7 @@ Partial Public Class cXPEServiceHost
                             " FROM event_activities LEFT JOIN users on users.id = event_activities.user_id AND users.deleted_at IS NULL LEFT JOIN zones on zones.id =event_activities.zone_id AND zones.deleted_at IS NULL LEFT JOIN readers on readers.id =event_activities.reader_id AND readers.deleted_at IS NULL  " & _
                             " WHERE event_activities.deleted_at IS NULL AND " & sWhere & " ORDER BY timestamp DESC"
 
-        ElseIf g_iConnType = DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
             ' Every row is shifted by the server's present UTC offset, whatever offset was in
             ' effect when the scan was stored.
             sSQL = "SELECT event_activities.id,valid as Allowed, CASE WHEN users.id IS NULL or users.id = -1 THEN 'Unknown (' || badge_no || ')' ELSE user_name END as Name, users.employee_no as [Employee #], " & _
@@ -314,7 +314,7 @@ Partial Public Class cXPEServiceHost
     ''' when there is no operation context, and then every client is told.
     ''' </summary>
     Public Sub EventModified(iEventID As Integer) Implements XPressEntry.IXPressEntryAPICallbacks.EventModified
-        WriteLog("EventModified", LOG_TYPE.Informational, LOG_SOURCE.Service)
+        WriteLog("EventModified", LOG_TYPE.INFORMATION, LOG_SOURCE.Service)
         Dim client As XPressEntry.IXPressEntryAPICallbacks = Nothing
         If ServiceModel.OperationContext.Current IsNot Nothing Then
             client = ServiceModel.OperationContext.Current.GetCallbackChannel(Of XPressEntry.IXPressEntryAPICallbacks)()
@@ -336,7 +336,7 @@ Partial Public Class cXPEServiceHost
 
 
     Public Sub NewHealthCheckActivity() Implements XPressEntry.IXPressEntryAPICallbacks.NewHealthCheckActivity
-        WriteLog("NewHealthCheckActivity", LOG_TYPE.Informational, LOG_SOURCE.Service)
+        WriteLog("NewHealthCheckActivity", LOG_TYPE.INFORMATION, LOG_SOURCE.Service)
 
     End Sub
 
@@ -376,7 +376,7 @@ Partial Public Class cXPEServiceHost
 
         ' A failure while formatting the settings is ignored so that logging cannot stop startup.
         Try
-            WriteLog("Initial Server Settings: " & modServiceOnly.SettingsToString(), LOG_TYPE.Informational, LOG_SOURCE.Service)
+            WriteLog("Initial Server Settings: " & modServiceOnly.SettingsToString(), LOG_TYPE.INFORMATION, LOG_SOURCE.Service)
         Catch ex As Exception
         End Try
 

@@ -126,7 +126,7 @@ Partial Public Class cXPEServiceHost
     ''' </summary>
     Public Function CancelMuster(iMusterSiteID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.CancelMuster
 
-        WriteLog("CancelMuster " & iMusterSiteID, LOG_TYPE.NORMAL, LOG_SOURCE.API)
+        WriteLog("CancelMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         CancelMuster(iMusterSiteID)
 
@@ -138,7 +138,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function FinishMuster(iMusterSiteID As Integer, iExistingMusterID As Integer, sMusterName As String, sMusterDescription As String, bExisting As Boolean, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.FinishMuster
 
-        WriteLog("FinishMuster " & iMusterSiteID, LOG_TYPE.NORMAL, LOG_SOURCE.API)
+        WriteLog("FinishMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         ' The argument order differs from this method's parameters: bExisting comes before
         ' iExistingMusterID here.
@@ -160,7 +160,7 @@ Partial Public Class cXPEServiceHost
 
     Public Function ResetMuster(iMusterSiteID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.ResetMuster
 
-        WriteLog("ResetMuster " & iMusterSiteID, LOG_TYPE.NORMAL, LOG_SOURCE.API)
+        WriteLog("ResetMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         ' Only activities not yet attached to a finished muster and not already deleted are reset.
         ' A site id of zero or less resets every site.
@@ -232,7 +232,7 @@ Partial Public Class cXPEServiceHost
             ' written to muster_activities.
             AddToActivityQueue(arrMusterActivities.ToList, sMessage)
 
-            WriteLog("MusterUser Called", LOG_TYPE.NORMAL, LOG_SOURCE.API)
+            WriteLog("MusterUser Called", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
             bRetVal = True
 
@@ -289,7 +289,7 @@ Partial Public Class cXPEServiceHost
 
                 AddToActivityQueue(arrMusterActivities, sMessage)
 
-                WriteLog("MusterUser Called. " & arrMusterActivities.Count & " activities added", LOG_TYPE.NORMAL, LOG_SOURCE.API)
+                WriteLog("MusterUser Called. " & arrMusterActivities.Count & " activities added", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
                 bRetVal = True
 
@@ -334,7 +334,7 @@ Partial Public Class cXPEServiceHost
                     ' musterAct is passed in already constructed, so SaveMusterActivity skips its
                     ' reload of the joined row and its InsertActivityForDataManagers call for
                     ' these start-of-muster records.
-                    bOK = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, XPressReports.HelperFunctions.UtcNowForDBInsert, iUserID, -1, sUsername, iZone, iZone, iMusterSiteID, musterAct, sMessage, conn, trans, sErr)
+                    bOK = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, Ralvaria.Utilities.cDb.UtcNowForDBInsert, iUserID, -1, sUsername, iZone, iZone, iMusterSiteID, musterAct, sMessage, conn, trans, sErr)
 
                     If musterAct IsNot Nothing AndAlso bOK <> False Then
                         lActivities.Add(musterAct)
@@ -460,7 +460,7 @@ Partial Public Class cXPEServiceHost
                     End If
 
                     If bReturnValue AndAlso g_ExternalDataManager IsNot Nothing Then
-                        g_ExternalDataManager.InsertActivityForDataManagers(iMusterActivityID, modXPEModelDataTypes.ActivityType.Muster, musterAct, conn, trans)
+                        g_ExternalDataManager.InsertActivityForDataManagers(iMusterActivityID, modXPEModelDataTypes.ActivityType.MUSTER_ACTIVITY, musterAct, conn, trans)
                     End If
                 End If
 

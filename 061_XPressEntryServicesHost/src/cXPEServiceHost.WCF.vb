@@ -117,8 +117,8 @@ Partial Public Class cXPEServiceHost
 		sColumns.Add("state") : oValues.Add(state)
 		sColumns.Add("address_zip") : oValues.Add(zip)
 
-		sColumns.Add("updated_at") : oValues.Add(HelperFunctions.UtcNowForDBInsert())
-		sColumns.Add("created_at") : oValues.Add(HelperFunctions.UtcNowForDBInsert())
+		sColumns.Add("updated_at") : oValues.Add(cDb.UtcNowForDBInsert())
+		sColumns.Add("created_at") : oValues.Add(cDb.UtcNowForDBInsert())
 		Dim bOK As Boolean = False
 
 		Dim iPictureID As Integer = -1
@@ -128,7 +128,7 @@ Partial Public Class cXPEServiceHost
 			'check for duplicate badge number
 			If DoRecordsExist("SELECT id FROM badges WHERE badge_no='" & sBadgeNoSql & "' AND deleted_at IS NULL", Nothing, conn, trans, sErr) Then
 				sErr = "Duplicate Badge Number"
-				AddToAppSpecificDatabaseLog("Attempted to enroll duplicate badge-" & sBadgeNo, Logging.LOG_TYPE.ERRORR, Logging.LOG_SOURCE.SERVICE)
+				AddToAppSpecificDatabaseLog("Attempted to enroll duplicate badge-" & sBadgeNo, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
 				bOK = False
 			Else
 				bOK = InsertRecord(sColumns, oValues, "users", g_sConn, , conn, trans, sErr, , iUserID)
@@ -206,7 +206,7 @@ Partial Public Class cXPEServiceHost
 					Q = "INSERT INTO groups_users (created_at, updated_at, user_id, group_id) VALUES(NOW(),NOW()," & iUserID & ",'" & iGroupID & "')"
 
 					If ExecuteNonQuery(Q, sErr, conn, trans) <= 0 Then
-						AddToAppSpecificDatabaseLog("Error when adding guest user group:" & sErr, Logging.LOG_TYPE.ERRORR, Logging.LOG_SOURCE.SERVICE)
+						AddToAppSpecificDatabaseLog("Error when adding guest user group:" & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
 					End If
 					iGroupBoxID = ExecuteScalarQuery(modDatabase.SQL_LAST_INSERTED_IDENTITY(conn), "", conn, trans, sErr)
 				End If
@@ -214,10 +214,10 @@ Partial Public Class cXPEServiceHost
 
 			If g_ExternalDataManager IsNot Nothing Then
 				'here trigger updates
-				g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.upsert_guest_created, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.upsert_badge_created, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iGroupBoxID, Models.modXPEModelDataTypes.ActivityType.upsert_groups_user_created, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iPictureID, Models.modXPEModelDataTypes.ActivityType.upsert_picture_created, conn:=conn, trans:=trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.USER_ROW_UPDATE, conn:=conn, trans:=trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.BADGE_ROW_UPDATE, conn:=conn, trans:=trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iGroupBoxID, Models.modXPEModelDataTypes.ActivityType.GROUP_USER_ROW_UPDATE, conn:=conn, trans:=trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iPictureID, Models.modXPEModelDataTypes.ActivityType.PICTURE_ROW_UPDATE, conn:=conn, trans:=trans)
 			End If
 
 			Return True
@@ -273,7 +273,7 @@ Partial Public Class cXPEServiceHost
 		If iCount <= 0 Then Return False
 
 		Dim sNow = "DATETIME('now')"
-		If modDatabase.g_iConnType = modDatabase.DB_TYPES.MSSQL_ODBC Then
+		If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
 			Dim dtUURE = DateTime.UtcNow
 			sNow = "'" & Format(dtUURE, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
 		End If
@@ -392,7 +392,7 @@ Partial Public Class cXPEServiceHost
 		End If
 
 		Dim fmap As AdditionalFieldMapping = Nothing
-		If tName = Models.modXPEModelDataTypes.ApplicationDataTypes.Zone Then
+		If tName = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
 			fmap = GetZonesAdditionalFieldMapping()
 		End If
 		Return GetList(BaseData.GetTypeFromApplicationDataType(tName), sFilters, sOrder, sErr, iLimit, iOffset, fmap)
@@ -409,11 +409,11 @@ Partial Public Class cXPEServiceHost
 
 	Private Function GetDataObjectInternal(t As Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, ByRef sErr As String, Optional ByVal conn As Common.DbConnection = Nothing, Optional ByVal trans As Common.DbTransaction = Nothing) As Object
 		Dim fmap As AdditionalFieldMapping = Nothing
-		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.Zone Then
+		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
 			fmap = GetZonesAdditionalFieldMapping()
 		End If
 		Dim WHERE = "WHERE id=" & iXPressEntryID
-		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.user_last_zone_id Then
+		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_users_last_zone Then
 			WHERE = "WHERE users.id=" & iXPressEntryID
 		End If
 		Dim sql As List(Of BaseData) = GetList(BaseData.GetTypeFromApplicationDataType(t), WHERE, "", sErr, -1, -1, fmap, conn, trans)
@@ -441,12 +441,12 @@ Partial Public Class cXPEServiceHost
 			Return Nothing
 		End If
 		Dim fmap As AdditionalFieldMapping = Nothing
-		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.Zone Then
+		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
 			fmap = GetZonesAdditionalFieldMapping()
 		End If
 		Dim sExternalIDSql As String = NullToString(sExternalID, "").Replace("'", "''")
 		Dim WHERE = "WHERE external_id='" & sExternalIDSql & "'"
-		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.user_last_zone_id Then
+		If t = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_users_last_zone Then
 			WHERE = "WHERE users.external_id='" & sExternalIDSql & "'"
 		End If
 
@@ -465,7 +465,7 @@ Partial Public Class cXPEServiceHost
 	''' <returns>False on failure</returns>
 	Function UpdateOrCreateDataObject(ByRef o As Models.BaseData, ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.UpdateOrCreateDataObject
 		If o Is Nothing Then
-			WriteLog("ERROR SAVING. EMPTY INPUT OBJECT ", Logging.LOG_TYPE.ERRORR, Logging.LOG_SOURCE.API)
+			WriteLog("ERROR SAVING. EMPTY INPUT OBJECT ", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
 			Return False
 		End If
 		WriteLog("UpdateOrCreateDataObject: " & o.GetType.ToString & " id: " & o.id & " external_id: " & NullToString(o.external_id, ""), Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
@@ -508,7 +508,7 @@ Partial Public Class cXPEServiceHost
 				End If
 			Else
 				ShowErrorMessages(sErr)
-				WriteLog("ERROR SAVING DATA: " & sErr, Logging.LOG_TYPE.ERRORR, Logging.LOG_SOURCE.API)
+				WriteLog("ERROR SAVING DATA: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
 			End If
 		Else
 			sErr = "Service Not Licensed"

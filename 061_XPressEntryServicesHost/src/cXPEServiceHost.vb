@@ -67,6 +67,7 @@ Partial Public Class cXPEServiceHost
     Public Event OnReaderSetupOccurred As IXPressEntryAPI.OnReaderSetupOccurredEventHandler Implements IXPressEntryAPI.OnReaderSetupOccurred
     Public Event OnHandheldSetupNumberDevicesChanged As IXPressEntryAPI.OnHandheldSetupNumberDevicesChangedEventHandler Implements IXPressEntryAPI.OnHandheldSetupNumberDevicesChanged
     Public Event OnReaderDoorChanged As IXPressEntryAPI.OnReaderDoorChangedEventHandler Implements IXPressEntryAPI.OnReaderDoorChanged
+    Public Event OnReaderChanged As IXPressEntryAPI.OnReaderChangedEventHandler Implements IXPressEntryAPI.OnReaderChanged
     Public Event OnReaderStreamConnected As IXPressEntryAPI.OnReaderStreamConnectedEventHandler Implements IXPressEntryAPI.OnReaderStreamConnected
     Public Event OnReaderStreamDisconnected As IXPressEntryAPI.OnReaderStreamDisconnectedEventHandler Implements IXPressEntryAPI.OnReaderStreamDisconnected
     Public Event OnServerLogActivity As IXPressEntryAPI.OnServerLogActivityEventHandler Implements IXPressEntryAPI.OnServerLogActivity
@@ -256,7 +257,7 @@ Partial Public Class cXPEServiceHost
         ' If no certificate is found, execution continues and the host is still opened without
         ' one. Any failure from Open is caught below, and the method returns Nothing.
         If xpeCertificate Is Nothing Then
-            WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+            WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         Else
             Dim bKeyAvailable As Boolean = True
             Try
@@ -270,7 +271,7 @@ Partial Public Class cXPEServiceHost
                 bKeyAvailable = False
             End Try
             If Not bKeyAvailable Then
-                WriteLog("Certificate Error. Private Key Not Available!" + vbNewLine + " Subject: " + xpeCertificate.Subject + " Thumb: " + xpeCertificate.Thumbprint, LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+                WriteLog("Certificate Error. Private Key Not Available!" + vbNewLine + " Subject: " + xpeCertificate.Subject + " Thumb: " + xpeCertificate.Thumbprint, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 Return Nothing
             End If
 
@@ -291,12 +292,12 @@ Partial Public Class cXPEServiceHost
                 sTmp &= String.Format("{0} ({1})", endpoint.Address.ToString(), endpoint.Binding.Name) & vbNewLine
             Next
 
-            WriteLog("The XPressEntry API service is running and is listening on:" + vbNewLine + sTmp, LOG_TYPE.LT_INFORMATION, LOG_SOURCE.ere_application)
+            WriteLog("The XPressEntry API service is running and is listening on:" + vbNewLine + sTmp, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
             ' The host is returned only after Open succeeds. On failure the caller gets Nothing,
             ' but the shared field still refers to the unopened host.
             oServiceHostRet = XPressEntryServiceHost
         Catch ex As Exception
-            WriteLog("ERROR STARTING SERVICE HOST:" + vbNewLine + GetExceptionText(ex), LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+            WriteLog("ERROR STARTING SERVICE HOST:" + vbNewLine + GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
             oServiceHostRet = Nothing
         End Try
         Return oServiceHostRet
@@ -310,7 +311,7 @@ Partial Public Class cXPEServiceHost
     ''' <param name="e"></param>
     Private Sub XPressEntryServiceHost_Faulted(ByVal sender As Object, ByVal e As EventArgs)
 
-        WriteLog("STARTING SERVICE HOST FAULTED", LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+        WriteLog("STARTING SERVICE HOST FAULTED", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         If Debugger.IsAttached Then
             Console.WriteLine("The XPressEntryService host has faulted When starting up.")
         End If
@@ -420,10 +421,10 @@ Partial Public Class cXPEServiceHost
             Dim sErr As String = ""
             EnableOrUpdateAllDataManagers(pDB, AddressOf modXpressEntry.AddToAppSpecificDatabaseLog, sErr)
 
-            WriteLog("DataManagers Restarted", LOG_TYPE.LT_NOTIFY, LOG_SOURCE.ere_service)
+            WriteLog("DataManagers Restarted", LOG_TYPE.WARNING, LOG_SOURCE.SERVICE)
             ' This is sent with Guid.Empty instead of a particular manager's id, because all
             ' managers were restarted.
-            LoggedEventCallbackToClients(Guid.Empty, "DataManagers Restarted", LOG_TYPE.LT_INFORMATION)
+            LoggedEventCallbackToClients(Guid.Empty, "DataManagers Restarted", LOG_TYPE.INFORMATION)
         End If
 
     End Sub
@@ -451,11 +452,11 @@ Partial Public Class cXPEServiceHost
 
         Dim sErr As String = "" 'We wouldve verified settings are correct in the UI before letting them click save. If we end up with a sErr here then it needs to be logged so we can tell it to whoever is calling this.
         If UpdateSingleDataManager(htSettings, sErr) Then
-            WriteLog("DataManager Settings Updated", LOG_TYPE.LT_NOTIFY, LOG_SOURCE.ere_service)
-            LoggedEventCallbackToClients(DMGuid, "DataManager Settings Updated", LOG_TYPE.LT_INFORMATION)
+            WriteLog("DataManager Settings Updated", LOG_TYPE.WARNING, LOG_SOURCE.SERVICE)
+            LoggedEventCallbackToClients(DMGuid, "DataManager Settings Updated", LOG_TYPE.INFORMATION)
         Else
-            WriteLog("DataManager Settings Update Error" & sErr, LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_service)
-            LoggedEventCallbackToClients(DMGuid, "DataManager Settings Update Error " & sErr, LOG_TYPE.LT_ERROR)
+            WriteLog("DataManager Settings Update Error" & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
+            LoggedEventCallbackToClients(DMGuid, "DataManager Settings Update Error " & sErr, LOG_TYPE.ERROR)
         End If
     End Sub
 
@@ -471,10 +472,10 @@ Partial Public Class cXPEServiceHost
         ' A failed save is only logged. The change is still logged as a notice and pushed to
         ' clients below.
         If Not modDatabaseXPE.SaveDataManagerTableStatus(sKey, sValue, DMGuid, Nothing, Nothing, sErr) Then
-            WriteLog("Error in DataManagerTableStateChanged for : " & sKey & ":" & sValue & vbNewLine & sErr, LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_service)
+            WriteLog("Error in DataManagerTableStateChanged for : " & sKey & ":" & sValue & vbNewLine & sErr, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
-        WriteLog("DataManager Table State Changed: " & sKey & ":" & sValue, LOG_TYPE.LT_NOTIFY, LOG_SOURCE.ere_service)
-        LoggedEventCallbackToClients(DMGuid, "DataManager Table State Changed: " & sKey & ":" & sValue, LOG_TYPE.LT_NOTIFY)
+        WriteLog("DataManager Table State Changed: " & sKey & ":" & sValue, LOG_TYPE.WARNING, LOG_SOURCE.SERVICE)
+        LoggedEventCallbackToClients(DMGuid, "DataManager Table State Changed: " & sKey & ":" & sValue, LOG_TYPE.WARNING)
     End Sub
 
     Public Sub DataManagerRunSync(DMGuid As Guid, st As modXPEModelDataTypes.SyncType) Implements IXPressEntryAPI.DataManagerRunSync
@@ -482,7 +483,7 @@ Partial Public Class cXPEServiceHost
         If g_ExternalDataManager IsNot Nothing Then
             g_ExternalDataManager.RunSync(DMGuid, st)
         Else
-            WriteLog("External DataManager Object is NULL", LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+            WriteLog("External DataManager Object is NULL", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
     End Sub
 
@@ -494,7 +495,7 @@ Partial Public Class cXPEServiceHost
             ' manager exists.
             bRetVal = g_ExternalDataManager.RunSyncNow(DMGuid, st)
         Else
-            WriteLog("External DataManager Object is NULL", LOG_TYPE.LT_ERROR, LOG_SOURCE.ere_application)
+            WriteLog("External DataManager Object is NULL", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
         End If
         Return bRetVal
     End Function

@@ -43,7 +43,7 @@ Public Class cXPEWebService
 
     Protected Friend Sub WriteLog(sMsg As String, iType As Logging.LOG_TYPE)
         If m_Logger IsNot Nothing Then
-            m_Logger(sMsg, iType, Logging.LOG_SOURCE.SystemError)
+            m_Logger(sMsg, iType, Logging.LOG_SOURCE.SYSTEM)
         End If
     End Sub
 
@@ -133,7 +133,7 @@ Public Class cXPEWebService
         Try
             XPEWebServiceHost.Open()
         Catch ex As Exception
-            WriteLog("Error in SimpleWebServiceHost: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.Info_Error)
+            WriteLog("Error in SimpleWebServiceHost: " & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
 
             If Environment.UserInteractive Then
                 Console.WriteLine("Error in SimpleWebServiceHost : " & modGeneral.GetExceptionText(ex, 25))
@@ -147,7 +147,7 @@ Public Class cXPEWebService
                 serviceEndpoints &= String.Format("{0} ({1})", endpoint.Address.ToString(), endpoint.Binding.Name) & vbNewLine
             Next
 
-            WriteLog("The Simple Web Service is running and is listening on:" & vbNewLine & serviceEndpoints, Logging.LOG_TYPE.Info_Normal)
+            WriteLog("The Simple Web Service is running and is listening on:" & vbNewLine & serviceEndpoints, Logging.LOG_TYPE.INFORMATION)
         End If
 
         Return XPEWebServiceHost
@@ -165,7 +165,7 @@ Public Class cXPEWebService
     ''' </summary>
     Public Overridable Sub WebServiceHost_Faulted(sender As Object, e As EventArgs)
         If Environment.UserInteractive Then
-            WriteLog("FAULT in SimpleWebServiceHost ", Logging.LOG_TYPE.Info_Error)
+            WriteLog("FAULT in SimpleWebServiceHost ", Logging.LOG_TYPE.ERROR)
             Console.WriteLine("Web Service Host Faulted")
         End If
     End Sub

@@ -44,7 +44,7 @@ Public Class cXPEWebSocketServer
     ''' </summary>
     Public Sub UpdateReaderStreamData(rData As ReaderData)
         If (rData Is Nothing) Then
-            WriteLog("UpdateReaderStreamData called with empty ReaderData", LOG_TYPE.SYS)
+            WriteLog("UpdateReaderStreamData called with empty ReaderData", LOG_TYPE.DEBUG)
             Return
         End If
         Try
@@ -53,10 +53,10 @@ Public Class cXPEWebSocketServer
             If econn IsNot Nothing Then
                 econn.rData = rData
             Else
-                WriteLog("Could not find attached client: " & rData.name & " -- " & If(rData.guid, ""), LOG_TYPE.SYS)
+                WriteLog("Could not find attached client: " & rData.name & " -- " & If(rData.guid, ""), LOG_TYPE.DEBUG)
             End If
         Catch ex As Exception
-            WriteLog("Could not find attached client: " & rData.name & " -- " & If(rData.guid, ""), LOG_TYPE.SYS)
+            WriteLog("Could not find attached client: " & rData.name & " -- " & If(rData.guid, ""), LOG_TYPE.DEBUG)
         End Try
     End Sub
     Private Sub RaiseReaderStreamConnected(ByVal rData As ReaderData)
@@ -114,7 +114,7 @@ Public Class cXPEWebSocketServer
                     End If
                 End If
             Catch ex As Exception
-                WriteLog("Error in SendVersionToClients: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.SYS)
+                WriteLog("Error in SendVersionToClients: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.DEBUG)
             End Try
         End If
 
@@ -164,7 +164,7 @@ Public Class cXPEWebSocketServer
         For Each s In webSocketListener.Prefixes
             web &= s & vbNewLine
         Next
-        WriteLog(web, LOG_TYPE.INFO)
+        WriteLog(web, LOG_TYPE.INFORMATION)
         ' The accept loop runs while this counter is above zero. StopServer decrements it, and
         ' Stop makes GetContextAsync throw, which ends the loop through the outer Catch.
         Interlocked.Increment(m_iRunning)
@@ -327,7 +327,7 @@ Public Class cXPEWebSocketServer
         Dim oConnection As DbConnection = Nothing
         Dim sErr As String = ""
         Try
-            oConnection = NewDBConnection(g_sConn, DB_TYPES.NONE)
+            oConnection = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             oConnection.Open()
             ' Deleted readers are excluded. If several rows match, the first one is used.
             Dim cPass = NewDbCommand("SELECT * from readers where deleted_at IS NULL and guid=@guid", oConnection)

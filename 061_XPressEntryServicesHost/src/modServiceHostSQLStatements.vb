@@ -36,7 +36,7 @@ Public Module modServiceHostSQLStatements
                 sQuery += " OFFSET " & iOffset
             End If
 
-        ElseIf g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
 
             sQuery = "SELECT CONVERT(datetime,        SWITCHOFFSET(CONVERT(datetimeoffset,timestamp),        DATENAME(TzOffset, SYSDATETIMEOFFSET()))) AS timestamp, * FROM " &
 "(SELECT ROW_NUMBER() OVER (ORDER BY badge_in.timestamp DESC) as RowNum, " & sAdditionalSelect & " badge_in.entry_granted, CASE WHEN badge_in.entry_granted = 0 THEN 'False' ELSE 'True' END as access_granted, CASE WHEN last_name IS NULL THEN '' ELSE last_name END + ', ' +  CASE WHEN first_name IS NULL then '' ELSE first_name END + ' ' +  CASE WHEN mi IS NULL THEN '' ELSE mi END  AS name, companies.name as company_name,users.employee_no,zone_in.name AS zone_name, " &
@@ -72,7 +72,7 @@ Public Module modServiceHostSQLStatements
                 End If
             End If
 
-        ElseIf g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             sQuery = "SELECT id, name, description, alert_source, acknowledged_flags,timestamp_local FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, id, name, description, alert_source, acknowledged_flags, " & modDatabase.SQL_LOCALTIME("timestamp") & " as timestamp_local FROM alerts WHERE deleted_at IS NULL) as mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
         End If
 
@@ -124,7 +124,7 @@ Public Module modServiceHostSQLStatements
             sQuery = "SELECT id, alarm_type, source_type, source, description, acknowledged, RTRIM(STRFTIME('%Y-%m-%d %H:%M:%f', timestamp,'localtime'),'0') as timestamp FROM alarm_activities WHERE deleted_at IS NULL " & sWhere
             sQuery &= " ORDER by timestamp DESC "
             sQuery &= sLimit & sOffset
-        ElseIf g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             If iOffset < 0 Then iOffset = 0
             If iLimit < 1 Then iLimit = 100000000
             sQuery = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, alarm_activities.* FROM alarm_activities WHERE deleted_at IS NULL " & sWhere & ") as mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
@@ -163,7 +163,7 @@ Public Module modServiceHostSQLStatements
 "ORDER by u.last_name ASC, u.first_name ASC"
 
             sQuery &= sLimit & sOffset
-        ElseIf g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             If iOffset < 0 Then iOffset = 0
             If iLimit < 1 Then iLimit = 100000000
 
@@ -199,7 +199,7 @@ Public Module modServiceHostSQLStatements
 " WHERE u.deleted_at Is NULL " & sFilterSQL &
 " ORDER by u.last_name ASC, u.first_name ASC"
 
-        ElseIf g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             sQuery = "SELECT COUNT(DISTINCT u.id) as user_count " &
 "FROM users u " &
 " LEFT JOIN badges b ON b.user_id = u.id " &
@@ -213,7 +213,7 @@ Public Module modServiceHostSQLStatements
     Public Function SQL_GetUserStart(iUserID As Integer, sFilter As String) As String
         Dim sQuery As String = ""
 
-        If g_iConnType = modDatabase.DB_TYPES.MSSQL Then
+        If g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             sQuery = "SELECT RowNum FROM (" & SQL_GetUsers(-1, -1, 1, sFilter) & ") as row WHERE user_id = " & iUserID
         ElseIf g_iConnType = modDatabase.DB_TYPES.SQLITE Then
             sQuery = "SELECT rowid FROM (" & SQL_GetUsers(-1, -1, -1, sFilter) & ") as row WHERE user_id = " & iUserID

@@ -31,7 +31,7 @@ Public Module modServiceOnly
     ''' log.
     ''' </summary>
     Sub ScheduleTimerError(sender As Object, e As ExceptionEventArgs)
-        Call AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), Logging.LOG_TYPE.FOR_ERROR, Logging.LOG_SOURCE.LOG_SOURCE_DB_SYNC)
+        Call AddToAppSpecificDatabaseLog("Import: " & GetExceptionText(e.Error, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
     End Sub
 
     ''' <summary>
@@ -49,9 +49,7 @@ Public Module modServiceOnly
     ''' </summary>
     ''' <remarks>This looks a little funny, but better isolates the calls so that only frmRTLBase has to be included since it was breaking the designers in other forms and this cXPEServiceHost partial class is included in a lot of places.</remarks>
     Public Function GetLocalizedResource(ByVal sInput As String) As String
-        ' Static, so one form is created on the first call and reused by every later call.
-        Static formRTL As New frmRTLBase
-        Return formRTL.GetLocalizedResource(sInput)
+        Return frmRTLBase.GetLocalizedResource(sInput)
     End Function
     Public Function SettingsToString() As String
         Return vbCrLf & "Connection String:" & g_sConn & vbCrLf &

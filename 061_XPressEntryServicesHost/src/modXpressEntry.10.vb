@@ -161,10 +161,10 @@ Partial Public Module modXpressEntry
         Try
             ' The same connection string and provider are passed for both connection pairs.
             If Not g_xpr.InitializeXPressReports(g_sConn, sDBType, g_sConn, sDBType, False, bUpdateDefaultReportFile, sDefRepFileName, sDefReportsFilesFileName, My.Settings.SelectedAppCulture, sErr) Then
-                AddToAppSpecificDatabaseLog("Error setting up XPressReports:" + sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+                AddToAppSpecificDatabaseLog("Error setting up XPressReports:" + sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error setting up XPressReports:" + GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+            AddToAppSpecificDatabaseLog("Error setting up XPressReports:" + GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
         End Try
     End Sub
 
@@ -196,7 +196,7 @@ Partial Public Module modXpressEntry
                 If _report Is Nothing Then
                     ' When the report is missing, nothing is sent and the method returns after
                     ' logging.
-                    AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbCrLf & "Muster ID: " & vbCrLf & CStr(iMusterID) & "COULD NOT FIND MUSTER REPORT", Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+                    AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbCrLf & "Muster ID: " & vbCrLf & CStr(iMusterID) & "COULD NOT FIND MUSTER REPORT", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
                     Exit Sub
                 End If
                 Dim _reportValues = _report.BuildDefaultReportValues()
@@ -225,16 +225,16 @@ Partial Public Module modXpressEntry
                     ByteArrayToFile(sFileName, sBody, False, 0L)
 
                     If Not g_xpr.SendEmailReport(sEmails, sTitle, "A Muster Event has finished. See attached report.", sFileName, False, sErr) Then
-                        AddToAppSpecificDatabaseLog("Error Sending Finishing Muster Email: " & sErr & " Muster ID: " & CStr(iMusterID), Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+                        AddToAppSpecificDatabaseLog("Error Sending Finishing Muster Email: " & sErr & " Muster ID: " & CStr(iMusterID), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
                     End If
                     ' The temporary PDF is removed whether or not the e-mail went out.
                     IO.File.Delete(sFileName)
                 Else
-                    AddToAppSpecificDatabaseLog("Error Generating Finished Muster Report: " & sErr & " Muster ID: " & CStr(iMusterID), Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+                    AddToAppSpecificDatabaseLog("Error Generating Finished Muster Report: " & sErr & " Muster ID: " & CStr(iMusterID), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
                 End If
             End If
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbCrLf & "Muster ID: " & vbCrLf & CStr(iMusterID) & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTS_GENERATION)
+            AddToAppSpecificDatabaseLog("Error Generating Muster Report: " & vbCrLf & "Muster ID: " & vbCrLf & CStr(iMusterID) & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)
         End Try
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public Module modXpressEntry
         For Each sNumber In lsUsers
             bSuccess = modTwilio.SendTextMessage(sNumber, aData.name & vbCrLf & aData.description, g_Settings.TwilioPhoneNumber, twilioClient, sErr)
             If Not bSuccess Then
-                AddToAppSpecificDatabaseLog("Failed To Send Alert. " & vbCrLf & "Admin Phone Number: " & sNumber & vbCrLf & "Message: " & aData.name & ": " & aData.description & vbCrLf & "Error: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERR, Ralvaria.Utilities.Logging.LOG_SOURCE.UNDEFINED)
+                AddToAppSpecificDatabaseLog("Failed To Send Alert. " & vbCrLf & "Admin Phone Number: " & sNumber & vbCrLf & "Message: " & aData.name & ": " & aData.description & vbCrLf & "Error: " & sErr, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.UNKNOWN)
             End If
         Next
         ' Only the result for the last number is returned. A failure on an earlier number is

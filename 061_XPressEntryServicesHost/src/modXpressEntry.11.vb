@@ -125,7 +125,7 @@ Partial Public Module modXpressEntry
                     If bAlertProcessed Then
                         lstProcessed.Add(logAlert)
                     Else
-                        AddToAppSpecificDatabaseLog("Failed to email alert: " & sErr, LOG_TYPE.ERROR_MSG, -1)
+                        AddToAppSpecificDatabaseLog("Failed to email alert: " & sErr, LOG_TYPE.ERROR, -1)
                     End If
                 Next
 
@@ -162,7 +162,7 @@ Partial Public Module modXpressEntry
                     If bAlertProcessed Then
                         lstProcessed.Add(textAlert)
                     Else
-                        AddToAppSpecificDatabaseLog("Failed to send SMS alert: " & sErr, LOG_TYPE.ERROR_MSG, -1)
+                        AddToAppSpecificDatabaseLog("Failed to send SMS alert: " & sErr, LOG_TYPE.ERROR, -1)
                     End If
                 Next
             End If
@@ -177,7 +177,7 @@ Partial Public Module modXpressEntry
                     If bAlertProcessed Then
                         lstProcessed.Add(popupAlert)
                     Else
-                        AddToAppSpecificDatabaseLog("Failed to send pop up alert: " & sErr, LOG_TYPE.ERROR_MSG, -1)
+                        AddToAppSpecificDatabaseLog("Failed to send pop up alert: " & sErr, LOG_TYPE.ERROR, -1)
                     End If
                 Next
             End If
@@ -202,7 +202,7 @@ Partial Public Module modXpressEntry
                     lstCols.Add("updated_at")
                     ' This value is taken once, so every alert acknowledged in this batch gets the
                     ' same updated_at.
-                    lstVals.Add(HelperFunctions.UtcNowForDBInsert)
+                    lstVals.Add(cDb.UtcNowForDBInsert)
 
 
                     ' An alert sent on more than one channel appears here once per successful
@@ -217,7 +217,7 @@ Partial Public Module modXpressEntry
 
                         iRecord += iRecordUpdated
                         If Not bAlertProcessed Then
-                            AddToAppSpecificDatabaseLog("Alert was not acknowledged.  Alert id = " & ack.id & " Error: " & sErr, LOG_TYPE.ERROR_MSG, -1)
+                            AddToAppSpecificDatabaseLog("Alert was not acknowledged.  Alert id = " & ack.id & " Error: " & sErr, LOG_TYPE.ERROR, -1)
                         End If
 
                     Next
@@ -255,7 +255,7 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
             ' An exception before the acknowledgement step skips acknowledgement for the whole
             ' batch.
-            AddToAppSpecificDatabaseLog("Error in Alert Processing: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR_MSG, -1)
+            AddToAppSpecificDatabaseLog("Error in Alert Processing: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR, -1)
         End Try
 
 
@@ -403,7 +403,7 @@ Partial Public Module modXpressEntry
 
 
                 If dtPrinter Is Nothing OrElse dtPrinter.Rows.Count = 0 Then
-                    AddToAppSpecificDatabaseLog("Error getting badge printer settings for door: " & iDoorID, LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+                    AddToAppSpecificDatabaseLog("Error getting badge printer settings for door: " & iDoorID, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                     Return
                 End If
 
@@ -413,12 +413,12 @@ Partial Public Module modXpressEntry
 
 
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Error Getting Printer Settings: " & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+                AddToAppSpecificDatabaseLog("Error Getting Printer Settings: " & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 Return
             End Try
 
             If String.IsNullOrWhiteSpace(sSerializedPrinterSettings) Then
-                AddToAppSpecificDatabaseLog("Error Deserializing Printer Settings for Door ID: " & iDoorID, LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+                AddToAppSpecificDatabaseLog("Error Deserializing Printer Settings for Door ID: " & iDoorID, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 Return
             End If
 
@@ -430,7 +430,7 @@ Partial Public Module modXpressEntry
                 ' a logged error that includes the stored settings.
                 If ps Is Nothing Then Throw New Exception("Is this a valid printer?  Please configure the printer again." & vbNewLine & "Print Settings- " & sSerializedPrinterSettings)
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Exception Deserializing Printer Settings for Door ID: " & iDoorID & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+                AddToAppSpecificDatabaseLog("Exception Deserializing Printer Settings for Door ID: " & iDoorID & vbNewLine & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 Return
             End Try
 
@@ -444,7 +444,7 @@ Partial Public Module modXpressEntry
 
 
             If dtBadgeLayout Is Nothing OrElse dtBadgeLayout.Rows.Count = 0 Then
-                AddToAppSpecificDatabaseLog("Error Getting Badge Layout for Badge ID: " & iBadgeID & vbNewLine & sSQL, LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+                AddToAppSpecificDatabaseLog("Error Getting Badge Layout for Badge ID: " & iBadgeID & vbNewLine & sSQL, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
                 Return
             End If
 
@@ -500,7 +500,7 @@ Partial Public Module modXpressEntry
 
             End SyncLock
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), LOG_TYPE.ERROR_MSG, LOG_SOURCE.SERVICE)
+            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
 
         End Try
 
@@ -514,7 +514,7 @@ Partial Public Module modXpressEntry
         ' gets CONVERT styles 106 (day, month name, year) and 108 (hh:mi:ss) joined by a space.
         ' Other databases return start_date and end_date as stored. host_name is an empty string
         ' when the user has no host.
-        If Ralvaria.DatabaseSync.modDatabase.g_iConnType = DB_TYPES.MS_SQL Then
+        If Ralvaria.DatabaseSync.modDatabase.g_iConnType = DB_TYPES.SQLSERVER Then
 
             retVal = "u.id, u.first_name, u.last_name, u.mi, u.employee_no, u.email, u.telephone, u.telephone_cell, u.address_line_1, u.address_line_2, u.address_city, u.state, u.address_zip, u.address_country, u.title," & _
                       " (CONVERT(VARCHAR(11), u.start_date, 106) + ' ' + CONVERT(VARCHAR(10), u.start_date, 108)) as start_date, " & _
@@ -530,7 +530,7 @@ Partial Public Module modXpressEntry
 
         ' Row limiting differs by dialect: TOP 1 for SQL Server, LIMIT 1 at the end for the
         ' others. The WHERE keeps @badge_id so the caller can replace it.
-        Return "SELECT " & IIf(modDatabase.g_iConnType = DB_TYPES.MS_SQL, "TOP 1 ", "") & retVal & _
+        Return "SELECT " & IIf(modDatabase.g_iConnType = DB_TYPES.SQLSERVER, "TOP 1 ", "") & retVal & _
                         "FROM users u " & _
                         "LEFT JOIN badges b On b.user_id = u.id " & _
                         "LEFT JOIN badge_types bt On bt.id = b.badge_type_id " & _
@@ -539,7 +539,7 @@ Partial Public Module modXpressEntry
                         "LEFT JOIN pictures p On p.id = u.picture_id " & _
                         "WHERE b.id = @badge_id " & _
                         "And u.deleted_at Is NULL And b.deleted_at Is NULL " & _
-                    IIf(Not Ralvaria.DatabaseSync.modDatabase.g_iConnType = DB_TYPES.MS_SQL, "LIMIT 1 ", "")
+                    IIf(Not Ralvaria.DatabaseSync.modDatabase.g_iConnType = DB_TYPES.SQLSERVER, "LIMIT 1 ", "")
     End Function
 
 
@@ -556,16 +556,16 @@ Partial Public Module modXpressEntry
                 ' A message is dropped when the source's configured level is lower than its type.
                 ' It is kept only when its type value is at or below that level.
                 If g_Settings.LogLevelDataManager < iType Then Return
-            Case LOG_SOURCE.DESKTOP_APP
+            Case LOG_SOURCE.DESKTOP
                 If g_Settings.LogLevelDesktop < iType Then Return
-            Case LOG_SOURCE.HANDHELD_APP
+            Case LOG_SOURCE.HANDHELD
                 If g_Settings.LogLevelHandheld < iType Then Return
-            Case LOG_SOURCE.RFID_APP
+            Case LOG_SOURCE.RFID
                 If g_Settings.LogLevelRFID < iType Then Return
             Case LOG_SOURCE.SERVICE
                 If g_Settings.LogLevelService < iType Then Return
             ' Android messages are always written, whatever the settings.
-            Case LOG_SOURCE.ANDROID_APP
+            Case LOG_SOURCE.HANDHELD
                 DatabaseLogger.AddToDatabaseLog(sMsg, iType, iSource)
                 Return
         End Select

@@ -118,11 +118,11 @@ Partial Public Module modXpressEntry
         ' The SQL dialect follows the actual connection type, falling back to g_iConnType when
         ' conn is Nothing or of another type.
         If TypeOf (conn) Is System.Data.SQLite.SQLiteConnection Then
-            iConn = DB_TYPES.DB_LITE
+            iConn = DB_TYPES.SQLITE
         ElseIf TypeOf (conn) Is System.Data.SqlClient.SqlConnection Then
-            iConn = DB_TYPES.DB_MSSQL
+            iConn = DB_TYPES.SQLSERVER
         End If
-        If iConn = DB_TYPES.DB_LITE Then
+        If iConn = DB_TYPES.SQLITE Then
             ' A badge counts as in use only when both the badge and its owning user are not
             ' deleted.
             sSQL = "SELECT * FROM badges WHERE deleted_at IS NULL AND (badge_no= @badge_no) AND user_id IS NOT NULL AND user_id > 0 AND (select deleted_at from users where users.id = badges.user_id LIMIT 1) IS NULL "

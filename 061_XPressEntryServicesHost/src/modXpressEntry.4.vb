@@ -207,7 +207,7 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
             ' On error the text built so far is returned, and iNumRecords counts only the rows
             ' already appended.
-            AddToAppSpecificDatabaseLog("Error in BuildUserCSVString: " & vbCrLf & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR_MSG, Logging.LOG_SOURCE.XpressEntry)
+            AddToAppSpecificDatabaseLog("Error in BuildUserCSVString: " & vbCrLf & modGeneral.GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
         Finally
             If dr IsNot Nothing Then
                 If Not dr.IsClosed Then dr.Close()
@@ -274,7 +274,7 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("deleted_at").ToString)
             End While
         Catch ex As Exception
-            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR_MSG, Logging.LOG_SOURCE.XpressEntry)
+            AddToAppSpecificDatabaseLog(GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             sErr = GetExceptionText(ex, 25)
             ' Nothing tells the caller to read sErr. The reader is closed even on a passed-in
             ' connection.

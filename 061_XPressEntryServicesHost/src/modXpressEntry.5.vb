@@ -50,7 +50,7 @@ Partial Module modXpressEntry
     Public Function GetNextAutoIncrementBadgeNo(conn As DbConnection, trans As DbTransaction) As String
         Dim sNewBadgeNo As String = ""
         Dim drc As DataRowCollection = Nothing
-        If g_iConnType = DB_TYPES.MSSQLSERVER Then
+        If g_iConnType = DB_TYPES.SQLSERVER Then
             drc = GetDataRowsBySQL("SELECT CAST(badge_no AS INTEGER) as badge_no from badges where (ISNUMERIC(badge_no) = 1) AND badge_no Is Not NULL And deleted_at Is null order by CAST(badge_no AS INTEGER) DESC LIMIT 1", conn, trans, "", -1)
         Else
             'get most recent sort as string of digits
@@ -108,7 +108,7 @@ Partial Module modXpressEntry
         Dim erc As DataRowCollection = GetDataRowsBySQL(sSQL, conn, trans, "", -1)
         ' With no row the result stays 0.
         If erc IsNot Nothing AndAlso erc.Count > 0 Then
-            iOccupancy = NullToInt(erc(0)("count"), -1)
+            iOccupancy = NullToInteger(erc(0)("count"), -1)
         End If
 
         Return iOccupancy
@@ -184,13 +184,13 @@ Partial Module modXpressEntry
         Dim iConnType As DB_TYPES = g_iConnType
         If conn IsNot Nothing Then
             If TypeOf conn Is SQLiteConnection Then
-                iConnType = DB_TYPES.SQLITE3
+                iConnType = DB_TYPES.SQLITE
             ElseIf TypeOf conn Is SqlConnection Then
-                iConnType = DB_TYPES.MSSQLSERVER
+                iConnType = DB_TYPES.SQLSERVER
             End If
         End If
 
-        If sOffset <> "" AndAlso iConnType = DB_TYPES.MSSQLSERVER Then
+        If sOffset <> "" AndAlso iConnType = DB_TYPES.SQLSERVER Then
             If String.IsNullOrEmpty(sOrderBy) Then
                 sOrderBy = "ORDER BY name ASC"
             End If
@@ -210,7 +210,7 @@ Partial Module modXpressEntry
         Dim r As DbDataReader = Nothing
         Dim sThumbnailSQL As String
 
-        If g_iConnType = DB_TYPES.SQLITE3 Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             sThumbnailSQL = "SELECT CAST(pictures.thumbnail as BLOB) as thumbnail  FROM users left join pictures on users.picture_id = pictures.id WHERE users.id=@user_id AND thumbnail IS NOT NULL"
         Else
             sThumbnailSQL = "SELECT pictures.thumbnail as thumbnail FROM users left join pictures on users.picture_id = pictures.id WHERE users.id=@user_id AND thumbnail IS NOT NULL"
@@ -351,7 +351,7 @@ Partial Module modXpressEntry
                     If sThumbnailID <> "" Then
                         ' SQLite needs the explicit BLOB cast so the tiny image comes back as
                         ' bytes.
-                        If g_iConnType = DB_TYPES.SQLITE3 Then
+                        If g_iConnType = DB_TYPES.SQLITE Then
                             drPic = GetRowFromID(CInt(sThumbnailID), "pictures", "CAST(tiny as BLOB) as tiny", conn)
                         Else
                             drPic = GetRowFromID(CInt(sThumbnailID), "pictures", "*", conn)

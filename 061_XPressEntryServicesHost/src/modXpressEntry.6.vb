@@ -95,7 +95,7 @@ Partial Public Module modXpressEntry
 
 
 
-        ElseIf g_iConnType = DB_TYPES.MSSQL Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
 
             ' The MSSQL branch covers badge activities only and uses fixed column aliases instead
             ' of the configured names. TOP is applied without an ORDER BY, and ba.* adds every raw
@@ -207,7 +207,7 @@ Partial Public Module modXpressEntry
         lFields.Add("last_seen_timestamp")
         lValues.Add(sTSMS)
         lFields.Add("updated_at")
-        lValues.Add(HelperFunctions.UtcNowForDBInsert())
+        lValues.Add(cDb.UtcNowForDBInsert())
 
         ' Only last_seen_timestamp and updated_at change, and only on the users row with this id.
         Return UpdateRecord(lFields, lValues, "users", g_sConn, "WHERE id = " & iUserId, 0, conn, trans, sErr, False)
@@ -277,7 +277,7 @@ Partial Public Module modXpressEntry
 
                 ' created_at and updated_at share one value, so a new row has both set to the same
                 ' instant.
-                Dim dInserted As DateTime = HelperFunctions.UtcNowForDBInsert()
+                Dim dInserted As DateTime = cDb.UtcNowForDBInsert()
 
                 Dim lSQLParams As New List(Of DbParameter)
                 lSQLParams.Add(NewDbParameter("event_id", DbType.Int32, iEventID, -1))
@@ -304,7 +304,7 @@ Partial Public Module modXpressEntry
                 ' in stays open.
                 If conn Is Nothing Then
                     bCloseConn = True
-                    conn = NewDBConnection(g_sConn, DB_TYPES.[NONE])
+                    conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
                     conn.Open()
                 End If
 

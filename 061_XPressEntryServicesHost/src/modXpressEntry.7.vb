@@ -202,7 +202,7 @@ Partial Public Module modXpressEntry
         Try
             ' One UTC value is shared by the response's created_at and updated_at and by the
             ' user's updated_at, so all three match.
-            Dim dtc = HelperFunctions.UtcNowForDBInsert()
+            Dim dtc = cDb.UtcNowForDBInsert()
             Dim o_sql_params As List(Of DbParameter) = New List(Of DbParameter)
             o_sql_params.Add(NewDbParameter("@user_id", DbType.Int32, iUserID, -1))
             o_sql_params.Add(NewDbParameter("@reader_id", DbType.Int32, iReaderID, -1))
@@ -304,20 +304,20 @@ Partial Public Module modXpressEntry
                 o_cols.Add("activity_type")
                 o_vals.Add(iActivityType)
                 o_cols.Add("created_at")
-                o_vals.Add(HelperFunctions.UtcNowForDBInsert())
+                o_vals.Add(cDb.UtcNowForDBInsert())
                 o_cols.Add("updated_at")
-                o_vals.Add(HelperFunctions.UtcNowForDBInsert())
+                o_vals.Add(cDb.UtcNowForDBInsert())
 
                 Dim sError = ""
                 ' The image is stored as decoded bytes, tagged with the activity id and type so
                 ' several activity kinds can share the table.
                 If Not InsertRecord(o_cols, o_vals, "activity_attachments", g_sConn, 0, conn, trans, sError, False, -1) Then
-                    AddToAppSpecificDatabaseLog("Error Inserting Attachment: " + sError, LOG_TYPE.Error, LOG_SOURCE.Server)
+                    AddToAppSpecificDatabaseLog("Error Inserting Attachment: " + sError, LOG_TYPE.Error, LOG_SOURCE.DESKTOP)
                 Else
-                    AddToAppSpecificDatabaseLog("Attachment added to activity of type: " & iActivityType & " with id:" & iActivityID, LOG_TYPE.Information, LOG_SOURCE.Server)
+                    AddToAppSpecificDatabaseLog("Attachment added to activity of type: " & iActivityType & " with id:" & iActivityID, LOG_TYPE.Information, LOG_SOURCE.DESKTOP)
                 End If
             Catch ex As Exception
-                AddToAppSpecificDatabaseLog("Error Inserting Attachment: " + GetExceptionText(ex, 25), LOG_TYPE.Error, LOG_SOURCE.Server)
+                AddToAppSpecificDatabaseLog("Error Inserting Attachment: " + GetExceptionText(ex, 25), LOG_TYPE.Error, LOG_SOURCE.DESKTOP)
             End Try
         Next
     End Sub
@@ -415,7 +415,7 @@ Partial Public Module modXpressEntry
             o_sql_params.Add(NewDbParameter("door_id", DbType.Int32, iDoorID, -1))
             o_sql_params.Add(NewDbParameter("acknowledged", DbType.Boolean, False, -1))
             o_sql_params.Add(NewDbParameter("server_generated", DbType.Boolean, (iServerGenerated > 0), -1))
-            o_sql_params.Add(NewDbParameter("timestamp", DbType.DateTime, HelperFunctions.UtcNowForDBInsert(), -1))
+            o_sql_params.Add(NewDbParameter("timestamp", DbType.DateTime, cDb.UtcNowForDBInsert(), -1))
 
             ' timestamp comes from the application's UTC clock, while created_at and updated_at
             ' come from the database's NOW(), so they may not agree.

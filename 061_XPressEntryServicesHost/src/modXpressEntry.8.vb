@@ -460,7 +460,7 @@ Partial Public Module modXpressEntry
                                                               New List(Of DbParameter) From {NewDbParameter("@name", DbType.String, sDoorName, -1)},
                                                               Nothing, Nothing, "")
         If dtDoor IsNot Nothing AndAlso dtDoor.Count > 0 Then
-            iDoorID = NullToInt(dtDoor(0)("id"), -1)
+            iDoorID = NullToInteger(dtDoor(0)("id"), -1)
             ' A matching door that was soft-deleted is restored and reused instead of creating a
             ' second door with the same name.
             If Not dtDoor(0)("deleted_at") Is DBNull.Value Then ' door was deleted...

@@ -37,7 +37,7 @@ Partial Public Module modXpressEntry
                            "%' OR last_name Like '%" & sFilter &
                            "%' OR first_name Like '%" & sFilter &
                            "%' OR companies.name Like '%" & sFilter & "%'"
-                ElseIf g_iConnType = modDatabase.DB_TYPES.ODBC_SQLSERVER Then
+                ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
                     sSQL = "(last_name + ', ' + first_name) LIKE '%" & sFilter &
                            "%' OR (first_name + ' ' + last_name) LIKE '%" & sFilter &
                            "%' OR last_name Like '%" & sFilter &
@@ -61,7 +61,7 @@ Partial Public Module modXpressEntry
                 ' Jane".
                 sSQL = "SELECT users.*, last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END as name FROM users LEFT JOIN companies on companies.id = users.company_id " & sSQL & " ORDER BY last_name ASC, first_name ASC"
                 rows = modDatabase.GetDataRowsBySQL(sSQL, Nothing, Nothing)
-            ElseIf g_iConnType = modDatabase.DB_TYPES.ODBC_SQLSERVER Then
+            ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
                 sSQL = "SELECT users.*, last_name  + ', ' + first_name + CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' + mi END as name FROM users LEFT JOIN companies on companies.id = users.company_id " & sSQL & " ORDER BY last_name ASC, first_name ASC"
                 rows = modDatabase.GetDataRowsBySQL(sSQL, Nothing, Nothing)
             ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then

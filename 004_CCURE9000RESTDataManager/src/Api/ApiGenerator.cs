@@ -332,7 +332,7 @@ namespace CCURE9000RESTDataManager.Api
                 if (clearanceDoorsResponseObject != null && clearanceDoorsResponseObject.HasValues && clearanceDoorsResponseObject.Count > 0)
                 {
                     // A missing or non-numeric TotalPages gives -1.
-                    pageCount = modGeneral.NullToInt(clearanceDoorsResponseObject[0]["TotalPages"], -1);
+                    pageCount = modGeneral.NullToInteger(clearanceDoorsResponseObject[0]["TotalPages"], -1);
                 }
                 
             }

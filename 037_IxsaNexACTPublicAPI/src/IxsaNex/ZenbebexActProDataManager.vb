@@ -157,7 +157,7 @@ Public Class ZenbebexActProDataManager
 
     Public Overrides Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lstOut As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         ' deserialize obj back to LogEvents
-        RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("ProcessMessageQueueSoftwareEventList", LOG_TYPE.ACTIONS)
         Dim htdoors As New Hashtable
         Dim bRet As Boolean = True
         Dim recordsArray As LogValueExt() = CType(DeserializeSoftwareEventObject(CStr(obj)), LogValueExt())
@@ -183,30 +183,30 @@ Public Class ZenbebexActProDataManager
     End Function
 
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Occupancy Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         If (m_bPullOccupancy = True) Then
             If (UpdateUsersOccupancy() = True) Then
-                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+                RaiseLoggedEvent("Successfully Updated XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
             Else
-                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.ERROR_FATAL)
+                RaiseLoggedEvent("Failed to Update XPE Occupancy: " & Now.ToLongTimeString, LOG_TYPE.CRITICAL)
             End If
         End If
-        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Occupancy Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Return True
     End Function
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
         Dim bRet As Boolean = True
-        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Activity Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         If m_bActivitiesFromDM Then
             bRet = GetActivitiesFromDM(m_sLastDMActivity)
         End If
-        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Activity Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Return bRet
     End Function
 
     Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
-        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         Dim bGoodToGo As Boolean = False
         Dim sFullSyncError As String = ""
         ' Order matters. Groups collect the timezone ids that UpdateTimeZones reads. Readers must
@@ -235,14 +235,14 @@ Public Class ZenbebexActProDataManager
             bGoodToGo = UpdateGroupsReaders(lstGuserGroups, lstDoorGroups)
         End If
 
-        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Partial Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         ' Always returns True, even when a step failed; failures appear only in the log.
         Return True
     End Function
 
     Public Overrides Function UpdateTables(sender As Object) As Boolean
         Dim sFullSyncError As String = ""
-        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         ' The partial update runs first so groups exist locally before UpdateUsersAndBadges maps
         ' users to groups.
         UpdatePartialTables(sender)
@@ -256,7 +256,7 @@ Public Class ZenbebexActProDataManager
             ' Pictures are fetched only for the users just returned by UpdateUsersAndBadges.
             bGoodToGo = UpdatePictures(lstUsersObj)
         End If
-        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Full Table Update Finish:  " & Now.ToLongTimeString, LOG_TYPE.ACTIONS)
         ' Always returns True, even when a step failed; failures appear only in the log.
         Return True
     End Function
@@ -466,7 +466,7 @@ Public Class ZenbebexActProDataManager
                 End If
             End If
         Catch ex As Exception
-            DatabaseLogger.AddToDatabaseLog("Exception in update doors : " + ex.Message, LOG_TYPE.ERROR_FATAL)
+            DatabaseLogger.AddToDatabaseLog("Exception in update doors : " + ex.Message, LOG_TYPE.CRITICAL)
             bRet = False
         Finally
             If conn IsNot Nothing AndAlso conn.State <> ConnectionState.Closed Then
@@ -526,7 +526,7 @@ Public Class ZenbebexActProDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed to Update Groups Readers " & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Failed to Update Groups Readers " & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -555,7 +555,7 @@ Public Class ZenbebexActProDataManager
             Return False
         End If
 
-        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", LOG_TYPE.INIFILE_REPORTING)
+        RaiseLoggedEvent("Entering SendXPressEntryActivitiesToDM", LOG_TYPE.DEBUG)
         Dim activity_processing_size = 100  'MaxGenericBuffer
         Dim nTosend As Integer = activity_processing_size
         Dim warnings As String = ""
@@ -570,7 +570,7 @@ Public Class ZenbebexActProDataManager
             Dim lstToSend As New List(Of BaseData)
             Dim wmsConn As DbConnection = Nothing
             Dim wmsTrans As DbTransaction = Nothing
-            RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.ERROR_JARED)
+            RaiseLoggedEvent("DB Query:  " & sSQL, LOG_TYPE.ERROR)
             Try
                 wmsConn = g_dbConn.CreateDbConnection
                 wmsConn.Open()
@@ -587,7 +587,7 @@ Public Class ZenbebexActProDataManager
                     lstToSend.Add(As1)
                 Next
             Catch ex As Exception
-                RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & vbCrLf & ex.Message, LOG_TYPE.ERROR_FATAL)
+                RaiseLoggedEvent("Error in SendXPressEntryActivitiesToDM: " & vbCrLf & ex.Message, LOG_TYPE.CRITICAL)
                 ' Any exception ends the loop, even though the batch collected so far is still
                 ' raised below.
                 nTosend = 0         ' don't send any more if we catch s fatal error
@@ -612,7 +612,7 @@ Public Class ZenbebexActProDataManager
 
     'to push activity to Zenbebex
     Public Overrides Function AddActivity(ByVal activityData As ActivityData, ByVal oSessionArgument As Object, ByRef sErr As String, Optional ByVal conn As DbConnection = Nothing, Optional ByVal trans As DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
-        RaiseLoggedEvent("Sending Activity", LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Sending Activity", LOG_TYPE.ACTIONS)
         Dim aRet As modXPEModelDataTypes.ACTIVITY_RESULT = modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS
         Dim dt As DateTime = activityData.timestamp.ToLocalTime
         Dim islogout = False
@@ -622,7 +622,7 @@ Public Class ZenbebexActProDataManager
             ' when it ends in the door's zone_2.
             If (activityData.zone_start_id <> activityData.zone_end_id) Then
                 sSQL = "SELECT * from doors where id=" & activityData.door_id
-                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.ERROR_JARED)
+                RaiseLoggedEvent("DB Query: " & sSQL, LOG_TYPE.ERROR)
                 Dim drcData As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
                 If drcData Is Nothing Then
                     Return modXPEModelDataTypes.ACTIVITY_RESULT.EXCEPTION
@@ -668,7 +668,7 @@ Public Class ZenbebexActProDataManager
             sErr = "Error in add activity: " & vbCrLf & GetExceptionText(ex)
             aRet = modXPEModelDataTypes.ACTIVITY_RESULT.EXCEPTION_ACTIVITY_INVALID
         End Try
-        RaiseLoggedEvent("Integrated Event Send Activity", LOG_TYPE.SERVICE)
+        RaiseLoggedEvent("Integrated Event Send Activity", LOG_TYPE.ACTIONS)
         Return aRet
     End Function
 
@@ -749,7 +749,7 @@ Public Class ZenbebexActProDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed To Update User Groups " & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Failed To Update User Groups " & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -790,7 +790,7 @@ Public Class ZenbebexActProDataManager
 
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Failed To Get Pictures Data " & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Failed To Get Pictures Data " & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -846,7 +846,7 @@ Public Class ZenbebexActProDataManager
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error In Zenbebex UpdateActivities:" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error In Zenbebex UpdateActivities:" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return bRet
     End Function
@@ -870,7 +870,7 @@ Public Class ZenbebexActProDataManager
             If dt IsNot Nothing Then
                 If (dt.Rows.Count > 0) Then
                     bRet = True
-                    RaiseLoggedEvent("ACT Pro Event Already Existing in badge_activities:  ", LOG_TYPE.SERVICE)
+                    RaiseLoggedEvent("ACT Pro Event Already Existing in badge_activities:  ", LOG_TYPE.ACTIONS)
                     GoTo Finished
                 End If
             End If
@@ -904,7 +904,7 @@ Public Class ZenbebexActProDataManager
                     Else
                         RaiseActivitiesAdded(lstActivityList)
                     End If
-                    RaiseLoggedEvent("Activities Added", LOG_TYPE.SERVICE)
+                    RaiseLoggedEvent("Activities Added", LOG_TYPE.ACTIONS)
                 End If
             End If
         End If
@@ -977,7 +977,7 @@ Finished:
             End If
         Catch ex As Exception
             bRet = False
-            RaiseLoggedEvent("Error In Zenbebex UpdateActivities:" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error In Zenbebex UpdateActivities:" & ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If conn IsNot Nothing Then
                 conn.Close()
@@ -1191,7 +1191,7 @@ Finished:
 
         Catch ex As Exception
             bd = Nothing
-            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error Occured in User Badge mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return bd
     End Function
@@ -1233,7 +1233,7 @@ Finished:
 
         Catch ex As Exception
             ud = Nothing
-            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return ud
     End Function
@@ -1254,7 +1254,7 @@ Finished:
 
         Catch ex As Exception
             ud = Nothing
-            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return ud
     End Function
@@ -1270,7 +1270,7 @@ Finished:
 
         Catch ex As Exception
             ud = Nothing
-            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error Occured in Groups Users mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return ud
     End Function
@@ -1375,7 +1375,7 @@ Finished:
                         End If
                     End If
                 Else
-                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.SERVICE)
+                    RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.ACTIONS)
                 End If
 
 
@@ -1384,7 +1384,7 @@ Finished:
             End If
         Catch ex As Exception
             ad = Nothing
-            RaiseLoggedEvent("Error Occured in Activity Mapping!!" & ex.Message, LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Error Occured in Activity Mapping!!" & ex.Message, LOG_TYPE.CRITICAL)
         End Try
         Return ad
     End Function
@@ -1421,7 +1421,7 @@ Finished:
         ' Watching needs at least one of activity pulling or occupancy pulling; with neither set,
         ' nothing registers.
         If Not (m_bActivitiesFromDM Or Me.m_bPullOccupancy) Then
-            RaiseLoggedEvent("Zenbebex DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.ERROR_FATAL)
+            RaiseLoggedEvent("Zenbebex DM Needs to Pull Occupancy or Activites to Watch Tables", LOG_TYPE.CRITICAL)
             Exit Sub
         End If
         MyBase.StartWatchingTables()
@@ -1510,10 +1510,10 @@ Finished:
                 serverAvailable = connection.EstablishPublicSession(htSettings("dbuser"), htSettings("dbpassword"), Environment.UserName, Environment.MachineName, "XPressEntry")
 
                 If serverAvailable = 1 Then
-                    DatabaseLogger.AddToDatabaseLog("Connection successfully established", LOG_TYPE.SERVICE, LOG_SOURCE.ImportService)
+                    DatabaseLogger.AddToDatabaseLog("Connection successfully established", LOG_TYPE.ACTIONS, LOG_SOURCE.DATA_MANAGER)
                     Return True
                 Else
-                    DatabaseLogger.AddToDatabaseLog("Could not login to service", LOG_TYPE.ERROR_FATAL, LOG_SOURCE.ImportService)
+                    DatabaseLogger.AddToDatabaseLog("Could not login to service", LOG_TYPE.CRITICAL, LOG_SOURCE.DATA_MANAGER)
 
                 End If
             End If
@@ -1526,7 +1526,7 @@ Finished:
     End Function
 
     Public Sub OnLogEvents(logEvent() As LogValueExt) Implements IActEnterprisePublicAPI_ExtCallback.OnLogEvents
-        DatabaseLogger.AddToDatabaseLog("event change", LOG_TYPE.SERVICE)
+        DatabaseLogger.AddToDatabaseLog("event change", LOG_TYPE.ACTIONS)
         Dim conn As DbConnection = Nothing
         Dim htdoors As New Hashtable
         Try
@@ -1551,7 +1551,7 @@ Finished:
             ' callback.
             getActivities(logEvent, htdoors, conn, True)
         Catch ex As Exception
-            DatabaseLogger.AddToDatabaseLog("Exception in OnLogEvents : " + ex.Message, LOG_TYPE.ERROR_FATAL)
+            DatabaseLogger.AddToDatabaseLog("Exception in OnLogEvents : " + ex.Message, LOG_TYPE.CRITICAL)
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
@@ -1567,7 +1567,7 @@ Finished:
     ''' Status change events are logged only; nothing is stored.
     ''' </summary>
     Public Sub OnStatusChangeEvents(statusEvents() As StatusValueExt) Implements IActEnterprisePublicAPI_ExtCallback.OnStatusChangeEvents
-        DatabaseLogger.AddToDatabaseLog("status change", LOG_TYPE.SERVICE)
+        DatabaseLogger.AddToDatabaseLog("status change", LOG_TYPE.ACTIONS)
 
     End Sub
 

@@ -168,7 +168,7 @@ Public Class frmZenbebexActProDataManager
             End If
 
         Catch e As Exception
-            Logging.DatabaseLogger.AddToDatabaseLog("Exception in fetching zones data : " + e.Message, Logging.LOG_TYPE.Error_Report)
+            Logging.DatabaseLogger.AddToDatabaseLog("Exception in fetching zones data : " + e.Message, Logging.LOG_TYPE.ERROR)
         Finally
             If dbConn IsNot Nothing AndAlso dbConn.State <> ConnectionState.Closed Then
                 dbConn.Close()

@@ -1,0 +1,257 @@
+Imports System.Data.Common
+Imports System.Windows.Forms
+Imports Ralvaria.Utilities
+Imports Ralvaria.Utilities.Logging
+
+Namespace DatabaseSync
+
+    ''' <summary>The program's global database (connection string and type) and the helpers that run on it.</summary>
+    Public Module modDatabase
+
+        Public Enum DB_TYPES
+            UNSPECIFIED = -1
+            SQLITE = 0
+            ODBC = 1
+            OLEDB = 2
+            MYSQL = 3
+            SQLSERVER = 4
+            POSTGRESQL = 5
+        End Enum
+
+        Public Delegate Sub SplashLogDelegate(sMsg As String, bSplash As Boolean)
+        Public Delegate Function CreateDatabaseTablesDelegate(ByRef sErr As String, usd As SplashLogDelegate) As Boolean
+
+        Public g_sConn As String = ""
+        Public g_iConnType As DB_TYPES = DB_TYPES.UNSPECIFIED
+        Public g_sPathData As String = ""
+        Public g_LicenseData As Object = Nothing
+        Public m_writeLogDelegate As WriteLogDelegate = Nothing
+        ' Table name -> column list of its CREATE TABLE (SQLite dialect) and its version; filled by the programs.
+        Public g_htTableCreateStatements As New Hashtable
+        Public g_htTableVersions As New Hashtable
+        ' Binary columns, written as base64 text when exported.
+        Public alBase64Fields As New ArrayList({"picture", "thumbnail", "tiny", "id_image", "id_scan", "fp1", "fp2", "header_image", "image", "template", "raw_data", "logo_file", "logo"})
+
+        Public Sub SetGlobalConnString(sConn As String, iConnType As DB_TYPES)
+            g_sConn = sConn
+            g_iConnType = iConnType
+        End Sub
+
+        Public Sub SetGlobalLicenseData(oData As Object)
+            g_LicenseData = oData
+        End Sub
+
+        ' The global database as a cDb; a type of -1 takes g_iConnType.
+        Public Function GlobalDb(Optional sConn As String = Nothing, Optional iType As DB_TYPES = DB_TYPES.UNSPECIFIED) As cDb
+            If iType = DB_TYPES.UNSPECIFIED Then iType = g_iConnType
+            Return New cDb(If(String.IsNullOrEmpty(sConn), g_sConn, sConn), cDb.GetDbConnNameType(iType))
+        End Function
+
+        ''' <summary>Logs through the delegate the program registered, else to the database log.</summary>
+        Public Sub AddToAppSpecificDatabaseLog(sMsg As String, iType As LOG_TYPE, iSource As LOG_SOURCE)
+            If m_writeLogDelegate IsNot Nothing Then
+                m_writeLogDelegate(sMsg, iType, iSource)
+            Else
+                DatabaseLogger.AddToDatabaseLog(sMsg, iType, iSource)
+            End If
+        End Sub
+
+        Public Function NewDBConnection(sConn As String, Optional iType As DB_TYPES = DB_TYPES.UNSPECIFIED) As DbConnection
+            Return GlobalDb(sConn, iType).CreateDbConnection()
+        End Function
+
+        ''' <summary>Opens a connection to sConn; False with sErr set when it fails.</summary>
+        Public Function TryDBConnection(sConn As String, ByRef sErr As String, Optional iType As DB_TYPES = DB_TYPES.UNSPECIFIED) As Boolean
+            Return GlobalDb(sConn, iType).TestConnection(sErr)
+        End Function
+
+        Public Function BuildSQLServerConnectionString(sServer As String, sInstance As String, sPort As String, sDatabase As String, bWindowsAuth As Boolean, sUser As String, sPassword As String) As String
+            Return cDb.BuildSQLServerConnectionString(sServer, sInstance, sPort, sDatabase, bWindowsAuth, sUser, sPassword)
+        End Function
+
+        Public Function NewDbCommand(sSQL As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As DbCommand
+            Return GlobalDb().NewDbCommand(sSQL, conn, trans)
+        End Function
+
+        Public Function NewDbParameter(sName As String, iType As DbType, Optional oValue As Object = Nothing, Optional iConnType As DB_TYPES = DB_TYPES.UNSPECIFIED) As DbParameter
+            Return GlobalDb(, iConnType).NewDbParameter(sName, iType, oValue)
+        End Function
+
+        Public Sub AddNewDBParameter(cmd As DbCommand, sName As String, oValue As Object)
+            GlobalDb().AddNewDBParameter(cmd, sName, oValue)
+        End Sub
+
+        Public Function NewDbDataAdapter(cmd As DbCommand) As DbDataAdapter
+            Return GlobalDb(, cDb.ConnType(cmd.Connection)).NewDbDataAdapter(cmd)
+        End Function
+
+        Public Function NewDbDataAdapter(sSQL As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As DbDataAdapter
+            Dim db As cDb = GlobalDb(, cDb.ConnType(conn))
+            Return db.NewDbDataAdapter(db.NewDbCommand(sSQL, conn, trans))
+        End Function
+
+        ''' <summary>sSQL with NOW() replaced by the current UTC time in the dialect of conn (else of g_iConnType); the bare expression for empty sSQL.</summary>
+        Public Function SQL_NOW(sSQL As String, conn As DbConnection) As String
+            If Not String.IsNullOrEmpty(sSQL) AndAlso Not sSQL.Contains("NOW()") Then Return sSQL
+            Dim sNow As String
+            Select Case If(conn Is Nothing, g_iConnType, cDb.ConnType(conn))
+                Case DB_TYPES.MYSQL : sNow = "UTC_TIMESTAMP()"
+                Case DB_TYPES.POSTGRESQL : sNow = "(now() AT TIME ZONE 'utc')"
+                Case DB_TYPES.SQLITE : sNow = "RTRIM(STRFTIME('%Y-%m-%d %H:%M:%f', 'now'),'0')"
+                Case Else : sNow = "'" & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss.FFF") & "'"
+            End Select
+            If String.IsNullOrEmpty(sSQL) Then Return sNow
+            Return sSQL.Replace("NOW()", sNow)
+        End Function
+
+        ''' <summary>Program SQL written for SQLite made fit for SQL Server: NOW(), IFNULL and a closing LIMIT n.</summary>
+        Public Function ReplaceSQLServerSpecificConstructs(sSQL As String, conn As DbConnection) As String
+            sSQL = SQL_NOW(sSQL, conn).Replace("IFNULL(", "ISNULL(").Replace("ifnull(", "ISNULL(")
+            Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(sSQL, "^\s*SELECT\s+(DISTINCT\s+)?([\s\S]*?)\s+LIMIT\s+(\d+)\s*;?\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If m.Success Then sSQL = "SELECT " & m.Groups(1).Value & "TOP " & m.Groups(3).Value & " " & m.Groups(2).Value
+            Return sSQL
+        End Function
+
+        Public Sub CloseCmdAndConn(cmd As DbCommand, conn As DbConnection)
+            If cmd IsNot Nothing Then cmd.Dispose()
+            If conn IsNot Nothing Then
+                If conn.State <> ConnectionState.Closed Then conn.Close()
+                conn.Dispose()
+            End If
+        End Sub
+
+        Public Function SQL_LAST_INSERTED_IDENTITY(Optional conn As DbConnection = Nothing) As String
+            Return GlobalDb().SQL_LAST_INSERTED_IDENTITY(conn)
+        End Function
+
+        Public Function SQL_LOCALTIME(sField As String) As String
+            Return GlobalDb().SQL_LOCALTIME(sField)
+        End Function
+
+        ''' <summary>SQL for a user's "last, first mi" name.</summary>
+        Public Function GetSQLForFullName() As String
+            Dim sCat As String = If(g_iConnType = DB_TYPES.SQLSERVER, " + ", " || ")
+            Return "users.last_name" & sCat & "', '" & sCat & "users.first_name" & sCat & "CASE WHEN (users.mi = '' OR users.mi IS NULL) THEN '' ELSE ' '" & sCat & "users.mi END "
+        End Function
+
+        Public Function ExecuteNonQuery(sSQL As String, Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional iTimeout As Integer = 0) As Integer
+            Return GlobalDb().ExecuteNonQuery(sSQL, Nothing, sErr, conn, trans, iTimeout)
+        End Function
+
+        Public Function ExecuteNonQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional iTimeout As Integer = 0) As Integer
+            Return GlobalDb().ExecuteNonQuery(sSQL, lstParams, sErr, conn, trans, iTimeout)
+        End Function
+
+        Public Function ExecuteScalarQuery(sSQL As String, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+            Return GlobalDb().ExecuteScalarQuery(sSQL, Nothing, sConnString, conn, trans, sErr)
+        End Function
+
+        Public Function ExecuteScalarQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+            Return GlobalDb().ExecuteScalarQuery(sSQL, lstParams, sConnString, conn, trans, sErr)
+        End Function
+
+        Public Function GetDataTableBySQL(sSQL As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional iTimeout As Integer = -1) As DataTable
+            Return GlobalDb().GetDataTableBySQL(sSQL, Nothing, conn, trans, sErr, iTimeout)
+        End Function
+
+        Public Function GetDataTableBySQL(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional iTimeout As Integer = -1) As DataTable
+            Return GlobalDb().GetDataTableBySQL(sSQL, lstParams, conn, trans, sErr, iTimeout)
+        End Function
+
+        Public Function GetDataRowsBySQL(sSQL As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional iTimeout As Integer = -1) As DataRowCollection
+            Return GlobalDb().GetDataRowsBySQL(sSQL, conn, trans, sErr, iTimeout)
+        End Function
+
+        Public Function DoRecordsExist(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Boolean
+            Return GlobalDb().DoRecordsExist(sSQL, lstParams, conn, trans, sErr)
+        End Function
+
+        Public Function GetIDFromField(oValue As Object, sTable As String, Optional sField As String = "name", Optional iDefault As Integer = -1, Optional bIncludeDeleted As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional bThrowOnError As Boolean = False) As Integer
+            Return GlobalDb().GetIDFromField(oValue, sTable, sField, iDefault, bIncludeDeleted, conn, trans, bThrowOnError)
+        End Function
+
+        Public Function GetFieldFromID(oID As Object, sTable As String, Optional sField As String = "name", Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sIDField As String = "id", Optional sExtraWhere As String = "", Optional bIncludeDeleted As Boolean = False) As String
+            Return GlobalDb().GetFieldFromID(oID, sTable, sField, sDefault, conn, trans, sIDField, sExtraWhere, bIncludeDeleted)
+        End Function
+
+        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "external_id", Optional sExtraWhere As String = "") As String
+            Return GlobalDb().GetFieldFromField(oValue, sTable, sField, sDefault, conn, trans, sWhereField, sExtraWhere)
+        End Function
+
+        Public Function GetFieldFromDB(sTable As String, sWhere As String, sConnString As String, sField As String, Optional oDefault As Object = Nothing, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Object
+            Return GlobalDb().GetFieldFromDB(sTable, sWhere, sConnString, sField, oDefault, conn, trans)
+        End Function
+
+        Public Function GetMaxIdFromTable(sTable As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
+            Return GlobalDb().GetMaxIdFromTable(sTable, conn, trans, sErr)
+        End Function
+
+        Public Function GetDataRowFromTable(oID As Object, sTable As String, Optional sIDField As String = "", Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As DataRow
+            Return GlobalDb().GetDataRowFromTable(oID, sTable, sIDField, sErr, conn, trans)
+        End Function
+
+        Public Function InsertRecord(lstColumns As List(Of String), lstValues As List(Of Object), sTable As String, sConnString As String, Optional ByRef iRowsAffected As Integer = 0, Optional ByRef conn As DbConnection = Nothing, Optional ByRef trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional bCloseConn As Boolean = True, Optional ByRef iNewID As Integer = -1) As Boolean
+            Return GlobalDb().InsertRecord(lstColumns, lstValues, sTable, sConnString, iRowsAffected, conn, trans, sErr, bCloseConn, iNewID)
+        End Function
+
+        Public Function UpdateRecord(lstColumns As List(Of String), lstValues As List(Of Object), sTable As String, sConnString As String, sWhere As String, Optional ByRef iRowsAffected As Integer = 0, Optional ByRef conn As DbConnection = Nothing, Optional ByRef trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional bCloseConn As Boolean = True) As Integer
+            Return GlobalDb().UpdateRecord(lstColumns, lstValues, sTable, sConnString, sWhere, iRowsAffected, conn, trans, sErr, bCloseConn)
+        End Function
+
+        Public Function CopyRecord(sTable As String, iSourceID As Integer, lstColumns As List(Of String), lstValues As List(Of Object), Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef iNewID As Integer = -1) As Integer
+            Return GlobalDb().CopyRecord(sTable, iSourceID, lstColumns, lstValues, conn, trans, iNewID)
+        End Function
+
+        Public Function GetTableSchema(sTable As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As String
+            Return GlobalDb().GetTableSchema(sTable, conn, trans)
+        End Function
+
+        Public Function GetTableFieldsList(sTable As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As List(Of String)
+            Return GlobalDb().GetTableFieldsList(sTable, conn, trans)
+        End Function
+
+        Public g_lstTablesIndexes As New List(Of cDb.DBIndexInfo)
+
+        Public Sub DBIndexAddStandard(sName As String, sTable As String, sColumns As String)
+            g_lstTablesIndexes.Add(New cDb.DBIndexInfo(sName, sTable, sColumns))
+        End Sub
+
+        Public Function RunCreateIndex(di As cDb.DBIndexInfo, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
+            Return GlobalDb().RunCreateIndex(di, conn, trans, sErr)
+        End Function
+
+        Public Function AddOrUpdateExtendedPropertyDBVersion(sTable As String, sVersion As String, conn As DbConnection, trans As DbTransaction) As Boolean
+            Return GlobalDb().SetTableVersion(sTable, sVersion, conn, trans)
+        End Function
+
+        ''' <summary>Creates sTable from g_htTableCreateStatements, or rebuilds it when g_htTableVersions asks a newer version.</summary>
+        Public Function CreateTableIfNecessary(sTable As String, Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional dicRename As Dictionary(Of String, String) = Nothing, Optional dicDefaults As Dictionary(Of String, String) = Nothing) As Boolean
+            Return GlobalDb().CreateTableIfNecessary(sTable, g_htTableCreateStatements(sTable), NullToInteger(g_htTableVersions(sTable), 0), sErr, conn, trans, dicRename, dicDefaults)
+        End Function
+
+        ''' <summary>Fills a list or combo box with ItemWithID(text of sDisplayField, id) for each row of sSQL.</summary>
+        Public Sub FillComboBoxFromDB(cbo As Object, sSQL As String, Optional sItemToSelect As String = "", Optional bForceSelection As Boolean = False, Optional iIDToSelect As Integer = -1, Optional bClear As Boolean = True, Optional sDisplayField As String = "name", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional bIsListIdField As Boolean = False, Optional bAllowBlankEntries As Boolean = False, Optional sFirstItem As String = "DO_NOT_INCLUDE", Optional sSecondItem As String = "DO_NOT_INCLUDE")
+            If bClear Then cbo.Items.Clear()
+            If sFirstItem <> "DO_NOT_INCLUDE" Then cbo.Items.Add(New Forms.ItemWithID(sFirstItem, -1))
+            If sSecondItem <> "DO_NOT_INCLUDE" Then cbo.Items.Add(New Forms.ItemWithID(sSecondItem, -1))
+            Dim dt As DataTable = GetDataTableBySQL(sSQL, conn, trans)
+            If dt Is Nothing Then Return
+            For Each dr As DataRow In dt.Rows
+                Dim sText As String = NullToString(dr(sDisplayField))
+                If sText.Trim() = "" AndAlso Not bAllowBlankEntries Then Continue For
+                Dim item As New Forms.ItemWithID(sText, dr("id"))
+                cbo.Items.Add(item)
+                If iIDToSelect <> -1 AndAlso NullToInteger(dr("id"), -2) = iIDToSelect Then cbo.SelectedItem = item
+            Next
+            If sItemToSelect <> "" Then
+                For i As Integer = 0 To cbo.Items.Count - 1
+                    If cbo.Items(i).ToString() = sItemToSelect Then cbo.SelectedIndex = i
+                Next
+            ElseIf bForceSelection AndAlso cbo.SelectedIndex < 0 AndAlso cbo.Items.Count > 0 Then
+                cbo.SelectedIndex = 0
+            End If
+        End Sub
+
+    End Module
+
+End Namespace

@@ -1,0 +1,33 @@
+// Stands in for MSMQ's System.Messaging: the access list that MessageQueue.SetPermissions applies.
+using System.Collections;
+
+namespace System.Messaging
+{
+	public enum GenericAccessRights { All = 1 << 28 }
+	public enum StandardAccessRights { All = 0x001F0000 }
+	public enum AccessControlEntryType { Allow = 1 }
+
+	public class Trustee
+	{
+		public Trustee(string name) { Name = name; }
+		public string Name { get; }
+	}
+
+	public class AccessControlEntry
+	{
+		public AccessControlEntry(Trustee trustee, GenericAccessRights genericAccessRights, StandardAccessRights standardAccessRights, AccessControlEntryType entryType)
+		{
+			Trustee = trustee;
+			GenericAccessRights = genericAccessRights;
+			EntryType = entryType;
+		}
+		public Trustee Trustee { get; }
+		public GenericAccessRights GenericAccessRights { get; }
+		public AccessControlEntryType EntryType { get; }
+	}
+
+	public class AccessControlList : CollectionBase
+	{
+		public int Add(AccessControlEntry entry) => List.Add(entry);
+	}
+}
