@@ -5,6 +5,7 @@ Imports Ralvaria.Utilities.modGeneral
 Imports System.IO
 Imports System.Drawing
 Imports Ralvaria.Utilities
+Imports Ralvaria.Utilities.Logging
 Imports System.Collections.Concurrent
 
 Public Class cZenbebexSyncClass

@@ -214,7 +214,7 @@ Partial Public Class AeosDataManager
                     ' dependency.
                     Dim pd As New PictureData
                     pd.external_id = ud.external_id
-                    pd.deleted_at = cDb.UtcNowForDBInsert()
+                    pd.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                     lst.Add(pd)
                     Return
                 End If
@@ -255,7 +255,7 @@ Partial Public Class AeosDataManager
                 If (dr IsNot Nothing) AndAlso (dr.Count > 0) Then
                     For Each row As DataRow In dr
                         Dim grpUser As New GroupUserData(row)
-                        grpUser.deleted_at = cDb.UtcNowForDBInsert()
+                        grpUser.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                         lst.Add(grpUser)
                     Next
                 End If
@@ -265,7 +265,7 @@ Partial Public Class AeosDataManager
     End Sub
 
     Private Sub LookUpUserGroups(ByRef lst As List(Of BaseData), ByRef conn As Data.Common.DbConnection, ByRef trans As Data.Common.DbTransaction, ByRef sErr As String)
-        Dim groupUsers As New List(Of BaseData)
+        Dim groupUsers As New List(Of GroupUserData)
 
         For Each bd As BaseData In lst
             If TypeOf bd Is GroupUserData Then
@@ -313,7 +313,7 @@ Partial Public Class AeosDataManager
                     ' Local and server links are matched on external_data_2 (the group's external
                     ' id), not on the row's own external_id.
                     If Not groupUsers.Exists(Function(gd) gd.external_data_2 = grpUser.external_data_2) Then
-                        grpUser.deleted_at = cDb.UtcNowForDBInsert()
+                        grpUser.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                         lst.Add(grpUser)
                     End If
                 Next
@@ -357,7 +357,7 @@ Partial Public Class AeosDataManager
             RaiseLoggedEvent("User Delete Error - Unknown User data fetched: ", LOG_TYPE.ERROR)
             Return
         End If
-        ud.deleted_at = cDb.UtcNowForDBInsert()
+        ud.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
         lst.Add(ud)
 
         ' Now Select All the existing groups for the user and delete those as well
@@ -366,7 +366,7 @@ Partial Public Class AeosDataManager
         If (dr IsNot Nothing) AndAlso (dr.Count > 0) Then
             For Each row As DataRow In dr
                 Dim grpUser As New GroupUserData(row)
-                grpUser.deleted_at = cDb.UtcNowForDBInsert()
+                grpUser.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                 lst.Add(grpUser)
             Next
         End If

@@ -409,7 +409,7 @@ Partial Public Class AeosDataManager
 
                                 ' Deletion is a soft delete that stamps deleted_at and hands
                                 ' the badge on through lst.
-                                badge.deleted_at = cDb.UtcNowForDBInsert
+                                badge.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
                                 lst.Add(badge)
 
                                 bSuccess = True

@@ -9,6 +9,7 @@ Imports Advantage.Data.Provider
 Imports System.Security.Cryptography.X509Certificates
 Imports Ralvaria.Forms.uiCustomDropZoneFiles
 Imports Ralvaria.Models
+Imports Ralvaria.Utilities.Logging
 Imports Ralvaria.Forms
 
 Imports Ralvaria.Utilities

@@ -10,6 +10,7 @@ Imports RestSharp
 Imports DataManagerBase
 Imports DataManagerBase.modDataManagerEnums
 Imports Ralvaria.Models
+Imports Ralvaria.Utilities.Logging
 Imports Ralvaria.Utilities
 
 

@@ -259,7 +259,7 @@ Partial Public Class EvmeriaAPACSDataManager
 
             For Each gu As DataRow In lGroupsUsers
                 Dim g As New GroupUserData(gu)
-                g.deleted_at = cDb.UtcNowForDBInsert()
+                g.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                 lgroupUserRemoved.Add(g)
             Next
         End If

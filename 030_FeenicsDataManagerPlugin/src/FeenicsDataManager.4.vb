@@ -495,19 +495,19 @@ Partial Public Class FeenicsDataManager
                                 If Not personInfo Then
                                     Dim userDataToDeal As New UserData()
                                     userDataToDeal.external_id = delExternelId
-                                    userDataToDeal.deleted_at = cDb.UtcNowForDBInsert
+                                    userDataToDeal.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
                                     lstOut.Add(userDataToDeal)
                                 End If
                             Case "CardAssignmentInfo"
                                 Dim badgeDataToDeal As New BadgeData()
                                 badgeDataToDeal.external_id = delExternelId
-                                badgeDataToDeal.deleted_at = cDb.UtcNowForDBInsert
+                                badgeDataToDeal.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
                                 lstOut.Add(badgeDataToDeal)
                             Case "AccessLevelInfo"
                                 If Not accesslevelInfo Then
                                     Dim groupDataToDeal As New GroupData()
                                     groupDataToDeal.external_id = delExternelId
-                                    groupDataToDeal.deleted_at = cDb.UtcNowForDBInsert
+                                    groupDataToDeal.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
                                     lstOut.Add(groupDataToDeal)
                                 End If
                         End Select

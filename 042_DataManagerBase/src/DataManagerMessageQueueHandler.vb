@@ -23,12 +23,13 @@ Public Class DataManagerMessageQueueHandler
         Dim bRetVal = False
         Try
             bRetVal = _dataManager.ProcessMessageQueueSoftwareEvent(message, b, Nothing, Nothing, sError)
+            oData = b
         Catch ex As Exception
-            Return MessageProcessingResult.MESSAGE_FAILEDPROCESS
+            Return MessageProcessingResult.Failed
         End Try
 
-        If bRetVal Then Return MessageProcessingResult.MESSAGE_SUCCEEDED
-        Return MessageProcessingResult.MESSAGE_RETRY
+        If bRetVal Then Return MessageProcessingResult.Success
+        Return MessageProcessingResult.Retry
     End Function
 
     ''' <summary>
@@ -55,7 +56,7 @@ Public Class DataManagerMessageQueueHandler
         If appSpecific > _dataManager.NumberMessageQueueRetries Then
             _logger.Invoke("Retried this message 3 times already Done Processing", LOG_TYPE.WARNING, LOG_SOURCE.DATA_MANAGER)
             'nope ack it
-            Return MessageProcessingResult.MESSAGE_SUCCEEDED
+            Return MessageProcessingResult.Success
         End If
         'process the XML into our list needed for SQL language stuff
         Dim sErr As String = ""
@@ -67,9 +68,9 @@ Public Class DataManagerMessageQueueHandler
         Next
         Dim result As MessageProcessingResult
         If _dataManager.ProcessMessageQueueSoftwareEventList(message, lRecs, conn, trans, sErr) Then
-            result = MessageProcessingResult.MESSAGE_SUCCEEDED
+            result = MessageProcessingResult.Success
         Else
-            result = MessageProcessingResult.MESSAGE_RETRY
+            result = MessageProcessingResult.Retry
         End If
         'we put things back into the main list here incase we modified any of the object in place and need to change what's actually being committed to the DB
         If lRecs IsNot Nothing AndAlso lRecs.Count > 0 Then

@@ -5,32 +5,29 @@ Imports Ralvaria.Models.modXPEModelDataTypes
 Imports Ralvaria.Utilities
 
 Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
-    ' used in so many functions that we should promote it up here to form a standard.
-
-    Public Event TableStateChanged As IDataManager.TableStateChangedEventHandler Implements IDataManager.TableStateChanged
 
 
-    Sub RaiseGroupsZonesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseGroupsZonesUpdated
+    Sub RaiseGroupsZonesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent GroupsZonesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseGroupsZonesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseGroupsZonesRemoved
+    Sub RaiseGroupsZonesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent GroupsZonesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaisePicturesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaisePicturesUpdated
+    Sub RaisePicturesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent PicturesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaisePicturesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaisePicturesRemoved
+    Sub RaisePicturesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent PicturesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseReadersUpdated(lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseReadersUpdated
+    Sub RaiseReadersUpdated(lsUpdated As List(Of BaseData))
         RaiseEvent ReadersUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseReadersRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseReadersRemoved
+    Sub RaiseReadersRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent ReadersRemoved(Me, lsRemoved)
     End Sub
 
@@ -50,109 +47,109 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
         RaiseEvent TableStateChanged(m_DMGuid, sKey, sValue)
     End Sub
 
-    Sub RaiseTimezoneIntervalsUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseTimezoneIntervalsUpdated
+    Sub RaiseTimezoneIntervalsUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent TimezoneIntervalsUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseTimezoneIntervalsRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseTimezoneIntervalsRemoved
+    Sub RaiseTimezoneIntervalsRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent TimezoneIntervalsRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseTimezonesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseTimezonesUpdated
+    Sub RaiseTimezonesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent TimezonesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseTimezonesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseTimezonesRemoved
+    Sub RaiseTimezonesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent TimezonesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseHolidaysUpdated(lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseHolidaysUpdated
+    Sub RaiseHolidaysUpdated(lsUpdated As List(Of BaseData))
         RaiseEvent HolidaysUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseHolidaysRemoved(lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseHolidaysRemoved
+    Sub RaiseHolidaysRemoved(lsRemoved As List(Of BaseData))
         RaiseEvent HolidaysRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseUsersZonesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseUsersZonesUpdated
+    Sub RaiseUsersZonesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent UsersZonesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseUsersZonesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseUsersZonesRemoved
+    Sub RaiseUsersZonesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent UsersZonesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseUsersLastZoneUpdated(ByVal lsUpdated As List(Of BaseData), Optional ByVal bMoveInsideUsersOutsideIfNotInList As Boolean = False) Implements IDataManager.RaiseUsersLastZoneUpdated
+    Sub RaiseUsersLastZoneUpdated(ByVal lsUpdated As List(Of BaseData), Optional ByVal bMoveInsideUsersOutsideIfNotInList As Boolean = False)
         ' The configured default outside zone goes with every call. Listeners use it for users
         ' with no last zone, and with the flag set, for inside users missing from the list.
         RaiseEvent UsersLastZoneUpdated(Me, lsUpdated, bMoveInsideUsersOutsideIfNotInList, m_iDefaultOutsideZoneIDForOccupancy)
     End Sub
 
-    Sub RaiseUsersUpdated(ByVal lsUpdated As List(Of BaseData), Optional ByVal lstIgnoredFields As List(Of String) = Nothing) Implements IDataManager.RaiseUsersUpdated
+    Sub RaiseUsersUpdated(ByVal lsUpdated As List(Of BaseData), Optional ByVal lstIgnoredFields As List(Of String) = Nothing)
         ' m_iDefaultUserProfileID is -1 when dm_default_user_profile is not set.
         RaiseEvent UsersUpdated(Me, m_iDefaultUserProfileID, lsUpdated, lstIgnoredFields)
     End Sub
 
-    Sub RaiseUsersRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseUsersRemoved
+    Sub RaiseUsersRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent UsersRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseVehiclesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseVehiclesUpdated
+    Sub RaiseVehiclesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent VehiclesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseVehiclesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseVehiclesRemoved
+    Sub RaiseVehiclesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent VehiclesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseVehicleTypesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseVehicleTypesUpdated
+    Sub RaiseVehicleTypesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent VehicleTypesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseVehicleTypesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseVehicleTypesRemoved
+    Sub RaiseVehicleTypesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent VehicleTypesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseUserVehicleTypesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseUserVehicleTypesUpdated
+    Sub RaiseUserVehicleTypesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent UserVehicleTypesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseUserVehicleTypesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseUserVehicleTypesRemoved
+    Sub RaiseUserVehicleTypesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent UserVehicleTypesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseValidationMessagesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseValidationMessagesUpdated
+    Sub RaiseValidationMessagesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent ValidationMessagesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseValidationMessagesRemoved(lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseValidationMessagesRemoved
+    Sub RaiseValidationMessagesRemoved(lsRemoved As List(Of BaseData))
         RaiseEvent ValidationMessagesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseZonesUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseZonesUpdated
+    Sub RaiseZonesUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent ZonesUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseZonesRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseZonesRemoved
+    Sub RaiseZonesRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent ZonesRemoved(Me, lsRemoved)
     End Sub
 
-    Sub RaiseUDFsUpdated(ByVal lsUpdated As List(Of BaseData)) Implements IDataManager.RaiseUDFsUpdated
+    Sub RaiseUDFsUpdated(ByVal lsUpdated As List(Of BaseData))
         RaiseEvent UDFsUpdated(Me, lsUpdated)
     End Sub
 
-    Sub RaiseUDFsRemoved(ByVal lsRemoved As List(Of BaseData)) Implements IDataManager.RaiseUDFsRemoved
+    Sub RaiseUDFsRemoved(ByVal lsRemoved As List(Of BaseData))
         RaiseEvent UDFsRemoved(Me, lsRemoved)
     End Sub
 
 
-    Public ReadOnly Property Guid As System.Guid Implements IDataManager.Guid
+    Public ReadOnly Property Guid As System.Guid
         Get
             Return m_DMGuid
         End Get
     End Property
 
-    Public Function GetExternalIDPrefix() As String Implements IDataManager.GetExternalIDPrefix
+    Public Function GetExternalIDPrefix() As String
         ' An empty or missing id_prefix gives "", so external IDs are then used without any
         ' prefix.
         If Not String.IsNullOrEmpty(m_sDMPrefix) Then
@@ -177,7 +174,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
         Return sRet
     End Function
 
-    Public ReadOnly Property NumberMessageQueueRetries As Integer Implements IDataManager.NumberMessageQueueRetries
+    Public ReadOnly Property NumberMessageQueueRetries As Integer
         Get
             Return m_iSoftwareRetryCount
         End Get

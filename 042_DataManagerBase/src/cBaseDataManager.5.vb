@@ -573,7 +573,7 @@ Partial Public MustInherit Class cBaseDataManager
                     'Process every second
                     SyncLock objProcessSoftwareEventsLock
                         If tmrProcessSoftwareEvents Is Nothing Then
-                            tmrProcessSoftwareEvents = New System.Threading.Timer(AddressOf ProcessSoftwareEvents, Nothing, 1000, 1000)
+                            tmrProcessSoftwareEvents = New System.Threading.Timer(New TimerCallback(AddressOf ProcessSoftwareEvents), Nothing, 1000, 1000)
                         Else
                             tmrProcessSoftwareEvents.Change(1000, 1000)
                         End If
@@ -603,7 +603,7 @@ Partial Public MustInherit Class cBaseDataManager
 
     End Sub
 
-    Public Overridable Function SerializeSoftwareEventObject(ByVal obj As Object) As String Implements IDataManager.SerializeSoftwareEventObject
+    Public Overridable Function SerializeSoftwareEventObject(ByVal obj As Object) As String
 
         ' Produces a base64 string. Pass it with bAlreadySerialized = True to avoid encoding it
         ' twice.

@@ -83,9 +83,9 @@ Partial Public MustInherit Class cBaseDataManager
                     lstColumns.Add("remove_event")
                     lstValues.Add(bRemoveEvent)
                     lstColumns.Add("created_at")
-                    lstValues.Add(cDb.UtcNowForDBInsert)
+                    lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
                     lstColumns.Add("updated_at")
-                    lstValues.Add(cDb.UtcNowForDBInsert)
+                    lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
                     lstColumns.Add("external_id")
                     lstValues.Add(sUniqueExternalID)
 
@@ -123,7 +123,7 @@ Partial Public MustInherit Class cBaseDataManager
     ''' removal. Types not tested below are ignored. Always returns True, including for Nothing or
     ''' an empty list.
     ''' </summary>
-    Public Overridable Function RaiseMessageQueueDataChanged(lstData As List(Of BaseData)) As Boolean Implements IDataManager.RaiseMessageQueueDataChanged
+    Public Overridable Function RaiseMessageQueueDataChanged(lstData As List(Of BaseData)) As Boolean
         Dim bReturn As Boolean = True
 
         If lstData IsNot Nothing AndAlso lstData.Count > 0 Then
@@ -390,11 +390,11 @@ Partial Public MustInherit Class cBaseDataManager
     ''' The default reports failure; derived classes override this to turn a queue message into
     ''' BaseData.
     ''' </summary>
-    Public Overridable Function ProcessMessageQueueSoftwareEvent(obj As Object, ByRef bd As BaseData, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean Implements IDataManager.ProcessMessageQueueSoftwareEvent
+    Public Overridable Function ProcessMessageQueueSoftwareEvent(obj As Object, ByRef bd As BaseData, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         Return False
     End Function
 
-    Public Overridable Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lst As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean Implements IDataManager.ProcessMessageQueueSoftwareEventList
+    Public Overridable Function ProcessMessageQueueSoftwareEventList(obj As Object, ByRef lst As List(Of BaseData), conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         Return False
     End Function
 
@@ -402,7 +402,7 @@ Partial Public MustInherit Class cBaseDataManager
     ''' The base version always returns False. Without an override, every queued row is recorded as
     ''' failed, and its retry count rises until the limit excludes it from the query.
     ''' </summary>
-    Public Overridable Function ProcessSoftwareEvent(obj As Object, lType As LISTS, ByRef lBaseData As List(Of BaseData), bRemoveEvent As Boolean, ByRef sErr As String) As Boolean Implements IDataManager.ProcessSoftwareEvent
+    Public Overridable Function ProcessSoftwareEvent(obj As Object, lType As LISTS, ByRef lBaseData As List(Of BaseData), bRemoveEvent As Boolean, ByRef sErr As String) As Boolean
         Return False
     End Function
 
@@ -411,7 +411,7 @@ Partial Public MustInherit Class cBaseDataManager
     ''' one transaction, the row is deleted or marked processed, or its retry count and last error
     ''' are written back.
     ''' </summary>
-    Overridable Sub ProcessSoftwareEvents() Implements IDataManager.ProcessSoftwareEvents
+    Overridable Sub ProcessSoftwareEvents()
         ' With MSMQ enabled the table is not read at all. This exit comes before the guard below
         ' is set, so the guard is not left raised.
         If m_bEnableMSMQ Then Exit Sub
@@ -543,7 +543,7 @@ Partial Public MustInherit Class cBaseDataManager
                         lstColumns.Add("processed")
                         lstValues.Add(True)
                         lstColumns.Add("updated_at")
-                        lstValues.Add(cDb.UtcNowForDBInsert)
+                        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
                         ' Only the columns added above are written. When serialization failed,
                         ' serialized_data_mapped is left as it was.
@@ -568,7 +568,7 @@ Partial Public MustInherit Class cBaseDataManager
                     lstColumns.Add("last_error")
                     lstValues.Add(sError)
                     lstColumns.Add("updated_at")
-                    lstValues.Add(cDb.UtcNowForDBInsert)
+                    lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
                     If g_dbConn.UpdateRecord(lstColumns, lstValues, "software_event_queue", g_dbConn.ConnectionString, " WHERE id = " & iSeqID, 0, conn, trans, sErr, False) = -1 Then
                         RaiseLoggedEvent("Failed to update software_event_queue id " & iSeqID & " as processed.  " & sErr, LOG_TYPE.ERROR)

@@ -350,7 +350,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	''' <param name="conn">Optional param that provides a connection to check deleted records from.</param>
 	''' <param name="trans">Optional param that indicates a transaction within which this function should load.</param>
 	''' <returns>The hashtable of data from the table with the Key name as the Hashtable Key and the Ecentral ID as the value.</returns>
-	Public Function GetTableMappingsIntoHashTable(sTable As String, Optional sKeyName As String = "external_id", Optional bCheckKeyNullOrBlank As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Hashtable
+	Public Function GetTableMappingsIntoHashTable(sTable As String, Optional sKeyName As String = "external_id", Optional bCheckKeyNullOrBlank As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Hashtable Implements IDataManager.GetTableMappingsIntoHashTable
 		' sTable and sKeyName are placed into the SQL text as they stand, so they must be actual
 		' table and column names. Rows always need a non-null external_id, even when sKeyName is
 		' another column.
@@ -382,7 +382,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	''' Does anything the data manager needs to after a local user has been created.
 	''' </summary>
 	''' <param name="iUserID">The ID of the newly created user.</param>
-	Public Overridable Sub LocalUserCreated(iUserID As Integer)
+	Public Overridable Sub LocalUserCreated(iUserID As Integer) Implements IDataManager.LocalUserCreated
 	End Sub
 
 	''' <summary>
@@ -391,7 +391,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	''' </summary>
 	''' <param name="lst">The particular table that is going to be checked.</param>
 	''' <returns>A string listing of fields that are only changed on the Ecentral system.</returns>
-	Public Overridable Function GetTableDataFields(lst As modDataManagerEnums.LISTS) As List(Of String)
+	Public Overridable Function GetTableDataFields(lst As modDataManagerEnums.LISTS) As List(Of String) Implements IDataManager.GetTableDataFields
 		Return New List(Of String)
 	End Function
 
@@ -414,7 +414,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	''' If you have to override ANY of the sync methods like UpdateTables, UpdateActivities etc..., then you have to use
 	''' C# to object --> Database table to be able to map things properly.
 	''' </remarks>
-	Public Overridable Function GetGenericAPIData(sTable As String, Optional ByRef sErr As String = "") As List(Of BaseData)
+	Public Overridable Function GetGenericAPIData(sTable As String, Optional ByRef sErr As String = "") As List(Of BaseData) Implements IDataManager.GetGenericAPIData
 		Return New List(Of BaseData)()
 	End Function
 
@@ -422,27 +422,27 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 	''' The base version reports success while setting sErr, so custom syncs over unimplemented
 	''' tables do not stop the loop.
 	''' </summary>
-	Public Overridable Function UpdateSingleTable(sender As Object, listName As modDataManagerEnums.LISTS, bPartial As Boolean, ByRef sErr As String, Optional ByRef oPreviousSyncData As Object = Nothing) As Boolean
+	Public Overridable Function UpdateSingleTable(sender As Object, listName As modDataManagerEnums.LISTS, bPartial As Boolean, ByRef sErr As String, Optional ByRef oPreviousSyncData As Object = Nothing) As Boolean Implements IDataManager.UpdateSingleTable
 		sErr = "Not Implemented"
 		Return True
 	End Function
 
-	Public Overridable Function UpdateActivities(sender As Object) As Boolean
+	Public Overridable Function UpdateActivities(sender As Object) As Boolean Implements IDataManager.UpdateActivities
 		RaiseLoggedEvent("UNIMPLEMENTED UpdateActivities FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
-	Public Overridable Function UpdatePartialTables(sender As Object) As Boolean
+	Public Overridable Function UpdatePartialTables(sender As Object) As Boolean Implements IDataManager.UpdatePartialTables
 		RaiseLoggedEvent("UNIMPLEMENTED UpdatePartialTables FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
-	Public Overridable Function UpdateTables(sender As Object) As Boolean
+	Public Overridable Function UpdateTables(sender As Object) As Boolean Implements IDataManager.UpdateTables
 		RaiseLoggedEvent("UNIMPLEMENTED UpdateTables FUNCTION CALLED", LOG_TYPE.ERROR)
 		Return False
 	End Function
 
-	Public Overridable Function UpdateCustomTables(sender As Object) As Boolean
+	Public Overridable Function UpdateCustomTables(sender As Object) As Boolean Implements IDataManager.UpdateCustomTables
 		Dim bRet As Boolean = False
 		' With no custom tables the result is False.
 		If m_lstCustomSyncTables Is Nothing OrElse m_lstCustomSyncTables.Count = 0 Then
@@ -466,7 +466,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		Return bRet
 	End Function
 
-	Public Overridable Function UpdateOccupancy(sender As Object) As Boolean
+	Public Overridable Function UpdateOccupancy(sender As Object) As Boolean Implements IDataManager.UpdateOccupancy
 		RaiseLoggedEvent("UpdateOccupancy is not implemented by the data manager", LOG_TYPE.ERROR)
 		Return False
 	End Function

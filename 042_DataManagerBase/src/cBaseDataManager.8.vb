@@ -22,7 +22,7 @@ Partial Public MustInherit Class cBaseDataManager
   ''' <param name="conn"></param>
   ''' <param name="trans"></param>
   ''' <returns></returns>
-  Public Overridable Function UpdateUDFs(ByRef sErr As String, ByVal lDMSpecificFields As List(Of String), Optional ByVal conn As Common.DbConnection = Nothing, Optional ByVal trans As Common.DbTransaction = Nothing, Optional ByVal AdditionalUDFFunction As UpdateExtraUDFs = Nothing) As Boolean Implements IDataManager.UpdateUDFs
+  Public Overridable Function UpdateUDFs(ByRef sErr As String, ByVal lDMSpecificFields As List(Of String), Optional ByVal conn As Common.DbConnection = Nothing, Optional ByVal trans As Common.DbTransaction = Nothing, Optional ByVal AdditionalUDFFunction As UpdateExtraUDFs = Nothing) As Boolean
     Dim bRet As Boolean = True
 
     RaiseLoggedEvent("Updating UDFs", LOG_TYPE.DEBUG)
@@ -128,7 +128,7 @@ Partial Public MustInherit Class cBaseDataManager
 
   End Function
 
-  Public Overridable Sub SetUserCustomField(t As Type, ByRef u As UserData, sFieldName As String, oFieldValue As Object) Implements IDataManager.SetUserCustomField
+  Public Overridable Sub SetUserCustomField(t As Type, ByRef u As UserData, sFieldName As String, oFieldValue As Object)
     ' Only public fields are found; an unknown name is ignored without error.
     Dim fi As FieldInfo = t.GetField(sFieldName)
     If fi IsNot Nothing Then
@@ -209,7 +209,7 @@ Partial Public MustInherit Class cBaseDataManager
       ' If any entry has an id above zero, every entry is matched by id, so entries in the same
       ' list with id 0 will not be found.
       If lstInput IsNot Nothing AndAlso lstInput.Count > 0 Then
-        For Each data In lstInput
+        For Each data As BaseData In lstInput
           If data.id > 0 Then
             bUseIDs = True
             Exit For
@@ -322,7 +322,7 @@ Partial Public MustInherit Class cBaseDataManager
             If dmLast.current_zone_timestamp.HasValue = False And dmLast.current_zone_id > 0 Then
               'If they have passed us no timestamp then either don't listen to the zone_id and let the date stamp dictate or set the timestamp to now.
               bSaveLocation = True
-              dmLast.current_zone_timestamp = cDb.UtcNowForDBInsert()
+              dmLast.current_zone_timestamp = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
             End If
             If dmLast.last_seen_timestamp.HasValue = False Then
               If dmLast.current_zone_timestamp.HasValue Then

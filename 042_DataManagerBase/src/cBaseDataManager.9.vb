@@ -163,15 +163,15 @@ Partial Public MustInherit Class cBaseDataManager
             ' nothing is deleted.
             Dim changeDate = New Date()
             Select Case m_interval
-                Case MODIFY_INTERVAL.Weekly
+                Case DM_DeleteActivityInterval.Weekly
                     changeDate = DateAdd(DateInterval.Day, -7, Now().ToUniversalTime)
-                Case MODIFY_INTERVAL.Monthly
+                Case DM_DeleteActivityInterval.Monthly
                     changeDate = DateAdd(DateInterval.Month, -1, Now().ToUniversalTime)
-                Case MODIFY_INTERVAL.Yearly
+                Case DM_DeleteActivityInterval.Yearly
                     changeDate = DateAdd(DateInterval.Year, -1, Now().ToUniversalTime)
-                Case MODIFY_INTERVAL.six_month
+                Case DM_DeleteActivityInterval.HalfYearly
                     changeDate = DateAdd(DateInterval.Month, -6, Now().ToUniversalTime)
-                Case MODIFY_INTERVAL.quarterly
+                Case DM_DeleteActivityInterval.Quarterly
                     changeDate = DateAdd(DateInterval.Quarter, -1, Now().ToUniversalTime)
             End Select
 

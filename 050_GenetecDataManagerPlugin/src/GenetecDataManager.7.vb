@@ -182,7 +182,7 @@ Partial Public Class GenetecDataManager
                     lFields.Add("processed")
                     lValues.Add(True)
                     lFields.Add("updated_at")
-                    lValues.Add(cDb.UtcNowForDBInsert())
+                    lValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
                     If g_dbConn.UpdateRecord(lFields, lValues, "software_event_queue", g_dbConn.ConnectionString, " WHERE id = " & id, , conn, trans, sErr) = -1 Then
                         RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.ERROR)
                     End If
@@ -203,7 +203,7 @@ Partial Public Class GenetecDataManager
                 lFields.Add("last_error")
                 lValues.Add(sErrorText)
                 lFields.Add("updated_at")
-                lValues.Add(cDb.UtcNowForDBInsert())
+                lValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
                 If g_dbConn.UpdateRecord(lFields, lValues, "software_event_queue", g_dbConn.ConnectionString(), " WHERE id = " & id, , conn, trans, sErr) = -1 Then
                     RaiseLoggedEvent("Failed to update software_event_queue id " & id & " as processed.  " & sErr, LOG_TYPE.ERROR)

@@ -276,7 +276,7 @@ Partial Public Class OnGuardDataManager
                                         Dim fieldValue As Object = NullToString(jObj($"{sSoftwareEventExt}{onGuardFieldName}"))
                                         Dim udfData As New UDFData
                                         udfData.Fill(GetUDFType(sUDFDM, Nothing, Nothing))
-                                        If udfData.udf_type = UDFTYPE.DATE_ Then
+                                        If udfData.udf_type = UDFWithType.UDF_TYPES.DateTime Then
 
                                             If Not String.IsNullOrEmpty(fieldValue) Then
                                                 Dim dt As Date

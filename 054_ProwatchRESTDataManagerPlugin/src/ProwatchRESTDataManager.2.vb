@@ -519,7 +519,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             Dim d As BaseData = GetEmptyBaseDataForAuditLog(CType(obj, AuditLog))
             Try
                 If (CType(obj, AuditLog).Operation = Honeywell.ProWatch.Audit.Common.OperationType.Remove) Then
-                    d.deleted_at = cDb.UtcNowForDBInsert()
+                    d.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                     lst.Add(d)
                 ElseIf TypeOf (d) Is UserData Then
                     AddMissingCardholders(New List(Of String) From {d.external_id}, lst, conn, trans, False, False)

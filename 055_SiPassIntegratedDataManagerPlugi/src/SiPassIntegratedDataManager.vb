@@ -314,7 +314,7 @@ Partial Public Class SiPassIntegratedDataManager
     End Function
     Private Function checkDuplicateMessage(ByVal message As JObject, ByVal conn As DbConnection) As Boolean
         Dim ts = modGeneral.NullToDate(message("EventDate"))
-        Dim ts1 = cDb.UtcNowForDBInsert
+        Dim ts1 = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
         Dim dt As DataTable
         Dim BadgeNo As String = message("CardId")
         Dim SourceId As String = message("SourceId")
@@ -2104,7 +2104,7 @@ Partial Public Class SiPassIntegratedDataManager
                     Dim userid As String = modGeneral.NullToString(jObject("Id"), "")
                     Dim muser = New UserData
                     muser.external_id = userid
-                    muser.deleted_at = cDb.UtcNowForDBInsert()
+                    muser.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                     Dim list As New List(Of BaseData) From {muser}
                     ' user removal event
                     lstOut.AddRange(list)
@@ -2119,7 +2119,7 @@ Partial Public Class SiPassIntegratedDataManager
                         Dim delcardnumber As Integer = modGeneral.NullToInteger(DirectCast(jObject("old"), JObject)("CardNumber"), -1)
                         If delemployeeid > 0 AndAlso delcardnumber > 0 Then
                             delbadgeData.external_id = delemployeeid & "_" & delcardnumber
-                            delbadgeData.deleted_at = cDb.UtcNowForDBInsert()
+                            delbadgeData.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                             Dim list As New List(Of BaseData) From {delbadgeData}
                             ' badge removal event
                             lstOut.AddRange(list)
@@ -2136,7 +2136,7 @@ Partial Public Class SiPassIntegratedDataManager
                         Dim delcardnumber As Integer = modGeneral.NullToInteger(DirectCast(jObject("old"), JObject)("resourceId"), -1)
                         If delemployeeid > 0 AndAlso delcardnumber > 0 Then
                             delgroupuser.external_id = delemployeeid & "_" & delcardnumber
-                            delgroupuser.deleted_at = cDb.UtcNowForDBInsert()
+                            delgroupuser.deleted_at = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                             Dim list As New List(Of BaseData) From {delgroupuser}
                             ' group user removal event
                             lstOut.AddRange(list)

@@ -297,7 +297,7 @@ Public Class cSynchronizeGeneric
                 Next
                 If bContainsUpdatedAt AndAlso Not lsFields.Contains("updated_at") Then
                     lsFields.Add("updated_at")
-                    loData.Add(cDb.UtcNowForDBInsert)
+                    loData.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
                 End If
             End If
 
@@ -419,7 +419,7 @@ Public Class cSynchronizeGeneric
                 If bNeedsInsert Then
                     If bContainsCreatedAt AndAlso Not lsFields.Contains("created_at") Then
                         lsFields.Add("created_at")
-                        loData.Add(cDb.UtcNowForDBInsert)
+                        loData.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
                     End If
                     ' Unless imported ids are kept, id is dropped so the database assigns a new
                     ' one. The mapped id has already served for the lookup above.

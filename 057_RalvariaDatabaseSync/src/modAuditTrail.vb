@@ -27,7 +27,7 @@ Module modAuditTrail
                                    Optional bInsert As Boolean = True, Optional bUpdate As Boolean = True, Optional bDelete As Boolean = True) As Boolean
     Dim sSQL As String = ""
     If (g_iConnType = DB_TYPES.SQLITE) Then
-      sSQL = "PRAGMA table_info('" & Replace(sTable, "'", "''") & "')"
+      sSQL = "SELECT name AS column_name, type AS TYPE_NAME FROM pragma_table_info('" & Replace(sTable, "'", "''") & "')"
     ElseIf (g_iConnType = DB_TYPES.SQLSERVER) Then
       sSQL = "EXEC sp_columns @table_name = N'" & Replace(sTable, "'", "''") & "',  
    @table_owner = N'dbo';  "
@@ -97,7 +97,7 @@ Module modAuditTrail
         If (dtColumns.Rows(iIdx).Item("TYPE_NAME").ToString.ToLower = "datetime2") Then
           sRet &= "convert(varchar(25), " & sOldorNew & "." & sColumn & ", 120) "
         Else
-          sRet &= "CAST(" & sOldorNew & "." & sColumn & " AS NVARCHAR(MAX)) "
+          sRet &= "CAST(" & sOldorNew & "." & sColumn & " AS " & If(g_iConnType = DB_TYPES.SQLITE, "TEXT", "NVARCHAR(MAX)") & ") "
         End If
         sRet &= " || '''' END || ''"
       End If

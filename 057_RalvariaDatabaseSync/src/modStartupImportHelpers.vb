@@ -493,7 +493,7 @@ Public Module modStartupImportHelpers
 				' updated_at is stamped on both insert and update.
 				If bContainsUpdatedAt Then
 					sColumns.Add("updated_at")
-					sValues.Add(cDb.UtcNowForDBInsert())
+					sValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 				End If
 			End If
 
@@ -539,7 +539,7 @@ Public Module modStartupImportHelpers
 							' The file is treated as changed when its size or its UTC write time
 							' differs; file_timestamp must be in the same "yyyy-MM-dd
 							' HH:mm:ss.FFF" form to compare equal, and FFF drops trailing zeros.
-							If dr("picture_size") <> FileLen(sFilenameToMatch) Or dr("file_timestamp") <> Format(IO.File.GetLastWriteTimeUtc(sFilenameToMatch), "yyyy-MM-dd HH:mm:ss.FFF") Then
+							If dr("picture_size") <> FileLen(sFilenameToMatch) Or dr("file_timestamp") <> Strings.Format(IO.File.GetLastWriteTimeUtc(sFilenameToMatch), "yyyy-MM-dd HH:mm:ss.FFF") Then
 								Dim iCount As Integer = 0
 								Dim sRenameFilename As String = ""
 
@@ -614,7 +614,7 @@ Public Module modStartupImportHelpers
 
 					If bContainsCreatedAt Then
 						sColumns.Add("created_at")
-						sValues.Add(cDb.UtcNowForDBInsert())
+						sValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 					End If
 
 					' Unless bUseImportedIDs is set, the id column is dropped so the database

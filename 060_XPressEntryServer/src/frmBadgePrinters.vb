@@ -313,14 +313,14 @@ Public Class frmBadgePrinters
 
 
         lstFields.Add("updated_at")
-        lstValues.Add(cDb.UtcNowForDBInsert())
+        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
         Select Case m_Mode
 
             Case ActionMode.CLONING_RECORD, ActionMode.ADDING_RECORD
 
                 lstFields.Add("created_at")
-                lstValues.Add(cDb.UtcNowForDBInsert())
+                lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
                 Dim newId As Integer = -1
                 bSuccess = modDatabase.InsertRecord(lstFields, lstValues, "badge_printers", g_sConn, 0, Nothing, Nothing, "", True, newId)

@@ -497,7 +497,7 @@ Public Class frmClientSettings
         values.Add(sEnabledMusterSites)
         values.Add(sEnabledMusterDashboards)
         values.Add(sEnabledMusterDashboardColumns)
-        values.Add(cDb.UtcNowForDBInsert)
+        values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
 
         Dim sDBError As String = ""

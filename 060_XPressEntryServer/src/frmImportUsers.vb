@@ -1,5 +1,6 @@
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Utilities
+Imports Ralvaria.Utilities.Logging
 
 Public Class frmImportUsers
     Private m_sUserFile As String = ""

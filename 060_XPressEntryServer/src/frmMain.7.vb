@@ -8,6 +8,7 @@ Imports Ralvaria.Forms
 Imports Ralvaria.Models
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Utilities
+Imports Ralvaria.Utilities.Logging
 Imports XPressEntry
 Imports XPressEntryAPIServiceInterface
 Imports Ralvaria.Alerts

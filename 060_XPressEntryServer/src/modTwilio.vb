@@ -62,7 +62,7 @@ Public Module modTwilio
                 If SendTextMessage(sPhoneCell, g_Settings.NotifyCancelBody, g_Settings.TwilioPhoneNumber, twil, sErr) = False Then
                     AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                 Else
-                    modAlerts.AddNewAlert("SMS Sent", "Successfully sent cancel text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.BADGE_SYSTEM, True, userId)
+                    modAlerts.AddNewAlert("SMS Sent", "Successfully sent cancel text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.SYSTEM, True, userId)
                 End If
 
                 i += 1
@@ -129,7 +129,7 @@ Public Module modTwilio
                 If Not contains AndAlso SendTextMessage(sPhoneCell, g_Settings.NotifyMusterBody, g_Settings.TwilioPhoneNumber, twil, sErr) = False Then
                     AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
                 ElseIf Not contains Then
-                    modAlerts.AddNewAlert("SMS Sent", "Successfully sent text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.MUSTER_START, True, userId)
+                    modAlerts.AddNewAlert("SMS Sent", "Successfully sent text message to " & sPhoneCell, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.SYSTEM, True, userId)
                 End If
 
                 i += 1

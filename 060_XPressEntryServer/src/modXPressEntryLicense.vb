@@ -10,6 +10,10 @@ Module modXPressEntryLicense
     Public g_sFullLicenseInfo As String = ""
     ' Most API clients a licence allows at once; 0 while no licence sets it.
     Public g_iMaxNumberClients As Integer = 0
+    ' The ID scanner keys and reader count a licence carries; empty while no licence sets them.
+    Public g_sIDScanLicense As String = ""
+    Public g_sIDScanMRZLicense As String = ""
+    Public g_iIDScanLicenseCount As Integer = 0
 
     Public Function LicenseCheck(sLicenseFile As String) As Boolean
         If String.IsNullOrEmpty(sLicenseFile) OrElse Not IO.File.Exists(sLicenseFile) Then

@@ -43,22 +43,22 @@ Partial Public Module modXpressEntry
 
             For Each oAlert As AlertData In lstAlert
                 Select Case oAlert.alert_source_type
-                    Case ALERT_SOURCE_TYPES.RFID
+                    Case ALERT_SOURCE_TYPES.RFID_ERROR
                         iAlertType = g_Settings.AlertTypeOnRFIDError
 
                         bRFIDAlert = True
 
-                    Case ALERT_SOURCE_TYPES.MUSTER
+                    Case ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT
                         iAlertType = g_Settings.AlertTypeOnMuster
 
                         bMusterAlert = True
 
-                    Case ALERT_SOURCE_TYPES.DATA_MANAGER
+                    Case ALERT_SOURCE_TYPES.DATAMANAGER_ERROR
                         iAlertType = g_Settings.AlertTypeOnDataManagerError
 
                         bDatamanagerAlert = True
 
-                    Case ALERT_SOURCE_TYPES.PANIC
+                    Case ALERT_SOURCE_TYPES.PANIC_ALERT
                         iAlertType = g_Settings.AlertTypeOnPanic
 
                         bPanicAlert = True
@@ -124,44 +124,44 @@ Partial Public Module modXpressEntry
                 If bDatamanagerAlert Then
 
                     'GetAdmindEmails 
-                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.DATA_MANAGER, lstDatamanagerEmail)
+                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.DATAMANAGER_ERROR, lstDatamanagerEmail)
 
                 End If
 
                 If bMusterAlert Then
 
                     'GetAdmindEmails 
-                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.MUSTER, lstMusterEmail)
+                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT, lstMusterEmail)
                 End If
 
                 If bRFIDAlert Then
 
                     'GetAdmindEmails 
-                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.RFID, lstRFIDEmail)
+                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.RFID_ERROR, lstRFIDEmail)
                 End If
 
                 If bPanicAlert Then
 
                     'GetAdmindEmails 
-                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.PANIC, lstPanicEmail)
+                    GetAdminEmails(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.PANIC_ALERT, lstPanicEmail)
                 End If
 
                 For Each oAlert As AlertData In lstEmailAlertData
 
                     Select Case oAlert.alert_source_type
-                        Case ALERT_SOURCE_TYPES.DATA_MANAGER
+                        Case ALERT_SOURCE_TYPES.DATAMANAGER_ERROR
                             cEmailAlertQueue.AddtoEmailQueue(lstDatamanagerEmail, oAlert)
                             bSent = True
 
-                        Case ALERT_SOURCE_TYPES.MUSTER
+                        Case ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT
                             cEmailAlertQueue.AddtoEmailQueue(lstMusterEmail, oAlert)
                             bSent = True
 
-                        Case ALERT_SOURCE_TYPES.RFID
+                        Case ALERT_SOURCE_TYPES.RFID_ERROR
                             cEmailAlertQueue.AddtoEmailQueue(lstRFIDEmail, oAlert)
                             bSent = True
 
-                        Case ALERT_SOURCE_TYPES.PANIC
+                        Case ALERT_SOURCE_TYPES.PANIC_ALERT
                             cEmailAlertQueue.AddtoEmailQueue(lstPanicEmail, oAlert)
                             bSent = True
                     End Select
@@ -186,38 +186,38 @@ Partial Public Module modXpressEntry
                 If bDatamanagerAlert Then
 
                     'GetAdmindPhoneNumbers
-                    lstDatamanagerSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.DATA_MANAGER)
+                    lstDatamanagerSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.DATAMANAGER_ERROR)
                 End If
                 If bMusterAlert Then
 
                     'GetAdmindPhoneNumbers
-                    lstMusterSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.MUSTER)
+                    lstMusterSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT)
                 End If
 
                 If bRFIDAlert Then
 
                     'GetAdmindPhoneNumbers
-                    lstRFIDSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.RFID)
+                    lstRFIDSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.RFID_ERROR)
                 End If
 
                 If bPanicAlert Then
 
                     'GetAdmindPhoneNumbers
-                    lstPanicSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.PANIC)
+                    lstPanicSMS = GetAdminPhoneNumbers(Ralvaria.Alerts.modAlerts.ALERT_SOURCE_TYPES.PANIC_ALERT)
                 End If
 
                 For Each oAlert As AlertData In lstSMSAlertData
                     Select Case oAlert.alert_source_type
-                        Case ALERT_SOURCE_TYPES.DATA_MANAGER
+                        Case ALERT_SOURCE_TYPES.DATAMANAGER_ERROR
                             bSent = SendSMSAlertToGroup(lstDatamanagerSMS, oAlert, sError)
 
-                        Case ALERT_SOURCE_TYPES.MUSTER
+                        Case ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT
                             bSent = SendSMSAlertToGroup(lstMusterSMS, oAlert, sError)
 
-                        Case ALERT_SOURCE_TYPES.RFID
+                        Case ALERT_SOURCE_TYPES.RFID_ERROR
                             bSent = SendSMSAlertToGroup(lstRFIDSMS, oAlert, sError)
 
-                        Case ALERT_SOURCE_TYPES.PANIC
+                        Case ALERT_SOURCE_TYPES.PANIC_ALERT
                             bSent = SendSMSAlertToGroup(lstPanicSMS, oAlert, sError)
                     End Select
 

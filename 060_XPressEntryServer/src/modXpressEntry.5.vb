@@ -188,7 +188,7 @@ Partial Public Module modXpressEntry
         col_values.Add(sDateStr)
 
         col_names.Add("updated_at")
-        col_values.Add(cDb.UtcNowForDBInsert)
+        col_values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
         ' Only the row whose id equals iUserId is updated.
         Return UpdateRecord(col_names, col_values, "users", g_sConn, "WHERE id = " & iUserId, 0, conn, trans, sErr, False)
@@ -246,7 +246,7 @@ Partial Public Module modXpressEntry
                     sErr = sErr & vbCrLf & "Duplicate entry....drop it, but return success"
                 Else
                     ' The same instant is used for created_at and updated_at.
-                    Dim dtTime As DateTime = Ralvaria.Utilities.cDb.UtcNowForDBInsert
+                    Dim dtTime As DateTime = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
                     ' Save the event activity with DB parameters
                     Dim DbParameters As New List(Of DbParameter)
                     DbParameters.Add(NewDbParameter("event_id", DbType.Int32, iEventID))

@@ -60,8 +60,8 @@ Partial Public Module modXpressEntry
 			cmd10.Parameters("@raw_data").Value = baFP
 			cmd10.Parameters("@template_type").Value = CInt(Val(sTemplateType))
 			cmd10.Parameters("@finger").Value = iFinger
-			cmd10.Parameters("@updated_at").Value = Ralvaria.Utilities.cDb.UtcNowForDBInsert()
-			cmd10.Parameters("@created_at").Value = Ralvaria.Utilities.cDb.UtcNowForDBInsert()
+			cmd10.Parameters("@updated_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
+			cmd10.Parameters("@created_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
 			cmd10.ExecuteNonQuery()
 		Catch ex As Exception
 			MsgBox("Error saving fingerprint to database: " & ex.Message)
@@ -333,9 +333,9 @@ Partial Public Module modXpressEntry
 			End If
 
 			fields.Add("updated_at")
-			values.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
+			values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 			fields.Add("created_at")
-			values.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
+			values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 			fields.Add("deleted_at")
 			' Clearing deleted_at restores a soft-deleted reader.
 			values.Add(DBNull.Value)
@@ -428,10 +428,10 @@ Partial Public Module modXpressEntry
 			doorvalues.Add(iInsideZoneID)
 
 			doorfields.Add("created_at")
-			doorvalues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
+			doorvalues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
 			doorfields.Add("updated_at")
-			doorvalues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert())
+			doorvalues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
 			' iDoorID is passed so it receives the id of the inserted door.
 			InsertRecord(doorfields, doorvalues, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID)

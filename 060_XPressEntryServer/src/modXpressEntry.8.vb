@@ -194,7 +194,7 @@ Partial Public Module modXpressEntry
         sMessage = "Alert From Reader- " & ReaderName & vbCrLf &
             "Door- " & DoorName & vbCrLf & sMessage
         ' The reader name is passed as the alert source.
-        Return modAlerts.AddNewAlert("RFID Alert", sMessage, ReaderName, ALERT_SOURCE_TYPES.MANUAL_ALERT_TYPE, False, -1)
+        Return modAlerts.AddNewAlert("RFID Alert", sMessage, ReaderName, ALERT_SOURCE_TYPES.RFID_ERROR, False, -1)
     End Function
 
     Public Function SavePanicAlert(ByVal sReader As String, ByVal sDoor As String,
@@ -218,7 +218,7 @@ Partial Public Module modXpressEntry
 
         ' The balloon is shown with a 5000 ms timeout before the alert is stored.
         dt.ShowBalloonTip(5000, "Panic Alert", sAlertMsg, ToolTipIcon.Info)
-        Return modAlerts.AddNewAlert("Panic Alert from reader " & sReader, CStr(sMessage), "Panic Alert", ALERT_SOURCE_TYPES.USER_MANUAL_ALERT_TYPE, False, -1)
+        Return modAlerts.AddNewAlert("Panic Alert from reader " & sReader, CStr(sMessage), "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT, False, -1)
     End Function
 
     Public Function SaveMessageActivity(ByVal iMessageType As Integer, ByVal sMessage As String,

@@ -356,15 +356,15 @@ Partial Module modXpressEntry
         ' Returns Nothing, not an empty list, for TOD_NONE, for a failed query and when no rows
         ' match. Callers must test for Nothing.
         GetAdminPhoneNumbers = Nothing
-        If iAlertType = ALERT_SOURCE_TYPES.TOD_NONE Then Exit Function
+        If iAlertType = ALERT_SOURCE_TYPES.NONE Then Exit Function
         Dim sAlertColumn As String = ""
-        If iAlertType = ALERT_SOURCE_TYPES.TOD_DATAMANAGER Then
+        If iAlertType = ALERT_SOURCE_TYPES.DATAMANAGER_ERROR Then
             sAlertColumn = "alerts_on_data_manager <> 0"
-        ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_MUSTER Then
+        ElseIf iAlertType = ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT Then
             sAlertColumn = "alerts_on_muster <> 0"
-        ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_RFID Then
+        ElseIf iAlertType = ALERT_SOURCE_TYPES.RFID_ERROR Then
             sAlertColumn = "alerts_on_rfid <> 0"
-        ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_PANIC Then
+        ElseIf iAlertType = ALERT_SOURCE_TYPES.PANIC_ALERT Then
             sAlertColumn = "alerts_on_panic <> 0"
         End If
         ' A number is not de-duplicated. It appears once for each matching login joined to its
@@ -413,14 +413,14 @@ Partial Module modXpressEntry
 
     Public Sub GetAdminEmails(iAlertType As ALERT_SOURCE_TYPES, ByRef liLoginsToEmail As List(Of KeyValuePair(Of Integer, String)))
         Dim sAlertColumn As String = ""
-        If iAlertType <> ALERT_SOURCE_TYPES.TOD_NONE Then
-            If iAlertType = ALERT_SOURCE_TYPES.TOD_DATAMANAGER Then
+        If iAlertType <> ALERT_SOURCE_TYPES.NONE Then
+            If iAlertType = ALERT_SOURCE_TYPES.DATAMANAGER_ERROR Then
                 sAlertColumn = "(alerts_on_data_manager <> 0)"
-            ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_MUSTER Then
+            ElseIf iAlertType = ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT Then
                 sAlertColumn = "(alerts_on_muster <> 0)"
-            ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_RFID Then
+            ElseIf iAlertType = ALERT_SOURCE_TYPES.RFID_ERROR Then
                 sAlertColumn = "(alerts_on_rfid <> 0)"
-            ElseIf iAlertType = ALERT_SOURCE_TYPES.TOD_PANIC Then
+            ElseIf iAlertType = ALERT_SOURCE_TYPES.PANIC_ALERT Then
                 sAlertColumn = "(alerts_on_panic <> 0)"
             End If
         End If

@@ -211,7 +211,7 @@ Partial Public Module modXpressEntry
         Dim t As String = ""
         ' Cutoff is 14 hours before the value UtcNowForDBInsert returns. A row is kept if either
         ' its entry or its exit falls on or after it.
-        Dim dt As Date = Ralvaria.Utilities.cDb.UtcNowForDBInsert().AddHours(-14)
+        Dim dt As Date = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert().AddHours(-14)
 
         If g_iConnType = DB_TYPES.MYSQL Then
             ' badge_out is the same user's very next activity after badge_in, and it is joined

@@ -490,15 +490,6 @@ Partial Public Module modXpressEntry
         MIFARE_ANDROID = 8
     End Enum
 
-    Public Structure SHITEMID
-        Dim cb As Long
-        Dim abID As Byte
-    End Structure
-
-    Public Structure ITEMIDLIST
-        Dim mkid As SHITEMID
-    End Structure
-
 End Module
 
 Public Module modXPressEntryConstants

@@ -440,8 +440,8 @@ ORDER BY id ASC
 
             cmdInsert.Parameters("message").Value = sLine
             cmdInsert.Parameters("client").Value = sClient
-            cmdInsert.Parameters("updated_at").Value = cDb.UtcNowForDBInsert()
-            cmdInsert.Parameters("created_at").Value = cDb.UtcNowForDBInsert()
+            cmdInsert.Parameters("updated_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
+            cmdInsert.Parameters("created_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
             cmdInsert.ExecuteNonQuery()
 
             bReturn = True

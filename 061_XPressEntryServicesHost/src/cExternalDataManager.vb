@@ -30,7 +30,7 @@ Public Class cExternalDataManager
     Public Event TableStateChanged(DMGuid As Guid, sName As String, sValue As String) Implements IExternalDataManager.TableStateChanged
     Public Event SyncStatusChange(DMGuid As Guid, st As SyncType, bRunning As Boolean, bUpdateDone As Boolean) Implements IExternalDataManager.SyncStatusChange
     Public Event LoggedEvent(DMGuid As Guid, sMsg As String, iLevel As LOG_TYPE) Implements IExternalDataManager.LoggedEvent
-    Public Event ActivitiesCreated(dtData As DataTable, st As SyncType) Implements IExternalDataManager.ActivitiesCreated
+    Public Event ActivitiesCreated(lst As List(Of BaseData)) Implements IExternalDataManager.ActivitiesCreated
     Public Event RecordsAddedOrUpdated(lst As List(Of BaseData))
     Public Event RecordsRemoved(lst As List(Of BaseData))
 
@@ -424,7 +424,7 @@ Public Class cExternalDataManager
 
     End Sub
 
-    Public Sub UsersLastZoneUpdatedHandler(sender As Object, lst As List(Of BaseData), bMoveInsideUsersOutsideIfNotInList As Boolean, iOutsideZoneID As Integer) Implements IExternalDataManager.UsersLastZoneUpdated
+    Public Sub UsersLastZoneUpdatedHandler(sender As Object, lst As List(Of BaseData), bMoveInsideUsersOutsideIfNotInList As Boolean, iOutsideZoneID As Integer) Implements IExternalDataManager.UsersLastZoneUpdatedHandler
 
         Dim iTotalNumChanged As Integer = 0
         Dim lstAdds As New List(Of BaseData)
@@ -1286,7 +1286,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
     ''' With Guid.Empty the result is that of the last enabled manager only, and False when none is
     ''' enabled.
     ''' </summary>
-    Public Function RunSyncNow(DMGuid As Guid, st As Ralvaria.Models.modXPEModelDataTypes.SyncType) As Boolean Implements IExternalDataManager.RunSyncNow
+    Public Function RunSyncNow(DMGuid As Guid, st As Ralvaria.Models.modXPEModelDataTypes.SyncType) As Boolean
         Dim bSuccess As Boolean = False
         If DMGuid = Guid.Empty Then
             For Each kvp As KeyValuePair(Of Guid, IndividualDataManagerWrapper) In m_CurrentDataManagers
@@ -1465,7 +1465,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
     ''' The running manager is always stopped first. When enabled, a new data manager is created,
     ''' and handlers are attached before it starts, so events raised on start reach this class.
     ''' </summary>
-    Public Sub UpdateSingleDataManagerSetting(htSettings As Hashtable) Implements IExternalDataManager.UpdateSingleDataManagerSetting
+    Public Sub UpdateSingleDataManagerSetting(htSettings As Hashtable)
         For Each kvp As Guid In m_CurrentDataManagers.Keys
             If kvp = CType(htSettings("dm_guid"), Guid) Then
                 m_CurrentDataManagers(kvp).StopRunning()
@@ -2163,7 +2163,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 dt = CDate(sDate)
                 bSucceed = True
             Catch ex As Exception
-                dt = cDb.UtcNowForDBInsert
+                dt = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
             End Try
         End If
         Return dt
@@ -2174,7 +2174,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 #Region "Activity Updates"
 
 
-    Public Function InsertActivityForDataManagerObjectUpdate(o As BaseData, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Boolean Implements IExternalDataManager.InsertActivityForDataManagerObjectUpdate
+    Public Function InsertActivityForDataManagerObjectUpdate(o As BaseData, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Boolean
         Dim bSuccess As Boolean = False
 
         If TypeOf (o) Is UserData Then
@@ -2216,7 +2216,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
     ''' activity or record change. ad returns the loaded record.
     ''' </summary>
     Public Function InsertActivityForDataManagers(iInsertedID As Integer, iActivityType As ActivityType, ByRef ad As BaseData,
-                                                  ByVal conn As DbConnection, ByVal trans As DbTransaction) As Boolean Implements IExternalDataManager.InsertActivityForDataManagers
+                                                  ByVal conn As DbConnection, ByVal trans As DbTransaction) As Boolean
         'For insertions of users or pictures, get the user external Id.  If the DM has a prefix and the external ID of the badge/user doesn't have this prefix do not add it to the queue
 
         Dim bSuccess As Boolean = False
@@ -2422,7 +2422,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
         Return lstEmpties
     End Function
 
-    Public Function PurgeActivities() As Boolean Implements IExternalDataManager.PurgeActivities
+    Public Function PurgeActivities() As Boolean
         'Delete any activies that are older than a certain date for each data manager
         'This is reset each time the service is reloaded
         Dim bSuccess = True

@@ -270,7 +270,7 @@ Public Class cWebOccupancy
                     If s Is DBNull.Value = True Then
                         sb.Append("")
                     ElseIf dt.Columns.Item(myColumnIndex).ColumnName = "Time in Zone" Then
-                        Dim secs As Long = Ralvaria.DatabaseSync.modDatabase.NullToLong(s, -1)
+                        Dim secs As Long = Ralvaria.Utilities.modGeneral.NullToLong(s, -1)
                         Dim ts = New TimeSpan(0, 0, secs)
                         sb.Append(ts.ToString)
                     ElseIf dt.Columns.Item(myColumnIndex).DataType Is GetType(String) Then
@@ -330,7 +330,7 @@ Public Class cWebOccupancy
                     Dim sC As String = Ralvaria.Utilities.modGeneral.NullToString(row("company_name"), "")
 
                     Dim sFullName As String = sLName & ", " & sFName
-                    Dim seconds As Long = Ralvaria.DatabaseSync.modDatabase.NullToLong(row("seconds_in_zone"), -1)
+                    Dim seconds As Long = Ralvaria.Utilities.modGeneral.NullToLong(row("seconds_in_zone"), -1)
                     Dim ts = New TimeSpan(0, 0, seconds)
                     Dim sPictureData As String = ""
                     If row.Item("picture") IsNot DBNull.Value Then

@@ -1024,7 +1024,7 @@ Public Class cXPERFID
 
 
         lDBFields.Add("updated_at")
-        lDBValues.Add(cDb.UtcNowForDBInsert)
+        lDBValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
         lDBFields.Add("memory")
         lDBValues.Add(baMemory)
@@ -1045,7 +1045,7 @@ Public Class cXPERFID
         ' rfid_reader_id are added only for the insert.
         If iRowsAffected = 0 Then
             lDBFields.Add("created_at")
-            lDBValues.Add(cDb.UtcNowForDBInsert)
+            lDBValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
             lDBFields.Add("rfid_reader_id")
             lDBValues.Add(iRFIDReaderId)
 

@@ -15,8 +15,6 @@ Imports Ralvaria.Models.modXPEModelDataTypes
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Alerts
 
-<System.ComponentModel.DesignerCategory("code")>
-<ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)> _
 Partial Public Class cXPEServiceHost
     Implements IXPressEntryAPI, IXPressEntryAPICallbacks, IXPressEntryCommonAPI
 
@@ -81,7 +79,7 @@ Partial Public Class cXPEServiceHost
                         End If
                     ElseIf oSMS.Body.ToLower.Contains(g_Settings.NotifySOSResponse.ToLower) Then
                         'this is a request for help so universal alert pop-up, the alert will play a sound regardless
-                        modAlerts.AddNewAlert("Incoming message from user", "User: " & sUserName & vbCrLf & "Message: " & oSMS.Body & vbCrLf & "Phone Number: " & oSMS.From, "Muster Message", ALERT_SOURCE_TYPES.ALERT_SOURCE_EVENT_LOG, False, -1)
+                        modAlerts.AddNewAlert("Incoming message from user", "User: " & sUserName & vbCrLf & "Message: " & oSMS.Body & vbCrLf & "Phone Number: " & oSMS.From, "Muster Message", ALERT_SOURCE_TYPES.SYSTEM, False, -1)
 
                     End If
                 End If
@@ -120,127 +118,6 @@ Partial Public Class cXPEServiceHost
         End If
     End Sub
 
-    Private Sub CloseAlertQueueHandler()
-        If g_alertQueueHandler Is Nothing = False Then
-            g_alertQueueHandler.Close()
-            g_alertQueueHandler = Nothing
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Each call replaces any pending one-shot timer, which delays the run (a debounce). Static
-    ''' locals in an instance method belong to that instance, so with per-session instancing each
-    ''' session has its own timers.
-    ''' </summary>
-    Public Sub DataManagerActualSendActivitiesIfAvailable() Implements IXPressEntryCommonAPI.DataManagerActualSendActivitiesIfAvailable
-        Static staticTimerSending As Threading.Timer = Nothing
-        Static staticTimerImportSending As Threading.Timer = Nothing
-        If g_ExternalDataManager IsNot Nothing Then
-            If staticTimerSending IsNot Nothing Then
-                SyncLock o_iActivityTimerSendingLock 'reset the timer
-                    ' The delay is 1000 ms while a run is in progress and 50 ms otherwise. A call
-                    ' during a run therefore schedules the next run about 1 s later, instead of 50
-                    ' ms.
-                    staticTimerSending.Change(iActivityTimerSending, Threading.Timeout.Infinite)
-                End SyncLock
-                staticTimerSending.Dispose()
-                staticTimerSending = Nothing
-            End If
-
-            'can an external API do any sending?
-            staticTimerSending = New Threading.Timer(Sub() RunDMSendActivitySync(), Nothing, iActivityTimerSending, Threading.Timeout.Infinite)
-        End If
-        If g_lsActivitySyncs IsNot Nothing AndAlso g_lsActivitySyncs.Count > 0 Then
-            'Pull data from DB and send 
-            If staticTimerImportSending IsNot Nothing Then
-                SyncLock o_iImportActivityTimerSendingLock 'reset the timer
-                    staticTimerImportSending.Change(iImportActivityTimerSending, Threading.Timeout.Infinite)
-                End SyncLock
-                staticTimerImportSending.Dispose()
-                staticTimerImportSending = Nothing
-            End If
-
-            staticTimerImportSending = New Threading.Timer(Sub() RunImportsForActivitySync(), Nothing, iImportActivityTimerSending, Threading.Timeout.Infinite)
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' The delay is held at 1000 ms during the run and set back to 50 ms in Finally, even if the
-    ''' import throws.
-    ''' </summary>
-    Private Sub RunImportsForActivitySync()
-        Try
-            If g_lsActivitySyncs IsNot Nothing AndAlso g_lsActivitySyncs.Count > 0 Then
-                SyncLock o_iImportActivityTimerSendingLock
-                    iImportActivityTimerSending = 1000
-                End SyncLock
-                For Each oImport As ThreadedStartupImport In g_lsActivitySyncs
-                    oImport.RunImportInThreadNow(AddressOf XPE_StartupImportLoggedEvent)
-                Next
-            End If
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunImportsForActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
-        Finally
-            SyncLock o_iImportActivityTimerSendingLock
-                iImportActivityTimerSending = 50
-            End SyncLock
-        End Try
-    End Sub
-    ''' <summary>
-    ''' This keeps the same 1000 ms / 50 ms delay rule as the import run, under its own lock.
-    ''' </summary>
-    Private Sub RunDMSendActivitySync()
-        Try
-            If g_ExternalDataManager IsNot Nothing Then
-                SyncLock o_iActivityTimerSendingLock
-                    iActivityTimerSending = 1000
-                End SyncLock
-                g_ExternalDataManager.SendActivitySync()
-            End If
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunDMSendActivitySync:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
-        Finally
-            SyncLock o_iActivityTimerSendingLock
-                iActivityTimerSending = 50
-            End SyncLock
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Errors are logged and not rethrown, so one failed import stops the remaining ones in the
-    ''' list.
-    ''' </summary>
-    Private Sub RunStartupImportsOnFrontEndLoad()
-        Try
-            If g_lsStartupSyncs IsNot Nothing AndAlso g_lsStartupSyncs.Count > 0 Then
-                For Each oImport As ThreadedStartupImport In g_lsStartupSyncs
-                    oImport.RunImportInThreadNow(AddressOf XPE_StartupImportLoggedEvent)
-                Next
-            End If
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error in RunStartupImportsOnFrontEndLoad:" & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' This returns Nothing when the query fails, with sErr set, and an empty list when there are
-    ''' no rows.
-    ''' </summary>
-    Public Function GetBadgeActivity(filterType As ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer,
-                                    iOffset As Integer, ByRef sErr As String) As List(Of ActivityData) Implements IXPressEntryAPI.GetBadgeActivity
-        Dim dt As DataTable = GetBadgeActivityDataTable(filterType, lstFilterIDS, sFilterText, dMoreRecentThan, iLimit, iOffset, sErr)
-        If dt Is Nothing Then
-            Return Nothing
-        End If
-
-        dt.TableName = "badge_activities"
-        Dim lstActivities As New List(Of ActivityData)
-        For Each row As DataRow In dt.Rows
-            lstActivities.Add(New BadgeActivityData(row, True))
-        Next
-        Return lstActivities
-    End Function
-
     Public Function GetBadgeActivityDataTable(filterType As ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer,
                                     iOffset As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryAPI.GetBadgeActivityDataTable
         WriteLog("GetBadgeActivityDataTable", LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
@@ -278,72 +155,23 @@ Partial Public Class cXPEServiceHost
         Return dt
     End Function
 
-    Public Function GetTempBadges(ByRef sErr As String) As DataTable Implements IXPressEntryAPI.GetTempBadges
-        WriteLog("GetTempBadges", LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
-        ' Badges with no user, or whose user is deleted, come back as 'Unassigned' with user_id
-        ' -1. Only live badges of a temporary type are listed.
-        Dim dt As DataTable = GetDataTableBySQL("SELECT badges.id as id, badge_no,  CASE WHEN users.id IS NULL THEN 'Unassigned' ELSE " & GetSQLForFullName() & "END " &
-            " as user_name,  CASE WHEN users.id IS NULL THEN -1 ELSE users.id END as user_id " &
-            "from badges  INNER join badge_types on badge_types.id = badges.badge_type_id " &
-            " LEFT JOIN users on users.id = badges.user_id AND users.deleted_at IS NULL " &
-            " WHERE badges.deleted_at IS NULL AND badge_types.temporary <> 0 ", Nothing, Nothing, sErr)
-        If dt IsNot Nothing Then
-            dt.TableName = "badge_types"
-        End If
-        Return dt
-    End Function
-
-    Public Function SetTempBadgeToUser(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.SetTempBadgeToUser
-        WriteLog("SetTempBadgeToUser: UserID:" & iUserID & " BadgeID:" & iBadgeID, LOG_TYPE.VERBOSE, LOG_SOURCE.SERVICE)
-
-        ' Only the badge id is checked. The user id goes into the update as given.
-        If iBadgeID <= 0 Then
-            sErr = "Invalid Parameter"
-            Return False
-        End If
-        Dim iExists As Integer = ExecuteScalarQuery("SELECT COUNT(badges.id) from badges INNER JOIN badge_types on badge_types.id=badges.badge_type_id " &
-                                                    "WHERE badges.deleted_at IS NULL AND badge_types.temporary <> 0 AND badges.id=" & iBadgeID, "", Nothing, Nothing, sErr)
-        ' A negative count means the query itself failed, and sErr is left as the query set it.
-        If iExists < 0 Then
-            Return False
-        ElseIf iExists = 0 Then
-            sErr = "Badge is not a temporary badge"
-            Return False
-        ElseIf iExists <> 1 Then
-            sErr = "Incorrect# of badges returned"
-            Return False
-        End If
-
-        Dim sDate As String = "DATETIME('now')"
-        ' For SQLite the timestamp is built in .NET as UTC text. FFFFFFF drops trailing zeros of
-        ' the fraction.
-        If g_iConnType = DB_TYPES.SQLITE Then
-            Dim dDate As Date = Date.UtcNow
-            sDate = "'" & Format(dDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
-        End If
-
-        Dim sSQL As String = "UPDATE badges set updated_at=" & sDate & ", user_id=" & iUserID &
-                             " WHERE id=" & iBadgeID
-        Dim sSQLErr As String = ""
-
-        ' A result of zero rows affected still returns True, and sErr is not changed here.
-        Return (ExecuteNonQuery(sSQL, sSQLErr, Nothing, Nothing, 0) >= 0)
-
-    End Function
-
     ''' <summary>
-    ''' Auto-increment wins over decimal generation. If neither of those two settings is on, the
-    ''' result is an empty string.
+    ''' This returns Nothing when the query fails, with sErr set, and an empty list when there are
+    ''' no rows.
     ''' </summary>
-    Public Function GetNextBadge() As String Implements IXPressEntryAPI.GetNextBadge
-        Dim sBadgeNo As String = ""
-        If g_Settings.AutoIncrementBadge = True Then
-            sBadgeNo = GetNextAutoIncrementBadgeNo(Nothing, Nothing)
-        ElseIf g_Settings.AutoGenerateDecimal = True Then
-            sBadgeNo = AutoGenerateBadgeDecimal(Nothing, Nothing)
-        ElseIf g_Settings.AutoGenerateHex = True Then
+    Public Function GetBadgeActivity(filterType As ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer,
+                                    iOffset As Integer, ByRef sErr As String) As List(Of ActivityData) Implements IXPressEntryAPI.GetBadgeActivity
+        Dim dt As DataTable = GetBadgeActivityDataTable(filterType, lstFilterIDS, sFilterText, dMoreRecentThan, iLimit, iOffset, sErr)
+        If dt Is Nothing Then
+            Return Nothing
         End If
-        Return sBadgeNo
+
+        dt.TableName = "badge_activities"
+        Dim lstActivities As New List(Of ActivityData)
+        For Each row As DataRow In dt.Rows
+            lstActivities.Add(New BadgeActivityData(row, True))
+        Next
+        Return lstActivities
     End Function
 
 End Class

@@ -22,45 +22,6 @@ Partial Public Class cXPEServiceHost
 
     'User Defined Fields
 
-    '************************* ZONES
-    Public Function GetMusterSites(ByRef sErr As String) As List(Of MusterSiteData) Implements IXPressEntryAPI.GetMusterSites
-        WriteLog("GetMusterSites", LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
-        Dim l_ms As List(Of MusterSiteData) = Nothing
-        Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * from muster_sites where deleted_at IS NULL order by name ASC", Nothing, Nothing, sErr)
-        If dt IsNot Nothing Then
-            l_ms = New List(Of MusterSiteData)
-            For Each row As DataRow In dt.Rows
-                Dim ms As MusterSiteData = New MusterSiteData(row)
-                Dim lMusterSitesMusterToZones As New List(Of MusterSitesMusterToZonesData)
-                Dim dtMusterSitesMusterToZones As DataTable = GetDataTableBySQL("SELECT * FROM muster_sites_muster_to_zones WHERE deleted_at IS NULL AND muster_site_id=" & ms.id, Nothing, Nothing, sErr)
-                If dtMusterSitesMusterToZones IsNot Nothing AndAlso dtMusterSitesMusterToZones.Rows.Count > 0 Then
-                    For Each rowMusterSitesMusterToZones As DataRow In dtMusterSitesMusterToZones.Rows
-                        lMusterSitesMusterToZones.Add(New MusterSitesMusterToZonesData(rowMusterSitesMusterToZones))
-                    Next
-                End If
-                Dim lMusterSitesMonitoredZones As New List(Of MusterSitesMonitoredZonesData)
-                Dim dtMusterSitesMonitoredZones As DataTable = GetDataTableBySQL("SELECT * FROM muster_sites_monitored_zones WHERE deleted_at IS NULL AND muster_site_id=" & ms.id, Nothing, Nothing, sErr)
-                If dtMusterSitesMonitoredZones IsNot Nothing AndAlso dtMusterSitesMonitoredZones.Rows.Count > 0 Then
-                    For Each rowMusterSitesMonitoredZones As DataRow In dtMusterSitesMonitoredZones.Rows
-                        lMusterSitesMonitoredZones.Add(New MusterSitesMonitoredZonesData(rowMusterSitesMonitoredZones))
-                    Next
-                End If
-                Dim lMusterSitesReaders As New List(Of MusterSitesReaderData)
-                Dim dtMusterSitesReaders As DataTable = GetDataTableBySQL("SELECT * FROM muster_sites_readers WHERE deleted_at IS NULL AND muster_site_id=" & ms.id, Nothing, Nothing, sErr)
-                If dtMusterSitesReaders IsNot Nothing AndAlso dtMusterSitesReaders.Rows.Count > 0 Then
-                    For Each rowMusterSitesReaders As DataRow In dtMusterSitesReaders.Rows
-                        lMusterSitesReaders.Add(New MusterSitesReaderData(rowMusterSitesReaders))
-                    Next
-                End If
-                ms.lMusterSitesMusterToZones = lMusterSitesMusterToZones
-                ms.lMusterSitesMonitoredZones = lMusterSitesMonitoredZones
-                ms.lMusterSitesReaders = lMusterSitesReaders
-                l_ms.Add(ms)
-            Next
-        End If
-        Return l_ms
-    End Function
-
     Public Function GetMusters(ByRef sErr As String) As List(Of MusterData) Implements IXPressEntryAPI.GetMusters
         WriteLog("GetMusters", LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
         Dim l_m As List(Of MusterData) = Nothing

@@ -91,34 +91,6 @@ Partial Public Class cXPEServiceHost
         Return bGood
 
     End Function
-    ''' <summary>
-    ''' In-process calls, which have no OperationContext, are always allowed. Network calls need an
-    ''' admin role.
-    ''' </summary>
-    Private Function UseUserAdmin(ByRef sErr As String) As Boolean
-
-        'if not a network request return TRUE --- Internals need no control 
-        If OperationContext.Current Is Nothing Then
-            Return True
-        End If
-
-
-        Dim roleData As LoggedInUserRoleData = GetLoggedInRole()
-        If roleData Is Nothing Then
-            sErr = "Could not Retrieve Logged In User"
-            Return False
-        End If
-
-
-        Dim bGood As Boolean = roleData.IsAdmin
-        If bGood = False Then
-            sErr = "User Is Not an Admin"
-        End If
-
-        Return bGood
-
-    End Function
-
     Public Function SaveEvent(ByRef ev As EventData, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.SaveEvent
 
 
@@ -355,57 +327,6 @@ Partial Public Class cXPEServiceHost
 
     'Event Operations
 
-    Private Function GetEventActivities(iEventID As Integer, lstActivities As List(Of Integer), ByRef sErr As String) As DataTable
-
-        Dim SQLWhere As String = ""
-
-        ' A non-empty id list is used only when iEventID is -1. For example, ids 4 and 9 give
-        ' "event_activities.id IN (4,9)". In every other case the filter is on event_id, including
-        ' event_id=-1 when the list is empty.
-        If iEventID = -1 AndAlso lstActivities IsNot Nothing AndAlso lstActivities.Count > 0 Then
-
-            Dim sActivities As String = ""
-
-            For Each iID In lstActivities
-
-                sActivities &= iID & ","
-
-            Next
-
-            sActivities = sActivities.TrimEnd(",")
-            SQLWhere = " event_activities.id IN (" & sActivities & ") "
-
-        Else
-
-
-            SQLWhere = " event_id=" & iEventID
-
-        End If
-
-        Dim sSQL As String = ""
-
-        If g_iConnType = DB_TYPES.SQLite Then
-
-            ' SQLite's strftime with 'localtime' shows the stored UTC timestamp in the server's
-            ' local time.
-            sSQL = "SELECT event_activities.id,valid as Allowed, CASE WHEN users.id IS NULL or users.id = -1 THEN 'Unknown (' || badge_no || ')' ELSE user_name END as Name, users.employee_no as [Employee #], " & " CASE WHEN invalid_reason = 'DENY' and users.id IS NULL THEN 'Not Found' ELSE invalid_reason END As [Access Status]," & " strftime('%m-%d-%Y %H:%M:%S',timestamp, 'localtime') as Time, CASE WHEN readers.id IS NOT NULL THEN readers.name ELSE '' END as Reader, CASE WHEN zones.id IS NOT NULL THEN zones.name ELSE '' END as Zone  " & " FROM event_activities LEFT JOIN users on users.id = event_activities.user_id AND users.deleted_at IS NULL LEFT JOIN zones on zones.id =event_activities.zone_id AND zones.deleted_at IS NULL LEFT JOIN readers on readers.id =event_activities.reader_id AND readers.deleted_at IS NULL  " & " WHERE event_activities.deleted_at IS NULL AND " & SQLWhere & " ORDER BY timestamp DESC"
-
-        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
-
-            ' SWITCHOFFSET applies the server's current UTC offset to the stored timestamp before
-            ' it is shown.
-            sSQL = "SELECT event_activities.id,valid as Allowed, CASE WHEN users.id IS NULL or users.id = -1 THEN 'Unknown (' || badge_no || ')' ELSE user_name END as Name, users.employee_no as [Employee #], " & " CASE WHEN invalid_reason = 'DENY' and users.id IS NULL THEN 'Not Found' ELSE invalid_reason END As [Access Status]," & " CONVERT(datetime, SWITCHOFFSET(CONVERT(datetimeoffset,timestamp), DATENAME(TzOffset, SYSDATETIMEOFFSET())))  As Time, CASE WHEN readers.id IS NOT NULL THEN readers.name ELSE '' END as Reader, CASE WHEN zones.id IS NOT NULL THEN zones.name ELSE '' END as Zone  " & " FROM event_activities LEFT JOIN users on users.id = event_activities.user_id AND users.deleted_at IS NULL LEFT JOIN zones on zones.id =event_activities.zone_id AND zones.deleted_at IS NULL LEFT JOIN readers on readers.id =event_activities.reader_id AND readers.deleted_at IS NULL  " & " WHERE event_activities.deleted_at IS NULL AND " & SQLWhere & " ORDER BY timestamp DESC"
-
-        End If
-
-
-        Dim dt As DataTable = GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
-
-        dt.TableName = "event_activities"
-
-        Return dt
-    End Function
-
     Public Function ListEventActivities(iEventID As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryAPI.ListEventActivities
 
         Return GetEventActivities(iEventID, Nothing, sErr)
@@ -544,7 +465,7 @@ Partial Public Class cXPEServiceHost
 
     End Function
 
-    Public Sub EventModified(iEventID As Integer) Implements IXPressEntryCommonAPI.EventModified
+    Public Sub EventModified(iEventID As Integer) Implements IXPressEntryAPICallbacks.EventModified
         WriteLog("EventModified", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
         Dim oCurrentClient As IXPressEntryAPICallbacks = Nothing
@@ -559,9 +480,8 @@ Partial Public Class cXPEServiceHost
             Try
 
                 If oKVP.Value IsNot oCurrentClient Then
-                    ' Callback channels that do not implement IXPressEntryEventsCallbacks throw
-                    ' here, and the error is swallowed.
-                    DirectCast(oKVP.Value, IXPressEntryEventsCallbacks).EventModified(iEventID)
+                    ' A closed channel throws here, and the error is swallowed.
+                    oKVP.Value.EventModified(iEventID)
 
                 End If
             Catch ex As Exception
@@ -678,16 +598,11 @@ Partial Public Class cXPEServiceHost
     ''' <param name="sMsg">Text of the message to be logged.</param>
     ''' <param name="iType">The LOG_TYPE of the message.</param>
     ''' <param name="iSource">The LOG_SOURCE of the message.</param>
-    Public Sub WriteLog(sMsg As String, iType As LOG_TYPE, iSource As LOG_SOURCE)
-        ' The database log is written on the calling thread. The delegate runs on the thread pool,
-        ' so callers do not wait on it, and messages may reach it out of order.
+    Public Sub WriteLog(sMsg As String, Optional iType As LOG_TYPE = LOG_TYPE.INFORMATION, Optional iSource As LOG_SOURCE = LOG_SOURCE.SERVICE)
         modXpressEntry.AddToAppSpecificDatabaseLog(sMsg, iType, iSource)
         If m_Logger IsNot Nothing Then
-            Task.Run(Sub()
-                         m_Logger(m_sTag, sMsg, iType, iSource, False)
-                     End Sub)
+            m_Logger.Invoke(sMsg, iType, iSource)
         End If
-
     End Sub
 #End Region
 

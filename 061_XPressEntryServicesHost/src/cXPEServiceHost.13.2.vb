@@ -25,11 +25,6 @@ Imports Schedule
 Imports System.Data.Common
 Imports Ralvaria.Email
 
-<ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession,
-                         [IncludeExceptionDetailInFaults]:=True,
-                         UseSynchronizationContext:=False,
-                         ConcurrencyMode:=ConcurrencyMode.Multiple)>
-<DesignerCategory("code")> _
 Partial Public Class cXPEServiceHost
     Implements XPressEntry.IXPressEntryAPI
     Implements XPressEntry.IXPressEntryAPICallbacks
@@ -138,15 +133,6 @@ Partial Public Class cXPEServiceHost
         Return lstPictures
     End Function
 
-    Private Async Function RenewLetsEncryptCert() As Task(Of Boolean)
-        Await Task.Delay(20000)
-        Return True
-    End Function
-
-    Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = Logging.LOG_TYPE.VERBOSE)
-        RaiseEvent LetsEncryptLoggedEvent(sMsg, Logging.LOG_TYPE.VERBOSE) 'Send all Lets Encrypt logging to the verbose log. These can be spammy.
-    End Sub
-
     Private Sub StartLetsEncryptRenewalTimer(bStarting As Boolean)
         If m_LetsEncryptScheduledTimer IsNot Nothing Then
             m_LetsEncryptScheduledTimer.ClearJobs()
@@ -167,32 +153,6 @@ Partial Public Class cXPEServiceHost
         End If
     End Sub
 
-    Private Async Sub RunCheckAndRenewLetsEncryptCertificate()
-        Await CheckAndRenewLetsEncryptCertificate()
-    End Sub
-
-    Private Function LetsEncryptCertNeedsRenewal() As Boolean
-        Dim bNeedsRenewal As Boolean = True
-        Try
-
-            Dim cert As X509Certificate2 = modCertificate.GetCertificate(g_Settings.SSLCertThumbprint)
-            If cert Is Nothing Then
-                WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
-            Else
-                If cert.NotBefore.AddDays(g_Settings.LetsEncryptCertRenewalPeriod) < Now Then
-                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate IS in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd"), Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
-                    bNeedsRenewal = True
-                Else
-                    WriteLog(modX509Cert.PrintCertInfo(cert) & vbCrLf & "Certificate is NOT in need of renewal. Issued: " & cert.NotBefore.ToString("yyyy-MM-dd") & " will renew on " & cert.NotBefore.AddDays(g_Settings.LetsEncryptCertRenewalPeriod).ToString("yyyy-MM-dd"), Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
-                    bNeedsRenewal = False
-                End If
-            End If
-        Catch ex As Exception
-            WriteLog("Error While Checking LetsEncrypt Cert:" & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
-        End Try
-
-        Return bNeedsRenewal
-    End Function
     Public Async Function CheckAndRenewLetsEncryptCertificate() As Task(Of Boolean) Implements IXPressEntryAPI.CheckAndRenewLetsEncryptCertificate
         If Not LetsEncryptCertNeedsRenewal() Then
             Return False
@@ -206,7 +166,7 @@ Partial Public Class cXPEServiceHost
             Ralvaria.Alerts.modAlerts.AddNewAlert("Let's Encrypt",
                                        "Error trying to renew Digital Certificate, Lets Encrypt Errored when trying to renew. Please file a bug report.",
                                        "Let's Encrypt error",
-                                       modAlerts.ALERT_SOURCE_TYPES.EMAIL,
+                                       modAlerts.ALERT_SOURCE_TYPES.SYSTEM,
                                        False)
         End If
 
@@ -214,84 +174,6 @@ Partial Public Class cXPEServiceHost
     End Function
 
 #Region "Interface Callback Methods"
-
-    Private Sub ShowUserEventHistoryDialogIfNotVisible(filterString As String) Implements IXPressEntryAPICallbacks.OnUserHistoryClicked
-        For Each cli In connectedClients.Values
-            Try
-                cli.Value.OnUserHistoryClicked(filterString)
-            Catch ex As Exception
-                WriteLog("Error Showing Event History of User! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
-            End Try
-        Next
-    End Sub
-
-    Private Sub ShowErrorMessageToClients(smsg As String) Implements IXPressEntryAPICallbacks.OnShowErrorMessage
-        Try
-            Dim callback As IXPressEntryAPICallbacks = Nothing
-            If OperationContext.Current IsNot Nothing Then
-                callback = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)
-            End If
-            callback.OnShowErrorMessage(smsg)
-        Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " & modGeneral.GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
-        End Try
-    End Sub
-
-    Public Sub AlarmUpdatedCallback(lst As List(Of AlarmActivityData)) Implements IXPressEntryAPICallbacks.AlarmUpdatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_AlarmsUpdatedCallback: ", Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
-        For Each cli In connectedClients.Values
-            Try
-                cli.Value.AlarmUpdatedCallback(lst)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent AlarmsUpdated(lst)
-    End Sub
-
-    Public Function SaveReaderGPSLocation(iReaderID As Integer, sLocationLatLng As String, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean Implements IXPressEntryAPICallbacks.SaveReaderGPSLocation
-        Dim bSuccess As Boolean = False
-        Const sTable As String = "reader_locations"
-
-        Dim lstFields As New List(Of String)
-        Dim lstValues As New List(Of Object)
-
-        lstFields.Add("reader_id")
-        lstValues.Add(iReaderID)
-        lstFields.Add("location_lat_lng")
-        lstValues.Add(sLocationLatLng)
-        lstFields.Add("updated_at")
-        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
-        lstFields.Add("created_at")
-        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
-
-        Dim sWhere As String
-        Dim iNewID As Integer
-        'Does a Record Already exist?
-        Dim bExists As Boolean = DoRecordsExist("SELECT id FROM reader_locations WHERE reader_id=" & iReaderID, Nothing, conn, trans, sErr)
-        If bExists Then
-            'udpate the reader
-            sWhere = "WHERE reader_id=" & iReaderID
-            bSuccess = UpdateRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, sWhere, iNewID, conn, trans, sErr, False)
-        Else
-            'Add it
-            bSuccess = InsertRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, iNewID, conn, trans, sErr)
-        End If
-
-        Return bSuccess
-    End Function
-
-    Public Sub ReaderLocationUpdatedCallback(readerLocationData As ReaderLocationData) Implements IXPressEntryAPICallbacks.ReaderLocationUpdatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_ReaderLocationUpdatedCallBack: ", Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.SYSTEM)
-        For Each cli In connectedClients.Values
-            Try
-                cli.Value.ReaderLocationUpdatedCallback(readerLocationData)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent ReaderLocationUpdated(readerLocationData)
-    End Sub
 
     Public Function SaveUserAccessCount(iUserID As Integer, iPolyTable As Integer, iPolyID As Integer, iCount As Integer, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean Implements IXPressEntryAPICallbacks.SaveUserAccessCount
         Dim bSuccess As Boolean = False
@@ -309,9 +191,9 @@ Partial Public Class cXPEServiceHost
         lstFields.Add("count")
         lstValues.Add(iCount)
         lstFields.Add("updated_at")
-        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
         lstFields.Add("last_timestamp")
-        lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
+        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
         Dim sWhere As String
         Dim iNewID As Integer
@@ -323,7 +205,7 @@ Partial Public Class cXPEServiceHost
             bSuccess = UpdateRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, sWhere, iNewID, conn, trans, sErr, False)
         Else
             lstFields.Add("created_at")
-            lstValues.Add(Ralvaria.Utilities.cDb.UtcNowForDBInsert)
+            lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
             'Add it
             bSuccess = InsertRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, iNewID, conn, trans, sErr)
@@ -333,5 +215,38 @@ Partial Public Class cXPEServiceHost
     End Function
 
 #End Region
+
+
+    Public Function SaveReaderGPSLocation(iReaderID As Integer, sLocationLatLng As String, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean Implements IXPressEntryAPICallbacks.SaveReaderGPSLocation
+        Dim bSuccess As Boolean = False
+        Const sTable As String = "reader_locations"
+
+        Dim lstFields As New List(Of String)
+        Dim lstValues As New List(Of Object)
+
+        lstFields.Add("reader_id")
+        lstValues.Add(iReaderID)
+        lstFields.Add("location_lat_lng")
+        lstValues.Add(sLocationLatLng)
+        lstFields.Add("updated_at")
+        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
+        lstFields.Add("created_at")
+        lstValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
+
+        Dim sWhere As String
+        Dim iNewID As Integer
+        'Does a Record Already exist?
+        Dim bExists As Boolean = DoRecordsExist("SELECT id FROM reader_locations WHERE reader_id=" & iReaderID, Nothing, conn, trans, sErr)
+        If bExists Then
+            'udpate the reader
+            sWhere = "WHERE reader_id=" & iReaderID
+            bSuccess = UpdateRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, sWhere, iNewID, conn, trans, sErr, False)
+        Else
+            'Add it
+            bSuccess = InsertRecord(lstFields, lstValues, sTable, DatabaseSync.modDatabase.g_sConn, iNewID, conn, trans, sErr)
+        End If
+
+        Return bSuccess
+    End Function
 
 End Class

@@ -99,96 +99,13 @@ Partial Public Class cXPEServiceHost
             If Not g_cTwilioListener Is Nothing Then g_cTwilioListener = Nothing
         End If
     End Sub
-    Public Sub TwilioXPressEntryMessageHandler(lst As List(Of SMSMessage))
-        Dim lstAct As New List(Of ActivityData)
-        Dim sError As String = ""
-        If Not lst Is Nothing Then
-            Dim oConn As DbConnection = Nothing
-            Try
-                oConn = NewDBConnection(g_sConn, Ralvaria.DatabaseSync.modDatabase.DB_TYPES.UNSPECIFIED)
-                oConn.Open()
-                Dim iServerReaderID As Integer = FindOrCreateServerReader(Nothing, Nothing, "")
-
-                For Each txtmsg As SMSMessage In lst
-                    Dim iUserID As Integer = -1
-                    Dim sBadgeNo As String = ""
-                    Dim iBadgeID As Integer = -1
-                    Dim lstUserParams As New List(Of DbParameter)
-                    lstUserParams.Add(NewDbParameter("telephone_cell", DbType.String, txtmsg.From, -1))
-                    ' The badge filter sits in WHERE, not in the join. A user with no badge row
-                    ' still matches, but a user whose badges are all deleted does not.
-                    Dim dt As DataTable = GetDataTableBySQL("SELECT users.id, badges.badge_no, badges.id AS badge_id FROM users LEFT JOIN badges ON badges.user_id = users.id WHERE (telephone_cell = @telephone_cell) AND (users.deleted_at IS NULL) AND (badges.deleted_at IS NULL)", lstUserParams, oConn, Nothing, sError)
-                    If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-                        ' Several rows can mean several users or one user with several badges.
-                        ' Either way a warning is logged and the first row is used.
-                        If dt.Rows.Count > 1 Then
-                            sError = "Found more than one user with the phone number: " & txtmsg.From
-                            AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
-                        End If
-                        iUserID = NullToInteger(dt.Rows(0).Item("id"), -1)
-                        sBadgeNo = NullToString(dt.Rows(0).Item("badge_no"), "")
-                        iBadgeID = NullToInteger(dt.Rows(0).Item("badge_id"), -1)
-                        Dim username As String = GetFieldFromID(iUserID, "users", "name", "", oConn, Nothing, "id", "", True)
-                        Dim iRoomNumber As Integer = GetFieldFromID(iUserID, "user_occupancy", "current_zone_id", "", oConn, Nothing, "id", "", True)
-                        Dim iDeviceLockNumber As Integer = -1
-                        ' The muster match is checked first and is case-insensitive. A body that
-                        ' matches both replies becomes a muster check-in when mustering on SMS is
-                        ' on, and an SOS alert otherwise.
-                        If txtmsg.Body.ToLower.Contains(g_Settings.NotifyMusterResponse.ToLower) And g_Settings.EnableMusterOnSMS Then
-                            'just creating new muster activity
-                            Dim loMusterActivities As New MusterActivityData
-                            ' The muster group comes from the profile of the server reader found
-                            ' once for the whole batch.
-                            Dim iMusterGroupID As Integer = ExecuteScalarQuery("SELECT reader_profiles.mustering_group_id as mustering_group_id from readers left join reader_profiles on readers.profile_id=reader_profiles.id where readers.id = " & iServerReaderID, "", oConn, Nothing, "")
-                            ' The send time is converted to UTC before it is formatted for SQL.
-                            If SaveMusterActivity(iServerReaderID, iBadgeID, sBadgeNo, SQL_DATE(txtmsg.DateSent.ToUniversalTime), iUserID, -1, username, iRoomNumber, iDeviceLockNumber, iMusterGroupID, loMusterActivities, txtmsg.Body, oConn, Nothing, sError) Then
-                                lstAct.Add(loMusterActivities)
-                            End If
-                        ElseIf txtmsg.Body.ToLower.Contains(g_Settings.NotifySOSResponse.ToLower) Then
-                            'we just create a normal alert
-                            AddNewAlert("Incoming message from user", "User: " & username & vbCrLf & "Message: " & txtmsg.Body & vbCrLf & "Phone Number: " & txtmsg.From, "Muster Message", modAlerts.ALERT_SOURCE_TYPES.SYSTEM, False, -1)
-                        Else
-                            'don't care, we didn't ask for a reply
-                        End If
-                    End If
-                Next
-            Catch ex As Exception
-                ' An exception ends the rest of the batch. Activities already saved are still
-                ' raised below, because the raise sits outside the Try.
-                sError = ex.Message()
-                AddToAppSpecificDatabaseLog(sError, Logging.LOG_TYPE.WARNING, Logging.LOG_SOURCE.API)
-            Finally
-                If Not oConn Is Nothing Then
-                    If oConn.State = ConnectionState.Open Then oConn.Close()
-                    oConn = Nothing
-                End If
-            End Try
-        End If
-        ' All muster activities from one batch go out in a single event.
-        If lstAct.Count > 0 Then
-            RaiseEvent ActivityCreated(lstAct)
-        End If
-    End Sub
-    Public Sub EnableOrUpdateAlertQueueManager(db As cDb)
-        ' -1 means that alert type is off. The handler runs while any of the three is set.
-        If g_Settings.AlertTypeOnMuster <> -1 Or g_Settings.AlertTypeOnRFIDError <> -1 Or g_Settings.AlertTypeOnDataManagerError <> -1 Then
-            ' Event handlers are attached only when the handler is created, so repeated calls do
-            ' not attach them twice.
-            If g_alertQueueHandler Is Nothing Then
-                g_alertQueueHandler = New Ralvaria.Alerts.modAlerts.AlertQueueHandler(db)
-                AddAlertEventHandlers()
-            End If
-        ElseIf Not g_alertQueueHandler Is Nothing Then
-            CloseAlertQueueHandler()
-        End If
-    End Sub
     Private Sub CloseAlertQueueHandler()
         If Not g_alertQueueHandler Is Nothing Then
             g_alertQueueHandler.Close()
             g_alertQueueHandler = Nothing
         End If
     End Sub
-    Public Sub DataManagerActualSendActivitiesIfAvailable()
+    Public Sub DataManagerActualSendActivitiesIfAvailable() Implements IXPressEntryCommonAPI.DataManagerActualSendActivitiesIfAvailable
         Static iActivityTimer As Threading.Timer = Nothing
         Static iImportActivityTimer As Threading.Timer = Nothing
         If Not g_ExternalDataManager Is Nothing Then
@@ -275,54 +192,6 @@ Partial Public Class cXPEServiceHost
     End Sub
 
 #Region "Delegate Functions"
-    Public Function GetBadgeActivity(filterType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer, iOffset As Integer, ByRef sErr As String) As List(Of ActivityData) Implements IXPressEntryCommonAPI.GetBadgeActivity
-        Dim dt As DataTable = GetBadgeActivityDataTable(filterType, lstFilterIDS, sFilterText, dMoreRecentThan, iLimit, iOffset, sErr)
-        ' Nothing means the query failed. No matching rows gives an empty list.
-        If dt Is Nothing Then Return Nothing
-        dt.TableName = "badge_activities"
-        Dim lst As New List(Of ActivityData)
-        For Each dr As DataRow In dt.Rows
-            lst.Add(New BadgeActivityData(dr, True))
-        Next
-        Return lst
-    End Function
-    Public Function GetBadgeActivityDataTable(filterType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer, iOffset As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryCommonAPI.GetBadgeActivityDataTable
-        WriteLog("GetBadgeActivityDataTable", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
-        Dim sFilterWhere As String = ""
-
-        Dim filterIDs As String = ""
-        Dim iFilterID As Integer
-        For Each iFilterID In lstFilterIDS
-            ' Ids are joined with commas, e.g. {3, 7} becomes "3,7".
-            filterIDs &= iFilterID & ","
-        Next
-        filterIDs = filterIDs.TrimEnd(",")
-
-        Select Case filterType
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeDoor
-                sFilterWhere = "WHERE door.id IN (" & filterIDs & ")"
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeReader
-                sFilterWhere = "WHERE reader.id IN (" & filterIDs & ")"
-            Case Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.ItemTypeZone
-                ' A -1 in the id list turns the zone filter off. A zone matches on either the end
-                ' zone or z1.
-                If Not lstFilterIDS.Contains(-1) Then
-                    sFilterWhere = "WHERE (end_zone.id IN (" & filterIDs & ") OR z1.id IN (" & filterIDs & "))"
-                End If
-        End Select
-        If sFilterText <> "" Then
-            Dim sActFilterText As String = GetActivitySQLFilterText(sFilterText)
-            If Not sFilterWhere.TrimStart(" ").StartsWith("WHERE") Then
-                sFilterWhere = " WHERE " & sActFilterText
-            End If
-            sFilterWhere &= " AND " & sActFilterText
-        End If
-        Dim sSQL As String = GetActivitySQLForMainView(sFilterWhere, dMoreRecentThan, iLimit)
-        Dim dt As DataTable = GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
-        If dt Is Nothing Then Return Nothing
-        dt.TableName = "badge_activities"
-        Return dt
-    End Function
     Public Function GetTempBadges(ByRef sErr As String) As DataTable Implements IXPressEntryCommonAPI.GetTempBadges
         WriteLog("GetTempBadges", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
         Dim dt As System.Data.DataTable = GetDataTableBySQL("SELECT badges.id as id, badge_no, " & _

@@ -30,69 +30,6 @@ Partial Public Class cXPEServiceHost
     Implements XPressEntry.IXPressEntryAPI, XPressEntry.IXPressEntryAPICallbacks, XPressEntry.IXPressEntryCommonAPI
 
 
-    Public Event ActivityCreated As XPressEntry.IXPressEntryAPICallbacks.ActivityCreatedEventHandler Implements XPressEntry.IXPressEntryAPICallbacks.ActivityCreated
-    Public Event DataObjectsChanged As XPressEntry.IXPressEntryAPICallbacks.DataObjectsChangedEventHandler Implements XPressEntry.IXPressEntryAPICallbacks.DataObjectsChanged
-    Public Event DataObjectsDeleted As XPressEntry.IXPressEntryAPICallbacks.DataObjectsDeletedEventHandler Implements XPressEntry.IXPressEntryAPICallbacks.DataObjectsDeleted
-
-    Public Function RestoreDataObject(XPEType As ApplicationDataTypes, bd As BaseData, ByRef sErr As String) As Boolean
-        If bd Is Nothing Then
-            sErr = "Must Specify id or external_id to restore."
-            Return False
-        End If
-
-        Dim t As Type = BaseData.GetTypeFromApplicationDataType(XPEType)
-
-        Dim sTableName As String = ""
-        Dim ptTable As ParentTable = CType(Attribute.GetCustomAttribute(t, GetType(ParentTable)), ParentTable)
-        If ptTable IsNot Nothing Then
-            sTableName = ptTable.table_name
-        Else
-            sErr = "No Parent Table Name"
-            Return False
-        End If
-
-        Dim bUseExternalID As Boolean = False
-        ' The id filter is built first and replaced only when id <= 0, so a positive id wins over
-        ' external_id.
-        Dim strWhere As String = sTableName & ".id=" & bd.id
-        If bd.id <= 0 Then
-            If String.IsNullOrEmpty(bd.external_id) Then
-                sErr = "Must Specify id or external_id to restore."
-                Return False
-            Else
-                bUseExternalID = True
-                ' Single quotes are doubled to keep the value inside the literal: O'Neil becomes
-                ' 'O''Neil'.
-                strWhere = sTableName & ".external_id='" & bd.external_id.Replace("'", "''") & "'"
-            End If
-        End If
-
-        Dim iChanged As Integer
-        Dim strSQL As String = "UPDATE " & sTableName & " set " & sTableName & ".deleted_at=NULL, " & sTableName & ".updated_at=NOW() WHERE " & strWhere
-
-        iChanged = ExecuteNonQuery(strSQL, sErr)
-
-        ' Callback failures are swallowed, so the return value depends only on the UPDATE's row
-        ' count.
-        Try
-            Dim lst As New List(Of BaseData)
-            If (Not bUseExternalID) Then
-                lst.Add(GetDataObject(XPEType, bd.id, sErr))
-            Else
-                lst.Add(GetDataObjectByExternalID(XPEType, bd.external_id, sErr))
-            End If
-
-            DataObjectsChangedCallBack(lst)
-        Catch ex As Exception
-
-        End Try
-
-        ' Cached versions are refreshed even when no row changed.
-        UpdateCachedVersionsResponse()
-
-        Return (iChanged > 0)
-    End Function
-
     Public Function DeleteDataObjectByExternal(tName As ApplicationDataTypes, sExternalID As String, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryAPI.DeleteDataObjectByExternal 'generic call used when the underlying table is known.
         WriteLog("DeleteDataObject: " & tName.ToString & " external_id: " & sExternalID, LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
 

@@ -54,105 +54,8 @@ Partial Public Class cXPEServiceHost
     Public Sub UserLastZoneHasChanged(lst As List(Of UserLastZoneData)) Implements IXPressEntryAPICallbacks.UserLastZoneHasChanged
         RecordsAddedOrUpdatedHandler(New List(Of BaseData)(lst))
     End Sub
-    Public Function GetCount(t1 As Type, fieldName As String, sWhere As String, ByRef sErr As String, Optional conn As Common.DbConnection = Nothing) As Integer Implements IXPressEntryCommonAPI.GetCount
-        Dim TableName As String = ""
-        Dim filters As String = ""
-        Dim parentTableAttr As ParentTable
-        parentTableAttr = System.Attribute.GetCustomAttribute(t1, GetType(ParentTable))
-        If parentTableAttr Is Nothing Then
-            sErr = "No ParentTable Attribute information."
-            Return 0
-        Else
-            TableName = parentTableAttr.table_name
-            If String.IsNullOrEmpty(fieldName) Then fieldName = "*"
-            Dim sEventQuery As String = "SELECT COUNT(" & fieldName & ") FROM " & TableName
-
-            If Not String.IsNullOrEmpty(sWhere) Then
-                If sWhere.TrimStart.ToLower.StartsWith("where") = False Then
-                    sWhere = " WHERE " & sWhere
-                End If
-                If sWhere.StartsWith(" ") = False Then
-                    sWhere = " " & sWhere
-                End If
-                sEventQuery &= sWhere
-                If Not String.IsNullOrWhiteSpace(filters) Then
-                    sEventQuery &= " AND " & filters
-                End If
-            ElseIf (Not String.IsNullOrEmpty(filters)) Then
-                sEventQuery &= " WHERE " & filters
-            End If
-
-            Return ExecuteScalarQuery(sEventQuery, "", conn, Nothing, sErr)
-        End If
-    End Function
-
-    Public Function GetPictures(lstUserIds As List(Of Integer), lstPictureIds As List(Of Integer), bPicture As Boolean, bThumbnail As Boolean, bTiny As Boolean, ByRef sErr As String) As List(Of PictureData) Implements IXPressEntryCommonAPI.GetPictures
-        If (lstUserIds Is Nothing OrElse lstUserIds.Count = 0) AndAlso
-            (lstPictureIds Is Nothing OrElse lstPictureIds.Count = 0) Then
-            WriteLog("Empty GetPictures Query", LOG_TYPE.ERROR)
-            sErr = "Must Specify UserIDs or PictureIDs"
-            Return Nothing
-        End If
-        WriteLog("GetPictures for " & If(lstUserIds Is Nothing, 0, lstUserIds.Count) & " Users")
-        Dim sColumns As String = ""
-        If bPicture Then sColumns &= "pictures.picture,"
-        If bThumbnail Then sColumns &= "pictures.thumbnail,"
-        If bTiny Then sColumns &= "pictures.tiny,"
-        sColumns = sColumns.TrimEnd(",")
-        Dim lstPictures As List(Of PictureData) = Nothing
-        Dim sBaseQuery As String = "SELECT pictures.id, users.id as user_id, pictures.picture_size, pictures.employee_no, " & sColumns & " FROM PICTURES " _
-            & "LEFT JOIN users on (users.picture_id=pictures.id) "
-        Dim sWhere As String = ""
-        Dim sWhereUsers As String = ""
-        Dim sWherePictures As String = ""
-        If Not lstPictureIds Is Nothing AndAlso lstPictureIds.Count > 0 Then
-            For Each id In lstPictureIds
-                sWherePictures &= id.ToString & ","
-            Next
-            sWherePictures = sWherePictures.TrimEnd(",")
-            sWhere = "pictures.id IN (" & sWherePictures & ")"
-        End If
-        If Not lstUserIds Is Nothing AndAlso lstUserIds.Count > 0 Then
-            For Each id In lstUserIds
-                sWhereUsers &= id.ToString & ","
-            Next
-            sWhereUsers = sWhereUsers.TrimEnd(",")
-            If sWhere <> "" Then
-                sWhere &= " OR "
-            End If
-            sWhere &= " (users.deleted_at IS NULL AND users.id IN (" & sWhereUsers & "))"
-        End If
-        sBaseQuery &= " WHERE " & sWhere
-        Dim datapics As Data.DataRowCollection = GetDataRowsBySQL(sBaseQuery, , , sErr)
-        If Not datapics Is Nothing Then
-            lstPictures = New List(Of PictureData)
-            For Each dr As DataRow In datapics
-                Dim picture As PictureData = New PictureData(dr, bPicture, bThumbnail, bTiny)
-                If Not picture Is Nothing Then
-                    lstPictures.Add(picture)
-                End If
-            Next
-        End If
-        Return lstPictures
-    End Function
     Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = LOG_TYPE.DEBUG)
         LetsEncryptLoggedEvent.Invoke(sMsg, LOG_TYPE.DEBUG)
-    End Sub
-    Private Sub StartLetsEncryptRenewalTimer(bStarting As Boolean)
-        If m_LetsEncryptScheduledTimer IsNot Nothing Then
-            m_LetsEncryptScheduledTimer.ClearJobs()
-            m_LetsEncryptScheduledTimer.Dispose()
-            m_LetsEncryptScheduledTimer = Nothing
-        End If
-        If g_Settings.LetsEncryptCertRenewalPeriod > 0 Then
-            Dim sched As New Schedule.ScheduledTime(Schedule.EventTimeBase.Daily, TimeSpan.FromHours(5))
-            m_LetsEncryptScheduledTimer = New Schedule.ScheduleTimer
-            m_LetsEncryptScheduledTimer.AddJob(sched, New CheckAndRenewLetsEncryptCertificateDelegate(AddressOf CheckAndRenewLetsEncryptCertificate))
-            m_LetsEncryptScheduledTimer.Start()
-            If bStarting Then
-                Static tmr As New Threading.Timer(Sub() RunCheckAndRenewLetsEncryptCertificate(), Nothing, 10000, -1)
-            End If
-        End If
     End Sub
     Private Function LetsEncryptCertNeedsRenewal() As Boolean
         Dim bRet As Boolean = True
@@ -216,7 +119,7 @@ Partial Public Class cXPEServiceHost
             params.Add(NewDbParameter("location_lat_lng", DbType.String, sLocationLatLng))
             params.Add(NewDbParameter("reader_id", DbType.Int32, iReaderID))
             params.Add(NewDbParameter("timestamp", DbType.DateTime2, dtTimestamp))
-            params.Add(NewDbParameter("updated_at", DbType.DateTime2, Ralvaria.Utilities.cDb.UtcNowForDBInsert))
+            params.Add(NewDbParameter("updated_at", DbType.DateTime2, Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert))
             sQry = vbCrLf + "UPDATE reader_locations SET location_lat_lng=@location_lat_lng, 
     timestamp=@timestamp,
     updated_at=@updated_at 
@@ -275,25 +178,4 @@ END
         Next
     End Sub
 
-    Public Function SaveUserAccessCount(iUserID As Integer, iPolyTable As Integer, iPolyID As Integer, iCount As Integer, conn As Common.DbConnection, trans As Common.DbTransaction, ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.SaveUserAccessCount
-        Dim bRet As Boolean = False
-        Dim lstFields As New List(Of String), lstVals As New List(Of Object)
-        lstFields.Add("user_id") : lstVals.Add(iUserID)
-        lstFields.Add("poly_table") : lstVals.Add(iPolyTable)
-        lstFields.Add("poly_id") : lstVals.Add(iPolyID)
-        lstFields.Add("count") : lstVals.Add(iCount)
-        lstFields.Add("updated_at") : lstVals.Add(cDb.UtcNowForDBInsert())
-        lstFields.Add("last_timestamp") : lstVals.Add(cDb.UtcNowForDBInsert())
-        Dim sSQL = "SELECT id FROM user_access_count WHERE " &
-        "user_id=" & iUserID & " AND poly_table = " & iPolyTable & " AND poly_id = " & iPolyID
-        If DoRecordsExist(sSQL, Nothing, conn, trans, sErr) Then
-
-            bRet = UpdateRecord(lstFields, lstVals, "user_access_count", g_sConn, "WHERE user_id=" & iUserID & " AND poly_table = " & iPolyTable & " AND poly_id = " & iPolyID, 0, conn, trans, sErr, False)
-        Else
-            lstFields.Add("created_at") : lstVals.Add(cDb.UtcNowForDBInsert())
-            Dim recordID As Integer = -1
-            bRet = InsertRecord(lstFields, lstVals, "user_access_count", g_sConn, 0, conn, trans, sErr, False, recordID)
-        End If
-        Return bRet
-    End Function
 End Class

@@ -450,6 +450,29 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
     End Function
 
 
+    Public Function GetBadgeActivity(iLimit As Integer, iOffset As Integer, Optional ByRef sErr As String = "") As List(Of ActivityData) Implements IXPressEntryAPI.GetBadgeActivity
+        WriteLog($"GetBadgeActivity Called")
+        Dim lActivity As New List(Of ActivityData)
+
+        Dim sSQL As String = SQL_GetBadgeActivityDatatable(iLimit, iOffset)
+        Dim dt As New DataTable
+        If DBQueryToDataTable(sSQL, dt, g_sConn, True, sErr) Then
+            For Each r As DataRow In dt.Rows
+                Dim oBA As New BadgeActivityData(r)
+                lActivity.Add(oBA)
+            Next
+        End If
+        If dt IsNot Nothing Then
+            dt.TableName = "reader_activities"
+        End If
+        Return lActivity
+
+    End Function
+
+
+
+
+
     ''' <summary>
     ''' Gets badge activity data from the DB, so this can under go manipulation
     ''' </summary>
@@ -472,25 +495,5 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
         End If
         Return dt
     End Function
-
-    Public Function GetBadgeActivity(iLimit As Integer, iOffset As Integer, Optional ByRef sErr As String = "") As List(Of ActivityData) Implements IXPressEntryAPI.GetBadgeActivity
-        WriteLog($"GetBadgeActivity Called")
-        Dim lActivity As New List(Of ActivityData)
-
-        Dim sSQL As String = SQL_GetBadgeActivityDatatable(iLimit, iOffset)
-        Dim dt As New DataTable
-        If DBQueryToDataTable(sSQL, dt, g_sConn, True, sErr) Then
-            For Each r As DataRow In dt.Rows
-                Dim oBA As New BadgeActivityData(r)
-                lActivity.Add(oBA)
-            Next
-        End If
-        If dt IsNot Nothing Then
-            dt.TableName = "reader_activities"
-        End If
-        Return lActivity
-
-    End Function
-
 
 End Class

@@ -111,26 +111,4 @@ Partial Public Class cXPEServiceHost
     End Sub
 
 
-    ''' <summary>
-    ''' Returns True when no renewal is due or the renewal reports success, and False when it fails
-    ''' or throws.
-    ''' </summary>
-    Public Async Function CheckAndRenewLetsEncryptCertificate() As Task(Of Boolean)
-        ' This check sits outside the Try, so an exception from it reaches the caller instead of
-        ' being logged here.
-        If Not LetsEncryptCertNeedsRenewal() Then
-            Return True
-        End If
-        Try
-
-            ' Awaiting inside the Try means a faulted renewal task is caught and logged below.
-            Dim success As Boolean = Await Me.RenewLetsEncryptCert()
-            Return success
-        Catch ex As Exception
-            ' The failure is logged as an error and not rethrown, so the caller only sees False.
-            LetsEncryptLoggedEvent(GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
-            Return False
-        End Try
-    End Function
-
 End Class

@@ -1,5 +1,6 @@
 Imports System.ServiceModel
 Imports Ralvaria.Utilities
+Imports Ralvaria.Utilities.Logging
 Imports System.IO
 Imports Ralvaria.Email
 Imports System.ServiceModel.Web
@@ -14,8 +15,6 @@ Imports System.Math
 Imports XPressReportsBackend
 Imports Ralvaria.Models
 
-<System.ComponentModel.DesignerCategory("code")> _
-<ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)> _
 Partial Public Class cXPEServiceHost
     Implements IXPressEntryAPI
     Implements IXPressEntryAPICallbacks
@@ -81,14 +80,6 @@ Partial Public Class cXPEServiceHost
             AddToAppSpecificDatabaseLog($"Error Retrieving Role for Logged in user: '{username}'", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
             Return Nothing
         End Try
-    End Function
-
-    Public Function GetSettingsData() As SettingsData Implements IXPressEntryCommonAPI.GetSettingsData
-        WriteLog("GetSettingsData Called", LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
-        If g_Settings IsNot Nothing Then
-            Return New SettingsData(g_Settings.AllVariables)
-        End If
-        Return Nothing
     End Function
 
     Public Function FindOrCreateClientReader(sComputerName As String, sGuid As String, ByRef sReaderName As String) As Integer Implements IXPressEntryCommonAPI.FindOrCreateClientReader
@@ -171,65 +162,6 @@ u.id={iUserID}", Nothing, Nothing, sErr)
             startup_import_wld_handler.Invoke("Import: " & sEvent, lvlImport, LOG_SOURCE.DATA_MANAGER)
         End If
     End Sub
-
-    Public Function HTTPServerSSLPostOrGet(sURL As String) As System.IO.Stream
-        Dim hdi As New HttpData
-        hdi.Request_Filename = "/" & sURL
-        If WebOperationContext.Current.IncomingRequest IsNot Nothing Then
-            hdi.Request_Filename = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.RequestUri.PathAndQuery
-        End If
-
-        Dim qparams As Specialized.NameValueCollection = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.QueryParameters
-
-        Dim props As OperationContext = OperationContext.Current
-        Dim prop As ServiceModel.Channels.RemoteEndpointMessageProperty = props.IncomingMessageProperties(ServiceModel.Channels.RemoteEndpointMessageProperty.Name)
-        hdi.Request_RemoteIP = prop.Address
-        hdi.Request_Method = WebOperationContext.Current.IncomingRequest.Method
-
-        If Not String.IsNullOrEmpty(OperationContext.Current.RequestContext.RequestMessage.ToString) Then
-            hdi.Request_Body = OperationContext.Current.RequestContext.RequestMessage.GetBody(Of Byte())
-        End If
-        If WebOperationContext.Current.IncomingRequest.Headers IsNot Nothing Then
-            hdi.Request_Headers = New Hashtable
-            For Each shdrs As String In WebOperationContext.Current.IncomingRequest.Headers.Keys
-                Try
-                    hdi.Request_Headers(shdrs) = WebOperationContext.Current.IncomingRequest.Headers(shdrs)
-                Catch ex As Exception
-                    'we're done catching all header info here...not needed right now
-                End Try
-            Next
-        End If
-        hdi.Request_ID = Now.ToString("yyyyMMddHHmmssfff_") & New Random().Next
-        Try
-            If XPressEntryHTTPAPI.ProcessWebRequestFunction(hdi) Then
-                WebOperationContext.Current.OutgoingResponse.StatusCode = hdi.Response_Number
-                WebOperationContext.Current.OutgoingResponse.ContentType = hdi.Response_ContentType
-                If String.IsNullOrWhiteSpace(hdi.Response_Filename) Then
-                    hdi.Response_Filename = hdi.Request_ID
-                End If
-                If hdi.Response_Filename.IndexOf(".") < 0 Then
-                    hdi.Response_Filename &= "." & HttpData.GetContentDispositionExtension(hdi.Response_ContentType)
-                End If
-                If hdi.Response_ContentType.Contains("text") Or hdi.Response_ContentType.Contains("image") Then
-                    WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "inline; filename=" & hdi.Response_Filename)
-                Else
-                    WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "attachment; filename=" & hdi.Response_Filename)
-                End If
-
-                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-Frame-Options", "SAMEORIGIN")
-                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-XSS-Protection", "1; mode=block")
-                WebOperationContext.Current.OutgoingResponse.Headers.Add("X-Content-Type-Options", "nosniff")
-                WebOperationContext.Current.OutgoingResponse.Headers.Add("Strict-Transport-Security", "max-age=31536000; includeSubDomains")
-                WebOperationContext.Current.OutgoingResponse.ContentLength = hdi.Response_Body.Length
-                Return New IO.MemoryStream(hdi.Response_Body)
-            Else
-                Return Nothing
-            End If
-        Catch ex As Exception
-            Debugger.Break()
-        End Try
-        Return Nothing
-    End Function
 
     Private Sub RunLogLimiting()
         Static bBusy As Boolean = False

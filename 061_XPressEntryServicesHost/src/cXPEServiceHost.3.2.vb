@@ -4,8 +4,6 @@ Imports Ralvaria.Utilities
 Imports Ralvaria.Utilities.Logging
 Imports Ralvaria.DatabaseSync
 
-<System.ComponentModel.DesignerCategory("code")>
-<System.ServiceModel.ServiceBehavior(InstanceContextMode:=ServiceModel.InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ServiceModel.ConcurrencyMode.Multiple)> _
 Partial Public Class cXPEServiceHost
     Implements XPressEntry.IXPressEntryAPI, XPressEntry.IXPressEntryAPICallbacks, XPressEntry.IXPressEntryCommonAPI
 
@@ -33,14 +31,6 @@ Partial Public Class cXPEServiceHost
 #End Region
 
 #Region " API V2 Server "
-    Private Sub StartApiV2Server()
-
-    End Sub
-
-    Private Sub HandleApiV2ClientAuthentication(authenticationId As Guid, mnemonic As String)
-
-    End Sub
-
 #End Region
 
 #Region " WebSocket Connection Routines "
@@ -81,116 +71,18 @@ Partial Public Class cXPEServiceHost
         End If
     End Sub
 
-    Private Sub StopWebSocketServer()
-        If oXPEWebSocketServer IsNot Nothing Then
-            oXPEWebSocketServer.StopServer()
-            oXPEWebSocketServer.Dispose()
-            ' Clearing the field lets Start and Stop be called again in any order.
-            oXPEWebSocketServer = Nothing
-        End If
-    End Sub
-
 #End Region
 
 #Region " Log Files "
-    Private Sub SetLogLimitsTimer()
-        ' The old timer is stopped and disposed first so repeated calls never leave two purge
-        ' timers running.
-        If m_tmrLogLimits IsNot Nothing Then
-            m_tmrLogLimits.Change(Timeout.Infinite, Timeout.Infinite)
-            m_tmrLogLimits.Dispose()
-            m_tmrLogLimits = Nothing
-        End If
-        If m_tmrLogLimits Is Nothing Then
-            ' For example, 30 minutes gives 1,800,000 ms. Above 35791 minutes the Integer product
-            ' overflows and throws. Zero fires once at once and never repeats, because a period of
-            ' 0 turns off repeating.
-            Dim ms As Integer = g_Settings.LogPurgeMinutes * 60 * 1000
-            ' The first purge runs after one full interval, not at startup.
-            m_tmrLogLimits = New System.Threading.Timer(AddressOf RunLogLimiting, Nothing, ms, ms)
-        End If
-    End Sub
 #End Region
 
 #Region " UserAccessCount "
-    Private Sub SetUserAccessCountResetTimer()
-        If m_tmrUserAccessReset IsNot Nothing Then
-            m_tmrUserAccessReset.Change(Timeout.Infinite, Timeout.Infinite)
-            m_tmrUserAccessReset.Dispose()
-            m_tmrUserAccessReset = Nothing
-        End If
-        ' Disabling the setting leaves no timer at all, because the old one was already disposed
-        ' above.
-        If m_tmrUserAccessReset Is Nothing AndAlso g_Settings IsNot Nothing AndAlso g_Settings.EnableUserAccessCountResetTime Then
-            Dim resetHours As Integer = g_Settings.UserAccessCountResetTime
-            WriteLog("User Access Count Reset time set to " & resetHours & " hours at every day")
-            ' Set up the timer to run at [resetHours] time everyday
-            Dim resetTime As TimeSpan = New TimeSpan(resetHours, 0, 0)
-            Dim currentTime As DateTime = DateTime.Now
-            ' resetHours is added to midnight, so a value of 24 or more spills into a later day;
-            ' 25 means 01:00 tomorrow.
-            Dim nextResetTime As DateTime = currentTime.Date.Add(resetTime)
-
-            ' If the reset time has already passed for today, schedule it for the next day
-            If nextResetTime < currentTime Then
-                nextResetTime = nextResetTime.AddDays(1)
-            End If
-
-            ' Calculate the initial delay until the next reset time
-            Dim initialDelay As TimeSpan = nextResetTime - currentTime
-
-            ' Create a timer to trigger the RunUserAccessCountReset method every day at the specified reset time
-            ' Timer will kick start the process, every 24hours then, 24hra means 1440 minites
-            m_tmrUserAccessReset = New System.Threading.Timer(AddressOf RunUserAccessCountReset, Nothing, initialDelay, TimeSpan.FromDays(1))
-        End If
-    End Sub
 #End Region
 
 #Region " Activity Queue Processing "
-    Private Sub StartActivityQueueProcessor()
-        ' The old processor's handlers are removed before it stops, so nothing it raises while
-        ' shutting down reaches this host; every call builds a new processor.
-        If ActivityQueueProcessor IsNot Nothing Then
-            RemoveHandler ActivityQueueProcessor.LocalUserCreated, AddressOf ActivityQueueLocalUserCreated
-            RemoveHandler ActivityQueueProcessor.MusterActivityFinishedByHttp, AddressOf MusterFinishedByHTTPServer
-            RemoveHandler ActivityQueueProcessor.ServerActivity, AddressOf ActivityQueueServerActivityData
-            RemoveHandler ActivityQueueProcessor.ServerLogEntry, AddressOf ServerLogActivity
-
-            ActivityQueueProcessor.StopProcessing()
-            ActivityQueueProcessor = Nothing
-        End If
-        ActivityQueueProcessor = New cActivityQueueProcessing(AddressOf HandleHandheldActivityRecord)
-
-        AddHandler ActivityQueueProcessor.LocalUserCreated, AddressOf ActivityQueueLocalUserCreated
-        AddHandler ActivityQueueProcessor.MusterActivityFinishedByHttp, AddressOf MusterFinishedByHTTPServer
-        AddHandler ActivityQueueProcessor.ServerActivity, AddressOf ActivityQueueServerActivityData
-        AddHandler ActivityQueueProcessor.ServerLogEntry, AddressOf ServerLogActivity
-    End Sub
-
-    Private Sub ActivityQueueServerActivityData(lst As List(Of Ralvaria.Models.ActivityData))
-        'jump this to global handler also
-        ActivityCreatedCallback(lst)
-
-        DataManagerActualSendActivitiesIfAvailable()
-
-    End Sub
-
 #End Region
 
 #Region " Auto Exit Processing "
-    Private Sub StartAutoExitProcesser()
-        ' Same pattern as the activity queue: the old processor is unhooked and stopped before a
-        ' new one is made with the current check interval.
-        If AutoExitProcessor IsNot Nothing Then
-            RemoveHandler AutoExitProcessor.ServerActivity, AddressOf ActivityCreatedCallback
-            RemoveHandler AutoExitProcessor.UserLastZoneActivity, AddressOf SaveUserOccupancyHelper
-            AutoExitProcessor.StopAutoExitProcessor()
-            AutoExitProcessor = Nothing
-        End If
-        AutoExitProcessor = New cAutoExitProcessing(g_Settings.AutoExitCheckInSeconds, AddressOf WriteLog)
-        AddHandler AutoExitProcessor.ServerActivity, AddressOf ActivityCreatedCallback
-        AddHandler AutoExitProcessor.UserLastZoneActivity, AddressOf SaveUserOccupancyHelper
-    End Sub
 #End Region
 
 #Region "IXPressEntryAPIAVSV"
@@ -198,7 +90,7 @@ Partial Public Class cXPEServiceHost
     ''' <summary>
     ''' Returns False with sErr set when settings are missing or the reader or user lookup fails.
     ''' </summary>
-    Public Function ExitUser(iUserID As Integer, iReaderID As Integer, sReason As String, ByRef sErr As String) As Boolean
+    Public Function ExitUser(iUserID As Integer, iReaderID As Integer, sReason As String, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryCommonAPI.ExitUser
         If g_Settings IsNot Nothing Then
             Dim nZone1ID As Integer = -1
             Dim sZone1Name As String = ""
@@ -257,62 +149,7 @@ Partial Public Class cXPEServiceHost
         End If
     End Function
 
-    Public Shadows Function EnterExitUser(iUserID As Integer, sUserName As String, iBadgeID As Integer, sBadgeNo As String, bAccessGranted As Boolean, iReaderID As Integer, iDoorID As Integer, dtTimestamp As Date, bEntryDirection As Boolean,
-                                          ByRef actRet As Ralvaria.Models.BadgeActivityData, sMessage As String, iOccupants As Integer, sDestination As String, sCompany As String, ByRef sErr As String, sFullData As String) As Boolean Implements XPressEntry.IXPressEntryAPI.EnterExitUser
-
-        ' The result is False when the door lookup finds nothing, because the zones stay -1.
-        Dim b As Boolean = False
-        WriteLog("EnterExitUser Called : " & sUserName & ":" & sBadgeNo & ":Access Granted :" & bAccessGranted & ":" & dtTimestamp & ":" & sMessage, Logging.LOG_TYPE.VERBOSE, Logging.LOG_SOURCE.API)
-
-        Dim iZoneStartID As Integer = -1
-        Dim iZoneEndID As Integer = -1
-
-
-        Dim sDenyMessage As String = ""
-        If Not bAccessGranted Then
-            sDenyMessage = "DENY:" & sMessage
-        End If
-
-        Dim iEntryActivityID As Integer = -1
-
-
-        Dim sQuery As String = "SELECT * from doors where id=" & iDoorID
-        Dim lrDoor As System.Data.DataRowCollection
-        Dim se As String = ""
-        lrDoor = modDatabase.GetDataRowsBySQL(sQuery, Nothing, Nothing, se)
-
-        If lrDoor IsNot Nothing AndAlso lrDoor.Count > 0 Then
-            ' Entry moves from zone_1 to zone_2 and exit moves back. If the door is not found both
-            ' zones stay -1, and SaveEntryActivity then rejects the call as having an invalid end
-            ' zone.
-            If Not bEntryDirection Then
-                iZoneStartID = NullToInteger(lrDoor(0)("zone_2_id"), -1)
-                iZoneEndID = NullToInteger(lrDoor(0)("zone_1_id"), -1)
-            Else
-                iZoneStartID = NullToInteger(lrDoor(0)("zone_1_id"), -1)
-                iZoneEndID = NullToInteger(lrDoor(0)("zone_2_id"), -1)
-            End If
-        End If
-
-        Using dba As DbConnection = modDatabase.NewDBConnection(modDatabase.g_sConn)
-            dba.Open()
-            'Need to insert ENTRY into the database
-            b = SaveEntryActivity(iUserID, sUserName, iBadgeID, sBadgeNo, True, iReaderID, iDoorID, dtTimestamp, iZoneStartID, iZoneEndID, actRet, sMessage, 1, "", sCompany, dba, Nothing, sErr, sFullData, se, "", iEntryActivityID)
-            If b Then
-                ' Zone listeners are told only about granted scans; a denied scan is stored but
-                ' does not move the user.
-                If bAccessGranted Then
-                    Dim LastZoneData = New Ralvaria.Models.UserLastZoneData(actRet)
-                    Dim listLastZoneData As New List(Of Ralvaria.Models.UserLastZoneData)
-                    listLastZoneData.Add(LastZoneData)
-                    UserLastZoneHasChanged(listLastZoneData)
-                End If
-            End If
-        End Using
-        Return b
-    End Function
-
-    Public Function SaveEntryActivity(iUserID As Integer, sUserName As String, iBadgeID As Integer, sBadgeNo As String, bAccessGranted As Boolean, iReaderID As Integer, iDoorID As Integer, dtTimestamp As Date, iZoneStartID As Integer, iZoneEndID As Integer, ByRef actRet As Ralvaria.Models.BadgeActivityData, sMessage As String, iOccupants As Integer, sDestination As String, sCompany As String, conn As DbConnection, trans As DbTransaction, ByRef sErr As String, sFullData As String, Optional ByRef readerGPS As String = "", Optional ByRef readerGPSNotes As String = "", Optional ByRef iInsertedBadgeActivityID As Integer = -1) As Boolean
+    Public Function SaveEntryActivity(iUserID As Integer, sUserName As String, iBadgeID As Integer, sBadgeNo As String, bAccessGranted As Boolean, iReaderID As Integer, iDoorID As Integer, dtTimestamp As Date, iZoneStartID As Integer, iZoneEndID As Integer, ByRef actRet As Ralvaria.Models.BadgeActivityData, sMessage As String, iVehicleID As Integer, iOccupants As Integer, sDestination As String, sCompany As String, conn As DbConnection, trans As DbTransaction, ByRef sErr As String, sFullData As String, Optional ByRef readerGPS As String = "", Optional ByRef readerGPSNotes As String = "", Optional ByRef iInsertedBadgeActivityID As Integer = -1) As Boolean
         Dim b As Boolean
         Dim sQuery As String = ""
         ' "F" digits drop trailing zeros, and the dot too when the fraction is zero, so a
@@ -368,7 +205,7 @@ Partial Public Class cXPEServiceHost
                     b = True
                 Else
                     If sMessage Is Nothing Then sMessage = ""
-                    Dim dtNow As DateTime = Ralvaria.Utilities.cDb.UtcNowForDBInsert
+                    Dim dtNow As DateTime = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
 
                     Dim lstParamsForInsert As New List(Of DbParameter)
                     lstParamsForInsert.Add(NewDbParameter("@user_id", DbType.Int32, iUserID))
@@ -398,9 +235,10 @@ Partial Public Class cXPEServiceHost
                     lstParamsForInsert.Add(NewDbParameter("@updated_at", DbType.DateTime, dtNow))
                     lstParamsForInsert.Add(NewDbParameter("@reader_gps", DbType.String, readerGPS))
                     lstParamsForInsert.Add(NewDbParameter("@reader_gps_notes", DbType.String, readerGPSNotes))
+                    lstParamsForInsert.Add(NewDbParameter("@vehicle_id", DbType.Int32, iVehicleID))
 
 
-                    sQuery = "INSERT INTO badge_activities (user_id, user_name, badge_id, badge_no, entry_granted, reader_id, door_id, zone_start_id, zone_end_id, TimeStamp, full_text, notes, company, created_at, updated_at, reader_gps, reader_gps_notes) VALUES (@user_id,@user_name,@badge_id,@badge_no,@entry_granted,@reader_id,@door_id,@zone_start_id,@zone_end_id,@timestamp,@full_text,@notes,@company,@created_at,@updated_at,@reader_gps,@reader_gps_notes)"
+                    sQuery = "INSERT INTO badge_activities (user_id, user_name, badge_id, badge_no, entry_granted, reader_id, door_id, zone_start_id, zone_end_id, TimeStamp, full_text, notes, company, created_at, updated_at, reader_gps, reader_gps_notes, vehicle_id) VALUES (@user_id,@user_name,@badge_id,@badge_no,@entry_granted,@reader_id,@door_id,@zone_start_id,@zone_end_id,@timestamp,@full_text,@notes,@company,@created_at,@updated_at,@reader_gps,@reader_gps_notes,@vehicle_id)"
 
                     Dim bDisposeConn As Boolean = False
                     If conn Is Nothing Then

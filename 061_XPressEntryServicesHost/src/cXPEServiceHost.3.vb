@@ -130,7 +130,7 @@ Partial Public Class cXPEServiceHost
                     lstForUpdate_fields.Add("deleted_at")
                     lstForUpdate_values.Add(Nothing)
                     lstForUpdate_fields.Add("updated_at")
-                    lstForUpdate_values.Add(cDb.UtcNowForDBInsert)
+                    lstForUpdate_values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
                     lstForUpdate_fields.Add("user_id") : lstForUpdate_values.Add(badgeData.user_id)
                     lstForUpdate_fields.Add("badge_no") : lstForUpdate_values.Add(badgeData.badge_no)
@@ -234,76 +234,7 @@ Partial Public Class cXPEServiceHost
     End Function
 
 
-    Public Function UpdateAlarms(ByVal bAcknowledge As Boolean, ByVal lstAlarmIDs As List(Of Integer)) As Boolean Implements IXPressEntryCommonAPI.UpdateAlarms
-        WriteLog("UpdateAlarms Called")
-
-        If (g_bLicenseValid = True) Then
-            Dim sErrss As String = ""
-            If CanLoginEditData(sErrss) = False Then
-                WriteLog("User does not have permission: " & sErrss, LOG_TYPE.ERROR)
-                Return False
-            End If
-        End If
-
-        Dim ackedFlag As Integer = 1
-        If (bAcknowledge = False) Then ackedFlag = 0
-
-
-        Dim lstForUpdate_fields As New List(Of String)
-        Dim lstForUpdate_values As New List(Of Object)
-
-        'Put all fields in an array
-        lstForUpdate_fields.Add("acknowledged") : lstForUpdate_values.Add(ackedFlag)
-        lstForUpdate_fields.Add("updated_at") : lstForUpdate_values.Add(cDb.UtcNowForDBInsert)
-
-        Dim sWhere As String = " WHERE deleted_at IS NULL and acknowledged = 0 "
-
-        If lstAlarmIDs Is Nothing Then
-            lstAlarmIDs = New List(Of Integer)
-            Dim dr As DataRowCollection = GetDataRowsBySQL("SELECT id from alarm_activities " & sWhere)
-
-            If dr IsNot Nothing Then
-                For Each row As DataRow In dr
-                    lstAlarmIDs.Add(NullToInteger(row("id")))
-                Next
-            End If
-        Else
-            Dim alarmIds As String = String.Join(Of Integer)(",", lstAlarmIDs)
-            sWhere = " WHERE deleted_at IS NULL and id IN (" & alarmIds & ")"
-        End If
-
-        Dim bStatus = UpdateRecord(lstForUpdate_fields, lstForUpdate_values, "alarm_activities", g_sConn, sWhere)
-
-        If bStatus Then
-            Dim alarmActivities As New List(Of Ralvaria.Models.AlarmActivityData)
-
-            Dim alarmIds As String = String.Join(Of Integer)(",", lstAlarmIDs)
-
-            Dim drcAlarms As DataRowCollection = GetDataRowsBySQL("SELECT * FROM alarm_activities WHERE deleted_at IS NULL and id IN (" & alarmIds & ")")
-
-            For Each drAlarm As DataRow In drcAlarms
-                alarmActivities.Add(New Ralvaria.Models.AlarmActivityData(drAlarm))
-            Next
-
-            AlarmUpdatedCallback(alarmActivities)
-        End If
-
-        Return bStatus
-    End Function
-
-    Public Function GetLoggedInRole() As Ralvaria.Models.LoggedInUserRoleData Implements IXPressEntryCommonAPI.GetLoggedInRole
-        Dim sUserName As String = ""
-
-        Try
-            sUserName = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name()
-            Return m_ServiceAuth.GetLoginInfo(sUserName)
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Retrieving Role for Logged in user: '" & sUserName & "'", LOG_TYPE.ERROR)
-            Return Nothing
-        End Try
-    End Function
-
-    Public Function GetSettingsData() As XPressEntry.SettingsData
+    Public Function GetSettingsData() As XPressEntry.SettingsData Implements IXPressEntryCommonAPI.GetSettingsData
         WriteLog("GetSettingsData Called")
 
         If (g_Settings Is Nothing) Then
@@ -312,99 +243,6 @@ Partial Public Class cXPEServiceHost
             Return New XPressEntry.SettingsData(g_Settings.AllVariables())
         End If
     End Function
-
-    '   Custom function for the UHF RFID App
-    Public Function FindOrCreateClientReader(sComputerName As String, sGuid As String, ByRef sReaderName As String) As Integer Implements IXPressEntryCommonAPI.FindOrCreateClientReader
-        WriteLog("FindOrCreateClientReader Called")
-
-        Return modDatabaseXPE.FindOrCreateClientReader(sComputerName, sGuid, Nothing, Nothing, sReaderName)
-    End Function
-
-    '   At the moment we simply push the command to the handheld
-    Public Function SendHandheldControlMessage(lstReaderIDs As List(Of Integer), iControlMessage As Integer, iUserID As Integer, sMsg As String) As Boolean Implements IXPressEntryCommonAPI.SendHandheldControlMessage
-        WriteLog("SendHandheldControlMessage Called")
-        Return SendHandheldControlMessages(lstReaderIDs, iControlMessage, iUserID, sMsg)
-    End Function
-
-    Public Function GetBadgePrintingDatatable(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As DataTable Implements IXPressEntryCommonAPI.GetBadgePrintingDatatable
-        Dim dtGetPrintDataTable As DataTable = Nothing
-
-        Dim dtQuery As DataTable = modDatabase.GetDataTableBySQL("SELECT TOP 1 query_string FROM users u 
-LEFT JOIN user_profiles up ON up.id = u.user_profile_id 
-LEFT JOIN badge_layouts bl ON up.badge_layout_id = bl.id 
-WHERE up.id IS NOT NULL AND up.deleted_at IS NULL AND 
-bl.id Is Not NULL And bl.deleted_at Is NULL AND 
-u.id=" & iUserID,,, sErr)
-
-        If dtQuery Is Nothing Then
-            sErr = "Failed to get print query string: " & sErr
-            Return dtQuery
-        End If
-
-        If dtQuery.Rows.Count > 0 Then
-            Dim sSQL As String = dtQuery.Rows(0)("query_string")
-            Dim lstDBParams As New List(Of Common.DbParameter)()
-            lstDBParams.Add(NewDbParameter("badge_id", DbType.Int32, iBadgeID))
-
-            If (Not String.IsNullOrEmpty(sSQL)) Then
-                dtGetPrintDataTable = GetDataTableBySQL(sSQL, lstDBParams)
-            Else
-                dtGetPrintDataTable = GetDataTableBySQL(modXpressEntry.SQL_DefaultBadgePrintingQuery(), lstDBParams)
-            End If
-
-            If dtGetPrintDataTable IsNot Nothing AndAlso dtGetPrintDataTable.Rows.Count > 0 Then
-                dtGetPrintDataTable.TableName = "users"
-            End If
-        Else
-            sErr = "No Badge Layout associated with User id " & iUserID
-        End If
-
-        Return dtGetPrintDataTable
-    End Function
-
-    Public Sub SilentPing() Implements IXPressEntryCommonAPI.SilentPing
-
-    End Sub
-
-    Public Function StartServerAndClasses(ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.StartServerAndClasses
-
-        WriteLog("StartServerAndClasses", LOG_TYPE.INFORMATION)
-
-        Dim bRes As Boolean = False
-
-        If g_Settings Is Nothing Then
-            sErr = "Settings Object isn't set. Database needs setup"
-            Return False
-        End If
-
-        Dim oDB As New Ralvaria.Utilities.cDb(modDatabase.g_sConn, Ralvaria.Utilities.cDb.GetDbConnNameType(modDatabase.g_iConnType))
-
-        bRes = oDB.TestConnection(sErr)
-
-        If (bRes) Then
-            CreateServiceAuth()
-        End If
-
-        '   Start Server
-        If bRes Then
-            bRes = StartXPressEntryServerAndClasses(True, sErr, AddressOf Me.WriteLog, oDB)
-        End If
-
-        If bRes = False Then
-            WriteLog("WaitForSettingsThread/StartServerAndOthers: " & sErr, LOG_TYPE.ERROR)
-        End If
-
-        Return bRes
-    End Function
-
-    Private Sub XPE_StartupImportLoggedEvent(sEvent As String, lvl As LOG_TYPE)
-        Dim lvl2 As LOG_TYPE = LOG_TYPE.INFORMATION
-        If (lvl = LOG_TYPE.ERROR) Then
-            lvl2 = LOG_TYPE.ERROR
-        End If
-
-        If (Not startup_import_wld_handler Is Nothing) Then startup_import_wld_handler("Import: " & sEvent, lvl2, LOG_SOURCE.SERVICE)
-    End Sub
 
     ' HTTP And SSL Calls redirect here.  
     ' SSL incoming SSL Traffic is decoded and translated back into an HTTP Request
@@ -523,21 +361,4 @@ u.id=" & iUserID,,, sErr)
         Dim bufferPropertyInfo = messageDataValue.[GetType]().GetProperty("Buffer")
         Return DirectCast(bufferPropertyInfo.GetValue(messageDataValue), Byte())
     End Function
-    Private Sub RunLogLimiting()
-        ' Only allow a single thread to execute log purges
-        Static bPurging As Boolean = False
-
-        If bPurging = True Then Return
-
-        bPurging = True
-        Try
-            RunActivityAndLogPurge(g_Settings.MaxLogAge, g_Settings.MaxLogSize)
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error When Running Log Limiting: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
-        Finally
-            bPurging = False
-        End Try
-
-    End Sub
-
 End Class

@@ -19,7 +19,6 @@ Imports Ralvaria.Email
 Imports Ralvaria.Utilities.FTPClient
 
 
-<ServiceBehavior(ConcurrencyMode:=ConcurrencyMode.[Multiple], IncludeExceptionDetailInFaults:=True, InstanceContextMode:=InstanceContextMode.PerSession, UseSynchronizationContext:=False), System.ComponentModel.DesignerCategory("code")> _
 Partial Public Class cXPEServiceHost
 Implements IXPressEntryAPI, IXPressEntryAPICallbacks, IXPressEntryCommonAPI
 
@@ -170,7 +169,7 @@ END
             ' This must run on the same connection and transaction straight after the INSERT, so
             ' the identity refers to this row. Attachments and data managers are keyed on that id.
             Dim iCreatedAttachmentID As Integer = ExecuteScalarQuery(SQL_LAST_INSERTED_IDENTITY(conn), g_sConn, conn, trans, "")
-            AddActivityAttachments(iCreatedAttachmentID, ACTIVITY_TYPE.VERIFY, sFullData, conn, trans)
+            AddActivityAttachments(iCreatedAttachmentID, ActivityType.VERIFY_ACTIVITY, sFullData, conn, trans)
 
             ' NewActivity goes to the data-manager call and then feeds the occupancy record. With
             ' no data manager the call is skipped and it stays Nothing.
@@ -473,37 +472,9 @@ END
         End If
     End Sub
 
-    Private Sub UserZoneChanged(lstULZ As List(Of UserLastZoneData)) Implements IXPressEntryAPICallbacks.UserZoneChanged
-        ' Each value is itself a key/value pair, and the callback is on its Value. One failing
-        ' client does not stop the others.
-        For Each clnt As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                clnt.Value.UserZoneChanged(lstULZ)
-            Catch ex As Exception
-                ' ignore errors. When clients disconnect, usually an object disposed error is thrown.
-            End Try
-        Next
-        ' The local event is raised after every client has been tried.
-        RaiseEvent OnUserZoneChanged(lstULZ)
-    End Sub
-
 #End Region
 
 #Region " XPressEntryServicesHost service setup "
-
-    Private Function LicenseCheckService() As Boolean
-        ' The data folder is either the application folder or CommonApplicationData, and the
-        ' license file is read from it.
-        If bUseAppPathForData Then
-            g_sPathData = My.Application.Info.DirectoryPath & "\"
-        Else
-            g_sPathData = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Ralvaria\XPressEntry\".Replace("\\", "\")
-        End If
-        ' This Replace acts on the whole path, collapsing a doubled separator where g_sPathData
-        ' meets the file name.
-        g_sLicenseFile = $"{g_sPathData}XPressEntry.lic".Replace("\\", "\")
-        Return LicenseCheck(g_sLicenseFile)
-    End Function
 
 #End Region
 
@@ -514,118 +485,16 @@ END
 
 #Region " cHTTPServer functions  "
 
-    Sub AddcHTTPServerServerHandlers()
-        ' Each event is removed before it is added, so calling this again leaves exactly one
-        ' subscription.
-        RemoveHandler cHTTPServer.HttpInfo, AddressOf cHTTPServer_HttpInfo
-        AddHandler cHTTPServer.HttpInfo, AddressOf cHTTPServer_HttpInfo
-
-        RemoveHandler cHTTPServer.ServerActivityData, AddressOf ActivityCreatedCallback
-        RemoveHandler cHTTPServer.ServerError, AddressOf cHTTPServer_ServerError
-        RemoveHandler cHTTPServer.UserCreated, AddressOf cHTTPServer_UserCreated
-        RemoveHandler cHTTPServer.ServerLogActivity, AddressOf ServerLogActivity
-
-        AddHandler cHTTPServer.ServerActivityData, AddressOf ActivityCreatedCallback
-        AddHandler cHTTPServer.ServerError, AddressOf cHTTPServer_ServerError
-        AddHandler cHTTPServer.UserCreated, AddressOf cHTTPServer_UserCreated
-        AddHandler cHTTPServer.ServerLogActivity, AddressOf ServerLogActivity
-
-        RemoveHandler cHTTPServer.ReaderStreamConnected, AddressOf ReaderStreamConnected
-        AddHandler cHTTPServer.ReaderStreamConnected, AddressOf ReaderStreamConnected
-
-        RemoveHandler cHTTPServer.ReaderStreamDisconnected, AddressOf ReaderStreamDisconnected
-        AddHandler cHTTPServer.ReaderStreamDisconnected, AddressOf ReaderStreamDisconnected
-
-        RemoveHandler cHTTPServer.ReaderSetupOccurred, AddressOf ReaderSetupOccurred
-        AddHandler cHTTPServer.ReaderSetupOccurred, AddressOf ReaderSetupOccurred
-
-        RemoveHandler cHTTPServer.HandheldSetupNumberDevicesChanged, AddressOf HandheldSetupNumberDevicesChanged
-        AddHandler cHTTPServer.HandheldSetupNumberDevicesChanged, AddressOf HandheldSetupNumberDevicesChanged
-        ' Cached versions are refreshed once the handlers are in place.
-        UpdateCachedVersionsResponse()
-    End Sub
-
-    ''' <summary>
-    ''' This is the same wiring as the HTTP server minus the reader stream events, again removing
-    ''' before adding.
-    ''' </summary>
-    Sub AddHTTPAPIHandlers()
-        RemoveHandler XPressEntryHTTPAPI.HttpInfo, AddressOf cHTTPServer_HttpInfo
-        AddHandler XPressEntryHTTPAPI.HttpInfo, AddressOf cHTTPServer_HttpInfo
-
-        RemoveHandler XPressEntryHTTPAPI.ServerActivityData, AddressOf ActivityCreatedCallback
-        RemoveHandler XPressEntryHTTPAPI.ServerError, AddressOf cHTTPServer_ServerError
-        RemoveHandler XPressEntryHTTPAPI.UserCreated, AddressOf cHTTPServer_UserCreated
-        RemoveHandler XPressEntryHTTPAPI.ServerLogActivity, AddressOf ServerLogActivity
-
-        AddHandler XPressEntryHTTPAPI.ServerActivityData, AddressOf ActivityCreatedCallback
-        AddHandler XPressEntryHTTPAPI.ServerError, AddressOf cHTTPServer_ServerError
-        AddHandler XPressEntryHTTPAPI.UserCreated, AddressOf cHTTPServer_UserCreated
-        AddHandler XPressEntryHTTPAPI.ServerLogActivity, AddressOf ServerLogActivity
-
-        RemoveHandler XPressEntryHTTPAPI.ReaderSetupOccurred, AddressOf ReaderSetupOccurred
-        AddHandler XPressEntryHTTPAPI.ReaderSetupOccurred, AddressOf ReaderSetupOccurred
-
-        RemoveHandler XPressEntryHTTPAPI.HandheldSetupNumberDevicesChanged, AddressOf HandheldSetupNumberDevicesChanged
-        AddHandler XPressEntryHTTPAPI.HandheldSetupNumberDevicesChanged, AddressOf HandheldSetupNumberDevicesChanged
-        UpdateCachedVersionsResponse()
-    End Sub
-
 
 #Region " cHTTPServer Methods "
 
 
 #End Region
 
-    Public Sub cHTTPServer_HttpInfo(sActivity As String, lvl As LOG_TYPE)
-        WriteLog(sActivity, lvl, LOG_SOURCE.HANDHELD)
-    End Sub
-
-    Public Sub cHTTPServer_ServerError(sError As String)
-        WriteLog($"Server Error: {sError}", LOG_TYPE.ERROR, LOG_SOURCE.HANDHELD)
-    End Sub
-
-    Public Sub cHTTPServer_UserCreated(iUserID As Int32)
-
-        ' If a user was added/changed through the HTTPS server then tell the data manager
-        ' to let it send it to the managed database. This feature writes users to OnGuard
-        ' or to a SFTP file.
-        g_ExternalDataManager?.LocalUserCreated(iUserID)
-    End Sub
-
 #End Region
 
 #Region " g_cXPERFID event handlers "
 
-
-    ''' <summary>
-    ''' Fires off after passing in a list of RFID class readers that are new.
-    ''' </summary>
-    ''' <param name="lReaders">The new RFID reader objects to attach the event handlers to.</param>
-    Public Sub AddRFIDReaderEventHandlers(lReaders As List(Of cBaseRFIDClass))
-
-        ' Should only happen in the service, not taskbar.
-        If Not g_cXPERFID Is Nothing Then
-            ' Readers passed as Nothing are skipped. Remove-then-add lets this run again for
-            ' readers already wired.
-            If Not lReaders Is Nothing Then
-                For Each obj As cBaseRFIDClass In lReaders
-                    RemoveHandler obj.ConnectionEstablished, AddressOf UpdateUIFromRFIDReaderChanges
-                    AddHandler obj.ConnectionEstablished, AddressOf UpdateUIFromRFIDReaderChanges
-
-                    RemoveHandler obj.RelayActuated, AddressOf UpdateUIActuateRelay
-                    AddHandler obj.RelayActuated, AddressOf UpdateUIActuateRelay
-
-                    RemoveHandler obj.RFIDMessage, AddressOf RFIDMessage
-                    AddHandler obj.RFIDMessage, AddressOf RFIDMessage
-
-                    RemoveHandler obj.RFIDAlert, AddressOf AddNewAlert
-                    AddHandler obj.RFIDAlert, AddressOf AddNewAlert
-                Next
-            End If
-        End If
-
-    End Sub
 
 
 #End Region

@@ -97,63 +97,6 @@ Partial Public Class cXPEServiceHost
         End If
     End Sub
 
-    Private Sub RunUserAccessCountReset()
-        Dim sSQL As String = "UPDATE user_access_count SET count = 0, last_timestamp = NULL, updated_at = NOW()"
-        ' ExecuteNonQuery returns rows affected, so an empty user_access_count table is also
-        ' logged as an error.
-        If ExecuteNonQuery(sSQL) > 0 Then
-            WriteLog("User Access Count Reset Done......... " & Date.Now)
-        Else
-            WriteLog("Error on User Access Count Reset......... " & Date.Now, Logging.LOG_TYPE.ERROR)
-        End If
-    End Sub
-
-    Private Sub StartHTTPSServer()
-        Try
-            ' With the legacy server and no SSL, this server is not used, so any running
-            ' instance is stopped.
-            If g_Settings.UseLegacyHTTPServer = False OrElse g_Settings.SSLEnabled Then
-                If oXPESSLServer Is Nothing Then oXPESSLServer = New cXPEWebService(AddressOf HTTPServerSSLPostOrGet, My.Resources.FAVICON, AddressOf WriteLog)
-                Dim cert As X509Certificate2 = Nothing
-                If g_Settings.SSLEnabled AndAlso String.IsNullOrEmpty(g_Settings.SSLCertThumbprint) = False Then
-                    cert = GetCertificate(g_Settings.SSLCertThumbprint)
-                    If cert Is Nothing Then
-                        ' The instance is cleared so the next start creates a new one, and no
-                        ' listener is started without the certificate.
-                        oXPESSLServer = Nothing
-                        WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", Logging.LOG_TYPE.ERROR)
-                        Exit Sub
-                    Else
-                        WriteLog("Certificate for HTTPS set to " & PrintCertInfo(cert))
-                    End If
-                End If
-                Dim iHTTPPort As Integer = CInt(g_Settings.ServerPort)
-                ' -1 is passed in place of the plain HTTP port when the legacy server handles
-                ' HTTP or HTTP is not allowed alongside SSL.
-                If g_Settings.UseLegacyHTTPServer Then iHTTPPort = -1
-                If Not g_Settings.AllowHTTPWhileSSL AndAlso g_Settings.SSLEnabled Then iHTTPPort = -1
-                ' Set before StartHost so that requests arriving after start can find the
-                ' queue processor and auth.
-                XPressEntryHTTPAPI.SetActivityQueueProcessor(ActivityQueueProcessor, m_ServiceAuth)
-                oXPESSLServer.StartHost(Of cXPEWebService)("", iHTTPPort, g_Settings.ServerSSLPort, Nothing, cert)
-                AddHTTPAPIHandlers()
-            Else
-                StopHTTPSServer()
-            End If
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error with  SSL Server: " & GetExceptionText(ex), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
-            ' The instance is dropped so that a later start does not reuse a half-started
-            ' host.
-            oXPESSLServer = Nothing
-        End Try
-    End Sub
-
-    Private Sub StopHTTPSServer()
-        ' Both statements after Then belong to the If, so the field is cleared only when a
-        ' host was stopped.
-        If oXPESSLServer IsNot Nothing Then oXPESSLServer.StopHost() : oXPESSLServer = Nothing
-    End Sub
-
     Private Sub ActivityQueueLocalUsersCreated(ByVal LocalUsersCreated As List(Of BaseData))
         Try
             DataObjectsChangedCallBack(LocalUsersCreated)

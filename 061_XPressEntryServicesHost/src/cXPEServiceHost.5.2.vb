@@ -10,53 +10,10 @@ Imports Ralvaria.Utilities
 Imports Ralvaria.Utilities.Logging
 Imports XPressEntry
 
-<System.ComponentModel.DesignerCategory("code")>
-<ServiceBehavior(IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, InstanceContextMode:=InstanceContextMode.PerSession, ConcurrencyMode:=ConcurrencyMode.Multiple)>
 Public Partial Class cXPEServiceHost
     Implements IXPressEntryAPI
     Implements IXPressEntryAPICallbacks
     Implements IXPressEntryCommonAPI
-
-    ''' <summary>
-    ''' RemoveHandler before each AddHandler keeps this safe to call more than once. Removing a
-    ''' handler that is not attached does nothing, and without it every extra call would attach
-    ''' another copy, so each alert would reach clients and ProcessAlert several times. Nothing
-    ''' is attached while g_alertQueueHandler is Nothing.
-    ''' </summary>
-    Public Sub AddAlertEventHandlers()
-        If g_alertQueueHandler IsNot Nothing Then
-            RemoveHandler g_alertQueueHandler.AlertIsAvailable, AddressOf AlertEvents
-            AddHandler g_alertQueueHandler.AlertIsAvailable, AddressOf AlertEvents
-            RemoveHandler g_alertQueueHandler.AlertIsAvailable, AddressOf modXpressEntry.ProcessAlert
-            AddHandler g_alertQueueHandler.AlertIsAvailable, AddressOf modXpressEntry.ProcessAlert
-        End If
-    End Sub
-
-    Public Sub RFIDMessage(lvl As LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer) Implements IXPressEntryAPI.RFIDMessage
-        If lvl = LOG_TYPE.ERROR Then
-            AddToAppSpecificDatabaseLog($"{sIPAndPort} : {modRFIDHelpers.GetReaderTypeName(iRFIDType)}{vbNewLine}{sMsg}", lvl, LOG_SOURCE.RFID)
-        Else
-            AddToAppSpecificDatabaseLog($"{sIPAndPort} : {modRFIDHelpers.GetReaderTypeName(iRFIDType)}{vbNewLine}{sMsg}", lvl, LOG_SOURCE.RFID)
-        End If
-    End Sub
-
-    Public Sub AddToActivityQueue(lsEvents As List(Of String), sClient As String) Implements IXPressEntryAPI.AddToActivityQueue
-        Dim sErrMsg As String = ""
-        Dim bSuccess As Boolean = False
-        If ActivityQueueProcessor IsNot Nothing Then
-            ' lsEvents must not be Nothing, because ToArray and Count are called on it. The
-            ' outcome is only logged and never returned to the caller.
-            bSuccess = ActivityQueueProcessor.AddHandheldActivityRecordsToQueue(lsEvents.ToArray, sClient, sErrMsg)
-        Else
-            bSuccess = False
-            sErrMsg = "Activity Queue Processor Doesn't Exist Somehow!"
-        End If
-        If bSuccess = True Then
-            WriteLog(lsEvents.Count & " Activities add to queue Success", LOG_TYPE.DEBUG, LOG_SOURCE.API)
-        Else
-            WriteLog(lsEvents.Count & " Activities add to queue ERROR: " & sErrMsg, LOG_TYPE.ERROR, LOG_SOURCE.API)
-        End If
-    End Sub
 
 #Region "IXPressEntryAPI.vb"
     'Implements IXPressEntryAPI
@@ -104,25 +61,6 @@ Public Partial Class cXPEServiceHost
         End Try
     End Sub
 
-    Private Sub BroadcastNumberConnectedChannels()
-        ' For example, "3 Clients". The count is taken after the add or remove that triggered
-        ' it.
-        Dim sMsg As String = connectedClients.Count & " Clients"
-        WriteLog(sMsg, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
-        Me.MessageToClients(sMsg)
-    End Sub
-
-    Public Sub CloseThisChannelCallbacks(sender As Object)
-        Dim icallback = DirectCast(sender, IXPressEntryAPICallbacks)
-        Dim pair As New KeyValuePair(Of String, IXPressEntryAPICallbacks)()
-        ' TryRemove returns False when the entry is already gone, for example on the Closed
-        ' event after UnsubscribeClient. The count is then broadcast only once per client.
-        ' pair is only an out slot.
-        If connectedClients.TryRemove(icallback.GetHashCode(), pair) Then
-            BroadcastNumberConnectedChannels()
-        End If
-    End Sub
-
     Public Sub ChannelFaulted(sender As Object, e As EventArgs)
         If Environment.UserInteractive Then
             Console.WriteLine(Now.ToLongTimeString & " ChannelFaulted ")
@@ -155,7 +93,7 @@ Public Partial Class cXPEServiceHost
         End Try
     End Sub
 
-    Public Sub XPESettingsUpdated(proSettings As cSettingsVariables) Implements IXPressEntryAPI.XPESettingsUpdated
+    Public Sub XPESettingsUpdated(proSettings As cSettingsVariables) Implements IXPressEntryAPI.XPESettingsUpdated, IXPressEntryCommonAPI.SettingsUpdated
         WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
         Dim sErr As String = ""
         Dim bok As Boolean = proSettings.DeserializeHash(sErr)
@@ -277,101 +215,11 @@ Public Partial Class cXPEServiceHost
         Me.SettingsSaved(g_Settings.AllVariables)
     End Sub
 
-    Public Sub ServerActivityData(lActivityData As List(Of ActivityData)) Implements IXPressEntryAPI.ServerActivityData
-        WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
-        Me.ActivityCreatedCallback(lActivityData)
-    End Sub
-
-    Public Sub XPEUDFsUpdated(lUDFs As List(Of UDFData)) Implements IXPressEntryAPI.XPEUDFsUpdated
-        WriteLog("XPESettingsUpdated Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
-        UDFsUpdated(lUDFs)
-    End Sub
-
-    Public Sub UsersHistoryClicked(sfilter As String) Implements IXPressEntryAPI.UsersHistoryClicked
-        WriteLog("UsersHistoryClicked Called", LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
-        ' A failing client is ignored, so the rest of the clients and the local
-        ' OnUserHistoryClicked event are still reached.
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.OnUserHistoryClicked(sfilter)
-            Catch ex As Exception
-                'Handled in Error Manager
-            End Try
-        Next
-        RaiseEvent OnUserHistoryClicked(sfilter)
-    End Sub
-
-    Public Sub ShowErrorMessage(smsg As String) Implements IXPressEntryAPI.ShowErrorMessage
-        Dim icallback As IXPressEntryAPICallbacks = Nothing
-        Try
-            ' Outside a service call there is no context, so icallback stays Nothing. The call
-            ' below then throws, and that is only logged.
-            If OperationContext.Current IsNot Nothing Then
-                icallback = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)
-            End If
-            icallback.OnShowErrorMessage(smsg)
-        Catch ex As Exception
-            WriteLog("Error during Show Error Message Pop Up! " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
-        End Try
-    End Sub
-
-
-    Public Sub UpdateCachedVersionsResponse() Implements IXPressEntryAPI.UpdateCachedVersionsResponse
-        CachedVersionsHandler.UpdateCachedVersionsResponse()
-    End Sub
-
-    Public Sub RunStartupImportIfRequired() Implements IXPressEntryAPI.RunStartupImportIfRequired
-        RunStartupImportsOnFrontEndLoad()
-    End Sub
-
-    Public Function GetConnectedReaderStreams() As List(Of ReaderData) Implements IXPressEntryAPI.GetConnectedReaderStreams
-        ' Returns Nothing when neither server exists or neither returns a list. Callers must
-        ' handle Nothing as well as an empty list.
-        Dim lReaders As List(Of ReaderData) = Nothing
-        If cHTTPServer IsNot Nothing Then
-            lReaders = cHTTPServer.GetConnectedReaderStreams()
-        End If
-        If oXPEWebSocketServer IsNot Nothing Then
-            Dim lWebSocketReaders As List(Of ReaderData) = oXPEWebSocketServer.GetConnectedReaderStreams()
-            If lWebSocketReaders IsNot Nothing Then
-                ' WebSocket readers are appended after any HTTP server readers.
-                If lReaders Is Nothing Then lReaders = New List(Of ReaderData)
-                lReaders.AddRange(lWebSocketReaders)
-            End If
-        End If
-
-        Return lReaders
-    End Function
 
 #End Region
 
 #Region "IXPressEntryAPICallbacks.vb"
-    'Implements IXPressEntryAPICallbacks
-    'This is where we define the stuff we can send back to the host
-    Private Sub MessageToClients(ByVal smsg As String) Implements IXPressEntryAPICallbacks.MessageToClients
-        ' Reading ConcurrentDictionary.Values gives a snapshot, so a channel removed by
-        ' ChannelClosed or ChannelFaulted during this loop does not break it. Errors from a
-        ' dead channel are ignored because that channel's Closed or Faulted handler removes
-        ' its entry.
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.MessageToClients(smsg)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
-
-    Public Sub LoggedEventCallbackToClients(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPICallbacks.LoggedEventCallbackToClients
-
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.DataManagerLoggedEvent(DMGuid, sEvent, lvl)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
-
-    Public Sub DataManagerLoggedEvent(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPI.DataManagerLoggedEvent
+    Public Sub DataManagerLoggedEvent(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPICallbacks.DataManagerLoggedEvent, IXPressEntryCommonAPI.DataManagerLoggedEvent2
         If g_Settings.LogLevelDataManager >= lvl Then
             WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, LOG_SOURCE.DATA_MANAGER)
         End If
@@ -379,130 +227,13 @@ Public Partial Class cXPEServiceHost
             ' Only ERR events raise an alert, and only when alerting on DataManager errors is
             ' not set to None.
             If g_Settings.AlertTypeOnDataManagerError <> AlertOptions.None Then
-                AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", ALERT_SOURCE_TYPES.Internal)
+                AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", ALERT_SOURCE_TYPES.DATAMANAGER_ERROR)
             End If
         End If
         LoggedEventCallbackToClients(DMGuid, sEvent, lvl)
     End Sub
 
-    Public Sub LetsEncryptCallbackToClients(sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPICallbacks.LetsEncryptCallbackToClients
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.LetsEncryptLoggedEvent(sEvent, lvl)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
 
-    Public Sub LetsEncryptLoggedEvent(sEvent As String, lvl As LOG_TYPE) Implements IXPressEntryAPI.LetsEncryptLoggedEvent
-        ' Let's Encrypt events are filtered by the DataManager log level, not a setting of
-        ' their own.
-        If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog("Let's Encrypt: " & sEvent, lvl, LOG_SOURCE.SERVICE)
-        End If
-
-        LetsEncryptCallbackToClients(sEvent, lvl)
-    End Sub
-
-    Public Sub ZoneOccupanciesChanged() Implements IXPressEntryAPI.ZoneOccupanciesChanged
-        WriteLog("ZoneOccupanciesChangedHandler()", LOG_TYPE.DEBUG, LOG_SOURCE.DATA_MANAGER)
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.ZoneOccupanciesChanged()
-            Catch ex As Exception
-            End Try
-        Next
-
-        ' Cached versions are refreshed after clients are told, whether or not any client call
-        ' failed.
-        UpdateCachedVersionsResponse()
-    End Sub
-
-
-    Sub UpdateUIFromRFIDReaderChanges(iConnectionStatus As Integer, localId As Integer) Implements IXPressEntryAPI.UpdateUIFromRFIDReaderChanges
-        Dim sNewStatus As String = ""
-        ' A status outside these three leaves the text empty in the log. Clients still receive
-        ' the raw integer.
-        Select Case iConnectionStatus
-            Case RFIDReaderStatus.Disabled
-                sNewStatus = "Disabled"
-            Case RFIDReaderStatus.TryingToConnect
-                sNewStatus = "Trying to Connect"
-            Case RFIDReaderStatus.Connected
-                sNewStatus = "Connected"
-
-        End Select
-        WriteLog("UpdateUiFromDownloadLists(" & sNewStatus & "," & localId & ")", LOG_TYPE.DEBUG, LOG_SOURCE.RFID)
-
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.UpdateUIFromRFIDReaderChanges(iConnectionStatus, localId)
-            Catch ex As Exception
-            End Try
-        Next
-
-
-    End Sub
-
-    Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String) Implements IXPressEntryAPI.UpdateUIActuateRelay
-        WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), LOG_TYPE.DEBUG, LOG_SOURCE.RFID)
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.UpdateUIActuateRelay(iRFIDReaderID, bSuccess, bOn, iPort, sErr)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
-
-    Sub ServerLogActivity(lstLM As List(Of Logging.LogEntry)) Implements IXPressEntryAPI.ServerLogActivity
-        'just passthrough
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.ServerLogActivity(lstLM)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
-
-    Sub UpdateUiFromFreedomBoardUpdated(iRFID As Integer, iBadges As Integer, iBadgeLength As Integer, iCurrentINdex As Integer) Implements IXPressEntryAPI.UpdateUiFromFreedomBoardUpdated
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.UpdateUiFromFreedomBoardUpdated(iRFID, iBadges, iBadgeLength, iCurrentINdex)
-            Catch ex As Exception
-            End Try
-        Next
-    End Sub
-
-    ''' <summary>
-    ''' Attached to the alert queue by AddAlertEventHandlers. Clients are notified first, then
-    ''' OnAlertEvents is raised for in-process listeners.
-    ''' </summary>
-    Sub AlertEvents(lstAlerts As List(Of AlertData), iQueueCount As Integer)
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.AlertEvents(lstAlerts, iQueueCount)
-            Catch ex As Exception
-            End Try
-        Next
-        RaiseEvent OnAlertEvents(lstAlerts, iQueueCount)
-    End Sub
-
-    Public Sub ReaderStreamConnected(rData As ReaderData) Implements IXPressEntryAPI.ReaderStreamConnected
-        ' A Nothing reader is logged and dropped. No client is called and
-        ' OnReaderStreamConnected is not raised.
-        If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
-            Return
-        End If
-        WriteLog("ReaderStreamConnected: " & rData.name & "-" & rData.guid, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
-        For Each cbPair As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                cbPair.Value.ReaderStreamConnected(rData)
-            Catch ex As Exception
-            End Try
-        Next
-        RaiseEvent OnReaderStreamConnected(rData)
-    End Sub
 #End Region
 
 End Class

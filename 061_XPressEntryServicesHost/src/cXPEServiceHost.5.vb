@@ -382,7 +382,7 @@ Partial Public Class cXPEServiceHost
                         iBadgeID = iCheckInID
                     End If
                     If iVisitUserID > 0 Then
-                        Dim NU As UserData = GetDataObjectInternal(XPE_ENTITIES.ENT_USER, iVisitUserID, sLastErr, conn, trans)
+                        Dim NU As UserData = GetDataObjectInternal(ApplicationDataTypes.user, iVisitUserID, sLastErr, conn, trans)
                         If NU IsNot Nothing Then
                             lstCreatedUsers.Add(CType(NU, BaseData))
                         End If
@@ -644,7 +644,7 @@ Partial Public Class cXPEServiceHost
                 If iUserID <> -1 Then
                     sUserName = sUserLastName & ", " & sUserFirstName
                     If bRet Then
-                        Dim C1 As UserData = GetDataObjectInternal(XPE_ENTITIES.ENT_USER, iUserID, sLastErr, conn, trans)
+                        Dim C1 As UserData = GetDataObjectInternal(ApplicationDataTypes.user, iUserID, sLastErr, conn, trans)
                         If C1 IsNot Nothing Then
                             lstCreatedUsers.Add(CType(C1, BaseData))
                         End If

@@ -30,35 +30,12 @@ Imports XPressReportsBackend.cExcelWriter
 Imports System.ComponentModel
 
 
-<DesignerCategory("code"), ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)>
 Partial Public Class cXPEServiceHost
     Implements IXPressEntryAPI
     Implements IXPressEntryAPICallbacks
     Implements IXPressEntryCommonAPI
 
 #Region "XPressEntryAPICallbacks"
-
-    Public Sub ReaderStreamDisconnected(rData As ReaderData) Implements IXPressEntryAPICallbacks.ReaderStreamDisconnected, IXPressEntryAPI.ReaderStreamDisconnected
-        ' Nothing is logged and ignored, so neither clients nor handlers are notified.
-        If rData Is Nothing Then
-            WriteLog("Error Empty Reader Data in ReaderStreamConnected", LOG_TYPE.ERROR, LOG_SOURCE.SERVICE)
-            Exit Sub
-        End If
-
-        WriteLog("ReaderStreamDisconnected: " & rData.name & "-" & rData.guid, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
-
-        ' Every client is called inside its own Try so that one failed or disconnected client
-        ' cannot stop the others or the local event below. Client errors are dropped without
-        ' logging.
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.ReaderStreamDisconnected(rData)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnReaderStreamDisconnected(rData)
-    End Sub
 
     Public Sub ReaderDoorChanged(r As ReaderData) Implements IXPressEntryAPICallbacks.ReaderDoorChanged, IXPressEntryAPI.ReaderDoorChanged
         Dim sError As String = ""
@@ -104,89 +81,6 @@ Partial Public Class cXPEServiceHost
         End If
     End Sub
 
-    Public Sub ReaderSetupOccurred(rdr As ReaderData) Implements IXPressEntryAPI.ReaderSetupOccurred, IXPressEntryAPICallbacks.ReaderSetupOccurred
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.ReaderSetupOccurred(rdr)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnReaderSetupOccurred(rdr)
-
-        ' Cached versions are refreshed only after every client and handler has run.
-        UpdateCachedVersionsResponse()
-    End Sub
-
-    Public Sub HandheldSetupNumberDevicesChanged(iCount As Integer) Implements IXPressEntryAPI.HandheldSetupNumberDevicesChanged, IXPressEntryAPICallbacks.HandheldSetupNumberDevicesChanged
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.HandheldSetupNumberDevicesChanged(iCount)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnHandheldSetupNumberDevicesChanged(iCount)
-    End Sub
-
-    Public Sub SyncStatusChange(DMGuid As Guid, st As SyncType, bRunning As Boolean, bupdatedone As Boolean) Implements IXPressEntryAPI.SyncStatusChange, IXPressEntryAPICallbacks.SyncStatusChange
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.SyncStatusChange(DMGuid, st, bRunning, bupdatedone)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnSyncStatusChange(DMGuid, st, bRunning, bupdatedone)
-
-        ' Here the refresh goes through oXPEService and is skipped while it is Nothing.
-        If (Not oXPEService Is Nothing) Then
-            oXPEService.UpdateCachedVersionsResponse()
-        End If
-    End Sub
-
-    Public Sub DataUpdatedFromDataManagerOrImport(ht As Hashtable) Implements IXPressEntryAPI.DataUpdatedFromDataManagerOrImport, IXPressEntryAPICallbacks.DataUpdatedFromDataManagerOrImport
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.DataUpdatedFromDataManagerOrImport(ht)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnDataUpdatedFromDataManagerOrImport(ht)
-
-        UpdateCachedVersionsResponse()
-    End Sub
-
-    Public Sub SettingsSaved(settings As cSettingsVariables) Implements IXPressEntryAPI.SettingsSaved, IXPressEntryAPICallbacks.SettingsSaved
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.SettingsSaved(settings)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnSettingsSaved(settings)
-    End Sub
-
-    Public Sub UDFsUpdated(lUDFs As List(Of UDFData)) Implements IXPressEntryAPI.UDFsUpdated, IXPressEntryAPICallbacks.UDFsUpdated
-        ' The new list is stored under the lock before clients and handlers are notified, so code
-        ' that reads g_UDF in response sees the update. The list reference itself is stored.
-        SyncLock g_UDFLockObject
-            g_UDF = lUDFs
-        End SyncLock
-
-
-        For Each c As KeyValuePair(Of String, IXPressEntryAPICallbacks) In connectedClients.Values
-            Try
-                c.Value.UDFsUpdated(lUDFs)
-            Catch ex As Exception
-            End Try
-        Next
-
-        RaiseEvent OnUDFsUpdated(lUDFs)
-    End Sub
-
 #End Region ' XPressEntryAPICallbacks
 
 
@@ -204,26 +98,6 @@ Partial Public Class cXPEServiceHost
 
         Return True
     End Function
-
-    Public Function FinishMuster(iMusterSiteID As Integer, iExistingMusterID As Integer, sMusterName As String, sMusterDescription As String, bExisting As Boolean, ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.FinishMuster
-        WriteLog("FinishMuster " & iMusterSiteID, LOG_TYPE.INFORMATION, LOG_SOURCE.SERVICE)
-
-        ' The existing muster ID is passed after bExisting in the overload's order, not in this
-        ' method's parameter order.
-        FinishMuster(iMusterSiteID, sMusterName, sMusterDescription, bExisting, iExistingMusterID, Nothing, Nothing)
-
-        ZoneOccupanciesChanged()
-
-        Return True
-    End Function
-
-    Public Sub MusterFinishedByHTTPServer(iMusterID As Integer) Implements IXPressEntryCommonAPI.MusterFinishedByHTTPServer
-        ' This only refreshes occupancy and cached versions, because the muster itself was
-        ' finished by the HTTP server.
-        ZoneOccupanciesChanged()
-
-        UpdateCachedVersionsResponse()
-    End Sub
 
     Public Function ResetMuster(iMusterSiteID As Integer,
                                 ByRef sErr As String) As Boolean Implements IXPressEntryCommonAPI.ResetMuster
@@ -271,7 +145,7 @@ Partial Public Class cXPEServiceHost
                                iBadgeID As Integer,
                                sBadgeNo As String,
                                iReaderID As Integer,
-                               ByRef sErr As String) As Boolean
+                               ByRef sErr As String) As Boolean Implements IXPressEntryAPI.MusterUser
 
         Dim sConn As String = ""
 
@@ -411,7 +285,7 @@ Partial Public Class cXPEServiceHost
                     Dim iCurrentZoneId As Integer = modGeneral.NullToInteger(dr("current_zone_id"), -1)
 
                     'muster_site_id is actually muster zone id here
-                    bRet = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, Ralvaria.Utilities.cDb.UtcNowForDBInsert(), iUserID, -1, sUserName, iCurrentZoneId, iCurrentZoneId, iMusterSiteID, actNew, sMessage, conn, trans, sErr)
+                    bRet = SaveMusterActivity(iReaderID, iBadgeID, sBadgeNo, Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert(), iUserID, -1, sUserName, iCurrentZoneId, iCurrentZoneId, iMusterSiteID, actNew, sMessage, conn, trans, sErr)
 
                     ' bRet is overwritten on each row, so the return value reflects the last row
                     ' saved. A failed row is only logged and is left out of lActivities.

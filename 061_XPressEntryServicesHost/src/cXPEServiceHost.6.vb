@@ -19,28 +19,6 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
 
 #Region "IXPressEntryAPICallbacks"
 
-    ''' <summary>
-    ''' Central location to send an alarm activity update event to all connected clients
-    ''' </summary>
-    ''' <param name="alarmData">Alarm that was created</param>
-    ''' <remarks></remarks>
-    Public Sub AlarmCreatedCallback(alarmData As AlarmActivityData) Implements XPressEntry.IXPressEntryAPICallbacks.AlarmCreatedCallback
-        WriteLog("IXPressEntrySDKCallbacks_AlarmsActivityCreatedCallBack: ", LOG_TYPE.DEBUG, LOG_SOURCE.API)
-
-        ' Each client is called inside its own Try, so one client that has dropped or fails does
-        ' not stop the alert reaching the others. Failed clients stay in the dictionary.
-        For Each kvp In connectedClients.Values
-            Try
-                kvp.Value.AlarmCreatedCallback(alarmData)
-            Catch Ex As Exception
-                'Expected
-            End Try
-        Next
-
-        ' In-process subscribers are notified only after every remote client has been tried.
-        RaiseEvent AlarmCreated(alarmData)
-    End Sub
-
 #End Region
 
 #Region "API Versions"
@@ -58,43 +36,6 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
 
 #Region "Websocket Server"
 
-    ''' <summary>
-    ''' Starts running websocket server
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Sub StartWebSocketServer()
-        ' The websocket server runs when legacy HTTP is off or SSL is on. Any other combination
-        ' stops an instance that is already running.
-        If Not modXpressEntry.g_Settings.UseLegacyHTTPServer OrElse modXpressEntry.g_Settings.WebSocketSSL Then
-            ' -1 is passed for a port that is not to be opened.
-            Dim non_ssl_port As Integer = -1
-            Dim ssl_port As Integer = -1
-
-            If Not modXpressEntry.g_Settings.UseLegacyHTTPServer Then
-                ' The plain port opens only outside legacy mode, and only when SSL is off or HTTP
-                ' is allowed alongside SSL. In legacy mode with SSL on, only the SSL port is
-                ' opened.
-                If Not modXpressEntry.g_Settings.WebSocketSSL OrElse modXpressEntry.g_Settings.AllowHTTPWhileSSL Then non_ssl_port = CInt(modXpressEntry.g_Settings.ServerPort)
-            End If
-
-            If modXpressEntry.g_Settings.WebSocketSSL Then ssl_port = modXpressEntry.g_Settings.ServerSSLPort
-
-            oXPEWebSocketServer = New cXPEWebSocketServer(non_ssl_port, ssl_port, modXpressEntry.g_Settings.WebSocketPushInterval, AddressOf XPressEntryHTTPAPI.GetCachedVersionsResponse, AddressOf WriteLog)
-            If oXPEWebSocketServer IsNot Nothing Then
-                ' Each handler is removed before it is added, so calling this again does not
-                ' attach the same handler twice.
-                RemoveHandler CachedVersionsHandler.CachedVersionChanged, AddressOf oXPEWebSocketServer.tcSendVersionToClients
-                AddHandler CachedVersionsHandler.CachedVersionChanged, AddressOf oXPEWebSocketServer.tcSendVersionToClients
-                RemoveHandler oXPEWebSocketServer.ReaderStreamConnected, AddressOf ReaderStreamConnected
-                AddHandler oXPEWebSocketServer.ReaderStreamConnected, AddressOf ReaderStreamConnected
-                RemoveHandler oXPEWebSocketServer.ReaderStreamDisconnected, AddressOf ReaderStreamDisconnected
-                AddHandler oXPEWebSocketServer.ReaderStreamDisconnected, AddressOf ReaderStreamDisconnected
-                oXPEWebSocketServer.StartServer()
-            End If
-        Else
-            StopWebSocketServer()
-        End If
-    End Sub
     ''' <summary>
     ''' Stops the websocket server
     ''' </summary>
@@ -250,69 +191,6 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
 #End Region
 
 #Region "IXPressEntryCommonAPI - External User Control (Deprecated)"
-    ''' <summary>
-    ''' Exits a user from their last zone or the specified reader with the options from the parameters and the settings. Doesn't seem to be used by UI.
-    ''' Must be pushing API event
-    ''' </summary>
-    ''' <param name="iUserID"></param>
-    ''' <param name="iReaderID"></param>
-    ''' <param name="sReason"></param>
-    ''' <param name="sErr"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ExitUser(iUserID As Integer, iReaderID As Integer, sReason As String, ByRef sErr As String) As Boolean Implements XPressEntry.IXPressEntryCommonAPI.ExitUser
-        ' Without settings, sErr is set and nothing is looked up.
-        If Not modXpressEntry.g_Settings Is Nothing Then
-            Dim iZoneID As Integer = -1, sZoneName As String = ""
-            Dim iDoorID As Integer = -1, sDoorName As String = "", sDoorString As String = ""
-            If Not cAutoExitProcessing.GetReaderDoorInfo(iReaderID, sDoorString, iDoorID, sDoorName, iZoneID, sZoneName, Nothing, Nothing, sErr) Then
-                WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, LOG_TYPE.WARNING, LOG_SOURCE.API)
-                Return False
-            End If
-
-            ' Either an exit activity is created and saved, or the user is moved out with no
-            ' activity record.
-            If Not modXpressEntry.g_Settings.AutoExitWithoutActivity Then
-                Dim sCurrentZone As String = ""
-                Dim iCurrentZoneID As Integer = -1
-
-                If Not cAutoExitProcessing.GetCurrentUserInfo(iUserID, sCurrentZone, iCurrentZoneID, Nothing, Nothing, sErr) Then
-                    WriteLog("ExitUser Error Getting Current User Info: " & sErr, LOG_TYPE.WARNING, LOG_SOURCE.API)
-                    Return False
-                End If
-
-                Dim act = cAutoExitProcessing.ExitUserCreateActivity(iUserID, sCurrentZone, iCurrentZoneID, iZoneID, sZoneName, _
-                                                           iReaderID, iDoorID, sReason, AddressOf WriteLog, Nothing, _
-                                                           Nothing, sErr)
-                If Not act Is Nothing Then
-                    ActivityCreatedCallback(New List(Of ActivityData)(New ActivityData() {act}))
-                    'Save user occupancy change
-                    Dim lz As New UserLastZoneData(act)
-                    SaveUserOccupancy(lz, Nothing, Nothing, "")
-                    ' Only activities with a positive id are passed to external data managers.
-                    If g_ExternalDataManager IsNot Nothing AndAlso act.id > 0 Then
-                        g_ExternalDataManager.InsertActivityForDataManagers(act.id, ActivityType.BADGE_ACTIVITY, act, Nothing, Nothing)
-                    End If
-                    'Send updated user info message
-                    UserLastZoneHasChanged(New List(Of UserLastZoneData) From {lz})
-                    Return True
-                End If
-            Else
-                Dim lst = cAutoExitProcessing.ExitUsersNoActivity(New List(Of Integer)(New Integer() {iUserID}), iReaderID, iZoneID, sReason, _
-                                                                  AddressOf WriteLog, Nothing, Nothing, sErr)
-                If Not lst Is Nothing Then
-                    'Send updated user info message
-                    UserLastZoneHasChanged(lst)
-                    Return True
-                End If
-            End If
-            ' Reached when creating the activity or doing the no-activity exit returned Nothing.
-            ' sErr holds whatever those calls set.
-            Return False
-        End If
-        sErr = "Settings Object is NULL"
-        Return False
-    End Function
     ''' <summary>
     ''' Saves entry activity to the database based on the reader. Doesn't seem to be called.
     ''' Must be pushing API event

@@ -34,8 +34,6 @@ Imports System.Web
 Imports XPressEntry
 Imports XPressReports
 
-<System.ComponentModel.DesignerCategory("code")>
-<ServiceBehavior(InstanceContextMode:=InstanceContextMode.PerSession, IncludeExceptionDetailInFaults:=True, UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)>
 Partial Public Class cXPEServiceHost
 	Implements IXPressEntryAPI
 	Implements IXPressEntryAPICallbacks
@@ -76,7 +74,7 @@ Partial Public Class cXPEServiceHost
 
             ' timestamp needed to be converted to correct format
             ' In some cases it was not being written correctly (time being invalid)
-            Dim dCreateUpdatedatTimestamp = cDb.UtcNowForDBInsert
+            Dim dCreateUpdatedatTimestamp = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert
 
             Dim params2 As List(Of DbParameter) = New List(Of DbParameter)()
             params2.Add(NewDbParameter("@alarm_type", DbType.Int32, iAlarmType))
@@ -221,24 +219,6 @@ Partial Public Class cXPEServiceHost
         Return result
     End Function
 
-    Public Function GetScannedMusterUsers(iMusterSiteID As Integer, sFilter As String, iLimit As Integer, ByRef sErr As String) As List(Of MusterActivityData) Implements IXPressEntryAPI.GetScannedMusterUsers
-        WriteLog($"GetScannedMusterUsers : {iMusterSiteID}", LOG_TYPE.DEBUG)
-        ' Limit 0 actually returns at least one record - so we can use it for 0 = No Limit
-        Dim dt As DataTable = modDatabase.GetDataTableBySQL(BuildMusterSQL(MUSTER_INFO_TYPE.SCANNED_USERS, sFilter, sFilter, "", iLimit, -1, iMusterSiteID, True), Nothing, Nothing, sErr)
-
-        Dim result As List(Of MusterActivityData)
-
-        If dt IsNot Nothing Then
-	        result = New List(Of MusterActivityData)
-	        For Each dr As DataRow In dt.Rows
-                result.Add(New MusterActivityData(dr))
-	        Next
-        Else
-	        result = Nothing
-        End If
-        Return result
-    End Function
-
     Public Sub FinishMuster(
         iMusterSiteID As Integer,
         sName As String, 
@@ -353,7 +333,7 @@ Partial Public Class cXPEServiceHost
         Dim sServerReaderErr As String = ""
         modDatabaseXPE.FindOrCreateServerReader(conn, trans, sServerReaderErr)
 
-        Dim sCreateUpdateTimestamp = cDb.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
+        Dim sCreateUpdateTimestamp = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
 
         ' Now add all missing users to the Muster so they can easily be resolved in Custom Reports when a Muster is not found with similar info.
         sSql = $"INSERT INTO muster_activities (muster_id , reader_id, badge_no, status, user_id,zone_start_id, created_at, updated_at, timestamp, deleted_at) SELECT {iMusterID},user_occupancy.last_seen_reader_id, (SELECT TOP 1 badge_no from badges where badges.user_id = users.id And deleted_at Is null order by badge_no ASC), 'UNVERIFIED', 
@@ -379,31 +359,7 @@ Partial Public Class cXPEServiceHost
 
     End Sub
 
-    Public Sub CancelMuster(iMusterSiteID As Integer) Implements IXPressEntryAPI.CancelMuster
-        Dim sMusterSite As String = "WHERE muster_id IS NULL AND deleted_at IS NULL"
-        If (iMusterSiteID > 0) Then
-            sMusterSite = sMusterSite & $" AND (muster_site_id = {iMusterSiteID})"
-        End If
-        ExecuteNonQuery($"UPDATE muster_activities SET deleted_at=NOW(), updated_at=NOW(){sMusterSite}")
-    End Sub
-
-    Public Function GetScannedCount(iMusterSiteID As Integer) As Integer
-        Dim sMusterSiteSQL As String = ""
-        If (iMusterSiteID > 0) Then
-            sMusterSiteSQL = sMusterSiteSQL & $" AND (m1.muster_site_id = {iMusterSiteID}) "
-        End If
-        Dim iScannedCount As Integer = ExecuteScalarQuery($"SELECT (
-              SELECT COUNT(DISTINCT(m1.user_id)) FROM muster_activities m1 LEFT JOIN users ON users.id = m1.user_id AND users.deleted_at IS NULL 
-              WHERE m1.muster_id Is NULL And (select id from zones where zones.deleted_at IS NULL AND zones.id=m1.zone_end_id) IS NOT NULL AND m1.deleted_at IS NULL 
-              AND (m1.user_id > 0 AND m1.user_name <> 'MUSTER, START') {sMusterSiteSQL}
-            ) 
-           + 
-              (SELECT COUNT(DISTINCT(m1.badge_no)) FROM muster_activities m1 LEFT JOIN users ON users.id = m1.user_id AND users.deleted_at IS NULL 
-              WHERE m1.muster_id Is NULL And (select id from zones where zones.deleted_at IS NULL AND zones.id=m1.zone_end_id) IS NOT NULL AND m1.deleted_at IS NULL 
-              AND (m1.user_id = -1 AND m1.user_name <> 'MUSTER, START') {sMusterSiteSQL}) as result")
-        Return iScannedCount
-    End Function
-    Public Function GetUnscannedCount(iMusterSiteID As Integer) As Integer
+    Public Function GetUnscannedCount(iMusterSiteID As Integer) As Integer Implements IXPressEntryAPI.GetUnscannedCount
         Dim sMusterSiteSQL As String = ""
         If (iMusterSiteID > 0) Then
             sMusterSiteSQL = $" AND user_occupancy.current_zone_id in {modXpressEntry.GetMusterFilterZones(False, iMusterSiteID)} "
@@ -417,52 +373,6 @@ Partial Public Class cXPEServiceHost
 
         Dim iUnscannedCount As Integer = ExecuteScalarQuery(sSQL)
         Return iUnscannedCount
-    End Function
-
-    ''' <summary>
-    ''' Returns a List of scanned users. Note this WILL ignore any users not at a known zone that is considered a Muster Zone.
-    ''' </summary>
-    ''' <param name="iMusterSiteID">Returns only Muster Activities for this muster location if > 0</param>
-    ''' <param name="dMoreRecentThan">Start date for activities</param>
-    ''' <param name="iLimit">Max. number of records returns</param>
-    ''' <param name="sErr">Returns error to the caller if any</param>
-    Public Function GetMusterActivities(iMusterSiteID As Integer, dMoreRecentThan As System.DateTime, iLimit As Integer, ByRef sErr As String) As List(Of MusterActivityData) Implements IXPressEntryAPI.GetMusterActivities
-
-        Dim sWhere As String = ""
-        If g_iConnType = Ralvaria.DatabaseSync.modDatabase.DB_TYPES.SQLITE Then
-            sWhere = "timestamp >= datetime('" + dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") + "')"
-        Else
-            sWhere = "timestamp >= CAST('" + dMoreRecentThan.ToString("yyyy-MM-dd HH:mm:ss") + "' AS DATETIME)"
-        End If
-        WriteLog($"GetMusterActivities : {iMusterSiteID} - {sWhere}", LOG_TYPE.DEBUG)
-        ' Limit 0 actually returns at least one record - so we can use it for 0 = No Limit
-        Dim dt As DataTable = modDatabase.GetDataTableBySQL(BuildMusterSQL(MUSTER_INFO_TYPE.SCANNED_USERS, "", "", sWhere, iLimit, -1, iMusterSiteID, True), Nothing, Nothing, sErr)
-
-        Dim result As List(Of MusterActivityData)
-
-        If dt IsNot Nothing Then
-            result = New List(Of MusterActivityData)
-            For Each dr As DataRow In dt.Rows
-                result.Add(New MusterActivityData(dr))
-            Next
-        Else
-            result = Nothing
-        End If
-        Return result
-    End Function
-
-    Public Function GetMusterCounts(iMusterSiteID As Integer, ByRef iScannedCount As Integer, ByRef iMissingCount As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.GetMusterCounts
-        Dim bSuccess As Boolean = False
-        WriteLog($"GetMusterCounts", LOG_TYPE.DEBUG)
-        Try
-            iScannedCount = GetScannedCount(iMusterSiteID)
-            iMissingCount = GetUnscannedCount(iMusterSiteID)
-            bSuccess = True
-        Catch ex As Exception
-            sErr = GetExceptionText(ex)
-            bSuccess = False
-        End Try
-        Return bSuccess
     End Function
 
 #End Region

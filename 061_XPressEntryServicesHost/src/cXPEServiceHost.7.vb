@@ -32,135 +32,6 @@ Partial Public Class cXPEServiceHost
     Implements IXPressEntryAPI, IXPressEntryAPICallbacks, IXPressEntryCommonAPI
 
 
-    'Starts or stops data manager plugin
-    'returns true on success
-    'false on error
-    Public Function EnableOrUpdateAllDataManagers(db As cDb, wld As Logging.WriteLogDelegate, ByRef sErr As String) As Boolean
-        ' Only the Start result below can set this True, so the disable path always returns False.
-        Dim bRes As Boolean = False
-
-        If (g_Settings.IsAtLeastOneDataManagerEnabled) Then
-            ' Plugins are scanned before any instance is built so the settings loop sees every
-            ' installed type.
-            cDataManagePlugin.ScanForDatamanagers()
-            '''''add data manager settings to settings file and register handlers
-
-            If (g_ExternalDataManager Is Nothing) Then
-                Try
-                    ' Licence messages are appended, so any non-empty text after the loop means at
-                    ' least one entry failed.
-                    sErr = ""
-                    ' Every setting is checked before anything is created, so all licence errors
-                    ' are reported in one message.
-                    For Each dmSetting As Hashtable In g_Settings.DataManagerSettingsList
-                        If (dmSetting("data_manager_type") = modDataManagerEnums.DATAMANAGER_TYPE.ONGUARD) Then
-                            If (Not g_bEnableDataManagerOnGuard) Then
-                                sErr &= "This software is not licensed for Data Manager (OnGuard)" & vbCrLf
-                            End If
-                        ElseIf (dmSetting("data_manager_type") = modDataManagerEnums.DATAMANAGER_TYPE.PRO_WATCH) Then
-                        ElseIf (dmSetting("data_manager_type") = modDataManagerEnums.DATAMANAGER_TYPE.GALAXY) Then
-                            If (Not g_bEnableDataManagerGalaxy) Then
-                                sErr &= "This software is not licensed for Data Manager (Galaxy)" & vbCrLf
-                            End If
-                        End If
-
-                        ' Once a licence error is recorded, later XPRESS_READER and NEXUS entries
-                        ' are not given this host, which does not matter because the method
-                        ' returns False.
-                        If (sErr = "") Then
-                            If (dmSetting("data_manager_type") = modDataManagerEnums.DATAMANAGER_TYPE.XPRESS_READER OrElse dmSetting("data_manager_type") = modDataManagerEnums.DATAMANAGER_TYPE.NEXUS) Then
-                                dmSetting("xpe_api_instance") = Me
-                            End If
-                        End If
-                    Next
-
-                    If (sErr <> "") Then
-                        AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
-                        If (g_ExternalDataManager IsNot Nothing) Then
-                            g_ExternalDataManager.Dispose()
-                            g_ExternalDataManager = Nothing
-                        End If
-                        Return False
-                    End If
-
-
-                    ' Handlers are attached only when a new instance is built; the Else branch
-                    ' reuses the instance and its existing handlers.
-                    g_ExternalDataManager = New cExternalDataManager(db, g_Settings.DataManagerSettingsList, wld, g_Settings.ThumbnailSize, g_Settings.ThumbnailQuality)
-                    AddHandler g_ExternalDataManager.ActivitiesCreated, AddressOf ActivitiesCreatedHandler
-                    AddHandler g_ExternalDataManager.RecordsRemoved, AddressOf RecordsRemovedHandler
-                    AddHandler g_ExternalDataManager.RecordsAddedOrUpdated, AddressOf RecordsAddedOrUpdatedHandler
-                    AddHandler g_ExternalDataManager.LoggedEvent, AddressOf DataManagerLoggedEvent
-                    AddHandler g_ExternalDataManager.SyncStatusChange, AddressOf SyncStatusChange
-
-                    AddHandler g_ExternalDataManager.SettingsUpdatedFromDataManager, AddressOf DataManagerSettingsUpdated
-                    AddHandler g_ExternalDataManager.TableStateChanged, AddressOf DataManagerTableStateChanged
-
-
-                Catch ex As Exception
-                    ' The exception text is logged but not put in sErr; if construction threw, the
-                    ' Nothing check below reports failure.
-                    wld.Invoke("Error Creating External Data Manager: " & GetExceptionText(ex,0), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
-                End Try
-            Else
-                ' An existing instance only has its settings list swapped, and Start below applies
-                ' it.
-                g_ExternalDataManager.SettingsList = g_Settings.DataManagerSettingsList
-            End If
-            If (g_ExternalDataManager IsNot Nothing) Then
-                ' Start runs on both new and reused instances, so each call applies the current
-                ' settings.
-                bRes = g_ExternalDataManager.Start(sErr)
-            Else
-                bRes = False
-            End If
-            If (Not bRes) Then
-                wld.Invoke("Error Starting External Data Manager: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
-            End If
-
-        Else
-            ' Disposing and clearing here means the next enable builds a fresh instance and wires
-            ' its handlers again.
-            If (g_ExternalDataManager IsNot Nothing) Then
-                g_ExternalDataManager.Dispose()
-                g_ExternalDataManager = Nothing
-            End If
-        End If
-
-        Return bRes
-    End Function
-
-
-    Sub RecordsRemovedHandler(ByVal lst As List(Of BaseData))
-        DataObjectsDeletedCallBack(lst)
-        ' Clients are told even for an empty or Nothing list; cached versions refresh only when
-        ' something was removed.
-        If lst IsNot Nothing AndAlso lst.Count > 0 Then
-            UpdateCachedVersionsResponse()
-        End If
-    End Sub
-
-    Sub RecordsAddedOrUpdatedHandler(ByVal lst As List(Of BaseData))
-        DataObjectsChangedCallBack(lst)
-        If lst IsNot Nothing AndAlso lst.Count > 0 Then
-            ' Routing uses only the first item's type, so a mixed list follows whatever type comes
-            ' first.
-            If TypeOf lst(0) Is ActivityData Then
-                ActivitiesCreatedHandler(lst)
-            ElseIf TypeOf lst(0) Is UserLastZoneData Then
-                ' The list is typed as BaseData, so items of other types are dropped before the
-                ' zone handler runs.
-                Dim lula As New List(Of UserLastZoneData)
-                For Each ob As BaseData In lst
-                    If TypeOf ob Is UserLastZoneData Then
-                        lula.Add(ob)
-                    End If
-                Next
-                UserZoneChangedHandler(lula)
-            End If
-            UpdateCachedVersionsResponse()
-        End If
-    End Sub
 
 
     Private Sub UserZoneChanged(lstULZ As List(Of UserLastZoneData)) Implements IXPressEntryAPICallbacks.UserZoneChanged
@@ -342,7 +213,7 @@ Partial Public Class cXPEServiceHost
     End Sub
 
 
-    Public Sub RFIDMessage(lvl As Logging.LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer)
+    Public Sub RFIDMessage(lvl As Logging.LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer) Implements IXPressEntryAPI.RFIDMessage
         If lvl = Logging.LOG_TYPE.ERROR Then
             ' The message is prefixed with the reader's address and type name so log entries can
             ' be traced to a device.
@@ -355,7 +226,7 @@ Partial Public Class cXPEServiceHost
     ''' <summary>
     ''' lsEvents must not be Nothing, since both ToArray and Count are used.
     ''' </summary>
-    Public Sub AddToActivityQueue(lsEvents As List(Of String), sClient As String)
+    Public Sub AddToActivityQueue(lsEvents As List(Of String), sClient As String) Implements IXPressEntryAPI.AddToActivityQueue
         Dim sErr As String = ""
         Dim bRes As Boolean = False
         If (ActivityQueueProcessor IsNot Nothing) Then
@@ -390,48 +261,6 @@ Partial Public Class cXPEServiceHost
         End Try
     End Sub
 
-    Public Sub SubscribeClient(ByVal sName As String) Implements IXPressEntryAPI.SubscribeClient
-        ' Zero or a negative maximum means no limit. With a maximum of 5 and 5 connected, the
-        ' sixth subscriber is rejected.
-        If (g_iMaxNumberClients > 0) Then
-            If (connectedClients.Count() + 1) > g_iMaxNumberClients Then
-                ' The exception is returned to the calling client and nothing is registered.
-                Throw New Exception("Too Many Connections")
-            End If
-        End If
-        ' Needs a current duplex operation context; the callback channel is what later broadcasts
-        ' use.
-        Dim nCallback As IXPressEntryAPICallbacks = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)()
-        Dim sIP As String = ""
-        Dim prop As Channels.RemoteEndpointMessageProperty = DirectCast(OperationContext.Current.IncomingMessageProperties(RemoteEndpointMessageProperty.Name), RemoteEndpointMessageProperty)
-        sIP = " " & prop.Address
-
-
-        Dim kvp As New KeyValuePair(Of String, IXPressEntryAPICallbacks)(sName & sIP, nCallback)
-
-
-        WriteLog("Subscribing Client: " & nCallback.GetHashCode() & " " & sName, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.SERVICE)
-
-        ' If the key already exists, the earlier entry stays and the result is not checked.
-        connectedClients.TryAdd(nCallback.GetHashCode(), kvp)
-        Dim ico As ICommunicationObject = DirectCast(nCallback, ICommunicationObject)
-
-        ' Closed and Faulted remove the entry by the same hash code, keeping the dictionary
-        ' limited to live channels.
-        AddHandler ico.Closed, AddressOf ChannelClosed
-        AddHandler ico.Faulted, AddressOf ChannelFaulted
-
-        ' The count includes the new subscriber and is sent to every client, including it.
-        BroadcastNumberConnectedChannels()
-        Try
-            If g_ExternalDataManager IsNot Nothing Then
-
-            End If
-        Catch ex As Exception
-            WriteLog("Error During SubscribeClient: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SERVICE)
-        End Try
-    End Sub
-
     Private Sub MessageToClients(smsg As String) Implements IXPressEntryAPICallbacks.MessageToClients
         ' Each send is wrapped separately so a dead channel does not block the others.
         For Each client In connectedClients.Values
@@ -460,17 +289,6 @@ Partial Public Class cXPEServiceHost
         If connectedClients.TryRemove(nCallback.GetHashCode(), kvp) Then
             BroadcastNumberConnectedChannels()
         End If
-    End Sub
-
-    Sub ChannelFaulted(sender As Object, e As EventArgs)
-        ' Console output only appears when run interactively rather than as a service.
-        If Environment.UserInteractive Then Console.WriteLine(Now.ToLongTimeString & " " & "ChannelFaulted ")
-        CloseThisChannelCallbacks(sender)
-    End Sub
-
-    Sub ChannelClosed(sender As Object, e As EventArgs)
-        If Environment.UserInteractive Then Console.WriteLine(Now.ToLongTimeString & " " & "ChannelClosed")
-        CloseThisChannelCallbacks(sender)
     End Sub
 
 End Class

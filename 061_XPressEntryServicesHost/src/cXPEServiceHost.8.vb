@@ -17,97 +17,6 @@ Partial Class cXPEServiceHost
 
 #Region "XPressEntryCallBackAPI"
 
-    Public Sub UnsubscribeClient() Implements IXPressEntryAPI.UnsubscribeClient
-        If Environment.UserInteractive Then Console.WriteLine(Now.ToLongTimeString & " UnsubscribeClient")
-        Dim oConnection As IXPressEntryAPICallbacks = OperationContext.Current.GetCallbackChannel(Of IXPressEntryAPICallbacks)()
-        WriteLog("Unsubscribing Client: " & CStr(oConnection.GetHashCode()), Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
-        ' The callback channel is closed before the caller's identity is read. A failure reading
-        ' the identity is logged and does not undo the unsubscribe.
-        CloseThisChannelCallbacks(oConnection)
-        Dim sLoggedIn As String = ""
-
-        Try : sLoggedIn = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
-        Catch ex As Exception
-            AddToAppSpecificDatabaseLog("Error Clearing Logged in user: '" & sLoggedIn & "'", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
-        End Try
-    End Sub
-    ''' <summary>
-    ''' A failed DeserializeHash reloads every setting from the database and restarts no server or
-    ''' timer. Only a successful one applies the sent values and restarts what the changed keys
-    ''' touch. Both paths then refresh Twilio, the alert queue, email alerts, RFID and the
-    ''' saved-settings broadcast.
-    ''' </summary>
-    Public Sub XPESettingsUpdated(proSettings As cSettingsVariables) Implements IXPressEntryAPI.XPESettingsUpdated, IXPressEntryCommonAPI.SettingsUpdated
-        WriteLog("XPESettingsUpdated Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
-        Dim sHash As String = ""
-        Dim HashChangeSuccess As Boolean = proSettings.DeserializeHash(sHash)
-        Dim dbCon As New cDb(g_sConn, cDb.GetDbConnNameType(g_iConnType))
-        If HashChangeSuccess = False Then
-            g_Settings = New cProgramSettings(dbCon)
-        Else
-            g_Settings = New cProgramSettings(dbCon, proSettings)
-            ' A change to UseLegacyHTTPServer restarts all three servers. XPressEntryServerPort
-            ' restarts both the legacy and the WebSocket server. SSLCertThumbprint and
-            ' AllowHTTPWhileSSL restart both the WebSocket and the HTTPS server.
-            Dim bLegacyHTTPSettingChanged = proSettings.GetChangedSettings.ContainsKey("XPressEntryServerPort") OrElse proSettings.GetChangedSettings.ContainsKey("UseLegacyHTTPServer")
-            Dim bHTTPSvrSettingChanged = proSettings.GetChangedSettings.ContainsKey("XPressEntryServerSSLPort") OrElse proSettings.GetChangedSettings.ContainsKey("XPressEntryServerPort") OrElse
-                proSettings.GetChangedSettings.ContainsKey("WebSocketSSL") OrElse proSettings.GetChangedSettings.ContainsKey("SSLCertThumbprint") OrElse proSettings.GetChangedSettings.ContainsKey("AllowHTTPWhileSSL") OrElse proSettings.GetChangedSettings.ContainsKey("UseLegacyHTTPServer")
-            Dim bHTTPSSettingChanged = proSettings.GetChangedSettings.ContainsKey("XPressEntryServerSSLPort") OrElse proSettings.GetChangedSettings.ContainsKey("SSLEnabled") OrElse proSettings.GetChangedSettings.ContainsKey("SSLCertThumbprint") OrElse proSettings.GetChangedSettings.ContainsKey("AllowHTTPWhileSSL") OrElse proSettings.GetChangedSettings.ContainsKey("UseLegacyHTTPServer")
-            Dim bHTTPCacheSettingChanged = proSettings.GetChangedSettings.ContainsKey("UserFieldsNotToSync") OrElse proSettings.GetChangedSettings.ContainsKey("Limit")
-            Dim bHTTPCacheTimerSettingChanged = proSettings.GetChangedSettings.ContainsKey("HTTPCacheAgeLimit")
-            Dim bAutoCheckOutTimerSettingChanged = proSettings.GetChangedSettings.ContainsKey("AutoExitCheckInSeconds")
-            Dim bLogTimerSettingChanged = proSettings.GetChangedSettings.ContainsKey("ILogPurgeMinutes")
-            Dim bLetsEncryptTimerSettingChanged = proSettings.GetChangedSettings.ContainsKey("LetsEncryptCertRenewalPeriod")
-            Dim bUserAccessCountTimerSettingChanged = proSettings.GetChangedSettings.ContainsKey("BEnableUserAccessCountReset") OrElse proSettings.GetChangedSettings.ContainsKey("IUserAccessCountResetTimer")
-            ' Each server restart has its own Try, so a failure on one still lets the others and
-            ' the timers below be updated. The failure is only logged, and that server may stay
-            ' stopped until the service restarts.
-            Try
-                If bLegacyHTTPSettingChanged Then
-                    StopTCPIPServer()
-                    StartTCPIPServer()
-                End If
-            Catch ex As Exception
-                WriteLog("Error While Setting Legacy HTTP Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
-            End Try
-            Try
-                If bHTTPSvrSettingChanged Then
-                    StopWebSocketServer()
-                    StartWebSocketServer()
-                End If
-            Catch ex As Exception
-                WriteLog("Error While Setting Websocket Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
-            End Try
-            Try
-                If bHTTPSSettingChanged Then
-                    StopHTTPSServer()
-                    StartHTTPSServer()
-                End If
-            Catch ex As Exception
-                WriteLog("Error While Setting HTTPS Port. Restart Service" & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
-            End Try
-            ' These timer updates are outside any Try. An exception here leaves the method before
-            ' the alert, email and RFID settings below are applied.
-            If bAutoCheckOutTimerSettingChanged Then StartAutoExitProcesser()
-            If bLogTimerSettingChanged Then SetLogLimitsTimer()
-            If bLetsEncryptTimerSettingChanged Then StartLetsEncryptRenewalTimer(False)
-            If bHTTPCacheSettingChanged Then XPressEntryHTTPAPI.ClearHttpServiceCache()
-            If bHTTPCacheTimerSettingChanged Then XPressEntryHTTPAPI.SetCacheTimer()
-            If bUserAccessCountTimerSettingChanged Then SetUserAccessCountResetTimer()
-        End If
-        EnableOrUpdateTwilioManager()
-        EnableOrUpdateAlertQueueManager(dbCon)
-        cEmailAlertQueue.UpdateAlertsSettings(g_Settings.MaxTimeToHoldEmail, g_Settings.SendEmailIfNotSeen)
-
-
-        ' RFID settings are pushed only when the RFID component exists. Otherwise they apply the
-        ' next time it is created from g_Settings.
-        If g_cXPERFID IsNot Nothing Then
-            g_cXPERFID.UpdateRFIDSettings(g_Settings.RFIDDownloadInterval, g_Settings.RFIDDTrendIntervalms, g_Settings.RFIDTrendPercentageThreshold, g_Settings.RFIDTrendThresholdMinScans, g_Settings.RfidSmoothingCoefficient, g_Settings.RFIDEvaluationInterval, g_Settings.RFIDNullValuesToAverageScans, g_Settings.RFIDRequireActivityFromEntryAndExit, g_Settings.RFIDNullValuesToTrim, g_Settings.RFIDEvaluationMethod, g_Settings.RFIDDebug)
-        End If
-
-        SettingsSaved(g_Settings.AllVariables)
-    End Sub
     Public Sub ServerActivityData(lActivityData As List(Of Ralvaria.Models.ActivityData)) Implements IXPressEntryAPI.ServerActivityData
         WriteLog("ServerActivityData Called", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
         ActivityCreatedCallback(lActivityData)
@@ -174,7 +83,7 @@ Partial Class cXPEServiceHost
         End If
         Return lReaders
     End Function
-    Public Sub LoggedEventCallbackToClients(DMGuid As Guid, sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.DataManagerLoggedEvent
+    Public Sub LoggedEventCallbackToClients(DMGuid As Guid, sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryAPICallbacks.LoggedEventCallbackToClients
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.DataManagerLoggedEvent(DMGuid, sEvent, lvl)
@@ -182,17 +91,7 @@ Partial Class cXPEServiceHost
             End Try
         Next
     End Sub
-    Public Sub DataManagerLoggedEvent(DMGuid As Guid, sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.DataManagerLoggedEvent2
-        ' LOG_TYPE values are compared as numbers, and an event is logged and forwarded only up to
-        ' the DataManager log level. The alert below is raised for every ERR event whenever
-        ' alerting is enabled, even when the log level filters it out.
-        If g_Settings.LogLevelDataManager >= lvl Then
-            WriteLog(IIf(g_Settings.IncludeGUIDINDataManagerLog, DMGuid.ToString & " : ", "") & sEvent, lvl, Logging.LOG_SOURCE.DATA_MANAGER)
-            LoggedEventCallbackToClients(DMGuid, sEvent, lvl)
-        End If
-        If lvl = Logging.LOG_TYPE.ERROR AndAlso g_Settings.AlertTypeOnDataManagerError <> 0 Then modAlerts.AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", modAlerts.ALERT_SOURCE_TYPES.XPressEntry, False, -1)
-    End Sub
-    Public Sub LetsEncryptCallbackToClients(sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.LetsEncryptLoggedEvent
+    Public Sub LetsEncryptCallbackToClients(sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryAPICallbacks.LetsEncryptCallbackToClients
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.LetsEncryptLoggedEvent(sEvent, lvl)
@@ -200,7 +99,7 @@ Partial Class cXPEServiceHost
             End Try
         Next
     End Sub
-    Public Sub LetsEncryptLoggedEvent(sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.LetsEncryptLoggedEventService
+    Public Sub LetsEncryptLoggedEvent(sEvent As String, lvl As Logging.LOG_TYPE) Implements IXPressEntryCommonAPI.LetsEncryptLoggedEventService, IXPressEntryAPICallbacks.LetsEncryptLoggedEvent
         ' Let's Encrypt events use the DataManager log level for the local log, but clients always
         ' receive them whatever the level.
         If g_Settings.LogLevelDataManager >= lvl Then
@@ -208,7 +107,7 @@ Partial Class cXPEServiceHost
         End If
         LetsEncryptCallbackToClients(sEvent, lvl)
     End Sub
-    Public Sub ZoneOccupanciesChanged() Implements IXPressEntryAPI.ZoneOccupanciesChanged
+    Public Sub ZoneOccupanciesChanged() Implements IXPressEntryAPICallbacks.ZoneOccupanciesChanged
         WriteLog("ZoneOccupanciesChangedHandler()", Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DATA_MANAGER)
         For Each Connection In connectedClients.Values
             Try
@@ -220,7 +119,7 @@ Partial Class cXPEServiceHost
         ' told.
         UpdateCachedVersionsResponse()
     End Sub
-    Public Sub UpdateUIFromRFIDReaderChanges(iConnectionStatus As Integer, localId As Integer) Implements IXPressEntryAPI.UpdateUIFromRFIDReaderChanges
+    Public Sub UpdateUIFromRFIDReaderChanges(iConnectionStatus As Integer, localId As Integer) Implements IXPressEntryAPICallbacks.UpdateUIFromRFIDReaderChanges
         ' Any status other than the three listed leaves the log text empty. Clients still receive
         ' the raw integer.
         Dim iStatus = ""
@@ -240,7 +139,7 @@ Partial Class cXPEServiceHost
             End Try
         Next
     End Sub
-    Public Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String) Implements IXPressEntryAPI.UpdateUIActuateRelay
+    Public Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String) Implements IXPressEntryAPICallbacks.UpdateUIActuateRelay
         WriteLog("UpdateUiActuateRelay:ReaderId:" & iRFIDReaderID & " Success:" & bSuccess & IIf(bOn = True, " Relay ON", " Relay OFF") & " Antenna Port:" & iPort & " Error:" & IIf(sErr = "", "None", sErr), Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.RFID)
         For Each Connection In connectedClients.Values
             Try
@@ -253,7 +152,7 @@ Partial Class cXPEServiceHost
         ' Does nothing if the reader status manager has not been created.
         If oReaderStatusManager IsNot Nothing Then oReaderStatusManager.ReaderStatusChanged(iReaderID, sListName, sClientEndpoint)
     End Sub
-    Public Sub ServerLogActivity(lstLM As List(Of Logging.LogEntry)) Implements IXPressEntryAPI.ServerLogActivity
+    Public Sub ServerLogActivity(lstLM As List(Of Logging.LogEntry)) Implements IXPressEntryAPICallbacks.ServerLogActivity
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.ServerLogActivity(lstLM)
@@ -262,7 +161,7 @@ Partial Class cXPEServiceHost
         Next
 
     End Sub
-    Public Sub UpdateUiFromFreedomBoardUpdated(iRFID As Integer, iBadges As Integer, iBadgeLength As Integer, iCurrentINdex As Integer) Implements IXPressEntryAPI.UpdateUiFromFreedomBoardUpdated
+    Public Sub UpdateUiFromFreedomBoardUpdated(iRFID As Integer, iBadges As Integer, iBadgeLength As Integer, iCurrentINdex As Integer) Implements IXPressEntryAPICallbacks.UpdateUiFromFreedomBoardUpdated
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.UpdateUiFromFreedomBoardUpdated(iRFID, iBadges, iBadgeLength, iCurrentINdex)
@@ -280,7 +179,7 @@ Partial Class cXPEServiceHost
         Next
         RaiseEvent OnAlertEvents(lstAlerts, iQueueCount)
     End Sub
-    Public Sub ReaderStreamConnected(rData As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderStreamConnected
+    Public Sub ReaderStreamConnected(rData As Ralvaria.Models.ReaderData) Implements IXPressEntryAPICallbacks.ReaderStreamConnected
         ' A null reader is only logged. Neither the status manager nor the clients nor the local
         ' event hear of it.
         If rData Is Nothing Then
@@ -308,7 +207,7 @@ Partial Class cXPEServiceHost
         Next
         RaiseEvent OnReaderStreamConnected(rData)
     End Sub
-    Public Sub ReaderStreamDisconnected(rData As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderStreamDisconnected
+    Public Sub ReaderStreamDisconnected(rData As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderStreamDisconnected, IXPressEntryAPICallbacks.ReaderStreamDisconnected
         If rData Is Nothing Then
             WriteLog("Error Empty Reader Data in ReaderStreamDisconnected", Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             Exit Sub
@@ -334,27 +233,7 @@ Partial Class cXPEServiceHost
         Task.Run(Sub() modRFID.g_cXPERFID.UpdateConnectedStatus(rData.serial_number))
         RaiseEvent OnReaderStreamDisconnected(rData)
     End Sub
-    Public Sub ReaderDoorChanged(r As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderDoorChanged
-        Dim sReader = ""
-        If r IsNot Nothing Then
-            ' The WebSocket server's copy of the stream is updated before the broadcast, so later
-            ' GetConnectedReaderStreams calls reflect the new door state. A null reader is ignored
-            ' without a log entry.
-            If oXPEWebSocketServer IsNot Nothing Then oXPEWebSocketServer.UpdateReaderStreamData(r)
-            sReader = r.name
-
-            WriteLog("ReaderDoorChanged: " & sReader, Logging.LOG_TYPE.DATABASE, Logging.LOG_SOURCE.DESKTOP)
-            For Each oConnection In connectedClients.Values
-                Try
-                    oConnection.Value.ReaderDoorChanged(r)
-                Catch ex As Exception
-                End Try
-            Next
-            RaiseEvent OnReaderDoorChanged(r)
-        End If
-    End Sub
-
-    Public Sub ReaderStatusChanged(lst As List(Of Ralvaria.Models.ReaderStatusData)) Implements IXPressEntryAPI.ReaderStatusChanged
+    Public Sub ReaderStatusChanged(lst As List(Of Ralvaria.Models.ReaderStatusData)) Implements IXPressEntryAPICallbacks.ReaderStatusChanged
         ' A null list is dropped silently. An empty list is still forwarded.
         If lst IsNot Nothing Then
             For Each oConnection In connectedClients.Values
@@ -366,7 +245,7 @@ Partial Class cXPEServiceHost
             RaiseEvent OnReaderStatusChanged(lst)
         End If
     End Sub
-    Public Sub ReaderSetupOccurred(rdr As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderSetupOccurred
+    Public Sub ReaderSetupOccurred(rdr As Ralvaria.Models.ReaderData) Implements IXPressEntryAPI.ReaderSetupOccurred, IXPressEntryAPICallbacks.ReaderSetupOccurred
         For Each Connection In connectedClients.Values
             Try
                 Connection.Value.ReaderSetupOccurred(rdr)

@@ -87,7 +87,7 @@ Partial Public Class cXPEServiceHost
 	Optional ByVal trans As Common.DbTransaction = Nothing,
 	Optional ByRef iBadgeID As Integer = -1,
 	Optional ByRef iAlternateBadgeID As Integer = -1
-	) As Boolean
+	) As Boolean Implements IXPressEntryAPI.CreateOrUpdateGuestUser
 		Dim sColumns As New List(Of String)
 		Dim oValues As New List(Of Object)
 		sColumns.Add("first_name") : oValues.Add(sFirst.Trim)
@@ -117,8 +117,8 @@ Partial Public Class cXPEServiceHost
 		sColumns.Add("state") : oValues.Add(state)
 		sColumns.Add("address_zip") : oValues.Add(zip)
 
-		sColumns.Add("updated_at") : oValues.Add(cDb.UtcNowForDBInsert())
-		sColumns.Add("created_at") : oValues.Add(cDb.UtcNowForDBInsert())
+		sColumns.Add("updated_at") : oValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
+		sColumns.Add("created_at") : oValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 		Dim bOK As Boolean = False
 
 		Dim iPictureID As Integer = -1
@@ -236,7 +236,7 @@ Partial Public Class cXPEServiceHost
 	''' <param name="v"></param>
 	''' <param name="sErr"></param>
 	''' <returns></returns>
-	Function AddVisitorToUser(ByVal iUserID As Integer, ByVal sFirstName As String, ByVal sLastName As String, iBadgeID As Integer, ByRef v As VisitorData, ByRef sErr As String) As Boolean
+	Function AddVisitorToUser(ByVal iUserID As Integer, ByVal sFirstName As String, ByVal sLastName As String, iBadgeID As Integer, ByRef v As VisitorData, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.AddVisitorToUser
 		WriteLog("AddVisitorToUser: iUser: " & iUserID & ": " & sLastName & "," & sFirstName, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
 		Dim bJobDone As Boolean = False
 		If iUserID <= 0 Or iBadgeID <= 0 Then
@@ -263,45 +263,6 @@ Partial Public Class cXPEServiceHost
 		End If
 	End Function
 
-	Public Function DeleteVisitor(iVisitorID As Integer, ByRef sErr As String) As Boolean
-		WriteLog("DeleteVisitor: " & iVisitorID, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
-		If iVisitorID <= 0 Then
-			sErr = "Invalid Parameter"
-			Return False
-		End If
-		Dim iCount As Integer = modDatabase.ExecuteScalarQuery("SELECT count(id) from users where is_visitor <> 0 AND id=" & iVisitorID, "", Nothing, Nothing, sErr)
-		If iCount <= 0 Then Return False
-
-		Dim sNow = "DATETIME('now')"
-		If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
-			Dim dtUURE = DateTime.UtcNow
-			sNow = "'" & Format(dtUURE, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
-		End If
-
-		Dim Q As String
-		Q = "UPDATE badges set updated_at=" & sNow & ", user_id=-1 WHERE user_id=" & iVisitorID
-		ExecuteNonQuery(Q, sErr)
-		Q = "UPDATE users set updated_at=" & sNow & ", deleted_at=" & sNow & " WHERE is_visitor <> 0 AND id=" & iVisitorID
-		Dim sERR2 As String = ""
-		Dim iRet = ExecuteNonQuery(Q, sERR2)
-		Return (iRet >= 0)
-	End Function
-
-	Function BuildReaderSetupData(iReaderID As Integer, Optional ByRef sQRDecoded As String = "") As String
-		Dim sErr As String = ""
-
-		If UseUserAdmin(sErr) = False Then Return ""
-
-		WriteLog("BuildReaderSetupData: " & iReaderID, Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
-		Dim sWHERE As String = "SELECT * from readers where id=" & iReaderID
-		sErr = ""
-		Dim dt = modDatabase.GetDataRowsBySQL(sWHERE, Nothing, Nothing, sErr)
-		If dt Is Nothing = False AndAlso dt.Count > 0 Then
-			Return XPressEntryHTTPAPI.BuildReaderSetupData(modXpressEntry.g_Settings, NullToString(dt(0)("name"), ""), NullToString(dt(0)("credential"), ""), iReaderID, sQRDecoded)
-		End If
-		Return ""
-	End Function
-
 	''' <summary>
 	''' Function to create a reader. 
 	''' Now WCF and HTTP API both call this one
@@ -311,7 +272,7 @@ Partial Public Class cXPEServiceHost
 	''' <param name="iReaderID"></param>
 	''' <param name="sErr"></param>
 	''' <returns></returns>
-	Function CreateReader(rdr As ReaderData, bCreateDoor As Boolean, ByRef iReaderID As Integer, ByRef sErr As String) As Boolean
+	Function CreateReader(rdr As ReaderData, bCreateDoor As Boolean, ByRef iReaderID As Integer, ByRef sErr As String) As Boolean Implements IXPressEntryAPI.CreateReader
 		Dim bRet As Boolean = False
 
 		'create the credential
@@ -349,7 +310,7 @@ Partial Public Class cXPEServiceHost
 	''' <param name="sName"></param>
 	''' <param name="sErr"></param>
 	''' <returns></returns>
-	Function FindOrCreateDoor(sName As String, sErr As String) As DoorData
+	Function FindOrCreateDoor(sName As String, sErr As String) As DoorData Implements IXPressEntryAPI.FindOrCreateDoor
 		If CanLoginEditData(sErr, Nothing) = False Then
 			Return Nothing
 		End If
@@ -384,20 +345,6 @@ Partial Public Class cXPEServiceHost
 		XPressEntryHTTPAPI.SetDebugHTTPCacheForTable(sTable, iLevel, bEnabled)
 	End Sub
 
-	Private Function IXPressEntryAPI_FindDataObjects(tName As Models.modXPEModelDataTypes.ApplicationDataTypes, sFilters As String, iLimit As Integer, iOffset As Integer, sOrder As String, ByRef sErr As String) As System.Collections.Generic.List(Of Models.BaseData) Implements XPressEntry.IXPressEntryAPI.FindDataObjects
-		WriteLog("IXPressEntryAPI_FindDataObjects: " & tName.ToString & " filters: " & NullToString(sFilters, "") & " LIMIT: " & iLimit & " OFFSET: " & iOffset & " ORDER: " & NullToString(sOrder, ""), Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
-		If g_bLicenseValid = False Then
-			sErr = "Service Not Licensed"
-			Return Nothing
-		End If
-
-		Dim fmap As AdditionalFieldMapping = Nothing
-		If tName = Models.modXPEModelDataTypes.ApplicationDataTypes.xpe_zones Then
-			fmap = GetZonesAdditionalFieldMapping()
-		End If
-		Return GetList(BaseData.GetTypeFromApplicationDataType(tName), sFilters, sOrder, sErr, iLimit, iOffset, fmap)
-	End Function
-
 	Private Function IXPressEntryAPI_GetDataObjectCount(tName As Models.modXPEModelDataTypes.ApplicationDataTypes, sField As String, sFilters As String, ByRef sErr As String) As Integer Implements XPressEntry.IXPressEntryAPI.GetDataObjectCount
 		WriteLog("IXPressEntryAPI_FindDataObjectCount: " & tName.ToString & " filters: " & NullToString(sFilters, ""), Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
 		If g_bLicenseValid = False Then
@@ -421,17 +368,6 @@ Partial Public Class cXPEServiceHost
 			Return sql.Item(0)
 		End If
 		Return Nothing
-	End Function
-
-	Function GetDataObject(t As Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, ByRef sErr As String) As Models.BaseData Implements IXPressEntryCommonAPI.GetDataObject
-		If g_bLicenseValid = False Then
-			sErr = "Service Not Licensed"
-			Return Nothing
-		End If
-
-		WriteLog("SDK GetDataObject: " & t.ToString & " id: " & NullToString(iXPressEntryID, ""), Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
-
-		Return GetDataObjectInternal(t, iXPressEntryID, sErr)
 	End Function
 
 	Function GetDataObjectByExternalID(t As Models.modXPEModelDataTypes.ApplicationDataTypes, sExternalID As String, ByRef sErr As String) As Models.BaseData Implements IXPressEntryCommonAPI.GetDataObjectByExternalID

@@ -371,13 +371,13 @@ Partial Public Module modXpressEntry
     Public Function GetAdminPhoneNumbers(iAlertType As ALERT_SOURCE_TYPES) As List(Of String)
         Dim sActivityFilter = ""
         Select Case iAlertType
-            Case ALERT_SOURCE_TYPES.DATABASE
+            Case ALERT_SOURCE_TYPES.DATAMANAGER_ERROR
                 sActivityFilter = "alerts_on_data_manager <> 0"
-            Case ALERT_SOURCE_TYPES.MUSTER
+            Case ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT
                 sActivityFilter = "alerts_on_muster <> 0"
-            Case ALERT_SOURCE_TYPES.RFID
+            Case ALERT_SOURCE_TYPES.RFID_ERROR
                 sActivityFilter = "alerts_on_rfid <> 0"
-            Case ALERT_SOURCE_TYPES.PANIC
+            Case ALERT_SOURCE_TYPES.PANIC_ALERT
                 sActivityFilter = "alerts_on_panic <> 0"
             Case Else
                 Return Nothing
@@ -426,15 +426,15 @@ Partial Public Module modXpressEntry
     ''' </summary>
     Public Sub GetAdminEmails(iAlertType As ALERT_SOURCE_TYPES, ByRef liLoginsToEmail As List(Of KeyValuePair(Of Integer, String)))
         Dim sActivityFilter = ""
-        If iAlertType <> ALERT_SOURCE_TYPES.UNDEFINED Then
+        If iAlertType <> ALERT_SOURCE_TYPES.NONE Then
             Select Case iAlertType
-                Case ALERT_SOURCE_TYPES.DATABASE
+                Case ALERT_SOURCE_TYPES.DATAMANAGER_ERROR
                     sActivityFilter = "(alerts_on_data_manager <> 0)"
-                Case ALERT_SOURCE_TYPES.MUSTER
+                Case ALERT_SOURCE_TYPES.MUSTER_ABANDONMENT
                     sActivityFilter = "(alerts_on_muster <> 0)"
-                Case ALERT_SOURCE_TYPES.RFID
+                Case ALERT_SOURCE_TYPES.RFID_ERROR
                     sActivityFilter = "(alerts_on_rfid <> 0)"
-                Case ALERT_SOURCE_TYPES.PANIC
+                Case ALERT_SOURCE_TYPES.PANIC_ALERT
                     sActivityFilter = "(alerts_on_panic <> 0)"
                 Case Else
             End Select

@@ -202,7 +202,7 @@ Partial Public Module modXpressEntry
                     lstCols.Add("updated_at")
                     ' This value is taken once, so every alert acknowledged in this batch gets the
                     ' same updated_at.
-                    lstVals.Add(cDb.UtcNowForDBInsert)
+                    lstVals.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert)
 
 
                     ' An alert sent on more than one channel appears here once per successful
@@ -543,7 +543,7 @@ Partial Public Module modXpressEntry
     End Function
 
 
-    Public Sub AddToAppSpecificDatabaseLog(sMsg As String, iType As LOG_TYPE, iSource As LOG_SOURCE)
+    Public Sub AddToAppSpecificDatabaseLog(sMsg As String, Optional iType As LOG_TYPE = LOG_TYPE.INFORMATION, Optional iSource As LOG_SOURCE = LOG_SOURCE.SERVICE)
 
         ' Until g_Settings is set, every message is written unfiltered.
         If g_Settings Is Nothing Then

@@ -207,7 +207,7 @@ Partial Public Module modXpressEntry
         lFields.Add("last_seen_timestamp")
         lValues.Add(sTSMS)
         lFields.Add("updated_at")
-        lValues.Add(cDb.UtcNowForDBInsert())
+        lValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
         ' Only last_seen_timestamp and updated_at change, and only on the users row with this id.
         Return UpdateRecord(lFields, lValues, "users", g_sConn, "WHERE id = " & iUserId, 0, conn, trans, sErr, False)
@@ -277,7 +277,7 @@ Partial Public Module modXpressEntry
 
                 ' created_at and updated_at share one value, so a new row has both set to the same
                 ' instant.
-                Dim dInserted As DateTime = cDb.UtcNowForDBInsert()
+                Dim dInserted As DateTime = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
 
                 Dim lSQLParams As New List(Of DbParameter)
                 lSQLParams.Add(NewDbParameter("event_id", DbType.Int32, iEventID, -1))

@@ -202,7 +202,7 @@ Partial Public Module modXpressEntry
         Try
             ' One UTC value is shared by the response's created_at and updated_at and by the
             ' user's updated_at, so all three match.
-            Dim dtc = cDb.UtcNowForDBInsert()
+            Dim dtc = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
             Dim o_sql_params As List(Of DbParameter) = New List(Of DbParameter)
             o_sql_params.Add(NewDbParameter("@user_id", DbType.Int32, iUserID, -1))
             o_sql_params.Add(NewDbParameter("@reader_id", DbType.Int32, iReaderID, -1))
@@ -304,9 +304,9 @@ Partial Public Module modXpressEntry
                 o_cols.Add("activity_type")
                 o_vals.Add(iActivityType)
                 o_cols.Add("created_at")
-                o_vals.Add(cDb.UtcNowForDBInsert())
+                o_vals.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
                 o_cols.Add("updated_at")
-                o_vals.Add(cDb.UtcNowForDBInsert())
+                o_vals.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
                 Dim sError = ""
                 ' The image is stored as decoded bytes, tagged with the activity id and type so
@@ -415,7 +415,7 @@ Partial Public Module modXpressEntry
             o_sql_params.Add(NewDbParameter("door_id", DbType.Int32, iDoorID, -1))
             o_sql_params.Add(NewDbParameter("acknowledged", DbType.Boolean, False, -1))
             o_sql_params.Add(NewDbParameter("server_generated", DbType.Boolean, (iServerGenerated > 0), -1))
-            o_sql_params.Add(NewDbParameter("timestamp", DbType.DateTime, cDb.UtcNowForDBInsert(), -1))
+            o_sql_params.Add(NewDbParameter("timestamp", DbType.DateTime, Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert(), -1))
 
             ' timestamp comes from the application's UTC clock, while created_at and updated_at
             ' come from the database's NOW(), so they may not agree.

@@ -263,7 +263,7 @@ Partial Public Module modXpressEntry
 
 
         ' The report window starts 14 hours before the time UtcNowForDBInsert returns.
-        Dim dtDateTime As Date = Ralvaria.Utilities.cDb.UtcNowForDBInsert.AddHours(-14)
+        Dim dtDateTime As Date = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert.AddHours(-14)
 
         ' Any connection type other than MySQL or SQLite returns an empty string.
         Select Case g_iConnType

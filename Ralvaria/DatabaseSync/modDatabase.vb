@@ -56,6 +56,11 @@ Namespace DatabaseSync
             End If
         End Sub
 
+        ''' <summary>The current UTC time, as written to created_at/updated_at columns.</summary>
+        Public Function UtcNowForDBInsert() As DateTime
+            Return DateTime.UtcNow
+        End Function
+
         Public Function NewDBConnection(sConn As String, Optional iType As DB_TYPES = DB_TYPES.UNSPECIFIED) As DbConnection
             Return GlobalDb(sConn, iType).CreateDbConnection()
         End Function
@@ -180,6 +185,126 @@ Namespace DatabaseSync
 
         Public Function GetFieldFromDB(sTable As String, sWhere As String, sConnString As String, sField As String, Optional oDefault As Object = Nothing, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Object
             Return GlobalDb().GetFieldFromDB(sTable, sWhere, sConnString, sField, oDefault, conn, trans)
+        End Function
+
+        Public Delegate Sub DbSubroutineDelegate(ByRef conn As DbConnection, ByRef trans As DbTransaction)
+
+        ''' <summary>Runs sub on a new connection (in a transaction when bTransaction, committed after it); a failure is rolled back and logged.</summary>
+        Public Sub executeDbSubroutine(dbSub As DbSubroutineDelegate, bTransaction As Boolean)
+            Dim conn As DbConnection = Nothing
+            Dim trans As DbTransaction = Nothing
+            Try
+                conn = NewDBConnection(g_sConn)
+                conn.Open()
+                If bTransaction Then trans = conn.BeginTransaction()
+                dbSub(conn, trans)
+                If trans IsNot Nothing Then trans.Commit()
+            Catch ex As Exception
+                If trans IsNot Nothing Then trans.Rollback()
+                AddToAppSpecificDatabaseLog("Database error: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
+            Finally
+                CloseCmdAndConn(Nothing, conn)
+            End Try
+        End Sub
+
+        Public Delegate Function DbFunctionDelegate(ByRef conn As DbConnection, ByRef trans As DbTransaction) As Boolean
+
+        ''' <summary>Like executeDbSubroutine for a function: its result, committed only when True; False on failure.</summary>
+        Public Function executeDbFunction(dbFunc As DbFunctionDelegate, bTransaction As Boolean) As Boolean
+            Dim conn As DbConnection = Nothing
+            Dim trans As DbTransaction = Nothing
+            Try
+                conn = NewDBConnection(g_sConn)
+                conn.Open()
+                If bTransaction Then trans = conn.BeginTransaction()
+                Dim bRes As Boolean = dbFunc(conn, trans)
+                If trans IsNot Nothing Then
+                    If bRes Then trans.Commit() Else trans.Rollback()
+                End If
+                Return bRes
+            Catch ex As Exception
+                If trans IsNot Nothing Then trans.Rollback()
+                AddToAppSpecificDatabaseLog("Database error: " & GetExceptionText(ex), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
+                Return False
+            Finally
+                CloseCmdAndConn(Nothing, conn)
+            End Try
+        End Function
+
+        ''' <summary>A date as the text the program stores and compares timestamps with.</summary>
+        Public Function SQL_DATE(dt As DateTime) As String
+            Return dt.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
+        End Function
+
+        ''' <summary>The value of sKey (e.g. "Data Source=") in a connection string, up to the next ";".</summary>
+        Public Function ParseConnectionString(sConn As String, sKey As String) As String
+            Dim i As Integer = sConn.IndexOf(sKey, StringComparison.OrdinalIgnoreCase)
+            If i < 0 Then Return ""
+            Dim sRest As String = sConn.Substring(i + sKey.Length)
+            Return If(sRest.Contains(";"), sRest.Substring(0, sRest.IndexOf(";"c)), sRest)
+        End Function
+
+        ''' <summary>The rows of sTable whose sField equals oValue.</summary>
+        Public Function GetDataRows(sTable As String, sField As String, oValue As Object, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As DataRowCollection
+            Dim db As cDb = GlobalDb()
+            Dim dt As DataTable = db.GetDataTableBySQL("SELECT * FROM " & sTable & " WHERE " & sField & "=@value", {db.NewDbParameter("value", DbType.Object, oValue)}, conn, trans)
+            Return If(dt Is Nothing, Nothing, dt.Rows)
+        End Function
+
+        ''' <summary>The rows cmd returns, on conn or on a connection of its own to sConnString.</summary>
+        Public Function GetDataRowsByCommand(cmd As DbCommand, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional ByRef sErr As String = "") As DataRowCollection
+            Dim bOwn As Boolean = conn Is Nothing AndAlso cmd.Connection Is Nothing
+            Try
+                If bOwn Then
+                    conn = NewDBConnection(sConnString)
+                    conn.Open()
+                End If
+                If conn IsNot Nothing Then cmd.Connection = conn
+                Dim dt As New DataTable()
+                NewDbDataAdapter(cmd).Fill(dt)
+                Return dt.Rows
+            Catch ex As Exception
+                sErr = ex.Message
+                Return Nothing
+            Finally
+                If bOwn Then CloseCmdAndConn(Nothing, conn)
+            End Try
+        End Function
+
+        Public Function GetDataSetBySQL(sSQL As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As DataSet
+            Dim dt As DataTable = GetDataTableBySQL(sSQL, conn, trans, sErr)
+            If dt Is Nothing Then Return Nothing
+            Dim ds As New DataSet()
+            ds.Tables.Add(dt)
+            Return ds
+        End Function
+
+        ''' <summary>Fills dt (emptied first when bClear) with the rows of sSQL on sConnString; False with sErr set on failure.</summary>
+        Public Function DBQueryToDataTable(sSQL As String, ByRef dt As DataTable, sConnString As String, bClear As Boolean, ByRef sErr As String) As Boolean
+            Dim dtNew As DataTable = GlobalDb(sConnString).GetDataTableBySQL(sSQL, Nothing, Nothing, Nothing, sErr)
+            If dtNew Is Nothing Then Return False
+            If dt Is Nothing Then dt = New DataTable()
+            If bClear Then dt.Clear()
+            dt.Merge(dtNew)
+            Return True
+        End Function
+
+        Public Async Function ExecuteNonQueryAsync(sSQL As String, lstParams As IEnumerable(Of DbParameter), conn As DbConnection, Optional trans As DbTransaction = Nothing) As Task(Of Integer)
+            Using cmd As DbCommand = NewDbCommand(sSQL, conn, trans)
+                If lstParams IsNot Nothing Then
+                    For Each p As DbParameter In lstParams
+                        cmd.Parameters.Add(p)
+                    Next
+                End If
+                Return Await cmd.ExecuteNonQueryAsync()
+            End Using
+        End Function
+
+        ''' <summary>Marks the rows sWhere (a whole "WHERE ..." clause) selects as deleted (deleted_at, updated_at set to now).</summary>
+        Public Function DeleteRecordWithFlag(sTable As String, sWhere As String, Optional ByRef sErr As String = "", Optional ByRef iRowsAffected As Integer = 0, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Boolean
+            Dim db As cDb = GlobalDb()
+            iRowsAffected = db.ExecuteNonQuery("UPDATE " & sTable & " SET deleted_at=@now, updated_at=@now " & sWhere, {db.NewDbParameter("now", DbType.DateTime, UtcNowForDBInsert())}, sErr, conn, trans)
+            Return iRowsAffected >= 0
         End Function
 
         Public Function GetMaxIdFromTable(sTable As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer

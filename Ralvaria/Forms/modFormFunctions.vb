@@ -31,6 +31,20 @@ Namespace Forms
             Next
         End Sub
 
+        ''' <summary>Shows sMsg in ctl and flashes its background in clr (light yellow when not given) for iMilliseconds.</summary>
+        Public Sub FlashResult(ByVal sMsg As String, ByVal ctl As Control, Optional ByVal clr As Color = Nothing, Optional ByVal iMilliseconds As Integer = 500)
+            Dim cOriginal As Color = ctl.BackColor
+            ctl.Text = sMsg
+            ctl.BackColor = If(clr.IsEmpty, Color.LightYellow, clr)
+            ctl.Refresh()
+            Dim tmr As New Timer With {.Interval = Math.Max(1, iMilliseconds)}
+            AddHandler tmr.Tick, Sub()
+                                     tmr.Dispose()
+                                     ctl.BackColor = cOriginal
+                                 End Sub
+            tmr.Start()
+        End Sub
+
         Public Sub SetFocusToTextBox(ByVal txt As TextBox)
             txt.Focus()
             txt.SelectAll()

@@ -68,9 +68,6 @@ Namespace Models
     <Serializable, DataContract, ParentTable("alarm_activities")>
     Public Class AlarmActivityData
         Inherits ActivityData
-        <DataMember> Public alarm_type As Integer
-        <DataMember> Public source_type As Integer
-        <DataMember> Public source As String
         <DataMember> Public description As String
         <DataMember> Public enter_exit As Integer
 
@@ -85,7 +82,6 @@ Namespace Models
     <Serializable, DataContract, ParentTable("verify_activities")>
     Public Class VerifyActivityData
         Inherits ActivityData
-        <DataMember> Public zone_id As Integer
 
         Public Sub New()
         End Sub
@@ -98,14 +94,6 @@ Namespace Models
     <Serializable, DataContract, ParentTable("reader_activities")>
     Public Class ReaderActivityData
         Inherits ActivityData
-        <DataMember> Public logged_in_at As Date?
         <DataMember> Public logged_out_at As Date?
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 End Namespace

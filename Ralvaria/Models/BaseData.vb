@@ -62,6 +62,8 @@ Namespace Models
     Public Class BaseDataDependency
         <DataMember> Public field_to_map As String
         <DataMember> Public data As BaseData
+        Public Sub New()
+        End Sub
         Public Sub New(sFieldToMap As String, oData As BaseData, Optional sTable As String = "")
             field_to_map = sFieldToMap
             data = oData
@@ -125,7 +127,7 @@ Namespace Models
             If tBase.IsInstanceOfType(o) Then Return o
             If tBase Is GetType(Date) Then
                 If TypeOf o Is Long OrElse TypeOf o Is Integer Then Return New Date(CLng(o))
-                Return CDate(o)
+                Return Date.Parse(o.ToString, Globalization.CultureInfo.InvariantCulture)
             End If
             If tBase Is GetType(String) Then
                 If TypeOf o Is Date Then Return CDate(o).ToString("yyyy-MM-dd HH:mm:ss")

@@ -69,8 +69,8 @@ Namespace Models
     <Serializable, DataContract>
     Public Class SearchFilterData
         <DataMember> Public sFilterText As String = ""
-        <DataMember> Public dtStart As Date
-        <DataMember> Public dtEnd As Date
+        <DataMember> Public dtStart As Date?
+        <DataMember> Public dtEnd As Date?
         <DataMember> Public iPageSize As Integer
         <DataMember> Public iCurrentPage As Integer
     End Class

@@ -51,8 +51,8 @@ Namespace Models
             MyBase.Fill(dr)
             If dr Is Nothing Then Exit Sub
             For Each c As DataColumn In dr.Table.Columns
-                If htCustomFields Is Nothing Then htCustomFields = New Hashtable
                 If c.ColumnName.StartsWith("udf_") AndAlso IsNumeric(c.ColumnName.Substring(4)) AndAlso Not IsDBNull(dr(c)) Then
+                    If htCustomFields Is Nothing Then htCustomFields = New Hashtable
                     htCustomFields(CInt(c.ColumnName.Substring(4))) = dr(c).ToString
                 End If
             Next
@@ -162,7 +162,7 @@ Namespace Models
         <DataMember> Public is_muster_point As Boolean
         <DataMember> Public is_hazard_area As Boolean
         <DataMember> Public description As String
-        <DataMember, FieldNotSynchronized> Public occupancy As Integer
+        <DataMember, FieldNotSynchronized> Public zone_occupancy As Integer
 
         Public Sub New()
         End Sub
@@ -207,9 +207,6 @@ Namespace Models
         <DataMember> Public udf_type As Integer
         <DataMember> Public show_globally As Boolean
         <DataMember> Public show_status As Boolean
-        <DataMember, MaxStringLength(iLength:=50)> Public lookup_table As String
-        <DataMember, MaxStringLength(iLength:=50)> Public lookup_field As String
-        <DataMember, MaxStringLength(iLength:=50)> Public lookup_value As String
 
         Public Sub New()
         End Sub
@@ -268,13 +265,6 @@ Namespace Models
         Inherits BaseData
         <DataMember> Public name As String
         <DataMember> Public description As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("timezone_intervals")>
@@ -290,13 +280,6 @@ Namespace Models
         <DataMember> Public friday As Boolean
         <DataMember> Public saturday As Boolean
         <DataMember> Public sunday As Boolean
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("groups_users")>
@@ -329,13 +312,6 @@ Namespace Models
         <DataMember> Public group_id As Integer
         <DataMember> Public reader_id As Integer
         <DataMember> Public timezone_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("groups_zones")>
@@ -345,13 +321,6 @@ Namespace Models
         <DataMember> Public group_id As Integer
         <DataMember> Public zone_id As Integer
         <DataMember> Public timezone_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("users_zones")>
@@ -360,26 +329,12 @@ Namespace Models
         <DataMember> Public user_id As Integer
         <DataMember> Public zone_id As Integer
         <DataMember> Public timezone_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("watch_lists")>
     Public Class WatchListData
         Inherits BaseData
         <DataMember> Public name As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("groups_holidays")>
@@ -388,13 +343,6 @@ Namespace Models
         <DataMember> Public group_id As Integer
         <DataMember> Public timezone_id As Integer
         <DataMember> Public holiday_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("holidays")>
@@ -405,13 +353,6 @@ Namespace Models
         <DataMember> Public end_date As Date
         <DataMember> Public repeat_yearly As Boolean
         <DataMember> Public description As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("badge_types")>

@@ -23,7 +23,6 @@ Namespace Models
     Public Class EventData
         Inherits BaseData
         <DataMember> Public name As String
-        <DataMember> Public description As String
         <DataMember> Public start_time As Date
         <DataMember> Public end_time As Date
         <DataMember, FieldNotSynchronized> Public users As New List(Of UserData)
@@ -121,13 +120,6 @@ Namespace Models
         <DataMember> Public acknowledged_flags As Integer
         <DataMember> Public timestamp As Date
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
-
         ''' <summary>Where an alert goes (the ids stored in the alert settings: 0 text/SMS, 1 e-mail, 3 both).</summary>
         Public Enum Alert_Types
             PHONE_EVENT_ONLY = 0
@@ -150,13 +142,6 @@ Namespace Models
         <DataMember> Public template_type As String
         <DataMember> Public template As Byte()
         <DataMember> Public raw_data As Byte()
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("vehicles")>
@@ -184,13 +169,6 @@ Namespace Models
         Inherits BaseData
         <DataMember> Public external_data_2 As String
         <DataMember> Public name As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("users_vehicle_types")>
@@ -199,13 +177,6 @@ Namespace Models
         <DataMember> Public external_data_2 As String
         <DataMember> Public user_id As Integer
         <DataMember> Public vehicle_type_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("validation_messages")>
@@ -213,13 +184,6 @@ Namespace Models
         Inherits BaseData
         <DataMember> Public message_id As String
         <DataMember> Public message As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("roles")>
@@ -228,7 +192,6 @@ Namespace Models
         <DataMember> Public name As String
         <DataMember> Public is_admin As Boolean
         <DataMember> Public is_default As Boolean
-        <DataMember> Public can_edit_records As Boolean
 
         Public Sub New()
         End Sub
@@ -243,13 +206,6 @@ Namespace Models
         Inherits BaseData
         <DataMember> Public name As String
         <DataMember> Public is_default As Boolean
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("logins")>
@@ -260,32 +216,13 @@ Namespace Models
         <DataMember, MaxStringLength(iLength:=40)> Public salt As String
         <DataMember> Public encryption_method As Integer
         <DataMember> Public pw_creation_date As String
-        <DataMember> Public role_id As Integer
-        <DataMember> Public user_id As Integer
         <DataMember, FieldNotSynchronized> Public new_password As String
         <DataMember, FieldNotSynchronized> Public update_password As Boolean
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("logins_ntids")>
     Public Class LoginsNTIDsData
         Inherits BaseData
-        <DataMember> Public login_id As Integer
-        <DataMember> Public ntid As String
-        <DataMember> Public sid As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("activity_form_fields")>
@@ -293,9 +230,6 @@ Namespace Models
         Inherits BaseData
         <DataMember, MaxStringLength(iLength:=55)> Public name As String
         <DataMember> Public prompt As String
-        <DataMember> Public input_field_type As Integer
-        <DataMember> Public field_type_data As String
-        <DataMember> Public is_required As Boolean
 
         Public Sub New()
         End Sub
@@ -309,25 +243,12 @@ Namespace Models
     Public Class MapViewData
         Inherits BaseData
         <DataMember> Public name As String
-        <DataMember> Public muster_site_id As Integer
-        <DataMember> Public map_id As Integer
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("map_view_summaries")>
     Public Class MapViewSummaryData
         Inherits BaseData
-        <DataMember> Public map_view_id As Integer
-        <DataMember> Public name As String
         <DataMember> Public query_sql As String
-        <DataMember> Public color As Integer
-        <DataMember> Public display_order As Integer
         <DataMember, FieldNotSynchronized> Public query_result_value As Integer
 
         Public Sub New()
@@ -351,16 +272,8 @@ Namespace Models
         <DataMember> Public start_date As Date?
         <DataMember> Public end_date As Date?
         <DataMember> Public host_id As Integer
-        <DataMember> Public is_visitor As Boolean
         <DataMember, FieldNotSynchronized> Public picture As PictureData
         <DataMember, FieldNotSynchronized> Public badges As List(Of BadgeData)
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 
     <Serializable, DataContract, ParentTable("reader_locations")>
@@ -381,15 +294,5 @@ Namespace Models
     <Serializable, DataContract, ParentTable("badge_printers")>
     Public Class PrintStationData
         Inherits BaseData
-        <DataMember> Public name As String
-        <DataMember> Public description As String
-        <DataMember> Public serialized_printerinfo As String
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
-        End Sub
     End Class
 End Namespace

@@ -5,10 +5,11 @@ Namespace Models
     ''' <summary>A user or badge defined field as the settings keep it: its text form (ToString) round-trips through New(sText).</summary>
     <Serializable, DataContract>
     Public Class UDFWithType
+        ' udfs.udf_type: 0 is the column's default, 4 a date
         Public Enum UDF_TYPES
             TextBox = 0
             CheckBox = 1
-            DateTime = 2
+            DateTime = 4
         End Enum
 
         <DataMember> Public Guid As System.Guid = System.Guid.NewGuid

@@ -225,4 +225,18 @@ Namespace Models
 
     End Module
 
+    ''' <summary>Column names as records and dependencies name them.</summary>
+    Public NotInheritable Class DATABASE_KEY_FIELD_NAME
+        Public Const external_id As String = "external_id"
+        Public Const reader_id As String = "reader_id"
+        Public Const timezone_id As String = "timezone_id"
+    End Class
+
+    ''' <summary>Table names as the sync code names them.</summary>
+    Public NotInheritable Class DATABASE_TABLE_NAME
+        Public Const groups As String = "groups"
+        Public Const groups_readers As String = "groups_readers"
+        Public Const groups_zones As String = "groups_zones"
+    End Class
+
 End Namespace

@@ -1,6 +1,7 @@
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.SQLite
+Imports Ralvaria.DatabaseSync
 Imports Ralvaria.DatabaseSync.modDatabase
 
 Namespace Utilities
@@ -15,7 +16,7 @@ Namespace Utilities
         Private ReadOnly m_sConnType As String
 
         ' Without a provider name the global connection type's is taken.
-        Public Sub New(sConnString As String, Optional sConnType As String = Nothing)
+        Public Sub New(Optional sConnString As String = "", Optional sConnType As String = Nothing)
             m_sConnString = sConnString
             m_sConnType = If(sConnType, GetDbConnNameType(g_iConnType))
         End Sub
@@ -52,10 +53,6 @@ Namespace Utilities
             Return "XPressEntry.db3"
         End Function
 
-        Public Shared Function UtcNowForDBInsert() As DateTime
-            Return DateTime.UtcNow
-        End Function
-
         Public Shared Function BuildSQLServerConnectionString(sServer As String, sInstance As String, sPort As String, sDatabase As String, bWindowsAuth As Boolean, sUser As String, sPassword As String) As String
             Dim sb As New SqlConnectionStringBuilder()
             sb.DataSource = sServer & If(String.IsNullOrWhiteSpace(sInstance), "", "\" & sInstance) & If(String.IsNullOrWhiteSpace(sPort), "", "," & sPort)
@@ -68,7 +65,7 @@ Namespace Utilities
             Return sb.ConnectionString
         End Function
 
-        Public ReadOnly Property DbType As DB_TYPES
+        Private ReadOnly Property ConnDbType As DB_TYPES
             Get
                 Return GetDbConnTypeFromName(m_sConnType)
             End Get
@@ -78,7 +75,7 @@ Namespace Utilities
         Public Function CreateDbConnection(Optional ByRef sError As String = "", Optional sConnString As String = "") As DbConnection
             If String.IsNullOrEmpty(sConnString) Then sConnString = m_sConnString
             Try
-                Select Case DbType
+                Select Case ConnDbType
                     Case DB_TYPES.SQLSERVER : Return New SqlConnection(sConnString)
                     Case DB_TYPES.MYSQL : Return New MySql.Data.MySqlClient.MySqlConnection(sConnString)
                     Case DB_TYPES.POSTGRESQL : Return New Npgsql.NpgsqlConnection(sConnString)
@@ -98,7 +95,7 @@ Namespace Utilities
         ' The program's SQL also uses NOW(), which SQLite lacks: it gives the UTC time as stored by UtcNowForDBInsert.
         Private Shared Sub SQLiteOpened(sender As Object, e As StateChangeEventArgs)
             If e.CurrentState = ConnectionState.Open Then
-                CType(sender, SQLiteConnection).CreateFunction("NOW", Function() UtcNowForDBInsert().ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+                CType(sender, SQLiteConnection).CreateFunction("NOW", Function() modDatabase.UtcNowForDBInsert().ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
             End If
         End Sub
 
@@ -125,7 +122,7 @@ Namespace Utilities
 
         Public Function NewDbParameter(sName As String, iType As DbType, Optional oValue As Object = Nothing) As DbParameter
             Dim p As DbParameter
-            Select Case DbType
+            Select Case ConnDbType
                 Case DB_TYPES.SQLSERVER : p = New SqlParameter()
                 Case DB_TYPES.MYSQL : p = New MySql.Data.MySqlClient.MySqlParameter()
                 Case DB_TYPES.POSTGRESQL : p = New Npgsql.NpgsqlParameter()
@@ -148,7 +145,7 @@ Namespace Utilities
         End Sub
 
         Public Function NewDbDataAdapter(cmd As DbCommand) As DbDataAdapter
-            Select Case DbType
+            Select Case ConnDbType
                 Case DB_TYPES.SQLSERVER : Return New SqlDataAdapter(CType(cmd, SqlCommand))
                 Case DB_TYPES.MYSQL : Return New MySql.Data.MySqlClient.MySqlDataAdapter(CType(cmd, MySql.Data.MySqlClient.MySqlCommand))
                 Case DB_TYPES.POSTGRESQL : Return New Npgsql.NpgsqlDataAdapter(CType(cmd, Npgsql.NpgsqlCommand))
@@ -160,7 +157,7 @@ Namespace Utilities
 
         ''' <summary>The SQL that reads the id of the row last inserted on the same connection.</summary>
         Public Function SQL_LAST_INSERTED_IDENTITY(Optional conn As DbConnection = Nothing) As String
-            Select Case If(conn Is Nothing, DbType, ConnType(conn))
+            Select Case If(conn Is Nothing, ConnDbType, ConnType(conn))
                 Case DB_TYPES.SQLSERVER, DB_TYPES.ODBC, DB_TYPES.OLEDB : Return "SELECT @@IDENTITY"
                 Case DB_TYPES.MYSQL : Return "SELECT LAST_INSERT_ID()"
                 Case DB_TYPES.POSTGRESQL : Return "SELECT lastval()"
@@ -170,7 +167,7 @@ Namespace Utilities
 
         ''' <summary>SQL turning the UTC time in sField into local time.</summary>
         Public Function SQL_LOCALTIME(sField As String) As String
-            Select Case DbType
+            Select Case ConnDbType
                 Case DB_TYPES.SQLSERVER : Return "DATEADD(minute, DATEDIFF(minute, GETUTCDATE(), GETDATE()), " & sField & ")"
                 Case DB_TYPES.MYSQL : Return "CONVERT_TZ(" & sField & ", '+00:00', @@session.time_zone)"
                 Case DB_TYPES.POSTGRESQL : Return "((" & sField & ") AT TIME ZONE 'UTC' AT TIME ZONE current_setting('TimeZone'))"
@@ -220,6 +217,25 @@ Namespace Utilities
             Try
                 conn = OpenConn(conn, bOwn)
                 Using cmd As DbCommand = PrepareCommand(sSQL, lstParams, conn, trans, iTimeout)
+                    Dim iRes As Integer = cmd.ExecuteNonQuery()
+                    cmd.Parameters.Clear()
+                    Return iRes
+                End Using
+            Catch ex As Exception
+                sErr = ex.Message
+                Return -1
+            Finally
+                If bOwn AndAlso conn IsNot Nothing Then conn.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>Runs the stored procedure sProcName with the parameters; its return count, or -1 with sErr set.</summary>
+        Public Function ExecuteStoredProcedure(sProcName As String, lstParams As IEnumerable(Of DbParameter), ByRef sErr As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As Integer
+            Dim bOwn As Boolean = False
+            Try
+                conn = OpenConn(conn, bOwn)
+                Using cmd As DbCommand = PrepareCommand(sProcName, lstParams, conn, trans, 0)
+                    cmd.CommandType = CommandType.StoredProcedure
                     Dim iRes As Integer = cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                     Return iRes
@@ -366,7 +382,7 @@ Namespace Utilities
             End Try
         End Function
 
-        Public Function InsertRecord(lstColumns As List(Of String), lstValues As List(Of Object), sTable As String, iRowsAffected As Integer, conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "", Optional bCloseConn As Boolean = True, Optional ByRef iNewID As Integer = -1) As Boolean
+        Public Function InsertRecord(lstColumns As List(Of String), lstValues As List(Of Object), sTable As String, Optional iRowsAffected As Integer = 0, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional bCloseConn As Boolean = True, Optional ByRef iNewID As Integer = -1) As Boolean
             Return InsertRecord(lstColumns, lstValues, sTable, m_sConnString, iRowsAffected, conn, trans, sErr, bCloseConn, iNewID)
         End Function
 
@@ -411,6 +427,14 @@ Namespace Utilities
             Return iRows
         End Function
 
+        ''' <summary>Stores sValue under sKey in a key/value table: updates the row, or inserts it when there is none.</summary>
+        Public Function WriteKeyValueString(sTable As String, sKeyField As String, sKey As String, sValueField As String, sValue As String) As Boolean
+            Dim lst = Function() New List(Of DbParameter) From {NewDbParameter("key", System.Data.DbType.String, sKey), NewDbParameter("value", System.Data.DbType.String, sValue)}
+            Dim iRows As Integer = ExecuteNonQuery("UPDATE " & sTable & " SET " & sValueField & "=@value WHERE " & sKeyField & "=@key", lst())
+            If iRows = 0 Then iRows = ExecuteNonQuery("INSERT INTO " & sTable & " (" & sKeyField & "," & sValueField & ") VALUES (@key,@value)", lst())
+            Return iRows > 0
+        End Function
+
         ''' <summary>Sets sField to oValue in the rows of sTable matching sWhere.</summary>
         Public Function SetValueInDB(sTable As String, sField As String, oValue As Object, sWhere As String) As Boolean
             Return ExecuteNonQuery("UPDATE " & sTable & " SET " & sField & "=@value WHERE " & sWhere, {NewDbParameter("value", System.Data.DbType.Object, oValue)}) >= 0
@@ -432,7 +456,7 @@ Namespace Utilities
         ''' <summary>Creates the index when it does not exist yet.</summary>
         Public Function RunCreateIndex(di As DBIndexInfo, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
             Dim sSQL As String
-            Select Case If(conn Is Nothing, DbType, ConnType(conn))
+            Select Case If(conn Is Nothing, ConnDbType, ConnType(conn))
                 Case DB_TYPES.SQLSERVER
                     sSQL = "IF NOT EXISTS (SELECT * FROM sys.indexes WHERE name='" & di.Name & "') CREATE INDEX " & di.Name & " ON " & di.Table & " (" & di.Columns & ")"
                 Case DB_TYPES.MYSQL
@@ -445,7 +469,7 @@ Namespace Utilities
         End Function
 
         Public Function TableExists(sTable As String, conn As DbConnection, trans As DbTransaction) As Boolean
-            Dim sSQL As String = If(If(conn Is Nothing, DbType, ConnType(conn)) = DB_TYPES.SQLITE,
+            Dim sSQL As String = If(If(conn Is Nothing, ConnDbType, ConnType(conn)) = DB_TYPES.SQLITE,
                 "SELECT COUNT(*) FROM sqlite_master WHERE name=@name",
                 "SELECT COUNT(*) FROM information_schema.tables WHERE LOWER(table_name)=LOWER(@name)")
             Return NullToInteger(ExecuteScalarQuery(sSQL, {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans)) > 0
@@ -453,7 +477,7 @@ Namespace Utilities
 
         ''' <summary>The CREATE text of a SQLite table or view, or the column names elsewhere; "" when it does not exist.</summary>
         Public Function GetTableSchema(sTable As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As String
-            If If(conn Is Nothing, DbType, ConnType(conn)) = DB_TYPES.SQLITE Then
+            If If(conn Is Nothing, ConnDbType, ConnType(conn)) = DB_TYPES.SQLITE Then
                 Return NullToString(ExecuteScalarQuery("SELECT sql FROM sqlite_master WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans))
             End If
             If Not TableExists(sTable, conn, trans) Then Return ""

@@ -8,16 +8,15 @@ Imports Ralvaria.Utilities.Logging
 
 Namespace Global.XPressEntry
 
+    ' Contracts the callback contract carries for event and RFID clients. Their operations are declared on
+    ' IXPressEntryAPICallbacks itself: Mono's WCF dispatches no operation of an inherited callback interface,
+    ' and hosts no service whose callback contract has no ServiceContract among its bases.
     <ServiceContract>
     Public Interface IXPressEntryEventsCallbacks
-        <OperationContract(IsOneWay:=True)> Sub EventModified(iEventID As Integer)
     End Interface
 
     <ServiceContract>
     Public Interface IRalvariaRFIDCallbacks
-        <OperationContract(IsOneWay:=True)> Sub UpdateUIFromRFIDReaderChanges(iConnectionStatus As Integer, localId As Integer)
-        <OperationContract(IsOneWay:=True)> Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String)
-        <OperationContract(IsOneWay:=True)> Sub UpdateUiFromFreedomBoardUpdated(iRFID As Integer, iBadges As Integer, iBadgeLength As Integer, iCurrentINdex As Integer)
     End Interface
 
     <ServiceContract>
@@ -41,6 +40,10 @@ Namespace Global.XPressEntry
     ' The callback contract of IXPressEntryAPI; the service host implements it too, to hear its own notifications in-process.
     Public Interface IXPressEntryAPICallbacks
         Inherits IXPressEntryEventsCallbacks, IRalvariaRFIDCallbacks
+        <OperationContract(IsOneWay:=True)> Sub EventModified(iEventID As Integer)
+        <OperationContract(IsOneWay:=True)> Sub UpdateUIFromRFIDReaderChanges(iConnectionStatus As Integer, localId As Integer)
+        <OperationContract(IsOneWay:=True)> Sub UpdateUIActuateRelay(iRFIDReaderID As Integer, bSuccess As Boolean, bOn As Boolean, iPort As Integer, sErr As String)
+        <OperationContract(IsOneWay:=True)> Sub UpdateUiFromFreedomBoardUpdated(iRFID As Integer, iBadges As Integer, iBadgeLength As Integer, iCurrentINdex As Integer)
         <OperationContract(IsOneWay:=True)> Sub ActivityCreatedCallback(lst As List(Of ActivityData))
         <OperationContract(IsOneWay:=True)> Sub DataObjectsChangedCallBack(lst As List(Of BaseData))
         <OperationContract(IsOneWay:=True)> Sub DataObjectsDeletedCallBack(lst As List(Of BaseData))
@@ -85,10 +88,11 @@ Namespace Global.XPressEntry
         Event AlarmUpdated(lst As List(Of AlarmActivityData))
     End Interface
 
-    ' The calls the service host offers to its own HTTP/web services and to in-process callers.
+    ' The calls the service host offers to its own HTTP/web services and to in-process callers. It does not
+    ' inherit the callback contract: a service contract that does cannot be hosted under Mono.
     <ServiceContract>
     Public Interface IXPressEntryCommonAPI
-        Inherits IXPressEntryAPICallbacks, IXPressEntryHealthCheck, IDisposable
+        Inherits IXPressEntryHealthCheck, IDisposable
         Sub EnableOrUpdateAlertQueueManager(db As cDb)
         <OperationContract> Sub DataManagerActualSendActivitiesIfAvailable()
         <OperationContract> Function GetBadgeActivity(filterType As ApplicationDataTypes, lstFilterIDS As List(Of Integer), sFilterText As String, dMoreRecentThan As Date, iLimit As Integer, iOffset As Integer, ByRef sErr As String) As List(Of ActivityData)
@@ -110,7 +114,7 @@ Namespace Global.XPressEntry
         <OperationContract> Sub NewQuestionnaireActivity()
         Function GetCount(t1 As Type, fieldName As String, sWhere As String, ByRef sErr As String, Optional conn As DbConnection = Nothing) As Integer
         <OperationContract> Function GetPictures(lstUserIds As List(Of Integer), lstPictureIds As List(Of Integer), bPicture As Boolean, bThumbnail As Boolean, bTiny As Boolean, ByRef sErr As String) As List(Of PictureData)
-        Overloads Function SaveReaderGPSLocation(iReaderID As Integer, sLocationLatLng As String, dtTimestamp As Date, conn As DbConnection, trans As DbTransaction, ByRef locationOut As ReaderLocationData, ByRef sErr As String) As Boolean
+        Function SaveReaderGPSLocation(iReaderID As Integer, sLocationLatLng As String, dtTimestamp As Date, conn As DbConnection, trans As DbTransaction, ByRef locationOut As ReaderLocationData, ByRef sErr As String) As Boolean
         Function AsyncGetDataObject(XPEType As ApplicationDataTypes, iXPressEntryID As Integer, cancellationToken As CancellationTokenProxy) As Task(Of BaseData)
         <OperationContract> Function GetIDScanLicenseCount(ByRef sErr As String) As Integer
         <OperationContract> Function GetAllHandhelds(ByRef sErr As String) As List(Of ReaderData)
@@ -205,16 +209,16 @@ Namespace Global.XPressEntry
         <OperationContract(Name:="UpdateCachedVersionsResponse0")> Shadows Sub UpdateCachedVersionsResponse()
         <OperationContract(Name:="RunStartupImportIfRequired0")> Shadows Sub RunStartupImportIfRequired()
         <OperationContract> Function GetConnectedReaderStreams() As List(Of ReaderData)
-        <OperationContract> Shadows Sub ReaderStreamDisconnected(rData As ReaderData)
-        <OperationContract> Shadows Sub ReaderDoorChanged(r As ReaderData)
-        <OperationContract> Shadows Sub ReaderChanged(r As ReaderData)
-        <OperationContract> Shadows Sub ReaderSetupOccurred(rdr As ReaderData)
-        <OperationContract> Shadows Sub HandheldSetupNumberDevicesChanged(iCount As Integer)
-        <OperationContract> Shadows Sub SyncStatusChange(DMGuid As Guid, st As SyncType, bRunning As Boolean, bupdatedone As Boolean)
-        <OperationContract> Shadows Sub DataUpdatedFromDataManagerOrImport(ht As Hashtable)
-        <OperationContract> Shadows Sub SettingsSaved(settings As cSettingsVariables)
-        <OperationContract> Shadows Sub UDFsUpdated(lUDFs As List(Of UDFData))
-        <OperationContract> Shadows Sub AlertEvents(lstAlerts As List(Of AlertData), iQueueCount As Integer)
+        <OperationContract> Sub ReaderStreamDisconnected(rData As ReaderData)
+        <OperationContract> Sub ReaderDoorChanged(r As ReaderData)
+        <OperationContract> Sub ReaderChanged(r As ReaderData)
+        <OperationContract> Sub ReaderSetupOccurred(rdr As ReaderData)
+        <OperationContract> Sub HandheldSetupNumberDevicesChanged(iCount As Integer)
+        <OperationContract> Sub SyncStatusChange(DMGuid As Guid, st As SyncType, bRunning As Boolean, bupdatedone As Boolean)
+        <OperationContract> Sub DataUpdatedFromDataManagerOrImport(ht As Hashtable)
+        <OperationContract> Sub SettingsSaved(settings As cSettingsVariables)
+        <OperationContract> Sub UDFsUpdated(lUDFs As List(Of UDFData))
+        <OperationContract> Sub AlertEvents(lstAlerts As List(Of AlertData), iQueueCount As Integer)
         <OperationContract> Function MusterUser(iMusterSiteID As Integer, iStartZoneID As Integer, iMusterZoneID As Integer, dtTime As Date, iUserID As Integer, sUsername As String, iBadgeID As Integer, sBadgeNo As String, iReaderID As Integer, ByRef sErr As String) As Boolean
         <OperationContract> Function GetDataObjectCount(tName As ApplicationDataTypes, sField As String, sFilters As String, ByRef sErr As String) As Integer
         <OperationContract> Function RFID_GetReaderState(iReaderID As Integer, ByRef sIP As String) As Integer
@@ -261,8 +265,8 @@ Namespace Global.XPressEntry
         Event OnRFIDMessage(lvl As LOG_TYPE, sMsg As String, sIPAndPort As String, iRFIDType As Integer, iReaderID As Integer)
         Event OnSettingsSaved(settings As cSettingsVariables)
         Event OnUDFsUpdated(lUDFs As List(Of UDFData))
-        Shadows Event OnUserHistoryClicked(sfilter As String)
-        Shadows Event OnShowErrorMessage(smsg As String)
+        Event OnUserHistoryClicked(sfilter As String)
+        Event OnShowErrorMessage(smsg As String)
         Shadows Event NewQuestionnaireActivity()
     End Interface
 
