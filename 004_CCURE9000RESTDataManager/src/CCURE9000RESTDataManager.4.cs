@@ -7,7 +7,7 @@ using System.Security.Cryptography.X509Certificates;
 using Ralvaria.Forms;
 using Ralvaria.Models;
 using Ralvaria.Utilities;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 using Microsoft.AspNet.SignalR.Client.Http;
 using Microsoft.AspNet.SignalR.Client.Transports;
 using Newtonsoft.Json;

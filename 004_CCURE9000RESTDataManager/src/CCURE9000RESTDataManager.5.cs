@@ -13,7 +13,7 @@ namespace CCURE9000RESTDataManager
     using Ralvaria.Models;
     using Ralvaria.Utilities;
     using Ralvaria.Utilities.Communications;
-    using Ralvaria.Utilities.Logging;
+    using static Ralvaria.Utilities.Logging;
 
     public partial class CCURE9000RESTDataManager : cBaseDataManager
     {

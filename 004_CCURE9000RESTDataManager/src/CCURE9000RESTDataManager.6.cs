@@ -12,7 +12,7 @@ using RestSharp;
 using Ralvaria.Forms;
 using Ralvaria.Models;
 using Ralvaria.Utilities;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 using CCURE9000RESTDataManager.Api;
 using DataManagerBase;
 

@@ -17,7 +17,7 @@ using System.Threading.Tasks;
 using System.Windows.Forms;
 using Ralvaria.Models;
 using Ralvaria.Utilities;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 using static Ralvaria.Models.modXPEModelDataTypes;
 using Task = System.Threading.Tasks.Task;
 

@@ -10,7 +10,7 @@ using System.Security.Principal;
 using Microsoft.AspNet.SignalR.Client;
 using ClientError = CCURE9000RESTDataManager.Api.ClientError;
 using static Ralvaria.Models.CCURE_Enums;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 using Exception = System.Exception;
 using System.Net;
 

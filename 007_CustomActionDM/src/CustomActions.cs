@@ -6,6 +6,7 @@ using Microsoft.Deployment.WindowsInstaller;
 using Microsoft.Win32;
 using DataManagerBase;
 using Ralvaria.Utilities;
+using static Ralvaria.DatabaseSync.modDatabase;
 using System.Collections;
 using XPressEntryDatabaseTool;
 using System.Linq;

@@ -14,7 +14,7 @@ using CyvaRo.Events;
 using CyvaRo.Objects;
 using Ralvaria.Models;
 using Ralvaria.Utilities;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 
 namespace CyvaRo {
     public class CYVELINDataManager : cBaseDataManager {

@@ -18,7 +18,7 @@ Partial Public Class BioStarDataManager
     Inherits cBaseDataManager
 
     Protected m_BioStarDatabaseConnString As String
-    Private BioStarConn As DatabaseAccess = Nothing
+    Private BioStarConn As cDb = Nothing
 
     Private Const HDR_APACS_AUTH As String = "Apacs.Auth"
     Private Const HDR_USER_AGENT As String = "User-Agent"
@@ -75,7 +75,7 @@ Partial Public Class BioStarDataManager
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
         Return DATAMANAGER_TYPE.BIOSTAR '49
     End Function
-    Public Overrides Sub SetSettings(ht As Hashtable, dbConn As DatabaseAccess)
+    Public Overrides Sub SetSettings(ht As Hashtable, dbConn As cDb)
 
         Const FUNCTION_NAME As String = "SetSettings"
         MyBase.SetSettings(ht, dbConn)

@@ -9,6 +9,7 @@ Imports Ralvaria.Certificates
 Imports System.Data.SQLite
 Imports System.Data.SqlClient
 Imports Ralvaria.Models
+Imports Ralvaria.Utilities
 
 
 Partial Public Class frmMainDatabaseTool
@@ -34,7 +35,7 @@ Partial Public Class frmMainDatabaseTool
     ''' </summary>
     Private m_sServiceCertIdentity As String = XPE_SERVICE_NAME   'Default value
     Private m_sSynchronizerMachineName As String = "localhost"       'Default value 
-    Private m_iCurrentSynchronizerMethod As APIServicesState = APIServicesState.RunningInService     'Default value
+    Private m_iCurrentSynchronizerMethod As APIServicesState = APIServicesState.AS_SingleCabinet     'Default value
     Private m_sInitialSQLiteDB As String = ""
     Private m_bRunningFromOtherApp As Boolean = False
 

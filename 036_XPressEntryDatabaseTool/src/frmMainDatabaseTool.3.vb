@@ -232,9 +232,9 @@ Partial Public Class frmMainDatabaseTool
 
                 End If
             End If
-            If htGlobalsTable.ContainsKey("ServiceCertIdentity") Then
-                If String.IsNullOrEmpty(htGlobalsTable.Item("ServiceCertIdentity")) = False Then
-                    m_sServiceCertIdentity = htGlobalsTable.Item("ServiceCertIdentity")
+            If htGlobalsTable.ContainsKey("ServiceCertificateIdentity") Then
+                If String.IsNullOrEmpty(htGlobalsTable.Item("ServiceCertificateIdentity")) = False Then
+                    m_sServiceCertIdentity = htGlobalsTable.Item("ServiceCertificateIdentity")
                 End If
             End If
         End If

@@ -22,6 +22,12 @@ Partial Public Class frmMainDatabaseTool
         AS_MultiCabinetDirect
         AS_MultiCabinetProxy
     End Enum
+    Enum PanelState
+        GOOD
+        WARN
+        BAD
+        NO_STATE
+    End Enum
 #End Region
 
 #Region "Main Form Functions"

@@ -8,6 +8,7 @@ Imports SMTPConfig = Ralvaria.Models.SMTPConfig
 Imports System.Security.Principal
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Forms
+Imports Ralvaria.Utilities
 
 Partial Public Class frmMainDatabaseTool
     Inherits System.Windows.Forms.Form

@@ -639,6 +639,44 @@ Partial Public Class frmMainDatabaseTool
         End If
     End Sub
 
+    Private Sub btnCreateCertificate_Click(sender As Object, e As EventArgs) Handles btnCreateCertificate.Click
+        If g_Settings Is Nothing Then Exit Sub
+        ' A self-signed certificate named as the service identity goes into LocalMachine\My.
+        Try
+            Dim cert As X509Certificate2 = CertificateLogic.CreateSelfSignedCertificate(m_sServiceCertIdentity, "SHA256", 2048)
+            SetServiceCertificate(StoreLocation.LocalMachine, StoreName.My, X509FindType.FindByThumbprint, cert.Thumbprint, cert)
+        Catch ex As Exception
+            lblCertificateExists.Text = "Error Creating Certificate: " & ex.Message
+        End Try
+    End Sub
+
+    Private Sub btnSetServiceCertFromStore_Click(sender As Object, e As EventArgs) Handles btnSetServiceCertFromStore.Click
+        If g_Settings Is Nothing Then Exit Sub
+        Dim storeLocation As StoreLocation = CType(g_Settings.ServiceCertStoreLocation, StoreLocation)
+        Dim storeName As StoreName = CType(g_Settings.ServiceCertStoreName, StoreName)
+        Dim x509FindType As X509FindType = CType(g_Settings.ServiceCertX509FindType, X509FindType)
+        Dim sFindValue As String = g_Settings.ServiceCertFindValue
+        Dim certificate As X509Certificate2 = Nothing
+        If New frmSetupSSLCertificate().ShowSetupSSLCertificateDialog(storeLocation, storeName, x509FindType, sFindValue, certificate) = DialogResult.OK AndAlso certificate IsNot Nothing Then
+            SetServiceCertificate(storeLocation, storeName, x509FindType, sFindValue, certificate)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Saves where the service finds its certificate, and the certificate's name as the service
+    ''' identity in the config file.
+    ''' </summary>
+    Private Sub SetServiceCertificate(sl As StoreLocation, sn As StoreName, ft As X509FindType, sFindValue As String, cert As X509Certificate2)
+        g_Settings.ServiceCertStoreLocation = sl
+        g_Settings.ServiceCertStoreName = sn
+        g_Settings.ServiceCertX509FindType = ft
+        g_Settings.ServiceCertFindValue = sFindValue
+        m_sServiceCertIdentity = cert.GetNameInfo(X509NameType.SimpleName, False)
+        Dim sErr As String = ""
+        If Not CreateAndSaveGlobalINIIfNotExists(True, GetGlobalINIText(), sErr) Then txtOutput.Text = "Error Saving Config: " & sErr
+        btnCheckCertificate_Click(Nothing, Nothing)
+    End Sub
+
 #End Region
 
     End Class

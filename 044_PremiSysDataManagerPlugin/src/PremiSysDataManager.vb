@@ -842,7 +842,7 @@ Public Class PremiSysDataManager
             For Each ch As IDCardHolder In retUsers
                 Dim user = _dataAPI.RetrieveCardholderByCardHolderID(m_sUserName, m_sPassword, ch.CardHolderID) 'added as cardholder object was incomplete
                 lstCardHolders.Add(user)
-                MaxUpdatedAtDate = Cdb.UtcNowForDBInsert()
+                MaxUpdatedAtDate = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
             Next
         End If
         'create a dictionary of user to reader id
@@ -955,7 +955,7 @@ Public Class PremiSysDataManager
             End Try
         Else
             lstCardHolders = _dataAPI.EnumerateCardHolders(m_sUserName, m_sPassword)
-            MaxUpdatedAtDate = Cdb.UtcNowForDBInsert()
+            MaxUpdatedAtDate = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
         End If
 
         'update the cardholder information fetched from journal table if it is partial update
@@ -1021,7 +1021,7 @@ Public Class PremiSysDataManager
                             Else
                                 RaiseLoggedEvent("Error in mapping badges for id : " & cardholder.CardHolderID, Logging.LOG_TYPE.DEBUG)
                             End If
-                            MaxUpdatedAtDate = Cdb.UtcNowForDBInsert()
+                            MaxUpdatedAtDate = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
                         Next
                     End If
                 Next

@@ -314,8 +314,8 @@ Partial Public Class frmImportExportData
       ' Parameters are added id first, then order. The loop sets them by index 0 and 1, so the two
       ' orders must match.
       cmd = NewDbCommand("update startup_import_databases SET  sync_order = @order WHERE id=@id", cn)
-      cmd.Parameters.Add(NewDbParameter("id", DbType.String, Nothing, -1))
-      cmd.Parameters.Add(NewDbParameter("order", DbType.Int32, Nothing, -1))
+      cmd.Parameters.Add(modDatabase.NewDbParameter("id", DbType.String, Nothing, -1))
+      cmd.Parameters.Add(modDatabase.NewDbParameter("order", DbType.Int32, Nothing, -1))
       cmd.Prepare()
 
       For i As Integer = 0 To lstExistingImportDataSources.Items.Count - 1
@@ -405,7 +405,7 @@ Partial Public Class frmImportExportData
       cn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
       cn.Open()
       cmd = NewDbCommand(sSQL, cn)
-      cmd.Parameters.Add(NewDbParameter("id", DbType.String, Nothing, -1))
+      cmd.Parameters.Add(modDatabase.NewDbParameter("id", DbType.String, Nothing, -1))
       cmd.Parameters(0).Value = sID
       Return cmd.ExecuteNonQuery()
     Catch ex As Exception

@@ -7,7 +7,7 @@ using System.Messaging;
 using System.Threading;
 
 using Ralvaria.Utilities;
-using Ralvaria.Utilities.Logging;
+using static Ralvaria.Utilities.Logging;
 
 /// <summary>
 /// A class that loads messages from an MSMQ queue and serializes them, as well as sending the results back.

@@ -384,7 +384,7 @@ Partial Module modDatabaseXPE
         End If
         If iRet = -1 Then
             'Create Reader
-            Dim sUpdated As String = Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
+            Dim sUpdated As String = Strings.Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
             ' server_reader is stored as 1 so the lookup above, which requires server_reader <> 0,
             ' finds this row next time.
             sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,NOW(),NOW());"
@@ -433,7 +433,7 @@ Partial Module modDatabaseXPE
         End If
         If iRet = -1 Then
             'Create Reader
-            Dim sUpdated As String = Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
+            Dim sUpdated As String = Strings.Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
             sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,NOW(),NOW());"
             Dim rowsi As DataRowCollection
             If ExecuteNonQuery(sSql, "", conn, trans) = 0 Then

@@ -205,7 +205,7 @@ Partial Public Class cProgramSettings
 
         ' Opens its own cDb from the global connection string and type, not m_db.
         Dim dbLocal As New cDb(Ralvaria.DatabaseSync.modDatabase.g_sConn, cDb.GetDbConnNameType(Ralvaria.DatabaseSync.modDatabase.g_iConnType))
-        Dim dt As DataTable = dbLocal.GetDataTableBySQL("SELECT * from datamanager_table_states WHERE deleted_at IS NULL", Nothing, Nothing)
+        Dim dt As DataTable = dbLocal.GetDataTableBySQL("SELECT * from datamanager_table_states WHERE deleted_at IS NULL")
         Dim dm_guid As Guid
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
             ' A newly created list is empty, so rows are merged only into entries that were

@@ -1,4 +1,5 @@
 Imports System.Text
+Imports Ralvaria.Utilities.modGeneral
 
 Public Class frmDMAddRemove
     Implements ISubSettingsForm

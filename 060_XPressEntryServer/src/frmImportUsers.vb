@@ -260,13 +260,13 @@ Public Class frmImportUsers
                 ' Without primary fields every row is inserted. When several users match the key
                 ' values, only the first returned id is updated.
                 If sPrimaryFields.Count > 0 AndAlso nID <> -1 Then
-                    bSuccess = UpdateRecordDynamic(sFields, sValues, "users", g_sConn, sSearch, 0, False, conn, trans, sErr, False)
+                    bSuccess = cSynchronizeGeneric.UpdateRecordDynamic(modDatabase.GlobalDb(), sFields, sValues, "users", g_sConn, sSearch, 0, False, conn, trans, sErr, False)
                     nUpdates += 1
                 Else
                     ' created_at is set only for new users.
                     sFields.Add("created_at")
                     sValues.Add(UtcNowForDBInsert)
-                    bSuccess = InsertRecordDynamic(sFields, sValues, "users", g_sConn, 0, conn, trans, sErr, False, nID)
+                    bSuccess = cSynchronizeGeneric.InsertRecordDynamic(modDatabase.GlobalDb(), sFields, sValues, "users", g_sConn, 0, conn, trans, sErr, False, nID)
                     nAdds += 1
                 End If
                 If sBadgeFields.Count > 0 Then

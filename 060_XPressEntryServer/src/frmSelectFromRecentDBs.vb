@@ -1,6 +1,7 @@
 Imports System.Data.SQLite
 Imports Ralvaria.Utilities
 Imports Ralvaria.Forms
+Imports Ralvaria.DatabaseSync
 
 Public Class frmSelectFromRecentDBs
     Inherits frmRTLBase

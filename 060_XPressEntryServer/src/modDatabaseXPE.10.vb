@@ -220,7 +220,7 @@ Partial Module modDatabaseXPE
         Catch ex As Exception
             ' Errors are only logged, and the function returns True in every case, so this step
             ' never stops the upgrade.
-            AddToDatabaseLog("Error in RunMigration209:" & GetExceptionText(ex))
+            DatabaseLogger.AddToDatabaseLog("Error in RunMigration209:" & GetExceptionText(ex))
         End Try
         Return True
     End Function

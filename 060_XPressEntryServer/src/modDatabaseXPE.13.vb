@@ -392,7 +392,7 @@ Partial Module modDatabaseXPE
       End If
 
       ' check if the users_ntid table still exists, which it may not in cases where migrations were not run
-      Dim users_ntidsTableExists As List(Of DataRow) = GetDataRowsBySQL(String.Format("SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = N'{0}'", "users_ntids"), conn, trans, sErr, -1)
+      Dim users_ntidsTableExists As DataRowCollection = GetDataRowsBySQL(String.Format("SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = N'{0}'", "users_ntids"), conn, trans, sErr, -1)
       If users_ntidsTableExists.Count > 0 Then
         ' migrate ntids from users_ntids into logins_ntids
         Dim loginNtidsSql As String =

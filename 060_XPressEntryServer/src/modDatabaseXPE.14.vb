@@ -133,9 +133,6 @@ Partial Module modDatabaseXPE
         Return False
     End Function
 
-    Private Function RunMigrationXXX(ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
-        Return modDatabase.executeDbFunction(AddressOf sp_XXX, True)
-    End Function
 
     Private Function RemoveColumnConstraints(sTable As String, sCol As String, ByVal conn As DbConnection, ByVal trans As DbTransaction, ByRef sErr As String) As Boolean
         Dim bRet As Boolean = True
@@ -445,7 +442,6 @@ Partial Module modDatabaseXPE
 
     End Function
 
-    Delegate Function UpdateUIDelegate(ctl As Control, sNewText As String) As Boolean
 
     ''' <summary>
     ''' Returns True only if at least one candidate row was found, so an empty set gives False

@@ -1,6 +1,6 @@
 Imports Ralvaria.DatabaseSync
 
-Partial Friend Module modDatabaseXPE
+Partial Module modDatabaseXPE
 
     ''' <summary>
     ''' Fills the two global tables that drive creation of the local SQLite schema, both keyed by

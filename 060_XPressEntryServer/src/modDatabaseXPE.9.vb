@@ -91,7 +91,7 @@ Partial Module modDatabaseXPE
                         arrValues.Add(iSeconds)
 
                         arrFields.Add("updated_at")
-                        arrValues.Add(Ralvaria.DatabaseSync.Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
+                        arrValues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
                         UpdateRecord(arrFields, arrValues, "rfid_readers", g_sConn, "WHERE id = " & NullToInteger(row("id"), -1), iRowsModified, conn, trans, sErr)
                         iRecordsModified += iRowsModified

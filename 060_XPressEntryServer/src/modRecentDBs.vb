@@ -1,6 +1,7 @@
 Imports System.Collections.Specialized
 Imports System.IO
 Imports Ralvaria.Utilities
+Imports Ralvaria.DatabaseSync
 
 ''' <summary>
 ''' Keeps recent database connections in a text file in the app data folder, one entry per line,

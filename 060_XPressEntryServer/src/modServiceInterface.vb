@@ -7,6 +7,8 @@ Imports XPressEntry
 Imports XPressReports
 Imports Ralvaria.Utilities
 Public Module modServiceInterface
+    Private Const WORKSTATION_SECTION As String = "" ' LoadGlobalINIValuesIntoHT's path: "" is this workstation's AppData INI
+    Private Const INI_CONN_TYPE As String = "ConnectionType", INI_CONN_STRING As String = "ConnectionString"
 
 
     ''' <summary>

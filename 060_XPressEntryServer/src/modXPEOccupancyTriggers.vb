@@ -1,6 +1,7 @@
 Imports System.Data.Common
 Imports Ralvaria.Utilities.Logging
 Imports Ralvaria.Utilities
+Imports Ralvaria.DatabaseSync
 
 Public Module modXPEOccupancyTriggers
 

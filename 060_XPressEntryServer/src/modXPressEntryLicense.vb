@@ -14,6 +14,9 @@ Module modXPressEntryLicense
     Public g_sIDScanLicense As String = ""
     Public g_sIDScanMRZLicense As String = ""
     Public g_iIDScanLicenseCount As Integer = 0
+    ' The licensed data managers that need their own licence; none while no licence sets them.
+    Public g_bEnableDataManagerOnGuard As Boolean = False
+    Public g_bEnableDataManagerGalaxy As Boolean = False
 
     Public Function LicenseCheck(sLicenseFile As String) As Boolean
         If String.IsNullOrEmpty(sLicenseFile) OrElse Not IO.File.Exists(sLicenseFile) Then

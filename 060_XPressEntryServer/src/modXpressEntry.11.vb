@@ -393,7 +393,7 @@ Partial Public Module modXpressEntry
                 End If
             Next
             Dim iTotalBits As Integer = 26
-            Dim cWB As New cWiegandBadgeInput(cWiegandBadgeInput.DATA_SOURCE.VALUE, iTotalBits, 1, g_aWF)
+            Dim cWB As New cWiegandBadgeInput(cWiegandBadgeInput.DATA_SOURCE.DATA_SOURCE_HID_RFID_READER, iTotalBits, 1, g_aWF)
             Try
                 ' A negative facility code is replaced with 1 rather than rejected.
                 If iFacilityCode < 0 Then iFacilityCode = 1
@@ -404,7 +404,7 @@ Partial Public Module modXpressEntry
                 ' If no format matched the name, WF_Used is Nothing and this line throws, which
                 ' the Catch turns into "".
                 For Each wf As WIEGAND_FIELD In WF_Used.Fields
-                    If wf.Field_Name.Contains("Employee No") AndAlso wf.Read_Conversion = WIEGAND_READ_CONVERSIONS.BIN_TO_NUM Then
+                    If wf.Field_Name.Contains("Employee No") AndAlso wf.Read_Conversion = WIEGAND_READ_CONVERSIONS.READ_HEXADECIMAL Then
                         ' For a format whose employee field converts BIN_TO_NUM, the badge number
                         ' is read as hex, so "1A" becomes 26. Non-hex text throws and the function
                         ' returns "".

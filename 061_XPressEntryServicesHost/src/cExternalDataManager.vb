@@ -1027,9 +1027,9 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
                 ' NOBODY turns off converting badge scans into muster scans. This relies on NOBODY
                 ' being the lowest value of MUSTER_SCANNED_USERS.
-                If eMustersiteActivityLogging > MUSTER_SCANNED_USERS.NOBODY Then
+                If eMustersiteActivityLogging > MUSTER_SCANNED_USERS.NEVER Then
                     'Look at users in the activites
-                    If eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ONLY_MUSTERED_USERS Then
+                    If eMustersiteActivityLogging = MUSTER_SCANNED_USERS.DURING_MUSTER_ONLY Then
                         'We only care about looking for users that were scanned in at the mustersite on the way out.
                         'So let's lookup the users that are currently scanned in at the muster site
                         Dim siteList As DataTable = GetDataTableBySQL("SELECT DISTINCT muster_site_id FROM muster_activities WHERE deleted_at IS NULL AND status IS NULL ",,, sErr)
@@ -1045,8 +1045,8 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
 
                     ' With ONLY_MUSTERED_USERS and no active site, no scan is converted and every
                     ' badge activity stays a plain badge activity.
-                    If eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ALL_USERS Or
-                        (eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ONLY_MUSTERED_USERS And lstMusterSites.Count > 0) Then
+                    If eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ALWAYS Or
+                        (eMustersiteActivityLogging = MUSTER_SCANNED_USERS.DURING_MUSTER_ONLY And lstMusterSites.Count > 0) Then
                         'Look at users in the activities currently (assume for demo if they are scanned near any muster scanner they are moving towards muster currently - we'll run with this right now
                         'First get the list of mustersites and the readers included (no need to log muster scans at the same reader im the same direction)
                         Dim lstNeededReaders = New List(Of Integer)
@@ -1079,7 +1079,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                                 For Each dr As DataRow In readerList.Rows
                                     If NullToBoolean(dr.Item("is_external_muster_reader")) Then
                                         Dim iMusterSiteID As Integer = NullToInteger(dr.Item("muster_site_id"), -1)
-                                        If lstMusterSites.Contains(iMusterSiteID) Or eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ALL_USERS Then
+                                        If lstMusterSites.Contains(iMusterSiteID) Or eMustersiteActivityLogging = MUSTER_SCANNED_USERS.ALWAYS Then
                                             ' The map goes from reader id to muster site id.
                                             ' Hashtable.Add throws on a repeated reader id, for
                                             ' example a reader joined to two muster sites. The
@@ -1896,7 +1896,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     End If
 
                     'Map ALL DB fields to IN Memory (except ID) for syncing here
-                    Dim tco As New TableMapping(lstSynchFields, lstSyncFieldsLastSync)
+                    Dim tco As New Ralvaria.DatabaseSync.TableMapping(lstSynchFields, lstSyncFieldsLastSync)
                     Dim lngCounter As Integer = 0
                     Call Ralvaria.DatabaseSync.cSynchronizeGeneric.ClearDynamicCommands()
 

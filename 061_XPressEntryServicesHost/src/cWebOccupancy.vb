@@ -38,12 +38,14 @@ Public Class cWebOccupancy
         OccupancyServiceHost = New ServiceHost(GetType(cWebOccupancy))
         If iSSLPort > 0 Then
 
+            ' Mono's WCF binds no certificate to an HTTP listener: there plain HTTP is the nearest it serves.
+            Dim bMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
             Dim binding_https = New WebHttpBinding(WebHttpSecurityMode.Transport)
 
             binding_https.MaxReceivedMessageSize = 2147483647
 
 
-            binding_https.Security.Mode = WebHttpSecurityMode.Transport
+            binding_https.Security.Mode = If(bMono, WebHttpSecurityMode.None, WebHttpSecurityMode.Transport)
             If basicAuthenticator IsNot Nothing Then
                 binding_https.Security.Transport.ClientCredentialType = HttpClientCredentialType.Basic
 
@@ -53,7 +55,7 @@ Public Class cWebOccupancy
                 binding_https.Security.Transport.ClientCredentialType = HttpClientCredentialType.None
             End If
 
-            Dim webEndpS As ServiceEndpoint = OccupancyServiceHost.AddServiceEndpoint(GetType(IWebOccupancy), binding_https, "https://localhost:" & iSSLPort & "/")
+            Dim webEndpS As ServiceEndpoint = OccupancyServiceHost.AddServiceEndpoint(GetType(IWebOccupancy), binding_https, If(bMono, "http", "https") & "://localhost:" & iSSLPort & "/")
 
 
             Dim ssb = New WebHttpBehavior() With {
@@ -270,7 +272,7 @@ Public Class cWebOccupancy
                     If s Is DBNull.Value = True Then
                         sb.Append("")
                     ElseIf dt.Columns.Item(myColumnIndex).ColumnName = "Time in Zone" Then
-                        Dim secs As Long = Ralvaria.Utilities.modGeneral.NullToLong(s, -1)
+                        Dim secs As Long = Ralvaria.DatabaseSync.modDatabase.NullToLong(s, -1)
                         Dim ts = New TimeSpan(0, 0, secs)
                         sb.Append(ts.ToString)
                     ElseIf dt.Columns.Item(myColumnIndex).DataType Is GetType(String) Then
@@ -293,7 +295,7 @@ Public Class cWebOccupancy
 
     Public Function GetOccupancy(ByVal zone_id As String) As System.IO.Stream Implements IWebOccupancy.GetOccupancy
         RaiseLoggedEvent("GetOccupancy for zone_id=" & zone_id, 16) 'LogType.DEBUG_)
-        Dim prin As Security.Principal.IPrincipal = System.Threading.Thread.CurrentPrincipal
+        Dim prin As System.Security.Principal.IPrincipal = System.Threading.Thread.CurrentPrincipal
 
         Dim iZoneId As Integer = -1
         If Integer.TryParse(zone_id, iZoneId) = False Then
@@ -330,7 +332,7 @@ Public Class cWebOccupancy
                     Dim sC As String = Ralvaria.Utilities.modGeneral.NullToString(row("company_name"), "")
 
                     Dim sFullName As String = sLName & ", " & sFName
-                    Dim seconds As Long = Ralvaria.Utilities.modGeneral.NullToLong(row("seconds_in_zone"), -1)
+                    Dim seconds As Long = Ralvaria.DatabaseSync.modDatabase.NullToLong(row("seconds_in_zone"), -1)
                     Dim ts = New TimeSpan(0, 0, seconds)
                     Dim sPictureData As String = ""
                     If row.Item("picture") IsNot DBNull.Value Then

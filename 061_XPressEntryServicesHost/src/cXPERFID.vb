@@ -520,7 +520,7 @@ Public Class cXPERFID
                 Dim i = sSaveBadgeNo.Length * 4
                 sHexString = "0x" & Ralvaria.Utilities.modBaseConversions.Conversions.IntToHex(i, 1) & sSaveBadgeNo
             End If
-            Dim ob As New Ralvaria.Utilities.cWiegandBadgeInput(Ralvaria.Utilities.cWiegandBadgeInput.DATA_SOURCE.RFID, sHexString, 26, 1, g_aWF)
+            Dim ob As New Ralvaria.Utilities.cWiegandBadgeInput(Ralvaria.Utilities.cWiegandBadgeInput.DATA_SOURCE.DATA_SOURCE_HID_RFID_READER, sHexString, 26, 1, g_aWF)
             If Not String.IsNullOrEmpty(ob.ToString()) Then
                 sSaveBadgeNo = ob.ToString()
 

@@ -301,7 +301,7 @@ Partial Public Class cXPEServiceHost
             If oTable IsNot Nothing Then
                 For Each oRow As DataRow In oTable.Rows
                     Dim ed As EventData = New EventData(oRow)
-                    If ed IsNot Nothing AndAlso ed.id <> Enums.INVALID_ID Then
+                    If ed IsNot Nothing AndAlso ed.id <> -1 Then
                         ed = FillEventData(ed, sErr, oConn) 'attach users, zones, companies & groups
                         l_e.Add(ed)
                     End If
@@ -339,7 +339,7 @@ Partial Public Class cXPEServiceHost
 
     Private Function FillEventData(ByRef ed As EventData, ByRef sErr As String, conn As DbConnection) As EventData
         Dim iEventID As Integer = ed.id
-        If iEventID = Enums.INVALID_ID Then Return Nothing
+        If iEventID = -1 Then Return Nothing
         WriteLog("FillEventData " & iEventID, LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
 
         Dim sWhere As String = " WHERE users.deleted_at IS NULL AND events_users.deleted_at IS NULL AND event_id=" & iEventID

@@ -123,7 +123,7 @@ Partial Public Class cXPEServiceHost
 
             ' The delay is 1000 ms while a send is running and 50 ms once it has finished. A call
             ' made during a send therefore waits about a second before the next send.
-            iActivityTimer = New Threading.Timer(AddressOf RunDMSendActivitySync, Nothing, iActivityTimerSending, Threading.Timeout.Infinite)
+            iActivityTimer = New Threading.Timer(Sub(o) RunDMSendActivitySync(), Nothing, iActivityTimerSending, Threading.Timeout.Infinite)
         End If
 
         If Not modStartupImportHelpers.g_lsActivitySyncs Is Nothing AndAlso modStartupImportHelpers.g_lsActivitySyncs.Count > 0 Then
@@ -137,7 +137,7 @@ Partial Public Class cXPEServiceHost
 
             ' Import syncs use their own timer, delay and lock, so they are scheduled apart from
             ' the data manager send.
-            iImportActivityTimer = New Threading.Timer(AddressOf RunImportsForActivitySync, Nothing, iImportActivityTimerSending, Threading.Timeout.Infinite)
+            iImportActivityTimer = New Threading.Timer(Sub(o) RunImportsForActivitySync(), Nothing, iImportActivityTimerSending, Threading.Timeout.Infinite)
         End If
     End Sub
     Private Sub RunImportsForActivitySync()

@@ -55,7 +55,7 @@ Partial Public Class cXPEServiceHost
         RecordsAddedOrUpdatedHandler(New List(Of BaseData)(lst))
     End Sub
     Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = LOG_TYPE.DEBUG)
-        LetsEncryptLoggedEvent.Invoke(sMsg, LOG_TYPE.DEBUG)
+        LetsEncryptLoggedEvent(sMsg, LOG_TYPE.DEBUG)
     End Sub
     Private Function LetsEncryptCertNeedsRenewal() As Boolean
         Dim bRet As Boolean = True
@@ -160,7 +160,7 @@ END
     End Sub
     Private Sub ActivityQueueReaderLocationsUpdated(lst As List(Of ReaderLocationData))
         Dim locationHash As New Hashtable
-        For Each loc In lst
+        For Each loc As ReaderLocationData In lst
             If locationHash.ContainsKey(loc.reader_id) Then
                 If locationHash(loc.reader_id).timestamp < loc.timestamp Then
                     locationHash(loc.reader_id) = loc
@@ -173,7 +173,7 @@ END
         For Each ID As Integer In locationHash.Keys
             lstLocations.Add(locationHash(ID))
         Next
-        For Each loc In lst
+        For Each loc As ReaderLocationData In lst
             ReaderLocationUpdatedCallback(loc)
         Next
     End Sub

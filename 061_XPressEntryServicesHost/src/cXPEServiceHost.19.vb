@@ -12,7 +12,7 @@ Partial Public Class cXPEServiceHost
     ''' caller through Await.
     ''' </summary>
     Public Async Function AsyncFindDataObjects(tName As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, sFilters As String, iLimit As Integer, iOffset As Integer, sOrder As String, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of System.Collections.Generic.List(Of Ralvaria.Models.BaseData)) Implements XPressEntry.IXPressEntryAPI.AsyncFindDataObjects
-        Return Await System.Threading.Tasks.Task.Run(Function() Me.FindDataObjects(tName, sFilters, iLimit, iOffset, sOrder), cancellationToken)             'Convert to async
+        Return Await System.Threading.Tasks.Task.Run(Function() Me.FindDataObjects(tName, sFilters, iLimit, iOffset, sOrder, Nothing), cancellationToken)             'Convert to async
     End Function
     Public Async Function AsyncGetDataObject(XPEType As Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes, iXPressEntryID As Integer, cancellationToken As Ralvaria.Cancellation.CancellationTokenProxy) As System.Threading.Tasks.Task(Of Ralvaria.Models.BaseData) Implements XPressEntry.IXPressEntryCommonAPI.AsyncGetDataObject
         Return Await System.Threading.Tasks.Task.Run(Function()

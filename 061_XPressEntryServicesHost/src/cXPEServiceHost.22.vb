@@ -202,7 +202,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
                             WriteLog("Certificate Not Found. Please Create XPressEntryService Certificate using the Database Tool.", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
                             Exit Sub
                         Else
-                            WriteLog("Certificate for HTTPS set to " & modX509Cert.PrintCertInfo(cert), LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
+                            WriteLog("Certificate for HTTPS set to " & Ralvaria.Encryption.modX509Cert.PrintCertInfo(cert), LOG_TYPE.VERBOSE, LOG_SOURCE.SYSTEM)
                         End If
                     End If
                 End If
@@ -216,7 +216,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
                     End If
                 End If
 
-                XPressEntryHTTPAPI.SetActivityQueueProcessor(AddressOf ActivityQueueProcessor, m_ServiceAuth)
+                XPressEntryHTTPAPI.SetActivityQueueProcessor(ActivityQueueProcessor, m_ServiceAuth)
                 oXPESSLServer.StartHost(Of cXPEWebService)("", iPort, g_Settings.ServerSSLPort, Nothing, cert)
                 AddHTTPAPIHandlers()
             Else

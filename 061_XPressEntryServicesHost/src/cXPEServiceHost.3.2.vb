@@ -122,7 +122,7 @@ Partial Public Class cXPEServiceHost
                         If Not g_ExternalDataManager Is Nothing Then
                             ' An activity with no stored id is not forwarded to the data managers.
                             If Activity.id > 0 Then
-                                g_ExternalDataManager.InsertActivityForDataManagers(activityId:=Activity.id, activityType:=Ralvaria.Models.ActivityType.BADGE_ACTIVITY, activity:=Activity)
+                                g_ExternalDataManager.InsertActivityForDataManagers(Activity.id, Ralvaria.Models.ActivityType.BADGE_ACTIVITY, Activity, Nothing, Nothing)
                             End If
                         End If
 
@@ -254,12 +254,12 @@ Partial Public Class cXPEServiceHost
                         ' The identity must be read on the same connection and transaction and
                         ' before anything else inserts; the data-manager, pairing and attachment
                         ' writes below would otherwise change the last inserted identity.
-                        iInsertedBadgeActivityID = modDatabase.ExecuteScalarQuery(modDatabase.SQL_LAST_INSERTED_IDENTITY(conn), g_sConn, conn, trans, msg:="")
+                        iInsertedBadgeActivityID = modDatabase.ExecuteScalarQuery(modDatabase.SQL_LAST_INSERTED_IDENTITY(conn), g_sConn, conn, trans, sErr:="")
 
                         'send to data managers
                         If Not g_ExternalDataManager Is Nothing Then
                             If iInsertedBadgeActivityID > 0 Then
-                                g_ExternalDataManager.InsertActivityForDataManagers(activityId:=iInsertedBadgeActivityID, activityType:=Ralvaria.Models.ActivityType.BADGE_ACTIVITY, activity:=actRet, conn:=conn, trans:=trans)
+                                g_ExternalDataManager.InsertActivityForDataManagers(iInsertedBadgeActivityID, Ralvaria.Models.ActivityType.BADGE_ACTIVITY, actRet, conn, trans)
                             End If
                         End If
 

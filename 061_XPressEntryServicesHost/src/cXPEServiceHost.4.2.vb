@@ -302,6 +302,10 @@ END
         WriteLog(sMsg, LOG_TYPE.INFORMATION, LOG_SOURCE.DESKTOP)
     End Sub
 
+    Private Sub SplashAndLogStatus(sMsg As String, bSplash As Boolean)
+        UpdateSplashStatus(sMsg)
+    End Sub
+
     ''' <summary>
     ''' This variant updates a single data manager only, not restarting the rest and leaving them running.
     ''' </summary>
@@ -357,7 +361,7 @@ END
                         If Not g_bEnableDataManagerOnGuard Then
                             sErr &= "This software is not licensed for Data Manager (OnGuard)" & vbCrLf
                         End If
-                    ElseIf Item("data_manager_type") = DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.PRO_WATCH Then
+                    ElseIf Item("data_manager_type") = DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.PROWATCH_DTU Then
                     ElseIf Item("data_manager_type") = DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.GALAXY Then
                         If Not g_bEnableDataManagerGalaxy Then
                             sErr = "This software is not licensed for Data Manager (Galaxy)" & vbCrLf
@@ -464,7 +468,7 @@ END
                             lstUserZones.Add(CType(Item, UserLastZoneData))
                         End If
                     Next
-                    UserZoneChangedHandler(lstUserZones)
+                    UserZoneChanged(lstUserZones)
                 End If
                 ' Every non-empty batch refreshes the cached versions, whatever its type.
                 UpdateCachedVersionsResponse()

@@ -684,7 +684,7 @@ Partial Public Class cXPEServiceHost
 
                     CreateOrUpdateGuestUser(True, iNewUserID, "Unknown", "Unknown", "", sSetupProfileID, sGroupAllAccess, sDefaultCompanyID, sBadgeNo, sAlternateBadgeNo,
                                             sEmployeeNo, "", "", "", "", "", "", "", "", "", "", "", "", "",
-                                            "", "", "", "", "", "", "", "", "", "", "", False, -1, "", "", False, conn, trans)
+                                            "", "", "", "", "", "", "", "", "", False, -1, "", "", False, conn, trans)
 
                     If Not iNewUserID = -1 Then
                         iUserID = iNewUserID

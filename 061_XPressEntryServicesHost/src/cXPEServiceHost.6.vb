@@ -92,7 +92,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
             ' The setting is in minutes and the timer takes milliseconds. Example: 30 minutes
             ' gives 1,800,000. A value of 0 runs the purge once, right away, and then never again.
             Dim interval As Integer = modXpressEntry.g_Settings.LogPurgeMinutes * 60000
-            m_tmrLogLimits = New Threading.Timer(AddressOf RunLogLimiting, Nothing, interval, interval)
+            m_tmrLogLimits = New Threading.Timer(Sub(o) RunLogLimiting(), Nothing, interval, interval)
         End If
     End Sub
 

@@ -193,7 +193,7 @@ Partial Public Class cXPEServiceHost
 
         Try
 
-            conn = modDatabase.NewDBConnection(g_sConn & modXpressEntry.ReadOnlyString, idataengine:=-1)
+            conn = modDatabase.NewDBConnection(g_sConn & modXpressEntry.ReadOnlyString, iType:=-1)
             conn.Open()
             Dim sZones As String = modXpressEntry.GetMusterFilterZones(False, iMusterSite)
 
@@ -245,11 +245,11 @@ Partial Public Class cXPEServiceHost
             iMusterID = iExistingMusterID
             ' Just add new activities to the existing muster record
             Dim iMusterCount As Integer = modDatabase.ExecuteScalarQuery($"SELECT COUNT(*) from musters where id={iMusterID}",
-                                                                         posterror:=sErr,
+                                                                         sErr:=sErr,
                                                                          conn:=conn,
                                                                          trans:=trans)
             If (iMusterCount <= 0) Then
-                modXpressEntry.AddToAppSpecificDatabaseLog($"Error finding existing muster! {sErr}", level:=LOG_TYPE.ERROR)
+                modXpressEntry.AddToAppSpecificDatabaseLog($"Error finding existing muster! {sErr}", iType:=LOG_TYPE.ERROR)
                 Return
             End If
         Else
@@ -288,7 +288,7 @@ Partial Public Class cXPEServiceHost
                                           conn,
                                           trans)
             If iAffected < 0 Then
-                modXpressEntry.AddToAppSpecificDatabaseLog("Error Updating existing muster_activities to mark newly verified users " & sErr, level:=LOG_TYPE.ERROR)
+                modXpressEntry.AddToAppSpecificDatabaseLog("Error Updating existing muster_activities to mark newly verified users " & sErr, iType:=LOG_TYPE.ERROR)
             End If
         End If
 
@@ -349,7 +349,7 @@ Partial Public Class cXPEServiceHost
                                       conn,
                                       trans)
         If iAffected < 0 Then
-            modXpressEntry.AddToAppSpecificDatabaseLog($"Serious Error adding missing users to Muster: {sErr}", level:=LOG_TYPE.ERROR)
+            modXpressEntry.AddToAppSpecificDatabaseLog($"Serious Error adding missing users to Muster: {sErr}", iType:=LOG_TYPE.ERROR)
         End If
 
         If (iMusterID <> -1) Then

@@ -6,6 +6,7 @@ Imports XPressEntry.cXPEServiceHost
 Imports Ralvaria.Utilities
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.RFID.modRFID
+Imports Ralvaria.RFID
 Imports Ralvaria.Alerts
 Imports System.Data.SQLite
 

@@ -214,10 +214,10 @@ Partial Public Class cXPEServiceHost
 
 			If g_ExternalDataManager IsNot Nothing Then
 				'here trigger updates
-				g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.USER_ROW_UPDATE, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.BADGE_ROW_UPDATE, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iGroupBoxID, Models.modXPEModelDataTypes.ActivityType.GROUP_USER_ROW_UPDATE, conn:=conn, trans:=trans)
-				g_ExternalDataManager.InsertActivityForDataManagers(iPictureID, Models.modXPEModelDataTypes.ActivityType.PICTURE_ROW_UPDATE, conn:=conn, trans:=trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iUserID, Models.modXPEModelDataTypes.ActivityType.USER_ROW_UPDATE, Nothing, conn, trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iBadgeID, Models.modXPEModelDataTypes.ActivityType.BADGE_ROW_UPDATE, Nothing, conn, trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iGroupBoxID, Models.modXPEModelDataTypes.ActivityType.GROUP_USER_ROW_UPDATE, Nothing, conn, trans)
+				g_ExternalDataManager.InsertActivityForDataManagers(iPictureID, Models.modXPEModelDataTypes.ActivityType.PICTURE_ROW_UPDATE, Nothing, conn, trans)
 			End If
 
 			Return True
@@ -413,7 +413,7 @@ Partial Public Class cXPEServiceHost
 
 			'check this user is in one of the user_profile_groups
 			If CanLoginEditData(sErr, o) = False Then
-				ShowErrorMessages(sErr)
+				ShowErrorMessage(sErr)
 				Return False
 			End If
 
@@ -443,7 +443,7 @@ Partial Public Class cXPEServiceHost
 					End If
 				End If
 			Else
-				ShowErrorMessages(sErr)
+				ShowErrorMessage(sErr)
 				WriteLog("ERROR SAVING DATA: " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.API)
 			End If
 		Else

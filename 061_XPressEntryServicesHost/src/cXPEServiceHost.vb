@@ -251,6 +251,11 @@ Partial Public Class cXPEServiceHost
         ' A reliable session with no messages for 25 seconds faults. This is shorter than the
         ' 30-second receive timeout.
         tcpBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 0, 25)
+        ' Mono's WCF serves net.tcp with neither message security nor reliable sessions: the nearest it has.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            tcpBinding.Security.Mode = SecurityMode.None
+            tcpBinding.ReliableSession.Enabled = False
+        End If
 
         Dim xpeCertificate As X509Certificate2 = GetCertificate(sCertThumbprint)
 

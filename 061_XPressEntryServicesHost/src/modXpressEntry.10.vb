@@ -222,7 +222,7 @@ Partial Public Module modXpressEntry
                     If IO.File.Exists(sFileName) Then
                         IO.File.Delete(sFileName)
                     End If
-                    ByteArrayToFile(sFileName, sBody, False, 0L)
+                    Ralvaria.Utilities.ByteArrayToFile(sFileName, sBody, False, 0L)
 
                     If Not g_xpr.SendEmailReport(sEmails, sTitle, "A Muster Event has finished. See attached report.", sFileName, False, sErr) Then
                         AddToAppSpecificDatabaseLog("Error Sending Finishing Muster Email: " & sErr & " Muster ID: " & CStr(iMusterID), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.REPORTING_SERVICE)

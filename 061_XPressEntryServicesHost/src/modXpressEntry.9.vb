@@ -187,7 +187,7 @@ Partial Public Module modXpressEntry
         ' header prefixed.
         sMessage = "Alert From Reader- " & sReader & vbCrLf & "Door- " & sDoor & vbCrLf & sMessage
 
-        Return AddNewAlert("RFID Alert", sMessage, sReader)
+        Return AddNewAlert("RFID Alert", sMessage, sReader, ALERT_SOURCE_TYPES.RFID_ERROR)
     End Function
 
     Public Function SavePanicAlert(sReader As String, sDoor As String, ByVal readerGPS As String, sUnixTimeStamp As String, conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "") As Boolean

@@ -37,6 +37,32 @@ Namespace DatabaseSync
             g_iConnType = iConnType
         End Sub
 
+        ''' <summary>Lets the user pick a place for a new SQLite database file and creates it; its connection string, or "" with sErr set.</summary>
+        Public Function TryToOpenNewDBFile(dlg As FileDialog, ByRef iType As DB_TYPES, ByRef sErr As String) As String
+            dlg.CheckFileExists = False
+            dlg.Filter = "SQLite Database (*.db3)|*.db3|All files (*.*)|*.*"
+            dlg.FileName = cDb.GetDefaultDBName()
+            If dlg.ShowDialog() <> DialogResult.OK Then
+                sErr = "No file chosen."
+                Return ""
+            End If
+            Dim sConn As String = "Data Source=" & dlg.FileName & ";"
+            If Not GlobalDb(sConn, DB_TYPES.SQLITE).TestConnection(sErr) Then Return ""
+            iType = DB_TYPES.SQLITE
+            Return sConn
+        End Function
+
+        ''' <summary>Creates the database on the SQL Server (when missing) and in it the program's tables (g_htTableCreateStatements).</summary>
+        Public Function CreateSQLServerDatabaseFromSQLite(sServer As String, sInstance As String, sPort As String, sDatabase As String, bTrusted As Boolean, sUser As String, sPassword As String, ByRef sErr As String) As Boolean
+            Dim dbMaster As New cDb(cDb.BuildSQLServerConnectionString(sServer, sInstance, sPort, "master", bTrusted, sUser, sPassword), cDb.GetDbConnNameType(DB_TYPES.SQLSERVER))
+            If dbMaster.ExecuteNonQuery("IF DB_ID(@name) IS NULL EXEC('CREATE DATABASE [" & sDatabase.Replace("]", "]]").Replace("'", "''") & "]')", {dbMaster.NewDbParameter("name", DbType.String, sDatabase)}, sErr) < 0 Then Return False
+            Dim db As New cDb(cDb.BuildSQLServerConnectionString(sServer, sInstance, sPort, sDatabase, bTrusted, sUser, sPassword), cDb.GetDbConnNameType(DB_TYPES.SQLSERVER))
+            For Each sTable As String In g_htTableCreateStatements.Keys
+                If Not db.CreateTableIfNecessary(sTable, g_htTableCreateStatements(sTable), NullToInteger(g_htTableVersions(sTable), 0), sErr) Then Return False
+            Next
+            Return True
+        End Function
+
         Public Sub SetGlobalLicenseData(oData As Object)
             g_LicenseData = oData
         End Sub
@@ -61,6 +87,15 @@ Namespace DatabaseSync
             Return DateTime.UtcNow
         End Function
 
+        Public Function NullToLong(o As Object, Optional lDefault As Long = 0) As Long
+            If o Is Nothing OrElse IsDBNull(o) Then Return lDefault
+            Try
+                Return CLng(o)
+            Catch ex As Exception
+                Return lDefault
+            End Try
+        End Function
+
         Public Function NewDBConnection(sConn As String, Optional iType As DB_TYPES = DB_TYPES.UNSPECIFIED) As DbConnection
             Return GlobalDb(sConn, iType).CreateDbConnection()
         End Function
@@ -78,8 +113,8 @@ Namespace DatabaseSync
             Return GlobalDb().NewDbCommand(sSQL, conn, trans)
         End Function
 
-        Public Function NewDbParameter(sName As String, iType As DbType, Optional oValue As Object = Nothing, Optional iConnType As DB_TYPES = DB_TYPES.UNSPECIFIED) As DbParameter
-            Return GlobalDb(, iConnType).NewDbParameter(sName, iType, oValue)
+        Public Function NewDbParameter(sName As String, iType As DbType, Optional oValue As Object = Nothing, Optional iConnType As Integer = DB_TYPES.UNSPECIFIED) As DbParameter
+            Return GlobalDb(, CType(iConnType, DB_TYPES)).NewDbParameter(sName, iType, oValue)
         End Function
 
         Public Sub AddNewDBParameter(cmd As DbCommand, sName As String, oValue As Object)
@@ -147,11 +182,11 @@ Namespace DatabaseSync
             Return GlobalDb().ExecuteNonQuery(sSQL, lstParams, sErr, conn, trans, iTimeout)
         End Function
 
-        Public Function ExecuteScalarQuery(sSQL As String, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+        Public Function ExecuteScalarQuery(sSQL As String, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
             Return GlobalDb().ExecuteScalarQuery(sSQL, Nothing, sConnString, conn, trans, sErr)
         End Function
 
-        Public Function ExecuteScalarQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+        Public Function ExecuteScalarQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
             Return GlobalDb().ExecuteScalarQuery(sSQL, lstParams, sConnString, conn, trans, sErr)
         End Function
 
@@ -165,6 +200,11 @@ Namespace DatabaseSync
 
         Public Function GetDataRowsBySQL(sSQL As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "", Optional iTimeout As Integer = -1) As DataRowCollection
             Return GlobalDb().GetDataRowsBySQL(sSQL, conn, trans, sErr, iTimeout)
+        End Function
+
+        Public Function GetDataRowsBySQL(sSQL As String, lstParams As IEnumerable(Of DbParameter), conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "") As DataRowCollection
+            Dim dt As DataTable = GlobalDb().GetDataTableBySQL(sSQL, lstParams, conn, trans, sErr)
+            Return If(dt Is Nothing, Nothing, dt.Rows)
         End Function
 
         Public Function DoRecordsExist(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Boolean
@@ -307,6 +347,10 @@ Namespace DatabaseSync
             Return iRowsAffected >= 0
         End Function
 
+        Public Function CreateOrLookupTableRercordFromIDAndName(oID As Object, sName As String, sTable As String, Optional sNameField As String = "name", Optional bIncludeDeleted As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
+            Return GlobalDb().CreateOrLookupTableRercordFromIDAndName(oID, sName, sTable, sNameField, bIncludeDeleted, conn, trans, sErr)
+        End Function
+
         Public Function GetMaxIdFromTable(sTable As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
             Return GlobalDb().GetMaxIdFromTable(sTable, conn, trans, sErr)
         End Function
@@ -337,8 +381,8 @@ Namespace DatabaseSync
 
         Public g_lstTablesIndexes As New List(Of cDb.DBIndexInfo)
 
-        Public Sub DBIndexAddStandard(sName As String, sTable As String, sColumns As String)
-            g_lstTablesIndexes.Add(New cDb.DBIndexInfo(sName, sTable, sColumns))
+        Public Sub DBIndexAddStandard(sName As String, sTable As String, sColumns As String, Optional sWhere As String = "", Optional bUnique As Boolean = False)
+            g_lstTablesIndexes.Add(New cDb.DBIndexInfo(sName, sTable, sColumns, sWhere, bUnique))
         End Sub
 
         Public Function RunCreateIndex(di As cDb.DBIndexInfo, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean

@@ -37,7 +37,7 @@ Namespace Models
     End Class
 
     ''' <summary>A field that is not a column of the record's table: it is never synchronized.</summary>
-    <AttributeUsage(AttributeTargets.Field Or AttributeTargets.Class)>
+    <AttributeUsage(AttributeTargets.Field)>
     Public Class FieldNotSynchronized
         Inherits Attribute
         Public Property useInSDK As Boolean = False

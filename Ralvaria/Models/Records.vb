@@ -247,13 +247,13 @@ Namespace Models
             MyBase.New(dr, bAllFields)
         End Sub
 
-        ''' <summary>The user's place after an activity: a granted scan moves the user to its end zone.</summary>
+        ''' <summary>The user's place after an activity: a granted scan moves the user to its end zone, unless it is marked to leave the occupancy alone.</summary>
         Public Sub New(act As ActivityData)
             id = act.user_id
-            external_id = act.external_id
             last_seen_reader_id = act.reader_id
             last_seen_timestamp = act.timestamp
-            If act.entry_granted Then
+            If TypeOf act Is BadgeActivityData Then ignore_occupancy_update = CType(act, BadgeActivityData).ignore_occupancy_update
+            If act.entry_granted AndAlso Not ignore_occupancy_update Then
                 current_zone_id = act.zone_end_id
                 current_zone_timestamp = act.timestamp
             End If

@@ -19,7 +19,7 @@ Namespace RFID
         Public Info As RFIDReaderInfo
         Public Personel As New List(Of RFIDUserInfo)
 
-        Private m_State As RFIDReaderStatus = RFIDReaderStatus.Disabled
+        Private m_State As ConnectionStatus = ConnectionStatus.DISABLED
         Private m_Thread As Thread = Nothing
         Private m_Stop As New ManualResetEvent(False)
         Private m_Tcp As TcpClient = Nothing
@@ -29,7 +29,7 @@ Namespace RFID
             Info = oInfo
         End Sub
 
-        Public ReadOnly Property State As RFIDReaderStatus
+        Public ReadOnly Property State As ConnectionStatus
             Get
                 Return m_State
             End Get
@@ -51,7 +51,7 @@ Namespace RFID
             CloseLink()
             If m_Thread IsNot Nothing AndAlso m_Thread IsNot Thread.CurrentThread Then m_Thread.Join(5000)
             m_Thread = Nothing
-            SetState(RFIDReaderStatus.Disabled)
+            SetState(ConnectionStatus.DISABLED)
         End Sub
 
         Private Sub ConnectionLoop()
@@ -59,16 +59,17 @@ Namespace RFID
             Dim iWaitMS As Integer = If(Info.iKeepAliveTimeout > 0, Info.iKeepAliveTimeout, 3000)
             Do
                 If Not Info.bEnabled Then
-                    SetState(RFIDReaderStatus.Disabled)
+                    SetState(ConnectionStatus.DISABLED)
                 ElseIf IsLinkUp() Then
                     iFailures = 0
+                    SetState(ConnectionStatus.CONNECTED)
                 Else
                     CloseLink()
-                    SetState(RFIDReaderStatus.TryingToConnect)
+                    SetState(ConnectionStatus.Try_Connect)
                     Dim sErr As String = ""
                     If OpenLink(sErr) Then
                         iFailures = 0
-                        SetState(RFIDReaderStatus.Connected)
+                        SetState(ConnectionStatus.CONNECTED)
                         Message(LOG_TYPE.INFORMATION, "Connected to " & Info.sReaderName)
                     Else
                         iFailures += 1
@@ -78,6 +79,12 @@ Namespace RFID
                 End If
             Loop Until m_Stop.WaitOne(iWaitMS)
             CloseLink()
+        End Sub
+
+        ' Reports the link state now; a link found down is opened again by the connection thread.
+        Public Sub CheckConnection()
+            If m_Thread Is Nothing OrElse Not Info.bEnabled Then Return
+            SetState(If(IsLinkUp(), ConnectionStatus.CONNECTED, ConnectionStatus.Try_Connect))
         End Sub
 
         Private Function OpenLink(ByRef sErr As String) As Boolean
@@ -118,7 +125,7 @@ Namespace RFID
             m_Serial = Nothing
         End Sub
 
-        Private Sub SetState(newState As RFIDReaderStatus)
+        Private Sub SetState(newState As ConnectionStatus)
             If m_State = newState Then Return
             m_State = newState
             RaiseEvent ConnectionEstablished(CInt(newState), Info.iRFIDReaderID)

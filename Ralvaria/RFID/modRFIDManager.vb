@@ -37,6 +37,7 @@ Namespace RFID
                 m_db = db
                 m_FilterMode = filterMode
                 m_SaveFreedomMemory = saveFreedomMemory
+                g_cXPERFID = Me
                 UpdateSettings(iDownloadSeconds, iTrendIntervalMS, iTrendPercentageThreshold, iTrendMinScans, bRequireBothDirections, iEvaluationIntervalMS,
                                dSmoothingCoefficient, bDebug, iNullValuesToAverage, iNullValuesToTrim, CInt(filterMode), iEvaluationMethod, -1D, -1)
             End Sub
@@ -105,7 +106,7 @@ Namespace RFID
                 If lvl = LOG_TYPE.ERROR OrElse (m_bDebug AndAlso lvl = LOG_TYPE.DEBUG) Then RaiseEvent RFIDMessage(sIPAndPort & ": " & sMsg, lvl, CStr(iReaderID))
             End Sub
 
-            ' The reader's RFIDReaderStatus, or -1 for a reader not held here.
+            ' The reader's ConnectionStatus, or -1 for a reader not held here.
             Public Function GetReaderState(iReaderID As Integer, ByRef sIPAddress As String) As Integer
                 Dim r As cBaseRFIDClass = Nothing
                 If Not m_Readers.TryGetValue(iReaderID, r) Then Return -1
@@ -121,6 +122,19 @@ Namespace RFID
                         RemoveHandler rOld.RFIDMessage, AddressOf ReaderMessage
                         rOld.Dispose()
                     End If
+                Next
+            End Sub
+
+            ' A device (rfid_readers.mac_address = its serial number) dropped its stream: its readers report their link state now.
+            Public Sub UpdateConnectedStatus(sSerialNumber As String)
+                If m_db Is Nothing OrElse String.IsNullOrEmpty(sSerialNumber) Then Return
+                Dim dt As DataTable = m_db.GetDataTableBySQL("SELECT id FROM rfid_readers WHERE mac_address = @serial AND deleted_at IS NULL",
+                                                             {m_db.NewDbParameter("@serial", DbType.String, sSerialNumber)})
+                If dt Is Nothing Then Return
+                For Each dr As DataRow In dt.Rows
+                    For Each r As cBaseRFIDClass In ReadersFor(CInt(dr("id")))
+                        r.CheckConnection()
+                    Next
                 Next
             End Sub
 
@@ -173,6 +187,7 @@ Namespace RFID
             Public Sub Dispose() Implements IDisposable.Dispose
                 CloseReaderThreads()
                 NotifyReadersRemoval(-1)
+                If g_cXPERFID Is Me Then g_cXPERFID = Nothing
             End Sub
         End Class
 

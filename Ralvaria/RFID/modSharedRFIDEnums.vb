@@ -19,12 +19,6 @@ Namespace RFID
         Public Enum ANTENNA_LOCATION_TYPES
             Entry = 0
         End Enum
-
-        Public Enum RFIDReaderStatus
-            Disabled = 0
-            TryingToConnect = 1
-            Connected = 2
-        End Enum
     End Module
 
 End Namespace

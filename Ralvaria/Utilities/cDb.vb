@@ -50,7 +50,7 @@ Namespace Utilities
         End Function
 
         Public Shared Function GetDefaultDBName() As String
-            Return "XPressEntry.db3"
+            Return "xpress_entry.db3"
         End Function
 
         Public Shared Function BuildSQLServerConnectionString(sServer As String, sInstance As String, sPort As String, sDatabase As String, bWindowsAuth As Boolean, sUser As String, sPassword As String) As String
@@ -77,7 +77,7 @@ Namespace Utilities
             Try
                 Select Case ConnDbType
                     Case DB_TYPES.SQLSERVER : Return New SqlConnection(sConnString)
-                    Case DB_TYPES.MYSQL : Return New MySql.Data.MySqlClient.MySqlConnection(sConnString)
+                    Case DB_TYPES.MYSQL : Return New MySqlConnector.MySqlConnection(sConnString)
                     Case DB_TYPES.POSTGRESQL : Return New Npgsql.NpgsqlConnection(sConnString)
                     Case DB_TYPES.ODBC : Return New Odbc.OdbcConnection(sConnString)
                     Case DB_TYPES.OLEDB : Return New OleDb.OleDbConnection(sConnString)
@@ -124,7 +124,7 @@ Namespace Utilities
             Dim p As DbParameter
             Select Case ConnDbType
                 Case DB_TYPES.SQLSERVER : p = New SqlParameter()
-                Case DB_TYPES.MYSQL : p = New MySql.Data.MySqlClient.MySqlParameter()
+                Case DB_TYPES.MYSQL : p = New MySqlConnector.MySqlParameter()
                 Case DB_TYPES.POSTGRESQL : p = New Npgsql.NpgsqlParameter()
                 Case DB_TYPES.ODBC : p = New Odbc.OdbcParameter()
                 Case DB_TYPES.OLEDB : p = New OleDb.OleDbParameter()
@@ -147,7 +147,7 @@ Namespace Utilities
         Public Function NewDbDataAdapter(cmd As DbCommand) As DbDataAdapter
             Select Case ConnDbType
                 Case DB_TYPES.SQLSERVER : Return New SqlDataAdapter(CType(cmd, SqlCommand))
-                Case DB_TYPES.MYSQL : Return New MySql.Data.MySqlClient.MySqlDataAdapter(CType(cmd, MySql.Data.MySqlClient.MySqlCommand))
+                Case DB_TYPES.MYSQL : Return New MySqlConnector.MySqlDataAdapter(CType(cmd, MySqlConnector.MySqlCommand))
                 Case DB_TYPES.POSTGRESQL : Return New Npgsql.NpgsqlDataAdapter(CType(cmd, Npgsql.NpgsqlCommand))
                 Case DB_TYPES.ODBC : Return New Odbc.OdbcDataAdapter(CType(cmd, Odbc.OdbcCommand))
                 Case DB_TYPES.OLEDB : Return New OleDb.OleDbDataAdapter(CType(cmd, OleDb.OleDbCommand))
@@ -177,7 +177,7 @@ Namespace Utilities
 
         Public Shared Function ConnType(conn As DbConnection) As DB_TYPES
             If TypeOf conn Is SqlConnection Then Return DB_TYPES.SQLSERVER
-            If TypeOf conn Is MySql.Data.MySqlClient.MySqlConnection Then Return DB_TYPES.MYSQL
+            If TypeOf conn Is MySqlConnector.MySqlConnection Then Return DB_TYPES.MYSQL
             If TypeOf conn Is Npgsql.NpgsqlConnection Then Return DB_TYPES.POSTGRESQL
             If TypeOf conn Is Odbc.OdbcConnection Then Return DB_TYPES.ODBC
             If TypeOf conn Is OleDb.OleDbConnection Then Return DB_TYPES.OLEDB
@@ -207,7 +207,7 @@ Namespace Utilities
             Return cmd
         End Function
 
-        ''' <summary>Rows affected, or -1 with sErr set.</summary>
+        ''' <summary>Rows affected (0 for statements that report none), or -1 with sErr set.</summary>
         Public Function ExecuteNonQuery(ByRef sSQL As String, Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional iTimeout As Integer = 0) As Integer
             Return ExecuteNonQuery(sSQL, Nothing, sErr, conn, trans, iTimeout)
         End Function
@@ -217,7 +217,7 @@ Namespace Utilities
             Try
                 conn = OpenConn(conn, bOwn)
                 Using cmd As DbCommand = PrepareCommand(sSQL, lstParams, conn, trans, iTimeout)
-                    Dim iRes As Integer = cmd.ExecuteNonQuery()
+                    Dim iRes As Integer = Math.Max(cmd.ExecuteNonQuery(), 0)
                     cmd.Parameters.Clear()
                     Return iRes
                 End Using
@@ -236,7 +236,7 @@ Namespace Utilities
                 conn = OpenConn(conn, bOwn)
                 Using cmd As DbCommand = PrepareCommand(sProcName, lstParams, conn, trans, 0)
                     cmd.CommandType = CommandType.StoredProcedure
-                    Dim iRes As Integer = cmd.ExecuteNonQuery()
+                    Dim iRes As Integer = Math.Max(cmd.ExecuteNonQuery(), 0)
                     cmd.Parameters.Clear()
                     Return iRes
                 End Using
@@ -249,7 +249,7 @@ Namespace Utilities
         End Function
 
         ''' <summary>The first column of the first row (Nothing for none or NULL); on a connection of its own made from sConnString when no conn is given.</summary>
-        Public Function ExecuteScalarQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+        Private Function ScalarValue(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
             Dim bOwn As Boolean = False
             Try
                 conn = OpenConn(conn, bOwn, sConnString)
@@ -266,7 +266,18 @@ Namespace Utilities
             End Try
         End Function
 
-        Public Function ExecuteScalarQuery(sSQL As String, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Object
+        ''' <summary>The (numeric) first column of the first row; 0 for none or NULL, -1 with sErr set on failure.</summary>
+        Public Function ExecuteScalarQuery(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
+            Dim sError As String = ""
+            Dim o As Object = ScalarValue(sSQL, lstParams, sConnString, conn, trans, sError)
+            If sError <> "" Then
+                sErr = sError
+                Return -1
+            End If
+            Return NullToInteger(o, 0)
+        End Function
+
+        Public Function ExecuteScalarQuery(sSQL As String, Optional sConnString As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
             Return ExecuteScalarQuery(sSQL, Nothing, sConnString, conn, trans, sErr)
         End Function
 
@@ -306,7 +317,7 @@ Namespace Utilities
         ''' <summary>The id of the first row whose sField equals oValue; iDefault when there is none.</summary>
         Public Function GetIDFromField(oValue As Object, sTable As String, Optional sField As String = "name", Optional iDefault As Integer = -1, Optional bIncludeDeleted As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional bThrowOnError As Boolean = False, Optional dbConn As DbConnection = Nothing) As Integer
             Dim sErr As String = ""
-            Dim o As Object = ExecuteScalarQuery("SELECT id FROM " & sTable & " WHERE " & sField & "=@value" & If(bIncludeDeleted, "", " AND deleted_at IS NULL"),
+            Dim o As Object = ScalarValue("SELECT id FROM " & sTable & " WHERE " & sField & "=@value" & If(bIncludeDeleted, "", " AND deleted_at IS NULL"),
                                                  {NewDbParameter("value", System.Data.DbType.Object, oValue)}, "", If(conn, dbConn), trans, sErr)
             If sErr <> "" AndAlso bThrowOnError Then Throw New InvalidOperationException(sErr)
             Return If(o Is Nothing, iDefault, CInt(o))
@@ -314,7 +325,7 @@ Namespace Utilities
 
         ''' <summary>sField of the row whose sIDField equals oID, as text; sDefault when there is none.</summary>
         Public Function GetFieldFromID(oID As Object, sTable As String, Optional sField As String = "name", Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sIDField As String = "id", Optional sExtraWhere As String = "", Optional bIncludeDeleted As Boolean = False) As String
-            Dim o As Object = ExecuteScalarQuery("SELECT " & sField & " FROM " & sTable & " WHERE " & sIDField & "=@id" & If(bIncludeDeleted, "", " AND deleted_at IS NULL") & If(sExtraWhere = "", "", " AND " & sExtraWhere),
+            Dim o As Object = ScalarValue("SELECT " & sField & " FROM " & sTable & " WHERE " & sIDField & "=@id" & If(bIncludeDeleted, "", " AND deleted_at IS NULL") & If(sExtraWhere = "", "", " AND " & sExtraWhere),
                                                  {NewDbParameter("id", System.Data.DbType.Object, oID)}, "", conn, trans)
             Return If(o Is Nothing, sDefault, o.ToString())
         End Function
@@ -350,7 +361,7 @@ Namespace Utilities
         End Function
 
         Public Function GetMaxIdFromTable(sTable As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
-            Return NullToInteger(ExecuteScalarQuery("SELECT MAX(id) FROM " & sTable, "", conn, trans, sErr), 0)
+            Return ExecuteScalarQuery("SELECT MAX(id) FROM " & sTable, "", conn, trans, sErr)
         End Function
 
         Public Function GetDataRowFromTable(oID As Object, sTable As String, Optional sIDField As String = "", Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As DataRow
@@ -369,7 +380,7 @@ Namespace Utilities
                     Next
                     iRowsAffected = cmd.ExecuteNonQuery()
                 End Using
-                iNewID = NullToInteger(ExecuteScalarQuery(SQL_LAST_INSERTED_IDENTITY(conn), "", conn, trans), -1)
+                iNewID = NullToInteger(ScalarValue(SQL_LAST_INSERTED_IDENTITY(conn), Nothing, "", conn, trans), -1)
                 Return iRowsAffected > 0
             Catch ex As Exception
                 sErr = "Database insert failed: " & ex.Message
@@ -427,6 +438,18 @@ Namespace Utilities
             Return iRows
         End Function
 
+        ''' <summary>The id of row oID of sTable when it exists, else of the row named sName, else of a new row named sName; -1 when there is no name.</summary>
+        Public Function CreateOrLookupTableRercordFromIDAndName(oID As Object, sName As String, sTable As String, Optional sNameField As String = "name", Optional bIncludeDeleted As Boolean = False, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Integer
+            Dim iID As Integer = NullToInteger(oID, -1)
+            If iID > 0 AndAlso GetIDFromField(iID, sTable, "id", -1, bIncludeDeleted, conn, trans) = iID Then Return iID
+            If String.IsNullOrWhiteSpace(sName) Then Return -1
+            iID = GetIDFromField(sName, sTable, sNameField, -1, bIncludeDeleted, conn, trans)
+            If iID > 0 Then Return iID
+            Dim dtNow As DateTime = modDatabase.UtcNowForDBInsert()
+            InsertRecord(New List(Of String) From {sNameField, "created_at", "updated_at"}, New List(Of Object) From {sName, dtNow, dtNow}, sTable, m_sConnString, 0, conn, trans, sErr, conn Is Nothing, iID)
+            Return iID
+        End Function
+
         ''' <summary>Stores sValue under sKey in a key/value table: updates the row, or inserts it when there is none.</summary>
         Public Function WriteKeyValueString(sTable As String, sKeyField As String, sKey As String, sValueField As String, sValue As String) As Boolean
             Dim lst = Function() New List(Of DbParameter) From {NewDbParameter("key", System.Data.DbType.String, sKey), NewDbParameter("value", System.Data.DbType.String, sValue)}
@@ -444,26 +467,32 @@ Namespace Utilities
             Public Name As String
             Public Table As String
             Public Columns As String
+            Public Where As String
+            Public Unique As Boolean
 
-            ' An empty name becomes idx_<table>_<columns>.
-            Public Sub New(sName As String, sTable As String, sColumns As String)
+            ' An empty name becomes idx_<table>_<columns>; sWhere makes a partial index (not on MySQL).
+            Public Sub New(sName As String, sTable As String, sColumns As String, Optional sWhere As String = "", Optional bUnique As Boolean = False)
                 Name = If(sName = "", "idx_" & sTable & "_" & sColumns.Replace(",", "_").Replace(" ", ""), sName)
                 Table = sTable
                 Columns = sColumns
+                Where = sWhere
+                Unique = bUnique
             End Sub
         End Class
 
         ''' <summary>Creates the index when it does not exist yet.</summary>
         Public Function RunCreateIndex(di As DBIndexInfo, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
+            Dim sIndex As String = "CREATE " & If(di.Unique, "UNIQUE ", "") & "INDEX "
+            Dim sOn As String = " ON " & di.Table & " (" & di.Columns & ")" & If(di.Where = "", "", " WHERE " & di.Where)
             Dim sSQL As String
             Select Case If(conn Is Nothing, ConnDbType, ConnType(conn))
                 Case DB_TYPES.SQLSERVER
-                    sSQL = "IF NOT EXISTS (SELECT * FROM sys.indexes WHERE name='" & di.Name & "') CREATE INDEX " & di.Name & " ON " & di.Table & " (" & di.Columns & ")"
+                    sSQL = "IF NOT EXISTS (SELECT * FROM sys.indexes WHERE name='" & di.Name & "') " & sIndex & di.Name & sOn
                 Case DB_TYPES.MYSQL
-                    If NullToInteger(ExecuteScalarQuery("SELECT COUNT(*) FROM information_schema.statistics WHERE table_schema=DATABASE() AND index_name=@name", {NewDbParameter("name", System.Data.DbType.String, di.Name)}, "", conn, trans, sErr)) > 0 Then Return True
-                    sSQL = "CREATE INDEX " & di.Name & " ON " & di.Table & " (" & di.Columns & ")"
+                    If ExecuteScalarQuery("SELECT COUNT(*) FROM information_schema.statistics WHERE table_schema=DATABASE() AND index_name=@name", {NewDbParameter("name", System.Data.DbType.String, di.Name)}, "", conn, trans, sErr) > 0 Then Return True
+                    sSQL = sIndex & di.Name & " ON " & di.Table & " (" & di.Columns & ")"
                 Case Else
-                    sSQL = "CREATE INDEX IF NOT EXISTS " & di.Name & " ON " & di.Table & " (" & di.Columns & ")"
+                    sSQL = sIndex & "IF NOT EXISTS " & di.Name & sOn
             End Select
             Return ExecuteNonQuery(sSQL, Nothing, sErr, conn, trans) >= 0
         End Function
@@ -472,13 +501,13 @@ Namespace Utilities
             Dim sSQL As String = If(If(conn Is Nothing, ConnDbType, ConnType(conn)) = DB_TYPES.SQLITE,
                 "SELECT COUNT(*) FROM sqlite_master WHERE name=@name",
                 "SELECT COUNT(*) FROM information_schema.tables WHERE LOWER(table_name)=LOWER(@name)")
-            Return NullToInteger(ExecuteScalarQuery(sSQL, {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans)) > 0
+            Return ExecuteScalarQuery(sSQL, {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans) > 0
         End Function
 
         ''' <summary>The CREATE text of a SQLite table or view, or the column names elsewhere; "" when it does not exist.</summary>
         Public Function GetTableSchema(sTable As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As String
             If If(conn Is Nothing, ConnDbType, ConnType(conn)) = DB_TYPES.SQLITE Then
-                Return NullToString(ExecuteScalarQuery("SELECT sql FROM sqlite_master WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans))
+                Return NullToString(ScalarValue("SELECT sql FROM sqlite_master WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans))
             End If
             If Not TableExists(sTable, conn, trans) Then Return ""
             Return String.Join(",", GetTableFieldsList(sTable, conn, trans))
@@ -492,7 +521,7 @@ Namespace Utilities
         ' Table versions are kept in the versions table (name, version).
         Public Function GetTableVersion(sTable As String, conn As DbConnection, trans As DbTransaction) As Integer
             If Not TableExists("versions", conn, trans) Then Return 0
-            Return NullToInteger(ExecuteScalarQuery("SELECT version FROM versions WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans), 0)
+            Return NullToInteger(ScalarValue("SELECT version FROM versions WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans), 0)
         End Function
 
         Public Function SetTableVersion(sTable As String, sVersion As String, conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "") As Boolean

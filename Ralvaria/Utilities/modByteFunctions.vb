@@ -70,7 +70,7 @@ Namespace Utilities
 
             ''' <summary>Binary digits as hex, four to a digit.</summary>
             Public Shared Function BinToHex(sBin As String) As String
-                sBin = sBin.PadLeft((sBin.Length + 3) \ 4 * 4, "0"c)
+                sBin = sBin.PadLeft(((sBin.Length + 3) \ 4) * 4, "0"c)
                 Return String.Concat(Enumerable.Range(0, sBin.Length \ 4).Select(Function(i) Convert.ToInt32(sBin.Substring(i * 4, 4), 2).ToString("X")))
             End Function
         End Class

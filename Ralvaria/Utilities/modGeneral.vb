@@ -23,15 +23,6 @@ Namespace Utilities
             End Try
         End Function
 
-        Public Function NullToLong(o As Object, Optional lDefault As Long = 0) As Long
-            If o Is Nothing OrElse IsDBNull(o) Then Return lDefault
-            Try
-                Return CLng(o)
-            Catch ex As Exception
-                Return lDefault
-            End Try
-        End Function
-
         Public Function NullToDouble(o As Object, Optional dDefault As Double = 0) As Double
             If o Is Nothing OrElse IsDBNull(o) Then Return dDefault
             Try
@@ -72,6 +63,10 @@ Namespace Utilities
                 sText &= vbCrLf & String.Join(vbCrLf, aLines.Take(iDepth))
             End If
             Return sText
+        End Function
+
+        Public Function GetExceptionText(ex As Exception, eDepth As GetExceptionDepth) As String
+            Return GetExceptionText(ex, CInt(eDepth))
         End Function
 
         ''' <summary>The folder of the running program, ending in a separator.</summary>

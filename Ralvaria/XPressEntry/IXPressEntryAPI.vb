@@ -152,6 +152,7 @@ Namespace Global.XPressEntry
         <OperationContract> Sub SettingsUpdated(proSettings As cSettingsVariables)
         <OperationContract> Sub DataManagerLoggedEvent2(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE)
         <OperationContract> Sub LetsEncryptLoggedEventService(sEvent As String, lvl As LOG_TYPE)
+        Sub TwilioXPressEntryMessageHandler(lst As List(Of Twilio.SMSMessage))
     End Interface
 
     <ServiceContract(CallbackContract:=GetType(IXPressEntryAPICallbacks), SessionMode:=SessionMode.Required)>

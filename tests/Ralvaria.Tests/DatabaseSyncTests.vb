@@ -67,6 +67,20 @@ Public Class DatabaseSyncTests
         Assert.Contains("'last_name':'Lovelace'", CStr(dtAudit.Rows(0)("data_new")))
         Assert.Equal("badges", dtAudit.Rows(2)("table_name"))
         Assert.Contains("'badge_no':'1001'", CStr(dtAudit.Rows(2)("data_new")))
+
+        ' Run again after a change at the source: the record found by its external id is updated, not added again.
+        Using c As New SQLiteConnection(sSource)
+            c.Open()
+            Using cmd As New SQLiteCommand("UPDATE employees SET last = 'Byron' WHERE emp_no = 'E1'", c)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Assert.True(modStartupImportHelpers.BuildStartupImportObjectFromSettings(7).RunFullImport())
+        Assert.Equal({"Byron", "Turing"}, GetDataTableBySQL("SELECT last_name FROM users ORDER BY id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        Dim dtUpdate As DataTable = GetDataTableBySQL("SELECT data_old, data_new FROM audit_trail WHERE table_name = 'users' AND action = 'UPDATE'")
+        Assert.Equal(1, dtUpdate.Rows.Count)
+        Assert.Contains("'last_name':'Lovelace'", CStr(dtUpdate.Rows(0)("data_old")))
+        Assert.Contains("'last_name':'Byron'", CStr(dtUpdate.Rows(0)("data_new")))
     End Sub
 
 End Class

@@ -46,7 +46,7 @@ Public Class XPressEntryTests
         Assert.True(received.SSLEnabled)
     End Sub
 
-    ' A reader is Connected while its TCP peer listens and TryingToConnect once the link drops.
+    ' A reader is CONNECTED while its TCP peer listens and Try_Connect once the link drops.
     <Fact>
     Public Sub RFIDManager_ReportsReaderConnection()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
@@ -62,15 +62,42 @@ Public Class XPressEntryTests
         Assert.Single(lNew)
         Dim peer As TcpClient = listener.AcceptTcpClient()
         Dim sIP As String = ""
-        Assert.True(WaitFor(Function() mgr.GetReaderState(7, sIP) = RFIDReaderStatus.Connected))
+        Assert.True(WaitFor(Function() mgr.GetReaderState(7, sIP) = ConnectionStatus.CONNECTED))
         Assert.Equal("127.0.0.1:" & iPort, sIP)
         Assert.Equal(2, iPersonelRequests)
 
         peer.Close()
         listener.Stop()
-        Assert.True(WaitFor(Function() mgr.GetReaderState(7, sIP) = RFIDReaderStatus.TryingToConnect))
+        Assert.True(WaitFor(Function() mgr.GetReaderState(7, sIP) = ConnectionStatus.Try_Connect))
         mgr.Dispose()
         Assert.Equal(-1, mgr.GetReaderState(7, sIP))
+    End Sub
+
+    ' A device's stream dropping makes the readers listed under its serial (rfid_readers.mac_address) report their link at once.
+    <Fact>
+    Public Sub RFIDManager_UpdateConnectedStatusChecksTheDevicesReaders()
+        Dim db As New Ralvaria.Utilities.cDb("Data Source=" & Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".db3"), "System.Data.SQLite")
+        db.ExecuteNonQuery("CREATE TABLE rfid_readers (id INTEGER PRIMARY KEY, mac_address VARCHAR(255), deleted_at TICKS)")
+        db.ExecuteNonQuery("INSERT INTO rfid_readers (id, mac_address) VALUES (3, 'SN-1')")
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim mgr As New modRFIDManager.cRFIDManager(db, 5, RFID_FILTER_MODE.Deduplicate, Nothing, 1000, 50, 3, 2, 0.5D, 1000, False, 1, 0, False)
+        Assert.Same(mgr, modRFID.g_cXPERFID)
+        mgr.Start()
+        mgr.UpdateOrCreateReaderThreadsFromDatabase(New List(Of modXPEXPTSharedRFID.RFIDReaderInfo) From {New modXPEXPTSharedRFID.RFIDReaderInfo With {
+            .iRFIDReaderID = 3, .bEnabled = True, .iConnectionType = 0, .sIPAddress = "127.0.0.1", .iTCPPort = CType(listener.LocalEndpoint, IPEndPoint).Port, .iKeepAliveTimeout = 60000}}, False)
+        Dim peer As TcpClient = listener.AcceptTcpClient()
+        Dim sIP As String = ""
+        Assert.True(WaitFor(Function() mgr.GetReaderState(3, sIP) = ConnectionStatus.CONNECTED))
+        peer.Close()
+        listener.Stop()
+        Thread.Sleep(300)
+        modRFID.g_cXPERFID.UpdateConnectedStatus("SN-2")
+        Assert.Equal(CInt(ConnectionStatus.CONNECTED), mgr.GetReaderState(3, sIP))
+        modRFID.g_cXPERFID.UpdateConnectedStatus("SN-1")
+        Assert.Equal(CInt(ConnectionStatus.Try_Connect), mgr.GetReaderState(3, sIP))
+        mgr.Dispose()
+        Assert.Null(modRFID.g_cXPERFID)
     End Sub
 
     Private Shared Function WaitFor(f As Func(Of Boolean)) As Boolean
