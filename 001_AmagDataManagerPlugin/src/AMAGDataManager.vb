@@ -74,7 +74,7 @@ Public Class AMAGDataManager
     ''' Gets the enum type of the data manager
     ''' </summary>
     Public Overrides Function GetDataManagerType() As DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.DM_AMAG
+        Return modDataManagerEnums.DATAMANAGER_TYPE.AMAG
     End Function
 
     Private customUserFields As Hashtable = Nothing

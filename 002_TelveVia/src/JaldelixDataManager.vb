@@ -534,7 +534,7 @@ Public Class JaldelixDataManager
 #Region "Overrides"
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.JALDELIX_XMP_SQL
+        Return modDataManagerEnums.DATAMANAGER_TYPE.JALDELIX
     End Function
 
     Public Overrides Function GetStatus(ByRef sErr As String) As Boolean

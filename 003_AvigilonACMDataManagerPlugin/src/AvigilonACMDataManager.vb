@@ -78,7 +78,7 @@ Public Class AvigilonACMDataManager
 
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.AVIGILANACM
+        Return modDataManagerEnums.DATAMANAGER_TYPE.AVIGILON_ACM
     End Function
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As cDb)
         MyBase.SetSettings(ht, dbConn)

@@ -156,7 +156,7 @@ namespace CCURE9000RESTDataManager
 
         public override DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE GetDataManagerType()
         {
-            return modDataManagerEnums.DATAMANAGER_TYPE.CCURE9000_REST;
+            return modDataManagerEnums.DATAMANAGER_TYPE.CCURE9000REST;
         }
 
         public bool BeginSession(ref string sErr)

@@ -71,7 +71,7 @@ Public Class ProwatchDTUDataManager
     Private m_sLastTimestampFormat As String = "yyyy-MM-dd HH:mm:ss"
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.DTU_PW
+        Return modDataManagerEnums.DATAMANAGER_TYPE.PROWATCH_DTU
     End Function
 
     ''' <summary>

@@ -116,7 +116,7 @@ Public Class BoschDataManager
     End Enum
 
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.BOSCH_DATAMANAGER
+        Return DATAMANAGER_TYPE.BOSCH_ACE
     End Function
 
     ''' <summary>

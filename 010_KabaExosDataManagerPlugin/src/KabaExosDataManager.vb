@@ -29,7 +29,7 @@ Public Class KabaExosDataManager
     Private Const ISO_8601_FORMAT As String = "yyyy-MM-ddTHH:mm:ss.fff"
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.EXOS
+        Return modDataManagerEnums.DATAMANAGER_TYPE.KABA_EXOS
     End Function
 
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As cDb)

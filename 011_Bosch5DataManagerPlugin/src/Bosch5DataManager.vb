@@ -118,7 +118,7 @@ Public Class Bosch5DataManager
     End Enum
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.BOSCH5
+        Return DATAMANAGER_TYPE.BOSCH_5_ACE
     End Function
 
     ''' <summary>

@@ -33,7 +33,7 @@ Partial Public Class CALLARELMultiAccessDataManager
 
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
         'This must match the database type specifier for this interface in table "data_managers"
-        Return DATAMANAGER_TYPE.DM_API_CALLAREL_MULTI_ACCESS_DATA
+        Return DATAMANAGER_TYPE.CALLAREL_MULTIACCESS
     End Function
 
     Public Overrides Function GetStatus(ByRef sErr As String) As Boolean

@@ -35,7 +35,7 @@ Public Class PacomGMSDataManager
     Private m_clientContext As APIClientContext = Nothing
 
     Overrides Function GetDataManagerType() As DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.PACOM_GMS
+        Return modDataManagerEnums.DATAMANAGER_TYPE.PACOMGMS
     End Function
     Private Const sSQLUsersPACOM As String = "SELECT dbo.fn_FormatCardnumber(CardNumber) As formattedCardNumber, CardNumber, LastName, FirstName, MidleName,PersonalID,Street,City,State,Zip,HomePhone,OfficePhone,dbo.fn_GetGmsDateTime(ModDate,ModTime) AS DateModified FROM carddetail"
     Private Const sSQLBadgesPACOM As String = "SELECT dbo.fn_FormatCardnumber(ci.CardNumber) as 'formattedCardNumber'

@@ -85,7 +85,7 @@ Partial Public Class AeosDataManager
     Private sDirectionIn As String = "1"
     Private sDirectionOut As String = "2"
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.PACS_AEOS
+        Return modDataManagerEnums.DATAMANAGER_TYPE.AEOS
     End Function
 
     Public Overrides Sub SetSettings(ByVal ht As System.Collections.Hashtable, ByVal dbConn As cDb)

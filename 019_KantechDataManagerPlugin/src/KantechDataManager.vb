@@ -74,7 +74,7 @@ Partial Public Class KantechDataManager
 #Region "Public Functions"
 
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.DM_KANTECH
+        Return DATAMANAGER_TYPE.KANTECH
     End Function
 
 #End Region

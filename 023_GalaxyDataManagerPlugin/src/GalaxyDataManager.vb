@@ -42,7 +42,7 @@ Public Class GalaxyDataManager
     Private dt1970 As New Date(1970, 1, 1, 0, 0, 0)
 
     Public Overrides Function GetDataManagerType() As DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE
-        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.GALAXY_PUSH_PULL
+        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.GALAXY
     End Function
 
     Public ReadOnly Property API() As GalaxyAPIInterface

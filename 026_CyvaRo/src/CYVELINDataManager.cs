@@ -69,7 +69,7 @@ namespace CyvaRo {
         }
 
         public override modDataManagerEnums.DATAMANAGER_TYPE GetDataManagerType() {
-            return modDataManagerEnums.DATAMANAGER_TYPE.CUSTOM_DATA_MANAGER_12;
+            return modDataManagerEnums.DATAMANAGER_TYPE.CYVELIN;
         }
 
         /// <summary>

@@ -60,7 +60,7 @@ Partial Public Class FeenicsDataManager
         'Must implement
 
         'Return the DataManager Type
-        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.FEENICS_PEOPLE_SENSE
+        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.FEENICS
     End Function
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As Ralvaria.Utilities.cDb)
         'Must implement

@@ -65,7 +65,7 @@ Public Class TeltavioDataManager
     Private m_iLastEventID As Integer = -1
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.TeltavioDataManager
+        Return modDataManagerEnums.DATAMANAGER_TYPE.TELTAVIO
     End Function
 
     Public Overrides Function GetSettings() As Hashtable

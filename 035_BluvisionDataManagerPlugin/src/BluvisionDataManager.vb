@@ -114,7 +114,7 @@ Public Class BluvisionDataManager
 #End Region
 #Region "Functions"
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.BLUVISION_PORTAL
+        Return DATAMANAGER_TYPE.BLUVISION
     End Function
 
     ''' <summary>

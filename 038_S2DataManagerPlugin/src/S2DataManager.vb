@@ -140,7 +140,7 @@ Public Class S2DataManager
 
 #Region "DataManagerBase Overrides"
     Public Overrides Function GetDataManagerType() As DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE
-        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.RANDY_S2_ENTERPRISE
+        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.S2
     End Function
 
     Public Overrides Function GetSettings() As Hashtable

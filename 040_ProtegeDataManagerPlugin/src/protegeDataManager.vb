@@ -194,7 +194,7 @@ Public Class protegeDataManager
     End Sub
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.ORACLE_PROTEGE
+        Return modDataManagerEnums.DATAMANAGER_TYPE.PROTEGE
     End Function
 
     Public Overrides Function GetSettings() As Hashtable

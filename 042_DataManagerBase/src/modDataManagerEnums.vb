@@ -156,6 +156,24 @@ Public Module modDataManagerEnums
         VERKADA = 71
         JALDELIX = 72
         SPICA = 73
+        AZURE_ENTRA = 74
+        CSDATA = 75
+        CSV_TEXT_FILE_IMPORT = 76
+        GARRETT_IS2020 = 77
+        GENERIC_SQL_MDB = 78
+        GENERIC_SQL_MEMO = 79
+        GENERIC_SQL_STAR = 80
+        GENERIC_SQL_USERINFO = 81
+        INDALA_READER_OPENPATH = 82
+        INNOMETRIKS = 83
+        ISONAS = 84
+        IS_ITS = 85
+        KEYSCAN_V_CLOUD = 86
+        MD5_PARDON_POINT = 87
+        MEDITECH_ADT = 88
+        OPENPATH = 89
+        PASSCHECK = 90
+        TIME_WATCH_API = 91
         SAMPLE = 99
     End Enum
 

@@ -119,7 +119,7 @@ Public Class PremiSysDataManager
     End Sub
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.PremiSysDataManager
+        Return modDataManagerEnums.DATAMANAGER_TYPE.PREMISYS
     End Function
 
     Public Overrides Sub SetSettings(ByVal ht As Hashtable, ByVal dbConn As cDb)

@@ -62,7 +62,7 @@ Public Class DSXDataManager
 #End Region
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.DSXDatabase
+        Return DATAMANAGER_TYPE.DSX
     End Function
 
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As cDb)

@@ -233,7 +233,7 @@ Partial Public Class GenetecDataManager
                     ' bits, and the hex that follows it is the badge data.
                     If Not m_bUseRawData AndAlso raw_badge_data.ToLower.StartsWith("0x") AndAlso raw_badge_data.Length >= 4 Then
                         'The first byte after 0x holds the length in bits, the rest is the badge data
-                        carrier_len = b2d(ConvertHexToBinary(raw_badge_data.Substring(2, 2)))
+                        carrier_len = b2d(HexStringToBinStr(raw_badge_data.Substring(2, 2)))
                         carrier_len_hex = raw_badge_data.Substring(4)
                         ' Converts the bit length to whole hex characters, then rounds up to
                         ' whole bytes. For example, 32 bits gives 8 characters. The padding
@@ -270,7 +270,7 @@ Partial Public Class GenetecDataManager
                         'With a 0x prefix the first byte holds the length in bits and the rest is the badge data.
                         'Otherwise every hex char counts for 4 bits.
                         If raw_badge_data.ToLower.StartsWith("0x") Then
-                            carrier_len = b2d(ConvertHexToBinary(raw_badge_data.Substring(2, 2)))
+                            carrier_len = b2d(HexStringToBinStr(raw_badge_data.Substring(2, 2)))
                             carrier_len_hex = raw_badge_data.Substring(4)
                         Else
                             Dim carrier_len_hex_record_count As Integer = 0

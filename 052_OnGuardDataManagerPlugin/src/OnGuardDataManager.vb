@@ -53,7 +53,7 @@ Partial Public Class OnGuardDataManager
     Public Const ONGUARD_DATETIME_FORMAT_IN As String = "yyyyMMddHHmmss.ffffff"
 
     Public Overrides Function GetDataManagerType() As DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE
-        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.DM_ONGUARD
+        Return DataManagerBase.modDataManagerEnums.DATAMANAGER_TYPE.ONGUARD
     End Function
 
     '*******************************************************

@@ -88,7 +88,7 @@ Partial Public Class ProwatchRESTDataManager
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
 
-        Return modDataManagerEnums.DATAMANAGER_TYPE.DATAMANAGER_PROWATCHTREA
+        Return modDataManagerEnums.DATAMANAGER_TYPE.PROWATCH_REST
     End Function
 
     Public Overrides Sub SetSettings(ByVal ht As Hashtable, ByVal dbConn As cDb)

@@ -150,7 +150,7 @@ Partial Public Class SiPassIntegratedDataManager
 
 #Region "Overrides"
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.SiPassIntegratedDM
+        Return DATAMANAGER_TYPE.SIPASS_INTEGRATED
     End Function
     Overrides Sub SetSettings(ByVal ht As Hashtable, ByVal dbConn As cDb)
         MyBase.SetSettings(ht, dbConn)

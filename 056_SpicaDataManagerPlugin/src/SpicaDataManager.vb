@@ -78,7 +78,7 @@ Public Class SpicaDataManager
     End Sub
 
     Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
-        Return DATAMANAGER_TYPE.DM_SPICA
+        Return DATAMANAGER_TYPE.SPICA
     End Function
 
     Public Overrides Sub SetSettings(ht As Hashtable, dbConn As cDb)

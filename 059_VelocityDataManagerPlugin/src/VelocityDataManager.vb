@@ -271,7 +271,7 @@ Public Class VelocityDataManager
         Return bRet
     End Function
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.VELOCITYSQLSERVER
+        Return modDataManagerEnums.DATAMANAGER_TYPE.VELOCITY
     End Function
 
     Public Overrides Function GetSettings() As Hashtable

@@ -23,7 +23,7 @@ Public Class frmAlerts : Implements ISubSettingsForm
 #End Region
 
 #Region "ISubSettingsForm Implementation"
-    Public Event SetRecordDirty As ISubSettingsForm.SetRecordDirtyEventHandler
+    Public Event SetRecordDirty As ISubSettingsForm.SetRecordDirtyEventHandler Implements ISubSettingsForm.SetRecordDirty
 
     Public Sub LoadData() Implements ISubSettingsForm.LoadData
         ' Set before any control is touched: assigning values, clearing lists and selecting items

@@ -116,6 +116,6 @@ Public Class frmDMSoftwareEventViewer
         Return Me
     End Function
 
-    Public Event SetRecordDirty As ISubSettingsForm.SetRecordDirtyEventHandler
+    Public Event SetRecordDirty As ISubSettingsForm.SetRecordDirtyEventHandler Implements ISubSettingsForm.SetRecordDirty
 
 End Class

@@ -79,4 +79,14 @@ Partial Public Class frmMain
         Await Me.RunUpdateDisplayActualAsync(bForceUpdate)
     End Sub
 
+    Private Sub tmrUpdateDisplay_Tick(sender As Object, e As EventArgs) Handles tmrUpdateDisplay.Tick
+        UpdateDisplay(False)
+    End Sub
+
+    ' The server checks in every minute, stamping its latest server_activities row as it does on closing.
+    Private Sub tmrCheckin_Tick(sender As Object, e As EventArgs) Handles tmrCheckin.Tick
+        Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery("UPDATE server_activities SET checked_in_at=NOW(),updated_at=NOW() WHERE " +
+                                    "id = (SELECT id from server_activities ORDER BY timestamp DESC LIMIT 1)", "", Nothing, Nothing, 0)
+    End Sub
+
 End Class

@@ -125,6 +125,8 @@ SkipNodeCheck:
     ''' </summary>
     Private Async Function FillFilteredActivity(ByVal tnSelectedNode As TreeNode, ByVal bShowOccupancy As Boolean, ByVal iRecordLimit As Integer, Optional ByVal conn As DbConnection = Nothing) As Task(Of Boolean)
         If tnSelectedNode Is Nothing Then Return False
+        ' The exit-user menu item applies only to the occupancy view, where each row is a user inside.
+        m_bHideExitUser = Not bShowOccupancy
         Dim dStartingTime As DateTime = ConvertCboFilterIndexToDate(My.Settings._filter_activity_time_constant)
 
         ' The label's first 13 characters are dropped and at most 30 are kept. A label of 13

@@ -176,7 +176,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub AlarmCreatedHandlerDelegate(alarmData As AlarmActivityData)
     Public Sub AlarmCreatedHandler(alarmData As AlarmActivityData)
         ' These handlers can be raised off the UI thread. BeginInvoke queues the same method on
         ' the UI thread without waiting, and the requeued call then finds InvokeRequired False.
@@ -196,7 +195,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub ActivityCreatedHandlerDelegate(lstInfo As List(Of ActivityData))
     Public Sub ActivityCreatedHandler(lstInfo As List(Of ActivityData))
 
         If InvokeRequired Then
@@ -293,7 +291,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub UserZoneChangedHandlerDelegate(lst As List(Of UserLastZoneData))
     Public Sub UserZoneChangedHandler(lst As List(Of UserLastZoneData))
 
         If InvokeRequired Then
@@ -307,7 +304,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub UserHistoryClickedDelegate(sUserId As String)
     Public Sub UserHistoryClicked(sUserId As String)
 
         If InvokeRequired Then
@@ -320,7 +316,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub AlarmUpdatedDelegate(lst As List(Of AlarmActivityData))
     Public Sub AlarmUpdated(lst As List(Of AlarmActivityData))
         If InvokeRequired Then
             BeginInvoke(New AlarmUpdatedDelegate(AddressOf AlarmUpdated), {lst})
@@ -330,7 +325,6 @@ Partial Public Class frmMain
         UpdateAlarmsCount()
     End Sub
 
-    Private Delegate Sub ShowErrorMessageDelegate(smsg As String)
     Public Sub ShowErrorMessage(smsg As String)
 
         If InvokeRequired Then
@@ -342,7 +336,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub ReaderStreamDelegate(rData As ReaderData)
     Public Sub ReaderStreamConnected(rData As ReaderData)
 
         If InvokeRequired Then
@@ -361,7 +354,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Delegate Sub DisplayServiceStateDelegate(ByVal oState As Integer, ByVal sErr As String)
     Public Sub DisplayServiceState(oState As Integer, sErr As String)
 
         If InvokeRequired Then
@@ -402,7 +394,6 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Delegate Sub SyncStatusChangedDelegate(DMGuid As Guid, st As modXPEModelDataTypes.SyncType, bRunning As Boolean, bupdate As Boolean)
     Public Sub SyncStatusChanged(DMGuid As Guid, st As modXPEModelDataTypes.SyncType, bRunning As Boolean, bupdate As Boolean)
 
         If InvokeRequired Then

@@ -137,6 +137,130 @@ Partial Public Class frmMain
     End Sub
 
 
+    Public Sub ReloadActivityTreeView()
+        If InvokeRequired Then
+            BeginInvoke(New ReloadActivityTreeViewDelegate(AddressOf ReloadActivityTreeView))
+            Exit Sub
+        End If
+        LoadActivityTreeView()
+    End Sub
+
+    Private Sub btnRefreshTreeView_Click(sender As Object, e As EventArgs) Handles btnRefreshTreeView.Click
+        LoadActivityTreeView()
+    End Sub
+
+    ''' <summary>
+    ''' The node the user selected, kept in sOldNodeIndex as "ImageIndex_Tag" so it is found again
+    ''' after the tree is rebuilt; the root node when there is none.
+    ''' </summary>
+    Private Function FindHighlightedMainNode() As TreeNode
+        Dim aKey() As String = sOldNodeIndex.Split("_"c)
+        Dim tn As TreeNode = Nothing
+        If aKey.Length = 2 AndAlso g_EquipmentTreeNode IsNot Nothing Then tn = FindNodeByTypeAndTag(g_EquipmentTreeNode, CType(CInt(aKey(0)), TREEVIEW_NODE), aKey(1))
+        Return If(tn, g_EquipmentTreeNode)
+    End Function
+
+    ' The node type is the node's image index (zone 0, door 1, reader 2).
+    Private Function FindNodeByTypeAndTag(ByVal tnParent As TreeNode, ByVal eType As TREEVIEW_NODE, ByVal oTag As Object) As TreeNode
+        For Each tn As TreeNode In tnParent.Nodes
+            If tn.ImageIndex = eType AndAlso CStr(tn.Tag) = CStr(oTag) Then Return tn
+            Dim tnFound As TreeNode = FindNodeByTypeAndTag(tn, eType, oTag)
+            If tnFound IsNot Nothing Then Return tnFound
+        Next
+        Return Nothing
+    End Function
+
+    ' Adds the zone of tnZone and of every zone below it; the root adds -1 (all zones).
+    Private Sub GetListOfSubZones(ByVal tnZone As TreeNode, ByRef lstZones As List(Of Integer))
+        If tnZone Is Nothing OrElse tnZone.ImageIndex <> TREEVIEW_NODE.ZONE Then Exit Sub
+        lstZones.Add(CInt(tnZone.Tag))
+        For Each tn As TreeNode In tnZone.Nodes
+            GetListOfSubZones(tn, lstZones)
+        Next
+    End Sub
+
+    Private Function CreateWhereSQLForFilteredAct(ByVal tnSelectedNode As TreeNode, ByVal sFilterText As String) As String
+        Dim sSQL As String = ""
+        If tnSelectedNode IsNot Nothing Then
+            Select Case tnSelectedNode.ImageIndex
+                Case TREEVIEW_NODE.DOOR
+                    sSQL = "WHERE door.id IN (" & CInt(tnSelectedNode.Tag) & ")"
+                Case TREEVIEW_NODE.READER
+                    sSQL = "WHERE reader.id IN (" & CInt(tnSelectedNode.Tag) & ")"
+                Case TREEVIEW_NODE.ZONE
+                    Dim lstZones As New List(Of Integer)
+                    GetListOfSubZones(tnSelectedNode, lstZones)
+                    ' The root (-1) stands for all zones, so it adds no zone filter.
+                    If Not lstZones.Contains(-1) Then sSQL = "WHERE (end_zone.id IN (" & String.Join(",", lstZones) & ") OR z1.id IN (" & String.Join(",", lstZones) & "))"
+            End Select
+        End If
+        If Not String.IsNullOrEmpty(sFilterText) Then sSQL = If(sSQL = "", "WHERE ", sSQL & " AND ") & CStr(GetActivitySQLFilterText(sFilterText))
+        Return sSQL & " "
+    End Function
+
+    ''' <summary>
+    ''' Puts each zone's current occupancy into its node's text, "Name (count)", and the total of the
+    ''' zones shown into the root node, as LoadActivityTreeView does.
+    ''' </summary>
+    Public Sub UpdateZoneOccupancies(Optional ByVal conn As DbConnection = Nothing)
+        If g_EquipmentTreeNode Is Nothing Then Exit Sub
+        Dim dt As DataTable = GetDataTableBySQL("SELECT current_zone_id, COUNT(id) AS zone_occupancy FROM user_occupancy WHERE deleted_at IS NULL GROUP BY current_zone_id", conn, Nothing, "")
+        If dt Is Nothing Then Exit Sub
+        Dim iTotal As Integer = 0
+        SetZoneNodesOccupancy(g_EquipmentTreeNode, dt, iTotal)
+        g_EquipmentTreeNode.Text = "All " & g_Settings.NCPluralZone & " (" & iTotal & ")"
+    End Sub
+
+    Private Sub SetZoneNodesOccupancy(ByVal tnParent As TreeNode, ByVal dt As DataTable, ByRef iTotal As Integer)
+        For Each tn As TreeNode In tnParent.Nodes
+            If tn.ImageIndex = TREEVIEW_NODE.ZONE Then
+                Dim iOccupancy As Integer = 0
+                For Each r As DataRow In dt.Rows
+                    If NullToInteger(r("current_zone_id"), -1) = CInt(tn.Tag) Then iOccupancy = NullToInteger(r("zone_occupancy"), 0)
+                Next
+                iTotal += iOccupancy
+                tn.Text = Mid(tn.Text, 1, InStrRev(tn.Text, " (") - 1) & " (" & iOccupancy & ")"
+                SetZoneNodesOccupancy(tn, dt, iTotal)
+            End If
+        Next
+    End Sub
+
+    ' Reader nodes are coloured by inactivity when the tree is built, so the tree is rebuilt.
+    Private Sub UpdateColorOfReaderNodes(ByVal conn As DbConnection)
+        LoadActivityTreeView()
+    End Sub
+
+    ' A left click selects the node and shows its activity; a right click on a zone opens its menu.
+    Private Sub trvZonesDoors_MouseClick(sender As Object, e As MouseEventArgs) Handles trvZonesDoors.MouseClick
+        Dim tn As TreeNode = trvZonesDoors.GetNodeAt(e.X, e.Y)
+        If tn Is Nothing Then Exit Sub
+        If e.Button = MouseButtons.Right Then
+            If tn.ImageIndex = TREEVIEW_NODE.ZONE Then
+                m_iClickedTrvZoneID = CInt(tn.Tag)
+                cmnuTrvZones.Show(trvZonesDoors, e.Location)
+            End If
+        Else
+            trvZonesDoors.SelectedNode = tn
+            sOldNodeIndex = tn.ImageIndex & "_" & CStr(tn.Tag)
+            FillFilteredActivity(tn, CType(IIf(tn.ImageIndex = 0, (cboFilterView.SelectedIndex = 0), False), Boolean), My.Settings._filter_activity_max_records, Nothing)
+        End If
+    End Sub
+
+    ' Exits every user inside the zone clicked in the tree and its sub-zones (the root: all zones).
+    Private Sub mnuSendAllOutside_Click(sender As Object, e As EventArgs) Handles mnuSendAllOutside.Click
+        Dim tnZone As TreeNode = If(m_iClickedTrvZoneID = -1, g_EquipmentTreeNode, FindNodeByTypeAndTag(g_EquipmentTreeNode, TREEVIEW_NODE.ZONE, m_iClickedTrvZoneID))
+        If tnZone Is Nothing OrElse Not ConfirmDialog(tnZone.Text & ": " & mnuSendAllOutside.Text & "?") Then Exit Sub
+        Dim lstZones As New List(Of Integer)
+        GetListOfSubZones(tnZone, lstZones)
+        Dim drc As DataRowCollection = GetDataRowsBySQL("SELECT user_occupancy.id FROM user_occupancy INNER JOIN users ON users.id = user_occupancy.id INNER JOIN zones ON zones.id = user_occupancy.current_zone_id WHERE user_occupancy.deleted_at IS NULL AND " & GetFilteredActWhereStatement(lstZones, ""))
+        If drc Is Nothing Then Exit Sub
+        Dim iReaderID As Integer = FindOrCreateServerReader(, , "")
+        Dim sErr As String = ""
+        For Each r As DataRow In drc
+            XPE_ExitUser(CInt(r("id")), iReaderID, GetLocalizedResource("frmMain_8922_Exited_manually_on_Server"), sErr)
+        Next
+    End Sub
+
     Private Sub AddDoorNodesToZoneNode(ByVal doorRows As DataRowCollection, ByVal readerRows As DataRowCollection, ByRef tnZoneNode As TreeNode, ByVal iZoneID As Integer, ByVal conn As DbConnection)
         Dim iThis As Integer
         For Each doorRow As DataRow In doorRows
@@ -336,7 +460,8 @@ Partial Public Class frmMain
 
             StoreDataGridScrollPosition(dgv)
 
-            Dim strSQL As String = GetActivitySQLForMainView(CreateWhereSQLForFilteredAct(tnSelectedNode, sFilterText), dMoreRecentThan, iRecordLimit) & " ORDER BY ba.timestamp DESC "
+            ' The SQLite query already ends in its own ORDER BY and LIMIT.
+            Dim strSQL As String = GetActivitySQLForMainView(CreateWhereSQLForFilteredAct(tnSelectedNode, sFilterText), dMoreRecentThan, iRecordLimit) & If(g_iConnType = DB_TYPES.SQLITE, "", " ORDER BY ba.timestamp DESC ")
             Command = NewDbCommand(strSQL, conn)
             DataReader = Command.ExecuteReader
 

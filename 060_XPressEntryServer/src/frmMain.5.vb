@@ -265,6 +265,116 @@ Partial Public Class frmMain
 
     End Sub
 
+    Private Sub btnFilterOn_Click(sender As Object, e As EventArgs) Handles btnFilterOn.Click
+        TurnFilterOn()
+    End Sub
+
+    Private Sub btnFilterClear_Click(sender As Object, e As EventArgs) Handles btnFilterClear.Click, contextMenuItemClearFilter.Click
+        TurnFilterOff()
+    End Sub
+
+    Private Sub txtFilterText_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtFilterText.KeyPress
+        If e.KeyChar = ChrW(Keys.Enter) Then
+            e.Handled = True
+            TurnFilterOn()
+        End If
+    End Sub
+
+    Private Sub lblFilterOn_MouseClick(sender As Object, e As MouseEventArgs) Handles lblFilterOn.MouseClick
+        If e.Button = MouseButtons.Right Then cmsFilterOff.Show(lblFilterOn, e.Location)
+    End Sub
+
+    Private Sub btnFilteredSettings_Click(sender As Object, e As EventArgs) Handles btnFilteredSettings.Click
+        cboFilteredTimeFilter.SelectedIndex = My.Settings._filter_activity_time_constant
+        txtFilteredMaxRecords.Text = CStr(My.Settings._filter_activity_max_records)
+        grbFilteredSettings.Visible = True
+        grbFilteredSettings.BringToFront()
+    End Sub
+
+    Private Sub btnFilteredSettingsSave_Click(sender As Object, e As EventArgs) Handles btnFilteredSettingsSave.Click
+        grbFilteredActivityLostFocus(True, True)
+    End Sub
+
+    Private Sub btnFilteredSettingsCancel_Click(sender As Object, e As EventArgs) Handles btnFilteredSettingsCancel.Click
+        grbFilteredActivityLostFocus(False, False)
+    End Sub
+
+    Private Sub btnRecentSettings_Click(sender As Object, e As EventArgs) Handles btnRecentSettings.Click
+        cboRecentFilterTime.SelectedIndex = My.Settings._recent_activity_time_constant
+        txtRecentMaxRecords.Text = CStr(My.Settings._recent_activity_max_records)
+        grbRecentSettings.Visible = True
+        grbRecentSettings.BringToFront()
+    End Sub
+
+    Private Sub btnRecentSettingsSave_Click(sender As Object, e As EventArgs) Handles btnRecentSettingsSave.Click
+        grbRecentFilterLostFocus(True)
+    End Sub
+
+    Private Sub btnRecentSettingsCancel_Click(sender As Object, e As EventArgs) Handles btnRecentSettingsCancel.Click
+        grbRecentFilterLostFocus(False)
+    End Sub
+
+    ' A max-records entry that is not a positive number falls back to the saved value.
+    Private Sub txtFilteredMaxRecords_LostFocus(sender As Object, e As EventArgs) Handles txtFilteredMaxRecords.LostFocus
+        If Val(txtFilteredMaxRecords.Text) <= 0 Then txtFilteredMaxRecords.Text = CStr(My.Settings._filter_activity_max_records)
+    End Sub
+
+    Private Sub txtRecentMaxRecords_LostFocus(sender As Object, e As EventArgs) Handles txtRecentMaxRecords.LostFocus
+        If Val(txtRecentMaxRecords.Text) <= 0 Then txtRecentMaxRecords.Text = CStr(My.Settings._recent_activity_max_records)
+    End Sub
+
+    Private Sub chkShowImagesFilteredAct_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowImagesFilteredAct.CheckedChanged
+        If m_bLoadingForm Or m_bFillingFields Then Exit Sub
+        lsvFilteredAct.Visible = chkShowImagesFilteredAct.Checked
+        dgvFilteredAct.Visible = Not chkShowImagesFilteredAct.Checked
+        My.Settings._display_filtered_activity_images = chkShowImagesFilteredAct.Checked
+        My.Settings.Save()
+        grbFilteredActivityLostFocus(False, True)
+    End Sub
+
+    Private Sub cboFilterView_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboFilterView.SelectedIndexChanged
+        If m_bLoadingForm Or m_bFillingFields Then Exit Sub
+        grbFilteredActivityLostFocus(False, True)
+    End Sub
+
+    Private Sub chkShowImagesRecentAct_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowImagesRecentAct.CheckedChanged
+        If m_bLoadingForm Or m_bFillingFields Then Exit Sub
+        My.Settings._display_recent_activity_images = chkShowImagesRecentAct.Checked
+        My.Settings.Save()
+        btnExitEntryActivityRefresh_Click(sender, e)
+    End Sub
+
+    Private Sub btnExitEntryActivityRefresh_Click(sender As Object, e As EventArgs) Handles btnExitEntryActivityRefresh.Click
+        LoadDataGrid(Nothing, dgvRecentAct, ConvertCboFilterIndexToDate(My.Settings._recent_activity_time_constant), "", My.Settings._recent_activity_max_records, chkShowImagesRecentAct.Checked, False, Nothing)
+    End Sub
+
+    Private Sub btnRefreshEntryExit_Click(sender As Object, e As EventArgs) Handles btnRefreshEntryExit.Click
+        UpdateDisplay(True)
+    End Sub
+
+    ' A right click on a listed user opens the exit menu for that user; Exit is offered only in the
+    ' occupancy view, where each row is a user inside.
+    Private Sub dgvFilteredAct_MouseClick(sender As Object, e As MouseEventArgs) Handles dgvFilteredAct.MouseClick
+        Dim hti As DataGridView.HitTestInfo = dgvFilteredAct.HitTest(e.X, e.Y)
+        If e.Button = MouseButtons.Right AndAlso hti.RowIndex >= 0 Then
+            m_iSelectedUserID = CInt(Val(dgvFilteredAct.Rows(hti.RowIndex).Cells(8).Value))
+            ContextMenuStripExitUser.Show(dgvFilteredAct, e.Location)
+        End If
+    End Sub
+
+    Private Sub lsvFilteredAct_MouseClick(sender As Object, e As MouseEventArgs) Handles lsvFilteredAct.MouseClick
+        Dim lvi As ListViewItem = lsvFilteredAct.GetItemAt(e.X, e.Y)
+        If e.Button = MouseButtons.Right AndAlso lvi IsNot Nothing Then
+            m_iSelectedUserID = CInt(Val(lvi.Tag))
+            ContextMenuStripExitUser.Show(lsvFilteredAct, e.Location)
+        End If
+    End Sub
+
+    Private Sub ContextMenuStripExitUser_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ContextMenuStripExitUser.Opening
+        ExitUserToolStripMenuItem.Visible = Not m_bHideExitUser
+        e.Cancel = (m_iSelectedUserID <= 0)
+    End Sub
+
     Private Sub tslblMessages_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tslblMessages.Click
         If m_bAlarmsTabOn Then
             tcMainTabs.SelectTab(tabAlarms)

@@ -454,7 +454,98 @@ Partial Public Class frmMain
     End Sub
 #End Region
 
+#Region "History search"
+    ''' <summary>
+    ''' Fills the activity history grid with the badge activities the checked filters select, newest
+    ''' first, up to the count chosen in cboAHMaxRecords. The paired view puts each activity and the
+    ''' later one paired with it on one row.
+    ''' </summary>
+    Private Sub SearchActivityHistory()
+        Dim lstWhere As New List(Of String)
+        Dim lstParams As New List(Of DbParameter)
+        Dim AddFilter = Sub(bOn As Boolean, sField As String, eType As DbType, oValue As Object)
+                            If bOn AndAlso oValue IsNot Nothing Then
+                                lstWhere.Add(sField & " = @p" & lstParams.Count)
+                                lstParams.Add(NewDbParameter("p" & lstParams.Count, eType, oValue, -1))
+                            End If
+                        End Sub
+        If Not chkAHShowDeleted.Checked Then lstWhere.Add("ba.deleted_at IS NULL")
+        If chkDate.Checked Then
+            lstWhere.Add("ba.timestamp >= @from AND ba.timestamp < @to")
+            lstParams.Add(NewDbParameter("from", DbType.DateTime, dtpAHFrom.Value.Date.ToUniversalTime, -1))
+            lstParams.Add(NewDbParameter("to", DbType.DateTime, dtpAHTo.Value.Date.AddDays(1).ToUniversalTime, -1))
+        End If
+        AddFilter(chkCompany.Checked, "users.company_id", DbType.Int32, ItemWithID.GetComboIDValue(cboAHCompanies))
+        AddFilter(chkUser.Checked, "ba.user_id", DbType.Int32, ItemWithID.GetComboIDValue(cboAHUsers))
+        AddFilter(chkBadgeNo.Checked AndAlso txtAHBadge.Text <> "", "ba.badge_no", DbType.String, txtAHBadge.Text)
+        AddFilter(chkDoor.Checked, "ba.door_id", DbType.Int32, ItemWithID.GetComboIDValue(cboAHDoors))
+        AddFilter(chkReader.Checked, "ba.reader_id", DbType.Int32, ItemWithID.GetComboIDValue(cboAHReaders))
+        AddFilter(chkAHBadgeTypes.Checked, "badges.badge_type_id", DbType.Int32, ItemWithID.GetComboIDValue(cboAHBadgeTypes))
+        If chkZones.Checked AndAlso lstAHZones.SelectedItems.Count > 0 Then
+            Dim sIDs As String = String.Join(",", lstAHZones.SelectedItems.Cast(Of ItemWithID).Select(Function(z) CInt(z.ID)))
+            lstWhere.Add("(ba.zone_start_id IN (" & sIDs & ") OR ba.zone_end_id IN (" & sIDs & "))")
+        End If
+        If chkAHPairedActivities.Checked Then lstWhere.Add("(pa.id IS NULL OR pa.timestamp > ba.timestamp)")
+        Dim iMax As Integer = CInt(Val(cboAHMaxRecords.Text))
+        Dim sSQL As String = "SELECT" & If(iMax > 0, " TOP " & iMax, "") & " ba.id AS ID, " & GetSQLForFullName() & " AS '" & g_Settings.NCUser & "', ba.badge_no AS Badge, ba.timestamp AS " &
+            If(chkAHPairedActivities.Checked, "'Time In', pa.timestamp AS 'Time Out', ", "Timestamp, ") &
+            "z1.name AS 'Start " & g_Settings.NCZone & "', z2.name AS 'End " & g_Settings.NCZone & "', doors.name AS '" & g_Settings.NCDoor & "', readers.name AS Reader, companies.name AS Company, " &
+            "CASE WHEN ba.entry_granted <> 0 THEN 'True' ELSE 'False' END AS 'Access Granted'" &
+            If(chkAHShowDeleted.Checked, ", CASE WHEN ba.deleted_at IS NULL THEN 'No' ELSE 'Yes' END AS Deleted", "") &
+            " FROM badge_activities ba LEFT JOIN users ON users.id = ba.user_id LEFT JOIN companies ON companies.id = users.company_id" &
+            " LEFT JOIN badges ON badges.id = ba.badge_id LEFT JOIN zones z1 ON z1.id = ba.zone_start_id LEFT JOIN zones z2 ON z2.id = ba.zone_end_id" &
+            " LEFT JOIN doors ON doors.id = ba.door_id LEFT JOIN readers ON readers.id = ba.reader_id LEFT JOIN badge_activities pa ON pa.id = ba.paired_activity_id" &
+            If(lstWhere.Count = 0, "", " WHERE " & String.Join(" AND ", lstWhere)) & " ORDER BY ba.timestamp DESC"
+        Dim sErr As String = ""
+        Dim dt As DataTable = GetDataTableBySQL(sSQL, lstParams, Nothing, Nothing, sErr)
+        If dt Is Nothing Then
+            AddToAppSpecificDatabaseLog("SearchActivityHistory: " & sErr, LOG_TYPE.ERROR)
+            Exit Sub
+        End If
+        dgvActHistory.DataSource = dt
+        SetActivityViewHiddenColumns()
+        lblAHRecordCount.Text = GetLocalizedResource("frmMain_8831_Record_Count_") & dt.Rows.Count
+        lblAHNewRecords.Visible = False
+    End Sub
+
+    ' Hides the activity history columns listed (by index) in the saved setting.
+    Private Sub SetActivityViewHiddenColumns()
+        Dim lstHidden As List(Of String) = If(My.Settings._display_hidden_activity_columns, "").Split(","c).ToList
+        For Each col As DataGridViewColumn In dgvActHistory.Columns
+            col.Visible = Not lstHidden.Contains(CStr(col.Index))
+        Next
+    End Sub
+
+    Private Sub cboAHMaxRecords_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboAHMaxRecords.SelectedIndexChanged
+        If Not m_bLoadingForm AndAlso dgvActHistory.DataSource IsNot Nothing Then SearchActivityHistory()
+    End Sub
+
+    ' The row clicked is the one the edit menu items act on.
+    Private Sub dgvActHistory_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvActHistory.CellClick
+        If e.RowIndex >= 0 Then m_iSelectedRowIndex = e.RowIndex
+    End Sub
+#End Region
+
 #Region "Admin ad-hoc"
+
+    ' The user is edited on the edit tab.
+    Private Sub EditUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EditUserToolStripMenuItem.Click, EntryExitEditUserToolStripMenuItem.Click
+        tcMainTabs.SelectedTab = tabEdit
+    End Sub
+
+    ' Logs out the login in use, or asks for one.
+    Private Sub LogInOut()
+        If LoggedInUser.LoginID() <> -1 Then
+            LoggedInUser.ClearLogin()
+            SetLoginInfoToForm(False)
+        Else
+            frmLogin.ShowFormLogin(AddressOf SetLoginInfoToForm)
+        End If
+    End Sub
+
+    Private Sub SetLoginInfoToForm(bLoggedIn As Boolean)
+        mnuLogin.Text = If(bLoggedIn, "Log Out (" & LoggedInUser.GetName() & ")", "Log In")
+    End Sub
 
     Private Sub ExitUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitUserToolStripMenuItem.Click
         If LoggedInUser.CanEdit = False Then

@@ -126,7 +126,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub HighlightControl_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub HighlightControl_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles trvZonesDoors.GotFocus
         Dim ctl As Control = DirectCast(sender, Control)
         If TypeOf ctl Is TextBox Then
             If DirectCast(ctl, TextBox).ReadOnly Then Return
@@ -138,7 +138,7 @@ Partial Public Class frmMain
             Ralvaria.Forms.modHighlight.resetFlag()
         End If
     End Sub
-    Private Sub HighlightControl_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub HighlightControl_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles trvZonesDoors.LostFocus
         Dim ctl As Control = DirectCast(sender, Control)
         Ralvaria.Forms.modHighlight.removeHighlightGradient(ctl)
     End Sub
@@ -173,7 +173,6 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Delegate Sub RunReportMenuDelegate()
     Private Sub RunSettingsMenu()
         If Me.InvokeRequired Then
             ' Reuses the report delegate because the signature is the same. BeginInvoke posts and
@@ -194,13 +193,227 @@ Partial Public Class frmMain
         mnuAdvancedReports_Click(Nothing, Nothing)
     End Sub
 
-    Private Sub mnuAdvancedReports_Click(sender As Object, e As EventArgs) Handles mnuAdvancedReports.Click
+    ' The occupancy is printed from the reports window.
+    Private Sub mnuAdvancedReports_Click(sender As Object, e As EventArgs) Handles mnuAdvancedReports.Click, btnPrintCurrentOccupancy.Click
         Dim sError As String = ""
         modXpressEntry.g_xpr.g_AllowReportsChanges = XPressEntry.modLoggedInUser.LoggedInUser.IsAdmin()
         If Not XPressReports.modXPressReports.ShowXPressReports(modXpressEntry.g_xpr, XPressEntry.modLoggedInUser.LoggedInUser.GetEnabledReports(), My.Settings.SelectedAppCulture, sError) Then
             MsgBox(GetLocalizedResource("frmMain_10010_Error_Showing_Report") + sError, MsgBoxStyle.OkOnly)
         End If
     End Sub
+
+    Private Sub SettingsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SettingsToolStripMenuItem.Click
+        frmSettings1.ShowDialog()
+    End Sub
+
+    Private Sub tsReaderStatuses_Click(sender As Object, e As EventArgs) Handles tsReaderStatuses.Click
+        XPE_ShowfrmReaderStatus()
+    End Sub
+
+    Private Sub ManualEnterExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ManualEnterExitToolStripMenuItem.Click
+        frmManualEnterExit.Show()
+        frmManualEnterExit.BringToFront()
+    End Sub
+
+    ' Reads a raw Wiegand value (hex: the bit count, then the data) and shows what the formats make of it.
+    Private Sub tsmiTestWiegand_Click(sender As Object, e As EventArgs) Handles tsmiTestWiegand.Click
+        Dim sRaw As String = InputBox(tsmiTestWiegand.Text, tsmiTestWiegand.Text)
+        If sRaw = "" Then Exit Sub
+        If Ralvaria.Utilities.modWiegandFormats.g_aWF Is Nothing Then Ralvaria.Utilities.modWiegandFormats.ReadWiegandFormats(g_Settings.WiegandFormatData)
+        Dim wbi As New Ralvaria.Utilities.cWiegandBadgeInput(Ralvaria.Utilities.cWiegandBadgeInput.DATA_SOURCE.DATA_SOURCE_HID_RFID_READER, sRaw, 26, 1, Ralvaria.Utilities.modWiegandFormats.g_aWF)
+        MsgBox("Facility: " & wbi.FacilityCode & vbCrLf & g_Settings.NCUser & ": " & wbi.ToString, MsgBoxStyle.OkOnly, tsmiTestWiegand.Text)
+    End Sub
+
+    Private Sub AddHandheldWizardToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AddHandheldWizardToolStripMenuItem.Click
+        Using frm As New frmHandheldSetupWizard
+            frm.ShowDialog()
+        End Using
+        g_frmHandheldSetupWizard = Nothing
+    End Sub
+
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
+    ' Checked hides the panel, as the saved layout does on load.
+    Private Sub HideManwayToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HideManwayToolStripMenuItem.Click
+        SplConMain.Panel1Collapsed = HideManwayToolStripMenuItem.Checked
+    End Sub
+
+    Private Sub HideOccupancyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HideOccupancyToolStripMenuItem.Click
+        SplConMainFilterAndActivity.Panel1Collapsed = HideOccupancyToolStripMenuItem.Checked
+        tslblOccupancy.Visible = Not HideOccupancyToolStripMenuItem.Checked
+    End Sub
+
+    Private Sub mnuMenuIcons_Click(sender As Object, e As EventArgs) Handles mnuMenuIcons.Click
+        mnuMenuIcons.Checked = Not mnuMenuIcons.Checked
+        For Each itm As ToolStripItem In MenuStrip1.Items
+            itm.DisplayStyle = If(mnuMenuIcons.Checked, ToolStripItemDisplayStyle.ImageAndText, ToolStripItemDisplayStyle.Text)
+        Next
+    End Sub
+
+    Private Sub mnuEntryExit_Click(sender As Object, e As EventArgs) Handles mnuEntryExit.Click
+        tcMainTabs.SelectedTab = tabMain
+    End Sub
+
+    Private Sub mnuMuster_Click(sender As Object, e As EventArgs) Handles mnuMuster.Click
+        tcMainTabs.SelectedTab = tabMuster
+    End Sub
+
+    Private Sub mnuLogin_Click(sender As Object, e As EventArgs) Handles mnuLogin.Click
+        LogInOut()
+    End Sub
+
+    Private Sub IndexToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles IndexToolStripMenuItem.Click
+        Help.ShowHelpIndex(Me, HelpProvider1.HelpNamespace)
+    End Sub
+
+    Private Sub AboutToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem1.Click
+        frmAboutBox.ShowDialog()
+    End Sub
+
+    ' The language chosen is used from now on and kept for the next start.
+    Private Sub tscboLanguage_SelectedIndexChanged(sender As Object, e As EventArgs) Handles tscboLanguage.SelectedIndexChanged
+        If m_bLoadingForm Then Exit Sub
+        My.Settings.SelectedAppCulture = CStr(CType(tscboLanguage.SelectedItem, Ralvaria.Forms.ItemWithID).ID)
+        My.Settings.Save()
+        Thread.CurrentThread.CurrentUICulture = New CultureInfo(My.Settings.SelectedAppCulture)
+    End Sub
+
+    ' A tab's contents are loaded when it is selected.
+    Private Sub tcMainTabs_Selecting(sender As Object, e As TabControlCancelEventArgs) Handles tcMainTabs.Selecting
+        If m_bLoadingForm Then Exit Sub
+        If e.TabPage Is tabServerActivity Then
+            btnSearchGo_Click(sender, e)
+        ElseIf e.TabPage Is tabMessages Then
+            LoadMessagesTab()
+        ElseIf e.TabPage Is tabActivityHistory AndAlso Not String.IsNullOrEmpty(m_sEmpIDToViewHistoryOf) Then
+            ' A user's history asked for from elsewhere (UserHistoryClicked) is searched at once.
+            chkUser.Checked = True
+            Ralvaria.Forms.ItemWithID.SetComboEntry(cboAHUsers, m_sEmpIDToViewHistoryOf)
+            m_sEmpIDToViewHistoryOf = ""
+            SearchActivityHistory()
+        End If
+    End Sub
+
+#Region "Server log"
+    ''' <summary>
+    ''' The server log search: the text anywhere in the data (with nudLogContext rows either side of
+    ''' each match) and the checked start and end days. The values stand in the text because the
+    ''' export adds this clause to its own statement.
+    ''' </summary>
+    Private Function BuildServerLogActivitySQLWhere() As String
+        Dim lstWhere As New List(Of String)
+        Dim sSearch As String = txtSearch.Text.Trim.Replace("'", "''")
+        If sSearch <> "" Then lstWhere.Add("EXISTS (SELECT m.id FROM server_logs m WHERE m.data LIKE '%" & sSearch & "%' AND server_logs.id BETWEEN m.id - " & CInt(nudLogContext.Value) & " AND m.id + " & CInt(nudLogContext.Value) & ")")
+        If chkLogStartDate.Checked Then lstWhere.Add("created_at >= '" & dtpLogDateStart.Value.Date.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "'")
+        If chkLogEndDate.Checked Then lstWhere.Add("created_at < '" & dtpLogDateEnd.Value.Date.AddDays(1).ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "'")
+        Return If(lstWhere.Count = 0, "", " WHERE " & String.Join(" AND ", lstWhere))
+    End Function
+
+    ''' <summary>
+    ''' Shows page m_iPageLocation (newest first, m_iPageSize rows a page) of the server log rows the
+    ''' search finds.
+    ''' </summary>
+    Private Sub LoadServerLog()
+        If m_bFillingLog Then Exit Sub
+        m_bFillingLog = True
+        Try
+            Dim sWhere As String = BuildServerLogActivitySQLWhere()
+            Dim iCount As Integer = ExecuteScalarQuery("SELECT COUNT(id) FROM server_logs" & sWhere)
+            m_iLastPage = Math.Max(1, CInt(Math.Ceiling(iCount / m_iPageSize)))
+            m_iPageLocation = Math.Min(Math.Max(1, m_iPageLocation), m_iLastPage)
+            Dim iOffset As Integer = (m_iPageLocation - 1) * m_iPageSize
+            Dim dt As DataTable = GetDataTableBySQL("SELECT id, created_at AS timestamp, type AS log_type, source AS log_source, data AS Data FROM server_logs" & sWhere & " ORDER BY id DESC" &
+                                                    If(g_iConnType = DB_TYPES.SQLSERVER, " OFFSET " & iOffset & " ROWS FETCH NEXT " & m_iPageSize & " ROWS ONLY", " LIMIT " & m_iPageSize & " OFFSET " & iOffset))
+            If dt IsNot Nothing Then
+                dt.Columns.Add("Type")
+                dt.Columns.Add("Source")
+                For Each r As DataRow In dt.Rows
+                    r("Type") = CType(NullToInteger(r("log_type"), 0), Ralvaria.Utilities.Logging.LOG_TYPE).ToString
+                    r("Source") = CType(NullToInteger(r("log_source"), -1), Ralvaria.Utilities.Logging.LOG_SOURCE).ToString
+                Next
+            End If
+            ServerLogsBindingSource.DataSource = dt
+            lblNoResults.Visible = (iCount = 0)
+            BindingNavigatorPositionItem.Text = CStr(m_iPageLocation)
+            BindingNavigatorCountItem.Text = String.Format(bnRecords.CountItemFormat, m_iLastPage)
+        Finally
+            m_bFillingLog = False
+        End Try
+    End Sub
+
+    Public Sub ServerLogActivity(lstLM As List(Of Ralvaria.Utilities.Logging.LogEntry))
+        If InvokeRequired Then
+            BeginInvoke(New ServerLogActivityDelegate(AddressOf ServerLogActivity), lstLM)
+            Exit Sub
+        End If
+        ' New rows go on the first page, so only that page, when shown, is reloaded.
+        If tcMainTabs.SelectedTab Is tabServerActivity AndAlso m_iPageLocation <= 1 Then LoadServerLog()
+    End Sub
+
+    Private Sub btnSearchGo_Click(sender As Object, e As EventArgs) Handles btnSearchGo.Click, chkLogStartDate.CheckedChanged, chkLogEndDate.CheckedChanged, dtpLogDateStart.ValueChanged, dtpLogDateEnd.ValueChanged
+        If m_bLoadingForm Then Exit Sub
+        dtpLogDateStart.Enabled = chkLogStartDate.Checked
+        dtpLogDateEnd.Enabled = chkLogEndDate.Checked
+        m_iPageLocation = 1
+        LoadServerLog()
+    End Sub
+
+    Private Sub btnSearchClr_Click(sender As Object, e As EventArgs) Handles btnSearchClr.Click
+        txtSearch.Text = ""
+        chkLogStartDate.Checked = False
+        chkLogEndDate.Checked = False
+        btnSearchGo_Click(sender, e)
+    End Sub
+
+    Private Sub txtSearch_KeyDown(sender As Object, e As KeyEventArgs) Handles txtSearch.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            e.SuppressKeyPress = True
+            btnSearchGo_Click(sender, e)
+        End If
+    End Sub
+
+    Private Sub BindingNavigatorMoveItem_Click(sender As Object, e As EventArgs) Handles BindingNavigatorMoveFirstItem.Click, BindingNavigatorMovePreviousItem.Click, BindingNavigatorMoveNextItem.Click, BindingNavigatorMoveLastItem.Click
+        If sender Is BindingNavigatorMoveFirstItem Then
+            m_iPageLocation = 1
+        ElseIf sender Is BindingNavigatorMovePreviousItem Then
+            m_iPageLocation -= 1
+        ElseIf sender Is BindingNavigatorMoveNextItem Then
+            m_iPageLocation += 1
+        Else
+            m_iPageLocation = m_iLastPage
+        End If
+        LoadServerLog()
+    End Sub
+
+    ' The page box takes digits only, and shows the page typed.
+    Private Sub BindingNavigatorPositionItem_KeyPress(sender As Object, e As KeyPressEventArgs) Handles BindingNavigatorPositionItem.KeyPress
+        If Not Char.IsDigit(e.KeyChar) AndAlso Not Char.IsControl(e.KeyChar) Then e.Handled = True
+    End Sub
+
+    Private Sub BindingNavigatorPositionItem_TextChanged(sender As Object, e As EventArgs) Handles BindingNavigatorPositionItem.TextChanged
+        If m_bFillingLog OrElse Val(BindingNavigatorPositionItem.Text) < 1 Then Exit Sub
+        m_iPageLocation = CInt(Val(BindingNavigatorPositionItem.Text))
+        LoadServerLog()
+    End Sub
+
+    ' Errors show red and warnings orange, as in the activity history.
+    Private Sub dgvServerLog_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs) Handles dgvServerLog.DataBindingComplete
+        For Each row As DataGridViewRow In dgvServerLog.Rows
+            Select Case NullToString(row.Cells(colServerLogType.Index).Value, "")
+                Case "CRITICAL", "ERROR" : row.DefaultCellStyle.BackColor = Color.Red
+                Case "WARNING" : row.DefaultCellStyle.BackColor = Color.Orange
+                Case Else : row.DefaultCellStyle.BackColor = Color.White
+            End Select
+        Next
+    End Sub
+
+    Private Sub dgvServerLog_SelectionChanged(sender As Object, e As EventArgs) Handles dgvServerLog.SelectionChanged
+        Dim row As DataGridViewRow = If(dgvServerLog.SelectedRows.Count > 0, dgvServerLog.SelectedRows(0), Nothing)
+        rtbServerLogData.Text = If(row Is Nothing, "", NullToString(row.Cells(colServerLogData.Index).Value, ""))
+    End Sub
+#End Region
 
     Private Sub RunDelayedZoneOccupancyUpdate()
         Dim dtTmrUpdatedFromLastRequest As Date
@@ -283,7 +496,6 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Delegate Sub RefreshZoneOccupanciesDelegate()
     Public Sub RefreshZoneOccupancies()
         Static bRunInMessageThread As Boolean = False
         ' The Static flag is only readable here and nothing shown sets it, so calls always go
@@ -299,7 +511,6 @@ Partial Public Class frmMain
         ZoneOccupanciesChanged()
     End Sub
 
-    Private Delegate Sub ZoneOccupanciesChangedDelegate()
     Private Sub ZoneOccupanciesChanged()
         If Me.InvokeRequired Then
             Me.BeginInvoke(New ZoneOccupanciesChangedDelegate(AddressOf ZoneOccupanciesChanged))
@@ -314,7 +525,6 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Delegate Sub SettingsChangedDelegate(settings As XPressEntry.cSettingsVariables)
     Public Sub SettingsChanged(settings As XPressEntry.cSettingsVariables)
         If Me.InvokeRequired Then
             ' Posted without waiting, and the handler re-enters on the UI thread.

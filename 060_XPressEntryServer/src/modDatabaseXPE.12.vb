@@ -375,12 +375,12 @@ Partial Module modDatabaseXPE
         Try
             'XC-3030 AMAG Custom badge Format updates
             Dim dt As DataTable = GetDataTableBySQL("SELECT name, value FROM settings WHERE name = 'data_manager_type'", conn, trans, sErr)
-            Dim eDataType As DATAMANAGER_TYPE = DATAMANAGER_TYPE.DM_INVALID
+            Dim eDataType As DATAMANAGER_TYPE = DATAMANAGER_TYPE.NONE
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 ' A null value falls back to -1, which does not match DM_AMAG_API, so nothing is
                 ' changed. With no row at all, the type stays DM_INVALID.
                 eDataType = NullToInteger(dt.Rows(0)("value"), -1)
-                If eDataType = DATAMANAGER_TYPE.DM_AMAG_API Then
+                If eDataType = DATAMANAGER_TYPE.AMAG Then
                     Dim dmSetting As Hashtable = GetOldDataManagerSetting(conn, trans) 'Handle must be open
                     Dim sFormat As String = dmSetting.Item("CustomBadgeFormat")
                     If Not String.IsNullOrEmpty(sFormat) Then
@@ -414,7 +414,7 @@ Partial Module modDatabaseXPE
             Dim dmSetting As Hashtable = GetOldDataManagerSetting(conn, trans) 'Handle must be open
 
             Dim bEnabled As Boolean = False
-            Dim eType As DATAMANAGER_TYPE = DATAMANAGER_TYPE.DM_INVALID
+            Dim eType As DATAMANAGER_TYPE = DATAMANAGER_TYPE.NONE
             Dim sActSyncTime As String = ""
             Dim sOccSyncTime As String = ""
             Dim sPartialSyncTime As String = ""
@@ -429,7 +429,7 @@ Partial Module modDatabaseXPE
                     ElseIf NullToString(dr("name"), "") = "data_manager_type" Then
                         eType = NullToInteger(dr("value"), -1)
                         ' Any value below DM_INVALID is treated as DM_INVALID.
-                        If eType < DATAMANAGER_TYPE.DM_INVALID Then eType = DATAMANAGER_TYPE.DM_INVALID
+                        If eType < DATAMANAGER_TYPE.NONE Then eType = DATAMANAGER_TYPE.NONE
                     ElseIf NullToString(dr("name"), "") = "data_manager_activity_sync_last_run" Then
                         sActSyncTime = NullToString(dr("value"), "")
                     ElseIf NullToString(dr("name"), "") = "data_manager_occupancy_sync_last_run" Then
@@ -459,7 +459,7 @@ Partial Module modDatabaseXPE
             dmSetting.Item("data_manager_partial_sync_last_run") = sPartialSyncTime
             dmSetting.Item("data_manager_full_sync_last_run") = sFullSyncTime
             dmSetting.Item("data_manager_custom_sync_last_run") = sCustomSyncTime
-            If (eType <> DATAMANAGER_TYPE.DM_INVALID) Then
+            If (eType <> DATAMANAGER_TYPE.NONE) Then
                 DMSettingList.Add(dmSetting)
             End If
             g_Settings.DataManagerSettingsList = DMSettingList

@@ -95,6 +95,7 @@ Partial Module modDatabaseXPE
     End Function
     Public Delegate Sub UpdateUIDelegate(ctl As Control, sUpdateStatus As String)
     Public Enum eXPEEncryptionMethod
+        Undefined = -1
         SHA1 = 0
         bcrypt = 1
     End Enum

@@ -593,7 +593,7 @@ Partial Public Module modXpressEntry
     ''' <summary>
     ''' Before settings are loaded, every message is written unfiltered.
     ''' </summary>
-    Public Sub AddToAppSpecificDatabaseLog(ByVal sMsg As String, ByVal iType As LOG_TYPE, ByVal iSource As LOG_SOURCE)
+    Public Sub AddToAppSpecificDatabaseLog(ByVal sMsg As String, Optional ByVal iType As LOG_TYPE = LOG_TYPE.INFORMATION, Optional ByVal iSource As LOG_SOURCE = LOG_SOURCE.DESKTOP)
 
         If g_Settings Is Nothing Then
             AddToDatabaseLog(sMsg, iType, iSource)

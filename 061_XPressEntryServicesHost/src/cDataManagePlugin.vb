@@ -44,7 +44,8 @@ Public Class cDataManagePlugin
             For Each sFolderName In lstAllFilesToSearch
                 ' Searches subfolders too. The same DLL found under several paths loads to one
                 ' assembly, and the Contains check below keeps its types from being listed twice.
-                lstDMAssemblyFiles.AddRange(Directory.GetFiles(sFolderName, sSearchPattern, SearchOption.AllDirectories))
+                ' The pattern is matched on the lower-cased name, so a case-sensitive file system finds them too.
+                lstDMAssemblyFiles.AddRange(Directory.GetFiles(sFolderName, "*.dll", SearchOption.AllDirectories).Where(Function(f) Path.GetFileName(f).ToLower() Like sSearchPattern))
             Next
         End If
 

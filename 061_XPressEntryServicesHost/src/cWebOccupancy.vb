@@ -40,7 +40,7 @@ Public Class cWebOccupancy
 
             ' Mono's WCF binds no certificate to an HTTP listener: there plain HTTP is the nearest it serves.
             Dim bMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
-            Dim binding_https = New WebHttpBinding(WebHttpSecurityMode.Transport)
+            Dim binding_https = New WebHttpBinding(If(bMono, WebHttpSecurityMode.None, WebHttpSecurityMode.Transport))
 
             binding_https.MaxReceivedMessageSize = 2147483647
 
@@ -382,11 +382,11 @@ Public Class cWebOccupancy
         If bIncludePictures = False Then
             sPic = ""
             sSelect = "first_name as 'First', last_name as 'Last'" &
-", strftime('%s', 'now') - strftime('%s',users.last_seen_timestamp) as 'Time in Zone'," &
+", strftime('%s', 'now') - strftime('%s',user_occupancy.last_seen_timestamp) as 'Time in Zone'," &
 "companies.name as 'Company', (SELECT badge_no from badges where badges.user_id= users.id  AND badges.deleted_at IS NULL and (badges.invalid='' or badges.invalid IS NULL) limit 1) as 'Badge #' "
         Else
             sSelect = "first_name, last_name" &
-", strftime('%s', 'now') - strftime('%s',users.last_seen_timestamp) as seconds_in_zone," &
+", strftime('%s', 'now') - strftime('%s',user_occupancy.last_seen_timestamp) as seconds_in_zone," &
     "companies.name as company_name, pictures.tiny  as picture, (SELECT badge_no from badges where badges.user_id= users.id  AND badges.deleted_at IS NULL and (badges.invalid='' or badges.invalid IS NULL) limit 1) as badge_no "
             sPic = "LEFT JOIN pictures on pictures.id = users.picture_id "
         End If

@@ -32,7 +32,7 @@ Public Partial Class cXPEServiceHost
         Dim oOperationContext = OperationContext.Current
         Dim messageProperties = oOperationContext.IncomingMessageProperties
         Dim endpointProperty = CType(messageProperties(RemoteEndpointMessageProperty.Name), RemoteEndpointMessageProperty)
-        sIP = " " & endpointProperty.Address.ToString()
+        sIP = " " & endpointProperty?.Address ' Mono's net.tcp gives no remote endpoint property
 
         ' The stored name is the client name, a space, then the remote address.
         Dim callBackPair As New KeyValuePair(Of String, IXPressEntryAPICallbacks)(sName & sIP, icallback)

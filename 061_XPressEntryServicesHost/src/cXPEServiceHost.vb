@@ -244,17 +244,18 @@ Partial Public Class cXPEServiceHost
 
         ' 2147483647 is Int32.MaxValue, so a single received message may be up to about 2 GB.
         tcpBinding.MaxReceivedMessageSize = 2147483647
-        ' Ordered reliable sessions deliver calls from one client in the order they were sent.
-        tcpBinding.ReliableSession.Enabled = True
-        tcpBinding.ReliableSession.Ordered = True
-
-        ' A reliable session with no messages for 25 seconds faults. This is shorter than the
-        ' 30-second receive timeout.
-        tcpBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 0, 25)
-        ' Mono's WCF serves net.tcp with neither message security nor reliable sessions: the nearest it has.
+        ' Mono's WCF serves net.tcp with neither message security nor reliable sessions (its
+        ' ReliableSession is Nothing): the nearest binding it has.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then
             tcpBinding.Security.Mode = SecurityMode.None
-            tcpBinding.ReliableSession.Enabled = False
+        Else
+            ' Ordered reliable sessions deliver calls from one client in the order they were sent.
+            tcpBinding.ReliableSession.Enabled = True
+            tcpBinding.ReliableSession.Ordered = True
+
+            ' A reliable session with no messages for 25 seconds faults. This is shorter than the
+            ' 30-second receive timeout.
+            tcpBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 0, 25)
         End If
 
         Dim xpeCertificate As X509Certificate2 = GetCertificate(sCertThumbprint)

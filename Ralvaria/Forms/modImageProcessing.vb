@@ -7,8 +7,8 @@ Namespace Forms
 
         Public Function ByteArrayToImage(ByVal baData As Byte()) As Bitmap
             If baData Is Nothing OrElse baData.Length = 0 Then Return Nothing
-            Using ms As New MemoryStream(baData)
-                Return New Bitmap(Image.FromStream(ms))
+            Using ms As New MemoryStream(baData), img As Image = Image.FromStream(ms)
+                Return New Bitmap(img)
             End Using
         End Function
 

@@ -50,6 +50,18 @@ Namespace Models
         Public Property iLength As Integer
     End Class
 
+    ''' <summary>A field a record is not saved without (an Integer above 0, a string not blank).</summary>
+    <AttributeUsage(AttributeTargets.Field)>
+    Public Class NotEmpty
+        Inherits Attribute
+    End Class
+
+    ''' <summary>A field whose value no other row of the table may hold.</summary>
+    <AttributeUsage(AttributeTargets.Field)>
+    Public Class NotDuplicate
+        Inherits Attribute
+    End Class
+
     ''' <summary>An extra sub query read into one Integer field of a record.</summary>
     Public Class AdditionalFieldMapping
         Public sSubQuery As String

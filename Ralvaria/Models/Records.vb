@@ -263,7 +263,7 @@ Namespace Models
     <Serializable, DataContract, ParentTable("timezones")>
     Public Class TimezoneData
         Inherits BaseData
-        <DataMember> Public name As String
+        <DataMember, NotEmpty> Public name As String
         <DataMember> Public description As String
     End Class
 
@@ -375,7 +375,7 @@ Namespace Models
     <Serializable, DataContract, ParentTable("companies")>
     Public Class CompanyData
         Inherits BaseData
-        <DataMember> Public name As String
+        <DataMember, NotEmpty> Public name As String
         <DataMember> Public address As String
         <DataMember, MaxStringLength(iLength:=55)> Public city As String
         <DataMember, MaxStringLength(iLength:=55)> Public state As String

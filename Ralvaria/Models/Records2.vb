@@ -228,7 +228,7 @@ Namespace Models
     <Serializable, DataContract, ParentTable("activity_form_fields")>
     Public Class ActivityFormFieldData
         Inherits BaseData
-        <DataMember, MaxStringLength(iLength:=55)> Public name As String
+        <DataMember, MaxStringLength(iLength:=55), NotEmpty, NotDuplicate> Public name As String
         <DataMember> Public prompt As String
 
         Public Sub New()

@@ -127,7 +127,7 @@ Namespace Utilities
         End Class
 
         ''' <summary>Appends lines to a dated log file in the application data folder.</summary>
-        Public Class FileLogger
+        Friend Class FileLogger
             Private Shared ReadOnly m_oLock As New Object
 
             Public Shared Property LogFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Ralvaria", "Logs")

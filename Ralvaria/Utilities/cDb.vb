@@ -92,12 +92,44 @@ Namespace Utilities
             End Try
         End Function
 
-        ' The program's SQL also uses NOW(), which SQLite lacks: it gives the UTC time as stored by UtcNowForDBInsert.
+        ' The program's SQL, written for SQL Server too, also runs on SQLite: the SQL Server functions it uses
+        ' (NOW() and GETUTCDATE() as UTC text like UtcNowForDBInsert, GETDATE() local, DATALENGTH in bytes, LEN) are given to each SQLite connection.
         Private Shared Sub SQLiteOpened(sender As Object, e As StateChangeEventArgs)
-            If e.CurrentState = ConnectionState.Open Then
-                CType(sender, SQLiteConnection).CreateFunction("NOW", Function() modDatabase.UtcNowForDBInsert().ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
-            End If
+            If e.CurrentState <> ConnectionState.Open Then Return
+            Dim conn As SQLiteConnection = CType(sender, SQLiteConnection)
+            conn.CreateFunction("NOW", Function() modDatabase.UtcNowForDBInsert().ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+            conn.CreateFunction("DATALENGTH", Function(o As Object) If(o Is Nothing OrElse IsDBNull(o), CType(Nothing, Long?), If(TypeOf o Is Byte(), CType(o, Byte()).LongLength, Text.Encoding.UTF8.GetByteCount(o.ToString()))))
+            conn.CreateFunction("GETUTCDATE", Function() DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+            conn.CreateFunction("GETDATE", Function() DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+            conn.CreateFunction("LEN", Function(o As Object) If(o Is Nothing OrElse IsDBNull(o), CType(Nothing, Long?), o.ToString().TrimEnd().Length))
         End Sub
+
+        ''' <summary>SQL Server's "SELECT [DISTINCT] TOP n ..." as SQLite's "SELECT ... LIMIT n" (also in parenthesised sub-queries), ISNULL( as IFNULL(.</summary>
+        Private Shared Function TranslateForSQLite(sSQL As String) As String
+            sSQL = System.Text.RegularExpressions.Regex.Replace(sSQL, "\bISNULL\s*\(", "IFNULL(", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim rx As New System.Text.RegularExpressions.Regex("\bSELECT\s+(DISTINCT\s+)?TOP\s+(\d+)\s+", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim ms = rx.Matches(sSQL).Cast(Of System.Text.RegularExpressions.Match)().Reverse().ToList()
+            For Each m As System.Text.RegularExpressions.Match In ms
+                ' The query ends where its enclosing parenthesis closes, or at the end of the text.
+                Dim iDepth As Integer = 0, iEnd As Integer = sSQL.Length, bQuote As Boolean = False
+                For i As Integer = m.Index + m.Length To sSQL.Length - 1
+                    Dim c As Char = sSQL(i)
+                    If c = "'"c Then bQuote = Not bQuote
+                    If bQuote Then Continue For
+                    If c = "("c Then iDepth += 1
+                    If c = ")"c Then iDepth -= 1
+                    If iDepth < 0 Then
+                        iEnd = i
+                        Exit For
+                    End If
+                Next
+                Dim sBody As String = sSQL.Substring(m.Index + m.Length, iEnd - m.Index - m.Length).TrimEnd()
+                Dim bSemicolon As Boolean = iEnd = sSQL.Length AndAlso sBody.EndsWith(";")
+                If bSemicolon Then sBody = sBody.TrimEnd(";"c)
+                sSQL = sSQL.Substring(0, m.Index) & "SELECT " & m.Groups(1).Value & sBody & vbLf & "LIMIT " & m.Groups(2).Value & If(bSemicolon, ";", If(iEnd < sSQL.Length, " ", "")) & sSQL.Substring(iEnd)
+            Next
+            Return sSQL
+        End Function
 
         ''' <summary>Opens conn and tells whether it worked.</summary>
         Public Function TestConnection(Optional ByRef sErr As String = "") As Boolean
@@ -115,7 +147,7 @@ Namespace Utilities
 
         Public Function NewDbCommand(sSQL As String, conn As DbConnection, Optional trans As DbTransaction = Nothing) As DbCommand
             Dim cmd As DbCommand = conn.CreateCommand()
-            cmd.CommandText = sSQL
+            cmd.CommandText = If(TypeOf conn Is SQLiteConnection, TranslateForSQLite(sSQL), sSQL)
             cmd.Transaction = trans
             Return cmd
         End Function
@@ -144,8 +176,9 @@ Namespace Utilities
             cmd.Parameters.Add(p)
         End Sub
 
+        ' The adapter goes by the command's own connection when it has one.
         Public Function NewDbDataAdapter(cmd As DbCommand) As DbDataAdapter
-            Select Case ConnDbType
+            Select Case If(cmd.Connection Is Nothing, ConnDbType, ConnType(cmd.Connection))
                 Case DB_TYPES.SQLSERVER : Return New SqlDataAdapter(CType(cmd, SqlCommand))
                 Case DB_TYPES.MYSQL : Return New MySqlConnector.MySqlDataAdapter(CType(cmd, MySqlConnector.MySqlCommand))
                 Case DB_TYPES.POSTGRESQL : Return New Npgsql.NpgsqlDataAdapter(CType(cmd, Npgsql.NpgsqlCommand))
@@ -175,7 +208,7 @@ Namespace Utilities
             End Select
         End Function
 
-        Public Shared Function ConnType(conn As DbConnection) As DB_TYPES
+        Friend Shared Function ConnType(conn As DbConnection) As DB_TYPES
             If TypeOf conn Is SqlConnection Then Return DB_TYPES.SQLSERVER
             If TypeOf conn Is MySqlConnector.MySqlConnection Then Return DB_TYPES.MYSQL
             If TypeOf conn Is Npgsql.NpgsqlConnection Then Return DB_TYPES.POSTGRESQL
@@ -201,7 +234,16 @@ Namespace Utilities
             If iTimeout > 0 Then cmd.CommandTimeout = iTimeout
             If lstParams IsNot Nothing Then
                 For Each p As DbParameter In lstParams
-                    cmd.Parameters.Add(p)
+                    ' A parameter made for another provider (the global database's) is carried over to this one's kind.
+                    Dim pCmd As DbParameter = cmd.CreateParameter()
+                    If pCmd.GetType() Is p.GetType() Then
+                        pCmd = p
+                    Else
+                        pCmd.ParameterName = p.ParameterName
+                        pCmd.DbType = p.DbType
+                        pCmd.Value = p.Value
+                    End If
+                    cmd.Parameters.Add(pCmd)
                 Next
             End If
             Return cmd
@@ -497,7 +539,7 @@ Namespace Utilities
             Return ExecuteNonQuery(sSQL, Nothing, sErr, conn, trans) >= 0
         End Function
 
-        Public Function TableExists(sTable As String, conn As DbConnection, trans As DbTransaction) As Boolean
+        Private Function TableExists(sTable As String, conn As DbConnection, trans As DbTransaction) As Boolean
             Dim sSQL As String = If(If(conn Is Nothing, ConnDbType, ConnType(conn)) = DB_TYPES.SQLITE,
                 "SELECT COUNT(*) FROM sqlite_master WHERE name=@name",
                 "SELECT COUNT(*) FROM information_schema.tables WHERE LOWER(table_name)=LOWER(@name)")
@@ -519,7 +561,7 @@ Namespace Utilities
         End Function
 
         ' Table versions are kept in the versions table (name, version).
-        Public Function GetTableVersion(sTable As String, conn As DbConnection, trans As DbTransaction) As Integer
+        Private Function GetTableVersion(sTable As String, conn As DbConnection, trans As DbTransaction) As Integer
             If Not TableExists("versions", conn, trans) Then Return 0
             Return NullToInteger(ScalarValue("SELECT version FROM versions WHERE name=@name", {NewDbParameter("name", System.Data.DbType.String, sTable)}, "", conn, trans), 0)
         End Function
@@ -533,7 +575,7 @@ Namespace Utilities
         End Function
 
         ''' <summary>A SQLite column list of a CREATE TABLE in the dialect of iType.</summary>
-        Public Shared Function TranslateCreateSQL(sColumns As String, iType As DB_TYPES) As String
+        Private Shared Function TranslateCreateSQL(sColumns As String, iType As DB_TYPES) As String
             If iType = DB_TYPES.SQLITE Then Return sColumns
             Dim s As String = System.Text.RegularExpressions.Regex.Replace(sColumns.Replace(" COLLATE NOCASE", ""), "INTEGER\(\d+\)", "INTEGER")
             Select Case iType

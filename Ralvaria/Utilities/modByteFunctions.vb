@@ -5,6 +5,20 @@ Namespace Utilities
 
     Public Module modByteFunctions
 
+        ''' <summary>Writes the bytes (or the text's UTF-8 bytes) at lOffset, or appended.</summary>
+        Public Function ByteArrayToFile(sFileName As String, oData As Object, Optional bAppend As Boolean = False, Optional lOffset As Long = 0) As Boolean
+            Dim ab As Byte() = If(TypeOf oData Is String, Text.Encoding.UTF8.GetBytes(CStr(oData)), CType(oData, Byte()))
+            Try
+                Using fs As New IO.FileStream(sFileName, If(bAppend, IO.FileMode.Append, IO.FileMode.Create), IO.FileAccess.Write)
+                    If Not bAppend Then fs.Seek(lOffset, IO.SeekOrigin.Begin)
+                    fs.Write(ab, 0, ab.Length)
+                End Using
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
         Public Function StringToByteArrayASCII(s As String) As Byte()
             Return Encoding.ASCII.GetBytes(If(s, ""))
         End Function
@@ -52,6 +66,27 @@ Namespace Utilities
                 sHex = sHex.Substring(2)
             End While
             Return sHex
+        End Function
+
+        ''' <summary>Binary digits as a number.</summary>
+        Public Function b2d(sBin As String) As Long
+            Return Convert.ToInt64(sBin, 2)
+        End Function
+
+        Public Function HexStringToByteArray(sHex As String) As Byte()
+            If sHex.StartsWith("0x", StringComparison.OrdinalIgnoreCase) Then sHex = sHex.Substring(2)
+            If sHex.Length Mod 2 = 1 Then sHex = "0" & sHex
+            Return Enumerable.Range(0, sHex.Length \ 2).Select(Function(i) Convert.ToByte(sHex.Substring(i * 2, 2), 16)).ToArray()
+        End Function
+
+        ''' <summary>The bytes as (ANSI) text.</summary>
+        Public Function ByteArrayToString(ab As Byte()) As String
+            Return Encoding.Default.GetString(ab)
+        End Function
+
+        ''' <summary>Each character's code as two hex digits, e.g. "AB" gives "4142".</summary>
+        Public Function strAsHexString(s As String) As String
+            Return String.Concat(s.Select(Function(c) (AscW(c) And &HFF).ToString("X2")))
         End Function
 
         ''' <summary>Each hex digit as four binary digits.</summary>

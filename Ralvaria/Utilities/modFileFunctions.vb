@@ -24,20 +24,6 @@ Namespace Utilities
             End Try
         End Function
 
-        ''' <summary>Writes the bytes (or the text's UTF-8 bytes) at lOffset, or appended.</summary>
-        Public Function ByteArrayToFile(sFileName As String, oData As Object, Optional bAppend As Boolean = False, Optional lOffset As Long = 0) As Boolean
-            Dim ab As Byte() = If(TypeOf oData Is String, Text.Encoding.UTF8.GetBytes(CStr(oData)), CType(oData, Byte()))
-            Try
-                Using fs As New FileStream(sFileName, If(bAppend, FileMode.Append, FileMode.Create), FileAccess.Write)
-                    If Not bAppend Then fs.Seek(lOffset, SeekOrigin.Begin)
-                    fs.Write(ab, 0, ab.Length)
-                End Using
-                Return True
-            Catch ex As Exception
-                Return False
-            End Try
-        End Function
-
     End Module
 
     Public Class TypeConvertor

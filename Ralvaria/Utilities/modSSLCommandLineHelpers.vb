@@ -29,7 +29,7 @@ Namespace Utilities
         End Function
 
         ''' <summary>The thumbprint of the certificate bound to the port, or "".</summary>
-        Public Function GetBoundThumbprint(sPort As String) As String
+        Private Function GetBoundThumbprint(sPort As String) As String
             Try
                 If IsWindows Then
                     Dim sOut As String = ""

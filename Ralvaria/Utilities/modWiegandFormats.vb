@@ -84,7 +84,7 @@ Namespace Utilities
 
         Public Property FacilityCode As Long = -1
         Public Property EmployeeID As Long = -1
-        Public Property Format As WIEGAND_FORMAT = Nothing
+        Private Property Format As WIEGAND_FORMAT = Nothing
         Private ReadOnly m_dicFields As New Dictionary(Of String, String)
 
         ''' <summary>iBits is the bit count assumed when a read does not give one; iDefaultFacility is used for formats without a facility field.</summary>

@@ -46,7 +46,11 @@ Namespace Global.XPressReports
                                       Next
                                       Dim sFile = Path.Combine(Path.GetTempPath(), xpr.BuildDefaultReportName(ri.name) & ".pdf")
                                       Dim bData As Byte() = Nothing, sGenErr As String = ""
-                                      If Not xpr.GenerateReport(ri, values, GenerationModes.PDF, bData, sFile, True, sGenErr) Then MsgBox(sGenErr, MsgBoxStyle.Exclamation, frm.Text)
+                                      Try
+                                          If Not xpr.GenerateReport(ri, values, GenerationModes.PDF, bData, sFile, True, sGenErr) Then MsgBox(sGenErr, MsgBoxStyle.Exclamation, frm.Text)
+                                      Catch ex As Exception
+                                          MsgBox(ex.Message & vbCrLf & sFile, MsgBoxStyle.Exclamation, frm.Text)
+                                      End Try
                                   End Sub
             frm.Controls.Add(dgv)
             frm.Controls.Add(lst)

@@ -29,6 +29,13 @@ Namespace Global.System.Data.SQLite
             End Set
         End Property
 
+        ' The transaction now open on this connection (Nothing when none).
+        Friend ReadOnly Property ActiveTransaction As SqliteTransaction
+            Get
+                Return Transaction
+            End Get
+        End Property
+
         ' Commands made by the connection are SQLiteCommands.
         Public Shadows Function CreateCommand() As SQLiteCommand
             Return New SQLiteCommand() With {.Connection = Me}
@@ -43,7 +50,8 @@ Namespace Global.System.Data.SQLite
         Private Shared Function Translate(sConnString As String) As String
             If String.IsNullOrEmpty(sConnString) Then Return sConnString
             Dim src As New DbConnectionStringBuilder() With {.ConnectionString = sConnString}
-            Dim dst As New SqliteConnectionStringBuilder()
+            ' System.Data.SQLite keeps no pool unless asked, so a closed connection releases its file.
+            Dim dst As New SqliteConnectionStringBuilder() With {.Pooling = False}
             For Each sKey As String In src.Keys
                 Dim sVal As String = CStr(src(sKey))
                 Select Case sKey.ToLowerInvariant().Replace(" ", "")

@@ -71,7 +71,7 @@ Public Class ZenbebexActProDataManager
     Private m_sActivityImportName As String = ""
 
     Public Overrides Function GetDataManagerType() As modDataManagerEnums.DATAMANAGER_TYPE
-        Return modDataManagerEnums.DATAMANAGER_TYPE.ZENBEBEX_ACT_PRO
+        Return modDataManagerEnums.DATAMANAGER_TYPE.ZENBEBEXACTPRO
     End Function
 
     ''' <summary>

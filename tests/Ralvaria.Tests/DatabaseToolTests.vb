@@ -1,0 +1,133 @@
+Imports System.Reflection
+Imports System.Security.Cryptography.X509Certificates
+Imports Ralvaria.Certificates
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Utilities
+Imports XPressEntryDatabaseTool
+Imports Xunit
+
+Public Class DatabaseToolTests
+
+    ' A new SQLite file becomes the program's database, with no settings loaded yet.
+    Private Shared Function UseNewSQLiteDb() As String
+        Dim sFile = IO.Path.Combine(IO.Path.GetTempPath(), "xpressentry_tool_" & Guid.NewGuid().ToString("N") & ".db3")
+        modDatabase.g_sConn = "Data Source=" & sFile & ";"
+        modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE
+        modXpressEntry.g_Settings = Nothing
+        Return sFile
+    End Function
+
+    ' As the tool's migration worker does, with the status lines kept instead of shown.
+    Private Shared Sub CreateTables()
+        Dim sErr As String = ""
+        Dim lstStatus As New List(Of String)
+        Assert.True(modDatabaseXPE.CreateDatabaseTables(sErr, Sub(sMsg, bSplash) lstStatus.Add(sMsg), False), sErr)
+    End Sub
+
+    Private Shared Function StoredDBVersion() As Integer
+        Return New cProgramSettings(New cDb(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType))).DBVersion
+    End Function
+
+    ' Runs a handler of the tool's form; the config file it writes is put back as it was.
+    Private Shared Sub Click(frm As frmMainDatabaseTool, sHandler As String)
+        Dim sIni = modGeneral.GetAndCreateAppDataPath(True) & modGlobaXPElINI.GLOBAL_INI_FILENAME
+        Dim sOld As String = If(IO.File.Exists(sIni), IO.File.ReadAllText(sIni), Nothing)
+        Try
+            GetType(frmMainDatabaseTool).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {Nothing, EventArgs.Empty})
+        Finally
+            If sOld Is Nothing Then IO.File.Delete(sIni) Else IO.File.WriteAllText(sIni, sOld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CreateDatabaseTablesMakesANewSQLiteDatabase()
+        UseNewSQLiteDb()
+        CreateTables()
+        Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION, StoredDBVersion())
+        Using conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.SQLITE)
+            conn.Open()
+            For Each sTable In {"users", "badges", "readers", "settings"}
+                Assert.Equal(1, CInt(modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM sqlite_master WHERE type='table' AND name='" & sTable & "'", "", conn, Nothing, "")))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CreateDatabaseTablesMigratesAnOlderDatabase()
+        UseNewSQLiteDb()
+        CreateTables()
+        modXpressEntry.g_Settings.DBVersion = modDatabaseXPE.CURRENTMAXDBVERSION - 10
+        modXpressEntry.g_Settings = Nothing
+        Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION - 10, StoredDBVersion())
+        CreateTables()
+        Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION, StoredDBVersion())
+    End Sub
+
+    <Fact>
+    Public Sub ImportDatabaseListsTheSQLiteTablesAndFollowsToSQLServer()
+        Dim sSource = UseNewSQLiteDb()
+        CreateTables()
+        ' The import copies into the SQL Server database the tool is set to; none answers here.
+        modDatabase.g_sConn = "Server=127.0.0.1,1;Database=XPressEntry;User Id=sa;Password=x;Connect Timeout=2"
+        modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER
+        Dim frm As New frmImportDatabase
+        Dim lstTables As New List(Of String), sLog As String = ""
+        AddHandler frm.Shown, Sub()
+                                  For Each r As DataGridViewRow In frm.dgvImportTables.Rows
+                                      lstTables.Add(CStr(r.Cells(1).Value))
+                                  Next
+                                  sLog = frm.txtImportOutput.Text
+                                  frm.Close()
+                              End Sub
+        frm.ShowForm("Data Source=" & sSource & ";", AddressOf modDatabaseXPE.CreateDatabaseTables)
+        Assert.Contains("users", lstTables)
+        Assert.Contains("Error Adding Import", sLog)
+        Assert.False(frm.btnRunImport.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub CreateCertificateSetsTheServiceCertificate()
+        UseNewSQLiteDb()
+        CreateTables()
+        Dim frm As New frmMainDatabaseTool
+        Click(frm, "btnCreateCertificate_Click")
+        Dim s = modXpressEntry.g_Settings
+        Assert.Equal(CInt(StoreLocation.LocalMachine), s.ServiceCertStoreLocation)
+        Assert.Equal(CInt(X509FindType.FindByThumbprint), s.ServiceCertX509FindType)
+        Dim cert = modCertificate.GetCertificate(s.ServiceCertFindValue)
+        Assert.Equal(s.ServiceCertFindValue, cert.Thumbprint)
+        Assert.Equal("Certificate Exists: " & s.ServiceCertFindValue, frm.lblCertificateExists.Text)
+    End Sub
+
+    <Fact>
+    Public Sub SetServiceCertificateFromStoreTakesTheDialogsChoice()
+        UseNewSQLiteDb()
+        CreateTables()
+        Dim sName = "XPEToolStore" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim cert = CreateSelfSignedCertificate(sName, "SHA256", 2048)
+        Dim s = modXpressEntry.g_Settings
+        s.ServiceCertStoreLocation = StoreLocation.LocalMachine
+        s.ServiceCertStoreName = StoreName.My
+        s.ServiceCertX509FindType = X509FindType.FindByThumbprint
+        s.ServiceCertFindValue = cert.Thumbprint
+        ' Plays the user: once the store dialog is up, it takes the certificate it found.
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If TypeOf f Is frmSetupSSLCertificate Then
+                                         tmr.Stop()
+                                         CType(f, frmSetupSSLCertificate).btnUseCertificate.PerformClick()
+                                         Exit For
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+        Dim frm As New frmMainDatabaseTool
+        Click(frm, "btnSetServiceCertFromStore_Click")
+        tmr.Dispose()
+        Assert.Equal(cert.Thumbprint, s.ServiceCertFindValue)
+        Assert.Equal(CInt(StoreName.My), s.ServiceCertStoreName)
+        Assert.Equal(sName, frm.GetGlobalINIText().Split({vbCrLf}, StringSplitOptions.None)(2))
+    End Sub
+
+End Class

@@ -1,0 +1,141 @@
+Imports System.IO
+Imports System.Net
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.ServiceModel
+Imports System.ServiceModel.Channels
+Imports System.ServiceModel.Dispatcher
+Imports DataManagerBase
+Imports Ralvaria.DatabaseSync
+Imports XPressEntry
+Imports XPressEntryAPIServiceInterface
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class ServicesHostTests
+
+    ' The licence refuses, so a cXPEServiceHost made by its constructors throws: the tests make the
+    ' host without them, as what lies behind the check, and the service's sessions get theirs the same way.
+    Private Class cUnlicensedInstances
+        Implements IInstanceProvider
+        Public Function GetInstance(ic As InstanceContext) As Object Implements IInstanceProvider.GetInstance
+            Return FormatterServices.GetUninitializedObject(GetType(cXPEServiceHost))
+        End Function
+        Public Function GetInstance(ic As InstanceContext, msg As Message) As Object Implements IInstanceProvider.GetInstance
+            Return GetInstance(ic)
+        End Function
+        Public Sub ReleaseInstance(ic As InstanceContext, o As Object) Implements IInstanceProvider.ReleaseInstance
+        End Sub
+    End Class
+
+    ' A database made by the program's schema code: zone 7 holds Ada (user 5, badge 1001); zone 6 lies
+    ' beside it and handheld reader 2 stands between them.
+    Private Shared Sub CreateDatabase()
+        Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_host_" & Guid.NewGuid().ToString("N") & ".db3")
+        modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
+        modXpressEntry.g_Settings = Nothing
+        Dim sErr As String = ""
+        Assert.True(modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        For Each sSQL In {"INSERT INTO zones (id, name) VALUES (7, 'Plant')", "INSERT INTO zones (id, name) VALUES (6, 'Yard')",
+                          "INSERT INTO readers (id, name) VALUES (2, 'Gate handheld')",
+                          "INSERT INTO users (id, first_name, last_name) VALUES (5, 'Ada', 'Lovelace')",
+                          "INSERT INTO badges (id, user_id, badge_no) VALUES (3, 5, '1001')",
+                          "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (5, 7, NOW())"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, sErr))
+        Next
+    End Sub
+
+    ' A host as its constructor leaves it behind the licence check: logging through the log queue.
+    Private Shared Function NewHost() As cXPEServiceHost
+        Dim host = DirectCast(FormatterServices.GetUninitializedObject(GetType(cXPEServiceHost)), cXPEServiceHost)
+        Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(AddressOf host.ServerLogActivity, modDatabase.GlobalDb(), Nothing)
+        Return host
+    End Function
+
+    Private Shared Sub StopHost(host As cXPEServiceHost, client As cXPressEntryAPIServiceInterface)
+        client.Dispose()
+        host.StopServiceHost()
+        Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+    End Sub
+
+    ' StartServiceHost on its API port with the given session instances; the 008 client connected to it.
+    Private Shared Function StartHostAndConnect(host As cXPEServiceHost) As cXPressEntryAPIServiceInterface
+        Dim sh As ServiceHost = host.StartServiceHost(29999)
+        Assert.NotNull(sh)
+        For Each cd As ChannelDispatcher In sh.ChannelDispatchers
+            For Each ed In cd.Endpoints
+                ed.DispatchRuntime.InstanceProvider = New cUnlicensedInstances()
+            Next
+        Next
+        Dim client As New cXPressEntryAPIServiceInterface("localhost", "admin", "", "ServicesHostTests", False, "", False)
+        Dim sErr As String = ""
+        Assert.True(client.CheckServiceConnection(True, sErr) = CONNECTION_STATUS.SERVICE_CONNECTED, sErr)
+        Return client
+    End Function
+
+    <Fact>
+    Public Sub HostAnswersZoneOccupancyThroughTheClient()
+        CreateDatabase()
+        Dim host = NewHost()
+        Dim client = StartHostAndConnect(host)
+        Try
+            Assert.Equal(1, client.GetZoneOccupantCount(7))
+            Assert.Equal(0, client.GetZoneOccupantCount(8))
+        Finally
+            StopHost(host, client)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReaderActivityPostedToTheHostIsQueuedAndSaved()
+        CreateDatabase()
+        Dim host = NewHost()
+        GetType(cXPEServiceHost).GetMethod("StartActivityQueueProcessor", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+        Dim client = StartHostAndConnect(host)
+        Try
+            client.AddToActivityQueue(New List(Of String) From {"request=access&user_id=5&badge_no=1001&reader_id=2&zone_start=7&zone_end=6&message_content=ALLOW&timestamp=2026-01-05 08:00:00"}, "handheld-1")
+            Dim dt As DataTable = Nothing
+            For i = 1 To 100
+                Threading.Thread.Sleep(100)
+                dt = modDatabase.GetDataTableBySQL("SELECT user_id, badge_no, reader_id, zone_start_id, zone_end_id, entry_granted FROM badge_activities")
+                If dt.Rows.Count > 0 Then Exit For
+            Next
+            Dim row = Assert.Single(dt.Rows.Cast(Of DataRow))
+            Assert.Equal({5, 2, 7, 6}, {CInt(row("user_id")), CInt(row("reader_id")), CInt(row("zone_start_id")), CInt(row("zone_end_id"))})
+            Assert.Equal("1001", CStr(row("badge_no")))
+            Assert.True(CBool(row("entry_granted")))
+        Finally
+            StopHost(host, client)
+        End Try
+        Assert.Equal(0, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM activity_queue"))
+        Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
+    End Sub
+
+    <Fact>
+    Public Sub WebOccupancyAnswersOverHttp()
+        CreateDatabase()
+        Dim web As New cWebOccupancy()
+        web.StartHost(29997, Nothing, Nothing)
+        Try
+            Using wc As New WebClient()
+                Dim sCsv = wc.DownloadString("http://127.0.0.1:29997/7/download")
+                Dim lines = sCsv.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                Assert.Equal("First,Last,Time in Zone,Company,Badge #", lines(0))
+                Assert.StartsWith("""Ada"",""Lovelace"",", lines(1))
+                Assert.EndsWith(",""1001""", lines(1))
+                Assert.Contains("attachment; filename=Plant_", wc.ResponseHeaders("Content-Disposition"))
+            End Using
+        Finally
+            web.StopHost()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DataManagerPluginIsFoundInTheProgramFolder()
+        Dim t As Type = cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SAMPLE)
+        Assert.Equal("SampleDataManager", t.Name)
+        Dim dm = DirectCast(Activator.CreateInstance(t), IDataManager)
+        Assert.Equal(DATAMANAGER_TYPE.SAMPLE, dm.GetDataManagerType())
+    End Sub
+
+End Class
