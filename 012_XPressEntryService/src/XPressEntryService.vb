@@ -281,7 +281,7 @@ Public Class XPressEntryService
 
 
         ' Makes Thread.CurrentPrincipal carry the Windows identity of the running account.
-        AppDomain.CurrentDomain.SetPrincipalPolicy(Security.Principal.PrincipalPolicy.WindowsPrincipal)
+        AppDomain.CurrentDomain.SetPrincipalPolicy(System.Security.Principal.PrincipalPolicy.WindowsPrincipal)
         InitializeComponent()
 
     End Sub

@@ -445,9 +445,9 @@ Public Class frmDMAddRemove
             Dim sListName As String = eList.ToString()
             ' Every other enum name is used as the table name itself, so renaming a LISTS member
             ' changes the SQL. Only this member maps to a different table.
-            If eList = DataManagerBase.modDataManagerEnums.LISTS.LISTACTIVITY_LOG Then
+            If eList = DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES Then
                 sListName = "badge_activities"
-            ElseIf eList = 11 OrElse eList = DataManagerBase.modDataManagerEnums.LISTS.LIST_UNKNOWN Then
+            ElseIf eList = 11 OrElse eList = DataManagerBase.modDataManagerEnums.LISTS.ALL Then
                 Continue For
             End If
             ' Counts rows whose external_id is filled in but matches none of the prefix patterns.

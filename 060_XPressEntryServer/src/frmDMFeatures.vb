@@ -61,27 +61,27 @@ Public Class frmDMFeatures
             ' Keys matching no case are ignored.
             For Each k As DM_FEATURES In ds.Keys
                 Select Case k
-                    Case DM_FEATURES.ACTIVITY
+                    Case DM_FEATURES.ACTIVITY_SYNC
                         ' dr.Item is a property, so VB copies the ByRef result back into the row
                         ' after the call.
                         SetCellToValue(dr.Item(colActivity.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.CUSTOM
+                    Case DM_FEATURES.CUSTOM_SYNC
                         SetCellToValue(dr.Item(colCustom.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.DBTOOL
+                    Case DM_FEATURES.DATABASE_QUEUE
                         SetCellToValue(dr.Item(colDBQueue.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.FULL
+                    Case DM_FEATURES.FULL_SYNC
                         SetCellToValue(dr.Item(colFull.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.MSMQ
+                    Case DM_FEATURES.MESSAGE_QUEUE
                         SetCellToValue(dr.Item(colMSMQ.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.OCCUPANCY
+                    Case DM_FEATURES.OCCUPANCY_SYNC
                         SetCellToValue(dr.Item(colOccupancy.DataPropertyName), ds.Item(k))
                     Case DM_FEATURES.SEND_XPE_RECORDS
                         SetCellToValue(dr.Item(colSendXPERecords.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.PARTIAL
+                    Case DM_FEATURES.PARTIAL_SYNC
                         SetCellToValue(dr.Item(colPartial.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.SENDING
+                    Case DM_FEATURES.SEND_ACTIVITIES_TO_DM
                         SetCellToValue(dr.Item(colSendActivities.DataPropertyName), ds.Item(k))
-                    Case DM_FEATURES.SW_EVENTS
+                    Case DM_FEATURES.SOFTWARE_EVENTS
                         SetCellToValue(dr.Item(colSWEvents.DataPropertyName), ds.Item(k))
                 End Select
             Next

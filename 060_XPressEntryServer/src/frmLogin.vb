@@ -214,10 +214,10 @@ Public Class frmLogin
 
                 'Validate
                 If (bIsLocalIP) Then
-                    ' A local host uses LocalLog sync; any other uses Distant.
-                    My.Settings.SynchronizerMethod = DatabaseTool.DatabaseSynchronizer.SyncMethod.LocalLog
+                    ' A local host uses the local service; any other the remote one.
+                    My.Settings.SynchronizerMethod = APIServicesState.RunningInService
                 Else
-                    My.Settings.SynchronizerMethod = DatabaseTool.DatabaseSynchronizer.SyncMethod.Distant
+                    My.Settings.SynchronizerMethod = APIServicesState.RunningRemotely
                 End If
 
                 '------------ Save -----------

@@ -370,15 +370,15 @@ Partial Public Class frmMain
             iLastState = oState
             tsServiceStatus.ToolTipText = ""
             Select Case oState
-                Case ServerSynchronizer.SvcState.DisconnectedUseLocal, ServerSynchronizer.SvcState.Warning
+                Case APIServicesState.RunningInWinforms, APIServicesState.RunningInService
                     tsServiceStatus.ForeColor = Color.DarkGreen
                     tsServiceStatus.Text = GetLocalizedResource("frmMain_15973_Service_Running_Locally")
 
-                Case ServerSynchronizer.SvcState.ConnectedUsingRemote
+                Case APIServicesState.RunningRemotely
                     tsServiceStatus.ForeColor = Color.Blue
                     tsServiceStatus.Text = GetLocalizedResource("frmMain_15976_Service_Running_on_") & My.Settings.SynchronizerMachineName
 
-                Case ServerSynchronizer.SvcState.Err
+                Case APIServicesState.SomeError
                     tsServiceStatus.ForeColor = Color.Red
                     tsServiceStatus.Text = GetLocalizedResource("frmMain_15979_Service_Error")
                     tsServiceStatus.ToolTipText = sErr

@@ -151,7 +151,7 @@ Partial Public Class frmMain
 
         ' Bounds height minus WorkingArea height is the space the taskbar takes. For example, 1080
         ' - 1040 = 40 puts the window just below a top taskbar.
-        If Not IsOnScreen(Me) Then
+        If Not Ralvaria.Forms.IsOnScreen(Me) Then
             Me.Left = 0
             Me.Top = Screen.PrimaryScreen.Bounds.Height - Screen.PrimaryScreen.WorkingArea.Height
             My.Settings._frmMainLeft = Me.Left
@@ -236,15 +236,15 @@ Partial Public Class frmMain
         If My.Settings.FirstTimeAppRun Then
             MakeSplashVisible(False)
             If Not (bDBFileExists) Then
-                Dim MYFirstResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_751_Will_you_being_viewing_Entry_and_Exit_activities_with_XPressEntry"), vbYesNo + vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
-                Dim MYSecondResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_752_Will_you_being_viewing_Muster_activities_with_XPressEntry"), vbYesNo + vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
+                Dim MYFirstResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_751_Will_you_being_viewing_Entry_and_Exit_activities_with_XPressEntry"), vbYesNo Or vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
+                Dim MYSecondResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_752_Will_you_being_viewing_Muster_activities_with_XPressEntry"), vbYesNo Or vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
                 If MYFirstResult = MsgBoxResult.Yes AndAlso MYSecondResult = MsgBoxResult.Yes Then
-                    ' Both answers yes gives a comma-joined value: ENTRY_EXIT, then MUSTER.
-                    sSelectedApp = FIRST_APP_NAME.ENTRY_EXIT & "," & FIRST_APP_NAME.MUSTER
+                    ' Both answers yes gives a comma-joined value: Entry / Exit, then Muster.
+                    sSelectedApp = APP_FUNCTIONS_ENTRY_EXIT & "," & APP_FUNCTIONS_MUSTER
                 ElseIf MYFirstResult = MsgBoxResult.Yes Then
-                    sSelectedApp = FIRST_APP_NAME.ENTRY_EXIT
+                    sSelectedApp = APP_FUNCTIONS_ENTRY_EXIT
                 ElseIf MYSecondResult = MsgBoxResult.Yes Then
-                    sSelectedApp = FIRST_APP_NAME.MUSTER
+                    sSelectedApp = APP_FUNCTIONS_MUSTER
                 Else
                     sSelectedApp = ""
                 End If
@@ -266,7 +266,7 @@ Partial Public Class frmMain
                                                   & g_sConn & vbCrLf _
                                                   & sdbloc & vbCrLf _
                                        & GetLocalizedResource("frmMain_780_Would_you_like_to_set_the_connection_manually__No_will_exit_the_application"),
-                                                  vbYesNo + vbExclamation + vbDefaultButton1, GetLocalizedResource("frmMain_781_XPressEntry_Database_Connection_Error"))
+                                                  vbYesNo Or vbExclamation Or vbDefaultButton1, GetLocalizedResource("frmMain_781_XPressEntry_Database_Connection_Error"))
                 If iRes = MsgBoxResult.Yes Then
                     If Not LaunchDatabaseTool(True, True, True) Then
                         m_bOverrideExitMsgBox = True
@@ -305,9 +305,9 @@ Partial Public Class frmMain
                 ' An older database is migrated and the loop runs again to re-check the version.
                 ' An equal or newer version is accepted as it stands.
                 If iCurrentDBVersion < iMaxDBVersion Then
-                    Dim res As MsgBoxResult = frmMsgBox.MessageBox("Database Migration is Needed. Launching database migration tool!", MsgBoxStyle.OkCancel + MsgBoxStyle.MsgBoxSetForeground, 20, Color.Black, Color.Yellow, Color.Yellow, Nothing, 10)
+                    Dim res As MsgBoxResult = frmMsgBox.MessageBox("Database Migration is Needed. Launching database migration tool!", MsgBoxStyle.OkCancel Or MsgBoxStyle.MsgBoxSetForeground, 20, Color.Black, Color.Yellow, Color.Yellow, Nothing, 10)
                     If res = MsgBoxResult.Cancel Then
-                        res = frmMsgBox.MessageBox("Database Migration Cancelled. Closing Application", MsgBoxStyle.OkOnly + MsgBoxStyle.MsgBoxSetForeground, 20, Color.Black, Color.Red, Color.Red, Nothing, 3)
+                        res = frmMsgBox.MessageBox("Database Migration Cancelled. Closing Application", MsgBoxStyle.OkOnly Or MsgBoxStyle.MsgBoxSetForeground, 20, Color.Black, Color.Red, Color.Red, Nothing, 3)
                         Me.Close()
                         Exit Sub
                     End If
@@ -382,6 +382,47 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub handleDatagridDataErrors(sender As Object, e As DataGridViewDataErrorEventArgs) Handles dgvActHistory.DataError, dgvServerLog.DataError
         'Ignore errors about type
+    End Sub
+
+    ''' <summary>
+    ''' Sets the window up once the database is known: services, login, names, title, the zone tree,
+    ''' the activity views, the counts and the timers. False when the services cannot be reached.
+    ''' </summary>
+    Private Function RefreshFormAfterSetDBLocation() As Boolean
+        Dim sErr As String = ""
+        If StartupOrConnectToXPEServices(sErr) = APIServicesState.SomeError Then
+            MsgBox(sErr)
+            Return False
+        End If
+        AttemptAutoLoginFromSID()
+        SetNCDoorsText()
+        SetNCZonesText()
+        SetNCUsersText()
+        SetMainTitle()
+        m_bFillingFields = True
+        chkShowImagesRecentAct.Checked = My.Settings._display_recent_activity_images
+        chkShowImagesFilteredAct.Checked = My.Settings._display_filtered_activity_images
+        lsvFilteredAct.Visible = chkShowImagesFilteredAct.Checked
+        dgvFilteredAct.Visible = Not chkShowImagesFilteredAct.Checked
+        cboFilterView.SelectedIndex = 0
+        m_bFillingFields = False
+        LoadActivityTreeView()
+        LoadDataGrid(Nothing, dgvRecentAct, ConvertCboFilterIndexToDate(My.Settings._recent_activity_time_constant), "", My.Settings._recent_activity_max_records, chkShowImagesRecentAct.Checked, False, Nothing)
+        UpdateMessagesAlert()
+        UpdateAlarmsCount()
+        ShowImportStatus()
+        tmrUpdateDisplay.Enabled = True
+        tmrCheckin.Enabled = True
+        Return True
+    End Function
+
+    Public Sub SetMainTitle()
+        Me.Text = Application.ProductName & " " & Application.ProductVersion & If(g_Settings Is Nothing, "", " - " & g_Settings.DatabaseName)
+    End Sub
+
+    ' The desktop's own log line; the database log falls back to the log file when it cannot be written.
+    Private Sub LogEvent(sMsg As String, eType As LOG_TYPE)
+        DatabaseLogger.AddToDatabaseLog(sMsg, eType, LOG_SOURCE.DESKTOP)
     End Sub
 
     ''' <summary>

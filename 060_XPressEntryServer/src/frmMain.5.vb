@@ -375,6 +375,20 @@ Partial Public Class frmMain
         e.Cancel = (m_iSelectedUserID <= 0)
     End Sub
 
+    ' The status bar shows the unread messages, or the unacknowledged alarms while there are any
+    ' (a click then opens the alarms tab).
+    Private Sub UpdateMessagesAlert()
+        m_NumMessages = ExecuteScalarQuery("SELECT COUNT(id) FROM messages WHERE deleted_at IS NULL AND (acknowledged = 0 OR acknowledged IS NULL)")
+        UpdateAlarmsCount()
+    End Sub
+
+    Private Sub UpdateAlarmsCount()
+        m_NumAlarms = ExecuteScalarQuery("SELECT COUNT(id) FROM alarm_activities WHERE deleted_at IS NULL AND acknowledged = 0")
+        m_bAlarmsTabOn = m_NumAlarms > 0
+        tslblMessages.Text = If(m_bAlarmsTabOn, tabAlarms.Text & ": " & m_NumAlarms, tabMessages.Text & ": " & m_NumMessages)
+        tslblMessages.ForeColor = If(m_bAlarmsTabOn OrElse m_NumMessages > 0, Color.Red, SystemColors.ControlText)
+    End Sub
+
     Private Sub tslblMessages_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tslblMessages.Click
         If m_bAlarmsTabOn Then
             tcMainTabs.SelectTab(tabAlarms)

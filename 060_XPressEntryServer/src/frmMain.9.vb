@@ -9,6 +9,7 @@ Imports XPressEntryForms
 Imports System.Runtime.CompilerServices
 Imports Ralvaria.Controls
 Imports System.Data.Common
+Imports Ralvaria.Utilities
 
 Partial Public Class frmMain
     Inherits Ralvaria.Forms.frmRTLBase
@@ -336,6 +337,8 @@ Partial Public Class frmMain
             End If
             ServerLogsBindingSource.DataSource = dt
             lblNoResults.Visible = (iCount = 0)
+            ' The navigator has no binding source of its own, so the page box is kept enabled here.
+            BindingNavigatorPositionItem.Enabled = True
             BindingNavigatorPositionItem.Text = CStr(m_iPageLocation)
             BindingNavigatorCountItem.Text = String.Format(bnRecords.CountItemFormat, m_iLastPage)
         Finally
@@ -465,7 +468,7 @@ Partial Public Class frmMain
             ' thread-pool thread, which is why RunRefreshZoneOccupancies marshals to the UI
             ' thread.
             tmrUpdateZoneOccupancy = New Threading.Timer(
-            AddressOf RunRefreshZoneOccupancies,
+            Sub(state) RunRefreshZoneOccupancies(),
             Nothing,
             2000,
             Threading.Timeout.Infinite)

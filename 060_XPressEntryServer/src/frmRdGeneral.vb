@@ -305,7 +305,7 @@ Public Class frmRdGeneral
             End If
         End If
         If Not profileObj.enable_musters Then
-            If value = StartupMode.MODE_MUSTERS Then
+            If value = StartupMode.MODE_MUSTER Then
                 enumCheck = False
             End If
         End If
@@ -320,13 +320,13 @@ Public Class frmRdGeneral
             End If
         End If
         If Not profileObj.freedom_access Then
-            ' freedom_access gates both adding new cards and freedom access.
-            If value = StartupMode.MODE_ADD_NEW_CARD Or value = StartupMode.MODE_FREEDOM_ACCESS Then
+            ' freedom_access gates both freedom entry and freedom exit.
+            If value = StartupMode.MODE_FREEDOM_ENTRY Or value = StartupMode.MODE_FREEDOM_EXIT Then
                 enumCheck = False
             End If
         End If
         If Not profileObj.enable_multi_user_entry_exit Then
-            If value = StartupMode.MODE_MULTIUSER_ENTRY_EXIT Then
+            If value = StartupMode.MODE_MULTI_USER Then
                 enumCheck = False
             End If
         End If

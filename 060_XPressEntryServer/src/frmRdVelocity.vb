@@ -65,7 +65,7 @@ Public Class frmRdVelocity
 
     Private Sub FillComboBoxFromEnum(ByRef cbo As ComboBox)
         cbo.Items.Clear()
-        For Each val In [Enum].GetValues(GetType(CredentialCardType))
+        For Each val As CredentialCardType In [Enum].GetValues(GetType(CredentialCardType))
             Dim ct As CredentialCardType = val
             ' The enum value is the item's ID and is what gets saved; the underscores become
             ' spaces only in the display text.

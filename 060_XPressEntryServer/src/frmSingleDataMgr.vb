@@ -367,7 +367,7 @@ Public Class frmSingleDataMgr
         m_DataManagerSettings("dm_activity_delete_frequency") = CInt(ItemWithID.GetComboIDValue(cboDeleteExternalActivityTimeFrame, 0))
         m_DataManagerSettings("dm_default_user_profile") = ItemWithID.GetComboIDValue(cboDefaultUserProfile, -1)
         m_DataManagerSettings("default_outside_zone_id") = ItemWithID.GetComboIDValue(cboDefaultOutsideArea, -1)
-        m_DataManagerSettings("convert_act_to_muster_type") = ItemWithID.GetComboIDValue(cboMusterScannedUsers, MUSTER_SCANNED_USERS.NONE)
+        m_DataManagerSettings("convert_act_to_muster_type") = ItemWithID.GetComboIDValue(cboMusterScannedUsers, MUSTER_SCANNED_USERS.NEVER)
         m_DataManagerSettings("sync_xpe_activities") = chkSyncXPEActivities.Checked
         m_DataManagerSettings("send_xpe_live_activities") = chkSendLiveActivities.Checked
         m_DataManagerSettings("pull_data_manager_occupancy") = chkPullDataManagerOccupancy.Checked
@@ -621,9 +621,9 @@ Public Class frmSingleDataMgr
             sExtraInfo = ""
             sSQLSelect = "SELECT id FROM " & sTable & " WHERE external_id Is Not NULL AND external_id <> ''"
             ' The enum name does not match this table name, so it is mapped explicitly.
-            If t = LISTS.BadgeActivities Then
+            If t = LISTS.ACTIVITIES Then
                 sTable = "badge_activities"
-            ElseIf t = LISTS.Areas OrElse t = LISTS.None Then
+            ElseIf t = LISTS.ALL Then
                 ' Skipped before the generic delete, so these tables are never touched.
                 Continue For
             ElseIf t = LISTS.Zones Then
@@ -810,38 +810,38 @@ Public Class frmSingleDataMgr
         Dim bSupportsCustomSync As Boolean = False
         Dim bSupportsLiveActivities As Boolean = False
         If ht IsNot Nothing Then
-            If ht.ContainsKey(DM_FEATURES.SYNC_XPE_ACTIVIES) Then
-                bSendXPEActivitiesEnabled = CBool(ht(DM_FEATURES.SYNC_XPE_ACTIVIES))
+            If ht.ContainsKey(DM_FEATURES.SEND_ACTIVITIES_TO_DM) Then
+                bSendXPEActivitiesEnabled = CBool(ht(DM_FEATURES.SEND_ACTIVITIES_TO_DM))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_WATCH_TABLES) Then
-                bWatchTables = CBool(ht(DM_FEATURES.SUPPORTS_WATCH_TABLES))
+            If ht.ContainsKey(DM_FEATURES.SOFTWARE_EVENTS) Then
+                bWatchTables = CBool(ht(DM_FEATURES.SOFTWARE_EVENTS))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_CUSTOM_SYNCS) Then
-                bCustomSyncEnabled = CBool(ht(DM_FEATURES.SUPPORTS_CUSTOM_SYNCS))
+            If ht.ContainsKey(DM_FEATURES.DATABASE_QUEUE) Then
+                bCustomSyncEnabled = CBool(ht(DM_FEATURES.DATABASE_QUEUE))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_SENDING_XPE_RECORD_CHANGES) Then
-                bsendXPERecoredsEnabled = CBool(ht(DM_FEATURES.SUPPORTS_SENDING_XPE_RECORD_CHANGES))
+            If ht.ContainsKey(DM_FEATURES.SEND_XPE_RECORDS) Then
+                bsendXPERecoredsEnabled = CBool(ht(DM_FEATURES.SEND_XPE_RECORDS))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_SEPARATE_ACTIVITY_SYNC) Then
-                bActivitySyncEnabled = CBool(ht(DM_FEATURES.SUPPORTS_SEPARATE_ACTIVITY_SYNC))
+            If ht.ContainsKey(DM_FEATURES.ACTIVITY_SYNC) Then
+                bActivitySyncEnabled = CBool(ht(DM_FEATURES.ACTIVITY_SYNC))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_ACTIVIY_OCCUPANCY) Then
-                boccupancyEnabled = CBool(ht(DM_FEATURES.SUPPORTS_ACTIVIY_OCCUPANCY))
+            If ht.ContainsKey(DM_FEATURES.OCCUPANCY_SYNC) Then
+                boccupancyEnabled = CBool(ht(DM_FEATURES.OCCUPANCY_SYNC))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_PARTIAL_SYNCS) Then
-                bPartialSyncenabled = CBool(ht(DM_FEATURES.SUPPORTS_PARTIAL_SYNCS))
+            If ht.ContainsKey(DM_FEATURES.PARTIAL_SYNC) Then
+                bPartialSyncenabled = CBool(ht(DM_FEATURES.PARTIAL_SYNC))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_FULL_SYNCS) Then
-                bFullSyncEnabled = CBool(ht(DM_FEATURES.SUPPORTS_FULL_SYNCS))
+            If ht.ContainsKey(DM_FEATURES.FULL_SYNC) Then
+                bFullSyncEnabled = CBool(ht(DM_FEATURES.FULL_SYNC))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_CUSTOM_DATAMANAGER_SYNC) Then
-                bSupportsCustomSync = CBool(ht(DM_FEATURES.SUPPORTS_CUSTOM_DATAMANAGER_SYNC))
+            If ht.ContainsKey(DM_FEATURES.CUSTOM_SYNC) Then
+                bSupportsCustomSync = CBool(ht(DM_FEATURES.CUSTOM_SYNC))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_XPE_RECORD_SEND_ENABLE_DISABLE) Then
-                bsendXPERecordsEnableChange = CBool(ht(DM_FEATURES.SUPPORTS_XPE_RECORD_SEND_ENABLE_DISABLE))
+            If ht.ContainsKey(DM_FEATURES.SEND_XPE_RECORDS) Then
+                bsendXPERecordsEnableChange = CBool(ht(DM_FEATURES.SEND_XPE_RECORDS))
             End If
-            If ht.ContainsKey(DM_FEATURES.SUPPORTS_SENDING_XPE_LIVE_ACTIVITIES) Then
-                bSupportsLiveActivities = CBool(ht(DM_FEATURES.SUPPORTS_SENDING_XPE_LIVE_ACTIVITIES))
+            If ht.ContainsKey(DM_FEATURES.SEND_LIVE_ACTIVITIES) Then
+                bSupportsLiveActivities = CBool(ht(DM_FEATURES.SEND_LIVE_ACTIVITIES))
             End If
         End If
         chkSyncXPEActivities.Enabled = bSendXPEActivitiesEnabled

@@ -64,8 +64,8 @@ Public Class frmSvrGeneral
         cboServiceType.Items.Clear()
         ' The order matters: index 0, the local service, is the fallback when the saved method
         ' matches neither item.
-        cboServiceType.Items.Add(New ItemWithID("Local Windows Service", SynchronizerMethodEnum.UseLocalService))
-        cboServiceType.Items.Add(New ItemWithID("Remote API Service", SynchronizerMethodEnum.UseRemoteService))
+        cboServiceType.Items.Add(New ItemWithID("Local Windows Service", APIServicesState.RunningInService))
+        cboServiceType.Items.Add(New ItemWithID("Remote API Service", APIServicesState.RunningRemotely))
         frmSettings1.ToolTip1.SetToolTip(btnSetupXPEServiceCertificate, tooltip)
 
         ItemWithID.SetComboEntry(cboServiceType, My.Settings.SynchronizerMethod, False)
@@ -387,13 +387,13 @@ Public Class frmSvrGeneral
             If iState <> oState Then
                 iState = oState
                 Select Case oState
-                    Case UIHelper.SERVICESTATE.Running, UIHelper.SERVICESTATE.LocalOnly
+                    Case APIServicesState.RunningInService, APIServicesState.RunningInWinforms
                         lblServiceStatus.ForeColor = Color.ForestGreen
                         lblServiceStatus.Text = "Service Running Locally"
-                    Case UIHelper.SERVICESTATE.NotRunning
+                    Case APIServicesState.RunningRemotely
                         lblServiceStatus.ForeColor = Color.Blue
                         lblServiceStatus.Text = "Service Running on " + My.Settings.SynchronizerMachineName
-                    Case UIHelper.SERVICESTATE.Error
+                    Case APIServicesState.SomeError
                         lblServiceStatus.ForeColor = Color.DarkRed
                         lblServiceStatus.Text = "Service Error: " + sErr
                 End Select

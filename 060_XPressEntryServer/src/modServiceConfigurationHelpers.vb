@@ -5,7 +5,7 @@ Imports System.Reflection
 Imports System.Math
 Imports Ralvaria.Utilities
 Imports Ralvaria.Utilities.Logging
-Imports XPressEntryServer.ServiceInstaller
+Imports Ralvaria.Utilities.ServiceInstaller
 Imports XPressEntry
 Imports System.Threading
 Imports XPressEntryAPIServiceInterface

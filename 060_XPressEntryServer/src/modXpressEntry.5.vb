@@ -23,13 +23,13 @@ Partial Public Module modXpressEntry
 
         If g_iConnType = DB_TYPES.SQLITE Then
 
-            ' Column names come from the first SELECT, so the NC labels from g_Settings become the
-            ' grid headers. Every later branch must keep the same column count and order. UNION
+            ' Column names come from the first SELECT: the same aliases as the SQL Server branch
+            ' (user_name, door_name, ...). Every later branch must keep the same column count and order. UNION
             ' also drops rows that are identical across branches.
             sSQL = "SELECT ba.id as ba_id, CAST(pictures.tiny AS BLOB) as tiny, CASE WHEN ba.entry_granted THEN 'True' WHEN ba.notes IS NULL or ba.notes = '' THEN 'DENY' ELSE ba.notes END as Granted, u.id as id, " &
-        " CASE WHEN u.id IS NULL THEN 'Unknown User' ELSE user_name END AS '" & g_Settings.NCUser & "', " &
-        " door.name as '" & g_Settings.NCDoor & "', reader.name as Reader, z1.name as 'Start " & g_Settings.NCZone & "', " &
-        " end_zone.name as 'End " & g_Settings.NCZone & "', c.name as 'Company', " &
+        " CASE WHEN u.id IS NULL THEN 'Unknown User' ELSE user_name END AS user_name, " &
+        " door.name as door_name, reader.name as reader_name, z1.name as zone_start_name, " &
+        " end_zone.name as zone_end_name, c.name as company_name, " &
         " ba.timestamp as timestamp, ba.badge_no as badge_no,u.picture_id " &
         "FROM badge_activities ba " &
         " LEFT JOIN users u ON ba.user_id=u.id " &
@@ -45,9 +45,9 @@ Partial Public Module modXpressEntry
         " UNION " &
         " SELECT ba.id as ba_id, CAST(pictures.tiny AS BLOB) as tiny, " &
         " CASE WHEN ba.entry_granted THEN 'True' WHEN ba.notes IS NULL or ba.notes = '' THEN 'DENY' ELSE ba.notes END as Granted, u.id as id, " &
-        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS '" & g_Settings.NCUser & "', " &
-        " 'Verify Activity' as '" & g_Settings.NCDoor & "', reader.name as Reader, z1.name as 'Start " & g_Settings.NCZone & "', " &
-        " z1.name as 'End " & g_Settings.NCZone & "', c.name as 'Company', " &
+        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS user_name, " &
+        " 'Verify Activity' as door_name, reader.name as reader_name, z1.name as zone_start_name, " &
+        " z1.name as zone_end_name, c.name as company_name, " &
         " ba.timestamp as timestamp, ba.badge_no as badge_no,u.picture_id " &
         "FROM verify_activities ba " &
         " LEFT JOIN users u ON ba.user_id=u.id " &
@@ -61,9 +61,9 @@ Partial Public Module modXpressEntry
         " timestamp >= datetime('" & dMoreRecentThan.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "')" &
         " UNION " &
         " SELECT ba.id as ba_id, CAST(pictures.tiny AS BLOB) as tiny, 'True' as Granted, u.id as id, " &
-        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS '" & g_Settings.NCUser & "', " &
-        " door.name as '" & g_Settings.NCDoor & "', reader.name as Reader, 'Login' as 'Start " & g_Settings.NCZone & "', " &
-        " '' as 'End " & g_Settings.NCZone & "', c.name as 'Company', " &
+        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS user_name, " &
+        " door.name as door_name, reader.name as reader_name, 'Login' as zone_start_name, " &
+        " '' as zone_end_name, c.name as company_name, " &
         " datetime(ba.logged_in_at, 'localtime') as timestamp, '' as badge_no,u.picture_id " &
         "FROM reader_activities ba " &
         " LEFT JOIN users u ON ba.user_id=u.id " &
@@ -76,9 +76,9 @@ Partial Public Module modXpressEntry
         " timestamp >= datetime('" & dMoreRecentThan.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "')" &
         " UNION " &
         " SELECT ba.id as ba_id, CAST(pictures.tiny AS BLOB) as tiny, 'True' as Granted, u.id as id, " &
-        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS '" & g_Settings.NCUser & "', " &
-        " door.name as '" & g_Settings.NCDoor & "', reader.name as Reader, 'Logout' as 'Start " & g_Settings.NCZone & "', " &
-        " '' as 'End " & g_Settings.NCZone & "', c.name as 'Company', " &
+        " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS user_name, " &
+        " door.name as door_name, reader.name as reader_name, 'Logout' as zone_start_name, " &
+        " '' as zone_end_name, c.name as company_name, " &
         " ba.logged_out_at as timestamp, '' as badge_no,u.picture_id " &
         "  FROM reader_activities ba " &
         " LEFT JOIN users u ON ba.user_id=u.id " &

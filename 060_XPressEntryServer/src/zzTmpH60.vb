@@ -1,12 +1,8 @@
 ' TEMPORARY (H60): lets the build reach method bodies; to be replaced.
-Public Class frmSettings1 : Inherits Form : End Class
 Namespace Global.XPressEntryForms
 Public Class frmEvents : Inherits Form : End Class
 Public Class frmMuster : Inherits Form : End Class
 Public Class frmAlarms : Inherits Form : End Class
 Public Class frmAddEditInfo : Inherits Form : End Class
 Public Class frmQuestionnaire : Inherits Form : End Class
-End Namespace
-Namespace Global.Ralvaria.Models
-Public Class CompanyColors : End Class
 End Namespace

@@ -65,12 +65,22 @@ Public Class HTTPServer
         Dim iHeadEnd As Integer = sReq.IndexOf(vbCrLf & vbCrLf)
         Dim saLines() As String = sReq.Substring(0, If(iHeadEnd < 0, sReq.Length, iHeadEnd)).Split({vbCrLf}, StringSplitOptions.None)
         Dim saFirst() As String = saLines(0).Split(" "c)
-        Dim http As New XPressReports.HttpData With {.Request_Method = saFirst(0), .Request_Filename = If(saFirst.Length > 1, saFirst(1), "/"), .Request_Headers = New Hashtable,
+        Dim http As New XPressReports.HttpData With {.Request_Method = saFirst(0), .Request_Filename = If(saFirst.Length > 1, saFirst(1), "/"), .Request_Headers = New Hashtable(StringComparer.OrdinalIgnoreCase),
             .Request_RemoteIP = CType(tc.TcpClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString(), .Request_ID = Now.ToString("yyyyMMddHHmmssfff_") & New Random().Next}
         For Each sLine In saLines.Skip(1)
             If sLine.IndexOf(":"c) > 0 Then http.Request_Headers(sLine.Substring(0, sLine.IndexOf(":"c)).Trim()) = sLine.Substring(sLine.IndexOf(":"c) + 1).Trim()
         Next
-        If iHeadEnd >= 0 Then http.Request_Body = Encoding.UTF8.GetBytes(sReq.Substring(iHeadEnd + 4))
+        If iHeadEnd >= 0 Then
+            ' The client read takes what arrived first; the rest of a Content-Length body is read here.
+            Dim lstBody As New List(Of Byte)(baRecvBytes.Skip(Encoding.UTF8.GetByteCount(sReq.Substring(0, iHeadEnd + 4))))
+            Dim baMore(4095) As Byte
+            Do While lstBody.Count < Ralvaria.Utilities.modGeneral.NullToInteger(http.Request_Headers("Content-Length"), 0)
+                Dim iRead As Integer = tc.TcpClient.GetStream().Read(baMore, 0, baMore.Length)
+                If iRead <= 0 Then Exit Do
+                lstBody.AddRange(baMore.Take(iRead))
+            Loop
+            http.Request_Body = lstBody.ToArray()
+        End If
         XPressReports.XPressEntryHTTPAPI.ProcessWebRequestFunction(http)
         If http.Response_Number = 200 AndAlso http.Request_Filename.StartsWith("/reader_stream") Then
             Dim iQuery As Integer = http.Request_Filename.IndexOf("?"c)

@@ -268,7 +268,7 @@ Partial Public Class cXPEServiceHost
         Dim remoteEndpoint = OperationContext.Current.IncomingMessageProperties.Item(RemoteEndpointMessageProperty.Name)
         Dim propV4 = CType(remoteEndpoint, RemoteEndpointMessageProperty)
 
-        http.Request_RemoteIP = propV4.Address
+        http.Request_RemoteIP = propV4?.Address ' Mono gives no remote endpoint property
 
         ' Set the Incoming Request Method (GET,POST,DELETE,OPTIONS)
         http.Request_Method = WebOperationContext.Current.IncomingRequest.Method

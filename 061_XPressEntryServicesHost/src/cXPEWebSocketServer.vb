@@ -150,7 +150,6 @@ Public Class cXPEWebSocketServer
     End Function
     Public Sub StartServer()
         webSocketListener = New HttpListener()
-        Dim tm As HttpListenerTimeoutManager = Me.webSocketListener.TimeoutManager
 
         ' A port of zero or less leaves that scheme out.
         If (m_iPort > 0) Then webSocketListener.Prefixes.Add("http://+:" & CStr(Me.m_iPort) & "/reader_stream/")

@@ -207,6 +207,10 @@ Namespace DatabaseSync
             Return If(dt Is Nothing, Nothing, dt.Rows)
         End Function
 
+        Public Function GetDataRowsBySQL(sSQL As String, lstParams As List(Of DbParameter)) As DataRowCollection
+            Return GetDataRowsBySQL(sSQL, lstParams, Nothing, Nothing)
+        End Function
+
         Public Function DoRecordsExist(sSQL As String, lstParams As IEnumerable(Of DbParameter), Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional ByRef sErr As String = "") As Boolean
             Return GlobalDb().DoRecordsExist(sSQL, lstParams, conn, trans, sErr)
         End Function
@@ -400,17 +404,26 @@ Namespace DatabaseSync
 
         ''' <summary>Fills a list or combo box with ItemWithID(text of sDisplayField, id) for each row of sSQL.</summary>
         Public Sub FillComboBoxFromDB(cbo As Object, sSQL As String, Optional sItemToSelect As String = "", Optional bForceSelection As Boolean = False, Optional iIDToSelect As Integer = -1, Optional bClear As Boolean = True, Optional sDisplayField As String = "name", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional bIsListIdField As Boolean = False, Optional bAllowBlankEntries As Boolean = False, Optional sFirstItem As String = "DO_NOT_INCLUDE", Optional sSecondItem As String = "DO_NOT_INCLUDE")
+            FillCombo(cbo, GetDataTableBySQL(sSQL, conn, trans), "id", sDisplayField, sItemToSelect, bForceSelection, iIDToSelect, bClear, bAllowBlankEntries, sFirstItem, sSecondItem)
+        End Sub
+
+        ''' <summary>The same on the database of sConn, with its id and text fields named.</summary>
+        Public Sub FillComboBoxFromDB(cbo As Object, sSQL As String, sConn As String, sIDField As String, sDisplayField As String, Optional sFirstItem As String = "DO_NOT_INCLUDE", Optional sSecondItem As String = "DO_NOT_INCLUDE", Optional sItemToSelect As String = "", Optional bForceSelection As Boolean = False, Optional bIsListIdField As Boolean = False, Optional bAllowBlankEntries As Boolean = False, Optional ByRef sErr As String = "")
+            FillCombo(cbo, GlobalDb(sConn).GetDataTableBySQL(sSQL, Nothing, Nothing, sErr), sIDField, sDisplayField, sItemToSelect, bForceSelection, -1, True, bAllowBlankEntries, sFirstItem, sSecondItem)
+        End Sub
+
+        ' "DO_NOT_INCLUDE" leaves an extra first or second entry (id -1) out.
+        Private Sub FillCombo(cbo As Object, dt As DataTable, sIDField As String, sDisplayField As String, sItemToSelect As String, bForceSelection As Boolean, iIDToSelect As Integer, bClear As Boolean, bAllowBlankEntries As Boolean, sFirstItem As String, sSecondItem As String)
             If bClear Then cbo.Items.Clear()
             If sFirstItem <> "DO_NOT_INCLUDE" Then cbo.Items.Add(New Forms.ItemWithID(sFirstItem, -1))
             If sSecondItem <> "DO_NOT_INCLUDE" Then cbo.Items.Add(New Forms.ItemWithID(sSecondItem, -1))
-            Dim dt As DataTable = GetDataTableBySQL(sSQL, conn, trans)
             If dt Is Nothing Then Return
             For Each dr As DataRow In dt.Rows
                 Dim sText As String = NullToString(dr(sDisplayField))
                 If sText.Trim() = "" AndAlso Not bAllowBlankEntries Then Continue For
-                Dim item As New Forms.ItemWithID(sText, dr("id"))
+                Dim item As New Forms.ItemWithID(sText, dr(sIDField))
                 cbo.Items.Add(item)
-                If iIDToSelect <> -1 AndAlso NullToInteger(dr("id"), -2) = iIDToSelect Then cbo.SelectedItem = item
+                If iIDToSelect <> -1 AndAlso NullToInteger(dr(sIDField), -2) = iIDToSelect Then cbo.SelectedItem = item
             Next
             If sItemToSelect <> "" Then
                 For i As Integer = 0 To cbo.Items.Count - 1

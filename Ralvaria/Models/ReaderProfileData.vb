@@ -206,7 +206,7 @@ Namespace Models
         <DataMember, FieldNotSynchronized> Public bio_algorithm As Integer
         <DataMember, FieldNotSynchronized> Public bio_extractor_type As Integer
         <DataMember, FieldNotSynchronized> Public bio_matcher_type As Integer
-        <DataMember, FieldNotSynchronized> Public company_validation_colors As String
+        <DataMember, FieldNotSynchronized> Public company_validation_colors As List(Of CompanyColors)
         <DataMember, FieldNotSynchronized> Public confirm_reader_logout As Boolean
         <DataMember, FieldNotSynchronized> Public custom_present_badge As String
         <DataMember, FieldNotSynchronized> Public device_time_sync_max_difference As Integer
@@ -282,10 +282,19 @@ Namespace Models
         Public Overrides Sub Fill(dr As DataRow)
             MyBase.Fill(dr)
             If String.IsNullOrEmpty(json_settings) Then Exit Sub
-            Dim ht As Dictionary(Of String, Object) = New Web.Script.Serialization.JavaScriptSerializer().DeserializeObject(json_settings)
+            Dim js As New Web.Script.Serialization.JavaScriptSerializer
+            Dim ht As Dictionary(Of String, Object) = js.DeserializeObject(json_settings)
             For Each f As Reflection.FieldInfo In GetSettingFields()
                 If ht.ContainsKey(f.Name) AndAlso ht(f.Name) IsNot Nothing AndAlso (Not dr.Table.Columns.Contains(f.Name) OrElse IsDBNull(dr(f.Name))) Then
-                    f.SetValue(Me, If(f.FieldType Is GetType(Byte()), Convert.FromBase64String(ht(f.Name)), Convert.ChangeType(ht(f.Name), f.FieldType, Globalization.CultureInfo.InvariantCulture)))
+                    Dim o As Object = ht(f.Name)
+                    If f.FieldType Is GetType(Byte()) Then
+                        o = Convert.FromBase64String(o)
+                    ElseIf TypeOf o Is IConvertible Then
+                        o = Convert.ChangeType(o, f.FieldType, Globalization.CultureInfo.InvariantCulture)
+                    Else
+                        o = js.Deserialize(js.Serialize(o), f.FieldType)
+                    End If
+                    f.SetValue(Me, o)
                 End If
             Next
         End Sub
@@ -302,6 +311,27 @@ Namespace Models
 
         Private Function GetSettingFields() As IEnumerable(Of Reflection.FieldInfo)
             Return Me.GetType.GetFields.Where(Function(f) f.DeclaringType Is GetType(ReaderProfileData) AndAlso f.Name <> "json_settings")
+        End Function
+    End Class
+
+    ''' <summary>The validation colors and messages a reader shows for one company's users; one entry per company.</summary>
+    <Serializable, DataContract>
+    Public Class CompanyColors
+        <DataMember> Public company_id As Integer = -1
+        <DataMember> Public company_name As String
+        <DataMember> Public valid_fore As Integer
+        <DataMember> Public valid_back As Integer
+        <DataMember> Public invalid_fore As Integer
+        <DataMember> Public invalid_back As Integer
+        <DataMember> Public granted_message As String
+        <DataMember> Public denied_message As String
+
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Return TypeOf obj Is CompanyColors AndAlso CType(obj, CompanyColors).company_id = company_id
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return company_id
         End Function
     End Class
 End Namespace

@@ -141,7 +141,6 @@ Namespace RFID
 
         Public Sub Dispose() Implements IDisposable.Dispose
             [Stop]()
-            m_Stop.Dispose()
         End Sub
     End Class
 

@@ -16,7 +16,7 @@ Public Class ServicesHostTests
 
     ' The licence refuses, so a cXPEServiceHost made by its constructors throws: the tests make the
     ' host without them, as what lies behind the check, and the service's sessions get theirs the same way.
-    Private Class cUnlicensedInstances
+    Friend Class cUnlicensedInstances
         Implements IInstanceProvider
         Public Function GetInstance(ic As InstanceContext) As Object Implements IInstanceProvider.GetInstance
             Return FormatterServices.GetUninitializedObject(GetType(cXPEServiceHost))
@@ -109,6 +109,36 @@ Public Class ServicesHostTests
         End Try
         Assert.Equal(0, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM activity_queue"))
         Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
+    End Sub
+
+    ' The handheld HTTP API on the legacy server (Mono's WCF web host takes no raw POST body): the reader
+    ' names itself with its setup credential, reads the versions and posts an activity line.
+    <Fact>
+    Public Sub HandheldPostsActivityOverHttp()
+        CreateDatabase()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE readers SET credential = 'k2' WHERE id = 2"))
+        modXpressEntry.g_Settings.UseLegacyHTTPServer = True
+        Dim host = NewHost()
+        Dim t As Type = GetType(cXPEServiceHost)
+        t.GetMethod("StartActivityQueueProcessor", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+        t.GetMethod("StartTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+        Dim sURL = "http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?reader_id=2&credential=k2"
+        Try
+            Using wc As New WebClient()
+                Assert.StartsWith("readers,reader_profiles,", wc.DownloadString(sURL))
+                Assert.Equal("OK", wc.UploadString(sURL, "request=access&user_id=5&badge_no=1001&reader_id=2&zone_start=7&zone_end=6&message_content=ALLOW&timestamp=2026-01-05 08:00:00"))
+                Dim ex = Assert.Throws(Of WebException)(Function() wc.DownloadString(sURL.Replace("k2", "k3")))
+                Assert.Equal(HttpStatusCode.Unauthorized, CType(ex.Response, HttpWebResponse).StatusCode)
+            End Using
+            For i = 1 To 100
+                If modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001' AND zone_end_id = 6") = 1 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001' AND zone_end_id = 6"))
+        Finally
+            t.GetMethod("StopTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
     End Sub
 
     <Fact>
