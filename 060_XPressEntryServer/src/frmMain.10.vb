@@ -1217,10 +1217,6 @@ Partial Public Class frmMain
         resources.ApplyResources(Me.colServerLogData, "colServerLogData")
         Me.colServerLogData.Name = "colServerLogData"
         '
-        'ServerLogsBindingSource
-        '
-        Me.ServerLogsBindingSource.Sort = ""
-        '
         'bnRecords
         '
         Me.bnRecords.AddNewItem = Nothing
@@ -1429,14 +1425,6 @@ Partial Public Class frmMain
         '
         Me.TextUserToolStripMenuItem.Name = "TextUserToolStripMenuItem"
         resources.ApplyResources(Me.TextUserToolStripMenuItem, "TextUserToolStripMenuItem")
-        '
-        'MusterScannedDataBindingSource
-        '
-        Me.MusterScannedDataBindingSource.Sort = "timestamp desc"
-        '
-        'MusterMissingDataBindingSource
-        '
-        Me.MusterMissingDataBindingSource.Sort = "timestamp desc"
         '
         'cmsMusterHeader
         '

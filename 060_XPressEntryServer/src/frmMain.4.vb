@@ -195,7 +195,7 @@ Partial Public Class frmMain
             End Select
         End If
         If Not String.IsNullOrEmpty(sFilterText) Then sSQL = If(sSQL = "", "WHERE ", sSQL & " AND ") & CStr(GetActivitySQLFilterText(sFilterText))
-        Return sSQL & " "
+        Return If(sSQL = "", "", sSQL & " ")
     End Function
 
     ''' <summary>

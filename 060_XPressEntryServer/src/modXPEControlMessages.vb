@@ -5,6 +5,7 @@ Public Module modXPEControlMessages
     ''' pairs must keep this pattern.
     ''' </summary>
     Public Enum XPE_CONTROL_MESSAGES As Integer
+        NULL = -1 ' no message chosen
         CUSTOM_MESSAGE = 0
         CUSTOM_MESSAGE_ACK = 1
         INSTALL_HH_SOFTWARE = 2

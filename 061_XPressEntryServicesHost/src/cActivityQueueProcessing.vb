@@ -438,10 +438,10 @@ ORDER BY id ASC
             cmdInsert.Connection = conn
             cmdInsert.Transaction = trans
 
-            cmdInsert.Parameters("@message").Value = sLine
-            cmdInsert.Parameters("@client").Value = sClient
-            cmdInsert.Parameters("@updated_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
-            cmdInsert.Parameters("@created_at").Value = Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert()
+            cmdInsert.Parameters("message").Value = sLine
+            cmdInsert.Parameters("client").Value = sClient
+            cmdInsert.Parameters("updated_at").Value = modDatabase.UtcNowForDBInsert()
+            cmdInsert.Parameters("created_at").Value = modDatabase.UtcNowForDBInsert()
             cmdInsert.ExecuteNonQuery()
 
             bReturn = True

@@ -25,6 +25,10 @@ Namespace DatabaseSync
         Public g_iConnType As DB_TYPES = DB_TYPES.UNSPECIFIED
         Public g_sPathData As String = ""
         Public g_LicenseData As Object = Nothing
+        ' SQLite PRAGMA journal_mode / locking_mode / synchronous for every connection cDb opens ("" leaves the default).
+        Public g_sSQLiteDBJournalMode As String = ""
+        Public g_sSQLiteDBLockingMode As String = ""
+        Public g_sSQLiteDBSynchronousMode As String = ""
         Public m_writeLogDelegate As WriteLogDelegate = Nothing
         ' Table name -> column list of its CREATE TABLE (SQLite dialect) and its version; filled by the programs.
         Public g_htTableCreateStatements As New Hashtable

@@ -57,19 +57,23 @@ Namespace Utilities
                 Dim le As New LogEntry(iType, sMsg, iSource)
                 If LogQueueHandler.Enqueue(le) Then Return
                 Dim sErr As String = ""
-                If String.IsNullOrEmpty(modDatabase.g_sConn) OrElse Not WriteLogEntry(modDatabase.GlobalDb(), le, Nothing, Nothing, sErr) Then
+                ' Written at once on its own connection; while the database is locked by another writer (e.g. a migration's
+            ' transaction) it waits at most LOCKED_WAIT_SECONDS and then goes to the file log instead.
+            If String.IsNullOrEmpty(modDatabase.g_sConn) OrElse Not WriteLogEntry(modDatabase.GlobalDb(), le, Nothing, Nothing, sErr, LOCKED_WAIT_SECONDS) Then
                     FileLogger.WriteToFile(iType.ToString & " : " & iSource.ToString & " : " & sMsg & If(sErr = "", "", " (" & sErr & ")"))
                 End If
             End Sub
 
-            Public Shared Function WriteLogEntry(db As cDb, le As LogEntry, conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
+            Private Const LOCKED_WAIT_SECONDS As Integer = 2
+
+            Public Shared Function WriteLogEntry(db As cDb, le As LogEntry, conn As DbConnection, trans As DbTransaction, ByRef sErr As String, Optional iTimeout As Integer = 0) As Boolean
                 Dim lstParams As New List(Of DbParameter) From {
                     db.NewDbParameter("source", DbType.Int32, CInt(le.source)),
                     db.NewDbParameter("type", DbType.Int32, CInt(le.type)),
                     db.NewDbParameter("created_at", DbType.DateTime, le.created_at),
                     db.NewDbParameter("updated_at", DbType.DateTime, le.created_at),
                     db.NewDbParameter("data", DbType.String, If(le.data, ""))}
-                Return db.ExecuteNonQuery("INSERT INTO server_logs (source,type,created_at,updated_at,data) VALUES (@source,@type,@created_at,@updated_at,@data)", lstParams, sErr, conn, trans) > 0
+                Return db.ExecuteNonQuery("INSERT INTO server_logs (source,type,created_at,updated_at,data) VALUES (@source,@type,@created_at,@updated_at,@data)", lstParams, sErr, conn, trans, iTimeout) > 0
             End Function
         End Class
 

@@ -93,7 +93,8 @@ Namespace Utilities
         End Function
 
         ' The program's SQL, written for SQL Server too, also runs on SQLite: the SQL Server functions it uses
-        ' (NOW() and GETUTCDATE() as UTC text like UtcNowForDBInsert, GETDATE() local, DATALENGTH in bytes, LEN) are given to each SQLite connection.
+        ' (NOW() and GETUTCDATE() as UTC text like UtcNowForDBInsert, GETDATE() local, DATALENGTH in bytes, LEN) are given to each SQLite
+        ' connection, with the PRAGMAs set on the command line (g_sSQLiteDB...).
         Private Shared Sub SQLiteOpened(sender As Object, e As StateChangeEventArgs)
             If e.CurrentState <> ConnectionState.Open Then Return
             Dim conn As SQLiteConnection = CType(sender, SQLiteConnection)
@@ -101,6 +102,14 @@ Namespace Utilities
             conn.CreateFunction("DATALENGTH", Function(o As Object) If(o Is Nothing OrElse IsDBNull(o), CType(Nothing, Long?), If(TypeOf o Is Byte(), CType(o, Byte()).LongLength, Text.Encoding.UTF8.GetByteCount(o.ToString()))))
             conn.CreateFunction("GETUTCDATE", Function() DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
             conn.CreateFunction("GETDATE", Function() DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+            For Each kv In {New KeyValuePair(Of String, String)("journal_mode", g_sSQLiteDBJournalMode), New KeyValuePair(Of String, String)("locking_mode", g_sSQLiteDBLockingMode), New KeyValuePair(Of String, String)("synchronous", g_sSQLiteDBSynchronousMode)}
+                If System.Text.RegularExpressions.Regex.IsMatch(If(kv.Value, ""), "^[A-Za-z0-9]+$") Then
+                    Using cmd As DbCommand = conn.CreateCommand()
+                        cmd.CommandText = "PRAGMA " & kv.Key & "=" & kv.Value
+                        cmd.ExecuteNonQuery()
+                    End Using
+                End If
+            Next
             conn.CreateFunction("LEN", Function(o As Object) If(o Is Nothing OrElse IsDBNull(o), CType(Nothing, Long?), o.ToString().TrimEnd().Length))
         End Sub
 
@@ -162,7 +171,7 @@ Namespace Utilities
                 Case DB_TYPES.OLEDB : p = New OleDb.OleDbParameter()
                 Case Else : p = New Microsoft.Data.Sqlite.SqliteParameter()
             End Select
-            p.ParameterName = If(sName.StartsWith("@"), sName, "@" & sName)
+            p.ParameterName = sName
             If iType <> System.Data.DbType.Object Then p.DbType = iType
             p.Value = If(oValue, DBNull.Value)
             Return p
