@@ -22,9 +22,9 @@ Namespace Forms
         End Sub
 
         ''' <summary>Adds an ItemWithID per row of sSQL, whose first column is the ID and second the text.</summary>
-        Public Sub FillComboOrListFromDbCmd(ByVal cbo As Object, ByVal sSQL As String)
+        Public Sub FillComboOrListFromDbCmd(ByVal cbo As Object, ByVal sSQL As String, Optional ByVal conn As Common.DbConnection = Nothing)
             Dim sErr As String = ""
-            Dim dt As DataTable = DatabaseSync.modDatabase.GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
+            Dim dt As DataTable = DatabaseSync.modDatabase.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
             If dt Is Nothing Then Exit Sub
             For Each dr As DataRow In dt.Rows
                 cbo.Items.Add(New ItemWithID(If(IsDBNull(dr(1)), "", dr(1).ToString()), dr(0)))

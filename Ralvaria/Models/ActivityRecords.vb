@@ -26,7 +26,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -39,7 +40,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -55,7 +57,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>Sets user from the user columns of a row read for this activity.</summary>
@@ -75,7 +78,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -87,7 +91,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 

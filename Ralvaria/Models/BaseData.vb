@@ -106,20 +106,12 @@ Namespace Models
         <DataMember> Public deleted_at As String
         <DataMember, FieldNotSynchronized> Public lstDependencies As New List(Of BaseDataDependency)
 
-        Public Sub New()
-        End Sub
-
-        ''' <summary>bAllFields also reads the fields that are not columns (names and values a query joins in).</summary>
-        Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            Fill(dr)
-            If bAllFields Then FillNotSynchronized(dr)
-        End Sub
-
         ''' <summary>Sets each column field from the column of the same name; NULL and missing columns leave the field as it is.</summary>
         Public Overridable Sub Fill(dr As DataRow)
             FillFields(dr, False)
         End Sub
 
+        ''' <summary>Sets the fields that are not columns (names and values a query joins in) the same way.</summary>
         Public Sub FillNotSynchronized(dr As DataRow)
             FillFields(dr, True)
         End Sub

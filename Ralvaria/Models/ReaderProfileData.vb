@@ -209,7 +209,7 @@ Namespace Models
         <DataMember, FieldNotSynchronized> Public company_validation_colors As List(Of CompanyColors)
         <DataMember, FieldNotSynchronized> Public confirm_reader_logout As Boolean
         <DataMember, FieldNotSynchronized> Public custom_present_badge As String
-        <DataMember, FieldNotSynchronized> Public device_time_sync_max_difference As Integer
+        <DataMember, FieldNotSynchronized> Public device_time_sync_max_difference As Integer = 1
         <DataMember, FieldNotSynchronized> Public disable_muster_zone_setting As Boolean
         <DataMember, FieldNotSynchronized> Public doors_selected As String
         <DataMember, FieldNotSynchronized> Public enable_entry_exit_item As Boolean
@@ -232,7 +232,7 @@ Namespace Models
         <DataMember, FieldNotSynchronized> Public need_pass_lock_mode As Boolean
         <DataMember, FieldNotSynchronized> Public need_pass_lockscreen As Boolean
         <DataMember, FieldNotSynchronized> Public need_pass_settings As Boolean
-        <DataMember, FieldNotSynchronized> Public online_timeout As Integer
+        <DataMember, FieldNotSynchronized> Public online_timeout As Integer = 2000
         <DataMember, FieldNotSynchronized> Public override_denied_access_in_events As Boolean
         <DataMember, FieldNotSynchronized> Public panic_alert_settings As String
         <DataMember, FieldNotSynchronized> Public pass_exit_app As String
@@ -246,12 +246,12 @@ Namespace Models
         <DataMember, FieldNotSynchronized> Public require_valid_badge_for_access As Boolean
         <DataMember, FieldNotSynchronized> Public send_full_pictures As Boolean
         <DataMember, FieldNotSynchronized> Public send_only_sha256_credential As Boolean
-        <DataMember, FieldNotSynchronized> Public server_connection_check_time_interval As Integer
+        <DataMember, FieldNotSynchronized> Public server_connection_check_time_interval As Integer = 10
         <DataMember, FieldNotSynchronized> Public server_connection_status_colors As String
         <DataMember, FieldNotSynchronized> Public server_offline_display_buffer_time As Integer
         <DataMember, FieldNotSynchronized> Public set_doors_based_on_handheld_gps_location As Boolean
         <DataMember, FieldNotSynchronized> Public show_search_filter As Boolean
-        <DataMember, FieldNotSynchronized> Public small_img_size As Integer
+        <DataMember, FieldNotSynchronized> Public small_img_size As Integer = 200
         <DataMember, FieldNotSynchronized> Public uhf_epc_parse As Boolean
         <DataMember, FieldNotSynchronized> Public uhf_validation As Boolean
         <DataMember, FieldNotSynchronized> Public uhf_validation_code As String
@@ -275,7 +275,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>The columns, then the settings kept only in json_settings.</summary>

@@ -43,7 +43,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>The columns, and the udf_(id) columns of the row into htCustomFields.</summary>
@@ -82,7 +83,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -111,7 +113,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -134,7 +137,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -149,7 +153,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -168,7 +173,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -187,11 +193,12 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         Public Sub New(dr As DataRow, bPicture As Boolean, bThumbnail As Boolean, bTiny As Boolean)
-            MyBase.New(dr)
+            Fill(dr)
             If Not bPicture Then picture = Nothing
             If Not bThumbnail Then thumbnail = Nothing
             If Not bTiny Then tiny = Nothing
@@ -212,7 +219,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -227,7 +235,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -244,7 +253,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>The user's place after an activity: a granted scan moves the user to its end zone, unless it is marked to leave the occupancy alone.</summary>
@@ -295,7 +305,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>Group and user together name one membership.</summary>
@@ -368,7 +379,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -389,7 +401,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 End Namespace

@@ -15,7 +15,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -34,7 +35,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -48,7 +50,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -64,7 +67,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -78,7 +82,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -92,7 +97,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -106,7 +112,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -160,7 +167,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -197,7 +205,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -235,7 +244,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
@@ -255,7 +265,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
 
         ''' <summary>A query counting the rows the summary query returns.</summary>
@@ -287,7 +298,8 @@ Namespace Models
         End Sub
 
         Public Sub New(dr As DataRow, Optional bAllFields As Boolean = False)
-            MyBase.New(dr, bAllFields)
+            Fill(dr)
+            If bAllFields Then FillNotSynchronized(dr)
         End Sub
     End Class
 
