@@ -423,7 +423,7 @@ Public Class AMAGDataManager
 
                 bRet = UpdateGroupsUsers(bPartial, lsUsersExternal)
 
-            Case LISTS.TIME_CODES
+            Case LISTS.TIMEZONES
 
                 bRet = UpdateGenericTable(AddressOf GetAmagTimeCodes, _
                                      "timezones", _
@@ -432,7 +432,7 @@ Public Class AMAGDataManager
                                      AddressOf MyBase.RaiseTimezonesUpdated, _
                                      AddressOf MyBase.RaiseTimezonesRemoved)
 
-            Case LISTS.TIME_CODE_INTERVALS
+            Case LISTS.TIMEZONE_INTERVALS
                 bRet = UpdateGenericTable(AddressOf GetAMAGTimeCodeIntervals, _
                                           "timezone_intervals", _
                                           Nothing, _

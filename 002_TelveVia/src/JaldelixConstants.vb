@@ -19,4 +19,9 @@ Module JaldelixConstants
     ''' Occupancy requests use their own page size instead of DEFAULT_PAGE_SIZE.
     ''' </summary>
     Public Const OCCUPANCY_PAGE_SIZE As Integer = 100
+    ''' <summary>Zones a new database starts with (modDatabaseXPE): 1 Building (inside), 2 Outside.</summary>
+    Public Enum ZONE_DEFAULTS
+        ROOM_IN = 1
+        ROOM_OUT = 2
+    End Enum
 End Module

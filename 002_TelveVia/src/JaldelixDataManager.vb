@@ -171,7 +171,7 @@ Public Class JaldelixDataManager
             arrDoors = dbConn.GetDataRowsBySQL(sSQL, , , sErr)
             If arrDoors IsNot Nothing AndAlso arrDoors.Count > 0 Then
                 For Each iRow As DataRow In arrDoors
-                    DoorIDs.Add(iRow("id"), iRow("name"))
+                    DoorIDs.Add(CInt(iRow("id")), iRow("name"))
                 Next
             End If
         End Sub
@@ -963,37 +963,37 @@ Public Class JaldelixDataManager
 
         Try
             Select Case listName  ' Switch statement to do various updates
-                Case modDataManagerEnums.LISTS.LIST_USERS
+                Case modDataManagerEnums.LISTS.USERS
                     If bRet Then
                         bRet = UpdateGenericTable(sErr, "users", False,
                                     AddressOf RaiseUsersUpdated, AddressOf RaiseUsersRemoved, AddressOf JaldelixRESTGetAllPersons, Nothing, Nothing, Nothing)
                     End If
-                Case modDataManagerEnums.LISTS.LIST_BADGES
+                Case modDataManagerEnums.LISTS.BADGES
                     If bRet Then
                         bRet = UpdateGenericTable(sErr, "badges", False,
                                                     AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved, AddressOf JaldelixRESTGetAllBadges, Nothing, Nothing, AddressOf MapBadgeData)
                     End If
-                Case modDataManagerEnums.LISTS.LIST_PICTURES
+                Case modDataManagerEnums.LISTS.PICTURES
                     ' The result is not assigned to bRet. A failed picture update still fails
                     ' the call through sErr, which the Finally checks.
                     UpdatePictures(sErr, bPartial)
-                Case modDataManagerEnums.LISTS.LIST_FINGERPRINTS
+                Case modDataManagerEnums.LISTS.FINGERPRINTS
                     If bRet Then
                         bRet = UpdateGenericTable(sErr, "fingerprints", False,
                                                 AddressOf RaiseFingerPrintsUpdated, AddressOf RaiseFingerPrintsRemoved, AddressOf JaldelixRESTGetAllFingerprints, Nothing, AddressOf MapFingerprintData, Nothing)
                     End If
-                Case modDataManagerEnums.LISTS.LIST_USERS_GROUPS
+                Case modDataManagerEnums.LISTS.GROUPS_USERS
                     If bRet Then
                         bRet = UpdateGenericCMMTable("groups_users", AddressOf MapBadges).Success
                     End If
-                Case modDataManagerEnums.LISTS.LIST_DOORS, modDataManagerEnums.LISTS.LIST_READERS
+                Case modDataManagerEnums.LISTS.DOORS, modDataManagerEnums.LISTS.READERS
                     CreateReadersAndDoors()
                     bRet = True
-                Case modDataManagerEnums.LISTS.LIST_TIMEZONES, modDataManagerEnums.LISTS.LIST_TIMEZONES_INT, modDataManagerEnums.LISTS.LIST_GROUPS, modDataManagerEnums.LISTS.LIST_GROUPS_READERS
+                Case modDataManagerEnums.LISTS.TIMEZONES, modDataManagerEnums.LISTS.TIMEZONE_INTERVALS, modDataManagerEnums.LISTS.GROUPS, modDataManagerEnums.LISTS.GROUPS_READERS
                     ' Timezones, groups and their reader links all come from the same profile
                     ' pull.
                     If bRet Then bRet = UpdatePartialCMMTables().Success
-                Case modDataManagerEnums.LISTS.LIST_VALIDATION_CODES
+                Case modDataManagerEnums.LISTS.VALIDATION_MESSAGES
                     If bRet Then bRet = UpdateValidationMessages(sErr)
                 Case Else
                     sErr = String.Format("Custom sync Not supported For table {0}", listName)
@@ -1803,6 +1803,7 @@ Public Class JaldelixDataManager
         sRoute = "/XMPRest" & sRoute
         Dim sLogMsg As String = method.ToString & " " & sRoute
         Try
+            If m_HttpXMPClient Is Nothing AndAlso Not GetRESTClient(sErr) Then Return Nothing
             Dim bLoginOK As Boolean = Not bRequiresAuthorization
             ' A stored token is reused while its expiration is still in the future. Requests
             ' that need no authorization skip login altogether, which keeps JaldelixRESTLogin
@@ -1826,9 +1827,8 @@ Public Class JaldelixDataManager
                 Return Nothing
             End If
 
-            ' The request is sent through m_HttpXMPClient with a relative route. GetRESTClient
-            ' must therefore have run first, as GetStatus does, to create the client and set
-            ' its BaseAddress.
+            ' The request is sent through m_HttpXMPClient with a relative route; the client is
+            ' built above when neither GetStatus nor an earlier request has built it.
             Dim request As HttpRequestMessage = New HttpRequestMessage(method, sRoute)
 
             If bRequiresAuthorization Then request.Headers.Add("Authorization", GetBearerToken())

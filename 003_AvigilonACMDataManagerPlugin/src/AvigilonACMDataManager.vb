@@ -61,7 +61,7 @@ Public Class AvigilonACMDataManager
 
 #Region "XML Event Listening"
     Private bClientListSync As New Object
-    Private ClientList As List(Of AvigilonThreadedTCPClient)
+    Private ClientList As List(Of Bosch5ThreadedTCPClient)
 
     Private listener As TcpListener = Nothing
     Private m_WatcherThread As Thread = Nothing
@@ -926,21 +926,8 @@ ORDER BY trxdateutc DESC
                 bRet = UpdateUsersBadgesPhotos(bPartial, sErr)
             Case modDataManagerEnums.LISTS.ZONES
                 bRet = UpdateZones(sErr, lstZones)
-            Case modDataManagerEnums.LISTS.WORK_HOURS
-            Case modDataManagerEnums.LISTS.VISIT_REASONS
-            Case modDataManagerEnums.LISTS.VISITORS
-            Case modDataManagerEnums.LISTS.WORK_SCHEDULES
             Case modDataManagerEnums.LISTS.BADGE_TYPES
             Case modDataManagerEnums.LISTS.ACTIVITIES
-            Case modDataManagerEnums.LISTS.COUNTERS
-            Case modDataManagerEnums.LISTS.SERVER_CONNECTION
-            Case modDataManagerEnums.LISTS.COMMANDS
-            Case modDataManagerEnums.LISTS.STATE
-            Case modDataManagerEnums.LISTS.APB_AREAS
-            Case modDataManagerEnums.LISTS.GLOBAL_COUNT
-            Case modDataManagerEnums.LISTS.ALARMS
-            Case modDataManagerEnums.LISTS.LOCKERS
-            Case modDataManagerEnums.LISTS.WATCH_TABLE
             Case modDataManagerEnums.LISTS.USERS_LAST_ZONE
 
         End Select
@@ -1047,13 +1034,13 @@ ORDER BY trxdateutc DESC
             bRet = UpdateDoorsAndReaders(sErr, lstReaders, lstDoors)
         End If
 
+        If bRet Then
+            bRet = UpdateGroupsAndGroupsReaders(lstDoors, sErr)
+        End If
+
         'Wipe our ROLE record list
         If bRet Then
             bRet = UpdateRoles(sErr)
-        End If
-
-        If bRet Then
-            bRet = UpdateGroupsAndGroupsReaders(lstDoors, sErr)
         End If
 
         If bFromPartial AndAlso m_bPartialUsers Then
@@ -1101,7 +1088,7 @@ ORDER BY trxdateutc DESC
         m_WatcherThread.Start()
     End Sub
 
-    Private Sub OnClientConnect(ByVal tc As AvigilonThreadedTCPClient)
+    Private Sub OnClientConnect(ByVal tc As Bosch5ThreadedTCPClient)
         Dim sIP As String = ""
         If tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing Then
             sIP = " from Remote IP:" & tc.TcpClient.Client.RemoteEndPoint.ToString
@@ -1109,11 +1096,11 @@ ORDER BY trxdateutc DESC
 
         MyBase.RaiseLoggedEvent("Watcher Client Connected" & sIP, LOG_TYPE.DEBUG)
     End Sub
-    Private Sub OnClientError(ByVal tc As AvigilonThreadedTCPClient, ByVal sErrorMessage As String)
+    Private Sub OnClientError(ByVal tc As Bosch5ThreadedTCPClient, ByVal sErrorMessage As String)
         MyBase.RaiseLoggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, LOG_TYPE.ERROR)
         m_bWatcherThreadError = True
     End Sub
-    Private Sub OnProcessTcpData(tc As AvigilonThreadedTCPClient, baData() As Byte, iReadLen As Integer)
+    Private Sub OnProcessTcpData(tc As Bosch5ThreadedTCPClient, baData() As Byte, iReadLen As Integer)
         Static sCurrentMessage As String = ""
         Dim sMessages As String = Text.Encoding.ASCII.GetString(baData)
         If Not String.IsNullOrEmpty(sCurrentMessage) Then
@@ -1147,7 +1134,7 @@ ORDER BY trxdateutc DESC
             sCurrentMessage &= sMessages
         End If
     End Sub
-    Private Sub OnClientDisconnect(ByVal tc As AvigilonThreadedTCPClient)
+    Private Sub OnClientDisconnect(ByVal tc As Bosch5ThreadedTCPClient)
         Dim sIP As String = ""
         On Error Resume Next
         If tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing Then
@@ -1185,11 +1172,11 @@ ORDER BY trxdateutc DESC
                     Dim iClientNumber As Integer = 0
                     SyncLock bClientListSync
                         If ClientList Is Nothing Then
-                            ClientList = New List(Of AvigilonThreadedTCPClient)
+                            ClientList = New List(Of Bosch5ThreadedTCPClient)
                         End If
                         iClientNumber = ClientList.Count + 1
                     End SyncLock
-                    Dim ClientItem As New AvigilonThreadedTCPClient(client, iClientNumber)
+                    Dim ClientItem As New Bosch5ThreadedTCPClient(client, iClientNumber)
 
                     AddHandler ClientItem.ClientConnect, AddressOf OnClientConnect
                     AddHandler ClientItem.ClientClose, AddressOf OnClientDisconnect
@@ -1199,7 +1186,7 @@ ORDER BY trxdateutc DESC
 
                     SyncLock bClientListSync
                         If ClientList Is Nothing Then
-                            ClientList = New List(Of AvigilonThreadedTCPClient)
+                            ClientList = New List(Of Bosch5ThreadedTCPClient)
                         End If
                         ClientList.Add(ClientItem)
                         ClientItem.ClientThread.Start()
@@ -1218,7 +1205,7 @@ ORDER BY trxdateutc DESC
         End Try
     End Sub
 
-    Private Sub CloseClient(ByRef cClient As AvigilonThreadedTCPClient)
+    Private Sub CloseClient(ByRef cClient As Bosch5ThreadedTCPClient)
         Try
             Dim ns As NetworkStream = cClient.TcpClient.GetStream()
             cClient.Connected = False
@@ -1251,7 +1238,7 @@ ORDER BY trxdateutc DESC
                 End If
 
                 For iPos As Integer = ClientList.Count - 1 To 0 Step -1
-                    Dim ClientItem As AvigilonThreadedTCPClient = ClientList(iPos)
+                    Dim ClientItem As Bosch5ThreadedTCPClient = ClientList(iPos)
                     CloseClient(ClientItem)
                 Next
             End SyncLock

@@ -93,14 +93,14 @@ Public Class frmAvigilonACMDataManager
                 htCFCurrentMap = m_htOptions.Item("CustomFields")
             End If
             If _testAvigilon Is Nothing Then _testAvigilon = New AvigilonACMDataManager
-            CtlCustomFields1.LoadDictionaryOfCustomFields(htCFCurrentMap, _testAvigilon.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.identities), Nothing, GetListOfUDFs)
+            CtlCustomFields1.LoadDictionaryOfCustomFields(htCFCurrentMap, _testAvigilon.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS), Nothing, GetListOfUDFs)
         End If
         m_bLoadingForm = False
         ' This rebuilds m_htOptions from the controls, so from here on it is a new table and the
         ' caller's original is not changed. The custom field control was loaded above, so the
         ' stored mapping carries over into "CustomFields".
         CreateOrLoadTestConnect()
-        Dim slAvigilonFields As List(Of String) = _testAvigilon.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.identities)
+        Dim slAvigilonFields As List(Of String) = _testAvigilon.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS)
         ' The mapping is loaded again because CreateOrLoadTestConnect is what guarantees
         ' _testAvigilon exists when there are no options.
         CtlCustomFields1.LoadDictionaryOfCustomFields(htCFCurrentMap, slAvigilonFields, Nothing, GetListOfUDFs())

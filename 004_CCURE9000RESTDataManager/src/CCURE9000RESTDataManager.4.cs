@@ -22,7 +22,7 @@ namespace CCURE9000RESTDataManager
         /// <summary>
         /// Syncs one table chosen by listName and returns true on success. Every path needs a live
         /// session first, and a connection failure returns false before any list is touched.
-        /// UPDATE_ALL_TABLES hands off to the full sync, which opens its own session. Any other
+        /// ALL hands off to the full sync, which opens its own session. Any other
         /// list value that has no case is logged and returns true, because bSuccess still holds the
         /// session result.
         /// </summary>
@@ -60,7 +60,7 @@ namespace CCURE9000RESTDataManager
             {
                 switch (listName)
                 {
-                    case DataManagerBase.modDataManagerEnums.LISTS.UPDATE_ALL_TABLES:
+                    case DataManagerBase.modDataManagerEnums.LISTS.ALL:
                         #region All
                         bSuccess = UpdateTables(sender);
                         #endregion
@@ -70,7 +70,7 @@ namespace CCURE9000RESTDataManager
                         bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Area", "zones",
                             new RaiseUpdated(RaiseZonesUpdated), new RaiseRemoved(RaiseZonesRemoved),
                             bPartial, ref lstZones, ref sErr, new MapDelegate(MapZone),
-                            m_lTimezoneDisplayProperties: m_lZoneDisplayProperties);
+                            displayProperties: m_lZoneDisplayProperties);
                         #endregion
                         break;
                     case modDataManagerEnums.LISTS.GROUPS:
@@ -79,7 +79,7 @@ namespace CCURE9000RESTDataManager
                             bSuccess = UpdateGeneric("Clearance", "groups",
                             new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                             bPartial, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                            m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                            displayProperties: m_lGroupDisplayProperties);
                         #endregion
                         break;
                     case modDataManagerEnums.LISTS.GROUPS_USERS:
@@ -100,7 +100,7 @@ namespace CCURE9000RESTDataManager
                             bSuccess = UpdateGeneric("Clearance", "groups",
                                                       new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                                                       false, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                                                      m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                                                      displayProperties: m_lGroupDisplayProperties);
 
                             // The per-group results all build up in lstGroupsUsers. The delete
                             // check below compares against this combined list, so it must hold
@@ -120,9 +120,9 @@ namespace CCURE9000RESTDataManager
                                                         "groups_users",
                                                         new RaiseUpdated(RaiseGroupsUsersUpdated), new RaiseRemoved(RaiseGroupsUsersRemoved),
                                                         bPartial, ref lstGroupsUsers, ref sErr,
-                                                        m_lMapFromDBDelegate: new MapDelegateDB(MapGroupUser),
-                                                        m_lTimezoneDisplayProperties: m_lGroupUserDisplayProperties,
-                                                        m_sURLParameters: RemoveDMPrefix(gh.external_id));
+                                                        mapFunctionDB: new MapDelegateDB(MapGroupUser),
+                                                        displayProperties: m_lGroupUserDisplayProperties,
+                                                        groupId: RemoveDMPrefix(gh.external_id));
                             }
 
                             if (bSuccess)
@@ -155,8 +155,8 @@ namespace CCURE9000RESTDataManager
                                                      "groups_users",
                                                      new RaiseUpdated(RaiseGroupsUsersUpdated), new RaiseRemoved(RaiseGroupsUsersRemoved),
                                                      bPartial, ref lstGroupsUsers, ref sErr,
-                                                     m_lMapFromDBDelegate: new MapDelegateDB(MapGroupUser),
-                                                     m_lTimezoneDisplayProperties: m_lGroupUserDisplayProperties);
+                                                     mapFunctionDB: new MapDelegateDB(MapGroupUser),
+                                                     displayProperties: m_lGroupUserDisplayProperties);
                         }
                         #endregion
                         break;
@@ -173,7 +173,7 @@ namespace CCURE9000RESTDataManager
                             bSuccess = UpdateGeneric("Clearance", "groups",
                                                       new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                                                       false, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                                                      m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                                                      displayProperties: m_lGroupDisplayProperties);
 
                             foreach (BaseData gh in lstGroups)
                             {
@@ -183,9 +183,9 @@ namespace CCURE9000RESTDataManager
                                                              "groups_readers",
                                                              new RaiseUpdated(RaiseGroupsReadersUpdated), new RaiseRemoved(RaiseGroupsReadersRemoved),
                                                              bPartial, ref lstGroupsReaders, ref sErr,
-                                                             m_lMapFromDBDelegate: new MapDelegateDB(MapGroupReader),
-                                                             m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties,
-                                                             m_sURLParameters: RemoveDMPrefix(gh.external_id));
+                                                             mapFunctionDB: new MapDelegateDB(MapGroupReader),
+                                                             displayProperties: m_lGroupItemsDisplayProperties,
+                                                             groupId: RemoveDMPrefix(gh.external_id));
                                 }
                             }
 
@@ -216,8 +216,8 @@ namespace CCURE9000RESTDataManager
                                                      "groups_readers",
                                                      new RaiseUpdated(RaiseGroupsReadersUpdated), new RaiseRemoved(RaiseGroupsReadersRemoved),
                                                      bPartial, ref lstGroupsReaders, ref sErr,
-                                                     m_lMapFromDBDelegate: new MapDelegateDB(MapGroupReader),
-                                                     m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties);
+                                                     mapFunctionDB: new MapDelegateDB(MapGroupReader),
+                                                     displayProperties: m_lGroupItemsDisplayProperties);
                         }
                         #endregion
                         break;
@@ -236,7 +236,7 @@ namespace CCURE9000RESTDataManager
                                 bSuccess = UpdateGeneric("Clearance", "groups",
                                                           new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                                                            false, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                                                           m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                                                           displayProperties: m_lGroupDisplayProperties);
                             }
 
                             foreach (BaseData gh in lstGroups)
@@ -247,9 +247,9 @@ namespace CCURE9000RESTDataManager
                                                              "groups_zones",
                                                              new RaiseUpdated(RaiseGroupsZonesUpdated), new RaiseRemoved(RaiseGroupsZonesRemoved),
                                                              bPartial, ref lstGroupsZones, ref sErr,
-                                                             m_lMapFromDBDelegate: new MapDelegateDB(MapGroupZone),
-                                                             m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties,
-                                                             m_sURLParameters: RemoveDMPrefix(gh.external_id));
+                                                             mapFunctionDB: new MapDelegateDB(MapGroupZone),
+                                                             displayProperties: m_lGroupItemsDisplayProperties,
+                                                             groupId: RemoveDMPrefix(gh.external_id));
                                 }
                             }
 
@@ -277,8 +277,8 @@ namespace CCURE9000RESTDataManager
                                                      "groups_zones",
                                                      new RaiseUpdated(RaiseGroupsZonesUpdated), new RaiseRemoved(RaiseGroupsZonesRemoved),
                                                      bPartial, ref lstGroupsZones, ref sErr,
-                                                     m_lMapFromDBDelegate: new MapDelegateDB(MapGroupZone),
-                                                     m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties);
+                                                     mapFunctionDB: new MapDelegateDB(MapGroupZone),
+                                                     displayProperties: m_lGroupItemsDisplayProperties);
                         }
                         #endregion
                         break;
@@ -300,8 +300,8 @@ namespace CCURE9000RESTDataManager
                         if (bSuccess)
                             bSuccess = UpdateGeneric("Credential", "badges",
                             new RaiseUpdated(RaiseBadgesUpdated), new RaiseRemoved(RaiseBadgesRemoved),
-                            bPartial, ref lstBadges, ref sErr, m_lMapFromSE: new MapDelegateFromSE(MapBadge),
-                            m_lTimezoneDisplayProperties: m_lBadgeDisplayProperties);
+                            bPartial, ref lstBadges, ref sErr, mapFunctionFromSE: new MapDelegateFromSE(MapBadge),
+                            displayProperties: m_lBadgeDisplayProperties);
                         #endregion
                         break;
                     case modDataManagerEnums.LISTS.READERS:
@@ -309,7 +309,7 @@ namespace CCURE9000RESTDataManager
                         bSuccess = UpdateGeneric("Reader", "readers",
                             new RaiseUpdated(RaiseReadersUpdated), new RaiseRemoved(RaiseReadersRemoved),
                             bPartial, ref lstReaders, ref sErr, new MapDelegate(MapReader),
-                            m_lTimezoneDisplayProperties: m_lReaderDisplayProperties);
+                            displayProperties: m_lReaderDisplayProperties);
                         #endregion
                         break;
                     case modDataManagerEnums.LISTS.COMPANIES:
@@ -322,8 +322,8 @@ namespace CCURE9000RESTDataManager
                         if (bSuccess)
                             bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Door", "doors",
                             new RaiseUpdated(RaiseDoorsUpdated), new RaiseRemoved(RaiseDoorsRemoved),
-                            bPartial, ref lstDoors, ref sErr, m_lMapFromDBDelegate: new MapDelegateDB(MapDoor),
-                            m_lTimezoneDisplayProperties: m_lDoorDisplayProperties);
+                            bPartial, ref lstDoors, ref sErr, mapFunctionDB: new MapDelegateDB(MapDoor),
+                            displayProperties: m_lDoorDisplayProperties);
                         #endregion
                         break;
                     case modDataManagerEnums.LISTS.ACTIVITIES:
@@ -340,7 +340,7 @@ namespace CCURE9000RESTDataManager
                             bSuccess = UpdateGeneric("Images", "pictures",
                                 new RaiseUpdated(RaisePicturesUpdated), new RaiseRemoved(RaisePicturesRemoved),
                                 bPartial, ref lstImages, ref sErr, new MapDelegate(MapPictureToUser),
-                                m_lTimezoneDisplayProperties: m_lImageDisplayProperties);
+                                displayProperties: m_lImageDisplayProperties);
                         }
                         else
                         {
@@ -360,11 +360,11 @@ namespace CCURE9000RESTDataManager
                             bSuccess = UpdateGeneric("Schedule", "timezones",
                             new RaiseUpdated(RaiseTimezonesUpdated), new RaiseRemoved(RaiseTimezonesRemoved),
                             bPartial, ref lstTimezones, ref sErr, new MapDelegate(MapTimezone),
-                            m_lTimezoneDisplayProperties: m_lTimezoneDisplayProperties);
+                            displayProperties: m_lTimezoneDisplayProperties);
                         #endregion
                         break;
 
-                    case modDataManagerEnums.LISTS.TIMEZONEINTERVALS:
+                    case modDataManagerEnums.LISTS.TIMEZONE_INTERVALS:
                         #region TimezoneIntervals
                         if (bSuccess)
                             bSuccess = UpdateGeneric("Time Interval", "timezone_intervals",
@@ -439,31 +439,31 @@ namespace CCURE9000RESTDataManager
                     bSuccess = UpdateGeneric("Clearance", "groups",
                         new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                         false, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                        m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                        displayProperties: m_lGroupDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Reader", "readers",
                         new RaiseUpdated(RaiseReadersUpdated), new RaiseRemoved(RaiseReadersRemoved),
                         false, ref lstReaders, ref sErr, new MapDelegate(MapReader),
-                        m_lTimezoneDisplayProperties: m_lReaderDisplayProperties);
+                        displayProperties: m_lReaderDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Area", "zones",
                         new RaiseUpdated(RaiseZonesUpdated), new RaiseRemoved(RaiseZonesRemoved),
                         false, ref lstZones, ref sErr, new MapDelegate(MapZone),
-                        m_lTimezoneDisplayProperties: m_lZoneDisplayProperties);
+                        displayProperties: m_lZoneDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Door", "doors",
                         new RaiseUpdated(RaiseDoorsUpdated), new RaiseRemoved(RaiseDoorsRemoved),
-                        false, ref lstDoors, ref sErr, m_lMapFromDBDelegate: new MapDelegateDB(MapDoor),
-                        m_lTimezoneDisplayProperties: m_lDoorDisplayProperties);
+                        false, ref lstDoors, ref sErr, mapFunctionDB: new MapDelegateDB(MapDoor),
+                        displayProperties: m_lDoorDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Schedule", "timezones",
                         new RaiseUpdated(RaiseTimezonesUpdated), new RaiseRemoved(RaiseTimezonesRemoved),
                         false, ref lstTimezones, ref sErr, new MapDelegate(MapTimezone),
-                        m_lTimezoneDisplayProperties: m_lTimezoneDisplayProperties);
+                        displayProperties: m_lTimezoneDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Time Interval", "timezone_intervals",
@@ -475,16 +475,16 @@ namespace CCURE9000RESTDataManager
                         "groups_readers",
                         new RaiseUpdated(RaiseGroupsReadersUpdated), new RaiseRemoved(RaiseGroupsReadersRemoved),
                         false, ref lstGroupsReaders, ref sErr,
-                        m_lMapFromDBDelegate: new MapDelegateDB(MapGroupReader),
-                        m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties);
+                        mapFunctionDB: new MapDelegateDB(MapGroupReader),
+                        displayProperties: m_lGroupItemsDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Clearance Item",
                         "groups_zones",
                         new RaiseUpdated(RaiseGroupsZonesUpdated), new RaiseRemoved(RaiseGroupsZonesRemoved),
                         false, ref lstGroupsZones, ref sErr,
-                        m_lMapFromDBDelegate: new MapDelegateDB(MapGroupZone),
-                        m_lTimezoneDisplayProperties: m_lGroupItemsDisplayProperties);
+                        mapFunctionDB: new MapDelegateDB(MapGroupZone),
+                        displayProperties: m_lGroupItemsDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateUsers(true, lstVisitorCompanies, ref sErr);
@@ -496,13 +496,13 @@ namespace CCURE9000RESTDataManager
                     UpdateGeneric("Images", "pictures",
                         new RaiseUpdated(RaisePicturesUpdated), new RaiseRemoved(RaisePicturesRemoved),
                         true, ref lstImages, ref sErr, new MapDelegate(MapPictureToUser),
-                        m_lTimezoneDisplayProperties: m_lImageDisplayProperties);
+                        displayProperties: m_lImageDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Credential", "badges",
                         new RaiseUpdated(RaiseBadgesUpdated), new RaiseRemoved(RaiseBadgesRemoved),
-                        true, ref lstBadges, ref sErr, m_lMapFromSE: new MapDelegateFromSE(MapBadge),
-                        m_lTimezoneDisplayProperties: m_lBadgeDisplayProperties);
+                        true, ref lstBadges, ref sErr, mapFunctionFromSE: new MapDelegateFromSE(MapBadge),
+                        displayProperties: m_lBadgeDisplayProperties);
 
                 if (bSuccess)
                 {
@@ -564,31 +564,31 @@ namespace CCURE9000RESTDataManager
                     bSuccess = UpdateGeneric("Clearance", "groups",
                         new RaiseUpdated(RaiseGroupsUpdated), new RaiseRemoved(RaiseGroupsRemoved),
                         false, ref lstGroups, ref sErr, new MapDelegate(MapGroup),
-                        m_lTimezoneDisplayProperties: m_lGroupDisplayProperties);
+                        displayProperties: m_lGroupDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Reader", "readers",
                         new RaiseUpdated(RaiseReadersUpdated), new RaiseRemoved(RaiseReadersRemoved),
                         false, ref lstReaders, ref sErr, new MapDelegate(MapReader),
-                        m_lTimezoneDisplayProperties: m_lReaderDisplayProperties);
+                        displayProperties: m_lReaderDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Area", "zones",
                         new RaiseUpdated(RaiseZonesUpdated), new RaiseRemoved(RaiseZonesRemoved),
                         false, ref lstZones, ref sErr, new MapDelegate(MapZone),
-                        m_lTimezoneDisplayProperties: m_lZoneDisplayProperties);
+                        displayProperties: m_lZoneDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("SoftwareHouse.NextGen.Common.SecurityObjects.Door", "doors",
                         new RaiseUpdated(RaiseDoorsUpdated), new RaiseRemoved(RaiseDoorsRemoved),
-                        false, ref lstDoors, ref sErr, m_lMapFromDBDelegate: new MapDelegateDB(MapDoor),
-                        m_lTimezoneDisplayProperties: m_lDoorDisplayProperties);
+                        false, ref lstDoors, ref sErr, mapFunctionDB: new MapDelegateDB(MapDoor),
+                        displayProperties: m_lDoorDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Schedule", "timezones",
                         new RaiseUpdated(RaiseTimezonesUpdated), new RaiseRemoved(RaiseTimezonesRemoved),
                         false, ref lstTimezones, ref sErr, new MapDelegate(MapTimezone),
-                        m_lTimezoneDisplayProperties: m_lTimezoneDisplayProperties);
+                        displayProperties: m_lTimezoneDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Time Interval", "timezone_intervals",
@@ -607,13 +607,13 @@ namespace CCURE9000RESTDataManager
                     bSuccess = UpdateGeneric("Images", "pictures",
                         new RaiseUpdated(RaisePicturesUpdated), new RaiseRemoved(RaisePicturesRemoved),
                         false, ref lstImages, ref sErr, new MapDelegate(MapPictureToUser),
-                        m_lTimezoneDisplayProperties: m_lImageDisplayProperties);
+                        displayProperties: m_lImageDisplayProperties);
 
                 if (bSuccess)
                     bSuccess = UpdateGeneric("Credential", "badges",
                         new RaiseUpdated(RaiseBadgesUpdated), new RaiseRemoved(RaiseBadgesRemoved),
-                        false, ref lstBadges, ref sErr, m_lMapFromSE: new MapDelegateFromSE(MapBadge),
-                        m_lTimezoneDisplayProperties: m_lBadgeDisplayProperties);
+                        false, ref lstBadges, ref sErr, mapFunctionFromSE: new MapDelegateFromSE(MapBadge),
+                        displayProperties: m_lBadgeDisplayProperties);
 
                 // Group assignments come last because the groups list was filled by the first
                 // step. Users, readers and zones are already stored by now, so the assignment rows
@@ -657,7 +657,7 @@ namespace CCURE9000RESTDataManager
                 bSuccess = UpdateGeneric("Personnel Type", "companies",
                     new RaiseUpdated(RaiseCompaniesUpdated), new RaiseRemoved(RaiseCompaniesRemoved),
                     bPartial, ref lstCompanies, ref sErr, new MapDelegate(MapCompany),
-                    m_lTimezoneDisplayProperties: m_lCompanyDisplayProperties);
+                    displayProperties: m_lCompanyDisplayProperties);
 
                 // The visitor company list is filled only for full and partial syncs. A
                 // single-table companies sync leaves it empty, and in that path nothing reads it

@@ -1,6 +1,6 @@
 namespace CCURE9000RESTDataManager
 {
-    using CCURE9000RESTDataManager.Api;
+    using global::CCURE9000RESTDataManager.Api;
     using DataManagerBase;
     using Newtonsoft.Json.Linq;
     using System;
@@ -12,7 +12,6 @@ namespace CCURE9000RESTDataManager
     using System.Xml.Serialization;
     using Ralvaria.Models;
     using Ralvaria.Utilities;
-    using Ralvaria.Utilities.Communications;
     using static Ralvaria.Utilities.Logging;
 
     public partial class CCURE9000RESTDataManager : cBaseDataManager
@@ -479,7 +478,7 @@ namespace CCURE9000RESTDataManager
                             }
                             else if (mapFunctionFromSE != null)
                             {
-                                mapFunctionFromSE(item, ref lstDBData, dbCon, dbTrans); 
+                                mapFunctionFromSE(item, ref lstDBData, dbCon, dbTrans, false);
                             }
                             else
                             {
@@ -705,6 +704,7 @@ namespace CCURE9000RESTDataManager
 
             BadgeActivityData badgeAct = new BadgeActivityData();
             int iID = -1;
+            string sErr = "";
 
             try
             {
@@ -721,7 +721,7 @@ namespace CCURE9000RESTDataManager
                 badgeAct.entry_granted = sMessageType == "CardAdmitted" ? true : false;
                 badgeAct.notes = sMessageType;
                 badgeAct.user_name = j["PrimaryObjectName"].ToString();
-                badgeAct.user_id = g_dbConn.GetIDFromField(sPersonnel, "users", "external_data", (object)1, false, null, null, false);
+                badgeAct.user_id = g_dbConn.GetIDFromField(sPersonnel, "users", "external_data", 1, false, null, null, false);
                 badgeAct.full_text = j["MessageText"].ToString();
 
                 //See if this is a duplicate entry, return if found
@@ -730,15 +730,15 @@ namespace CCURE9000RESTDataManager
                     // The timestamp is compared as text with up to seven fractional digits.
                     // Duplicate detection therefore depends on the stored timestamp formatting
                     // matching this exactly.
-                    iID = g_dbConn.ExecuteScalarQuery("select id from badge_activities where user_id=" + badgeAct.user_id.ToString() + " AND timestamp='" + badgeAct.timestamp.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") + "'", "", null, null, "");
+                    iID = g_dbConn.ExecuteScalarQuery("select id from badge_activities where user_id=" + badgeAct.user_id.ToString() + " AND timestamp='" + badgeAct.timestamp.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") + "'", "", null, null, ref sErr);
                     if (iID <= 0)
-                        iID = g_dbConn.ExecuteScalarQuery("select id from muster_activities where user_id=" + badgeAct.user_id.ToString() + " AND timestamp='" + badgeAct.timestamp.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") + "'", "", null, null, "");
+                        iID = g_dbConn.ExecuteScalarQuery("select id from muster_activities where user_id=" + badgeAct.user_id.ToString() + " AND timestamp='" + badgeAct.timestamp.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF") + "'", "", null, null, ref sErr);
                     if (iID > 0)
                         return;
                 }
 
                 //Now get Access Start and End zones based on door in/out
-                badgeAct.door_id = g_dbConn.GetIDFromField(sDoorID, "doors", "external_data_2", (object)1, false, null, null, false);
+                badgeAct.door_id = g_dbConn.GetIDFromField(sDoorID, "doors", "external_data_2", 1, false, null, null, false);
                 if (badgeAct.door_id > 0)
                 {
                     // Messages marked "(OUT)" reverse the door's zones, so travel runs from zone 2

@@ -454,9 +454,9 @@ namespace CCURE9000RESTDataManager
             // A reader id that is missing or not numeric leaves that side's reader unset rather
             // than throwing.
             if (int.TryParse(doorJsonObject["InReaderID"].ToString(), out iInreaderId))
-                doorData.external_entry_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + iInreaderId.ToString(), "readers", "external_id", null, false, conn, trans);
+                doorData.external_entry_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + iInreaderId.ToString(), "readers", "external_id", -1, false, conn, trans);
             if (int.TryParse(doorJsonObject["OutReaderID"].ToString(), out iOutreaderId))
-                doorData.external_exit_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + iOutreaderId.ToString(), "readers", "external_id", null, false, conn, trans);
+                doorData.external_exit_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + iOutreaderId.ToString(), "readers", "external_id", -1, false, conn, trans);
             doorData.external_data_2 = doorJsonObject["GUID"].ToString();
             lstDoors.Add(doorData);
         }
@@ -478,16 +478,16 @@ namespace CCURE9000RESTDataManager
             // The link's AreaID becomes zone 2 and its AdjacentAreaID becomes zone 1. Group zone
             // mapping reads both columns from the door row, so swapping them swaps its two
             // entries.
-            d.zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + dzLink["AreaID"].ToString(), "zones", "external_id", null, false, conn, trans);
-            d.zone_1_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + dzLink["AdjacentAreaID"].ToString(), "zones", "external_id", null, false, conn, trans);
+            d.zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + dzLink["AreaID"].ToString(), "zones", "external_id", -1, false, conn, trans);
+            d.zone_1_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() + dzLink["AdjacentAreaID"].ToString(), "zones", "external_id", -1, false, conn, trans);
         }
 
         private void MapReaderFromDoor(JObject door, ref GroupReaderData gr, ref GroupReaderData gr2, string doorID, string groupID, string scheduleID, DbConnection conn, DbTransaction trans)
         {
             // inbound
             gr.reader_id = int.Parse(g_dbConn.GetFieldFromField(doorID, "doors", "external_entry_reader_id", null, conn, trans));
-            gr.group_id = g_dbConn.GetIDFromField(groupID, "groups", "external_id", null, false, conn, trans);
-            gr.timezone_id = g_dbConn.GetIDFromField(scheduleID, "timezones", "external_id", null, false, conn, trans);
+            gr.group_id = g_dbConn.GetIDFromField(groupID, "groups", "external_id", -1, false, conn, trans);
+            gr.timezone_id = g_dbConn.GetIDFromField(scheduleID, "timezones", "external_id", -1, false, conn, trans);
             // The key is group:reader:timezone. The reader and timezone parts are local database
             // ids, not source ids. Example: prefix + "12", reader 5, timezone 3 gives prefix +
             // "12:5:3".
@@ -561,8 +561,8 @@ namespace CCURE9000RESTDataManager
             {
                 //zone 1
                 gz.zone_id = int.Parse(g_dbConn.GetFieldFromField(doorID, "doors", "zone_1_id", null, conn, trans));
-                gz.group_id = g_dbConn.GetIDFromField(groupID, "groups", "external_id", null, false, conn, trans);
-                gz.timezone_id = g_dbConn.GetIDFromField(scheduleID, "timezones", "external_id", null, false, conn, trans);
+                gz.group_id = g_dbConn.GetIDFromField(groupID, "groups", "external_id", -1, false, conn, trans);
+                gz.timezone_id = g_dbConn.GetIDFromField(scheduleID, "timezones", "external_id", -1, false, conn, trans);
                 // Group zone keys get no second prefix, because groupID already carries it. Each
                 // clearance door yields one entry per side of the door.
                 gz.external_id = groupID + ":" + gz.zone_id + ":" + gz.timezone_id;

@@ -1,7 +1,6 @@
 using CCURE9000RESTDataManager.Api;
 using CCURE9000RESTDataManager.Model;
 using DataManagerBase;
-using DataManagerBase.DataTables;
 using Microsoft.AspNet.SignalR.Client;
 using Newtonsoft.Json.Linq;
 using RestSharp;
@@ -93,7 +92,6 @@ namespace CCURE9000RESTDataManager
         private readonly object m_oSessionLock;
         private DateTime LastJournalNotificationTime = new DateTime(1970, 1, 1);
         private System.Threading.Timer m_KeepAliveSignalRTimer = null;
-        private CCURERestEvent LastObjectEvent;
         private CCURERestEvent LastJournalEvent;
 
         private List<string> m_lUserDisplayProperties = new List<string>() { {"MiddleName"},{ "CanHost"},{ "PersonnelTypeID"},{ "LastModifiedTime" } };
@@ -514,7 +512,7 @@ namespace CCURE9000RESTDataManager
                 // door is taken from the reader's row.
                 if (door <= 0 && (reader != -1))
                 {
-                    door = g_dbConn.ExecuteScalarQuery("SELECT door_id from readers where id=" + reader.ToString(), "", conn, trans, sErr);
+                    door = g_dbConn.ExecuteScalarQuery("SELECT door_id from readers where id=" + reader.ToString(), "", conn, trans, ref sErr);
                 }
                 if (obj.GetType() == typeof(MusterActivityData))
                 {

@@ -8,8 +8,6 @@ using Newtonsoft.Json;
 using Ralvaria.Utilities;
 using System.Security.Principal;
 using Microsoft.AspNet.SignalR.Client;
-using ClientError = CCURE9000RESTDataManager.Api.ClientError;
-using static Ralvaria.Models.CCURE_Enums;
 using static Ralvaria.Utilities.Logging;
 using Exception = System.Exception;
 using System.Net;

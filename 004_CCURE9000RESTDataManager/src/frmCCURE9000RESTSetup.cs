@@ -179,7 +179,7 @@ namespace CCURE9000RESTDataManager
                 {
                     int id = int.Parse(m_htOptions["default_clearance_user_profile"].ToString());
 
-                    ItemWithID.SetComboEntry(ref this.cboUserProfiles, id, false);
+                    ItemWithID.SetComboEntry(this.cboUserProfiles, id, false);
                 }
                 else
                 {
@@ -330,7 +330,7 @@ namespace CCURE9000RESTDataManager
             }
 
             //Load CustomMapping UI                                 
-            this.ctlCCURE9000RestUDFs.LoadDictionaryOfCustomFields(CustomMapping, this.testDM.GetTableDataFields(modDataManagerEnums.LISTS.IC_FIELD), null, udfData);
+            this.ctlCCURE9000RestUDFs.LoadDictionaryOfCustomFields(CustomMapping, this.testDM.GetTableDataFields(modDataManagerEnums.LISTS.USERS), null, udfData);
 
         }
 
@@ -342,7 +342,7 @@ namespace CCURE9000RESTDataManager
             // INVALID_ID is stored when no user profile is selected.
             int id = INVALID_ID;
             if (this.cboUserProfiles.SelectedIndex >= 0)
-                id = int.Parse(((ItemWithID)(this.cboUserProfiles.Items[this.cboUserProfiles.SelectedIndex])).ID);
+                id = int.Parse(((ItemWithID)(this.cboUserProfiles.Items[this.cboUserProfiles.SelectedIndex])).ID.ToString());
             // Builds a new table rather than updating the old one, so any key not listed here is
             // gone from the result. NumericUpDown values are stored as decimal, which Load reads
             // back with ToString and int.Parse.
@@ -361,7 +361,7 @@ namespace CCURE9000RESTDataManager
                 ["download_pictures"] = this.cbDownloadPictures.Checked,
                 ["personneltype_company"] = this.cbPersonnelTypeForCompany.Checked,
                 ["chuid_for_badge"] = this.cbUseCHUID.Checked,
-                ["ignore_disabled"] = this.cbIgnoreDisabled.Checked,
+                ["ignored_disabled"] = this.cbIgnoreDisabled.Checked,
                 ["enable_pagination"] = this.cbEnablePagination.Checked,
                 ["map_visitor"] = this.cbMapVisitor.Checked,
                 ["trim_chuid"] = this.chkTrimCHUID.Checked,

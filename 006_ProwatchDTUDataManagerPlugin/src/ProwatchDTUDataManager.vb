@@ -934,7 +934,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 Else
-                    If Not InsertSoftwareEventObjectIntoDatabase(al, modDataManagerEnums.LISTS.AUDITLOG, False, sErr) Then
+                    If Not InsertSoftwareEventObjectIntoDatabase(al, modDataManagerEnums.LISTS.SOFTWARE_EVENTS, False, sErr) Then
                         RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, Logging.LOG_TYPE.ERROR)
                     End If
                 End If
@@ -1386,15 +1386,11 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             ' left as it was. Only lists not named in any Case get an error text.
             Case modDataManagerEnums.LISTS.USERS_ZONES
 
-            Case modDataManagerEnums.LISTS.ACCESS_GROUPS
             Case modDataManagerEnums.LISTS.ACTIVITIES
-            Case modDataManagerEnums.LISTS.AUDITLOG
             Case modDataManagerEnums.LISTS.BADGES
             Case modDataManagerEnums.LISTS.GROUPS_READERS
             Case modDataManagerEnums.LISTS.GROUPS_USERS
-            Case modDataManagerEnums.LISTS.LOG_MESSAGES
                 'Do nothing
-            Case modDataManagerEnums.LISTS.APIUSERS
             Case modDataManagerEnums.LISTS.SOFTWARE_EVENTS
             Case Else
                 bRet = False
@@ -1978,7 +1974,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 ' with code C5 gives "L1:H9_C5" after the prefix.
                 gr.external_id = NullToString(drReader.Item("external_id"), "") & "_" & pw.ClearCodeID
                 ' A clearance code missing from htGroups gives CInt(Nothing) = 0 as the group id.
-                gr.group_id = CInt(htGroups.Item(pw.ClearCodeID))
+                gr.group_id = CInt(htGroups.Item(GetExternalIDPrefix() & pw.ClearCodeID))
 
                 gr.reader_id = NullToInteger(drReader.Item("id"), -1)
 
@@ -2136,12 +2132,12 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
                 door.external_entry_reader_id = readerMain.id
                 If ld.InOut = PwDtuServiceReference.PwAreaLogDev.pwInOutReader.In Then
-                    ' htzones is indexed by the raw AreaID. An area with no local mapping gives
+                    ' htzones is indexed by the prefixed AreaID. An area with no local mapping gives
                     ' CInt(Nothing) = 0, which UpdateDoors later replaces with the default outside
                     ' zone when one is set.
-                    door.zone_2_id = CInt(htzones(ld.AreaID))
+                    door.zone_2_id = CInt(htzones(GetExternalIDPrefix() & ld.AreaID))
                 Else
-                    door.zone_1_id = CInt(htzones(ld.AreaID))
+                    door.zone_1_id = CInt(htzones(GetExternalIDPrefix() & ld.AreaID))
                 End If
             Else
                 ' With two readers, an In link makes the main reader the entry reader and the
@@ -2156,7 +2152,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         door.external_entry_reader_id = readerMain.id
                     End If
                     If door.zone_2_id <= 0 Then
-                        door.zone_2_id = CInt(htzones(ld.AreaID))
+                        door.zone_2_id = CInt(htzones(GetExternalIDPrefix() & ld.AreaID))
                     End If
                 Else
                     If door.external_exit_reader_id <= 0 Then
@@ -2167,8 +2163,8 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     End If
                     ' zone_1 is not set to the same zone as zone_2, so a device listed as In and
                     ' Out for one area keeps distinct sides.
-                    If door.zone_1_id <= 0 AndAlso htzones(ld.AreaID) <> door.zone_2_id Then
-                        door.zone_1_id = CInt(htzones(ld.AreaID))
+                    If door.zone_1_id <= 0 AndAlso htzones(GetExternalIDPrefix() & ld.AreaID) <> door.zone_2_id Then
+                        door.zone_1_id = CInt(htzones(GetExternalIDPrefix() & ld.AreaID))
                     End If
 
                 End If
@@ -3146,7 +3142,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     'Only the Badge ID and Card list from QueryBadges is good - all other data points in this method should be IGNORED.
                     If m_bDisablePagination Then
                         RaiseLoggedEvent("Grabbing All Badge Data via QueryBadges", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
-                        resultQueryBadges = PwDtuServiceClientInstance.QueryBadges(lstFilters.ToArray, lstSorts.ToArray)
+                        resultQueryBadges = PwDtuServiceClientInstance.QueryBadges(lstFilters.ToArray, lstSorts.ToArray, True)
                         bResultsFromServer = False
 
                     Else
@@ -3270,7 +3266,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                             ' are attached to them as dependencies.
                             If lstUserData.Count > 0 Then
                                 Dim lstCardsRemovedPassword As New List(Of String)
-                                RaiseUsersUpdated(lstUserData, True, lstCardsRemovedPassword)
+                                RaiseUsersUpdated(lstUserData)
                             End If
                             If lstBadgeData.Count > 0 OrElse lstGroupUserRecords.Count > 0 OrElse lstPictureData.Count > 0 Then
 

@@ -325,7 +325,7 @@ Public Class frmProwatchDTUDataSetup
             Dim udfs As List(Of UDFData) = GetListOfUDFs()
 
             CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, _
-                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.Cardholders), Nothing, udfs)
+                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS), Nothing, udfs)
         End If
 
     End Sub
@@ -496,7 +496,7 @@ Public Class frmProwatchDTUDataSetup
             ' Reloads the grid with its own current mapping, so the user's edits survive while the
             ' server field list is refreshed.
             CtlCustomFields1.LoadDictionaryOfCustomFields(CtlCustomFields1.GetDictionaryOfCustomFields(hsFieldNames), _
-                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.Cardholders), Nothing, udfs)
+                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS), Nothing, udfs)
             ' Runs after BuildOptionsHashTable, so the zones the user just checked are re-checked
             ' after the list reloads.
             FillOccupancyAreas()
@@ -562,7 +562,7 @@ Public Class frmProwatchDTUDataSetup
         ' UDFs.
         If _testProwatchDTU IsNot Nothing Then
             CtlCustomFields1.LoadDictionaryOfCustomFields(New Hashtable, _
-                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.Cardholders), Nothing, udfs)
+                                                          _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS), Nothing, udfs)
         Else
             CtlCustomFields1.LoadDictionaryOfCustomFields(New Hashtable, _
                                               Nothing, Nothing, udfs)

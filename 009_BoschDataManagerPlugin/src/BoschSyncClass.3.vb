@@ -496,7 +496,7 @@ Partial Public Class BoschSyncClass
 
     End Sub
 
-    Private Sub CloseClient(ByRef cClient As BoschThreadedTCPClient)
+    Private Sub CloseClient(ByRef cClient As Bosch5ThreadedTCPClient)
         Try
             ' The stream is taken before Close, because GetStream throws on a closed TcpClient.
             ' Any exception before the SyncLock skips the removal and leaves the client in
@@ -536,7 +536,7 @@ Partial Public Class BoschSyncClass
                     ' ClientList. Taking the same SyncLock again inside CloseClient on this thread
                     ' does not block.
                     For ic As Integer = ClientList.Count - 1 To 0 Step -1
-                        Dim client As BoschThreadedTCPClient = ClientList(ic)
+                        Dim client As Bosch5ThreadedTCPClient = ClientList(ic)
                         CloseClient(client)
                     Next
                 End If
@@ -549,7 +549,7 @@ Partial Public Class BoschSyncClass
         End Try
     End Sub
 
-    Private Sub OnClientConnect(ByVal tc As BoschThreadedTCPClient)
+    Private Sub OnClientConnect(ByVal tc As Bosch5ThreadedTCPClient)
         Dim sDetails As String = ""
         If Not tc Is Nothing AndAlso Not tc.TcpClient Is Nothing AndAlso Not tc.TcpClient.Client Is Nothing Then
             ' Details are added only when the client and its socket exist. Otherwise the log line
@@ -560,7 +560,7 @@ Partial Public Class BoschSyncClass
         RaiseloggedEvent("Watcher Client Connected" & sDetails, Logging.LOG_TYPE.DEBUG)
     End Sub
 
-    Private Sub OnClientError(ByVal tc As BoschThreadedTCPClient, ByVal sErrorMessage As String)
+    Private Sub OnClientError(ByVal tc As Bosch5ThreadedTCPClient, ByVal sErrorMessage As String)
         'Paralell Scheme.  pass all errors frmo here to Main thread
         RaiseloggedEvent("Watcher Client Error" & vbCrLf & sErrorMessage, Logging.LOG_TYPE.ERROR)
         ' The sync thread picks this flag up, stops event distribution and logs out. It then logs

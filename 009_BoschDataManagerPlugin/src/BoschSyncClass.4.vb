@@ -17,7 +17,7 @@ Partial Public Class BoschSyncClass
 
 
 
-    Private Sub OnClientDisconnect(tc As BoschThreadedTCPClient)
+    Private Sub OnClientDisconnect(tc As Bosch5ThreadedTCPClient)
 
         Dim sIPBit As String = ""
         If (tc IsNot Nothing AndAlso tc.TcpClient IsNot Nothing AndAlso tc.TcpClient.Client IsNot Nothing) Then
@@ -35,7 +35,7 @@ Partial Public Class BoschSyncClass
 
     End Sub
 
-    Private Sub OnProcessTcpData(tc As BoschThreadedTCPClient, baData() As Byte, iReadLen As Integer)
+    Private Sub OnProcessTcpData(tc As Bosch5ThreadedTCPClient, baData() As Byte, iReadLen As Integer)
 
         Static m As String = "" 'Used to collect messages that are prepended to.
 
@@ -124,19 +124,19 @@ Partial Public Class BoschSyncClass
                     Dim iClientNumber As Integer = 0
                     SyncLock (bClientListSync)
                         If (ClientList Is Nothing) Then
-                            ClientList = New List(Of BoschThreadedTCPClient)
+                            ClientList = New List(Of Bosch5ThreadedTCPClient)
                         End If
                         iClientNumber = ClientList.Count + 1
                     End SyncLock
 
-                    Dim oClient As BoschThreadedTCPClient = New BoschThreadedTCPClient(connectedClient, iClientNumber)
+                    Dim oClient As Bosch5ThreadedTCPClient = New Bosch5ThreadedTCPClient(connectedClient, iClientNumber)
                     AddHandler oClient.ClientConnect, AddressOf OnClientConnect
                     AddHandler oClient.ClientClose, AddressOf OnClientDisconnect
                     AddHandler oClient.ClientError, AddressOf OnClientError
                     AddHandler oClient.ProcessTcpData, AddressOf OnProcessTcpData
                     SyncLock (bClientListSync)
                         If (ClientList Is Nothing) Then
-                            ClientList = New List(Of BoschThreadedTCPClient)
+                            ClientList = New List(Of Bosch5ThreadedTCPClient)
                         End If
                         ClientList.Add(oClient)
                         oClient.ClientThread.Start()
@@ -482,7 +482,7 @@ Partial Public Class BoschSyncClass
                 Dim dtStart As DateTime = DateTime.Now
                 Dim rc As API_RETURN_CODES_CS = rs.Select(" LEFT(d.parameters, 254) AS parameters,d.description,d.displaytext,d.id,d.orderno,d.systemtype,d.dateupdated,d.datecreated,dig.devgroupid", "devices d LEFT JOIN devicesingroup dig ON d.id=dig.devid", sWhere)
 
-                If (rc = API_RETURN_CODES_CS.SUCCESS) Then
+                If (rc = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     Me.RaiseloggedEvent("Reader Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0
@@ -545,7 +545,7 @@ Partial Public Class BoschSyncClass
                 Dim dtStart As DateTime = DateTime.Now
                 Dim rc As API_RETURN_CODES_CS = rs.Select("companyid,name,dateupdated,datecreated", "companies", sWhere)
 
-                If (rc = API_RETURN_CODES_CS.SUCCESS) Then
+                If (rc = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     Me.RaiseloggedEvent("companies Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0
@@ -604,7 +604,7 @@ Partial Public Class BoschSyncClass
                 Dim dtStart As DateTime = DateTime.Now
                 Dim rc As API_RETURN_CODES_CS = rs.Select("areaid,name,description,parentarea,dateupdated,datecreated", "areas", sWhere)
 
-                If (rc = API_RETURN_CODES_CS.SUCCESS) Then
+                If (rc = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     Me.RaiseloggedEvent("Zone Query Success", LOG_TYPE.DEBUG)
 
                     Dim iCount As Integer = 0

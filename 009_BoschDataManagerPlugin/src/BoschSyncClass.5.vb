@@ -42,7 +42,7 @@ Partial Public Class BoschSyncClass
 
                 Dim sStartTime As Date = DateTime.Now
                 Dim intRes As API_RETURN_CODES_CS = q.Select("devgroupid,devgroup,type,description,displaytext,parameters,dateupdated,datecreated,direction,orderno", "devicegroups", sSearch)
-                If intRes = API_RETURN_CODES_CS.OK Then
+                If intRes = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseLoggedEvent("Door Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
 
@@ -173,7 +173,7 @@ Partial Public Class BoschSyncClass
                      "LEFT JOIN ACPERSONS ap ON ap.PERSID=p.PERSID",
                      sSearch)
 
-                If intRes = API_RETURN_CODES_CS.OK Then
+                If intRes = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseLoggedEvent("Person Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
                     While q.FetchNextRow()
@@ -327,7 +327,7 @@ Partial Public Class BoschSyncClass
                     RaiseLoggedEvent("Querying Cards: SELECT " & sFields & " FROM " & sTable & " WHERE " & sSearch, LOG_TYPE.DATABASE)
                     Dim intRes As API_RETURN_CODES_CS = q.Select(sFields, sTable, sSearch)
 
-                    If Not intRes = API_RETURN_CODES_CS.OK Then
+                    If Not intRes = API_RETURN_CODES_CS.API_S_SUCCESS Then
                         bResult = False
                         RaiseLoggedEvent("Failed to query cards. Error message: " & intRes.ToString, LOG_TYPE.ERROR)
                     Else
@@ -420,7 +420,7 @@ Partial Public Class BoschSyncClass
                 RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sFields & " FROM " & sTable & " WHERE " & sWhereAlwaysTrue, LOG_TYPE.DATABASE)
                 intRes = q.Select(sFields, sTable, "")
 
-                If intRes <> API_RETURN_CODES_CS.OK Then
+                If intRes <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bResult = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & intRes.ToString, LOG_TYPE.ERROR)
                 Else
@@ -566,7 +566,7 @@ Partial Public Class BoschSyncClass
 
                 Dim intRes As API_RETURN_CODES_CS = q.Select("*", "Authorizations", sSearch)
 
-                If intRes = API_RETURN_CODES_CS.OK Then
+                If intRes = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseLoggedEvent("Authorization Query Success", LOG_TYPE.DEBUG)
                     Dim nCounter As Integer = 0
                     While q.FetchNextRow()

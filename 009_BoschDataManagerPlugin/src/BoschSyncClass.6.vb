@@ -21,7 +21,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateGroupsUsers(ByRef engine As AccessEngine, bPartial As Boolean, lUsers As List(Of BaseData), htGroupsLookup As Hashtable, htUserLookup As Hashtable) As Boolean
 
         Dim bSuccess As Boolean = True
-        RaiseEvent loggedEvent("Begin Update Groups Users", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Begin Update Groups Users", LOG_TYPE.DEBUG)
 
         ' A partial sync with no changed users returns True straight away. No query runs and no
         ' deletes are computed.
@@ -82,12 +82,12 @@ Partial Public Class BoschSyncClass
                     ' sending "persid IN ()".
                     If Not bPartial OrElse Not String.IsNullOrEmpty(sWhereUsers) Then
 
-                        RaiseEvent loggedEvent("AuthPerPerson Query : " & sUserSQL, LOG_TYPE.DEBUG)
+                        RaiseEvent RaiseloggedEventEvent("AuthPerPerson Query : " & sUserSQL, LOG_TYPE.DEBUG)
                         Dim ret As API_RETURN_CODES_CS = q.Select("ID, PERSID, AUTHID", "authperperson", sUserSQL)
-                        If ret = API_RETURN_CODES_CS.C_OK Then
+                        If ret = API_RETURN_CODES_CS.API_S_SUCCESS Then
                             bSuccess = True
 
-                            RaiseEvent loggedEvent("AuthPerPerson Query Success", LOG_TYPE.DEBUG)
+                            RaiseEvent RaiseloggedEventEvent("AuthPerPerson Query Success", LOG_TYPE.DEBUG)
 
                             If htGroupsLookup Is Nothing Then
                                 ' Both lookups are loaded the first time any query succeeds and
@@ -110,7 +110,7 @@ Partial Public Class BoschSyncClass
                                 If Not groupsuser Is Nothing Then lGroupsUsers.Add(groupsuser)
 
                                 If iCount Mod 100 = 0 Then
-                                    RaiseEvent loggedEvent("Downloaded " & iCount & " AuthorizationsPerPerson", LOG_TYPE.DEBUG)
+                                    RaiseEvent RaiseloggedEventEvent("Downloaded " & iCount & " AuthorizationsPerPerson", LOG_TYPE.DEBUG)
                                 End If
                             End While
 
@@ -119,7 +119,7 @@ Partial Public Class BoschSyncClass
                             End If
                         Else
                             bSuccess = False
-                            RaiseEvent loggedEvent("Failed to query AuthPerPerson for groups_users. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                            RaiseEvent RaiseloggedEventEvent("Failed to query AuthPerPerson for groups_users. Error message: " & ret.ToString, LOG_TYPE.ERROR)
                         End If
                     End If
 
@@ -129,12 +129,12 @@ Partial Public Class BoschSyncClass
                     'no point doing a second query with nothing on the in clause
                     If Not bPartial OrElse Not String.IsNullOrEmpty(sWhereVisitors) Then
 
-                        RaiseEvent loggedEvent("AuthPerVisitor Query : " & sVisSQL, LOG_TYPE.DEBUG)
+                        RaiseEvent RaiseloggedEventEvent("AuthPerVisitor Query : " & sVisSQL, LOG_TYPE.DEBUG)
                         Dim ret As API_RETURN_CODES_CS = q.Select("ID, PERSID, AUTHID", "AUTHPERVISITOR", sVisSQL)
-                        If ret = API_RETURN_CODES_CS.C_OK Then
+                        If ret = API_RETURN_CODES_CS.API_S_SUCCESS Then
                             bSuccess = True
 
-                            RaiseEvent loggedEvent("AuthPerVisitor Query Success", LOG_TYPE.DEBUG)
+                            RaiseEvent RaiseloggedEventEvent("AuthPerVisitor Query Success", LOG_TYPE.DEBUG)
 
                             If htGroupsLookup Is Nothing Then
                                 htGroupsLookup = GetTableMappingsIntoHashTable("groups")
@@ -151,7 +151,7 @@ Partial Public Class BoschSyncClass
                                 If Not groupsuser Is Nothing Then lGroupsUsers.Add(groupsuser)
 
                                 If iCount Mod 100 = 0 Then
-                                    RaiseEvent loggedEvent("Downloaded " & iCount & " AuthorizationsPerPerson", LOG_TYPE.DEBUG)
+                                    RaiseEvent RaiseloggedEventEvent("Downloaded " & iCount & " AuthorizationsPerPerson", LOG_TYPE.DEBUG)
                                 End If
                             End While
 
@@ -160,7 +160,7 @@ Partial Public Class BoschSyncClass
                             End If
                         Else
                             bSuccess = False
-                            RaiseEvent loggedEvent("Failed to query AuthPerVisitor for groups_users. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                            RaiseEvent RaiseloggedEventEvent("Failed to query AuthPerVisitor for groups_users. Error message: " & ret.ToString, LOG_TYPE.ERROR)
                         End If
                     End If
 
@@ -195,7 +195,7 @@ Partial Public Class BoschSyncClass
             End If
 
         Catch ex As Exception
-            RaiseEvent loggedEvent("Failed to update groups users: " & ex.Message, LOG_TYPE.ERROR)
+            RaiseEvent RaiseloggedEventEvent("Failed to update groups users: " & ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         End Try
 
@@ -210,7 +210,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateGroupsReaders(engine As AccessEngine, bPartial As Boolean, lGroups As List(Of BaseData)) As Boolean
 
         Dim bSuccess As Boolean = False
-        RaiseEvent loggedEvent("Begin Update Groups Readers", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Begin Update Groups Readers", LOG_TYPE.DEBUG)
         Dim dbconn As DbConnection = Nothing
         Dim dbOpenError As String = ""
         Dim lGroupsReaders As New List(Of BaseData)
@@ -256,13 +256,13 @@ Partial Public Class BoschSyncClass
                     ' still returns a row, with a null devid.
                     Dim ret As API_RETURN_CODES_CS = q.Select("rc.authid, dig.devid, rc.direction", "rcpperauth rc LEFT JOIN devicesingroup dig ON dig.devgroupid=rc.devgroupid ", sGroupsReadersSQL)
 
-                    If ret <> API_RETURN_CODES_CS.C_OK Then
+                    If ret <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                         bSuccess = False
-                        RaiseEvent loggedEvent("Failed to query groups readers. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                        RaiseEvent RaiseloggedEventEvent("Failed to query groups readers. Error message: " & ret.ToString, LOG_TYPE.ERROR)
                     Else
                         bSuccess = True
 
-                        RaiseEvent loggedEvent("Rcpperauth Query Success", LOG_TYPE.DEBUG)
+                        RaiseEvent RaiseloggedEventEvent("Rcpperauth Query Success", LOG_TYPE.DEBUG)
                         Dim iCount As Integer = 0
 
 
@@ -339,7 +339,7 @@ Partial Public Class BoschSyncClass
                             If Not groupsreader Is Nothing Then lGroupsReaders.Add(groupsreader)
 
                             If iCount Mod 100 = 0 Then
-                                RaiseEvent loggedEvent("Downloaded " & iCount & " Groups Readers", LOG_TYPE.DEBUG)
+                                RaiseEvent RaiseloggedEventEvent("Downloaded " & iCount & " Groups Readers", LOG_TYPE.DEBUG)
                             End If
                         End While
 
@@ -380,7 +380,7 @@ Partial Public Class BoschSyncClass
             End If
 
         Catch ex As Exception
-            RaiseEvent loggedEvent("Failed to update groups readers: " & ex.Message, LOG_TYPE.ERROR)
+            RaiseEvent RaiseloggedEventEvent("Failed to update groups readers: " & ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If Not dbconn Is Nothing Then
@@ -407,7 +407,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateTimeZones(engine As AccessEngine, bPartial As Boolean, ByRef lTimezones As List(Of BaseData)) As Boolean
 
         Dim bSuccess As Boolean = False
-        RaiseEvent loggedEvent("Begin Update TimeZones", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Begin Update TimeZones", LOG_TYPE.DEBUG)
         Dim dbconn As DbConnection = Nothing
 
         Try
@@ -423,11 +423,11 @@ Partial Public Class BoschSyncClass
                 End If
 
                 Dim ret As API_RETURN_CODES_CS = q.Select("*", "timemodels", sTimeZoneSQL)
-                If ret <> API_RETURN_CODES_CS.C_OK Then
+                If ret <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bSuccess = False
-                    RaiseEvent loggedEvent("Failed to query timezones. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                    RaiseEvent RaiseloggedEventEvent("Failed to query timezones. Error message: " & ret.ToString, LOG_TYPE.ERROR)
                 Else
-                    RaiseEvent loggedEvent("Time Model Query Success", LOG_TYPE.DEBUG)
+                    RaiseEvent RaiseloggedEventEvent("Time Model Query Success", LOG_TYPE.DEBUG)
                     Dim iCount As Integer = 0
                     While q.FetchNextRow
 
@@ -436,7 +436,7 @@ Partial Public Class BoschSyncClass
                         If Not timezone Is Nothing Then lTimezones.Add(timezone)
 
                         If iCount Mod 100 = 0 Then
-                            RaiseEvent loggedEvent("Downloaded " & iCount & " timezones", LOG_TYPE.DEBUG)
+                            RaiseEvent RaiseloggedEventEvent("Downloaded " & iCount & " timezones", LOG_TYPE.DEBUG)
                         End If
 
                     End While
@@ -459,7 +459,7 @@ Partial Public Class BoschSyncClass
             End Using
 
         Catch ex As Exception
-            RaiseEvent loggedEvent("Failed to update timezones: " & ex.Message, LOG_TYPE.ERROR)
+            RaiseEvent RaiseloggedEventEvent("Failed to update timezones: " & ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If Not dbconn Is Nothing Then
@@ -481,7 +481,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateTimeZoneIntervals(engine As AccessEngine, bPartial As Boolean, lTimezones As List(Of BaseData)) As Boolean
 
         Dim bSuccess As Boolean = False
-        RaiseEvent loggedEvent("Begin Update TimeZone Intervals", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Begin Update TimeZone Intervals", LOG_TYPE.DEBUG)
         Dim dbconn As DbConnection = Nothing
 
         Try
@@ -498,12 +498,12 @@ Partial Public Class BoschSyncClass
                 ' Because of the LEFT JOIN, a DMPERTM row with no matching DAYMODELSAC row still
                 ' comes back, with null day-model columns.
                 Dim ret As API_RETURN_CODES_CS = q.Select("DMPERTM.TMID,DAYMODELSAC.DMID,DAYMODELSAC.NAME,DAYMODELSAC.DESCRIPTION,DAYMODELSAC.INTERVAL1B,DAYMODELSAC.INTERVAL1E,DAYMODELSAC.INTERVAL2B,DAYMODELSAC.INTERVAL2E,DAYMODELSAC.INTERVAL3B,DAYMODELSAC.INTERVAL3E", "DMPERTM LEFT JOIN DAYMODELSAC ON DAYMODELSAC.DMID = DMPERTM.DMID", sDaymodelSQL)
-                If ret <> API_RETURN_CODES_CS.C_OK Then
+                If ret <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bSuccess = False
-                    RaiseEvent loggedEvent("Failed to query timezones intervals. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                    RaiseEvent RaiseloggedEventEvent("Failed to query timezones intervals. Error message: " & ret.ToString, LOG_TYPE.ERROR)
 
                 Else
-                    RaiseEvent loggedEvent("Timezone Interval Query Success", LOG_TYPE.DEBUG)
+                    RaiseEvent RaiseloggedEventEvent("Timezone Interval Query Success", LOG_TYPE.DEBUG)
 
                     Dim htTimezoneIntervalMapping As New Hashtable
                     Dim sTimezoneIntervalQuery As String = "SELECT * FROM timezone_intervals WHERE external_id IS NOT NULL"
@@ -540,7 +540,7 @@ Partial Public Class BoschSyncClass
                         If lNewTimezoneIntervals IsNot Nothing AndAlso lNewTimezoneIntervals.Count > 0 Then lTimezoneIntervals.AddRange(lNewTimezoneIntervals)
 
                         If icount2 Mod 100 = 0 Then
-                            RaiseEvent loggedEvent("Downloaded " & icount2 & " timezones", LOG_TYPE.DEBUG)
+                            RaiseEvent RaiseloggedEventEvent("Downloaded " & icount2 & " timezones", LOG_TYPE.DEBUG)
                         End If
                     End While
 
@@ -563,7 +563,7 @@ Partial Public Class BoschSyncClass
             End Using
 
         Catch ex As Exception
-            RaiseEvent loggedEvent("Failed to update timezones intervals: " & ex.Message, LOG_TYPE.ERROR)
+            RaiseEvent RaiseloggedEventEvent("Failed to update timezones intervals: " & ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If Not dbconn Is Nothing Then
@@ -585,7 +585,7 @@ Partial Public Class BoschSyncClass
     Private Function UpdateHolidays(engine As AccessEngine, bPartial As Boolean, ByRef lHolidays As List(Of BaseData)) As Boolean
 
         Dim bSuccess As Boolean = False
-        RaiseEvent loggedEvent("Begin Update Holidays", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Begin Update Holidays", LOG_TYPE.DEBUG)
         Dim dbconn As DbConnection = Nothing
 
         Try
@@ -599,11 +599,11 @@ Partial Public Class BoschSyncClass
                 End If
 
                 Dim ret As API_RETURN_CODES_CS = q.Select("*", "specialdays", sHolidaySQL)
-                If ret <> API_RETURN_CODES_CS.C_OK Then
+                If ret <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bSuccess = False
-                    RaiseEvent loggedEvent("Failed to query holidays. Error message: " & ret.ToString, LOG_TYPE.ERROR)
+                    RaiseEvent RaiseloggedEventEvent("Failed to query holidays. Error message: " & ret.ToString, LOG_TYPE.ERROR)
                 Else
-                    RaiseEvent loggedEvent("Special Day Query Success", LOG_TYPE.DEBUG)
+                    RaiseEvent RaiseloggedEventEvent("Special Day Query Success", LOG_TYPE.DEBUG)
                     Dim iCount As Integer = 0
                     While q.FetchNextRow
 
@@ -612,7 +612,7 @@ Partial Public Class BoschSyncClass
                         If Not holiday Is Nothing Then lHolidays.Add(holiday)
 
                         If iCount Mod 100 = 0 Then
-                            RaiseEvent loggedEvent("Downloaded " & iCount & " holidays", LOG_TYPE.DEBUG)
+                            RaiseEvent RaiseloggedEventEvent("Downloaded " & iCount & " holidays", LOG_TYPE.DEBUG)
                         End If
 
                     End While
@@ -635,7 +635,7 @@ Partial Public Class BoschSyncClass
             End Using
 
         Catch ex As Exception
-            RaiseEvent loggedEvent("Failed to update holidays: " & ex.Message, LOG_TYPE.ERROR)
+            RaiseEvent RaiseloggedEventEvent("Failed to update holidays: " & ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If Not dbconn Is Nothing Then
@@ -662,7 +662,7 @@ Partial Public Class BoschSyncClass
     ''' </summary>
     Private Function UpdatePictures(bPartial As Boolean, lUsers As List(Of BaseData)) As Boolean
 
-        RaiseEvent loggedEvent("Updating Pictures", LOG_TYPE.DEBUG)
+        RaiseEvent RaiseloggedEventEvent("Updating Pictures", LOG_TYPE.DEBUG)
         Dim bSuccess As Boolean = True
 
         Dim lPictureData As New List(Of BaseData)
@@ -690,7 +690,7 @@ Partial Public Class BoschSyncClass
         For Each oID As String In lUserIds
 
             ' The message is logged before lc is incremented, so the first one reads "Pulled 0/N".
-            If (lc Mod 100 = 0) Then RaiseEvent loggedEvent("Pulled " & lc & "/" & lUserIds.Count & " pictures", LOG_TYPE.DEBUG)
+            If (lc Mod 100 = 0) Then RaiseEvent RaiseloggedEventEvent("Pulled " & lc & "/" & lUserIds.Count & " pictures", LOG_TYPE.DEBUG)
 
             ' Example: external id "1042" requests m_sPictureURL followed by "1042.jpg".
             Dim sPictureLocation As String = m_sPictureURL & oID & ".jpg"
@@ -716,11 +716,11 @@ Partial Public Class BoschSyncClass
                         lPictureData.Add(oPicture)
                     End If
                 Else
-                    RaiseEvent loggedEvent("Picture Is nothing.  User external Id- " & oID, LOG_TYPE.DEBUG)
+                    RaiseEvent RaiseloggedEventEvent("Picture Is nothing.  User external Id- " & oID, LOG_TYPE.DEBUG)
                 End If
 
             Catch ex As Exception
-                RaiseEvent loggedEvent("Error Getting picture. User external Id- " & oID & " Error: " & ex.Message, LOG_TYPE.DEBUG)
+                RaiseEvent RaiseloggedEventEvent("Error Getting picture. User external Id- " & oID & " Error: " & ex.Message, LOG_TYPE.DEBUG)
             End Try
 
             lc += 1

@@ -59,7 +59,7 @@ Partial Public Class BoschSyncClass
                 ' accesstime is returned as text already formatted as 'yyyy-MM-dd HH:mm:ss'.
                 Dim res As API_RETURN_CODES_CS = QUERY.Select("persid,areaid,FORMAT(accesstime, 'yyyy-MM-dd HH:mm:ss') as accesstime,parkingareaid,accesstimep", "currentaccessstate", sCondizione)
 
-                If res = API_RETURN_CODES_CS.API_SUCCESS Then
+                If res = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.INFORMATION)
 
                     Dim userLastZoneItems As New List(Of BaseData)

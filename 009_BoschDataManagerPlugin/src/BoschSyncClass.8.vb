@@ -14,7 +14,6 @@ Partial Public Class BoschSyncClass
     ' Callback to get the deleted child records for a given parent table and foreign key mapping to use
     Public Delegate Function GetChildDeletedRecordsCallbackDelegate(ByVal sTable As String, ByVal lstParentRecords As List(Of BaseData), ByVal lstData As List(Of BaseData), ByVal sParentFieldMapping As String, ByVal bParentFieldQuotes As Boolean) As List(Of BaseData)
 
-    Public Delegate Sub RaiseActivitiesAddedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseBadgesRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseBadgesUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseCompaniesRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
@@ -29,18 +28,14 @@ Partial Public Class BoschSyncClass
     Public Delegate Sub RaiseGroupsUsersUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseHolidaysRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseHolidaysUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
-    Public Delegate Sub RaisePicturesUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseReadersRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseReadersUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
-    Public Delegate Sub RaiseSendActivitiesdEventEventHandler(ByVal sender As Object)
-    Public Delegate Sub RaiseTableStateChangedFromDataManagerEventEventHandler(ByVal sKey As String, ByVal sValue As String)
     Public Delegate Sub RaiseTimezoneIntervalsRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseTimezoneIntervalsUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseTimezonesRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseTimezonesUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseUDFsRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseUDFsUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
-    Public Delegate Sub RaiseUsersLastZoneUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseUsersRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseUsersUpdatedEventEventHandler(ByVal lBaseData As List(Of BaseData))
     Public Delegate Sub RaiseZonesRemovedEventEventHandler(ByVal lBaseData As List(Of BaseData))
@@ -366,7 +361,7 @@ Partial Public Class BoschSyncClass
         Dim nLogin As New API_RETURN_CODES_CS
         ' Any return code other than RET_OK is reported through sErr by its enum name.
         nLogin = engine.Login(m_username, m_password, m_server)
-        If nLogin = API_RETURN_CODES_CS.RET_OK Then
+        If nLogin = API_RETURN_CODES_CS.API_S_SUCCESS Then
             Return True
         Else
             sErr = "Failed to connect: " & nLogin.ToString

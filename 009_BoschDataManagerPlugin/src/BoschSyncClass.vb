@@ -51,7 +51,7 @@ Partial Public Class BoschSyncClass
 
     Dim m_WatcherThread As Thread
 
-    Dim ClientList As List(Of BoschThreadedTCPClient)
+    Dim ClientList As List(Of Bosch5ThreadedTCPClient)
 
     Dim listener As TcpListener
 

@@ -17,7 +17,7 @@ Partial Public Class Bosch5SyncClass
             Case LISTS.users
                 If bReturn Then bReturn = UpdateCompanies(engine, bPartial)
                 If m_bStopSyncThread Then Return False
-            Case LISTS.devices, LISTS.doors, LISTS.zones
+            Case LISTS.READERS, LISTS.doors, LISTS.zones
                 If bReturn Then bReturn = UpdateZones(engine, bPartial)
 
                 ' Zone mappings are read after UpdateZones has raised its updates. Readers go
@@ -30,7 +30,7 @@ Partial Public Class Bosch5SyncClass
                 If m_bStopSyncThread Then Return False
                 If bReturn Then bReturn = UpdateDoors(engine, bPartial, htZones)
                 If m_bStopSyncThread Then Return False
-            Case LISTS.timezones, LISTS.timezoneintervals
+            Case LISTS.timezones, LISTS.TIMEZONE_INTERVALS
                 Dim lTimeZones As New List(Of BaseData)
                 ' UpdateTimeZones fills lTimeZones, and UpdateTimeZoneIntervals then works from
                 ' that list.
@@ -38,7 +38,7 @@ Partial Public Class Bosch5SyncClass
                 If m_bStopSyncThread Then Return False
                 If bReturn Then bReturn = UpdateTimeZoneIntervals(engine, bPartial, lTimeZones)
                 If m_bStopSyncThread Then Return False
-            Case LISTS.groups, LISTS.devicesingroup
+            Case LISTS.groups, LISTS.GROUPS_READERS
                 ' Time zone mappings must be in place before groups are mapped.
                 Dim htTimeZones = GetTableMappingsIntoHashTable("timezones")
                 Dim lGroups As New List(Of BaseData)
@@ -49,7 +49,7 @@ Partial Public Class Bosch5SyncClass
                 If m_bStopSyncThread Then Return False
                 If bReturn Then bReturn = UpdateGroupsReaders(engine, bPartial, lGroups)
                 If m_bStopSyncThread Then Return False
-            Case LISTS.credentials, LISTS.credentialgroups, LISTS.credentialsingroup
+            Case LISTS.BADGES, LISTS.GROUPS_USERS
                 Dim htCompanies = GetTableMappingsIntoHashTable("companies")
                 Dim lPersons As New List(Of BaseData)
                 ' UpdateUsers fills lPersons, which badges and group membership both work from.
@@ -73,7 +73,7 @@ Partial Public Class Bosch5SyncClass
                 End If
                 If m_bStopSyncThread Then Return False
 
-            Case LISTS.images
+            Case LISTS.PICTURES
                 ' If picture download is off, this returns True without querying.
                 If bReturn And m_bDownloadPictures Then bReturn = UpdatePictures(engine, bPartial)
                 If m_bStopSyncThread Then Return False
@@ -147,7 +147,7 @@ Partial Public Class Bosch5SyncClass
                 Dim tStart As Date = Date.Now
                 'Request device information from ACE to get ALL device info - just get everything possible
                 Dim result As API_RETURN_CODES_CS = hQuery.Select(" LEFT(d.parameters, 254) AS parameters,d.description,d.displaytext,d.id,d.orderno,d.systemtype,d.dateupdated,d.datecreated,dig.devgroupid", "devices d LEFT JOIN devicesingroup dig ON d.id=dig.devid", sCriteria)
-                If result = API_RETURN_CODES_CS.ACE_S_OKAY Then
+                If result = API_RETURN_CODES_CS.API_S_SUCCESS Then
 
                     RaiseloggedEvent("Reader Query Success", Logging.LOG_TYPE.DEBUG)
 
@@ -204,7 +204,7 @@ Partial Public Class Bosch5SyncClass
 
                 Dim tStart As Date = Date.Now
                 Dim result As API_RETURN_CODES_CS = hQuery.Select("companyid,name,dateupdated,datecreated", "companies", sCriteria)
-                If result = API_RETURN_CODES_CS.ACE_S_OKAY Then
+                If result = API_RETURN_CODES_CS.API_S_SUCCESS Then
 
                     RaiseloggedEvent("companies Query Success", Logging.LOG_TYPE.DEBUG)
 
@@ -258,7 +258,7 @@ Partial Public Class Bosch5SyncClass
 
                 Dim tStart As Date = Date.Now
                 Dim result As API_RETURN_CODES_CS = hQuery.Select("areaid,name,description,parentarea,dateupdated,datecreated", "areas", sCriteria)
-                If result = API_RETURN_CODES_CS.ACE_S_OKAY Then
+                If result = API_RETURN_CODES_CS.API_S_SUCCESS Then
 
                     RaiseloggedEvent("Zone Query Success", Logging.LOG_TYPE.DEBUG)
 
@@ -313,7 +313,7 @@ Partial Public Class Bosch5SyncClass
                 Dim tStart As Date = Date.Now
                 'Request device information from ACE to get ALL device info - just get everything possible
                 Dim result As API_RETURN_CODES_CS = hQuery.Select("devgroupid,devgroup,type,description,displaytext,parameters,dateupdated,datecreated,direction,orderno", "devicegroups", sCriteria)
-                If result = API_RETURN_CODES_CS.ACE_S_OKAY Then
+                If result = API_RETURN_CODES_CS.API_S_SUCCESS Then
 
                     RaiseloggedEvent("Door Query Success", Logging.LOG_TYPE.DEBUG)
 
@@ -427,7 +427,7 @@ Partial Public Class Bosch5SyncClass
 
                 Dim tStart As Date = Date.Now
                 Dim result As API_RETURN_CODES_CS = hQuery.Select("p.firstname,p.lastname,p.persid,p.persno,p.companyid,p.department,p.dateupdated,p.datecreated,v.visid,v.VISITEDPID,v.ATTENDANTID, ap.TMID, v.ATTENDANTID,v.AUTHFROM,v.AUTHUNTIL", "persons p LEFT JOIN visitors v ON v.persid = p.persid LEFT JOIN ACPERSONS ap ON ap.PERSID=p.PERSID", sCriteria)
-                If result = API_RETURN_CODES_CS.ACE_S_OKAY Then
+                If result = API_RETURN_CODES_CS.API_S_SUCCESS Then
 
                     RaiseloggedEvent("Person Query Success", Logging.LOG_TYPE.DEBUG)
 
@@ -583,7 +583,7 @@ Partial Public Class Bosch5SyncClass
                     Dim result As API_RETURN_CODES_CS = hQuery.Select(projections, sQueryTable, sCriteria)
 
 
-                    If result <> API_RETURN_CODES_CS.ACE_S_OKAY Then
+                    If result <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                         bReturn = False
                         RaiseloggedEvent("Failed to query cards. Error message: " & result.ToString, Logging.LOG_TYPE.CRITICAL)
                     Else

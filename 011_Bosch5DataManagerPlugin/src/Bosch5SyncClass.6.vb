@@ -31,7 +31,7 @@ Partial Public Class Bosch5SyncClass
             Using qv As New ACEQuery(engine)
                 RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sArgs & " FROM " & sTable & " WHERE " & sWhere, Logging.LOG_TYPE.DEBUG)
                 rc = qv.Select(sArgs, sTable, "")
-                If rc <> API_RETURN_CODES_CS.DB_FUNC_OK Then
+                If rc <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     UpdateLockedOutBadges = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & rc.ToString, Logging.LOG_TYPE.CRITICAL)
                 Else
@@ -185,7 +185,7 @@ Partial Public Class Bosch5SyncClass
                     sWhere = "(DATEUPDATED > '" & lastUpdated & "' OR DATECREATED > '" & lastUpdated & "')"
                 End If
                 rc = qv.Select("*", "Authorizations", sWhere)
-                If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
+                If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseLoggedEvent("Authorization Query Success", Logging.LOG_TYPE.VERBOSE)
                     Dim count As Integer = 0
                     Do While qv.FetchNextRow()
@@ -285,7 +285,7 @@ Partial Public Class Bosch5SyncClass
                         RaiseLoggedEvent("AuthPerPerson Query : " & sPWhere, Logging.LOG_TYPE.DEBUG)
                         rc = qv.Select("ID, PERSID, AUTHID", "authperperson", sPWhere)
 
-                        If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
+                        If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
                             UpdateGroupsUsers = True
                             RaiseLoggedEvent("AuthPerPerson Query Success", Logging.LOG_TYPE.VERBOSE)
                             ' The lookups are loaded only after a successful query, and only when
@@ -315,7 +315,7 @@ Partial Public Class Bosch5SyncClass
                     If Not bPartial OrElse Not String.IsNullOrEmpty(sVids) Then
                         RaiseLoggedEvent("AuthPerVisitor Query : " & sVWhere, Logging.LOG_TYPE.DEBUG)
                         rc = qv.Select("ID, PERSID, AUTHID", "AUTHPERVISITOR", sVWhere)
-                        If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
+                        If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
                             UpdateGroupsUsers = True
                             RaiseLoggedEvent("AuthPerVisitor Query Success", Logging.LOG_TYPE.VERBOSE)
                             If htGroupsLookup Is Nothing Then
@@ -411,7 +411,7 @@ Partial Public Class Bosch5SyncClass
                     ' The LEFT JOIN keeps authorizations whose device group has no devices, so
                     ' devid can be null for those rows.
                     rc = qv.Select("rc.authid, dig.devid, rc.direction", "rcpperauth rc LEFT JOIN devicesingroup dig ON dig.devgroupid=rc.devgroupid ", sWhere)
-                    If rc <> API_RETURN_CODES_CS.DB_FUNC_OK Then
+                    If rc <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                         UpdateGroupsReaders = False
                         RaiseLoggedEvent("Failed to query groups readers. Error message: " & rc.ToString(), Logging.LOG_TYPE.CRITICAL)
                     Else
@@ -540,7 +540,7 @@ Partial Public Class Bosch5SyncClass
                     sWhere = "DATEUPDATED > '" & lastUpdated & "' OR DATECREATED > '" & lastUpdated & "'"
                 End If
                 rc = qv.Select("*", "timemodels", sWhere)
-                If rc = API_RETURN_CODES_CS.DB_FUNC_OK Then
+                If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
                     RaiseLoggedEvent("Time Model Query Success", Logging.LOG_TYPE.VERBOSE)
                     Dim count As Integer = 0
                     Do While qv.FetchNextRow()

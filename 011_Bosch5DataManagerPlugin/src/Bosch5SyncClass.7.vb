@@ -35,7 +35,7 @@ Partial Public Class Bosch5SyncClass
                 ' mapper has to accept empty intervals.
                 nResult = QUERY.Select("DMPERTM.TMID,DAYMODELSAC.DMID,DAYMODELSAC.NAME,DAYMODELSAC.DESCRIPTION,DAYMODELSAC.INTERVAL1B,DAYMODELSAC.INTERVAL1E,DAYMODELSAC.INTERVAL2B,DAYMODELSAC.INTERVAL2E,DAYMODELSAC.INTERVAL3B,DAYMODELSAC.INTERVAL3E", "DMPERTM LEFT JOIN DAYMODELSAC ON DAYMODELSAC.DMID = DMPERTM.DMID", sWhere)
 
-                If (nResult = API_RETURN_CODES_CS.OK) Then
+                If (nResult = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     RaiseloggedEvent("Timezone Interval Query Success", Logging.LOG_TYPE.DEBUG)
                     Dim htTimezonesIntervals As New Hashtable
 
@@ -142,7 +142,7 @@ Partial Public Class Bosch5SyncClass
                 End If
                 nResult = QUERY.Select("*", "specialdays", strWhere)
 
-                If (nResult = API_RETURN_CODES_CS.OK) Then
+                If (nResult = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     RaiseloggedEvent("Special Day Query Success", Logging.LOG_TYPE.DEBUG)
                     Dim iCount As Integer = 0
                     Do While (QUERY.FetchNextRow)
@@ -397,7 +397,7 @@ Partial Public Class Bosch5SyncClass
                 ' layout whatever the server's date settings are.
                 Dim nResult As API_RETURN_CODES_CS = QUERY.Select("persid,areaid,FORMAT(accesstime, 'yyyy-MM-dd HH:mm:ss') as accesstime,parkingareaid,accesstimep", "currentaccessstate", sWhere)
 
-                If (nResult = API_RETURN_CODES_CS.OK) Then
+                If (nResult = API_RETURN_CODES_CS.API_S_SUCCESS) Then
                     RaiseloggedEvent("Current Zone Query Success", Logging.LOG_TYPE.DEBUG)
 
                     ' Holds the zones to be updated

@@ -12,6 +12,28 @@ Partial Public Class Bosch5SyncClass
     Public Delegate Function GetChildDeletedRecordsCallbackDelegate(sTable As String, lstParentRecords As List(Of BaseData), lstData As List(Of BaseData), sParentFieldMapping As String, bParentFieldQuotes As Boolean) As List(Of BaseData)
     Public Delegate Function GetDeletedRecordsCallbackDelegate(sTable As String, lBData As List(Of BaseData)) As List(Of BaseData)
     Public Delegate Function GetTableMappingsIntoHashTableDelegate(sTable As String) As Hashtable
+    Public Delegate Sub RaiseActivitiesAddedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseBadgesRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseBadgesUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsReadersRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsReadersUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsUsersRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseGroupsUsersUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseHolidaysRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseHolidaysUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaisePicturesRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaisePicturesUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseSendActivitiesdEventEventHandler(sender As Object)
+    Public Delegate Sub RaiseTableStateChangedFromDataManagerEventEventHandler(sKey As String, sValue As String)
+    Public Delegate Sub RaiseTimezoneIntervalsRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseTimezoneIntervalsUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseTimezonesRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseTimezonesUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseUsersLastZoneUpdatedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseUsersRemovedEventEventHandler(lBaseData As List(Of BaseData))
+    Public Delegate Sub RaiseUsersUpdatedEventEventHandler(lBaseData As List(Of BaseData))
 
     Private Class LockoutData
         Public LOCKID As String

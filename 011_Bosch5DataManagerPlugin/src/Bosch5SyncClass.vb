@@ -25,58 +25,58 @@ Partial Public Class Bosch5SyncClass
     ''' RaiseEvent on any of these with no handlers attached does nothing, and attached handlers run
     ''' on the thread that raises the event, so a slow handler holds up that sync or worker thread.
     ''' </summary>
-    Public Event RaiseloggedEvent(sMsg As String, lvl As Logging.LOG_TYPE)
+    Public Event RaiseloggedEventEvent As RaiseloggedEventEventEventHandler
 
-    Public Event RaiseCompaniesUpdated(lBaseData As List(Of BaseData))
-    Public Event RaiseCompaniesRemoved(lBaseData As List(Of BaseData))
+    Public Event RaiseCompaniesUpdatedEvent(lBaseData As List(Of BaseData))
+    Public Event RaiseCompaniesRemovedEvent(lBaseData As List(Of BaseData))
 
-    Public Event RaiseZonesUpdated(lBaseData As List(Of BaseData))
-    Public Event RaiseZonesRemoved(lBaseData As List(Of BaseData))
+    Public Event RaiseZonesUpdatedEvent(lBaseData As List(Of BaseData))
+    Public Event RaiseZonesRemovedEvent(lBaseData As List(Of BaseData))
 
-    Public Event RaiseUDFsUpdated(lBaseData As List(Of BaseData))
-    Public Event RaiseUDFsRemoved(lBaseData As List(Of BaseData))
+    Public Event RaiseUDFsUpdatedEvent(lBaseData As List(Of BaseData))
+    Public Event RaiseUDFsRemovedEvent(lBaseData As List(Of BaseData))
 
-    Public Event RaiseReadersUpdated(lBaseData As List(Of BaseData))
-    Public Event RaiseReadersRemoved(lBaseData As List(Of BaseData))
+    Public Event RaiseReadersUpdatedEvent(lBaseData As List(Of BaseData))
+    Public Event RaiseReadersRemovedEvent(lBaseData As List(Of BaseData))
 
-    Public Event RaiseDoorsUpdated(lBaseData As List(Of BaseData))
-    Public Event RaiseDoorsRemoved(lBaseData As List(Of BaseData))
-
-    Public Event RaiseUsersUpdated As RaiseUsersUpdatedEventHandler
-    Public Event RaiseUsersRemoved As RaiseUsersRemovedEventHandler
-
-    Public Event RaiseBadgesUpdated As RaiseBadgesUpdatedEventHandler
-    Public Event RaiseBadgesRemoved As RaiseBadgesRemovedEventHandler
-
-    Public Event RaiseGroupsUpdated As RaiseGroupsUpdatedEventHandler
-    Public Event RaiseGroupsRemoved As RaiseGroupsRemovedEventHandler
-
-    Public Event RaiseGroupsUsersUpdated As RaiseGroupsUsersUpdatedEventHandler
-    Public Event RaiseGroupsUsersRemoved As RaiseGroupsUsersRemovedEventHandler
-
-    Public Event RaiseGroupsReadersUpdated As RaiseGroupsReadersUpdatedEventHandler
-    Public Event RaiseGroupsReadersRemoved As RaiseGroupsReadersRemovedEventHandler
-
-    Public Event RaiseTimezonesUpdated As RaiseTimezonesUpdatedEventHandler
-    Public Event RaiseTimezonesRemoved As RaiseTimezonesRemovedEventHandler
-
-    Public Event RaiseTimezoneIntervalsUpdated As RaiseTimezoneIntervalsUpdatedEventHandler
-    Public Event RaiseTimezoneIntervalsRemoved As RaiseTimezoneIntervalsRemovedEventHandler
-
-    Public Event RaiseHolidaysRemoved As RaiseHolidaysRemovedEventHandler
-    Public Event RaiseHolidaysUpdated As RaiseHolidaysUpdatedEventHandler
-
-    Public Event RaisePicturesUpdated As RaisePicturesUpdatedEventHandler
-    Public Event RaisePicturesRemoved As RaisePicturesRemovedEventHandler
-
-    Public Event RaiseUsersLastZoneUpdated As RaiseUsersLastZoneUpdatedEventHandler
-
-    Public Event RaiseActivitiesAdded As RaiseActivitiesAddedEventHandler
-    Public Event RaiseSendActivitiesd As RaiseSendActivitiesdEventHandler
-
-    Public Event RaiseTableStateChangedFromDataManager As RaiseTableStateChangedFromDataManagerEventHandler
+    Public Event RaiseDoorsUpdatedEvent(lBaseData As List(Of BaseData))
+    Public Event RaiseDoorsRemovedEvent(lBaseData As List(Of BaseData))
 
 #End Region
+
+    Private Sub RaiseloggedEvent(sMsg As String, lvl As Logging.LOG_TYPE)
+        RaiseEvent RaiseloggedEventEvent(sMsg, lvl)
+    End Sub
+    Private Sub RaiseCompaniesUpdated(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseCompaniesUpdatedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseCompaniesRemoved(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseCompaniesRemovedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseZonesUpdated(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseZonesUpdatedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseZonesRemoved(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseZonesRemovedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseUDFsUpdated(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseUDFsUpdatedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseUDFsRemoved(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseUDFsRemovedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseReadersUpdated(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseReadersUpdatedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseReadersRemoved(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseReadersRemovedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseDoorsUpdated(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseDoorsUpdatedEvent(lBaseData)
+    End Sub
+    Private Sub RaiseDoorsRemoved(lBaseData As List(Of BaseData))
+        RaiseEvent RaiseDoorsRemovedEvent(lBaseData)
+    End Sub
 
 
     ''' <summary>

@@ -120,7 +120,7 @@ Public Class ZenbebexDataManager
 			AddHandler m_SyncClass.RaiseGroupsRemovedEvent, AddressOf RaiseGroupsRemoved
 			AddHandler m_SyncClass.RaiseGroupsUsersUpdatedEvent, AddressOf RaiseGroupsUsersUpdated
 			AddHandler m_SyncClass.RaiseGroupsUsersRemovedEvent, AddressOf RaiseGroupsUsersRemoved
-			AddHandler m_SyncClass.RaiseloggedEventEvent, AddressOf RaiseLoggedEvent
+			AddHandler m_SyncClass.RaiseloggedEvent, AddressOf RaiseLoggedEvent
 			AddHandler m_SyncClass.RaisePicturesUpdatedEvent, AddressOf RaisePicturesUpdated
 			AddHandler m_SyncClass.RaiseReadersUpdatedEvent, AddressOf RaiseReadersUpdated
 			AddHandler m_SyncClass.RaiseReadersRemovedEvent, AddressOf RaiseReadersRemoved
@@ -167,7 +167,7 @@ Public Class ZenbebexDataManager
 			RemoveHandler m_SyncClass.RaiseGroupsRemovedEvent, AddressOf RaiseGroupsRemoved
 			RemoveHandler m_SyncClass.RaiseGroupsUsersUpdatedEvent, AddressOf RaiseGroupsUsersUpdated
 			RemoveHandler m_SyncClass.RaiseGroupsUsersRemovedEvent, AddressOf RaiseGroupsUsersRemoved
-			RemoveHandler m_SyncClass.RaiseloggedEventEvent, AddressOf RaiseLoggedEvent
+			RemoveHandler m_SyncClass.RaiseloggedEvent, AddressOf RaiseLoggedEvent
 			RemoveHandler m_SyncClass.RaisePicturesUpdatedEvent, AddressOf RaisePicturesUpdated
 			RemoveHandler m_SyncClass.RaiseReadersUpdatedEvent, AddressOf RaiseReadersUpdated
 			RemoveHandler m_SyncClass.RaiseReadersRemovedEvent, AddressOf RaiseReadersRemoved

@@ -30,7 +30,7 @@ Partial Public Class MaxxessDataManager
                 End Try
 
 
-            Case DataManagerBase.modDataManagerEnums.LISTS.CARDHOLDERS
+            Case DataManagerBase.modDataManagerEnums.LISTS.BADGES
 
                 Try
                     RaiseLoggedEvent("Grabbing EmpBadge to get Custom Fields ", Ralvaria.Utilities.Logging.LOG_TYPE.Debug)

@@ -129,11 +129,11 @@ Public Class frmMaxxessDataManagerPlugin
                 Next
             End If
             If _testConnect.GetStatus(sStatus) Then
-                ctlCustomBadgeFields.LoadDictionaryOfCustomFields(htBadgeCustomFields, _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.emp_list),
+                ctlCustomBadgeFields.LoadDictionaryOfCustomFields(htBadgeCustomFields, _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.BADGES),
                                                       modDataManagerTypeHelper.GetFieldsForDataType(GetType(Ralvaria.Models.BadgeData)),
                                                       Nothing)
 
-                ctlCustomUserFields.LoadDictionaryOfCustomFields(htUserCustomFields, _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.udf_list),
+                ctlCustomUserFields.LoadDictionaryOfCustomFields(htUserCustomFields, _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.USERS),
                                                        Nothing, lstUDFDatas)
 
                 chkListTemplates.Items.Clear()
@@ -222,11 +222,11 @@ Public Class frmMaxxessDataManagerPlugin
 
         If Not _testConnect Is Nothing Then
             'MapTab
-            ctlCustomBadgeFields.LoadDictionaryOfCustomFields(ctlCustomBadgeFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.emp_list),
+            ctlCustomBadgeFields.LoadDictionaryOfCustomFields(ctlCustomBadgeFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.BADGES),
                                                   modDataManagerTypeHelper.GetFieldsForDataType(GetType(Ralvaria.Models.BadgeData)),
                                                   Nothing)
 
-            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.udf_list),
+            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.USERS),
                                                   Nothing, lstUDFDatas)
 
         Else
@@ -323,11 +323,11 @@ Public Class frmMaxxessDataManagerPlugin
                     lstUDFDatas.Add(New Ralvaria.Models.UDFData(objRow))
                 Next
             End If
-            ctlCustomBadgeFields.LoadDictionaryOfCustomFields(ctlCustomBadgeFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.emp_list),
+            ctlCustomBadgeFields.LoadDictionaryOfCustomFields(ctlCustomBadgeFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.BADGES),
                                                   modDataManagerTypeHelper.GetFieldsForDataType(GetType(Ralvaria.Models.BadgeData)),
                                                   Nothing)
 
-            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.udf_list),
+            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.USERS),
                                                   Nothing, lstUDFDatas)
 
             ' Clearing drops the current check marks. Each template is re-checked only if it is in

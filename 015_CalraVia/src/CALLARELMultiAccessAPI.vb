@@ -54,7 +54,7 @@ Public Class CALLARELMultiAccessAPI
     End Sub
 
     Public Sub SetServerIP(serverIP As String)
-        ServerIP = serverIP
+        Me.ServerIP = serverIP
         If serverIP = "https://mock-server.example" Then
             m_bMockServer = True
         End If

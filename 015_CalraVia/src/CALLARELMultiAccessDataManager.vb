@@ -641,7 +641,6 @@ Partial Public Class CALLARELMultiAccessDataManager
                     If useDB Then
                         conn = g_dbConn.CreateDbConnection(sErr)
                         conn.Open()
-                        trans = conn.BeginTransaction()
                     End If
                     For Each jData In objData
                         Dim mappedDataObject As BaseData = If(useDB, dbMapFunc.Invoke(jData, conn, trans), mapFunc.Invoke(jData))
@@ -781,7 +780,6 @@ Partial Public Class CALLARELMultiAccessDataManager
             RaiseLoggedEvent("Deleting duplicate badges...", Logging.LOG_TYPE.VERBOSE)
             conn = g_dbConn.CreateDbConnection(sErr)
             conn.Open()
-            trans = conn.BeginTransaction()
             Dim drBadges As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT badge_no FROM badges where external_id is not null and deleted_at is null GROUP BY badge_no HAVING COUNT(*) > 1", conn, trans, sErr)
             If drBadges Is Nothing Then
                 Return False
@@ -882,7 +880,6 @@ Partial Public Class CALLARELMultiAccessDataManager
                     'Map the Data and send it via the raise event
                     conn = g_dbConn.CreateDbConnection(sErr)
                     conn.Open()
-                    trans = conn.BeginTransaction()
                     'We cannot read groups, readers and zones without reading access rules
                     'So we read the access rules, and upack the rules to generically update groups, group_readers and group_zones
                     For Each jData In objData
@@ -1029,7 +1026,7 @@ Partial Public Class CALLARELMultiAccessDataManager
 
         'set badge status
         userExternal = g_dbConn.GetFieldFromID(badgeData.user_id, "users", "external_data", "", conn, trans)
-        If badge.Status = CALLARELMultiAccessObjects.SCSMABadgeStatus.Inactive Then
+        If badge.Status = CALLARELMultiAccessObjects.SCSMAActiveStatus.Inactive Then
             badgeData.invalid = "DISABLED"
         Else
             If Not String.IsNullOrEmpty(userExternal) Then
@@ -1069,6 +1066,13 @@ CONTINUE_HERE:
         End If
 
         Return badgeData
+    End Function
+
+    'Map the data to a business object and send the updated data
+    Private Function MapZoneData(ByVal objZone As JObject) As BaseData
+        If objZone Is Nothing Then Return Nothing
+        Dim zone As CALLARELMultiAccessObjects.SCSMAZone = CType(objZone, JToken).ToObject(Of CALLARELMultiAccessObjects.SCSMAZone)()
+        Return New ZoneData With {.external_id = GetExternalIDPrefix() & zone.Id, .name = zone.Name, .zone_outside = zone.IsOutsideZone}
     End Function
 
     'Map the data to a business object and send the updated data

@@ -1327,7 +1327,7 @@ Public Class PacomGMSDataManager
 
             If Not userData Is Nothing Then
                 If bRet Then
-                    If action = CardHolderEventInfo.tAction.DELETED Then
+                    If action = CardHolderEventInfo.tAction.eDELETED Then
                         userData.deleted_at = CStr(Now.ToUniversalTime)
                     End If
                     lst.Add(userData)
@@ -1355,7 +1355,7 @@ Public Class PacomGMSDataManager
                     Dim badgeTypeData As BaseData = MapBadgeTypeData(drRow)
                     If Not badgeData Is Nothing Then
                         If bRet Then
-                            If action = CardHolderEventInfo.tAction.DELETED Then
+                            If action = CardHolderEventInfo.tAction.eDELETED Then
                                 badgeData.deleted_at = CStr(Now.ToUniversalTime)
                             End If
                             lst.Add(badgeData)
@@ -1386,7 +1386,7 @@ Public Class PacomGMSDataManager
 
                     If Not groupsUsersData Is Nothing Then
                         If bRet Then
-                            If action = CardHolderEventInfo.tAction.DELETED Then
+                            If action = CardHolderEventInfo.tAction.eDELETED Then
                                 groupsData.deleted_at = CStr(Now.ToUniversalTime)
                             End If
                             lst.Add(groupsUsersData)
@@ -1420,7 +1420,7 @@ Public Class PacomGMSDataManager
             Dim b As Byte() = Convert.FromBase64String(obj.ToString())
             Dim memStream As New MemoryStream(b)
             Dim binForm As New BinaryFormatter()
-            binForm.Binder = New GMSPublic.VersionDeserializer()
+            binForm.Binder = New VersionDeserializer()
             Dim eventObject As Object = binForm.Deserialize(memStream)
 
             If eventObject.GetType().Equals(GetType(CardHolderEventInfo)) Then

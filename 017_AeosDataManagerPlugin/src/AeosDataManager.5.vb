@@ -469,7 +469,7 @@ Partial Public Class AeosDataManager
                                         End If
                                     Else
                                         'Add to Software Event
-                                        If Not Me.InsertSoftwareEventObjectIntoDatabase(sEvent, LISTS.MessageQueueSoftwareEvent, False, sErr, "", False) Then
+                                        If Not Me.InsertSoftwareEventObjectIntoDatabase(sEvent, LISTS.SOFTWARE_EVENTS, False, sErr, "", False) Then
                                             RaiseLoggedEvent($"Failed TypeOf insert software event into queue- {sErr}", LOG_TYPE.ERROR)
                                         End If
                                     End If

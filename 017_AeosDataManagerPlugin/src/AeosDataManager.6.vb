@@ -19,12 +19,7 @@ Partial Public Class AeosDataManager
     Inherits cBaseDataManager
 
 #Region " Local Variables "
-    Private Const sSQLReadersXPE As String = "select r_exit.external_id as exitReader, r_exit.id as exitReaderId,r_exit.name as exitReaderName," & vbCrLf &
-                                             "    r_entry.external_id as entryReader,r_entry.id as entryReaderId,r_entry.name as entryReaderName," & vbCrLf &
-                                             "    d.id as doorId,d.zone_1_id,d.zone_2_id,(select name from zones where id = d.zone_1_id) as zone_1_name," & vbCrLf &
-                                             "    (select name from zones where id = d.zone_2_id) as zone_2_name from doors d" & vbCrLf &
-                                             "    left join readers r_entry on r_entry.id= d.external_entry_reader_id and r_entry.external_id is not null and r_entry.deleted_at is null" & vbCrLf &
-                                             "    left join readers r_exit on d.external_exit_reader_id = r_exit.id and r_exit.external_id is not null and r_exit.deleted_at is null where d.deleted_at is null"
+    Private Const ISO_DATE_STRING As String = "yyyy-MM-ddTHH:mm:ss"
 
 #End Region
 

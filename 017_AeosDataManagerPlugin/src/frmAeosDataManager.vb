@@ -556,7 +556,7 @@ Public Class frmAeosDataManager
         If testNedapDM.GetStatus(sStatus) Then
             ReportStatus(True, "Connection Success! " + sStatus)
             ''now update the rest of the tabs
-            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), testNedapDM.GetTableDataFields(LISTS.UDF), GetFieldsForDataType(GetType(UserData)))
+            ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), testNedapDM.GetTableDataFields(LISTS.UDFS), GetFieldsForDataType(GetType(UserData)))
             ctlCustomVisitorFields.LoadDictionaryOfCustomFields(ctlCustomVisitorFields.GetDictionaryOfCustomFields(), testNedapDM.GetTableDataFields(LISTS.VISITOR_UDF), GetFieldsForDataType(GetType(UserData)))
             ctlCustomContractorFields.LoadDictionaryOfCustomFields(ctlCustomContractorFields.GetDictionaryOfCustomFields(), testNedapDM.GetTableDataFields(LISTS.CONTRACTOR_UDF), GetFieldsForDataType(GetType(UserData)))
 

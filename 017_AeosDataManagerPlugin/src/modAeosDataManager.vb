@@ -418,7 +418,7 @@ Partial Public Class AeosDataManager
         Dim out As New List(Of String)
 
         Select Case iList
-            Case LISTS.LIST_XPEAEOSGROUPUSERS, LISTS.LIST_XPEAEOSZONES, LISTS.LIST_XPEAEOSDOORS
+            Case LISTS.GROUPS_USERS, LISTS.ZONES, LISTS.DOORS
                 Return out
             Case Else
                 Return New List(Of String)

@@ -368,7 +368,7 @@ Public Class VerkadaDataManager
                     RaiseGroupsRemoved(lstRemovedGroups)
                 End If
 
-                Dim lstRemovedGroupReaders As List(Of BaseData) = GetDeletedRecords("groups_readers", lstGroups, True, Nothing)
+                Dim lstRemovedGroupReaders As List(Of BaseData) = GetDeletedRecords("groups_readers", lstgroupReader, True, Nothing)
 
                 If lstRemovedGroupReaders.Count > 0 Then
                     RaiseGroupsReadersRemoved(lstRemovedGroupReaders)
@@ -854,7 +854,7 @@ Public Class VerkadaDataManager
 
             If userJsonObject.ContainsKey("has_profile_photo") Then
                 Dim hasProfilePhoto As Boolean = userJsonObject.Item("has_profile_photo")
-                userData.external_data_2 = hasProfilePhoto.ToString
+                userData.external_data_2 = hasProfilePhoto.ToString.ToLower()
             End If
             data = userData
         Else
@@ -1067,13 +1067,12 @@ Public Class VerkadaDataManager
     End Function
 
     Private Function BuildBaseAPIRoute() As String
-        Return "https://" & m_sServer
+        Return If(m_sServer.Contains("://"), m_sServer, "https://" & m_sServer)
     End Function
 
     Private Function BuildRestClient() As IRestClient
         Try
-            Dim options = New RestClientOptions(BuildBaseAPIRoute())
-            Return New RestClient(options)
+            Return New RestClient(BuildBaseAPIRoute())
         Catch
             RaiseLoggedEvent("Error in BuildestClient", LOG_TYPE.CRITICAL)
             Return Nothing
@@ -1124,7 +1123,7 @@ Public Class VerkadaDataManager
             End If
             If tmr_APISessionRenew Is Nothing AndAlso m_timeoutSession > 0 Then
                 Dim time As Integer = (m_timeoutSession * 60 * 1000) / 3 ' Heartbeat every 1/3 the timeout
-                tmr_APISessionRenew = New Threading.Timer(AddressOf RenewSession, Nothing, time, time)
+                tmr_APISessionRenew = New Threading.Timer(Sub(o) RenewSession(), Nothing, time, time)
             End If
 
         Else
@@ -1150,9 +1149,8 @@ Public Class VerkadaDataManager
         Dim restClient As RestClient = BuildRestClient()
 
         'Apparently this is necessary, but I have no idea why ....
-        Dim options As New RestClientOptions()
         If m_bIgnoreSSLErrors Then
-            options.RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) IgnoreSSL()
+            restClient.RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) IgnoreSSL()
         End If
         Dim request As RestRequest = New RestRequest(sAPIRoute, Method.GET)
         request.AddHeader("PublicKey", m_sAPILegacyKey)

@@ -463,7 +463,7 @@ Partial Public Class KantechDataManager
             If bSuccess Then
 
                 ' ** PLEASE RUN THIS FUNCTION FIRST!!! **
-                bSuccess = Me.UpdateGenericTable(Of cKantechSiteShort())(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
+                bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
                                                                 AddressOf Me.KantechMapSites, Nothing, AddressOf Me.RaiseCompaniesUpdated, AddressOf Me.RaiseCompaniesRemoved)
 
             End If
@@ -489,7 +489,7 @@ Partial Public Class KantechDataManager
                 ' This has to run before the user list
                 ' Get the master group set and put them in a list here
                 Dim lGroups As New List(Of BaseData)
-                If bSuccess Then bSuccess = Me.UpdateGenericTable(Of cKantechAccessLevel())(AddressOf Me.KantechGetAccessLevels, _
+                If bSuccess Then bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetAccessLevels, _
                             "groups", "LightComponentOfAccessLevel", AddressOf Me.KantechMapGroups, Nothing, _
                             AddressOf Me.RaiseGroupsUpdated, AddressOf Me.RaiseGroupsRemoved, lGroups)
 
@@ -546,7 +546,7 @@ Partial Public Class KantechDataManager
             If bSuccess Then
 
                 ' ** PLEASE RUN THIS FUNCTION FIRST!!! **
-                bSuccess = Me.UpdateGenericTable(Of cKantechSiteShort())(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
+                bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
                                                                 AddressOf Me.KantechMapSites, Nothing, AddressOf Me.RaiseCompaniesUpdated, AddressOf Me.RaiseCompaniesRemoved)
 
             End If
@@ -569,7 +569,7 @@ Partial Public Class KantechDataManager
                 ' This has to run before the user list
                 ' Get the master group set and put them in a list here
                 Dim lGroups As New List(Of BaseData)
-                If bSuccess Then bSuccess = Me.UpdateGenericTable(Of cKantechAccessLevel())(AddressOf Me.KantechGetAccessLevels, _
+                If bSuccess Then bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetAccessLevels, _
                             "groups", "LightComponentOfAccessLevel", AddressOf Me.KantechMapGroups, Nothing, _
                             AddressOf Me.RaiseGroupsUpdated, AddressOf Me.RaiseGroupsRemoved, lGroups)
 
@@ -630,7 +630,7 @@ Partial Public Class KantechDataManager
 
                 Case LISTS.COMPANIES
 
-                    If bSuccess Then bSuccess = Me.UpdateGenericTable(Of cKantechSiteShort())(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
+                    If bSuccess Then bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetSites, "companies", "LightComponentOfSite", _
                                                                  AddressOf Me.KantechMapSites, Nothing, AddressOf Me.RaiseCompaniesUpdated, AddressOf Me.RaiseCompaniesRemoved)
 
                 Case LISTS.READERS, LISTS.DOORS
@@ -645,7 +645,7 @@ Partial Public Class KantechDataManager
 
 
                 ' ZONES has no step of its own. It runs the schedule and interval updates.
-                Case LISTS.ZONES, LISTS.SCHEDULES
+                Case LISTS.ZONES, LISTS.TIMEZONES
 
                     ' Specifically get schedules and zone mappings first - we need these for the doors
                     ' and later the user list
@@ -661,11 +661,11 @@ Partial Public Class KantechDataManager
                     ' This has to run before the user list
                     ' Get the master group set and put them in a list here
                     Dim lGroups As New List(Of BaseData)
-                    If bSuccess Then bSuccess = Me.UpdateGenericTable(Of cKantechAccessLevel())(AddressOf Me.KantechGetAccessLevels, _
+                    If bSuccess Then bSuccess = Me.UpdateGenericTable(AddressOf Me.KantechGetAccessLevels, _
                                 "groups", "LightComponentOfAccessLevel", AddressOf Me.KantechMapGroups, Nothing, _
                                 AddressOf Me.RaiseGroupsUpdated, AddressOf Me.RaiseGroupsRemoved, lGroups)
 
-                Case LISTS.CARDHOLDERS
+                Case LISTS.USERS
 
                     ' Re-read right before use to pick up a last_sync written by another sync
                     ' since entry.
@@ -679,7 +679,7 @@ Partial Public Class KantechDataManager
                         If bSuccess Then bSuccess = Me.UpdateUsersAndAccessGroups(dtThisSync)
                     End If
 
-                Case LISTS.PHOTOS
+                Case LISTS.PICTURES
                     If bSuccess Then bSuccess = Me.UpdatePictures()
 
                 Case Else

@@ -148,7 +148,7 @@ Partial Public Class KantechDataManager
         SyncLock m_oSessionLock
             If String.IsNullOrEmpty(m_sSessionKey) = False Then
                 Dim iStatusID As Integer = -1
-                Dim lsites As List(Of Site) = KantechGetSites(sErr, iStatusID)
+                Dim lsites As XElement = KantechGetSites(sErr, iStatusID)
                 ' Any status other than a stale session counts as a live session, including other
                 ' errors.
                 If iStatusID <> STALE_SESSION Then

@@ -217,7 +217,7 @@ Partial Public Class KantechDataManager
 
         ' Only the counter for this sync type is reset, so full and partial runs keep separate
         ' totals and buffers.
-        If synctype = SyncTypes.FULL Then
+        If synctype = SyncTypes.FullSync Then
             m_iTotalFull = 0
         Else
             m_iTotalPartial = 0
@@ -293,7 +293,7 @@ Partial Public Class KantechDataManager
                 Dim iCurrentTotal As Integer = -1
 
                 'Give update
-                If synctype = SyncTypes.FULL Then
+                If synctype = SyncTypes.FullSync Then
                     iCurrentTotal = Interlocked.Read(m_iTotalFull)
                 Else
                     iCurrentTotal = Interlocked.Read(m_iTotalPartial)
@@ -312,7 +312,7 @@ Partial Public Class KantechDataManager
                 Dim lMoveThese As List(Of BaseData) = Nothing
 
                 'Dynamically Update things regardless of the thread status
-                If synctype = SyncTypes.FULL Then
+                If synctype = SyncTypes.FullSync Then
                     SyncLock (m_olbdFull)
                         ' The buffer is handed on only once it exceeds m_iUpdatePicturesPer. It is
                         ' copied and cleared under the lock, and RaisePicturesUpdated runs outside
@@ -348,7 +348,7 @@ Partial Public Class KantechDataManager
             ' threshold.
             Dim lMoveTheseEnd As List(Of BaseData) = Nothing
 
-            If synctype = SyncTypes.FULL Then
+            If synctype = SyncTypes.FullSync Then
                 SyncLock (m_olbdFull)
                     If m_lbdFull.Count > 0 Then
                         RaiseLoggedEvent("Updating " & m_lbdFull.Count & " pictures", LOG_TYPE.VERBOSE)
@@ -383,7 +383,7 @@ Partial Public Class KantechDataManager
             lBW.Clear()
         End If
 
-        If synctype = SyncTypes.FULL Then
+        If synctype = SyncTypes.FullSync Then
             Return Interlocked.Read(m_iTotalFull)
         Else
             Return Interlocked.Read(m_iTotalPartial)

@@ -236,7 +236,7 @@ Partial Public Class KantechDataManager
     End Sub
     ''' <summary>
     ''' Progress and completion handlers must stay in step, since both feed the same lists and
-    ''' totals. Full_Sync goes to the full list and every other sync type to the partial list.
+    ''' totals. FullSync goes to the full list and every other sync type to the partial list.
     ''' </summary>
     Private Sub bw_ProgressChangedNew(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs)
         Dim bwUserState As BackgroundWorkerUserState = CType(e.UserState, BackgroundWorkerUserState)
@@ -244,7 +244,7 @@ Partial Public Class KantechDataManager
         Dim SyncType As SyncTypes = bwUserState.SyncType
 
         If lPictures Is Nothing Then Return
-        If SyncType = SyncTypes.Full_Sync Then
+        If SyncType = SyncTypes.FullSync Then
             ' m_olbdFull and m_olbdPartial must be set before any worker runs, because SyncLock on
             ' Nothing throws.
             SyncLock m_olbdFull
@@ -277,7 +277,7 @@ Partial Public Class KantechDataManager
         Dim SyncType As SyncTypes = bwUserState.SyncType
 
         If lPictures Is Nothing Then Return
-        If SyncType = SyncTypes.Full_Sync Then
+        If SyncType = SyncTypes.FullSync Then
             SyncLock m_olbdFull
                 If lPictures.Count > 0 Then
                     System.Threading.Interlocked.Add(m_iTotalFull, lPictures.Count)

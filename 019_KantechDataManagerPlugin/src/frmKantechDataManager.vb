@@ -298,7 +298,7 @@ Public Class frmKantechDataManager
             ' Rebuilding the list drops any checks made in it so far, but txtSites keeps its text
             ' until an item is checked or unchecked.
             clbSites.Items.Clear()
-            For Each site In sites
+            For Each site As BaseData In sites
                 clbSites.Items.Add(New ItemWithID(site.external_data, site.external_id))
             Next
 

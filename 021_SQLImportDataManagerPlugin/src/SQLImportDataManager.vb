@@ -146,8 +146,8 @@ Public Class SQLImportDataManager
 
         Dim errText As String = ""
         Dim result As Boolean
-        ' Any non-Nothing dataset counts as success, even with no rows. errText is not reported.
-        If imp.GetSelectDataSet(CStr(dr.Item(0)("test_query")), errText, Nothing, Nothing) IsNot Nothing Then
+        ' A dataset filled without error counts as success, even with no rows. errText is not reported.
+        If imp.GetSelectDataSet(CStr(dr.Item(0)("test_query")), errText, Nothing, Nothing) IsNot Nothing AndAlso errText = "" Then
             result = True
         Else
             result = False

@@ -470,7 +470,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             RaiseLoggedEvent("Error In RS2 UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
-                If conn.State <> ConnectionState.Closed Then
+                If conn.State <> Data.ConnectionState.Closed Then
                     conn.Close()
                     conn.Dispose()
                 End If
@@ -757,7 +757,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                     Dim lstMainBadges As New List(Of BaseData)
                     bSuccess = UpdateBadges(lstMainBadges)
 
-                Case modDataManagerEnums.LISTS.GROUP_READERS
+                Case modDataManagerEnums.LISTS.GROUPS_READERS
                     bSuccess = UpdateGroupReadersTimeZones()
 
                 Case modDataManagerEnums.LISTS.TIMEZONES
@@ -766,7 +766,6 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 Case modDataManagerEnums.LISTS.TIMEZONE_INTERVALS
                     bSuccess = UpdateTimeZonesIntervals()
 
-                Case modDataManagerEnums.LISTS.GROUPS_BADGES
                 Case modDataManagerEnums.LISTS.GROUPS_USERS
 
                 Case Else
@@ -1513,7 +1512,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             bSuccess = False
         Finally
             If conn IsNot Nothing Then
-                If conn.State <> ConnectionState.Closed Then
+                If conn.State <> Data.ConnectionState.Closed Then
                     conn.Close()
                     conn.Dispose()
                 End If
@@ -2029,7 +2028,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
     Protected Overrides Function DeserializeSoftwareEventObject(obj As String) As Object
         Dim userJsonObject As JObject = Nothing
         Try
-            userJsonObject = CType(CType(obj.Item("A"), JToken), JArray).Item(0)
+            userJsonObject = CType(CType(JObject.Parse(obj).Item("A"), JToken), JArray).Item(0)
         Catch ex As Exception
             RaiseLoggedEvent("Exception in DeserializeSoftwareEventObject : " & ex.Message, LOG_TYPE.ERROR)
         End Try

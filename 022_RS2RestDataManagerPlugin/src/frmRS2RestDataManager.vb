@@ -149,7 +149,7 @@ Public Class frmRS2RestDataManager
                 ' UDFs, but no server fields.
                 If _testRS2RestDM.GetStatus(sStatus) Then
                     ctlRS2CustomUserFields.LoadDictionaryOfCustomFields(m_htCustomUserFields,
-                                                             _testRS2RestDM.GetTableDataFields(modDataManagerEnums.LISTS.CARDHOLDERS),
+                                                             _testRS2RestDM.GetTableDataFields(modDataManagerEnums.LISTS.USERS),
                                                              Nothing, udfData)
                 Else
                     ctlRS2CustomUserFields.LoadDictionaryOfCustomFields(m_htCustomUserFields, Nothing, Nothing, udfData)

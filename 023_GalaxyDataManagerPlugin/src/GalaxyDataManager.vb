@@ -160,7 +160,7 @@ Public Class GalaxyDataManager
 
     ''' <summary>
     ''' cGalaxy is assigned only here. Methods that use the field directly depend on an earlier call
-    ''' through API, GetStatus or this method.
+    ''' through SetSettings, API, GetStatus or this method.
     ''' </summary>
     Private Sub CreateGalaxyAPIObject()
         SyncLock cGalaxyLockObject
@@ -224,6 +224,7 @@ Public Class GalaxyDataManager
         ' This is the page size for picture downloads; see UpdatePictures.
         If ht.ContainsKey("pictures_per_query") Then m_iPicturesPerQuery = ht("pictures_per_query")
         If ht.ContainsKey("reader_type_ids") Then m_sReaderTypeIDs = ht("reader_type_ids")
+        CreateGalaxyAPIObject()
         RaiseLoggedEvent("Set Settings" & IIf(_IsMaster, "- XPressEntry is Master", ""), Logging.LOG_TYPE.VERBOSE)
     End Sub
 
@@ -1554,7 +1555,7 @@ Public Class GalaxyDataManager
             conn.Open()
             For Each table As DataManagerBase.modDataManagerEnums.LISTS In [Enum].GetValues(GetType(DataManagerBase.modDataManagerEnums.LISTS))
                 Select Case table
-                    ' NONE and GROUPS_OCCUPANCY get no entry.
+                    ' NONE and OCCUPANCY get no entry.
                     Case DataManagerBase.modDataManagerEnums.LISTS.NONE
                     Case DataManagerBase.modDataManagerEnums.LISTS.USERS
                         If (bGetBadges) Then
@@ -1566,7 +1567,7 @@ Public Class GalaxyDataManager
                         If (bGetBadges) Then
                             col(table) = GetLastExternalData("badges", conn, trans)
                         End If
-                    Case DataManagerBase.modDataManagerEnums.LISTS.GROUPS_OCCUPANCY
+                    Case DataManagerBase.modDataManagerEnums.LISTS.OCCUPANCY
                     Case Else
                         ' The enum member's name is used as the table name, so each member
                         ' reaching here must match a local table.

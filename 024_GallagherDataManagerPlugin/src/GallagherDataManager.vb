@@ -35,6 +35,7 @@ Public Class GallagherDataManager
     Private m_bEnableOccupancyUpdate As Boolean = True
     Private m_bVerboseApiData As Boolean = False
     Private m_htCustomUserFields As Hashtable = Nothing
+    Private m_sExternalIDField As String = "external_id"
     Private Const PRIORITY_ALARM_VALUE = 1
 
     ''' <summary>
@@ -73,7 +74,7 @@ Public Class GallagherDataManager
         If ht.ContainsKey("eventOccupancyURL") Then m_sEventOccupancyURL = ht("eventOccupancyURL")
         If ht.ContainsKey("debugLogging") Then m_bEnableVerboseDMLogs = ht("debugLogging")
         If ht.ContainsKey("chkSendEvent") Then m_bEnableSendEvent = ht("chkSendEvent")
-        If ht.ContainsKey("chkOccupancyUpdate") Then m_bEnableOccupancyUpdate = ht("chkOccupancyUpdate")
+        If ht.ContainsKey("chkUpdateLocation") Then m_bEnableOccupancyUpdate = ht("chkUpdateLocation")
         If ht.ContainsKey("verboseApiData") Then m_bVerboseApiData = ht("verboseApiData")
 
         If ht.ContainsKey("customFields") Then
@@ -177,7 +178,7 @@ Public Class GallagherDataManager
         Select Case listName
             Case LISTS.badge_types
                 bReturn = UpdateBadgeTypes(sErr)
-            Case LISTS.cards
+            Case LISTS.BADGES
                 bReturn = UpdateBadgesSingleTable(sErr, bPartial)
             Case LISTS.zones
                 bReturn = UpdateZones(sErr)
@@ -1094,7 +1095,7 @@ Public Class GallagherDataManager
 
         If bReturn Then
             'Get Removed Group Zones
-            Dim lGroupsZonesRemove As List(Of Ralvaria.Models.BaseData) = GetDeletedRecords("groups_readers", lGroupsZones)
+            Dim lGroupsZonesRemove As List(Of Ralvaria.Models.BaseData) = GetDeletedRecords("groups_zones", lGroupsZones)
             If lGroupsZonesRemove.Count > 0 Then
                 RaiseGroupsZonesRemoved(lGroupsZonesRemove)
             End If

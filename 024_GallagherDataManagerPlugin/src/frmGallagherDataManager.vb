@@ -69,7 +69,7 @@ Public Class frmGallagherDataManager
 
         CreateOrLoadTestConnect()
 
-        Dim udfNames = _testGallagherDM.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.UDF)
+        Dim udfNames = _testGallagherDM.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.UDFS)
 
         Dim udfList As New List(Of UDFData)
         Dim udfSQL = "SELECT * FROM udfs WHERE deleted_at IS NULL"

@@ -160,35 +160,35 @@ namespace CyvaRo {
                 return ret;
             }
             switch( listName ) {
-                case modDataManagerEnums.LISTS.badges:
+                case modDataManagerEnums.LISTS.BADGES:
                     ret = UpdateTables( sender );
                     break;
 
-                case modDataManagerEnums.LISTS.reader_access_upserts:
-                case modDataManagerEnums.LISTS.backup_reader_access_upserts:
-                case modDataManagerEnums.LISTS.reader_access:
-                case modDataManagerEnums.LISTS.two_person_one_reader_requests:
+                case modDataManagerEnums.LISTS.READER_ACCESS_UPSERTS:
+                case modDataManagerEnums.LISTS.BACKUP_READER_ACCESS_UPSERTS:
+                case modDataManagerEnums.LISTS.READER_ACCESS:
+                case modDataManagerEnums.LISTS.TWO_PERSON_ONE_READER_REQUESTS:
                     ret = UpdateAccess( ref sErr );
                     break;
 
-                case modDataManagerEnums.LISTS.badge_access:
-                case modDataManagerEnums.LISTS.zone_guards:
-                case modDataManagerEnums.LISTS.muster_cards:
-                case modDataManagerEnums.LISTS.system_users:
+                case modDataManagerEnums.LISTS.BADGE_ACCESS:
+                case modDataManagerEnums.LISTS.ZONE_GUARDS:
+                case modDataManagerEnums.LISTS.MUSTER_CARDS:
+                case modDataManagerEnums.LISTS.SYSTEM_USERS:
                     ret = UpdateCardHolders( ref sErr );
                     break;
 
-                case modDataManagerEnums.LISTS.holidays:
+                case modDataManagerEnums.LISTS.HOLIDAYS:
                     ret = UpdateHolidays( ref sErr );
                     break;
 
-                case modDataManagerEnums.LISTS.groups_readers:
-                case modDataManagerEnums.LISTS.groups_users:
+                case modDataManagerEnums.LISTS.GROUPS_READERS:
+                case modDataManagerEnums.LISTS.GROUPS_USERS:
                     ret = UpdateGroupsData( ref sErr );
                     break;
 
-                case modDataManagerEnums.LISTS.timezone_intervals:
-                case modDataManagerEnums.LISTS.time_zones:
+                case modDataManagerEnums.LISTS.TIMEZONE_INTERVALS:
+                case modDataManagerEnums.LISTS.TIMEZONES:
                     ret = UpdateTimezones( ref sErr );
                     break;
 

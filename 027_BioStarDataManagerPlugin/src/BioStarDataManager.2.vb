@@ -14,7 +14,7 @@ Imports DataManagerBase.modDataManagerEnums
 
 Imports Ralvaria.Models.modXPEModelTypes
 Imports Ralvaria.Models.modXPEModelDataTypes
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 
 Partial Public Class BioStarDataManager
   Inherits DataManagerBase.cBaseDataManager
@@ -285,7 +285,7 @@ Partial Public Class BioStarDataManager
         eRet = ACTIVITY_RESULT.InvalidData
       End If
 
-    Catch ex As MySql.Data.MySqlClient.MySqlException
+    Catch ex As MySqlException
       sErr = "Failed to send badge activity: " & vbCrLf & GetExceptionText(ex, 25)
       eRet = ACTIVITY_RESULT.DidNotConnect
     Catch ex As Exception
@@ -390,16 +390,16 @@ Partial Public Class BioStarDataManager
           bS = UpdateGroups(sGroups)
         Case LISTS.READERS
           bS = UpdateReaders(sReaders)
-        Case LISTS.USERS_AND_USER_GROUPS
+        Case LISTS.USERS
           bS = UpdateUsersAndUserGroups(sUserGroups)
         ' Both lists are refreshed by the same routine.
-        Case LISTS.PHOTOS_AND_FINGERPRINTS, LISTS.FINGERPRINT_RECORDS
+        Case LISTS.PICTURES, LISTS.FINGERPRINTS
           bS = UpdatePhotosAndFingerPrints()
         Case LISTS.BADGES
           bS = UpdateBadges()
-        Case LISTS.TIME_ZONES
+        Case LISTS.TIMEZONES
           bS = UpdateTimeZones(tSD)
-        Case LISTS.TIME_ZONE_TIME_INTERVALS
+        Case LISTS.TIMEZONE_INTERVALS
           bS = UpdateTimeZonesIntervals()
         Case Else
           bS = False

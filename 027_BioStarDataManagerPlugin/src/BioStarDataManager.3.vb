@@ -158,7 +158,7 @@ Partial Public Class BioStarDataManager
                         Dim lstCards As JArray = CType(objUser.Item("cards"), JArray)
 
                         For Each objCard As JObject In lstCards
-                            Dim objBadgeData As BadgeData = MapBadges(objCard)
+                            Dim objBadgeData As BadgeData = MapBadges(objCard, Nothing)
 
                             If objBadgeData IsNot Nothing Then
                                 ' Badges of an inactive user are published with the DISABLED_USER
@@ -312,7 +312,6 @@ Partial Public Class BioStarDataManager
         Try
             conn = g_dbConn.CreateDbConnection()
             conn.Open()
-            transaction = conn.BeginTransaction
 
             'Get users only if pictures or fingerprints are not updated.
             Dim sSql As String = "select * from users 
@@ -407,8 +406,6 @@ and ("
             If lstDelPictures.Count > 0 Then Me.RaisePicturesRemoved(lstDelPictures)
             If lstDelFingerPrints.Count > 0 Then Me.RaiseFingerPrintsRemoved(lstDelFingerPrints)
 
-            ' The transaction wraps the user query and is committed after all events are raised;
-            ' any exception rolls it back instead.
             If transaction IsNot Nothing Then
                 transaction.Commit()
             End If

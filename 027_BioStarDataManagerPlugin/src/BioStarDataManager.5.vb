@@ -13,7 +13,7 @@ Imports System.Data.Common
 Imports Ralvaria.Utilities.modGeneral
 Imports Ralvaria.Models.GLOBALS
 Imports System.Drawing
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 Imports System.Security.Cryptography
 Imports System.Reflection
 Imports WebSocket4Net

@@ -1,6 +1,6 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Threading
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports RestSharp
@@ -231,7 +231,7 @@ Partial Public Class BioStarDataManager
             'start an apac session renewal timer to run at 1/3 of the timeout so we don't get flagged as disconnected
             If tmr_APISessionRenew Is Nothing AndAlso m_timeoutSession > 0 Then
                 Dim renewalTime As Integer = CInt((m_timeoutSession * 60000) / 3)
-                tmr_APISessionRenew = New Threading.Timer(AddressOf RenewSession, Nothing, renewalTime, renewalTime)
+                tmr_APISessionRenew = New Threading.Timer(Sub(o) RenewSession(), Nothing, renewalTime, renewalTime)
             End If
         Else
             Dim sErr As String = "Error Getting API Data: " & resp1.StatusDescription & " : " & resp1.StatusDescription

@@ -225,6 +225,8 @@ Partial Public Class BioStarDataManager
 
         ' Regarded as an access Denied 0x1908
         ACCESS_EXCUSED_SOFT_APB = 6408
+        ' Not an access attempt: no score.
+        TA_NOT_USED_TA_NOT_MATCH_AUTH_MODE = &H1B00
 
     End Enum
     Enum EventTypesAccessGranted
@@ -334,6 +336,8 @@ Partial Public Class BioStarDataManager
 
         UPDATE_SUCCESS = &H2200
         DELETE_SUCCESS = &H1301
+        ' Door opened by its exit button: no score.
+        TA_DOOR_OPEN_BY_EXIT_BUTTON = &H5900
 
     End Enum
 End Class

@@ -186,9 +186,9 @@ Partial Public Class EvmeriaAPACSDataManager
                 Case DataManagerBase.modDataManagerEnums.LISTS.ZONES
                     Dim oZoneData As New List(Of BaseData)
                     bSuccess = UpdateZones(oZoneData)
-                Case DataManagerBase.modDataManagerEnums.LISTS.GROUPREADER_TIMEZONES
+                Case DataManagerBase.modDataManagerEnums.LISTS.GROUPS_READERS
                     bSuccess = UpdateGroupReadersTimeZones()
-                Case DataManagerBase.modDataManagerEnums.LISTS.USERGROUPS
+                Case DataManagerBase.modDataManagerEnums.LISTS.GROUPS_USERS
                     bSuccess = UpdateUserGroups()
                 Case DataManagerBase.modDataManagerEnums.LISTS.TIMEZONES
                     bSuccess = UpdateTimeZones()
@@ -389,18 +389,18 @@ Partial Public Class EvmeriaAPACSDataManager
     End Function
 
     Public Function GetApiFilterData(ppty As String, operation As String, value As Object) As String
-        Dim m = New EvmeriaApiFilterData With {
+        Dim m = New Evmeria.APACS.API.SimpleFilter With {
             .Start = 0,
             .Count = 0
             }
 
-        Dim exp = New EvmeriaApiFilterData.Expns With {
+        Dim exp = New Evmeria.APACS.API.TApExpression With {
             .Property = ppty,
             .Operation = operation,
             .Value = value
             }
 
-        Dim l = New List(Of EvmeriaApiFilterData.Expns) From {exp}
+        Dim l = New List(Of Evmeria.APACS.API.TApExpression) From {exp}
         m.Expressions = l
 
         Return JsonConvert.SerializeObject(m)

@@ -22,7 +22,7 @@ Partial Public Class EvmeriaAPACSDataManager
         ' request. With TotalCount 1200 and pages of 500, Start goes 0, 500, 1000, and the loop
         ' ends when the third page brings the count to 1200.
         While iRecordsDownloaded < iTotalRecords
-            Dim objPagination As EvmeriaApiPaginationFilter = New EvmeriaApiPaginationFilter With {.Start = iRecordsDownloaded, .Count = PAGINATION_COUNT}
+            Dim objPagination As Evmeria.APACS.API.SimpleFilter = New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = PAGINATION_COUNT}
             Dim strPagination As String = JsonConvert.SerializeObject(objPagination)
             Dim jData As JObject = GetEvmeriaAPIData("/cardholdergroup?filter=" & strPagination)
             Dim lstMappedCompanies As New List(Of BaseData)
@@ -92,15 +92,15 @@ Partial Public Class EvmeriaAPACSDataManager
                 ' Start and TotalCount then count card issues, not cardholders, and a cardholder
                 ' with no active card issue is missing from the list used for removal detection.
                 If m_bPullOnlyActiveUsers Then
-                    Dim filterRequest As New EvmeriaApiFilterData With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
-                    Dim filterExp1 As New EvmeriaApiFilterData.Expns With {.Property = "Active", .Operation = "Eq", .Value = True}
-                    Dim lstExpns As New List(Of EvmeriaApiFilterData.Expns)
+                    Dim filterRequest As New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
+                    Dim filterExp1 As New Evmeria.APACS.API.TApExpression With {.Property = "Active", .Operation = "Eq", .Value = True}
+                    Dim lstExpns As New List(Of Evmeria.APACS.API.TApExpression)
                     lstExpns.Add(filterExp1)
                     filterRequest.Expressions = lstExpns
                     Dim strFilterRequest As String = JsonConvert.SerializeObject(filterRequest)
                     jData = GetEvmeriaAPIData("/cardissue?filter=" & strFilterRequest)
                 Else
-                    Dim objPagination As EvmeriaApiPaginationFilter = New EvmeriaApiPaginationFilter With {.Start = iRecordsDownloaded, .Count = USERS_PER_QUERY}
+                    Dim objPagination As Evmeria.APACS.API.SimpleFilter = New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = USERS_PER_QUERY}
                     Dim strPagination As String = JsonConvert.SerializeObject(objPagination)
                     jData = GetEvmeriaAPIData("/cardholder?filter=" & strPagination)
                 End If
@@ -252,14 +252,14 @@ Partial Public Class EvmeriaAPACSDataManager
                 ' The active-only filter adds a single expression, Active Eq True, to the same
                 ' Start and Count paging.
                 If m_bPullOnlyActiveBadges Then
-                    Dim filterRequest As New EvmeriaApiFilterData With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
-                    Dim filterExp1 As New EvmeriaApiFilterData.Expns With {.Property = "Active", .Operation = "Eq", .Value = True}
-                    Dim lstExpns As New List(Of EvmeriaApiFilterData.Expns)
+                    Dim filterRequest As New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
+                    Dim filterExp1 As New Evmeria.APACS.API.TApExpression With {.Property = "Active", .Operation = "Eq", .Value = True}
+                    Dim lstExpns As New List(Of Evmeria.APACS.API.TApExpression)
                     lstExpns.Add(filterExp1)
                     filterRequest.Expressions = lstExpns
                     strFilterRequest = JsonConvert.SerializeObject(filterRequest)
                 Else
-                    Dim objPagination As EvmeriaApiPaginationFilter = New EvmeriaApiPaginationFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
+                    Dim objPagination As Evmeria.APACS.API.SimpleFilter = New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
                     strFilterRequest = JsonConvert.SerializeObject(objPagination)
                 End If
 
@@ -337,14 +337,14 @@ Partial Public Class EvmeriaAPACSDataManager
             While iRecordsDownloaded < iTotalRecords
                 Dim strFilterRequest As String = Nothing
                 If m_bPullOnlyActiveBadges Then
-                    Dim filterRequest As New EvmeriaApiFilterData With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
-                    Dim filterExp1 As New EvmeriaApiFilterData.Expns With {.Property = "Active", .Operation = "Eq", .Value = True}
-                    Dim lstExpns As New List(Of EvmeriaApiFilterData.Expns)
+                    Dim filterRequest As New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
+                    Dim filterExp1 As New Evmeria.APACS.API.TApExpression With {.Property = "Active", .Operation = "Eq", .Value = True}
+                    Dim lstExpns As New List(Of Evmeria.APACS.API.TApExpression)
                     lstExpns.Add(filterExp1)
                     filterRequest.Expressions = lstExpns
                     strFilterRequest = JsonConvert.SerializeObject(filterRequest)
                 Else
-                    Dim objPagination As EvmeriaApiPaginationFilter = New EvmeriaApiPaginationFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
+                    Dim objPagination As Evmeria.APACS.API.SimpleFilter = New Evmeria.APACS.API.SimpleFilter With {.Start = iRecordsDownloaded, .Count = BADGES_PER_QUERY}
                     strFilterRequest = JsonConvert.SerializeObject(objPagination)
                 End If
 

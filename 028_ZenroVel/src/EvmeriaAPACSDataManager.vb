@@ -424,17 +424,17 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
             ' Pages are requested by offset. For example, a TotalCount of 1200 with 500 per query
             ' gives requests at Start 0, 500 and 1000.
             While nActivityCntr < nTotalActivityCount
-                Dim Filter As New EvmeriaApiFilterData
+                Dim Filter As New Evmeria.APACS.API.SimpleFilter
                 Filter.Start = nActivityCntr
                 Filter.Count = ACTIVITIES_PER_QUERY
 
-                Dim exp As New EvmeriaApiFilterData.Expns
+                Dim exp As New Evmeria.APACS.API.TApExpression
                 With exp
                     .Property = "Type"
                     .Operation = "Eq"
                     .Value = "Access"
                 End With
-                Dim expnsList As New List(Of EvmeriaApiFilterData.Expns)
+                Dim expnsList As New List(Of Evmeria.APACS.API.TApExpression)
                 expnsList.Add(exp)
                 Filter.Expressions = expnsList
 
@@ -496,7 +496,7 @@ Partial Public Class EvmeriaAPACSDataManager : Inherits cBaseDataManager
             RaiseLoggedEvent("Error In Evmeria UpdateActivities:" & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
-                If conn.State <> ConnectionState.Closed Then
+                If conn.State <> Data.ConnectionState.Closed Then
                     conn.Close()
                     conn.Dispose()
                 End If

@@ -26,11 +26,11 @@ Public Class RS2DataManager
 
         If String.IsNullOrEmpty(m_sActivityImportID) Then Return False
 
-        RaiseLoggedEvent(String.Concat("Activity Update Begin: ", m_sActivityImportID, " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Activity Update Begin: ", CStr(m_sActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
         If Not String.IsNullOrEmpty(m_sActivityImportID) Then RunImportByID(m_sActivityImportID)
 
-        RaiseLoggedEvent(String.Concat("Activity Update Finish: ", m_sActivityImportID, " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Activity Update Finish: ", CStr(m_sActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
         Return True
 
@@ -40,12 +40,12 @@ Public Class RS2DataManager
 
         Dim ret As Boolean = False
 
-        RaiseLoggedEvent(String.Concat("Full Table Update Begin: ", m_sFullImportID, " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Full Table Update Begin: ", CStr(m_sFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
         If Not String.IsNullOrEmpty(m_sFullImportID) Then ret = RunImportByID(m_sFullImportID)
         ' The partial import runs only after a successful full import. Because ret starts False, a
         ' missing full import also skips it.
         If ret AndAlso Not String.IsNullOrEmpty(m_sPartialImportID) AndAlso m_sPartialImportID <> -1 Then ret = RunImportByID(m_sPartialImportID)
-        RaiseLoggedEvent(String.Concat("Full Table Update Finish: ", m_sFullImportID, " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Full Table Update Finish: ", CStr(m_sFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
         Return ret
 

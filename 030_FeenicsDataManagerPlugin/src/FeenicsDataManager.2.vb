@@ -119,7 +119,7 @@ Partial Public Class FeenicsDataManager
                 Dim lstLocalBadges As New List(Of Ralvaria.Models.BaseData)
                 Dim lstLocalPics As New List(Of Ralvaria.Models.BaseData)
 
-                Dim apiUsers As IEnumerable(Of PersonInfo) = Nito.AsyncEx.AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.PEOPLE, iPageIndex))
+                Dim apiUsers As IEnumerable(Of PersonInfo) = Nito.AsyncEx.AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.USERS, iPageIndex))
 
                 If apiUsers.Count() > 0 Then
                     iPageIndex = iPageIndex + 1
@@ -382,7 +382,7 @@ Partial Public Class FeenicsDataManager
             hshUsers = GetTableMappingsIntoHashTable("users", "external_id", False, bConnmyCon, Nothing)
             hshGroups = GetTableMappingsIntoHashTable("groups", "external_id", False, bConnmyCon, Nothing)
 
-            Dim apiGroups As IEnumerable(Of AccessLevelInfo) = Nito.AsyncEx.AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.ACCESSLEVELS, 0, 0, Nothing, Nothing, Nothing, Nothing))
+            Dim apiGroups As IEnumerable(Of AccessLevelInfo) = Nito.AsyncEx.AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.GROUPS, 0, 0, Nothing, Nothing, Nothing, Nothing))
             If apiGroups IsNot Nothing Then
                 Dim lstGroups = apiGroups.ToList
                 If lstGroups IsNot Nothing Then

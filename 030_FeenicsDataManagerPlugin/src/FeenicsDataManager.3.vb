@@ -99,7 +99,7 @@ Partial Public Class FeenicsDataManager
             Dim eventNameId As String
             Dim messageLong As String
             Dim occureOn As DateTime
-            Dim eventData As Byte()
+            Dim eventData As String
             Dim objectLink As ObjectLinkItem()
             eventNameId = eventInfo.EventTypeKey
             messageLong = eventInfo.MessageLong

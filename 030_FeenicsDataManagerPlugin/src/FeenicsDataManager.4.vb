@@ -251,7 +251,7 @@ Partial Public Class FeenicsDataManager
 
                 ' AsyncContext.Run blocks this thread until PostEventData finishes. A False result
                 ' is treated as a connection problem and returns RETRY.
-                If AsyncContext.Run(Function() ImportManager.PostEventData(eventData, eventTypeMoniker, controllerData, cardFormatData, readerInfo, userInfo, timestamp)) = True Then
+                If AsyncContext.Run(Function() PostEventData(eventTypeMoniker, timestamp, eventData, readerInfo, cardFormatData, controllerData, userInfo)) = True Then
                     lRet = ACTIVITY_RESULT.ACCEPTED
                     RaiseLoggedEvent("Sending Activity Successfully Finished", LOG_TYPE.VERBOSE)
                 Else
@@ -340,7 +340,7 @@ Partial Public Class FeenicsDataManager
                 For Each it As String In jTypes
                     Select Case it
                         Case "AccessLevel"
-                            operationEventListType = LISTS.usergroups
+                            operationEventListType = LISTS.GROUPS_USERS
                             Exit For
                         Case "Person"
                             operationEventListType = LISTS.users
@@ -352,7 +352,7 @@ Partial Public Class FeenicsDataManager
                             operationEventListType = LISTS.badges
                             Exit For
                         Case "EventMessage"
-                            operationEventListType = LISTS.activity
+                            operationEventListType = LISTS.ACTIVITIES
                             Exit For
                     End Select
                 Next
@@ -366,7 +366,7 @@ Partial Public Class FeenicsDataManager
         If operationEventListType <> -1 Then
             ' The raw bytes are queued, not the parsed JSON. The fourth argument is False only for
             ' EventMessage notices.
-            InsertSoftwareEventObject((bytesData), sErr, CStr(True), (operationEventListType <> LISTS.activity), LISTS.users)
+            InsertSoftwareEventObject((bytesData), sErr, CStr(True), (operationEventListType <> LISTS.ACTIVITIES), LISTS.users)
         End If
     End Sub
 

@@ -11,12 +11,6 @@ Imports Ralvaria.Utilities
 Partial Public Class FeenicsDataManager
     Inherits DataManagerBase.cBaseDataManager
 
-    Private Const sSQLReadersXPE As String = "SELECT r_exit.external_id AS exitReader, r_exit.id AS exitReaderId,r_exit.name AS exitReaderName,
-      r_entry.external_id AS entryReader,r_entry.id AS entryReaderId,r_entry.name AS entryReaderName,
-      d.id AS doorId,d.zone_1_id,d.zone_2_id,(SELECT name FROM zones where id = d.zone_1_id) AS zone_1_name,
-     (SELECT name FROM zones WHERE id = d.zone_2_id) AS zone_2_name FROM doors d
-     left join readers r_entry on r_entry.id= d.external_entry_reader_id and (r_entry.external_id IS NOT NULL) AND (r_entry.deleted_at IS NULL)
-     left join readers r_exit on d.external_exit_reader_id = r_exit.id and (r_exit.external_id IS NOT NULL) AND (r_exit.deleted_at IS NULL) WHERE d.deleted_at IS NULL"
 
     Private Sub LookUpActivityEventData(ByRef jsonObject As JObject, ByRef lstOut As List(Of BaseData), ByRef conn As System.Data.Common.DbConnection, ByRef trans As System.Data.Common.DbTransaction)
         Try
@@ -139,7 +133,7 @@ Partial Public Class FeenicsDataManager
 
             ' Group memberships are fetched from the service only when access levels changed.
             If isAccessLevelUpdated Then
-                Dim alDevicesFromAPI As IEnumerable(Of AccessLevelInfo) = AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.ACCESS_LEVELS_USERS, 0, 0, Nothing, Nothing, personInfo, Nothing))
+                Dim alDevicesFromAPI As IEnumerable(Of AccessLevelInfo) = AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.BADGE_ACCESS, 0, 0, Nothing, Nothing, personInfo, Nothing))
                 If Not alDevicesFromAPI Is Nothing Then
 
                     Dim alDevices As List(Of AccessLevelInfo) = alDevicesFromAPI.ToList

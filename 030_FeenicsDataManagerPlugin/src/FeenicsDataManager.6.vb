@@ -17,25 +17,25 @@ Partial Public Class FeenicsDataManager
             ' Result" and Nothing is returned.
             Dim result As IEnumerable(Of Object) = Nothing
             Select Case lists
-                Case LISTS.ACCESSLEVELS
+                Case LISTS.GROUPS
                     result = Await m_client.GetAccessLevelsAsync(m_folderInfo)
-                Case LISTS.BADGETYPE
+                Case LISTS.BADGE_TYPES
                     result = Await m_client.GetBadgeTypesAsync(m_folderInfo)
-                Case LISTS.CARDDEVICES
+                Case LISTS.READERS
                     result = Await m_client.GetMercuryReadersAsync(m_folderInfo)
-                Case LISTS.PEOPLE
+                Case LISTS.USERS
                     result = Await m_client.GetPeopleAsync(m_folderInfo, page, pageSize)
-                Case LISTS.SCHEDULES
+                Case LISTS.TIMEZONES
                     result = Await m_client.GetSchedulesAsync(m_folderInfo)
-                Case LISTS.ACCESSLEVELMEMBERS
+                Case LISTS.GROUPS_USERS
                     result = Await m_client.GetPeopleForAccessLevelAsync(accessLevelInfo)
-                Case LISTS.LOCALAREAS
+                Case LISTS.ZONES
                     result = Await m_client.GetLocalAreasForControllerAsync(controller)
-                Case LISTS.LOCALAREACARDHOLDERS
+                Case LISTS.OCCUPANCY
                     result = Await m_client.GetPeopleInLocalAreaAsync(localArea)
-                Case LISTS.HOLIDAY
+                Case LISTS.HOLIDAYS
                     result = Await m_client.GetHolidayDaysAsync(m_folderInfo)
-                Case LISTS.ACCESSLEVELSBADGETYPE
+                Case LISTS.BADGE_ACCESS
                     result = Await m_client.GetAccessLevelsForPersonAsync(personInfo)
             End Select
             If m_bOverlyVerboseAPIData Then
@@ -65,7 +65,7 @@ Partial Public Class FeenicsDataManager
                 For Each controller In lstControllers
                     ' The fifth argument is the controller, so the four empty positions before
                     ' it must stay.
-                    Dim lstLocalAreas As IEnumerable(Of LocalAreaInfo) = Await GetFeenicsDataAsync(LISTS.LOCALAREAS, , , , controller)
+                    Dim lstLocalAreas As IEnumerable(Of LocalAreaInfo) = Await GetFeenicsDataAsync(LISTS.ZONES, , , , controller)
                     ' A Nothing result, such as when no folder is set, is skipped without a
                     ' warning. An empty result does log one.
                     If lstLocalAreas IsNot Nothing Then

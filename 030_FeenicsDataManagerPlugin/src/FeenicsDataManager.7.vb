@@ -47,9 +47,9 @@ Partial Public Class FeenicsDataManager
 
         If m_bOverlyVerboseAPIData Then
             If singleImage IsNot Nothing Then
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - " & singleImage.ToString, LOG_TYPE.DEBUG)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.PICTURES.ToString & " - " & singleImage.ToString, LOG_TYPE.DEBUG)
             Else
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ImageInfo.ToString & " - No Result", LOG_TYPE.DEBUG)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.PICTURES.ToString & " - No Result", LOG_TYPE.DEBUG)
             End If
         End If
 
@@ -75,10 +75,10 @@ Partial Public Class FeenicsDataManager
         If m_bOverlyVerboseAPIData Then
             If events IsNot Nothing Then
                 For Each resultObj In events
-                    RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - " & resultObj.ToString, LOG_TYPE.DEBUG)
+                    RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ACTIVITIES.ToString & " - " & resultObj.ToString, LOG_TYPE.DEBUG)
                 Next
             Else
-                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.EventList.ToString & " - No Result", LOG_TYPE.DEBUG)
+                RaiseLoggedEvent("Feenics API Resutlt for " & LISTS.ACTIVITIES.ToString & " - No Result", LOG_TYPE.DEBUG)
             End If
         End If
 

@@ -209,7 +209,7 @@ Partial Public Class FeenicsDataManager
             ' non-empty page, and the first empty page ends the loop.
             While bContinue
                 Dim activities As New List(Of BaseData)
-                Dim events As IEnumerable(Of EventMessageData) = AsyncContext.Run(Function() GetActivitiesFromFeenics(iCounter))
+                Dim events As IEnumerable(Of EventMessageData) = AsyncContext.Run(Function() GetEvents(iCounter))
                 If (events.Count > 0) Then
                     iCounter += 1
                 Else
@@ -334,25 +334,25 @@ Partial Public Class FeenicsDataManager
                 bolRet = UpdateUsersAndBadges(activities, False, True)
             Case modDataManagerEnums.LISTS.ZONES
                 bolRet = UpdateZones()
-            Case modDataManagerEnums.LISTS.GROUPS_READERS_CYCLELIST
+            Case modDataManagerEnums.LISTS.GROUPS_READERS
                 bolRet = UpdateGroupsAndReaderGroups()
-            Case modDataManagerEnums.LISTS.USERS_GROUPS
+            Case modDataManagerEnums.LISTS.GROUPS_USERS
 
                 bolRet = UpdateUserGroups(False)
-            Case modDataManagerEnums.LISTS.TIME_ZONES
+            Case modDataManagerEnums.LISTS.TIMEZONES
                 bolRet = UpdateTimeZonesAndIntervals()
-            Case modDataManagerEnums.LISTS.INTERVALS
+            Case modDataManagerEnums.LISTS.TIMEZONE_INTERVALS
                 bolRet = UpdateTimeZonesAndIntervals()
             Case modDataManagerEnums.LISTS.HOLIDAYS
                 bolRet = UpdateHolidays()
             ' This branch and the SW_* branches leave bolRet as the login result from GetStatus.
             Case modDataManagerEnums.LISTS.DOORS '20200828 Partial update for a door (which requires some reader info)
                 'not able to get relevant delta information, so do nothing
-            Case modDataManagerEnums.LISTS.SW_TYPES
+            Case modDataManagerEnums.LISTS.SOFTWARE_EVENTS
                 'not really selected
-            Case modDataManagerEnums.LISTS.SW_GROUPS
+            Case modDataManagerEnums.LISTS.SOFTWARE_EVENTS
                 'not really used
-            Case modDataManagerEnums.LISTS.SW_USERS
+            Case modDataManagerEnums.LISTS.SOFTWARE_EVENTS
                 'no developer app
             Case Else
                 ' Unhandled lists fail and report the list name in sErr.

@@ -23,6 +23,8 @@ Public Class BrivoDataManager
 
     Private m_sClientID As String = ""
     Private m_sClientSecret As String = ""
+    Private m_sAuthURL As String = "https://auth.brivo.com/"
+    Private m_sAPIURL As String = "https://api.brivo.com/v1/api/"
 
     Private m_sAccessToken As String = ""
     Private m_sRefreshToken As String = ""
@@ -77,6 +79,8 @@ Public Class BrivoDataManager
         If ht.ContainsKey("admin_password") Then m_sAdminPassword = ht("admin_password")
         If ht.ContainsKey("client_id") Then m_sClientID = ht("client_id")
         If ht.ContainsKey("client_secret") Then m_sClientSecret = ht("client_secret")
+        If ht.ContainsKey("auth_url") Then m_sAuthURL = ht("auth_url")
+        If ht.ContainsKey("api_url") Then m_sAPIURL = ht("api_url")
 
         If ht.ContainsKey("event_server_external_name") Then m_sEventServerExternalName = ht("event_server_external_name")
         If ht.ContainsKey("event_server_route") Then m_sEventServerRoute = ht("event_server_route")
@@ -296,7 +300,7 @@ Public Class BrivoDataManager
 
         Try
 
-            Dim restClient As New RestSharp.RestClient("https://auth.brivo.com/")
+            Dim restClient As New RestSharp.RestClient(m_sAuthURL)
             restClient.Authenticator = New RestSharp.Authenticators.HttpBasicAuthenticator(m_sClientID, m_sClientSecret)
 
             Dim postBody As String = ""
@@ -504,7 +508,7 @@ Public Class BrivoDataManager
 
         Try
 
-            Dim restClient As New RestSharp.RestClient("https://api.brivo.com/v1/api/")
+            Dim restClient As New RestSharp.RestClient(m_sAPIURL)
             restClient.Authenticator = New BrivoAPIAuthenicator(m_sAccessToken, m_sAPIKey)
 
             Dim restRequest As New RestSharp.RestRequest(sRequest, restMeth)
@@ -570,7 +574,7 @@ Public Class BrivoDataManager
 
         Try
 
-            Dim restClient As New RestSharp.RestClient("https://api.brivo.com/v1/api/")
+            Dim restClient As New RestSharp.RestClient(m_sAPIURL)
             restClient.Authenticator = New BrivoAPIAuthenicator(m_sAccessToken, m_sAPIKey)
 
             Dim restRequest As New RestSharp.RestRequest(sTable, RestSharp.Method.GET)

@@ -572,4 +572,8 @@ Partial Class frmBrivoDataManager
     Friend WithEvents btnCreateEventSubscriptions As Button
     Friend WithEvents chkHTTPS As CheckBox
     Protected WithEvents txtStatus As TextBox
+    Private components As System.ComponentModel.IContainer
+    Friend WithEvents Label1, Label2, Label3, Label4, Label5, Label6, Label7, Label8, Label9, Label10, Label11, Label13 As Label
+    Friend WithEvents txtAPIKey, txtEventServerErrorEmails, txtEventServerName, txtEventServerPort As TextBox
+    Friend WithEvents chkVerboseData As CheckBox
 End Class

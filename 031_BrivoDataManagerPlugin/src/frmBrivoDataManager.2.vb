@@ -183,12 +183,16 @@ Public Class frmBrivoDataManager
     End Sub
 
     ''' <summary>
-    ''' A new table is built every time, so any key not listed here is dropped from what the caller
-    ''' gets back. The port is stored as String and the HTTPS and verbose flags as Boolean, which
+    ''' A new table is built every time, so any key not listed here (other than the service addresses
+    ''' auth_url and api_url, carried over) is dropped from what the caller gets back. The port is stored as String and the HTTPS and verbose flags as Boolean, which
     ''' matches the casts in Load.
     ''' </summary>
     Private Sub BuildOptionsHashTable()
+        Dim htOld = m_htOptions
         m_htOptions = New Hashtable
+        For Each sKey In {"auth_url", "api_url"}
+            If htOld IsNot Nothing AndAlso htOld.ContainsKey(sKey) Then m_htOptions(sKey) = htOld(sKey)
+        Next
         m_htOptions("api_key") = txtAPIKey.Text
         m_htOptions("admin_username") = txtUsername.Text
         m_htOptions("admin_password") = txtPassword.Text
@@ -452,7 +456,7 @@ Public Class frmBrivoDataManager
         'fill or empty out the txtSiteIDFilter
         If m_bLoadingForm = False Then
             'use an event timer to delay by 20ms the final state of the list so the items get set properly
-            Dim tmrCheckEvalTimer As New System.Threading.Timer(AddressOf DelayEvaluateCheckedItems, Nothing, 20, -1)
+            Dim tmrCheckEvalTimer As New System.Threading.Timer(Sub(o) DelayEvaluateCheckedItems(), Nothing, 20, -1)
         End If
     End Sub
     Public Delegate Sub DelayEvaluateCheckedItemsDelegate()

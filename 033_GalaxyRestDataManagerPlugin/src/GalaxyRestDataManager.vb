@@ -848,7 +848,7 @@ Public Class GalaxyRestDataManager
                bSuccess = UpdateZones(htAllClusters)
             Case modDataManagerEnums.LISTS.USERS
                bSuccess = UpdateUsersBadgesAndPictures()
-            Case modDataManagerEnums.LISTS.GROUPS_READERS_ZONES_TIMEZONES
+            Case modDataManagerEnums.LISTS.GROUPS_READERS
                Dim htAllClusters As New Hashtable()
                htAllClusters = getAllClusters()
                bSuccess = UpdateGroupReadersZonesTimeZones(htAllClusters)

@@ -169,7 +169,7 @@ Public Class frmGalaxyRestDataManager
             ' control's earlier state. It also creates _galaxyRestDM, which the next line needs.
             CreateOrLoadTestConnect()
             'Now load up the custom field mappings
-            Dim lsUserColumns As List(Of String) = _galaxyRestDM.GetTableDataFields(modDataManagerEnums.LISTS.USER)
+            Dim lsUserColumns As List(Of String) = _galaxyRestDM.GetTableDataFields(modDataManagerEnums.LISTS.USERS)
             ctlCustomUserFields.LoadDictionaryOfCustomFields(htUFEUserMapping, lsUserColumns, DataManagerBase.modDataManagerTypeHelper.GetFieldsForDataType(GetType(UserData), True, True), udfs)
 
         Catch ex As Exception
@@ -239,7 +239,7 @@ Public Class frmGalaxyRestDataManager
             If _galaxyRestDM.GetStatus(sError) Then
                 ReportStatus("Connection Success!", True)
                 'We need to get the table headers and display on the management screen..
-                ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _galaxyRestDM.GetTableDataFields(modDataManagerEnums.LISTS.USER), DataManagerBase.modDataManagerTypeHelper.GetFieldsForDataType(GetType(UserData), True, True), Nothing)
+                ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _galaxyRestDM.GetTableDataFields(modDataManagerEnums.LISTS.USERS), DataManagerBase.modDataManagerTypeHelper.GetFieldsForDataType(GetType(UserData), True, True), Nothing)
             Else
                 ReportStatus("Connection Failure! " & vbNewLine & sError, False)
             End If

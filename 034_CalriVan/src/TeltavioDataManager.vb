@@ -898,8 +898,8 @@ Public Class TeltavioDataManager
                 For intCounter As Integer = 1 To 10
                     ' Empty values are not copied. The key written is the host field taken from
                     ' m_htUDFs, not the source column name.
-                    If (Not String.IsNullOrEmpty(NullToString(rdr("UserInfo" + intCounter.ToString), ""))) AndAlso m_htUDFs.ContainsKey("UserInfo" & intCounter) Then
-                        htUserDefinedFields(m_htUDFs("UserInfo" & intCounter)) = rdr("UserInfo" & intCounter)
+                    If (Not String.IsNullOrEmpty(NullToString(rdr("UserInfo" + intCounter.ToString), ""))) AndAlso Udfs.ContainsKey("UserInfo" & intCounter) Then
+                        htUserDefinedFields(Udfs("UserInfo" & intCounter)) = rdr("UserInfo" & intCounter)
                     End If
                 Next
             End SyncLock

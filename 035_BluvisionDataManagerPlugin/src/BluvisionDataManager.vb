@@ -50,7 +50,7 @@ Public Class BluvisionDataManager
     ''' Base route. Each format below takes the project ID as {0}; for example, project 42 gives
     ''' this base plus projects/42/devices/beacons.
     ''' </summary>
-    Private Const m_sPath As String = "https://bluzone.io/portal/papis/v1/"
+    Private m_sPath As String = "https://bluzone.io/portal/papis/v1/"
     Private Const m_sGetProject As String = "projects/{0}"
     Private Const m_sGetCards As String = "projects/{0}/devices/beacons"
     Private Const m_sGetBluFi As String = "projects/{0}/devices/blufis"
@@ -163,6 +163,9 @@ Public Class BluvisionDataManager
         End If
         If m_htSettings.Contains("project_id") Then
             m_sProjectID = m_htSettings("project_id")
+        End If
+        If m_htSettings.Contains("api_base_url") Then
+            m_sPath = m_htSettings("api_base_url")
         End If
 
         If m_htSettings.ContainsKey("badge_no_field") Then
@@ -583,14 +586,14 @@ Public Class BluvisionDataManager
                                 ' The saved position moves forward before the insert below, even
                                 ' when that insert fails. A restart therefore resumes after this
                                 ' record, not at it.
-                                m_LastDateTime = r.ApproximateArrivalTimestamp.ToLocalTime
+                                m_LastDateTime = r.ApproximateArrivalTimestamp.Value.ToLocalTime
                                 Dim sObj = New System.IO.StreamReader(r.Data).ReadToEnd()
                                 Dim sID As String = ""
                                 Dim bOK As Boolean = False
                                 If m_bEnableMSMQ Then
                                     bOK = InsertSoftwareEventObjectIntoMessageQueue(sObj, sID, False)
                                 Else
-                                    bOK = InsertSoftwareEventObjectIntoDatabase(sObj, DataManagerBase.modDataManagerEnums.LISTS.SOFTWARE_EVENT_LIST, False, sID, "", False)
+                                    bOK = InsertSoftwareEventObjectIntoDatabase(sObj, DataManagerBase.modDataManagerEnums.LISTS.SOFTWARE_EVENTS, False, sID, "", False)
                                 End If
 
                                 If bOK Then
@@ -670,9 +673,9 @@ Public Class BluvisionDataManager
         Dim sErr = ""
 
         If m_bActivitiesFromDM Then
-            bRet = InsertSoftwareEventObjectIntoDatabase(System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray()), LISTS.SOFTWARE_EVENT_LIST, False, sErr, "", False)
+            bRet = InsertSoftwareEventObjectIntoDatabase(System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray()), LISTS.SOFTWARE_EVENTS, False, sErr, "", False)
         ElseIf m_bPullOccupancy Then
-            bRet = InsertSoftwareEventObjectIntoDatabase(System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray()), LISTS.OCCUPANCY_LIST, False, sErr, "", False)
+            bRet = InsertSoftwareEventObjectIntoDatabase(System.Text.Encoding.UTF8.GetString(eventargs.Data.Body.ToArray()), LISTS.OCCUPANCY, False, sErr, "", False)
         End If
 
         If Not bRet Then

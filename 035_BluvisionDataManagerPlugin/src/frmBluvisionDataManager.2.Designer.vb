@@ -15,6 +15,7 @@ Partial Class frmBluvisionDataManager
     End Sub
 
     'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
@@ -543,4 +544,14 @@ Partial Class frmBluvisionDataManager
     Friend WithEvents txtAWSStreamName As TextBox
     Friend WithEvents nudMSBetweenShardIteration As NumericUpDown
     Friend WithEvents clbMusterPolicies As CheckedListBox
+    Friend WithEvents txtProjectID As TextBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents Label5 As Label
+    Friend WithEvents Label11 As Label
+    Friend WithEvents Label12 As Label
+    Friend WithEvents Label13 As Label
+    Friend WithEvents Label14 As Label
+    Friend WithEvents Label15 As Label
+    Friend WithEvents txtMusterPolicyIDs As TextBox
+    Friend WithEvents chkCreateActivitiesWithGeofence As CheckBox
 End Class

@@ -635,7 +635,7 @@ Public Class S2DataManager
                 For Each dr In dt.Rows
                     ' Maps local group id to external id without prefix. For rows from S2MapGroup
                     ' this is the access level key.
-                    htGroupsAll.Item(dr("id")) = RemoveDMPrefix(dr("external_id"))
+                    htGroupsAll.Item(CInt(dr("id"))) = RemoveDMPrefix(dr("external_id"))
                     If NullToString(dr("external_data"), "").Contains("READER") Then
                         ' Keyed by access level key. When several rows share one key, only the
                         ' last row read is kept.

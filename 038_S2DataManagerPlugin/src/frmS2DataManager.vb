@@ -104,7 +104,7 @@ Public Class frmS2DataManager
         End If
 
         If Not m_TestS2DM Is Nothing Then
-            CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, m_TestS2DM.GetTableDataFields(LISTS.PERSONNEL), Nothing, tableDataType)
+            CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, m_TestS2DM.GetTableDataFields(LISTS.USERS), Nothing, tableDataType)
         Else
             CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, Nothing, Nothing, tableDataType)
         End If

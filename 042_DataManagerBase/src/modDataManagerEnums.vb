@@ -32,6 +32,21 @@ Public Module modDataManagerEnums
         ACTIVITY_FORM_FIELDS = 23
         USERS_ZONES = 24
         VALIDATION_MESSAGES = 25
+        NONE = 26
+        SOFTWARE_EVENTS = 27
+        OCCUPANCY = 28
+        READER_ACCESS_UPSERTS = 29
+        BACKUP_READER_ACCESS_UPSERTS = 30
+        READER_ACCESS = 31
+        TWO_PERSON_ONE_READER_REQUESTS = 32
+        BADGE_ACCESS = 33
+        ZONE_GUARDS = 34
+        MUSTER_CARDS = 35
+        SYSTEM_USERS = 36
+        SEGMENT_REQUIREMENTS = 37
+        USERS_ENROLLMENTS_AND_WORK_AROUND = 38
+        VISITOR_UDF = 39
+        CONTRACTOR_UDF = 40
     End Enum
 
     ''' <summary>
@@ -236,7 +251,7 @@ Public Module modDataManagerEnums
                 Return DATAMANAGER_TYPE.BLUVISION
             Case "keyscandatamanager"
                 Return DATAMANAGER_TYPE.KEYSCAN
-            Case "chubbdatamanager"
+            Case "teltaviodatamanager"
                 Return DATAMANAGER_TYPE.TELTAVIO
             ' Returns GENETEC_57, which has the same value, 29, as ODYSSEY.
             Case "odysseydatamanager"
@@ -271,7 +286,7 @@ Public Module modDataManagerEnums
                 Return DATAMANAGER_TYPE.PROWATCH_REST
             Case "3xlogicdatamanager"
                 Return DATAMANAGER_TYPE._3XLOGIC
-            Case "apolloapacsdatamanager"
+            Case "evmeriaapacsdatamanager"
                 Return DATAMANAGER_TYPE.EVMERIA_APACS
             Case "genetec58datamanager"
                 Return DATAMANAGER_TYPE.GENETEC58
@@ -299,7 +314,7 @@ Public Module modDataManagerEnums
                 Return DATAMANAGER_TYPE.FEENICS
             Case "premisysdatamanager"
                 Return DATAMANAGER_TYPE.PREMISYS
-            Case "sabadatamanager"
+            Case "cyvelindatamanager"
                 Return DATAMANAGER_TYPE.CYVELIN
             Case "galaxyrestdatamanager"
                 Return DATAMANAGER_TYPE.GALAXY_REST
@@ -317,9 +332,9 @@ Public Module modDataManagerEnums
                 Return DATAMANAGER_TYPE.DMP_ENTRE
             Case "zktecodatamanager"
                 Return DATAMANAGER_TYPE.ZKTECO
-            Case "scsmultiaccessdatamanager"
+            Case "callarelmultiaccessdatamanager"
                 Return DATAMANAGER_TYPE.CALLAREL_MULTIACCESS
-            Case "autecdatamanager"
+            Case "jaldelixdatamanager"
                 Return DATAMANAGER_TYPE.JALDELIX
             Case "verkadadatamanager"
                 Return DATAMANAGER_TYPE.VERKADA

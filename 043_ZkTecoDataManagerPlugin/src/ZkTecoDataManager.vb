@@ -217,7 +217,7 @@ Public Class ZkTecoDataManager
         ' The connection string is built only when this is enabled. Otherwise it stays empty, and
         ' the door and group-reader reads from the server database fail.
         If m_bEnableDbConnection Then
-            m_sZkTecoConnectionString = String.Format("Host={0}:{1};Username={2};Password={3};Database={4}", m_sDbserver, m_sDbport, m_sDbuser, m_sDbpassword, m_sDbName)
+            m_sZkTecoConnectionString = String.Format("Host={0};Port={1};Username={2};Password={3};Database={4}", m_sDbserver, m_sDbport, m_sDbuser, m_sDbpassword, m_sDbName)
         End If
 
         If ht.Contains("timezoneinfo") Then
@@ -361,8 +361,7 @@ Public Class ZkTecoDataManager
     Public Function GetDBConnection(ByRef sErr As String) As Boolean
         Dim bRet As Boolean = False
         Try
-            Dim datasource = NpgsqlDataSource.Create(m_sZkTecoConnectionString)
-            Dim conn = datasource.CreateConnection()
+            Dim conn = New NpgsqlConnection(m_sZkTecoConnectionString)
             conn.Open()
             conn.Close()
             bRet = True
@@ -426,7 +425,8 @@ Public Class ZkTecoDataManager
         Dim bRet As Boolean = False
         Dim sSQL As String = "SELECT id,company_id,door_no,name,dev_id FROM acc_door"
         Try
-            Using conn As NpgsqlConnection = Await NpgsqlDataSource.Create(m_sZkTecoConnectionString).OpenConnectionAsync()
+            Using conn As New NpgsqlConnection(m_sZkTecoConnectionString)
+                Await conn.OpenAsync()
                 Using dr As NpgsqlDataReader = Await New NpgsqlCommand(sSQL, conn).ExecuteReaderAsync()
                     Do While Await dr.ReadAsync()
                         Dim doorData As DoorData = MapDoors(dr)
@@ -534,8 +534,9 @@ Public Class ZkTecoDataManager
             Dim dr As NpgsqlDataReader = Nothing
             Try
                 Dim sSQL As String = "SELECT id,level_id,door_id FROM acc_level_door"
-                Using datasource = NpgsqlDataSource.Create(m_sZkTecoConnectionString)
-                    dr = datasource.CreateCommand(sSQL).ExecuteReader()
+                Using datasource = New NpgsqlConnection(m_sZkTecoConnectionString)
+                    datasource.Open()
+                    dr = New NpgsqlCommand(sSQL, datasource).ExecuteReader()
                     If dr IsNot Nothing AndAlso dr.HasRows Then
 
                         Do While dr.Read()
@@ -1469,11 +1470,11 @@ Public Class ZkTecoDataManager
     Private Function BuildRestClient(port As String) As IRestClient
         Try
 
-            Dim options As New RestClientOptions(BuildBaseAPIRoute(port))
+            Dim client As New RestClient(BuildBaseAPIRoute(port))
             If m_iRESTTimeoutInSeconds > 0 Then
-                options.Timeout = System.TimeSpan.FromSeconds(m_iRESTTimeoutInSeconds)
+                client.Timeout = m_iRESTTimeoutInSeconds * 1000
             End If
-            Return New RestClient(options)
+            Return client
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1513,10 +1514,9 @@ Public Class ZkTecoDataManager
 
             Dim client As RestClient = BuildRestClient(m_sAPIPort)
 
-            Dim options As New RestClientOptions()
 
             If m_bIgnoreSSLErrors Then
-                options.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
+                client.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
             End If
 
             'Build request
@@ -1846,10 +1846,9 @@ Public Class ZkTecoDataManager
             End If
 
             Dim client As RestClient = BuildRestClient(m_sPushAPIPort)
-            Dim options As New RestClientOptions()
 
             If m_bIgnoreSSLErrors Then
-                options.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
+                client.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
             End If
 
             'Build request
@@ -1905,10 +1904,9 @@ Public Class ZkTecoDataManager
         timer.Start()
 
         Dim client As RestClient = BuildRestClient(m_sPushAPIPort)
-        Dim options As New RestClientOptions()
 
         If m_bIgnoreSSLErrors Then
-            options.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
+            client.RemoteCertificateValidationCallback = Function(a, b, c, d) IgnoreSSL()
         End If
 
         Dim request As New RestRequest(sAPIRoute, sAPIMethod)

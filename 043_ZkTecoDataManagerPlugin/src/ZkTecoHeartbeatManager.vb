@@ -21,7 +21,7 @@ Public Class ZkTecoHeartbeatManager
             End If
 
             ' Binds to the given manager; first heartbeat after 15 seconds, then every 15.
-            tmr_maintainHeartbeat = New Threading.Timer(AddressOf m_dm.GetHeartBeat, Nothing, ZkTecoHeartbeatManager.period, ZkTecoHeartbeatManager.period)
+            tmr_maintainHeartbeat = New Threading.Timer(New TimerCallback(AddressOf m_dm.GetHeartBeat), Nothing, ZkTecoHeartbeatManager.period, ZkTecoHeartbeatManager.period)
 
             isInitialized = True
         End SyncLock

@@ -960,7 +960,7 @@ Public Class PremiSysDataManager
 
         'update the cardholder information fetched from journal table if it is partial update
         If Not lstCardholder Is Nothing AndAlso lstCardholder.Count > 0 Then
-            For Each cardholder In lstCardholder
+            For Each cardholder As IDCardHolder In lstCardholder
                 If Not lstCardHolders.Contains(cardholder) Then
                     lstCardHolders.Add(cardholder)
                 End If
@@ -972,7 +972,7 @@ Public Class PremiSysDataManager
             Dim de As DictionaryEntry
 
             If lstCardHolders.Count > 0 Then
-                For Each cardholder In lstCardHolders
+                For Each cardholder As IDCardHolder In lstCardHolders
                     'fetch the whole dataset as API method give partial  data
                     Dim cardholderDataSet As DataSet = _dataAPI.RetrieveFullCardHolderDataByCardHolderId(m_sUserName, m_sPassword, cardholder.CardHolderID)
                     RaiseLoggedEvent("Retrieving cardholder info for id : " & cardholder.CardHolderID, LOG_TYPE.DEBUG)

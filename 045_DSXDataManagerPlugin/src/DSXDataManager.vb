@@ -309,35 +309,35 @@ Public Class DSXDataManager
         If bRet Then
             bRet = False
             Select Case listName
-                Case LISTS.lsDoors
+                Case LISTS.DOORS
                     bRet = UpdateDSXDoors()
-                Case LISTS.lsGroups
+                Case LISTS.GROUPS
                     bRet = UpdateGenericTable(AddressOf GetDSXGroups, "groups", AddressOf DSXMapGroups, Nothing, AddressOf RaiseGroupsUpdated, AddressOf RaiseGroupsRemoved)
-                Case LISTS.lsReaders
+                Case LISTS.READERS
                     bRet = UpdateGenericTable(AddressOf GetDSXReaders, "readers", AddressOf DSXMapReader, Nothing, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
-                Case LISTS.lsUsers
+                Case LISTS.USERS
                     bRet = UpdateUsers(bPartial)
-                Case LISTS.lsPictures
+                Case LISTS.PICTURES
                     bRet = UpdatePictures(bPartial)
-                Case LISTS.lsBadges
+                Case LISTS.BADGES
                     bRet = UpdateBadges(bPartial)
-                Case LISTS.lsZones
+                Case LISTS.ZONES
                     bRet = UpdateGenericTable(AddressOf GetDSXZones, "zones", AddressOf DSXMapZones, Nothing, AddressOf RaiseZonesUpdated, AddressOf RaiseZonesRemoved)
-                Case LISTS.lsCompanies
+                Case LISTS.COMPANIES
                     bRet = UpdateGenericTable(AddressOf GetDSXCompanies, "companies", AddressOf DSXMapCompany, Nothing, AddressOf RaiseCompaniesUpdated, AddressOf RaiseCompaniesRemoved)
-                Case LISTS.lsGroupsReaders
+                Case LISTS.GROUPS_READERS
                     bRet = GetDSXGroupsReaders()
-                Case LISTS.lsGroupsUsers
+                Case LISTS.GROUPS_USERS
                     bRet = GetDSXGroupsUsers()
-                Case LISTS.lsGroupsZones
+                Case LISTS.GROUPS_ZONES
                     bRet = GetDSXGroupsZones()
-                Case LISTS.lsTimeZones
+                Case LISTS.TIMEZONES
                     bRet = UpdateGenericTable(AddressOf GetDSXTimeZones, "timezones", AddressOf DSXMapTimeZones, Nothing, AddressOf RaiseTimezonesUpdated, AddressOf RaiseTimezonesRemoved)
-                Case LISTS.lsTimeZoneIntervals
+                Case LISTS.TIMEZONE_INTERVALS
                     bRet = GetDSXTimeZoneIntervals()
-                Case LISTS.lsHolidays
+                Case LISTS.HOLIDAYS
                     bRet = UpdateGenericTable(AddressOf GetDSXHolidays, "holidays", AddressOf DSXMapHolidays, Nothing, AddressOf RaiseHolidaysUpdated, AddressOf RaiseHolidaysRemoved)
-                Case LISTS.lsActivities
+                Case LISTS.ACTIVITIES
                     bRet = ConnectToLogDb(sErr)
                     If bRet = False Then
                         Return bRet

@@ -190,6 +190,7 @@ Public Class DMPVirtualKeypadDataManager
             End If
 
         Catch ex As Exception
+            bRet = False
             ' _client stays Nothing when SetSettings found a required key missing. The
             ' resulting exception is reported as unset settings rather than as its own
             ' message.

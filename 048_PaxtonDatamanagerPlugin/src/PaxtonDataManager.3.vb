@@ -387,7 +387,7 @@ Partial Public Class PaxtonDataManager
                         lBaseData.Add(model)
                         RaiseActivitiesAdded(lBaseData)
                     End If
-                Case LISTS.USER_LAST_ZONE
+                Case LISTS.USERS_LAST_ZONE
                     model = MapUserLastZone(ev, conn, Nothing, sErr)
                     If model IsNot Nothing Then
                         lBaseData.Add(model)

@@ -1024,7 +1024,7 @@ Partial Public Class PaxtonDataManager
                 If m_bActivitiesFromDM Then
                     InsertSoftwareEventObjectIntoDatabase(ev, LISTS.ACTIVITIES, False, sErr, CStr(e.EventId), False)
                 ElseIf m_bPullOccupancy Then
-                    InsertSoftwareEventObjectIntoDatabase(ev, LISTS.USER_LAST_ZONE, False, sErr, CStr(e.EventId), False)
+                    InsertSoftwareEventObjectIntoDatabase(ev, LISTS.USERS_LAST_ZONE, False, sErr, CStr(e.EventId), False)
                 End If
             End If
         End If

@@ -273,7 +273,7 @@ Public Class FrontierDataManager
                 For Each ba As BadgeActivityData In lstBadgeActives
                     ba.user_id = htPeople(ba.external_data)
                     ba.reader_id = htReaders(ba.reader_name)
-                    ba.door_id = htReaders(ba.reader_name)
+                    ba.door_id = htDoors(ba.reader_name)
                     Dim sDTString As String = ba.timestamp.ToString("yyyy-MM-ddTHH:mm:ssZ")
                     If String.IsNullOrEmpty(sNewestLastVersion) OrElse sDTString > sNewestLastVersion Then
                         sNewestLastVersion = sDTString

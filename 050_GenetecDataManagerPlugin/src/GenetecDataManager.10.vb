@@ -32,25 +32,25 @@ Partial Public Class GenetecDataManager
         ' mapper.
         Select Case listName
             Case modDataManagerEnums.LISTS.BADGES
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(9, EntityType), "badges", Nothing, AddressOf MapCardHolderCredential, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved)
-            Case modDataManagerEnums.LISTS.CARD_HOLDER
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups", AddressOf MapEntityGroup, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseGroupsUpdated, AddressOf RaiseGroupsRemoved)
-            Case modDataManagerEnums.LISTS.CARD_HOLDER_USERS
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(7, EntityType), "users", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseCardHoldersUpdated, AddressOf RaiseUsersRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(9, EntityType), "badges", Nothing, AddressOf GenetecMapBadge, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved)
+            Case modDataManagerEnums.LISTS.GROUPS
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups", AddressOf GenetecMapGroup, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseGroupsUpdated, AddressOf RaiseGroupsRemoved)
+            Case modDataManagerEnums.LISTS.USERS
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(7, EntityType), "users", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseUsersUpdated, AddressOf RaiseUsersRemoved)
             Case modDataManagerEnums.LISTS.DOORS
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(11, EntityType), "doors", Nothing, Nothing, AddressOf MapDoor, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseDoorsUpdated, AddressOf RaiseDoorsRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(11, EntityType), "doors", Nothing, Nothing, AddressOf GenetecMapDoor, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseDoorsUpdated, AddressOf RaiseDoorsRemoved)
             Case modDataManagerEnums.LISTS.READERS
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(1, EntityType), "readers", AddressOf MapReader, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(1, EntityType), "readers", AddressOf GenetecMapReader, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
             Case modDataManagerEnums.LISTS.ZONES
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(5, EntityType), "zones", AddressOf MapEntity, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseZonesUpdated, AddressOf RaiseZonesRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(5, EntityType), "zones", AddressOf GenetecMapZone, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf RaiseZonesUpdated, AddressOf RaiseZonesRemoved)
             Case modDataManagerEnums.LISTS.GROUPS_READERS
                 ' Same entity type value as the groups and groups_users cases. Only the label, the
                 ' mapper slot and the raise callbacks differ.
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups_readers", Nothing, Nothing, Nothing, Nothing, AddressOf MapCHGroup, Nothing, Nothing, AddressOf RaiseGroupsReadersUpdated, AddressOf RaiseGroupsReadersRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups_readers", Nothing, Nothing, Nothing, Nothing, AddressOf GenetecMapGroupReader, Nothing, Nothing, AddressOf RaiseGroupsReadersUpdated, AddressOf RaiseGroupsReadersRemoved)
             Case modDataManagerEnums.LISTS.GROUPS_USERS
-                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups_users", Nothing, Nothing, Nothing, Nothing, AddressOf MapCHGroupUser, Nothing, Nothing, AddressOf RaiseGroupsUsersUpdated, AddressOf RaiseGroupsUsersRemoved)
+                If bSuccessful Then bSuccessful = Await UpdateGenericTableAsync(CType(2, EntityType), "groups_users", Nothing, Nothing, Nothing, Nothing, AddressOf GenetecMapGroupUser, Nothing, Nothing, AddressOf RaiseGroupsUsersUpdated, AddressOf RaiseGroupsUsersRemoved)
             ' Either schedule list refreshes both schedules and intervals in one call.
-            Case modDataManagerEnums.LISTS.TIMEZONES, modDataManagerEnums.LISTS.TIMEZONES_INTERVALS
+            Case modDataManagerEnums.LISTS.TIMEZONES, modDataManagerEnums.LISTS.TIMEZONE_INTERVALS
                 UpdateTimezonesAndTimezoneIntervals(strError)
             Case Else
                 ' Unsupported lists return False.

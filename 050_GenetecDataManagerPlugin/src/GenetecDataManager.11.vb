@@ -46,7 +46,7 @@ Partial Public Class GenetecDataManager
     ''' batches, and local rows whose keys were not seen are flagged at the end. Returns True only
     ''' after the last, short page was reached without an exception.
     ''' </summary>
-    Private Async Function UpdateGenericTableAsync(ByVal tEntityType As EntityType, ByVal sXPETableName As String, ByVal mapDataFunction As BaseDataDelegateMapData, ByVal mapDataFunctionWithCustomField As BaseDataDelegateCustomFieldMapData, ByVal mapRelatedDataFunction As BaseDataLookupTableDelegateMapData, ByVal mapDualDataFunction As BaseDataLookupTableTwoResultsDelegateMapData, ByVal mapJoinTableFromSingleRecord As BaseDataJoinTableDelegateMapDataList, ByVal mapWithHTLookup As BaseDataHTLookupTableDelegateMapData, ByVal htLookup As Hashtable, ByVal updatedFunction As DelegateRecordsUpdated, ByVal deletedFunction As DelegateRecordDeleted) As Task(Of Boolean)
+    Private Async Function UpdateGenericTableAsync(ByVal tEntityType As EntityType, ByVal sXPETableName As String, Optional ByVal mapDataFunction As BaseDataDelegateMapData = Nothing, Optional ByVal mapDataFunctionWithCustomField As BaseDataDelegateCustomFieldMapData = Nothing, Optional ByVal mapRelatedDataFunction As BaseDataLookupTableDelegateMapData = Nothing, Optional ByVal mapDualDataFunction As BaseDataLookupTableTwoResultsDelegateMapData = Nothing, Optional ByVal mapJoinTableFromSingleRecord As BaseDataJoinTableDelegateMapDataList = Nothing, Optional ByVal mapWithHTLookup As BaseDataHTLookupTableDelegateMapData = Nothing, Optional ByVal htLookup As Hashtable = Nothing, Optional ByVal updatedFunction As DelegateRecordsUpdated = Nothing, Optional ByVal deletedFunction As DelegateRecordDeleted = Nothing) As Task(Of Boolean)
         Dim bUpdatedSuccesssfully As Boolean = False
         Dim qryEntityConfig As EntityConfigurationQuery
         Dim bketUpdateDone As Boolean = False
@@ -78,13 +78,12 @@ Partial Public Class GenetecDataManager
             qryEntityConfig.DownloadAllRelatedData = True
             qryEntityConfig.Page = 1
             qryEntityConfig.PageSize = m_iPageSize
-            ' A connection and transaction are opened only for mappers that take them. They stay
-            ' open across all pages and are committed after deletion detection, or rolled back on
-            ' any exception.
+            ' A connection is opened only for mappers that take one and stays open across all
+            ' pages. Its lookups run without a transaction: the batches below are written on the
+            ' program's own connections meanwhile, which an open transaction here would lock out.
             If mapRelatedDataFunction IsNot Nothing OrElse mapDualDataFunction IsNot Nothing OrElse mapJoinTableFromSingleRecord IsNot Nothing Then
                 _conn = g_dbConn.CreateDbConnection("")
                 _conn.Open()
-                _trans = _conn.BeginTransaction()
             End If
             Do Until bketUpdateDone
                 ' Wraps the BeginQuery/EndQuery pair in a Task. The same query object is reused

@@ -13,7 +13,6 @@ Partial Public Class GenetecDataManager
 
     Private m_bDownloadRelatedData As Boolean
 
-    Private Property _sdk As Genetec.Sdk.Engine
     ''' <summary>
     ''' This is the UTC start point of the next activity query.
     ''' </summary>
@@ -32,7 +31,7 @@ Partial Public Class GenetecDataManager
         Dim lstTimezoneIntervals As New List(Of BaseData)
 
         Try
-            Dim report = CType(_sdk.ReportManager.CreateReportQuery(Genetec.Sdk.ReportType.Configuration), Genetec.Sdk.Queries.EntityConfigurationQuery)
+            Dim report = CType(_sdk.ReportManager.CreateReportQuery(Genetec.Sdk.ReportType.EntityConfiguration), Genetec.Sdk.Queries.EntityConfigurationQuery)
             report.EntityTypeFilter.Add(Genetec.Sdk.EntityType.Schedule)
             report.DownloadAllRelatedData = m_bDownloadRelatedData
 
@@ -72,7 +71,7 @@ Partial Public Class GenetecDataManager
                 For Each row As DataRow In result.Data.Rows
                     Try
                         Dim schedule = CType(_sdk.GetEntity(CType(row(0), System.Guid)), Genetec.Sdk.Entities.Schedule)
-                        Dim Timezone As BaseData = lstTimezones.Find(Function(t As BaseData) t.external_data = schedule.Guid.ToString)
+                        Dim Timezone As BaseData = lstTimezones.Find(Function(t As BaseData) t.external_id = GetExternalIDPrefix() & schedule.Guid.ToString)
                         If Timezone IsNot Nothing Then
                             GenetecMapTimezoneInterval(schedule, Timezone.id, lstTimezoneIntervals)
                         End If
@@ -142,7 +141,7 @@ Partial Public Class GenetecDataManager
         Try
             Dim customFieldService As Genetec.Sdk.Entities.CustomFields.ICustomFieldService = CType(_sdk.GetEntity(Genetec.Sdk.Entities.SystemConfiguration.SystemConfigurationGuid), Genetec.Sdk.Entities.SystemConfiguration).CustomFieldService
 
-            Dim report = CType(_sdk.ReportManager.CreateReportQuery(Genetec.Sdk.ReportType.Configuration), Genetec.Sdk.Queries.EntityConfigurationQuery)
+            Dim report = CType(_sdk.ReportManager.CreateReportQuery(Genetec.Sdk.ReportType.EntityConfiguration), Genetec.Sdk.Queries.EntityConfigurationQuery)
             report.EntityTypeFilter.Add(Genetec.Sdk.EntityType.Cardholder)
             ' Credentials are in the same filter, so their GUIDs go into lstAllUsers along
             ' with the cardholders.
@@ -164,7 +163,7 @@ Partial Public Class GenetecDataManager
                         lstAllUsers.Add(CType(row(0), Guid))
                     Next
 
-                    bRet = GenetecUpdateUsersFromList(lstAllUsers, customFieldService)
+                    bRet = GenetecUpdateUsersFromList(lstAllUsers, customFieldService, True)
                 End If
             ElseIf result.TimedOut Then
                 RaiseLoggedEvent("Error Looking Up Users. Result Timed out", LOG_TYPE.ERROR)

@@ -174,7 +174,7 @@ Partial Public Class GenetecDataManager
     ''' <param name="geneSchedule">Genetec Schedule to Map</param>
     ''' <param name="sErr">Error to add to (So that if there are multiple in the chain it can be nested)</param>
     ''' <returns>TimezoneData model</returns>
-    Private Function GenetecMapTimezone(geneSchedule As Schedule, sErr As String) As TimezoneData
+    Private Function GenetecMapTimezone(geneSchedule As Entities.Schedule, sErr As String) As TimezoneData
         Dim tz As TimezoneData = Nothing
         If geneSchedule IsNot Nothing Then
             Try
@@ -197,7 +197,7 @@ Partial Public Class GenetecDataManager
     ''' Appends to the caller's list. Any exception is logged and swallowed, so intervals already
     ''' added for this schedule stay in the list.
     ''' </summary>
-    Private Sub GenetecMapTimezoneInterval(geneSchedule As Schedule, tzID As Integer, ByRef lstTimezoneIntervals As List(Of BaseData))
+    Private Sub GenetecMapTimezoneInterval(geneSchedule As Entities.Schedule, tzID As Integer, ByRef lstTimezoneIntervals As List(Of BaseData))
 
         Dim tzi As TimezoneIntervalData = Nothing
 

@@ -384,6 +384,9 @@ Partial Public Class GenetecDataManager
         ' go through OnAssemblyResolve.
         AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf OnAssemblyResolve
         _sdk = New Engine()
+        AddHandler _sdk.LoggedOn, AddressOf SDKLoggedOn
+        AddHandler _sdk.LoggedOff, AddressOf SDKLoggedOff
+        AddHandler _sdk.LogonFailed, AddressOf SDKLogonFailed
     End Sub
 
     Private Sub SDKLoggedOn(sender As Object, e As LoggedOnEventArgs)
@@ -489,7 +492,7 @@ Partial Public Class GenetecDataManager
             For Each gAccessRule As Guid In lstAccessRules
                 ' Each access-rule event carries the cardholder and credential GUIDs from the same
                 ' batch.
-                Dim oEvent As New GenetecMSMQEvent(New SerializableAccessLevelEntitySWEvent(gAccessRule, bAddOrUpdate, lstCardholders, lstCredentials), LISTS.ACCESS_LEVELS, bAddOrUpdate)
+                Dim oEvent As New GenetecMSMQEvent(New SerializableAccessLevelEntitySWEvent(gAccessRule, bAddOrUpdate, lstCardholders, lstCredentials), LISTS.GROUPS, bAddOrUpdate)
                 lstEvents.Add(oEvent)
             Next
         End If

@@ -28,21 +28,21 @@ Partial Public Class GenetecDataManager
         Try
             Dim bd As BaseData = Nothing
             Select Case lType
-                Case modDataManagerEnums.LISTS.ACTIVITY
+                Case modDataManagerEnums.LISTS.ACTIVITIES
                     bRet = GenetecMapActivity(obj, bd, conn, trans)
                     ' Mapping can succeed without producing a record, so only a non-null result is
                     ' added.
                     If bd IsNot Nothing Then lBaseData.Add(bd)
 
-                Case modDataManagerEnums.LISTS.CARDHOLD
+                Case modDataManagerEnums.LISTS.USERS
                     RaiseLoggedEvent("Cardholder Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = GenetecProcessCardholderSoftwareEvent(obj, lBaseData, conn, trans)
 
-                Case modDataManagerEnums.LISTS.CREDENTIAL
+                Case modDataManagerEnums.LISTS.BADGES
                     RaiseLoggedEvent("Credential Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = HandleCardSoftwareEvent(obj, lBaseData, conn, trans)
 
-                Case modDataManagerEnums.LISTS.ACCESS_LEVEL
+                Case modDataManagerEnums.LISTS.GROUPS
                     RaiseLoggedEvent("Access Rule Event with GUID: " & se.guid.ToString, LOG_TYPE.DEBUG)
                     bRet = HandleAccessRuleEvent(obj, lBaseData, conn, trans)
 
@@ -272,9 +272,9 @@ Partial Public Class GenetecDataManager
         Try
             ' The stored type picks the concrete class. Cardholder, credential and any other type
             ' fall back to SerializableEntitySWEvent.
-            If iType = LISTS.ACTIVITY Then
+            If iType = LISTS.ACTIVITIES Then
                 serializer = New XmlSerializer(GetType(SerializableActivitySWEvent))
-            ElseIf iType = LISTS.ACCESS_LEVEL Then
+            ElseIf iType = LISTS.GROUPS Then
                 serializer = New XmlSerializer(GetType(SerializableAccessLevelEntitySWEvent))
             Else
                 serializer = New XmlSerializer(GetType(SerializableEntitySWEvent))

@@ -388,7 +388,7 @@ Partial Public Class GenetecDataManager
         entities.Add(se.guid)
 
         If se.bAddOrUpdate Then
-            HandleCardSoftwareEvent = UpdateGenericGenetecTableFromListOfEntityGuids(Genetec.Sdk.EntityType.Card, entities, "badges", Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf GenetecMapBadge, Nothing, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved, False, True, lDataReturned, conn, trans)
+            HandleCardSoftwareEvent = UpdateGenericGenetecTableFromListOfEntityGuids(Genetec.Sdk.EntityType.Credential, entities, "badges", Nothing, Nothing, Nothing, Nothing, Nothing, AddressOf GenetecMapBadge, Nothing, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved, False, True, lDataReturned, conn, trans)
         Else
             Dim lGroupUserchanges As New List(Of BaseData)
 

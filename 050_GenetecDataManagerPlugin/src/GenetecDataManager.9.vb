@@ -63,13 +63,13 @@ Partial Public Class GenetecDataManager
 
         ' Each table syncs only if every earlier step succeeded. Groups, readers, zones and doors
         ' go first, ahead of the groups_readers join table built from access rules.
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessRule, "groups", AddressOf GenetecMapGroups,,,,,,, AddressOf RaiseGroupsUpdated, AddressOf RaiseGroupsRemoved)
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessPoint, "readers", AddressOf GenetecMapReaders,,,,,,, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Area, "zones", AddressOf GenetecMapZones,,,,,,, AddressOf RaiseZonesUpdated, AddressOf RaiseZonesRemoved)
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Door, "doors",,, AddressOf GenetecMapDoors,,,,, AddressOf RaiseDoorsUpdated, AddressOf RaiseDoorsRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessRule, "groups", AddressOf GenetecMapGroup,,,,,,, AddressOf RaiseGroupsUpdated, AddressOf RaiseGroupsRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessPoint, "readers", AddressOf GenetecMapReader,,,,,,, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Area, "zones", AddressOf GenetecMapZone,,,,,,, AddressOf RaiseZonesUpdated, AddressOf RaiseZonesRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Door, "doors",,, AddressOf GenetecMapDoor,,,,, AddressOf RaiseDoorsUpdated, AddressOf RaiseDoorsRemoved)
         ' Runs whatever bSuccess is, and its error text is the only content put into sError.
         UpdateTimezonesAndTimezoneIntervals(sError)
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessRule, "groups_readers",,,,, AddressOf GenetecMapReaderGroupJoinTable,,, AddressOf RaiseGroupsReadersUpdated, AddressOf RaiseGroupsReadersRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.AccessRule, "groups_readers",,,,, AddressOf GenetecMapGroupReader,,, AddressOf RaiseGroupsReadersUpdated, AddressOf RaiseGroupsReadersRemoved)
         If Not bSuccess Then RaiseLoggedEvent("Error in Partial tables Sync: " & sError, LOG_TYPE.CRITICAL)
 
         Return bSuccess
@@ -82,8 +82,8 @@ Partial Public Class GenetecDataManager
         bSuccess = Await RunPartialUpdateAsync(True)
         ' Users and badges sync only after the partial tables succeed, and badges only after
         ' users.
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Cardholder, "users",,,,,,,, AddressOf GenetecMapUsers, AddressOf RaiseUsersRemoved)
-        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Credential, "badges",, AddressOf GenetecMapBadgeCustomField,,,,,, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Cardholder, "users",,,,,,,, AddressOf RaiseUsersUpdated, AddressOf RaiseUsersRemoved)
+        If bSuccess Then bSuccess = Await UpdateGenericTableAsync(EntityType.Credential, "badges",, AddressOf GenetecMapBadge,,,,,, AddressOf RaiseBadgesUpdated, AddressOf RaiseBadgesRemoved)
 
         Return bSuccess
     End Function

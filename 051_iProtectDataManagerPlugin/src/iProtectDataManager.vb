@@ -594,7 +594,7 @@ Public Class iProtectDataManager
                     htGroups = Me.GetTableMappingsIntoHashTable("groups", "external_id", False, Nothing, Nothing)
 
                 End If
-            Case modDataManagerEnums.LISTS.GROUP_ZONES
+            Case modDataManagerEnums.LISTS.GROUPS_ZONES
                 bSuccess = Me.UpdateGroupsZones(sErr, htGroups, htZones)
             Case modDataManagerEnums.LISTS.USERS
                 bSuccess = Me.UpdateUsers(lstUsers, sErr)
@@ -609,7 +609,7 @@ Public Class iProtectDataManager
                 If bSuccess Then
                     htReaders = Me.GetTableMappingsIntoHashTable("readers", "external_id", False, Nothing, Nothing)
                 End If
-            Case modDataManagerEnums.LISTS.GROUP_READERS
+            Case modDataManagerEnums.LISTS.GROUPS_READERS
                 bSuccess = Me.UpdateGroupsReaders(sErr, htGroups, htReaders)
             Case modDataManagerEnums.LISTS.TIMEZONES
                 bSuccess = Me.UpdateTimeZones(lstTimeZones, sErr)
@@ -620,9 +620,8 @@ Public Class iProtectDataManager
             Case modDataManagerEnums.LISTS.HOLIDAYS
                 bSuccess = Me.UpdateHolidays(sErr)
             ' These lists are not synced one by one. Like Case Else, they return False.
-            Case modDataManagerEnums.LISTS.GROUP_USERS, modDataManagerEnums.LISTS.DOORS, modDataManagerEnums.LISTS.PICTURES,
-                 modDataManagerEnums.LISTS.ACTIVITIES, modDataManagerEnums.LISTS.USER_LAST_ZONES, modDataManagerEnums.LISTS.GROUP_HOLIDAYS,
-                 modDataManagerEnums.LISTS.GROUP_TIMEZONES
+            Case modDataManagerEnums.LISTS.GROUPS_USERS, modDataManagerEnums.LISTS.DOORS, modDataManagerEnums.LISTS.PICTURES,
+                 modDataManagerEnums.LISTS.ACTIVITIES, modDataManagerEnums.LISTS.USERS_LAST_ZONE, modDataManagerEnums.LISTS.GROUPS_HOLIDAYS
             Case Else
                 bRet = False
                 Return bRet
@@ -673,10 +672,9 @@ Public Class iProtectDataManager
 
                     Dim dt As New DataTable("ROW")
                     dt.Columns.Add("VERSION")
-                    ' Removing the ROWSET wrapper lets the ROW elements be read as rows of the
-                    ' "ROW" table. If no row is read, Rows(0) throws, and the Catch reports the
-                    ' message.
-                    Using sr As StringReader = New StringReader(response.Content.Replace("<ROWSET>", "").Replace("</ROWSET>", ""))
+                    ' The ROWSET element wraps the ROW elements, read as rows of the "ROW" table.
+                    ' If no row is read, Rows(0) throws, and the Catch reports the message.
+                    Using sr As StringReader = New StringReader(response.Content)
                         dt.ReadXml(sr)
                     End Using
                     sErr = "Version is " & NullToString(dt.Rows(0).Item("VERSION"), "")
@@ -1153,17 +1151,22 @@ Public Class iProtectDataManager
         Dim lsColumnsHoliday As New List(Of String)({"ZONEHOLIDAYID", "HOLIDAYID", "TIMEZONEID"})
 
         'this is for readers
-        If bSuccess Then bSuccess = Me.GetGroups(sErr, lsColumnsReader, "groups_readers", "READERGROUP")
-        If bSuccess Then bSuccess = Me.GetGroups(sErr, lsColumnsZone, "groups_zones", "KEYGROUP")
+        Dim lstAllModels As New List(Of BaseData)
+        If bSuccess Then bSuccess = Me.GetGroups(sErr, lsColumnsReader, "groups_readers", "READERGROUP", lstAllModels)
+        If bSuccess Then bSuccess = Me.GetGroups(sErr, lsColumnsZone, "groups_zones", "KEYGROUP", lstAllModels)
+        ' Both kinds share the "groups" table, so the removal check runs once with both kinds' models.
+        If bSuccess Then
+            Dim lstDeletedRecords As List(Of BaseData) = Me.GetDeletedRecords("groups", lstAllModels, True, Nothing)
+            If lstDeletedRecords.Count > 0 Then Me.RaiseGroupsRemoved(lstDeletedRecords)
+        End If
 
         Return bSuccess
     End Function
 
     ''' <summary>
-    ''' Fetches one kind of group and raises it. The removal check runs on the "groups" table with
-    ''' only this kind's models.
+    ''' Fetches one kind of group, raises it and adds it to lstAllModels.
     ''' </summary>
-    Private Function GetGroups(ByRef sErr As String, lsColumns As List(Of String), sTable As String, sDMTable As String) As Boolean
+    Private Function GetGroups(ByRef sErr As String, lsColumns As List(Of String), sTable As String, sDMTable As String, lstAllModels As List(Of BaseData)) As Boolean
         Dim bSuccess As Boolean = False
 
         Dim lstModels As New List(Of BaseData)
@@ -1185,12 +1188,7 @@ Public Class iProtectDataManager
                 Me.RaiseGroupsUpdated(lstModels)
             End If
 
-            If bSuccess Then
-
-                Dim lstDeletedRecords As List(Of BaseData) = Me.GetDeletedRecords("groups", lstModels, True, Nothing)
-
-                If lstDeletedRecords.Count > 0 Then Me.RaiseGroupsRemoved(lstDeletedRecords)
-            End If
+            lstAllModels.AddRange(lstModels)
 
         Else
             Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
@@ -1934,7 +1932,7 @@ Public Class iProtectDataManager
     ''' </summary>
     Private Function XMLSQLQuery(lsColumns As List(Of String), sTable As String, sOrderBy As String, ByRef sErr As String, Optional sWhereCondition As String = Nothing, Optional sInnerJoin As String = Nothing, Optional currentPage As Integer = -1, Optional bIsPicture As Boolean = False) As DataTable
 
-        Dim MyData As New DataTable(sTable)
+        Dim MyData As New DataTable("ROW")
 
         Try
             Dim client As RestClient = GetRestClientWithCookies()
@@ -2027,9 +2025,8 @@ Public Class iProtectDataManager
 
                     Next
 
-                    ' The ROWSET wrapper is stripped before ReadXml, the same way GetStatus does
-                    ' it.
-                    Using sr As StringReader = New StringReader(response.Content.Replace("<ROWSET>", "").Replace("</ROWSET>", ""))
+                    ' ROWSET wraps the ROW elements, read the same way GetStatus does it.
+                    Using sr As StringReader = New StringReader(response.Content)
                         MyData.ReadXml(sr)
                     End Using
                     Me.RaiseLoggedEvent("Success making XMLSQL Query on " & sTable & ":" & CType(MyData.Rows.Count, String) & " records returned", LOG_TYPE.DEBUG)

@@ -325,7 +325,7 @@ Partial Public Class OnGuardDataManager
             bSuccess = False
         Finally
             If connTempTables IsNot Nothing Then
-                If connTempTables.State = ConnectionState.Open Then connTempTables.Close()
+                If connTempTables.State = Data.ConnectionState.Open Then connTempTables.Close()
                 connTempTables.Dispose()
                 connTempTables = Nothing
             End If
@@ -471,7 +471,7 @@ Partial Public Class OnGuardDataManager
             bQuerySuccess = False
         Finally
             If connTempTables IsNot Nothing Then
-                If connTempTables.State = ConnectionState.Open Then connTempTables.Close()
+                If connTempTables.State = Data.ConnectionState.Open Then connTempTables.Close()
                 connTempTables.Dispose()
                 connTempTables = Nothing
             End If

@@ -406,15 +406,15 @@ Partial Public Class OnGuardDataManager
 #Region "WatchForChanges"
                         If m_bBadgeAndPersonSoftwareEvents Then
                             'One New Badge (creation - Lnl_Badge Insert);
-                            m_oBadgeWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_CARDS_NEW, "Lnl_Badge",
+                            m_oBadgeWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.BADGES, "Lnl_Badge",
                                                                                "__InstanceOperationEvent", caucsScope, Nothing)
                             If m_bCardholdersNoVisitors = True Then
                                 'Users new (creation of person via Lnl_CardHolder Insert)
-                                m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_USERS_NEW, "Lnl_Cardholder",
+                                m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Cardholder",
                                                                                "__InstanceOperationEvent", caucsScope, Nothing)
                             Else
                                 'Users new (creation of person via Lnl_Person Insert)
-                                m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_USERS_NEW, "Lnl_Person",
+                                m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
                                                                                "__InstanceOperationEvent", caucsScope, Nothing)
                             End If
 #End Region
@@ -424,7 +424,7 @@ Partial Public Class OnGuardDataManager
                         ' list for filtering.
                         If m_bActivitiesFromDM AndAlso m_bActivitySoftwareEvents Then
                             'Activities - new Activities, badge reassigns to Activites
-                            m_oActivityWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_ACTIVITIES_NEW, "Lnl_AccessEvent",
+                            m_oActivityWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES, "Lnl_AccessEvent",
                                                                                "__InstanceCreationEvent", caucsScope, m_lstOccupancySegments)
                         End If
 
@@ -432,25 +432,25 @@ Partial Public Class OnGuardDataManager
 #Region "WatchForChanges"
                         If m_bBadgeAndPersonSoftwareEvents Then
                             'One New Badge (creation - Lnl_Badge Insert);
-                            m_oBadgeWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_CARDS_NEW, "Lnl_Badge",
+                            m_oBadgeWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.BADGES, "Lnl_Badge",
                                                                                "__InstanceOperationEvent", caucsScope, Nothing)
 
                             'Person - New Person (creation -'Lnl_Person' Insert)
-                            m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_USERS_NEW, "Lnl_Person",
+                            m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
                                                                                "__InstanceOperationEvent", caucsScope, Nothing)
                             If m_bCardholdersNoVisitors = True Then
                                 'Users new (creation of person via Lnl_CardHolder Insert)
-                                m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_USERS_NEW, "Lnl_Cardholder",
+                                m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Cardholder",
                                                                                    "__InstanceOperationEvent", caucsScope, Nothing)
                             Else
                                 'Users new (creation of person via Lnl_Person Insert)
-                                m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_USERS_NEW, "Lnl_Person",
+                                m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
                                                                                    "__InstanceOperationEvent", caucsScope, Nothing)
                             End If
                         End If
 
                         If m_bActivitiesFromDM AndAlso m_bActivitySoftwareEvents Then
-                            m_oActivityWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.LT_ACTIVITIES_NEW, "Lnl_AccessEvent",
+                            m_oActivityWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES, "Lnl_AccessEvent",
                                                                                    "__InstanceCreationEvent", caucsScope, m_lstOccupancySegments)
                         End If
 #End Region

@@ -165,7 +165,7 @@ Partial Public Class OnGuardDataManager
             lst = New List(Of BaseData)
 
             Select Case lType
-                Case modDataManagerEnums.LISTS.ACTIVITY
+                Case modDataManagerEnums.LISTS.ACTIVITIES
                     Dim conn As DbConnection = Nothing
                     Dim trans As DbTransaction = Nothing
                     Try
@@ -194,7 +194,7 @@ Partial Public Class OnGuardDataManager
                         End If
                     End Try
 
-                Case modDataManagerEnums.LISTS.BADGE
+                Case modDataManagerEnums.LISTS.BADGES
 
                     Dim oldBadgeID As String
                     Dim sRateInvalidText As String
@@ -329,15 +329,15 @@ Partial Public Class OnGuardDataManager
                                             Dim dbConn2 As DbConnection = g_dbConn.CreateDbConnection() 'Have to clone this working-connection.
                                             dbConn2.Open()
 
-                                            Dim g As List(Of GroupData) = SRSGetGroups(dbConn2, sErr, Nothing)
+                                            Dim g As List(Of GroupData) = NORRELIXGetGroups(dbConn2, sErr, Nothing)
                                             If Not g Is Nothing Then
                                                 Dim cCnt As Integer = g.Count
                                             End If
-                                            Dim u As List(Of UDFData) = SRSGetUDFs(dbConn2, sErr)
+                                            Dim u As List(Of UDFData) = NORRELIXGetUDFs(dbConn2, sErr)
 
                                             'Build up the Structures that will hold the loaded-data.
                                             '-------------------------------------------------------
-                                            SRSGetBadgeUDFs(iookupBadgesByPersonWhereClause, iookupUDFAsByBadge, dbConn2, sErr, CType(user, BadgeData))
+                                            NORRELIXGetBadgeUDFs(iookupBadgesByPersonWhereClause, iookupUDFAsByBadge, dbConn2, sErr, CType(user, BadgeData))
                                             '-------------------------------------------------------
 
                                             '-------------------------------------------------------
@@ -347,11 +347,11 @@ Partial Public Class OnGuardDataManager
                                                 If iookupUDFAsByBadge.ContainsKey(user.external_id) Then
                                                     ' Assignments from UDFs are added only when the
                                                     ' badge has UDF values loaded.
-                                                    SRSGetAssignmentsForUserOrBadge(user, Nothing, g, user.external_id, u, iookupUDFAsByBadge(user.external_id))
+                                                    NORRELIXGetAssignmentsForUserOrBadge(user, Nothing, g, user.external_id, u, iookupUDFAsByBadge(user.external_id))
                                                 End If
                                             End If
                                             Dim lst2 As List(Of BaseData) = New List(Of BaseData)() From {user}
-                                            SRSUpdateAssignmentsFromSE(lst2, iookupUDFAsByBadge(user.external_id), Nothing, g, u)
+                                            NORRELIXUpdateAssignmentsFromSE(lst2, iookupUDFAsByBadge(user.external_id), Nothing, g, u)
                                             '-------------------------------------------------------
                                             dbConn2.Close()
                                             dbConn2.Dispose()
@@ -368,9 +368,9 @@ Partial Public Class OnGuardDataManager
                     Else
                         user = OnGuardMapBadge(obj, Nothing, Nothing, Nothing, "", True)
                     End If
-                Case modDataManagerEnums.LISTS.PICTURE
+                Case modDataManagerEnums.LISTS.PICTURES
                     user = OnGuardMapPicture(obj)
-                Case modDataManagerEnums.LISTS.PEOPLE
+                Case modDataManagerEnums.LISTS.USERS
                     If m_bUseOpenAccess Then
                         If bRemoveEvent Then
                             lst = OnGuardOpenAccessMapUser(obj, Me.CompanyReference, WatchListField, VisitorIDField, VisitorCompanyField, "old_", False, m_bOnguardSyncEmail, m_bOnguardSyncPhoneNo, Nothing, Nothing, Nothing, Nothing)
@@ -484,7 +484,7 @@ Partial Public Class OnGuardDataManager
                                 'Even if the Event (ADD/PUT) does NOT affect Assignments. We CALL this to ensure the Custom Tables be updated.
                                 '--------------------------------------------------------------------------------------------------------------
                                 'We pass in ourselves to obtain what Previous-User was assigned to a particular Badge.
-                                bRet = SRSUpdateAssignmentsFromSE(lst, Nothing, userBefore, Nothing, Nothing)
+                                bRet = NORRELIXUpdateAssignmentsFromSE(lst, Nothing, userBefore, Nothing, Nothing)
                                 If Not bRet Then RaiseLoggedEvent("Error in custom assignment for access levels in software event: " & sErr, LOG_TYPE.ERROR)
                             End If
 

@@ -232,10 +232,10 @@ Partial Public Class OnGuardDataManager
             'Write to user watch list field
             SyncLock m_oUDFLock
                 If Not String.IsNullOrWhiteSpace(sWatchListField) AndAlso
-                    m_htUDFs.ContainsKey("WatchListField") Then
+                    Udfs.ContainsKey("WatchListField") Then
 
                     Dim user_custom_fields As New Hashtable
-                    user_custom_fields(m_htUDFs("WatchListField")) = NullToString(queryOBJ(sWatchListField), "")
+                    user_custom_fields(Udfs("WatchListField")) = NullToString(queryOBJ(sWatchListField), "")
                     user.htCustomFields = user_custom_fields
                 End If
             End SyncLock

@@ -229,10 +229,10 @@ Partial Public Class OnGuardDataManager
                 End If
                 u.is_visitor = False
                 Dim hashTable As New Hashtable
-                ' m_htUDFs is shared, so it is read under m_oUDFLock.
+                ' Udfs is shared, so it is read under m_oUDFLock.
                 SyncLock m_oUDFLock
-                    If Not String.IsNullOrWhiteSpace(sWatchListField) AndAlso m_htUDFs.ContainsKey("WatchListField") Then
-                        hashTable(m_htUDFs("WatchListField")) = NullToString(jObj($"{sSoftwareEventExt}{sWatchListField}"))
+                    If Not String.IsNullOrWhiteSpace(sWatchListField) AndAlso Udfs.ContainsKey("WatchListField") Then
+                        hashTable(Udfs("WatchListField")) = NullToString(jObj($"{sSoftwareEventExt}{sWatchListField}"))
                     End If
                 End SyncLock
                 ' This watch-list table is replaced below when any custom field is mapped.

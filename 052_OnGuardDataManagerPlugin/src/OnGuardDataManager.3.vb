@@ -181,7 +181,7 @@ Partial Public Class OnGuardDataManager
                         If m_bEnableOccupancyDebug Then
                             RaiseLoggedEvent("badge: " & obj.badge_no & " is restricted=" & sRestrictedChk, LOG_TYPE.ERROR)
                         End If
-                        PostSJPassActivity(sRestrictedChk, obj.user_id)
+                        PostTalneToActivity(sRestrictedChk, obj.user_id)
                     End If
                 End If
             End If

@@ -92,9 +92,9 @@ Partial Public Class OnGuardDataManager
             ' first, and the Update calls below are given this same connection. A failure here
             ' skips the list update.
             If listName <> DataManagerBase.modDataManagerEnums.LISTS.SEGMENT_REQUIREMENTS AndAlso
-                listName <> DataManagerBase.modDataManagerEnums.LISTS.BADGETYPES AndAlso
+                listName <> DataManagerBase.modDataManagerEnums.LISTS.BADGE_TYPES AndAlso
                 listName <> DataManagerBase.modDataManagerEnums.LISTS.PICTURES AndAlso
-                listName <> DataManagerBase.modDataManagerEnums.LISTS.LOGIN_USERS AndAlso
+                listName <> DataManagerBase.modDataManagerEnums.LISTS.SYSTEM_USERS AndAlso
                 listName <> DataManagerBase.modDataManagerEnums.LISTS.USERS Then
                 If bReturn Then
                     bReturn = CreateOnGuardTempTables(DataManagerBase.modDataManagerEnums.LISTS.READERS, connTempTables, sErr)
@@ -112,7 +112,7 @@ Partial Public Class OnGuardDataManager
 
             If bReturn Then
                 Select Case listName
-                    Case DataManagerBase.modDataManagerEnums.LISTS.BADGETYPES
+                    Case DataManagerBase.modDataManagerEnums.LISTS.BADGE_TYPES
                         If m_bUseOpenAccess Then
                             Dim dictBadgeIdsUserIDs As Hashtable = Nothing
                             'build a hash of the existing user keys to the badge ids
@@ -172,7 +172,7 @@ Partial Public Class OnGuardDataManager
                         End If
                     Case DataManagerBase.modDataManagerEnums.LISTS.ZONES
                         bReturn = UpdateZones(connTempTables)
-                    Case DataManagerBase.modDataManagerEnums.LISTS.LOGIN_USERS
+                    Case DataManagerBase.modDataManagerEnums.LISTS.SYSTEM_USERS
                         Dim lstExistingLoginKeys = New List(Of String)()
                         ' Login users only do work when fingerprint sync is on. Otherwise this
                         ' case returns True without changes.

@@ -104,7 +104,7 @@ Partial Public Class OnGuardDataManager
             For Each l As DataManagerBase.modDataManagerEnums.LISTS In [Enum].GetValues(GetType(DataManagerBase.modDataManagerEnums.LISTS))
                 ' Badge activity rows live in "badge_activities". Every other list is read from a
                 ' table named after its enum member.
-                If l = DataManagerBase.modDataManagerEnums.LISTS.LIST_BADGE_ACTIVITY Then
+                If l = DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES Then
                     ht(l) = GetLastExternalData("badge_activities", conn:=conn)
                 Else
                     ht(l) = GetLastExternalData(l.ToString, conn:=conn)

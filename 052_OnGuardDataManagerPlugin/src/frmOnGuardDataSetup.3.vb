@@ -663,7 +663,7 @@ Partial Public Class frmOnGuardDataSetup
 
     End Sub
 
-    Private Sub chkDeleteSoftwareEventsUponProcessing_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub chkDeleteSoftwareEventsUponProcessing_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDeleteSoftwareEventsUponProcessing.CheckedChanged
         ' Age-based removal days only matter when events are kept after processing.
         nudDaysBeforeSoftwareEventRemoval.Enabled = Not chkDeleteSoftwareEventsUponProcessing.Checked
 

@@ -1,3 +1,5 @@
+Imports Ralvaria.Forms
+Imports Ralvaria.Utilities.modGeneral
 Partial Public Class frmOnGuardDataSetup
     Inherits System.Windows.Forms.Form
 
@@ -114,6 +116,92 @@ Partial Public Class frmOnGuardDataSetup
         End If
 
         chkApplyFilterVisitors.Enabled = visitorEnabled
+    End Sub
+
+    ' Shows the data manager's saved options (m_htOptions, as BuildOptionsHashTable writes them) in the controls;
+    ' a control whose key is not saved keeps its own default.
+    Private Sub frmOnGuardDataSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        If m_htOptions Is Nothing Then m_htOptions = New Hashtable
+        Dim htControls As New Dictionary(Of String, Control) From {
+            {"access_denied_events", chkAccessDeniedEvents}, {"accesslevel_segment", chkSegmentAccessLevel}, _
+            {"activity_software_events", chkActivitySoftwareEvents}, {"alarm_logical_device_reader_prefix", txtAlarmLogicalDeviceReaderPrefix}, _
+            {"alarm_logical_source_name", txtAlarmLogicalSourceName}, {"async_event_handling", chkAsyncEventHandling}, _
+            {"badge_and_person_software_events", chkBadgeAndPersonSoftwareEvents}, {"badge_deactivation", chkBadgeDeactivation}, _
+            {"badge_invalid_override", txtBadgeInvalidOverride}, {"cardholder_segment", chkCardholderSegment}, _
+            {"cardholders_no_visitors", chkCardholdersOnlyNoVisitors}, {"check_heartbeat", chkCheckHeartbeat}, {"companies_list", txtCustomList}, _
+            {"companies_reference", txtCustomReference}, {"custom_access_levels", chkCustomAccessLevelAssignmentsForSRS}, _
+            {"dataconduit_door_prefix", txtDataconduITDoorPrefix}, {"dataconduit_source_name", txtDataconduITSourceName}, _
+            {"days_between_software_event_cleanup", nudDaysBeforeSoftwareEventRemoval}, _
+            {"delete_software_events_upon_processing", chkDeleteSoftwareEventsUponProcessing}, _
+            {"dont_send_access_grant_or_deny", chkDontSendAccessGrantOrDeny}, {"download_activity_timer", nudLastNumHours}, _
+            {"enable_data_protect", chkDataProtect}, {"enable_occupancy_debug", chkOccupancyDebug}, {"enable_record_deletion", chkDeleteRecords}, _
+            {"enable_user_gender_mappings", chkEnableUserGenderSync}, {"enable_vehicle_mappings", chkEnableVehiclesFromBadgeTypes}, _
+            {"exclude_badge_types", chkExcludeSelectedBadges}, {"filter_active_cardholders", chkFilterActiveBadge}, _
+            {"filter_active_cardholders_days", nudFilterExpiredDateDays}, {"filter_apply_visitors", chkApplyFilterVisitors}, _
+            {"filter_expired_cardholders", chkFilterExpiredBadges}, {"fingerprint_type_ids", txtFingerprintTypeIDs}, _
+            {"gender_field", txtUserGenderField}, {"get_activities", chkActivities}, {"get_occupancies", chkOccupancy}, _
+            {"ignore_empty_area", chkIgnoreEmptyArea}, {"ignore_last_dm_sync_hours", chkIgnoreLastDMSyncHours}, _
+            {"in_memory_temp_tables", chkInMemoryTempTables}, {"large_data_failure_count", txtLargeDataFailureCount}, _
+            {"large_data_step_size", txtLargeDataStepSize}, {"large_user_table", chkLargeUserSet}, {"legacy_api", chkLegacy}, _
+            {"new_pictures_function", chkNewPicturesFunction}, {"onguard_hazard_safe_areas", chkUseOnGuardHazardSafeAreas}, _
+            {"only_cardholders_with_badges", chkCardholdersWithBadges}, {"open_access_login", radioBtnOpenAccess}, _
+            {"open_access_port", nudOpenAccessPort}, {"page_size", nudPageSize}, {"picture_query_size", nudPictureQuerySize}, _
+            {"reader_segment", chkSegmentReader}, {"remote_name", txtRemoteName}, {"remote_namespace", txtNamespace}, {"request_timeout", nudTimeout}, _
+            {"send_login_activities", chkSendLoginActivities}, {"send_visitors", chkSendVisitors}, {"software_event_retry_count", nudRetryCount}, _
+            {"software_events", chkSoftwareEvents}, {"subscribe_to_soft_apb_events", chkSoftAPBEvents}, {"subscription_description", txtSubName}, _
+            {"sync_employee_id", chkSyncEmployeeID}, {"sync_fingerprints_from_onguard", chkSyncFingerprintsFromOnGuard}, _
+            {"sync_user_email", chkSyncEmail}, {"sync_user_phone_no", chkSyncPhoneNo}, {"thread_count", nudThreadCount}, _
+            {"trace_software_events_openaccess", chkTraceSoftwareEvents}, {"upload_attachments", chkUploadAttachments}, {"use_login", chkUseUserInfo}, _
+            {"user", txtUsername}, {"value_female", txtUserGenderFieldFemale}, {"value_male", txtUserGenderFieldMale}, _
+            {"vehicle_company_name", txtVehicleCompanyName}, {"vehicle_id_field", txtVehicleID}, {"vehicle_lic_plate_field", txtVehicleLicPlate}, _
+            {"vehicle_type_field", txtVehicleType}, {"visit_host_id", txtVisitHostID}, {"visitor_company_field", txtVisitorCompanyField}, _
+            {"visitor_id_field", txtVisitorIDField}, {"visitor_segment", chkVisitorSegment}, {"watch_list_field", txtWatchList}, _
+            {"watch_list_table", txtWatchListTable}}
+        For Each kv In htControls
+            If Not m_htOptions.ContainsKey(kv.Key) OrElse m_htOptions(kv.Key) Is Nothing Then Continue For
+            Dim v As Object = m_htOptions(kv.Key)
+            If TypeOf kv.Value Is CheckBox Then
+                CType(kv.Value, CheckBox).Checked = CBool(v)
+            ElseIf TypeOf kv.Value Is RadioButton Then
+                CType(kv.Value, RadioButton).Checked = CBool(v)
+                radioBtnDataConduit.Checked = Not CBool(v)
+            ElseIf TypeOf kv.Value Is NumericUpDown Then
+                CType(kv.Value, NumericUpDown).Value = CDec(v)
+            Else
+                kv.Value.Text = CStr(v)
+            End If
+        Next
+        If _testConnect IsNot Nothing AndAlso m_htOptions.ContainsKey("password") Then
+            txtPassword.Text = DataManagerBase.cBaseDataManager.LoadPasswordField(chkDataProtect.Checked, CStr(m_htOptions("password")), _testConnect)
+        End If
+        If NullToString(m_htOptions("open_access_directory_id"), "") <> "" Then
+            cmbDirectory.DisplayMember = "Name"
+            cmbDirectory.ValueMember = "ID"
+            cmbDirectory.DataSource = New List(Of ItemWithID) From {New ItemWithID(NullToString(m_htOptions("open_access_directory_name"), ""), m_htOptions("open_access_directory_id"))}
+        End If
+        DeSerializeCustomMappings(lsvFieldMappingsCardHolder, NullToString(m_htOptions("custom_mappings"), ""))
+        m_lstSegments = ParseLstOfIntegers(NullToString(m_htOptions("occupancy_segments"), ""))
+        m_lstBadgeTypes = ParseLstOfIntegers(NullToString(m_htOptions("badge_types_filter"), ""))
+        m_lstVehicleTypes = ParseLstOfIntegers(NullToString(m_htOptions("vehicle_types_filter"), ""))
+        ' The segment and badge type lists come from the tables the last sync kept (none before the first sync).
+        If m_dbConn IsNot Nothing Then
+            For Each lst In {New With {.clb = clbSelectedSegments, .sTable = "Lnl_Segment", .ids = m_lstSegments},
+                             New With {.clb = clbBadgeTypes, .sTable = "Lnl_BadgeType", .ids = m_lstBadgeTypes},
+                             New With {.clb = clbVehicleBadgeTypes, .sTable = "Lnl_BadgeType", .ids = m_lstVehicleTypes}}
+                Dim rows As DataRowCollection = m_dbConn.GetDataRowsBySQL("SELECT ID, NAME FROM " & lst.sTable, Nothing, Nothing, "")
+                If rows Is Nothing Then Continue For
+                For Each dr As DataRow In rows
+                    Dim iID As Integer = NullToInteger(dr("ID"), -1)
+                    lst.clb.Items.Add(New ItemWithID(NullToString(dr("NAME"), ""), iID), lst.ids.Contains(iID))
+                Next
+            Next
+        End If
+        Dim lstMappingEnabled As New HashSet(Of String)(NullToString(m_htOptions("customFieldsMappingEnabled"), "").Split({","c}, StringSplitOptions.RemoveEmptyEntries))
+        ctlCustomFields.LoadDictionaryOfCustomFieldsGeneric(If(TryCast(m_htOptions("customFields"), Hashtable), New Hashtable), "users", Nothing, Nothing)
+        ctlCustomFields.LoadCustomFieldMappingCheckbox(lstMappingEnabled)
+        ctlOnguardCustomBadgeFields.LoadDictionaryOfCustomFieldsGeneric(If(TryCast(m_htOptions("customBadgeFields"), Hashtable), New Hashtable), "badges", Nothing, Nothing)
+        ShowOpenAccessOrDataConduitSettings(radioBtnOpenAccess.Checked)
+        BuildNamespaceString()
     End Sub
 
 End Class

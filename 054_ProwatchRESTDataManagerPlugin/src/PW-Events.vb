@@ -98,7 +98,7 @@ Public Class ProwatchEventSubscription
         signalREventHubConn = New Microsoft.AspNet.SignalR.Client.HubConnection(sURL)
         If (bTrace = True) Then
             signalREventHubConn.TraceLevel = Microsoft.AspNet.SignalR.Client.TraceLevels.All
-            signalREventHubConn.TraceWriter = Console.Out
+            signalREventHubConn.TraceWriter = System.Console.Out
         End If
     End Sub
     Public Sub Subscribe()

@@ -30,7 +30,7 @@ Partial Public Class ProwatchRESTDataManager
                 RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.ERROR)
             End If
         Else
-            If Not InsertSoftwareEventObjectIntoDatabase(p, modDataManagerEnums.LISTS.none, False, strErr, "", False) Then
+            If Not InsertSoftwareEventObjectIntoDatabase(p, modDataManagerEnums.LISTS.NONE, False, strErr, "", False) Then
                 RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & strErr, LOG_TYPE.ERROR)
             End If
         End If

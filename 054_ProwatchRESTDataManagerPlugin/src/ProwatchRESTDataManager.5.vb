@@ -319,7 +319,7 @@ Partial Public Class ProwatchRESTDataManager
             If Not m_bPicturesOutsideUsers OrElse bMissingCardholder Then
                 'search for the picture we just loaded.
                 Dim sPicture As String = Nothing
-                sPicture = Me.GetAPIDataAsString(String.Format("/badges/{0}/photo", btNewUser.external_id), 0, 0)
+                sPicture = Me.GetAPIDataAsString(String.Format("/badges/{0}/photo", pw("BadgeID").ToString), 0, 0)
 
                 If Not String.IsNullOrEmpty(sPicture) Then
                     ' The photo comes back as a quoted JSON string, so the quotes are trimmed
@@ -473,7 +473,7 @@ Partial Public Class ProwatchRESTDataManager
             Dim sGroupExtID As String = groupUserJsonObject("ClearCode")("ClearCodeID")
             If Not String.IsNullOrEmpty(sGroupExtID) Then
                 ' A clearance code missing from htGroups converts Nothing to group_id 0.
-                btGroupUser.group_id = CType(htGroups(sGroupExtID), Integer)
+                btGroupUser.group_id = CType(htGroups(Me.GetExternalIDPrefix() & sGroupExtID), Integer)
             Else
                 Return Nothing
             End If

@@ -526,6 +526,15 @@ Partial Public Class ProwatchRESTDataManager
         Success = 0
         Fail = 1
     End Enum
+
+    Public Enum pwHardwareType
+        Reader = 8
+    End Enum
+
+    Public Enum pwInOutConfiguration
+        SingleSidedReader = 1
+        DoubleSidedReader = 2
+    End Enum
 End Class
 
 Friend Class PwEventPostData

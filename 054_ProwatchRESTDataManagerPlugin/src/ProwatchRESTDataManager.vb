@@ -386,7 +386,7 @@ Partial Public Class ProwatchRESTDataManager
         Try
             RaiseLoggedEvent("Grabbing Badges Data to get Custom Fields ", Logging.LOG_TYPE.INFORMATION)
             Select Case iList
-                Case LISTS.BADGE_HOLDERS
+                Case LISTS.USERS
                     ' Only the first returned object is inspected, and its top-level property
                     ' names become the field list.
                     Dim antrx_obj As JArray = GetAPIDataAsArray("badges/cards/paging/1/1", 0, 0)
@@ -482,7 +482,7 @@ Partial Public Class ProwatchRESTDataManager
         Finally
             ' The connection is closed and disposed even when processing throws.
             If Not conn Is Nothing Then
-                If conn.State = ConnectionState.Open Then conn.Close()
+                If conn.State = System.Data.ConnectionState.Open Then conn.Close()
                 conn.Dispose()
                 conn = Nothing
             End If

@@ -680,7 +680,7 @@ Partial Public Class ProwatchRESTDataManager
                         RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.CRITICAL)
                     End If
                 Else
-                    If Not InsertSoftwareEventObjectIntoDatabase(AuditLogObj, LISTS.software_events, False, sErr, "", False) Then
+                    If Not InsertSoftwareEventObjectIntoDatabase(AuditLogObj, LISTS.SOFTWARE_EVENTS, False, sErr, "", False) Then
                         RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.CRITICAL)
                     End If
                 End If

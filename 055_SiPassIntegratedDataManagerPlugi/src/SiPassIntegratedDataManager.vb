@@ -523,7 +523,7 @@ Partial Public Class SiPassIntegratedDataManager
             RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
-                If dbConn.State <> ConnectionState.Closed Then
+                If dbConn.State <> Data.ConnectionState.Closed Then
                     dbConn.Close()
                     dbConn.Dispose()
                 End If
@@ -728,7 +728,7 @@ Partial Public Class SiPassIntegratedDataManager
             RaiseLoggedEvent("Failed to Get user Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not dbConn Is Nothing Then
-                If dbConn.State <> ConnectionState.Closed Then
+                If dbConn.State <> Data.ConnectionState.Closed Then
                     dbConn.Close()
                     dbConn.Dispose()
                 End If
@@ -932,7 +932,7 @@ Partial Public Class SiPassIntegratedDataManager
 
         Finally
             If Not dbConn Is Nothing Then
-                If dbConn.State <> ConnectionState.Closed Then
+                If dbConn.State <> Data.ConnectionState.Closed Then
                     dbConn.Close()
                     dbConn.Dispose()
 
@@ -1028,7 +1028,7 @@ Partial Public Class SiPassIntegratedDataManager
             bRet = False
         Finally
             If Not dbConn Is Nothing Then
-                If dbConn.State <> ConnectionState.Closed Then
+                If dbConn.State <> Data.ConnectionState.Closed Then
                     dbConn.Close()
                     dbConn.Dispose()
                 End If
@@ -1875,7 +1875,7 @@ Partial Public Class SiPassIntegratedDataManager
                     RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                 End If
             Else
-                If Not InsertSoftwareEventObjectIntoDatabase(jsonPostObj, LISTS.Badge_Activities, False, sErr, "", False) Then
+                If Not InsertSoftwareEventObjectIntoDatabase(jsonPostObj, LISTS.ACTIVITIES, False, sErr, "", False) Then
                     RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                 End If
             End If
@@ -1955,7 +1955,7 @@ Partial Public Class SiPassIntegratedDataManager
                 dbTrans = Nothing
             End If
             If Not dbConn Is Nothing Then
-                If dbConn.State <> ConnectionState.Closed Then
+                If dbConn.State <> Data.ConnectionState.Closed Then
                     dbConn.Close()
                     dbConn.Dispose()
                 End If
@@ -1987,7 +1987,7 @@ Partial Public Class SiPassIntegratedDataManager
                                 RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                             End If
                         Else
-                            If Not InsertSoftwareEventObjectIntoDatabase(jArElement, LISTS.Badge_Activities, False, sErr, "", False) Then
+                            If Not InsertSoftwareEventObjectIntoDatabase(jArElement, LISTS.ACTIVITIES, False, sErr, "", False) Then
                                 RaiseLoggedEvent("Failed TypeOf insert software event into queue- " & sErr, LOG_TYPE.ERROR)
                             End If
                         End If
@@ -2002,6 +2002,22 @@ Partial Public Class SiPassIntegratedDataManager
     Public Overrides Sub ProcessSoftwareEvents()
         MyBase.ProcessSoftwareEvents()
     End Sub
+    ''' <summary>A management API access message (card at a point): a badge activity unless checkDuplicateMessage knows it.</summary>
+    Private Function ProcessMessage(ByVal jMessage As JObject, ByRef lstOut As List(Of BaseData), bRet As Boolean, ByRef sErr As String, ByVal conn As DbConnection, ByVal trans As DbTransaction) As Boolean
+        Try
+            If checkDuplicateMessage(jMessage, conn) Then Return bRet
+            Dim act As New BadgeActivityData
+            act.badge_no = modGeneral.NullToString(jMessage("CardNumber"), "")
+            act.timestamp = modGeneral.NullToDate(jMessage("EventDate")).ToUniversalTime()
+            act.external_id = act.badge_no & "_" & act.timestamp.Ticks & "_" & modGeneral.NullToString(jMessage("SourceId"), "")
+            act.reader_id = modGeneral.NullToInteger(GetTableMappingsIntoHashTable("readers", "external_id", False, conn, trans)(modGeneral.NullToString(jMessage("SourceId"), "")), -1)
+            lstOut.Add(act)
+        Catch ex As Exception
+            sErr = ex.Message
+            bRet = False
+        End Try
+        Return bRet
+    End Function
     Private Function ProcessEvents(ByVal jObject As JObject, ByRef lstOut As List(Of BaseData), bRet As Boolean, sErr As String, ByVal conn As DbConnection, ByVal trans As DbTransaction, type As HRSubscriptionTypes) As Boolean
         Dim lstUsers As New List(Of BaseData)
         Dim lstPictures As New List(Of BaseData)
@@ -2018,7 +2034,7 @@ Partial Public Class SiPassIntegratedDataManager
             RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
             If Not conn Is Nothing Then
-                If conn.State <> ConnectionState.Closed Then
+                If conn.State <> Data.ConnectionState.Closed Then
                     conn.Close()
                     conn.Dispose()
                 End If

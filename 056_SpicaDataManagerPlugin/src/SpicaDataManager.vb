@@ -17,6 +17,10 @@ Imports Ralvaria.Utilities.Logging
 Public Class SpicaDataManager
     Inherits cBaseDataManager
 
+    Private Overloads Sub RaiseLoggedEvent(sVal As String)
+        RaiseLoggedEvent(sVal, LOG_TYPE.ERROR)
+    End Sub
+
     Private hubConn As HubConnection = Nothing
     Private EventSrvProxy As IHubProxy = Nothing
     Private m_tReconnect As Thread = Nothing
@@ -226,7 +230,7 @@ Public Class SpicaDataManager
 
                 End If
             Else
-                If InsertSoftwareEventObjectIntoDatabase(EventPostData, LISTS.LIST_TYPE_SOFTWARE_EVENTS, False, sErr) = False Then
+                If InsertSoftwareEventObjectIntoDatabase(EventPostData, LISTS.SOFTWARE_EVENTS, False, sErr) = False Then
                     RaiseLoggedEvent("Failed TypeOf insert software event into queue- " + sErr)
 
                 End If
@@ -935,7 +939,7 @@ Public Class SpicaDataManager
             RaiseLoggedEvent("Failed to Get User or Groups mappings: " & ex.Message)
         Finally
             If conn IsNot Nothing Then
-                If conn.State <> ConnectionState.Closed Then
+                If conn.State <> Data.ConnectionState.Closed Then
                     conn.Close()
                     conn.Dispose()
                 End If
@@ -1066,7 +1070,7 @@ Public Class SpicaDataManager
             RaiseLoggedEvent("Error In Spica UpdateActivities:" + ex.Message)
         Finally
             If m_serverConn IsNot Nothing Then
-                If m_serverConn.State <> ConnectionState.Closed Then
+                If m_serverConn.State <> Data.ConnectionState.Closed Then
                     m_serverConn.Close()
                     m_serverConn.Dispose()
                 End If
@@ -1679,9 +1683,9 @@ Public Class SpicaDataManager
     End Function
 
     Private Function GetRestClient(Optional bSpaceAPI As Boolean = True) As IRestClient
-        Dim options As New RestSharp.RestClientOptions(BuildBaseAPIRoute(bSpaceAPI))
+        Dim options As New RestSharp.RestClient(BuildBaseAPIRoute(bSpaceAPI))
         If m_bIgnoreSSLErrors Then options.RemoteCertificateValidationCallback = AddressOf IgnoreSSL
-        Return New RestSharp.RestClient(options)
+        Return options
     End Function
     Public Function IgnoreSSL() As Boolean
         Return True
@@ -1726,7 +1730,7 @@ Public Class SpicaDataManager
                 If tmr_APISessionRenew Is Nothing AndAlso m_sSessionTimeout > 0 Then
                     Dim iTimeOut As Integer = (m_sSessionTimeout * 60 * 1000) / 3
 
-                    tmr_APISessionRenew = New Threading.Timer(AddressOf RenewSession, Nothing, iTimeOut, iTimeOut)
+                    tmr_APISessionRenew = New Threading.Timer(Sub(o) RenewSession(), Nothing, iTimeOut, iTimeOut)
                 End If
             Else
                 m_sSessionToken = ""

@@ -491,7 +491,7 @@ Public Class VelocityDataManager
                 End If
             ' USERS_GROUPS always pulls every credential. A list name not handled here returns
             ' the session result.
-            Case LISTS.USERS_GROUPS
+            Case LISTS.GROUPS_USERS
                 bRet = GetUserGroupsFromCredential(m_vsCustom, False, Nothing)
 
         End Select

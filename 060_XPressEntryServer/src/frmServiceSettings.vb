@@ -203,6 +203,7 @@ done2:
 
             lblReaderDefaultDataStatus.Text = "Generating ZIP from HTTP Server.  This can take a while."
             lblReaderDefaultDataStatus.Update()
+            zip = modGenericXPEHandheldDBCreation.GetDefaultDataZip()
             zip.Save(sZipName)
 
             bSuccess = True

@@ -16,7 +16,7 @@ Partial Public Module modXpressEntry
     ''' Builds the main-view activity query for the active database type and returns "" for any
     ''' other type. sWhere must be empty or a complete WHERE clause ending in whitespace, because
     ''' "AND" or "WHERE" is appended to it directly. It is repeated in every UNION branch, so it may
-    ''' only use aliases common to all of them: ba, u, pictures, reader, door and c.
+    ''' only use aliases common to all of them: ba, u, pictures, reader, door, c, z1 and end_zone.
     ''' </summary>
     Public Function GetActivitySQLForMainView(sWhere As String, dMoreRecentThan As Date, iRecordLimit As Integer) As String
         Dim sSQL = ""
@@ -53,6 +53,7 @@ Partial Public Module modXpressEntry
         " LEFT JOIN users u ON ba.user_id=u.id " &
         " LEFT JOIN pictures ON u.picture_id=pictures.id " &
         " LEFT JOIN zones z1 ON ba.zone_id=z1.id " &
+        " LEFT JOIN zones end_zone ON ba.zone_id=end_zone.id " &
         " LEFT JOIN readers reader ON ba.reader_id=reader.id " &
         " LEFT JOIN doors door on door.id = reader.door_id " &
         " LEFT JOIN companies c ON u.company_id=c.id " &
@@ -69,6 +70,7 @@ Partial Public Module modXpressEntry
         " LEFT JOIN users u ON ba.user_id=u.id " &
         " LEFT JOIN pictures ON u.picture_id=pictures.id " &
         " LEFT JOIN doors as door ON ba.door_id=door.id " &
+        " LEFT JOIN zones z1 ON door.zone_1_id=z1.id LEFT JOIN zones end_zone ON door.zone_2_id=end_zone.id " &
         " LEFT JOIN readers reader ON ba.reader_id=reader.id " &
         " LEFT JOIN companies c ON u.company_id=c.id " &
         sWhere & IIf(Len(sWhere) = 0, "WHERE", "AND") &
@@ -84,6 +86,7 @@ Partial Public Module modXpressEntry
         " LEFT JOIN users u ON ba.user_id=u.id " &
         " LEFT JOIN pictures ON u.picture_id=pictures.id " &
         " LEFT JOIN doors as door ON ba.door_id=door.id " &
+        " LEFT JOIN zones z1 ON door.zone_1_id=z1.id LEFT JOIN zones end_zone ON door.zone_2_id=end_zone.id " &
         " LEFT JOIN readers reader ON ba.reader_id=reader.id " &
         " LEFT JOIN companies c ON u.company_id=c.id " &
         sWhere & IIf(Len(sWhere) = 0, "WHERE", "AND") &

@@ -104,7 +104,7 @@ Namespace Models
         <DataMember> Public external_id As String
         <DataMember> Public external_data As String
         <DataMember> Public deleted_at As String
-        <DataMember, FieldNotSynchronized> Public lstDependencies As New List(Of BaseDataDependency)
+        <DataMember> Public lstDependencies As New List(Of BaseDataDependency)
 
         ''' <summary>Sets each column field from the column of the same name; NULL and missing columns leave the field as it is.</summary>
         Public Overridable Sub Fill(dr As DataRow)
@@ -166,7 +166,7 @@ Namespace Models
             If a Is Nothing OrElse b Is Nothing Then Return a Is b
             If a.GetType IsNot b.GetType Then Return False
             For Each f As FieldInfo In a.GetType.GetFields(BindingFlags.Public Or BindingFlags.Instance)
-                If f.IsDefined(GetType(FieldNotSynchronized), False) Then Continue For
+                If f.IsDefined(GetType(FieldNotSynchronized), False) OrElse f.Name = "lstDependencies" Then Continue For
                 Dim oA As Object = f.GetValue(a), oB As Object = f.GetValue(b)
                 If TypeOf oA Is String AndAlso oA = "" Then oA = Nothing
                 If TypeOf oB Is String AndAlso oB = "" Then oB = Nothing

@@ -49,6 +49,14 @@ Namespace Utilities
             Return dtDefault
         End Function
 
+        Public Function NullableToDate(o As Object) As Date?
+            If o Is Nothing OrElse IsDBNull(o) Then Return Nothing
+            If TypeOf o Is Date Then Return CDate(o)
+            Dim dt As Date
+            If Date.TryParse(o.ToString(), dt) Then Return dt
+            Return Nothing
+        End Function
+
         ''' <summary>The message of ex and of its inner exceptions, then up to iDepth lines of its stack trace.</summary>
         Public Function GetExceptionText(ex As Exception, Optional iDepth As Integer = GetExceptionDepth.const_STANDARD) As String
             If ex Is Nothing Then Return ""

@@ -33,6 +33,13 @@ Namespace Global.XPressEntry
             Dim sName As String = page.ToString.Replace("GUARD_PAGE_", "").Replace("_", " ").ToLowerInvariant
             Return CultureInfo.InvariantCulture.TextInfo.ToTitleCase(sName)
         End Function
+
+        ' The client's activity columns (GetBadgeActivityDataTable): caption per column; the key columns it never shows.
+        Public g_dicClientActivityColumnMappings As New Dictionary(Of String, String) From {
+            {"access_granted", "Access Granted"}, {"name", "Name"}, {"company_name", "Company"}, {"employee_no", "Employee No"},
+            {"badge_no", "Badge No"}, {"timestamp", "Time"}, {"zone_name", "Zone"}, {"zone_start", "Start Zone"}, {"door_name", "Door"},
+            {"reader_name", "Reader"}, {"user_name", "User Name"}, {"notes", "Notes"}, {"auto_exit", "Auto Exit"}}
+        Public g_lstClientActivityColumnHiddenNames As New List(Of String) From {"id", "RowNum", "entry_granted", "reader_id", "user_id", "updated_at"}
     End Module
 
 End Namespace

@@ -175,7 +175,7 @@ Namespace PwDtuServiceReference
                 Return Me.FilterComparerField
             End Get
             Set
-                If (Me.FilterComparerField.Equals(value) <> true) Then
+                If (Me.FilterComparerField <> value) Then
                     Me.FilterComparerField = value
                     Me.RaisePropertyChanged("FilterComparer")
                 End If
@@ -442,7 +442,7 @@ Namespace PwDtuServiceReference
                 Return Me.FilterComparerField
             End Get
             Set
-                If (Me.FilterComparerField.Equals(value) <> true) Then
+                If (Me.FilterComparerField <> value) Then
                     Me.FilterComparerField = value
                     Me.RaisePropertyChanged("FilterComparer")
                 End If

@@ -1,0 +1,126 @@
+' Stands in for the AEOS server that 017 AeosDataManager talks to: its SOAP web service (POST https://<host>:<port>/aeosws,
+' Basic auth, namespace http://www.nedap.com/aeosws/schema) answering each *SearchInfo / CarrierId* request from the
+' <Answer request="..."> lists of its store (filtered by the request's criteria, paged by its SearchRange), and its
+' TCP event socket (greeting, login, subscribeEvents, createEvent(...) kept in lstCreatedEvents, logout).
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports System.Xml.Linq
+
+Public Class cAeosStandIn
+    Inherits cStandInHttps
+
+    Public Shared ReadOnly NS As XNamespace = "http://www.nedap.com/aeosws/schema"
+    Private Shared ReadOnly SOAP As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
+    Public Store As XElement
+    Public ReadOnly lstCreatedEvents As New List(Of String)
+    Private m_tcp As TcpListener
+
+    Public Sub New(xSeed As XElement)
+        Store = xSeed
+    End Sub
+
+    Protected Overrides Function Answer(req As cRequest) As cReply
+        If req.sPath <> "/aeosws" Then Return New cReply(404)
+        Dim sAuth = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(Store.@login & ":" & Store.@password))
+        If CStr(req.htHeaders("Authorization")) <> sAuth Then Return New cReply(401)
+        Dim xReq = XDocument.Parse(req.sBody).Root.Element(SOAP + "Body").Elements().First()
+        Dim xAns = Store.Elements(NS + "Answer").FirstOrDefault(Function(a) a.@request = xReq.Name.LocalName)
+        If xAns Is Nothing Then Return Reply(New XElement(SOAP + "Fault", New XElement("faultstring", "Unknown request " & xReq.Name.LocalName)), 500)
+
+        ' Criteria: every filled leaf of the request (outside its SearchRange); a bare CarrierId* request names a carrier.
+        Dim lstCrit = xReq.Descendants().Where(Function(e) Not e.HasElements AndAlso e.Value <> "" AndAlso e.Parent.Name <> NS + "SearchRange").Select(Function(e) Tuple.Create(e.Name, e.Value)).ToList()
+        If Not xReq.HasElements Then lstCrit.Add(Tuple.Create(NS + "CarrierId", xReq.Value))
+        Dim items = xAns.Elements().Where(Function(it) lstCrit.All(Function(c)
+                                                                       Dim x = it.DescendantsAndSelf(c.Item1).FirstOrDefault()
+                                                                       Return x Is Nothing OrElse x.Value = c.Item2
+                                                                   End Function))
+        Dim xRange = xReq.Element(NS + "SearchRange")
+        If xRange IsNot Nothing Then items = items.Skip(CInt(xRange.Element(NS + "startRecordNo"))).Take(CInt(xRange.Element(NS + "nrOfRecords")))
+        If String.IsNullOrEmpty(xAns.@list) Then Return Reply(items.ToArray())
+        Return Reply(New XElement(NS + xAns.@list, items.ToArray()))
+    End Function
+
+    Private Shared Function Reply(oContent As Object, Optional iStatus As Integer = 200) As cReply
+        Dim x As New XElement(SOAP + "Envelope", New XAttribute(XNamespace.Xmlns + "soap", SOAP.NamespaceName), New XElement(SOAP + "Body", oContent))
+        Return New cReply(iStatus, x.ToString(SaveOptions.DisableFormatting)) With {.sType = "text/xml"}
+    End Function
+
+    ' The event socket: one thread per client, commands end with ';' and replies go back per read.
+    Public Sub StartEvents(iPort As Integer)
+        m_tcp = New TcpListener(IPAddress.Loopback, iPort)
+        m_tcp.Start()
+        Dim lis = m_tcp
+        Dim th As New Thread(Sub()
+                                 Try
+                                     While True
+                                         Dim cli = lis.AcceptTcpClient()
+                                         Dim thc As New Thread(AddressOf ServeEvents) With {.IsBackground = True}
+                                         thc.Start(cli)
+                                     End While
+                                 Catch ex As Exception
+                                 End Try
+                             End Sub) With {.IsBackground = True}
+        th.Start()
+    End Sub
+
+    Public Sub StopEvents()
+        If m_tcp IsNot Nothing Then m_tcp.Stop()
+        m_tcp = Nothing
+    End Sub
+
+    Private Sub ServeEvents(o As Object)
+        Using cli = DirectCast(o, TcpClient)
+            Try
+                Dim ns = cli.GetStream()
+                Send(ns, "Status:connected to AEOS" & vbCrLf)
+                Dim bLoggedIn = False
+                Dim ba(4095) As Byte
+                While True
+                    Dim n = ns.Read(ba, 0, ba.Length)
+                    If n <= 0 Then Exit While
+                    Dim sb As New StringBuilder
+                    For Each sCmd In Encoding.ASCII.GetString(ba, 0, n).Split(";"c).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
+                        Dim i = sCmd.IndexOf("("c)
+                        Dim sArgs = If(i < 0, "", sCmd.Substring(i + 1).TrimEnd(")"c))
+                        Select Case If(i < 0, sCmd, sCmd.Substring(0, i))
+                            Case "login"
+                                bLoggedIn = (sArgs = Store.@login & "," & Store.@password)
+                                sb.Append("Response:" & bLoggedIn.ToString().ToLower() & ";")
+                            Case "createEvent"
+                                If bLoggedIn Then SyncLock lstCreatedEvents : lstCreatedEvents.Add(sArgs) : End SyncLock
+                                sb.Append("Response:" & bLoggedIn.ToString().ToLower() & ";")
+                            Case "unsubscribeEvents"
+                                sb.Append("Response: acknowledgement=off;")
+                            Case "logout"
+                                Send(ns, "Response:;")
+                                Exit Sub
+                            Case "subscribeEvents", "setEventGenerateConnection", "setRmiEventConnection", "setRmiEventFilter"
+                                If Not sb.ToString().Contains("Response:") Then sb.Append("Response:" & bLoggedIn.ToString().ToLower() & ";")
+                        End Select
+                    Next
+                    If sb.Length > 0 Then Send(ns, sb.ToString())
+                End While
+            Catch ex As Exception
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Sub Send(ns As NetworkStream, s As String)
+        Dim ba = Encoding.ASCII.GetBytes(s)
+        ns.Write(ba, 0, ba.Length)
+    End Sub
+
+    Public Shared Sub Main(args As String())
+        Dim iPort = If(args.Length > 0, CInt(args(0)), 8443)
+        Dim host As New cAeosStandIn(XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AeosSeed.xml")))
+        host.Start(iPort)
+        host.StartEvents(If(args.Length > 1, CInt(args(1)), 8035))
+        Console.WriteLine("AEOS stand-in on https://localhost:" & iPort & "/aeosws; press Enter to stop")
+        Console.ReadLine()
+        host.StopEvents()
+        host.Stop()
+    End Sub
+End Class

@@ -1,0 +1,96 @@
+' Stand-in for the CALLAREL MultiAccess panel's XPE integration REST API that 015_CalraVia calls, under
+' /CALLARELApi/api/XPEIntegration: POST getAccessToken/XPE {client_id, client_secret} -> {access_token}; with the token
+' (header DIT_XPE_TKACC) GET cardholder|badge|reader|zone|door|timezone|accessRule|badgeRule|activity?page=&size=
+' [&userId=&badgeId=&ruleId=] -> {data, pagingInfo {pageNo, pageSize, pageCount, totalRecordCount}} and POST activity.
+' It answers from its store {"client_id", "client_secret", "<entity>": [records as the panel sends them]}, a JSON seed.
+Imports System.Net
+Imports Newtonsoft.Json.Linq
+
+Public Class cMultiAccessStandIn
+    Private Const BASE As String = "/CALLARELApi/api/XPEIntegration/"
+    Public ReadOnly Store As JObject
+    Private m_listener As HttpListener
+    Private m_sToken As String = ""
+
+    Public Sub New(store As JObject)
+        Me.Store = store
+    End Sub
+
+    Public Sub Start(iPort As Integer)
+        m_listener = New HttpListener
+        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
+        m_listener.Start()
+        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+    End Sub
+
+    Public Sub [Stop]()
+        m_listener.Close()
+    End Sub
+
+    Private Sub OnRequest(ar As IAsyncResult)
+        Dim ctx As HttpListenerContext
+        Try
+            ctx = m_listener.EndGetContext(ar)
+            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+        Catch ex As Exception
+            Return
+        End Try
+        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
+        Dim iStatus As Integer = 200, body As Byte() = {}
+        SyncLock Store
+            Dim ans As Object = Answer(ctx.Request, sBody)
+            If TypeOf ans Is Integer Then
+                iStatus = ans
+            Else
+                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
+                ctx.Response.ContentType = "application/json"
+            End If
+        End SyncLock
+        ctx.Response.StatusCode = iStatus
+        ctx.Response.OutputStream.Write(body, 0, body.Length)
+        ctx.Response.Close()
+    End Sub
+
+    Private Function Answer(req As HttpListenerRequest, sBody As String) As Object
+        Dim sPath = req.Url.AbsolutePath
+        If Not sPath.StartsWith(BASE) Then Return 404
+        Dim sEntity = sPath.Substring(BASE.Length)
+        If req.HttpMethod = "POST" AndAlso sEntity = "getAccessToken/XPE" Then
+            Dim login = JObject.Parse(sBody)
+            If CStr(login("client_id")) <> CStr(Store("client_id")) OrElse CStr(login("client_secret")) <> CStr(Store("client_secret")) Then Return 401
+            m_sToken = Guid.NewGuid().ToString("N")
+            Return New JObject From {{"access_token", m_sToken}}
+        End If
+        If m_sToken = "" OrElse req.Headers("DIT_XPE_TKACC") <> m_sToken OrElse req.Headers("DIT_APP") <> "XPE" Then Return 401
+        If req.HttpMethod = "POST" AndAlso sEntity = "activity" Then
+            If Store("activity") Is Nothing Then Store("activity") = New JArray
+            CType(Store("activity"), JArray).Add(JObject.Parse(sBody))
+            Return New JObject
+        End If
+        If req.HttpMethod <> "GET" OrElse Store(sEntity) Is Nothing Then Return 404
+        ' Filters are the record's own fields (userId, badgeId, ruleId); page and size cut the list.
+        Dim lst = Store(sEntity).Cast(Of JObject)().ToList()
+        For Each sKey As String In req.QueryString.AllKeys
+            If sKey <> "page" AndAlso sKey <> "size" Then
+                Dim sVal = req.QueryString(sKey)
+                lst = lst.Where(Function(r) CStr(r(sKey)) = sVal).ToList()
+            End If
+        Next
+        Dim iSize = If(req.QueryString("size") Is Nothing, Math.Max(lst.Count, 1), CInt(req.QueryString("size")))
+        Dim iPage = If(req.QueryString("page") Is Nothing, 1, CInt(req.QueryString("page")))
+        Return New JObject From {{"data", New JArray(lst.Skip((iPage - 1) * iSize).Take(iSize))},
+                                 {"pagingInfo", New JObject From {{"pageNo", iPage}, {"pageSize", iSize},
+                                     {"pageCount", CInt(Math.Ceiling(lst.Count / iSize))}, {"totalRecordCount", lst.Count}}}}
+    End Function
+End Class
+
+Module modMain
+    ' CALLARELMultiAccessStandIn.exe <port> <seed.json>
+    Sub Main(args As String())
+        Dim host As New cMultiAccessStandIn(JObject.Parse(IO.File.ReadAllText(args(1))))
+        host.Start(CInt(args(0)))
+        Console.WriteLine("CALLAREL MultiAccess stand-in on http://localhost:" & args(0) & "/ - Enter stops it")
+        Console.ReadLine()
+        host.Stop()
+    End Sub
+End Module

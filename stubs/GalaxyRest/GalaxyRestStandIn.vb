@@ -1,0 +1,118 @@
+' Stand-in for the Galaxy access-control REST API under /api that 033_GalaxyRestDataManagerPlugin calls: POST user/signon
+' (gives a TokenGuid), then with parameters.userTokenGuid: cluster/get, customer/getlist, person/carddataformatlist,
+' area/getlist, accessgroup/get(summarylist), door/getdoorlistbasic, schedules/listwithdetails, schedules/specialdates,
+' person/getpersonslist (paged), door/getactivitiespage (paged, from a date), POST door/ralvariaevent (kept as an
+' activity) and POST person/setcarddisabledstatus. It answers from its store: {"users", "clusters", "customers",
+' "card_formats", "areas", "access_groups", "doors", "schedules", "special_dates", "people", "activities"}, the
+' per-cluster lists keyed by LoopClusterID; given as a JSON seed file or object.
+Imports System.Net
+Imports Newtonsoft.Json.Linq
+
+Public Class cGalaxyRestStandIn
+    Public ReadOnly Store As JObject
+    Private m_listener As HttpListener
+    Private m_lstTokens As New List(Of String)
+
+    Public Sub New(store As JObject)
+        Me.Store = store
+    End Sub
+
+    Public Sub Start(iPort As Integer)
+        m_listener = New HttpListener
+        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
+        m_listener.Start()
+        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+    End Sub
+
+    Public Sub [Stop]()
+        m_listener.Close()
+    End Sub
+
+    Private Sub OnRequest(ar As IAsyncResult)
+        Dim ctx As HttpListenerContext
+        Try
+            ctx = m_listener.EndGetContext(ar)
+            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+        Catch ex As Exception
+            Return
+        End Try
+        Dim iStatus As Integer = 200, ans As JToken
+        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
+        SyncLock Store
+            ans = Answer(ctx.Request, If(sBody = "", Nothing, JToken.Parse(sBody)), iStatus)
+        End SyncLock
+        Dim body = Text.Encoding.UTF8.GetBytes(If(ans Is Nothing, "", ans.ToString()))
+        ctx.Response.StatusCode = iStatus
+        ctx.Response.ContentType = "application/json"
+        ctx.Response.OutputStream.Write(body, 0, body.Length)
+        ctx.Response.Close()
+    End Sub
+
+    Private Function Message(ByRef iStatus As Integer, iCode As Integer, sMsg As String) As JToken
+        iStatus = iCode
+        Return New JObject From {{"Message", sMsg}}
+    End Function
+
+    Private Function ByCluster(sList As String, sCluster As String) As JArray
+        Return New JArray(Store(sList).Where(Function(o) CStr(o("LoopClusterID")) = sCluster))
+    End Function
+
+    Private Function Page(lst As IEnumerable(Of JToken), q As Specialized.NameValueCollection, sName As String) As JObject
+        Dim iSize = CInt(q("parameters.pageSize")), iPage = CInt(q("parameters.pageNumber"))
+        Return New JObject From {{"TotalItemCount", lst.Count()}, {sName, New JArray(lst.Skip((iPage - 1) * iSize).Take(iSize))}}
+    End Function
+
+    Private Function Answer(req As HttpListenerRequest, body As JToken, ByRef iStatus As Integer) As JToken
+        Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c).ToLower()
+        If sPath = "/api/user/signon" Then
+            Dim user = Store("users").FirstOrDefault(Function(u) CStr(u("UserName")) = CStr(body("UserName")) AndAlso CStr(u("Password")) = CStr(body("Password")))
+            If user Is Nothing Then Return Message(iStatus, 401, "Invalid user name or password")
+            m_lstTokens.Add(Guid.NewGuid().ToString())
+            Return New JObject From {{"UserID", user("UserID")}, {"CustomerID", user("CustomerID")}, {"TokenGuid", m_lstTokens.Last()}}
+        End If
+        Dim q = req.QueryString
+        If Not m_lstTokens.Contains(If(CStr(body?("UserTokenGuid")), q("parameters.userTokenGuid"))) Then Return Message(iStatus, 401, "Session expired")
+        Dim sCluster = q("parameters.loopClusterId")
+        Select Case sPath
+            Case "/api/cluster/get" : Return Store("clusters")
+            Case "/api/customer/getlist" : Return Store("customers")
+            Case "/api/person/carddataformatlist" : Return Store("card_formats")
+            Case "/api/area/getlist" : Return ByCluster("areas", sCluster)
+            Case "/api/accessgroup/get", "/api/accessgroup/getsummarylist" : Return ByCluster("access_groups", sCluster)
+            Case "/api/door/getdoorlistbasic" : Return Store("doors")
+            Case "/api/schedules/listwithdetails" : Return ByCluster("schedules", sCluster)
+            Case "/api/schedules/specialdates" : Return New JObject From {{"SpecialDates", ByCluster("special_dates", sCluster)}}
+            Case "/api/person/getpersonslist" : Return Page(Store("people"), q, "People")
+            Case "/api/door/getactivitiespage"
+                Dim dtFrom = Date.Parse(q("parameters.startingDateTime"))
+                Return Page(Store("activities").Where(Function(a) Date.Parse(CStr(a("ActivityDateTime"))) >= dtFrom), q, "Events")
+            Case "/api/door/ralvariaevent"
+                If Store("doors").All(Function(d) CStr(d("DoorId")) <> CStr(body("ReaderId"))) Then Return Message(iStatus, 404, "Unknown reader")
+                If Store("activities").Any(Function(a) CStr(a("SequenceNumber")) = CStr(body("SequenceNumber"))) Then Return Message(iStatus, 500, "Duplicate event")
+                CType(Store("activities"), JArray).Add(New JObject From {{"DoorId", body("ReaderId")}, {"PersonId", body("PersonId")}, {"CardId", body("CardId")},
+                    {"ActivityDateTime", body("ActivityDateTime")}, {"ActivityTypeCode", body("EventTypeCode")}, {"SequenceNumber", body("SequenceNumber")}})
+                iStatus = 201
+                Return Nothing
+            Case "/api/person/setcarddisabledstatus"
+                Dim person = Store("people").FirstOrDefault(Function(p) CStr(p("PersonID")) = CStr(body("PersonId")))
+                Dim card = person?("Cards").FirstOrDefault(Function(c) CStr(c("CardID")) = CStr(body("CardId")))
+                If card Is Nothing Then Return Message(iStatus, 404, "Unknown card")
+                card("Disabled") = body("DisabledStatus")
+                Return person
+        End Select
+        Return Message(iStatus, 404, "No such route")
+    End Function
+
+    ' GalaxyRestStandIn.exe <port> [seed.json]: serves until Enter.
+    Public Shared Sub Main(args As String())
+        Dim store = JObject.Parse(If(args.Length > 1, IO.File.ReadAllText(args(1)), "{}"))
+        For Each s In {"users", "clusters", "customers", "card_formats", "areas", "access_groups", "doors", "schedules", "special_dates", "people", "activities"}
+            If store(s) Is Nothing Then store(s) = New JArray
+        Next
+        Dim host As New cGalaxyRestStandIn(store)
+        host.Start(CInt(args(0)))
+        Console.WriteLine("Galaxy REST stand-in on http://localhost:" & args(0) & "/api ; Enter stops it")
+        Console.ReadLine()
+        host.Stop()
+    End Sub
+End Class

@@ -1,0 +1,121 @@
+' Stands in for the access-control server's REST API under /pwapi/ (basic authentication): version, areas and their
+' occupants, companies, badge types, clearance codes, logical devices, time zones, badge fields, badges with cards
+' (paged), badge photos (one by one, and paged as "blobs"), and reader events posted to events/reader. It answers from the JSON store it is seeded with
+' (a seed file: an object holding those lists, "photos" by badge ID, optional "login"/"password") and keeps the
+' events it is given in the store's "events" list.
+Imports System.Net
+Imports System.Text
+Imports System.Threading
+Imports Newtonsoft.Json.Linq
+
+Public Class cProwatchRESTHost
+    Public ReadOnly Store As JObject
+    Private m_listener As HttpListener
+
+    Public Sub New(oSeed As JObject)
+        Store = oSeed
+        If Store("events") Is Nothing Then Store("events") = New JArray
+    End Sub
+
+    Public Sub Start(iPort As Integer)
+        m_listener = New HttpListener
+        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
+        m_listener.Start()
+        Dim th As New Thread(AddressOf Listen) With {.IsBackground = True}
+        th.Start(m_listener)
+    End Sub
+
+    Public Sub [Stop]()
+        If m_listener IsNot Nothing Then m_listener.Close()
+        m_listener = Nothing
+    End Sub
+
+    Private Sub Listen(o As Object)
+        Dim lis = CType(o, HttpListener)
+        While lis.IsListening
+            Try
+                Dim ctx = lis.GetContext()
+                ThreadPool.QueueUserWorkItem(Sub() Answer(ctx))
+            Catch ex As Exception
+                Exit While
+            End Try
+        End While
+    End Sub
+
+    Private Function List(sName As String) As JArray
+        Dim p = Store.Properties().FirstOrDefault(Function(x) String.Equals(x.Name, sName, StringComparison.OrdinalIgnoreCase))
+        Return If(p Is Nothing, New JArray, CType(p.Value, JArray))
+    End Function
+
+    Private Sub Answer(ctx As HttpListenerContext)
+        Dim iStatus = 200
+        Dim oReply As JToken = Nothing
+        Try
+            Dim sAuth = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(CStr(Store("login")) & ":" & CStr(Store("password"))))
+            Dim a = ctx.Request.Url.AbsolutePath.Trim("/"c).Split("/"c).Select(Function(s) Uri.UnescapeDataString(s).Trim().ToLowerInvariant()).ToArray()
+            If Store("login") IsNot Nothing AndAlso ctx.Request.Headers("Authorization") <> sAuth Then
+                iStatus = 401
+            ElseIf a.Length < 2 OrElse a(0) <> "pwapi" Then
+                iStatus = 404
+            ElseIf ctx.Request.HttpMethod = "POST" AndAlso String.Join("/", a.Skip(1)) = "events/reader" Then
+                Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
+                Dim t = JToken.Parse(sBody)
+                If t.Type = JTokenType.String Then t = JToken.Parse(CStr(t))
+                SyncLock Store
+                    List("events").Add(t)
+                End SyncLock
+                oReply = New JObject
+            Else
+                oReply = Lookup(a.Skip(1).ToArray())
+                If oReply Is Nothing Then iStatus = 404
+            End If
+        Catch ex As Exception
+            iStatus = 500
+        End Try
+        ctx.Response.StatusCode = iStatus
+        If oReply IsNot Nothing Then
+            Dim b = Encoding.UTF8.GetBytes(oReply.ToString(Newtonsoft.Json.Formatting.None))
+            ctx.Response.ContentType = "application/json"
+            ctx.Response.OutputStream.Write(b, 0, b.Length)
+        End If
+        ctx.Response.Close()
+    End Sub
+
+    ' a: the path below /pwapi/, lower case.
+    Private Function Lookup(a As String()) As JToken
+        Select Case a(0)
+            Case "version"
+                Return Store("version")
+            Case "areas"
+                If a.Length = 3 AndAlso a(2) = "occupants" Then
+                    Dim area = List("areas").FirstOrDefault(Function(x) CStr(x("AreaID")).ToLowerInvariant() = a(1))
+                    Return If(area Is Nothing, Nothing, If(area("Occupants"), New JArray))
+                End If
+                Return List("areas")
+            Case "hwclass"
+                Return New JArray(List("logdevs").Where(Function(x) CStr(x("HwClass")) = a(1)))
+            Case "badges"
+                If a.Length = 5 AndAlso a(2) = "paging" Then
+                    Dim iSize = CInt(a(3)), iPage = CInt(a(4))
+                    Return New JArray(List(If(a(1) = "blobs", "blobs", "badges")).Skip((iPage - 1) * iSize).Take(iSize))
+                ElseIf a.Length = 3 AndAlso a(2) = "photo" Then
+                    Dim p = CType(Store("photos"), JObject)?.Properties().FirstOrDefault(Function(x) x.Name.ToLowerInvariant() = a(1))
+                    Return If(p Is Nothing, Nothing, p.Value)
+                End If
+                Return List("badges")
+            Case Else
+                Dim p = Store.Properties().FirstOrDefault(Function(x) x.Name.ToLowerInvariant() = a(0))
+                Return If(p Is Nothing, Nothing, p.Value)
+        End Select
+    End Function
+End Class
+
+Public Module modMain
+    Public Sub Main(args As String())
+        Dim host As New cProwatchRESTHost(JObject.Parse(IO.File.ReadAllText(args(1))))
+        host.Start(CInt(args(0)))
+        Console.WriteLine("Listening on http://localhost:" & args(0) & "/pwapi/ - Enter to stop")
+        Console.ReadLine()
+        host.Stop()
+    End Sub
+End Module

@@ -1,0 +1,44 @@
+' Stands in for the SignalR 2 hub side of the outside REST hosts (022 RS2 "MessageHub", 056 Spica "NotificationHub"):
+' the served ASP.NET SignalR 2 server (Microsoft.AspNet.SignalR.Core on OWIN's HttpListener) on http://127.0.0.1:<port>/,
+' reached through the stand-in's HTTPS front, which hands it the requests under /signalr.
+Imports Microsoft.AspNet.SignalR
+Imports Microsoft.AspNet.SignalR.Hubs
+Imports Microsoft.AspNet.SignalR.Infrastructure
+Imports Owin
+
+Public Class cStandInHub
+    Private m_resolver As DefaultDependencyResolver
+    Private m_app As IDisposable
+    ' How many clients are in each group (joined through Join/Leave by the hubs of this process).
+    Private Shared ReadOnly s_dicMembers As New Concurrent.ConcurrentDictionary(Of String, Integer)
+
+    Public Shared Function Join(hub As Hub, sGroup As String) As Task
+        Return hub.Groups.Add(hub.Context.ConnectionId, sGroup).ContinueWith(Sub(t) s_dicMembers.AddOrUpdate(sGroup, 1, Function(k, n) n + 1))
+    End Function
+
+    Public Shared Function Leave(hub As Hub, sGroup As String) As Task
+        s_dicMembers.AddOrUpdate(sGroup, 0, Function(k, n) Math.Max(n - 1, 0))
+        Return hub.Groups.Remove(hub.Context.ConnectionId, sGroup)
+    End Function
+
+    Public Sub Start(front As cStandInHttps, iPort As Integer)
+        m_resolver = New DefaultDependencyResolver()
+        m_app = Microsoft.Owin.Hosting.WebApp.Start("http://127.0.0.1:" & iPort & "/", Sub(app As IAppBuilder) app.MapSignalR(New HubConfiguration With {.Resolver = m_resolver}))
+        front.iHubPort = iPort
+    End Sub
+
+    ' Calls sMethod(args) on the clients of hub THub that joined group sGroup (waiting up to 5 s for one to join).
+    Public Sub Push(Of THub As IHub)(sGroup As String, sMethod As String, ParamArray args As Object())
+        Dim sw = Stopwatch.StartNew()
+        While s_dicMembers.GetOrAdd(sGroup, 0) = 0 AndAlso sw.ElapsedMilliseconds < 5000
+            Threading.Thread.Sleep(50)
+        End While
+        Dim ctx = m_resolver.Resolve(Of IConnectionManager)().GetHubContext(Of THub)()
+        CType(ctx.Clients.Group(sGroup), IClientProxy).Invoke(sMethod, args).Wait()
+    End Sub
+
+    Public Sub [Stop]()
+        If m_app IsNot Nothing Then m_app.Dispose()
+        m_app = Nothing
+    End Sub
+End Class

@@ -1,0 +1,103 @@
+' Stand-in for the Verkada cloud API that 018_VerkadaDataManagerPlugin calls: POST /token (x-api-key), and with the
+' token (x-verkada-auth) GET access/v1/door/access_level, access/v1/doors, access/v1/access_users, .../user?user_id=,
+' .../user/profile_photo?user_id=, events/v1/access?start_time=&page_size=&page_token=. It answers from its store:
+' {"api_key", "access_members": [{user_id, full_name, email, cards[], access_groups[], photo (base64)}], "doors",
+' "access_levels", "events": [{timestamp (ISO), event_type, event_info}]}, given as a JSON seed file or object.
+Imports System.Net
+Imports Newtonsoft.Json.Linq
+
+Public Class cVerkadaStandIn
+    Public ReadOnly Store As JObject
+    Private m_listener As HttpListener
+    Private m_sToken As String = ""
+
+    Public Sub New(store As JObject)
+        Me.Store = store
+    End Sub
+
+    Public Sub Start(iPort As Integer)
+        m_listener = New HttpListener
+        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
+        m_listener.Start()
+        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+    End Sub
+
+    Public Sub [Stop]()
+        m_listener.Close()
+    End Sub
+
+    Private Sub OnRequest(ar As IAsyncResult)
+        Dim ctx As HttpListenerContext
+        Try
+            ctx = m_listener.EndGetContext(ar)
+            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+        Catch ex As Exception
+            Return
+        End Try
+        Dim iStatus As Integer = 200, body As Byte() = {}
+        SyncLock Store
+            Dim ans As Object = Answer(ctx.Request)
+            If ans Is Nothing Then
+                iStatus = 404
+            ElseIf TypeOf ans Is Integer Then
+                iStatus = ans
+            ElseIf TypeOf ans Is Byte() Then
+                body = ans
+            Else
+                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
+                ctx.Response.ContentType = "application/json"
+            End If
+        End SyncLock
+        ctx.Response.StatusCode = iStatus
+        ctx.Response.OutputStream.Write(body, 0, body.Length)
+        ctx.Response.Close()
+    End Sub
+
+    Private Function Member(sID As String) As JObject
+        Return Store("access_members").FirstOrDefault(Function(m) CStr(m("user_id")) = sID)
+    End Function
+
+    Private Function Answer(req As HttpListenerRequest) As Object
+        Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c)
+        If sPath = "/token" AndAlso req.HttpMethod = "POST" Then
+            If req.Headers("x-api-key") <> CStr(Store("api_key")) Then Return 401
+            m_sToken = Guid.NewGuid().ToString("N")
+            Return New JObject From {{"token", m_sToken}}
+        End If
+        If m_sToken = "" OrElse req.Headers("x-verkada-auth") <> m_sToken Then Return 401
+        Dim q = req.QueryString
+        Select Case sPath
+            Case "/access/v1/door/access_level"
+                Return New JObject From {{"access_levels", Store("access_levels")}}
+            Case "/access/v1/doors"
+                Return New JObject From {{"doors", Store("doors")}}
+            Case "/access/v1/access_users"
+                Return New JObject From {{"access_members", Store("access_members")}}
+            Case "/access/v1/access_users/user"
+                Return Member(q("user_id"))
+            Case "/access/v1/access_users/user/profile_photo"
+                Dim m = Member(q("user_id"))
+                If m Is Nothing OrElse m("photo") Is Nothing Then Return Nothing
+                Return Convert.FromBase64String(CStr(m("photo")))
+            Case "/events/v1/access"
+                Dim dtStart = DateTimeOffset.FromUnixTimeSeconds(CLng(q("start_time")))
+                Dim lst = Store("events").Where(Function(e) DateTimeOffset.Parse(CStr(e("timestamp"))) >= dtStart).ToList()
+                Dim iFrom = CInt(If(q("page_token"), "0")), iSize = CInt(q("page_size"))
+                Dim res As New JObject From {{"events", New JArray(lst.Skip(iFrom).Take(iSize))}}
+                If iFrom + iSize < lst.Count Then res("next_page_token") = CStr(iFrom + iSize)
+                Return res
+        End Select
+        Return Nothing
+    End Function
+
+    ' VerkadaStandIn.exe <port> [seed.json]: serves until Enter.
+    Public Shared Sub Main(args As String())
+        Dim store = If(args.Length > 1, JObject.Parse(IO.File.ReadAllText(args(1))),
+                       JObject.Parse("{""api_key"":"""",""access_members"":[],""doors"":[],""access_levels"":[],""events"":[]}"))
+        Dim host As New cVerkadaStandIn(store)
+        host.Start(CInt(args(0)))
+        Console.WriteLine("Verkada stand-in on http://localhost:" & args(0) & "/ ; Enter stops it")
+        Console.ReadLine()
+        host.Stop()
+    End Sub
+End Class

@@ -1,0 +1,124 @@
+Imports System.IO
+Imports System.Net
+Imports System.Xml.Linq
+Imports System.Xml.Serialization
+Imports AeosDataManagerPlugin
+Imports AeosStandIn
+Imports DataManagerBase
+Imports Ralvaria.Models
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports Ralvaria.Utilities.modGeneral
+Imports XPressEntryServicesHost
+Imports Xunit
+
+' 017 AeosDataManager against stubs/Aeos: the SOAP service over HTTPS (the stand-in's self-signed certificate is
+' trusted here as a site would trust its server's) and the TCP event socket the socket interface pushes to.
+Public Class AeosDataManagerTests
+    Implements IDisposable
+
+    Private Const PORT As Integer = 42700
+
+    Public Sub New()
+        ServicePointManager.ServerCertificateValidationCallback = Function(a, b, c, d) True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ServicePointManager.ServerCertificateValidationCallback = Nothing
+    End Sub
+
+    Private Shared Function NewHost(iPort As Integer) As cAeosStandIn
+        Dim host As New cAeosStandIn(XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AeosSeed.xml")))
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"server_ip", "localhost"}, {"server_port", iPort}, {"login", "admin"}, {"password", "aeos-pw"}, {"events_port", iPort + 50}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.AEOS)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.AEOS, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"server_ip", "old.example"}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "localhost"}, {"txtServerPort", CStr(PORT)}, {"txtUserName", "op"}, {"txtPassword", "pw-9"}, {"txtEventsPort", "8036"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal("localhost", ht("server_ip"))
+        Assert.Equal(PORT, CInt(ht("server_port")))
+        Assert.Equal("op pw-9 8036", ht("login") & " " & ht("password") & " " & ht("events_port"))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim host = NewHost(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, Settings(PORT + 1), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
+            Dim dtBadges = Rows("SELECT b.badge_no, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
+            Assert.Equal("1001 Lovelace ;1002 Turing BLOCKED", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("last_name") & " " & r("invalid").ToString())))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.last_name = 'Lovelace'").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE deleted_at IS NULL AND external_id IS NOT NULL").Rows.Count)
+            Assert.Equal("Front", Rows("SELECT name FROM doors WHERE external_entry_reader_id > 0 AND external_exit_reader_id <> external_entry_reader_id").Rows(0)(0))
+            Assert.Equal({"Main doors", "Staff"}, Rows("SELECT name FROM groups WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Assert.Equal({"Lovelace Staff", "Turing Main doors"}, Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY u.last_name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddActivityReachesTheStandInThroughTheSocketInterface()
+        Dim host = NewHost(PORT + 2)
+        host.StartEvents(PORT + 3)
+        Dim dm As IDataManager = Nothing
+        Dim ht = Settings(PORT + 2)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim r = Rows("SELECT b.id, b.badge_type_id, d.id AS door_id, d.zone_2_id FROM badges b, doors d WHERE b.badge_no = '1001' AND d.external_id IS NOT NULL").Rows(0)
+            Dim oSocket As New SocketInterfaceModel("localhost", "AEPU1", CStr(PORT + 3), "admin", "aeos-pw", "C", CStr(r("badge_type_id")))
+            Using sw As New StringWriter
+                Call New XmlSerializer(GetType(SocketInterfaceModel)).Serialize(sw, oSocket)
+                ht("socket_interface_settings") = sw.ToString() & vbBack
+            End Using
+            ht("sync_xpe_activities") = True
+            dm = edm.GetInternalDM(guid)
+            dm.SetSettings(ht, modDatabase.GlobalDb())
+            Dim act As New BadgeActivityData With {.badge_id = CInt(r("id")), .badge_no = "1001", .door_id = CInt(r("door_id")), .zone_end_id = NullToInteger(r("zone_2_id"), -1), .entry_granted = True, .timestamp = Date.UtcNow}
+            Dim sErr = ""
+            Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, dm.AddActivity(act, Nothing, sErr))
+            Dim sEvent = host.lstCreatedEvents.Single()
+            Assert.StartsWith("AEOS|210|AEPU1:Front|1015|", sEvent)
+            Assert.Contains("|C1001|", sEvent)
+        Finally
+            If dm IsNot Nothing Then
+                ht("sync_xpe_activities") = False
+                dm.SetSettings(ht, modDatabase.GlobalDb())
+            End If
+            host.StopEvents()
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host = NewHost(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, Settings(PORT + 4), guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store.@password = "other"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim g2 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.AEOS, Settings(PORT + 5), g2).GetConnectedStatus(g2, ""))
+    End Sub
+
+End Class

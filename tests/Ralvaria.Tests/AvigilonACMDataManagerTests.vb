@@ -1,0 +1,112 @@
+Imports System.IO
+Imports AvigilonACMStandIn
+Imports DataManagerBase
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports Xunit
+
+' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
+' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
+' badge 5002 lost)) on port 41720 (the sync tests on 43100-43101). The plug-in keeps its REST client for the life of an instance.
+Public Class AvigilonACMDataManagerTests
+
+    Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
+
+    Private Shared Function StartStandIn(Optional iPort As Integer = 41720) As cAvigilonACMStandIn
+        Dim host As New cAvigilonACMStandIn(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AvigilonACMSeed"), "admin", "secret")
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(Optional iPort As Integer = 41720) As Hashtable
+        Return New Hashtable From {{"server_ip", "localhost"}, {"server_port", CStr(iPort)}, {"use_ssl", False}, {"username", "admin"}, {"password", "secret"}, {"xml_events_port", "41721"}}
+    End Function
+
+    Private Shared Function Values(sSQL As String) As String
+        Return String.Join(";", Rows(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim host = StartStandIn()
+        Try
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(), guid).GetInternalDM(guid)
+            Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerPort", "41722"}, {"txtPostGREDatabase", "acm"}}, "btnOK"))
+            Dim ht = dm.GetSettings()
+            Assert.Equal({"localhost", "41722", "acm"}, {CStr(ht("server_ip")), CStr(ht("server_port")), CStr(ht("postgre_database"))})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDown()
+        Dim host = StartStandIn()
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(), guid).GetInternalDM(guid)
+        Dim sErr As String = ""
+        Assert.True(dm.GetStatus(sErr), sErr)
+        host.Stop()
+        Assert.False(dm.GetStatus(sErr))
+    End Sub
+
+    ' An entry through a door mapped to ACM reader "rdr-7" reaches the gateway found by GetStatus as a transaction (400: granted locally, the default).
+    <Fact>
+    Public Sub AddActivityReachesTheStandIn()
+        Dim host = StartStandIn()
+        Try
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(), guid).GetInternalDM(guid)
+            Assert.True(dm.GetStatus(""))
+            Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_id) VALUES (81, 'Lab Door', 1, 2, 'rdr-7')", ""))
+            Dim sErr As String = ""
+            Dim act As New BadgeActivityData With {.door_id = 81, .zone_end_id = 2, .badge_no = "5001", .badge_id = 3, .entry_granted = True, .timestamp = New Date(2026, 1, 2, 3, 4, 5)}
+            Assert.Equal(modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS, dm.AddActivity(act, Nothing, sErr))
+            Dim t = Assert.Single(host.Transactions)
+            Assert.Equal({"rdr-7", "5001", "20260102030405Z", "400"}, {t("evdn"), t("cardno"), t("transtime"), t("address")})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersDoorsAndZonesIntoTheProgramDatabase()
+        Dim host = StartStandIn(43100)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(43100), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Ada Lovelace 5001  1;Alan Turing 5002 Lost 0", Values("SELECT u.first_name, u.last_name, b.badge_no, b.invalid, (SELECT COUNT(*) FROM pictures p WHERE p.id = u.picture_id AND length(p.picture) > 0) FROM users u JOIN badges b ON b.user_id = u.id ORDER BY b.badge_no"))
+            Assert.Equal("Lab Door Lab Door Lobby Lab;Lobby Door Lobby Door Lab Lobby", Values("SELECT d.name, r.name, z1.name, z2.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id ORDER BY d.name"))
+            Assert.Equal("Lab Access Lab Door", Values("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id"))
+            Assert.Equal("Ada Lab Access;Ada Role: Staff", Values("SELECT u.first_name, g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY g.name"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' Needs the local PostgreSQL with role standin/standin (CREATEDB), as .ci/run sets up. Granted entries (evtypeaddress 8)
+    ' of the last day become badge activities at the reader's zone; a denied one (7) does not.
+    <Fact>
+    Public Sub TransactionsInRptTrxBecomeBadgeActivities()
+        cAvigilonACMStandIn.CreateTransactionDatabase(PG, "INSERT INTO rpt_trx (id, evtypeaddress, trxdateutc, loggeddateutc, identitydn, sourcedn, cardno, fullname) " &
+            "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 60 * i, extract(epoch from now())::bigint - 60 * i, 'cn=100' || i || ',ou=identities,dc=plasec', " &
+            "'cn=d' || i || ',ou=doors,dc=plasec', '500' || i, 'Person ' || i FROM generate_series(1, 3) i")
+        Dim host = StartStandIn(43101)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(43101)
+            For Each kv In {"postgre_ip_address=localhost", "postgre_port=5432", "postgre_database=standin_avigilonacm", "postgre_username=standin", "postgre_password=standin", "sync_dm_activities=True"}
+                ht(kv.Split("="c)(0)) = kv.Split("="c)(1)
+            Next
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            edm.GetInternalDM(guid).UpdateActivities(Nothing)
+            Assert.Equal("5001 Lovelace Lab Door Lab True;5002 Turing Lobby Door Lobby True", Values("SELECT a.badge_no, u.last_name, r.name, z.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id ORDER BY a.badge_no"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+End Class

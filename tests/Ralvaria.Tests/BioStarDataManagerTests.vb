@@ -1,0 +1,92 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+' 027 against stubs/BioStar: the https REST host (seeded with two people) and a throwaway MariaDB biostar2_ac.
+Public Class BioStarDataManagerTests
+
+    Private Const PORT As Integer = 42120
+
+    Private Shared Function StartStandIn(iPort As Integer) As cBioStarHost
+        Dim host As New cBioStarHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BioStarSeed.json"))))
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"server", "127.0.0.1"}, {"port", CStr(iPort)}, {"userid", "admin"}, {"password", "biostar"}, {"download_fingerprints", False},
+                                   {"dbserver", "127.0.0.1"}, {"dbport", "42950"}, {"dbuser", "root"}, {"dbpassword", ""}, {"dbname", "biostar2_ac"}}
+    End Function
+
+    Private Shared Function Joined(sSQL As String) As String
+        Return String.Join(";", Rows(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+    End Function
+
+    <Fact>
+    Public Sub SetupFormSavesTheServerSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.BIOSTAR)), IDataManager)
+        dm.SetSettings(ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.BIOSTAR, PORT), modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txt_server", "127.0.0.1"}, {"txt_port", CStr(PORT)}, {"txt_dbname", "biostar2_ac"}}, "btnOK"))
+        Assert.Equal({"127.0.0.1", CStr(PORT), "biostar2_ac", "admin"}, {dm.GetSettings()("server"), dm.GetSettings()("port"), dm.GetSettings()("dbname"), dm.GetSettings()("userid")})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabaseAndActivityReachesTheBioStarDatabase()
+        Dim host = StartStandIn(42910)
+        Dim db As New cBioStarDatabase
+        Try
+            db.Start(42950)
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, Settings(42910), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("1 Ada Lovelace;2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("7001 1 ;7002 2 Disabled User", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
+            Assert.Equal("1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id"))
+            Assert.Equal("1 Staff;2 Staff;2 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
+            Assert.Equal("Front 541531001 541531002;Store 541531003 ", Joined("SELECT d.name || ' ' || r1.external_id || ' ' || IFNULL(r2.external_id, '') FROM doors d JOIN readers r1 ON r1.id = d.external_entry_reader_id LEFT JOIN readers r2 ON r2.id = d.external_exit_reader_id WHERE d.external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("Staff 541531001;Staff 541531002;Staff 541531003;Stores 541531003", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
+            Assert.Equal("Always", Joined("SELECT name FROM timezones WHERE external_id = '1'"))
+
+            ' Ada badges in at the front door, whose far side the program maps to zone 7: its entry reader logs it.
+            Dim dr = Rows("SELECT d.id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = '1' AND u.external_id = '1'").Rows(0)
+            Dim sErr As String = ""
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & dr("id"), sErr))
+            Dim act As New BadgeActivityData With {.door_id = CInt(dr("id")), .zone_end_id = 7, .user_id = CInt(dr("user_id")), .badge_id = CInt(dr("badge_id")), .badge_no = "7001", .entry_granted = True, .timestamp = Date.UtcNow}
+            Assert.Equal(ACTIVITY_RESULT.AlreadySent, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+            Using conn As New MySqlConnector.MySqlConnection("server=127.0.0.1;port=42950;uid=root;pwd=;database=biostar2_ac")
+                conn.Open()
+                Using rdr = New MySqlConnector.MySqlCommand("SELECT USRID, DEVUID, EVT, DRUID FROM t_lg" & Now.ToString("yyyyMM"), conn).ExecuteReader()
+                    Assert.True(rdr.Read())
+                    Assert.Equal("1 541531001 4102 1", String.Join(" ", rdr(0), rdr(1), rdr(2), rdr(3)))
+                End Using
+            End Using
+        Finally
+            host.Stop()
+            db.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
+        Dim host = StartStandIn(42911)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, Settings(42911), guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store("account")("password") = "changed"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim ht = ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.BIOSTAR, PORT + 1)
+        ht("server") = "localhost" : ht("port") = CStr(PORT + 1)
+        Dim edm2 As New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {ht}, Nothing, 0, 0)
+        Assert.False(edm2.GetConnectedStatus(CType(ht("dm_guid"), Guid), ""))
+    End Sub
+
+End Class

@@ -1,0 +1,108 @@
+Imports BluvisionStandIn
+Imports DataManagerBase
+Imports DataManagerBase.modDataManagerEnums
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class BluvisionDataManagerTests
+
+    Private Const PORT As Integer = 42400
+
+    ' Project 42 with two beacons (badges), two BluFis (readers) and two policies (zones).
+    Private Shared Function Seed() As JObject
+        Return JObject.Parse("{""bzid"":""k-1"",""projects"":[{""projectId"":42,""name"":""Plant"",
+            ""beacons"":[{""deviceId"":""9001"",""name"":""C_917"",""status"":""OK"",""configuration"":{""eddystoneUidInstance"":""e1"",""iBeaconUuidValue"":""u1""}},
+                         {""deviceId"":""9002"",""name"":""C_918"",""status"":""OK"",""configuration"":{""eddystoneUidInstance"":""e2"",""iBeaconUuidValue"":""u2""}}],
+            ""blufis"":[{""deviceId"":""1596"",""name"":""Location - Production"",""latitude"":""29.92"",""longitude"":""-95.54""},
+                        {""deviceId"":""1487"",""name"":""Location - Kitchen"",""latitude"":""29.93"",""longitude"":""-95.55""}],
+            ""policies"":[{""policyId"":1328,""name"":""Production"",""locationId"":1181,""metricType"":""GEOFENCE""},
+                          {""policyId"":1329,""name"":""Kitchen"",""locationId"":1182,""metricType"":""PROXIMITY_ALERT""}]}]}")
+    End Function
+
+    Private Shared Function Settings(iPort As Integer, Optional sKey As String = "k-1") As Hashtable
+        Return New Hashtable From {{"api_base_url", "http://localhost:" & iPort & "/portal/papis/v1/"}, {"private_key", sKey}, {"project_id", "42"}, {"badge_no_field", "eddystoneUidInstance"}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT)
+        Try
+            Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.BLUVISION)), IDataManager)
+            Dim guid As Guid
+            StartDataManager(DATAMANAGER_TYPE.BLUVISION, New Hashtable, guid)
+            Dim ht = Settings(PORT)
+            ht("dm_guid") = guid
+            dm.SetSettings(ht, modDatabase.GlobalDb())
+            Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtKey", "k-9"}, {"txtProjectID", "43"}, {"txtMusterPolicyIDs", "1328"}}, "btnOk"))
+            ht = dm.GetSettings()
+            Assert.Equal("k-9 43 1328", String.Join(" ", ht("private_key"), ht("project_id"), ht("muster_policy_ids")))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsBadgesReadersDoorsAndZonesIntoTheProgramDatabase()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 1), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("BLU_9001 e1;BLU_9002 e2", String.Join(";", Rows("SELECT external_id, badge_no FROM badges WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("1487 Location - Kitchen;1596 Location - Production", String.Join(";", Rows("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal(2, Rows("SELECT d.id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id = r.external_id").Rows.Count)
+            Assert.Equal("1328 Production;1329 Kitchen", String.Join(";", Rows("SELECT external_id, name FROM zones WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AGeofenceEventOfTheFeedMovesTheBadgeHolderIntoThePolicyZone()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim db = modDatabase.GlobalDb()
+            db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'u1')")
+            db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = 'u1') WHERE external_id = 'BLU_9001'")
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            dm.StartWatchingTables()
+            Dim lst As New List(Of BaseData), sErr As String = ""
+            Dim sEvent = "{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180}"
+            Assert.True(dm.ProcessSoftwareEvent(sEvent, LISTS.SOFTWARE_EVENTS, lst, False, sErr))
+            dm.StopWatchingTables()
+            Dim ulz = DirectCast(lst.Single(), UserLastZoneData)
+            Assert.Equal(CInt(Rows("SELECT id FROM zones WHERE external_id = '1328'").Rows(0)(0)), ulz.current_zone_id)
+            Assert.Equal("u1", ulz.external_id)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 2)
+        Try
+            Dim guid, g2 As Guid
+            Assert.True(StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 2), guid).GetConnectedStatus(guid, ""))
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 2, "other"), g2).GetConnectedStatus(g2, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim g3 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 3), g3).GetConnectedStatus(g3, ""))
+    End Sub
+
+End Class

@@ -1,0 +1,29 @@
+Imports DataManagerBase
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports Ralvaria.Tests.Bosch5DataManagerTests
+Imports Xunit
+
+' 009 against the ACE SDK stand-in (see Bosch5DataManagerTests).
+Public Class BoschDataManagerTests
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings("acehost", 41711), guid).GetInternalDM(guid)
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "/tmp/ace.db3"}, {"txtEventPort", "41712"}}, "btnClose"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"/tmp/ace.db3", "ACE_API", "41712"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings(NewAceServer(), 41713), guid)
+        edm.GetInternalDM(guid).StartWatchingTables()
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.Equal("5001 Alice Anders Acme;5002 Bob Brandt Acme", WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id ORDER BY b.badge_no", "5001 Alice Anders Acme;5002 Bob Brandt Acme"))
+        Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'D1'", "Front"))
+        edm.GetInternalDM(guid).StopWatchingTables()
+    End Sub
+
+End Class

@@ -1,0 +1,87 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class GenetecDataManagerTests
+
+    ' The Security Center Directory (stubs/Genetec) as a JSON file: Ada (photo, Wiegand 26 card 12/1001) and Alan (CSN
+    ' card 1234ABCD) on access rule "Staff" (schedule "Office hours", both sides of door "Front"), custom event "XPE Granted".
+    Private Shared Function NewDirectory() As String
+        Dim sFile = Path.Combine(Path.GetTempPath(), "gsc_" & Guid.NewGuid().ToString("N") & ".json")
+        File.WriteAllText(sFile, "{""users"":[{""name"":""admin"",""password"":""pw""}], ""custom_events"":[{""id"":101,""name"":""XPE Granted""}], ""entities"":[
+          {""guid"":""00000000-0000-0000-0000-0000000000a1"",""type"":""Cardholder"",""name"":""Ada"",""first_name"":""Ada"",""last_name"":""Lovelace"",""picture"":""" & Convert.ToBase64String(Jpeg()) & """,""access_rules"":[""00000000-0000-0000-0000-0000000000e1""]},
+          {""guid"":""00000000-0000-0000-0000-0000000000a2"",""type"":""Cardholder"",""name"":""Alan"",""first_name"":""Alan"",""last_name"":""Turing"",""access_rules"":[""00000000-0000-0000-0000-0000000000e1""]},
+          {""guid"":""00000000-0000-0000-0000-0000000000c1"",""type"":""Credential"",""name"":""Ada card"",""cardholder"":""00000000-0000-0000-0000-0000000000a1"",""format"":{""kind"":""standard"",""facility"":12,""card"":1001}},
+          {""guid"":""00000000-0000-0000-0000-0000000000c2"",""type"":""Credential"",""name"":""Alan card"",""cardholder"":""00000000-0000-0000-0000-0000000000a2"",""format"":{""kind"":""csn32"",""card"":305441741}},
+          {""guid"":""00000000-0000-0000-0000-0000000000e1"",""type"":""AccessRule"",""name"":""Staff"",""members"":[""00000000-0000-0000-0000-0000000000a1"",""00000000-0000-0000-0000-0000000000a2""],
+           ""access_points"":[""00000000-0000-0000-0000-0000000000b1"",""00000000-0000-0000-0000-0000000000b2""],""schedule"":""00000000-0000-0000-0000-0000000000f1""},
+          {""guid"":""00000000-0000-0000-0000-0000000000f1"",""type"":""Schedule"",""name"":""Office hours"",""coverage"":{""start"":""08:00"",""end"":""17:00"",""days"":[1,2,3,4,5]}},
+          {""guid"":""00000000-0000-0000-0000-0000000000d1"",""type"":""Door"",""name"":""Front"",""door_sides"":[""00000000-0000-0000-0000-0000000000b1"",""00000000-0000-0000-0000-0000000000b2""]},
+          {""guid"":""00000000-0000-0000-0000-0000000000b1"",""type"":""AccessPoint"",""name"":""In"",""door"":""00000000-0000-0000-0000-0000000000d1"",""side"":""Alpha""},
+          {""guid"":""00000000-0000-0000-0000-0000000000b2"",""type"":""AccessPoint"",""name"":""Out"",""door"":""00000000-0000-0000-0000-0000000000d1"",""side"":""Omega""},
+          {""guid"":""00000000-0000-0000-0000-000000000051"",""type"":""Area"",""name"":""Office""}]}")
+        Return sFile
+    End Function
+
+    Private Shared Function Settings(sDirectory As String, Optional sPassword As String = "pw") As Hashtable
+        Return New Hashtable From {{"server", sDirectory}, {"username", "admin"}, {"password", sPassword}, {"rio_enabled", False}, {"cardholder_event", "XPE Granted"}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.GENETEC)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.GENETEC, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"server", "old.json"}, {"rio_enabled", False}}, modDatabase.GlobalDb())
+        Dim sDirectory = NewDirectory()
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", sDirectory}, {"txtUsername", "admin"}, {"txtPassword", "pw"}, {"txtCardholderEvent", "XPE Granted"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({sDirectory, "admin", "pw", "XPE Granted", "False"}, {ht("server"), ht("username"), ht("password"), ht("cardholder_event"), ht("rio_enabled").ToString()})
+        dm.SetSettings(ht, modDatabase.GlobalDb())
+        Assert.True(dm.GetStatus(""))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, Settings(NewDirectory()), guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.Equal("Ada Lovelace 1001 12;Alan Turing 1234ABCD ", String.Join(";", Rows("SELECT u.first_name, u.last_name, b.badge_no, IFNULL(b.facility_code, '') FROM users u JOIN badges b ON b.user_id = u.id ORDER BY u.first_name").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.external_id = p.external_id WHERE u.first_name = 'Ada'").Rows.Count)
+        Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.name = 'Staff' AND gu.deleted_at IS NULL").Rows.Count)
+        Assert.Equal({"Front : In", "Front : Out"}, Rows("SELECT r.name FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id ORDER BY r.name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Assert.Equal("Front Front : In Front : Out", String.Join(" ", Rows("SELECT d.name, ri.name, ro.name FROM doors d JOIN readers ri ON ri.id = d.external_entry_reader_id JOIN readers ro ON ro.id = d.external_exit_reader_id").Rows(0).ItemArray))
+        Assert.Equal(1, Rows("SELECT id FROM timezone_intervals WHERE monday = 1 AND sunday = 0").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AddActivityRaisesTheCustomEventInTheDirectory()
+        Dim sDirectory = NewDirectory()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, Settings(sDirectory), guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim r = Rows("SELECT u.id, b.id, d.id, d.external_entry_reader_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Ada' AND d.external_id IS NOT NULL").Rows(0)
+        Dim sErr = ""
+        Dim act As New BadgeActivityData With {.user_id = CInt(r(0)), .badge_id = CInt(r(1)), .badge_no = "1001", .door_id = CInt(r(2)), .reader_id = CInt(r(3)), .entry_granted = True, .timestamp = Date.UtcNow}
+        Assert.Equal(ACTIVITY_RESULT.ADDED_ACTIVITY, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+        Dim ev = JObject.Parse(File.ReadAllText(sDirectory))("raised_events").Single()
+        Assert.Equal({"101", "00000000-0000-0000-0000-0000000000a1", "Cardholder: Ada Lovelace Badge: 1001 Reader: Front : In Door: Front"}, {CStr(ev("custom_event_id")), CStr(ev("source")), CStr(ev("message"))})
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsADirectoryThatIsDownOrRefusesTheLogon()
+        Dim sDirectory = NewDirectory()
+        Dim guid, g2 As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, Settings(sDirectory), guid)
+        Assert.True(edm.GetConnectedStatus(guid, ""))
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.GENETEC, Settings(sDirectory, "wrong"), g2).GetConnectedStatus(g2, ""))
+        File.Delete(sDirectory)
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+    End Sub
+
+End Class

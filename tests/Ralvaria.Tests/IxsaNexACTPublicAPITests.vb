@@ -1,0 +1,108 @@
+Imports DataManagerBase
+Imports IxsaNex.ACTPublicAPI
+Imports IxsaNexACTStandIn
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class IxsaNexACTPublicAPITests
+
+    Private Const PORT As Integer = 41910
+
+    ' User group 3 (door group 1: doors 21/22, time zone 4 08:00-17:00 on weekdays); Ada (user 1, card 1001, photo in
+    ' 100-byte pieces) and Alan (user 2, one-to-one card 2002), both in group 3.
+    Private Shared Function StartStandIn(iPort As Integer) As cIxsaNexACTStandIn
+        Dim host As New cIxsaNexACTStandIn
+        With host.Store
+            .DBName = "xpe" : .DBPassword = "pw" : .ChunkSize = 100
+            .Users.Add(New UserValueExt With {.PrimaryKey = 1, .UserNumber = 1, .Forename = "Ada", .Surname = "Lovelace", .Group = 3, .HasPhotograph = True, .Cards = {1001UI, 0UI}})
+            .Users.Add(New UserValueExt With {.PrimaryKey = 2, .UserNumber = 2, .Forename = "Alan", .Surname = "Turing", .Group = 3, .OneToOneCard = 2002UI, .Cards = {}})
+            .Photos(1) = Jpeg()
+            .UserGroups.Add(New UserGroupValue With {.PrimaryKey = 3, .UserGroupNumber = 3, .UserGroupName = "Staff", .TimeZones = {4}, .DoorGroups = {1}})
+            .TimeZones.Add(New TimeZoneValue With {.PrimaryKey = 4, .TimezoneNumber = 4, .TimezoneName = "Office", .TimePeriods = {New TimePeriod With {.FromHour = 8, .ToHour = 17, .monday = True, .friday = True}}})
+            .Doors.Add(New DoorValueExt With {.PrimaryKey = 21, .Name = "Front"})
+            .Doors.Add(New DoorValueExt With {.PrimaryKey = 22, .Name = "Back"})
+            .DoorGroups.Add(New DoorGroupValue With {.PrimaryKey = 1, .DoorGroupNumber = 1, .Name = "All", .MemberDoors = {21, 22}})
+        End With
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"serverip", "localhost"}, {"serviceport", iPort}, {"dbuser", "xpe"}, {"dbpassword", "pw"}, {"timezoneinfo", "UTC"}, {"pagesize", 1}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT), guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"timezoneinfo", "UTC"}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "localhost"}, {"txtServicePort", CStr(PORT)}, {"txtDBUserName", "xpe"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal("localhost", ht("serverip"))
+        Assert.Equal(CStr(PORT), ht("serviceport"))
+        Assert.Equal("xpe", ht("dbuser"))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim host = StartStandIn(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 1), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('1','2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("1-1001;2-2002", String.Join(";", Rows("SELECT b.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal(Jpeg().Length, CType(Rows("SELECT p.picture FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows(0)(0), Byte()).Length)
+            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = '3'").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = '3'").Rows.Count)
+            Assert.Equal("21_3;22_3", String.Join(";", Rows("SELECT external_id FROM groups_readers ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal(1, Rows("SELECT i.id FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = '4' AND i.monday = 1 AND i.tuesday = 0").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddActivityReachesTheStandIn()
+        Dim host = StartStandIn(PORT + 2)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 2), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dr = Rows("SELECT d.id AS door_id, d.zone_2_id, u.id AS user_id FROM doors d, users u WHERE d.external_id = '21' AND u.external_id = '1'").Rows(0)
+            Dim act As New BadgeActivityData With {.door_id = dr("door_id"), .user_id = dr("user_id"), .zone_start_id = -5, .zone_end_id = Ralvaria.Utilities.modGeneral.NullToInteger(dr("zone_2_id"), -1), .entry_granted = True, .timestamp = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc)}
+            Dim sErr As String = ""
+            Assert.Equal(ACTIVITY_RESULT.SUCCESS, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+            Assert.Equal("login 1 " & act.timestamp.ToLocalTime().ToString("s"), host.Store.ManualMoves.Single())
+            ' A user the host no longer knows is refused.
+            host.Store.Users.RemoveAt(0)
+            Assert.Equal(ACTIVITY_RESULT.EXCEPTION_ACTIVITY_INVALID, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host = StartStandIn(PORT + 3)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 3), guid)
+        Assert.True(edm.GetConnectedStatus(guid, ""))
+        host.Stop()
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+        Dim ht = Settings(PORT + 4)
+        ht("dbpassword") = "wrong"
+        host = StartStandIn(PORT + 4)
+        Try
+            Dim g2 As Guid
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, ht, g2).GetConnectedStatus(g2, ""))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,110 @@
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports OnGuardStandIn
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class OnGuardDataManagerTests
+
+    Private Const PORT As Integer = 42200
+
+    ' Two cardholders with an employee badge each (Alan's is lost; Ada's opens the Staff level's Front reader), the
+    ' OpenAccess sign-in and one directory.
+    Private Shared Function Seed() As JObject
+        Return JObject.Parse("{""user_name"":""sa"",""password"":""pw"",""directories"":[{""ID"":""id-1"",""Name"":""Internal""}],
+            ""instances"":{
+              ""Lnl_Cardholder"":[{""ID"":1,""FIRSTNAME"":""Ada"",""LASTNAME"":""Lovelace"",""SSNO"":""E1"",""LASTCHANGED"":""2024-01-01T10:00:00""},
+                                 {""ID"":2,""FIRSTNAME"":""Alan"",""LASTNAME"":""Turing"",""SSNO"":""E2"",""LASTCHANGED"":""2024-01-01T10:00:00""}],
+              ""Lnl_Badge"":[{""BADGEKEY"":11,""ID"":1001,""PERSONID"":1,""STATUS"":1,""TYPE"":1,""ACTIVATE"":""2024-01-01T00:00:00"",""DEACTIVATE"":""2099-01-01T00:00:00"",""LASTCHANGED"":""2024-01-01T10:00:00""},
+                             {""BADGEKEY"":12,""ID"":1002,""PERSONID"":2,""STATUS"":2,""TYPE"":1,""ACTIVATE"":""2024-01-01T00:00:00"",""DEACTIVATE"":""2099-01-01T00:00:00"",""LASTCHANGED"":""2024-01-01T10:00:00""}],
+              ""Lnl_BadgeType"":[{""ID"":1,""NAME"":""Employee"",""BadgeTypeClass"":0}],
+              ""Lnl_Panel"":[{""ID"":1,""NAME"":""Panel 1"",""SEGMENTID"":0}],
+              ""Lnl_Reader"":[{""PANELID"":1,""READERID"":1,""NAME"":""Front""}],
+              ""Lnl_AccessLevel"":[{""ID"":5,""NAME"":""Staff"",""SEGMENTID"":0}],
+              ""Lnl_AccessLevelReaderAssignment"":[{""ACCESSLEVELID"":5,""PANELID"":1,""READERID"":1,""TIMEZONEID"":1}],
+              ""Lnl_AccessLevelAssignment"":[{""ACCESSLEVELID"":5,""BADGEKEY"":11,""ACTIVATE"":null,""DEACTIVATE"":null}],
+              ""Lnl_BadgeStatus"":[{""ID"":1,""NAME"":""Active""},{""ID"":2,""NAME"":""Lost""}]}}")
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"remote_name", "localhost"}, {"open_access_port", CStr(iPort)}, {"open_access_login", True}, {"user", "sa"}, {"password", "pw"},
+                                   {"open_access_directory_id", "id-1"}, {"cardholders_no_visitors", True}, {"get_occupancies", False}, {"get_activities", False}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormShowsTheSavedOptionsAndSavesThem()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.ONGUARD)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.ONGUARD, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"remote_name", "old.example"}, {"open_access_port", 42299}, {"open_access_login", True},
+                                          {"subscription_description", "XPressEntry Plant"}, {"page_size", 50}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtRemoteName", "localhost"}, {"txtUsername", "sa"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"localhost", "sa", "42299", "True", "XPressEntry Plant", "50"},
+                     {ht("remote_name"), ht("user"), CStr(ht("open_access_port")), CStr(ht("open_access_login")), ht("subscription_description"), CStr(ht("page_size"))})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersAndBadgesAndAnActivityReachesTheStandIn()
+        Dim host As New cOnGuardStandIn(Seed())
+        host.Start(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, Settings(PORT + 1), guid)
+            ' The server's status poll makes the data manager's OpenAccess client before any sync.
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("n"))))
+            Assert.Equal("1001 E1 ;1002 E2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.employee_no, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("employee_no") & " " & r("invalid"))))
+
+            Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' AND u.employee_no = 'E1'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT id FROM readers WHERE name = 'Front' AND external_data = 'Panel 1'").Rows.Count)
+
+            ' Ada's badge at a door whose entry reader is the synced "Front" of "Panel 1" goes to the host as an incoming event.
+            Dim sErr As String = ""
+            Dim iReader = Rows("SELECT id FROM readers WHERE name = 'Front'").Rows(0)(0)
+            Assert.True(modDatabase.GlobalDb().ExecuteNonQuery("INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id) VALUES ('Front', 1, 2, '" & iReader & "')", sErr) > 0, sErr)
+            Dim ba As New BadgeActivityData With {.door_id = Rows("SELECT id FROM doors WHERE name = 'Front'").Rows(0)(0), .badge_no = "1001", .zone_start_id = 1, .zone_end_id = 2, .entry_granted = True, .timestamp = Now}
+            Assert.Equal(ACTIVITY_RESULT.ACT_SENT, edm.GetInternalDM(guid).AddActivity(ba, Nothing, sErr))
+            Dim ev = host.Store("executed_methods")(0)
+            Assert.Equal({"SendIncomingEvent", "Panel 1", "Front", "1001", "True"},
+                         {CStr(ev("method_name")), CStr(ev("in_parameter_value_map")("Source")), CStr(ev("in_parameter_value_map")("Device")), CStr(ev("in_parameter_value_map")("BadgeID")), CStr(ev("in_parameter_value_map")("IsAccessGrant"))})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host As New cOnGuardStandIn(Seed())
+        host.Start(PORT + 2)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, Settings(PORT + 2), guid)
+        Try
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store("password") = "other"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+    End Sub
+
+    <Fact>
+    Public Sub DataConduITStatusReportsTheNamespaceAndAHostThatIsDown()
+        Dim guid As Guid
+        Dim ht As New Hashtable From {{"remote_name", "localhost"}, {"namespace", "\\localhost\root\OnGuard"}}
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
+        ' The host's namespace is made as WMI makes one: a __Namespace put into root.
+        Dim ns = New Management.ManagementClass(New Management.ManagementScope("\\localhost\root", Nothing), New Management.ManagementPath("__Namespace"), Nothing).CreateInstance()
+        ns("Name") = "OnGuard"
+        ns.Put()
+        Assert.True(edm.GetConnectedStatus(guid, ""))
+        ht("namespace") = "\\onguard-down.invalid\root\OnGuard"
+        edm.GetInternalDM(guid).SetSettings(ht, modDatabase.GlobalDb())
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+    End Sub
+End Class

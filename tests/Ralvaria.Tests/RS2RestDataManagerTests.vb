@@ -1,0 +1,103 @@
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports RS2RestStandIn
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class RS2RestDataManagerTests
+
+    Private Const PORT As Integer = 41120
+
+    ' The stand-in's seed: Ada (photo, card 1001, access level Staff) and Alan (inactive, card 1002 with Staff); readers Front and Back.
+    Private Shared Function StartHost(iPort As Integer) As cRS2RestHost
+        Dim host As New cRS2RestHost(JObject.Parse(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RS2RestSeed.json"))))
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer, Optional sToken As String = "pk-1") As Hashtable
+        Return New Hashtable From {{"serverip", "127.0.0.1"}, {"port", CStr(iPort)}, {"api_token", sToken}, {"username", "api"}, {"password", "secret"},
+                                   {"enable_data_protect", False}, {"validate_ssl", False}, {"pagesize", 1}, {"timezoneinfo", "UTC"}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.RS2_REST)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.RS2_REST, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"serverip", "old.example"}, {"enable_data_protect", False}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtAPIPort", CStr(PORT)}, {"txtAPIToken", "pk-9"}, {"txtUsername", "api"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"127.0.0.1", CStr(PORT), "pk-9", "api"}, {ht("serverip"), ht("port"), ht("api_token"), ht("username")})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersAndAnActivityGoesBack()
+        Dim host = StartHost(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 1), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace Acme", "Alan Turing "}, Rows("SELECT u.first_name || ' ' || u.last_name || ' ' || IFNULL(c.name, '') AS n FROM users u LEFT JOIN companies c ON c.id = u.company_id WHERE u.external_id IS NOT NULL ORDER BY u.external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("n"))))
+            Assert.Equal("1001 H1 ;1002 H2 INACTIVE BADGE ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') AS invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("invalid"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'H1' AND p.picture_size = 70").Rows.Count)
+            Assert.Equal("H1;H2", String.Join(";", Rows("SELECT u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' ORDER BY u.external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0)))))
+            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.name = 'Front' AND t.name = 'Always'").Rows.Count)
+            Dim dr = Rows("SELECT d.id AS door_id, u.id AS user_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id, users u WHERE r.external_id = 'R1' AND u.external_id = 'H1'").Rows(0)
+
+            ' Ada is let in at the Front reader: the event reaches the stand-in.
+            modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & dr("door_id"), "")
+            Dim ba As New BadgeActivityData With {.door_id = dr("door_id"), .user_id = dr("user_id"), .badge_no = "1001", .zone_end_id = 7, .entry_granted = True, .timestamp = Date.UtcNow}
+            Dim sErr As String = ""
+            Assert.Equal(ACTIVITY_RESULT.ACTIVITY_RESULT_SUCCESS, edm.GetInternalDM(guid).AddActivity(ba, Nothing, sErr))
+            Dim jEvent = CType(Assert.Single(host.Store("events")), JObject)
+            Assert.Equal({"S1", "H1", "K1", "Front", "601"}, {CStr(jEvent("SiteId")), CStr(jEvent("CardholderId")), CStr(jEvent("CardId")), CStr(jEvent("EventLocation")), CStr(jEvent("EventType"))})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
+        Dim host = StartHost(PORT + 2)
+        Try
+            Dim guid As Guid
+            Assert.True(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 2), guid).GetConnectedStatus(guid, ""))
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 2, "pk-2"), guid).GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim g2 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
+    End Sub
+
+    <Fact(Skip:="Mono: the OWIN HttpListener host of the hub throws on a closed response after it stops and ends the test process")>
+    Public Sub AMessagePushedThroughTheHubBecomesABadgeActivity()
+        Dim host = StartHost(43000)
+        host.StartHub(43001)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(43000)
+            ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            host.PushMessage(JObject.Parse("{'MessageId':1,'MessageType':0,'SequenceNumber':41,'Transaction':{'SiteId':'S1','CardholderId':'H1','CardId':'K1','CardNumber':'1001'," &
+                                           "'SourceId':'R1','Cardholder':'Ada Lovelace','Location':'Front','Description':'Granted','EventDate':'2026-02-01T08:00:00','EventType':'601'}}"))
+            Dim sql = "SELECT a.badge_no || ' ' || u.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id"
+            Dim sw = Stopwatch.StartNew()
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            Assert.Equal("1001 H1 41", CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,100 @@
+Imports System.IO
+Imports System.Xml
+Imports DataManagerBase
+Imports Ralvaria.DatabaseSync
+Imports S2NetBoxStandIn
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+' 038 against stubs/S2NetBox (NetBox XML API on loopback), seeded from S2NetBoxSeed.xml (paged one record at a time).
+Public Class S2DataManagerTests
+
+    Private Const PORT As Integer = 42300
+
+    Private Shared Function Seed() As XmlDocument
+        Seed = New XmlDocument
+        Seed.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "S2NetBoxSeed.xml"))
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"server_url", "http://localhost:" & iPort & "/"}, {"username", "admin"}, {"password", "secret"}, {"sync_xpe_activities", True}}
+    End Function
+
+    Private Shared Function Value(sSQL As String) As String
+        Return String.Join(";", Rows(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.S2, New Hashtable, guid).GetInternalDM(guid)
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerURL", "http://localhost:" & PORT + 9 & "/"}, {"txtUsername", "admin"}, {"txtPassword", "pw"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"http://localhost:" & PORT + 9 & "/", "admin", "pw"}, {CStr(ht("server_url")), CStr(ht("username")), CStr(ht("password"))})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim host As New cS2NetBoxStandIn(Seed())
+        host.Start(PORT)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Ada Lovelace ada@example.org;Alan Turing ", Value("SELECT first_name, last_name, email FROM users WHERE external_id IS NOT NULL ORDER BY last_name"))
+            Assert.Equal("1001 Lovelace ;1002 Turing Lost", Value("SELECT b.badge_no, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
+            Assert.Equal("Lovelace", Value("SELECT u.last_name FROM users u JOIN pictures p ON p.id = u.picture_id"))
+            Assert.Equal("Back In;Front In", Value("SELECT name FROM readers WHERE deleted_at IS NULL ORDER BY name"))
+            Assert.Equal("Back;Front", Value("SELECT name FROM doors WHERE external_id IS NOT NULL ORDER BY name"))
+            Assert.Equal("Staff Lovelace", Value("SELECT g.name, u.last_name FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
+            Assert.Contains("Everyone Front In", Value("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY g.name"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddActivityReachesTheStandIn()
+        Dim host As New cS2NetBoxStandIn(Seed())
+        host.Start(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 1), guid)
+            ' Doors find their readers from the second sync on (the readers of a portal are stored after its door is mapped).
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = edm.GetInternalDM(guid)
+            ' The server logs in through its send of pending activities; each activity then goes on that session.
+            Assert.True(dm.SendXPressEntryActivitiesToDM(Nothing))
+            Dim r = Rows("SELECT u.id AS user_id, d.id AS door_id, d.zone_2_id FROM users u, doors d WHERE u.last_name = 'Lovelace' AND d.name = 'Front'").Rows(0)
+            Dim act As New BadgeActivityData With {.id = 9, .user_id = r("user_id"), .badge_no = "1001", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow, .notes = ""}
+            Dim sErr As String = ""
+            Assert.True(CInt(dm.AddActivity(act, Nothing, sErr)) = 0, sErr)
+            Dim sent As XmlElement = host.Store.SelectSingleNode("/S2/ACTIVITIES/ACTIVITY")
+            Assert.Equal("ACCESSGRANTED p1 11 5 1001 26 bit", String.Join(" ", {"ACTIVITYTYPE", "PERSONID", "READERKEY", "PORTALKEY", "ENCODEDNUM", "CARDFORMAT"}.Select(Function(s As String) sent(s).InnerText)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host As New cS2NetBoxStandIn(Seed())
+        host.Start(PORT + 2)
+        Try
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 2), guid).GetInternalDM(guid)
+            Dim sErr As String = ""
+            Assert.True(dm.GetStatus(sErr), sErr)
+            host.Store.DocumentElement.SetAttribute("password", "other")
+            Assert.False(dm.GetStatus(sErr))
+        Finally
+            host.Stop()
+        End Try
+        Dim g2 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 3), g2).GetInternalDM(g2).GetStatus(""))
+    End Sub
+
+End Class

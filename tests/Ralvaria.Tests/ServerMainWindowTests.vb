@@ -1,0 +1,142 @@
+Imports System.IO
+Imports System.Reflection
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Utilities.Logging
+Imports XPressEntryServer
+Imports Xunit
+
+Public Class ServerMainWindowTests
+
+    ' A database made by the program's schema code (with its own Building zone and admin): zone Plant (7)
+    ' holds Ada and Bob, zone Yard (6) holds Cy, door Gate (4) joins them; each has a badge and badged in
+    ' at the gate just now, and Ada also an hour ago. The main window is made directly, behind the
+    ' licence check, which its Load runs.
+    Private Shared Function NewMainWindow() As frmMain
+        Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_main_" & Guid.NewGuid().ToString("N") & ".db3")
+        modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
+        XPressEntryServer.modXpressEntry.g_Settings = Nothing
+        Dim sErr As String = ""
+        Assert.True(XPressEntryServer.modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        Dim lstSQL As New List(Of String) From {"INSERT INTO zones (id, name) VALUES (7, 'Plant')", "INSERT INTO zones (id, name) VALUES (6, 'Yard')",
+            "INSERT INTO doors (id, name, zone_1_id, zone_2_id) VALUES (4, 'Gate', 6, 7)", "INSERT INTO readers (id, name, door_id) VALUES (2, 'Gate reader', 4)"}
+        For Each u In {New With {.id = 5, .first = "Ada", .last = "Lovelace", .zone = 7}, New With {.id = 8, .first = "Bob", .last = "Babbage", .zone = 7}, New With {.id = 9, .first = "Cy", .last = "Conway", .zone = 6}}
+            lstSQL.Add($"INSERT INTO users (id, first_name, last_name) VALUES ({u.id}, '{u.first}', '{u.last}')")
+            lstSQL.Add($"INSERT INTO badges (id, user_id, badge_no) VALUES ({u.id}, {u.id}, '10{u.id}')")
+            lstSQL.Add($"INSERT INTO user_occupancy (id, current_zone_id, current_zone_timestamp, last_seen_timestamp) VALUES ({u.id}, {u.zone}, NOW(), NOW())")
+            lstSQL.Add($"INSERT INTO badge_activities (user_id, badge_id, badge_no, user_name, reader_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) " &
+                       $"VALUES ({u.id}, {u.id}, '10{u.id}', '{u.last}, {u.first}', 2, 4, {If(u.zone = 7, 6, 7)}, {u.zone}, 1, NOW())")
+        Next
+        lstSQL.Add("INSERT INTO badge_activities (user_id, badge_id, badge_no, user_name, reader_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) " &
+                   "VALUES (5, 5, '105', 'Lovelace, Ada', 2, 4, 7, 6, 1, datetime('now', '-1 hour'))")
+        For Each sSQL In lstSQL
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, sErr))
+        Next
+        Dim frm As New frmMain With {.m_bLoadingForm = False}
+        modXPEFormHelpers.g_frmMainReference = frm
+        Return frm
+    End Function
+
+    ' Runs a handler of the main window as its control's event would.
+    Private Shared Sub Run(frm As frmMain, sHandler As String)
+        GetType(frmMain).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm, EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Column0(dgv As DataGridView) As List(Of String)
+        Return dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList
+    End Function
+
+    <Fact>
+    Public Sub RecentActivityListsTheBadgeActivitiesOfTheTimeChosen()
+        Dim frm = NewMainWindow()
+        Run(frm, "btnExitEntryActivityRefresh_Click")
+        Assert.Equal({"Babbage, Bob", "Conway, Cy", "Lovelace, Ada"}, Column0(frm.dgvRecentAct).OrderBy(Function(s) s))
+    End Sub
+
+    <Fact>
+    Public Sub FilteredActivityShowsWhoIsInsideAndTheFilterNarrowsIt()
+        Dim frm = NewMainWindow()
+        Run(frm, "btnRefreshTreeView_Click")
+        frm.cboFilterView.SelectedIndex = 0
+        Assert.Equal(3, frm.dgvFilteredAct.Rows.Count)
+        frm.txtFilterText.Text = "Lov"
+        Run(frm, "btnFilterOn_Click")
+        Assert.Equal({"Lovelace, Ada"}, Column0(frm.dgvFilteredAct))
+        Assert.EndsWith("Lov", frm.lblFilterOn.Text)
+        Run(frm, "btnFilterClear_Click")
+        Assert.Equal(3, frm.dgvFilteredAct.Rows.Count)
+        ' The activity view lists the badge activities instead.
+        frm.cboFilterView.SelectedIndex = 1
+        Assert.Equal(3, Column0(frm.dgvFilteredAct).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ServerLogShowsTheRowsOfTheDaysChosen()
+        Dim frm = NewMainWindow()
+        Dim sErr As String = ""
+        For Each le In {New LogEntry(LOG_TYPE.WARNING, "ten days ago", LOG_SOURCE.SERVICE) With {.created_at = Date.UtcNow.AddDays(-10)},
+                        New LogEntry(LOG_TYPE.ERROR, "two days ago", LOG_SOURCE.API) With {.created_at = Date.UtcNow.AddDays(-2)}}
+            Assert.True(DatabaseLogger.WriteLogEntry(modDatabase.GlobalDb(), le, Nothing, Nothing, sErr), sErr)
+        Next
+        frm.dtpLogDateStart.Value = Date.Today.AddDays(-5)
+        frm.dtpLogDateEnd.Value = Date.Today.AddDays(-1)
+        frm.chkLogStartDate.Checked = True
+        frm.chkLogEndDate.Checked = True
+        Dim rows = frm.ServerLogsBindingSource.List.Cast(Of DataRowView).ToList
+        Assert.Equal({"two days ago"}, rows.Select(Function(r) CStr(r("Data"))))
+        Assert.Equal("ERROR", rows(0)("Type"))
+        frm.chkLogStartDate.Checked = False
+        frm.dtpLogDateEnd.Value = Date.Today.AddDays(-5)
+        Assert.Equal({"ten days ago"}, frm.ServerLogsBindingSource.List.Cast(Of DataRowView).Select(Function(r) CStr(r("Data"))))
+    End Sub
+
+    <Fact>
+    Public Sub ZoneTreeShowsEachZonesOccupancy()
+        Dim frm = NewMainWindow()
+        Run(frm, "btnRefreshTreeView_Click")
+        Dim tnRoot = frm.trvZonesDoors.Nodes(0)
+        ' The schema's own Building zone is empty; its Outside zone is not shown.
+        Assert.Equal("All Zones (3)", tnRoot.Text)
+        Assert.Equal({"Building (0)", "Plant (2)", "Yard (1)"}, tnRoot.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.Equal("Gate", tnRoot.Nodes(1).Nodes(0).Text)
+        ' Cy walks through the gate into the plant.
+        modDatabase.ExecuteNonQuery("UPDATE user_occupancy SET current_zone_id = 7 WHERE id = 9", "")
+        frm.UpdateZoneOccupancies()
+        Assert.Equal({"Building (0)", "Plant (3)", "Yard (0)"}, tnRoot.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.Equal("All Zones (3)", tnRoot.Text)
+    End Sub
+    <Fact>
+    Public Sub ZoneActivityListsTheZonesBadgeVerifyAndLoginActivity()
+        Dim frm = NewMainWindow()
+        For Each sSQL In {"INSERT INTO verify_activities (badge_no, reader_id, user_id, entry_granted, zone_id, timestamp) VALUES ('108', 2, 8, 1, 7, NOW())",
+                          "INSERT INTO verify_activities (badge_no, reader_id, user_id, entry_granted, zone_id, timestamp) VALUES ('109', 2, 9, 1, 6, NOW())",
+                          "INSERT INTO reader_activities (reader_id, user_id, door_id, logged_in_at) VALUES (2, 5, 4, datetime('now', '-1 minute'))"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, ""))
+        Next
+        Run(frm, "btnRefreshTreeView_Click")
+        ' The Plant: the four badge-ins through its gate, Bob's verify there (not Cy's in the yard), Ada's login at the gate.
+        frm.LoadDataGrid(frm.trvZonesDoors.Nodes(0).Nodes(1), frm.dgvFilteredAct, Date.Now.AddDays(-1), "", 100, False)
+        Assert.Equal({"Babbage, Bob", "Babbage, Bob", "Conway, Cy", "Lovelace, Ada", "Lovelace, Ada", "Lovelace, Ada"}, Column0(frm.dgvFilteredAct).OrderBy(Function(s) s))
+    End Sub
+
+    <Fact>
+    Public Sub DefaultHandheldDataIsBuiltFromTheServersLists()
+        NewMainWindow()
+        Dim frm As New frmServiceSettings()
+        frm.BuildNewReaderDefaultData()
+        Dim sZip As String = XPressEntryServer.modXpressEntry.g_Settings.ReaderDefaultDataFilename
+        Assert.True(File.Exists(sZip), frm.lblReaderDefaultDataStatus.Text)
+        Dim sDir = Path.Combine(Path.GetTempPath(), "xpe_hh_" & Guid.NewGuid().ToString("N"))
+        Using zip = Ionic.Zip.ZipFile.Read(sZip)
+            Assert.Equal({"headers.txt", "install_settings.txt", "xpdb_hh.db3"}, zip.EntryFileNames.Where(Function(s) Not s.EndsWith(".csv")).OrderBy(Function(s) s))
+            zip("xpdb_hh.db3").Extract(sDir)
+        End Using
+        Using conn As New Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(sDir, "xpdb_hh.db3"))
+            conn.Open()
+            Dim dt = modDatabase.GetDataTableBySQL("SELECT u.last_name, b.badge_no, z.zone_id FROM users u JOIN badges b ON b.user_id = u.id JOIN users_last_zone z ON z.id = u.id ORDER BY u.id", conn)
+            Assert.Equal({"Lovelace 105 7", "Babbage 108 7", "Conway 109 6"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {r(2)}"))
+            ' Each list's version as the handheld check (cHandheldDatabaseCompare) reads the server's.
+            Assert.Equal(XPressEntryServer.modXpressEntry.GetLastUpdatedSingle("zones", "updated_at", Nothing, Nothing, " WHERE deleted_at IS NULL"), CStr(modDatabase.GetFieldFromDB("versions", "name='zones'", "", "version", Nothing, conn)))
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,82 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+' 055 against stubs/SiPass (HR and management hosts on two ports, one store seeded with two cardholders).
+Public Class SiPassIntegratedDataManagerTests
+
+    Private Const PORT As Integer = 41360
+
+    Private Shared Function StartStandIns(iPort As Integer) As cSiPassHost()
+        Dim hr As New cSiPassHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SiPassSeed.json"))))
+        Dim ms As New cSiPassHost(hr.Store)
+        hr.Start(iPort)
+        ms.Start(iPort + 1)
+        Return {hr, ms}
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"hr_server_ip", "127.0.0.1"}, {"hr_port", CStr(iPort)}, {"ms_server_ip", "127.0.0.1"}, {"ms_port", CStr(iPort + 1)},
+                                   {"userid", "xpe"}, {"password", "sipass"}, {"validate_ssl", False}}
+    End Function
+
+    Private Shared Function Joined(sSQL As String) As String
+        Return String.Join(";", Rows(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"hr_server_ip", "old.example"}, {"pagesize", 50}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtHRHostIP", "127.0.0.1"}, {"txtHRPort", CStr(PORT)}, {"txtUserID", "xpe"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"127.0.0.1", CStr(PORT), "xpe", "50"}, {ht("hr_server_ip"), ht("hr_port"), ht("userid"), CStr(ht("pagesize"))})
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsHostsThatAreDown()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, New Hashtable From {{"hr_server_ip", "127.0.0.1"}, {"hr_port", CStr(PORT + 1)}, {"ms_server_ip", "127.0.0.1"},
+                                   {"ms_port", CStr(PORT + 2)}, {"userid", "xpe"}, {"password", "p"}, {"validate_ssl", False}}, guid)
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim hosts = StartStandIns(42900)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(42900), guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("c1 Ada Lovelace;c2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("7001 c1 ;7002 c2 Void", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
+            Assert.Equal("c1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id"))
+            Assert.Equal("ap1 Main entrance;ap2 Warehouse", Joined("SELECT external_id || ' ' || name FROM readers WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("c1 Staff;c1 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
+            Assert.Equal("Staff ap1;Staff ap2;Stores ap2", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
+            Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = 'z1'"))
+        Finally
+            hosts(0).Stop() : hosts(1).Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsHostsThatRefuseTheLogin()
+        Dim hosts = StartStandIns(42902)
+        hosts(0).Store("account")("password") = "changed"
+        Try
+            Dim guid As Guid
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(42902), guid).GetConnectedStatus(guid, ""))
+        Finally
+            hosts(0).Stop() : hosts(1).Stop()
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,105 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class SpicaDataManagerTests
+
+    Private Const PORT As Integer = 41330
+
+    Private Shared Function StartStandIn(iPort As Integer) As cSpicaHost
+        Dim host As New cSpicaHost
+        host.Load(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SpicaSeed.json")))
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"serverip", "127.0.0.1"}, {"spaceApiPort", CStr(iPort)}, {"spaceApiGuid", "5f1e2d3c-0000-4000-8000-00000000a001"},
+                                   {"username", "xpe"}, {"password", "spicapass"}, {"validate_ssl", False}, {"enablePictures", True}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SPICA)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.SPICA, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"serverip", "old.example"}, {"sessionTimeout", 20}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtSpaceAPI", CStr(PORT)}, {"txtUserName", "xpe"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"127.0.0.1", CStr(PORT), "xpe", "20"}, {ht("serverip"), ht("spaceApiPort"), ht("username"), CStr(ht("sessionTimeout"))})
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabaseAndActivityReachesSpica()
+        Dim host = StartStandIn(PORT)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
+            Assert.Equal("5001 u1;5002 u2", String.Join(";", Rows("SELECT b.badge_no || ' ' || u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("u1", Rows("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('r1','r2')").Rows.Count)
+            Assert.Equal("Office hours", Rows("SELECT name FROM timezones WHERE external_id = '7'").Rows(0)(0))
+            Assert.Equal(3, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
+            Assert.Equal("u1 Staff;u2 Staff;u2 Stores", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+
+            ' Ada badges in at the main entrance door, whose far side the program maps to zone 7.
+            Dim iDoor = CInt(Rows("SELECT id FROM doors WHERE external_id = 'r1'").Rows(0)(0))
+            Dim sErr As String = ""
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & iDoor, sErr))
+            Dim act As New BadgeActivityData With {.door_id = iDoor, .zone_end_id = 7, .badge_no = "5001", .timestamp = Date.UtcNow}
+            Assert.Equal(ACTIVITY_RESULT.SUCCESS, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+            Dim jEvent = Assert.Single(host.Store("AccessEvent"))
+            Assert.Equal({"5001", "101", "C1"}, {jEvent("BadgeNumber").ToString(), jEvent("ReaderId").ToString(), jEvent("ControllerId").ToString()})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host = StartStandIn(PORT + 1)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT + 1), guid)
+        Try
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store("account")("password") = "changed"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim g2 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
+    End Sub
+
+    <Fact(Skip:="Mono: the OWIN HttpListener host of the hub throws on a closed response after it stops and ends the test process")>
+    Public Sub AClockingPushedThroughTheHubIsQueuedInTheProgramDatabase()
+        Dim host = StartStandIn(43010)
+        host.StartHub(43011)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(43010)
+            ht("sync_dm_activities") = True
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid).GetInternalDM(guid)
+            dm.StartWatchingTables()
+            host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'r1','UserId':'u1','Direction':1}"))
+            Dim sql = "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS)
+            Dim sw = Stopwatch.StartNew()
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            Dim jClocking = JObject.Parse(CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,99 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports VelocityAdapter
+Imports VelocityAdapter.Credential
+Imports VelocityAdapter.People
+Imports VelocityDoorGroups.Doors
+Imports VelocityDoorGroups.MasterDoors
+Imports VelocityDoorGroups.Readers
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class VelocityDataManagerTests
+
+    ' A Velocity server (its JSON file) with Ada (photo, card 1001 in door group 1 and master door group 7) and Alan
+    ' (card 1002, deactivated); readers 1 and 2 in door group 1, which master door group 7 holds.
+    Private Shared Function NewServer(Optional sPassword As String = "") As String
+        Dim sDir = Path.Combine(Path.GetTempPath(), "velocity_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sDir)
+        Dim st As New cVelocityStore With {.Password = sPassword}
+        st.People.Add(New cPerson With {.PersonID = 1, .FirstName = "Ada", .LastName = "Lovelace", .PhotoID = 1, .Photo = Jpeg(), .Version = Now})
+        st.People.Add(New cPerson With {.PersonID = 2, .FirstName = "Alan", .LastName = "Turing", .Version = Now})
+        Dim c1 As New cCredential With {.CredentialID = 11, .PersonID = 1, .MATCH = "1001", .CardData = "26:12:1001"}
+        c1.Functions.Add(New VelocityAdapter.CredentialFunctions.cAccessFunction With {.CredentialFunctionID = 1, .GroupType = ObjectTypes.FunctionGroup, .GroupId = 1})
+        c1.Functions.Add(New VelocityAdapter.CredentialFunctions.cAccessFunction With {.CredentialFunctionID = 2, .GroupType = ObjectTypes.MasterDoorGroup, .GroupId = 7})
+        st.Credentials.Add(c1)
+        st.Credentials.Add(New cCredential With {.CredentialID = 12, .PersonID = 2, .MATCH = "1002", .fDeactivated = True})
+        st.Readers.Add(New cReader With {.ReaderID = 1, .ReaderName = "Front In", .DoorName = "Front", .Address = "1.1.1.1.1.R", .ReaderIndex = 1})
+        st.Readers.Add(New cReader With {.ReaderID = 2, .ReaderName = "Front Out", .DoorName = "Front", .Address = "1.1.1.1.2.R", .ReaderIndex = 2})
+        st.DoorGroups.Add(New cDoorGroup With {.DoorGroupID = 1, .DoorGroupName = "Lobby", .ReaderIDs = New List(Of Integer) From {1, 2}})
+        st.MasterDoorGroups.Add(New cMasterDoorGroup With {.MasterDoorGroupID = 7, .MasterDoorGroupName = "All doors", .DoorGroupIDs = New List(Of Integer) From {1}})
+        File.WriteAllText(Path.Combine(sDir, "Velocity.json"), JsonConvert.SerializeObject(st))
+        Return sDir
+    End Function
+
+    Private Shared Function Settings(sServer As String, Optional sPassword As String = "") As Hashtable
+        Return New Hashtable From {{"SQLServerInstance", sServer}, {"DatabaseName", "Velocity"}, {"Password", sPassword}, {"CustomFields", New Hashtable}}
+    End Function
+
+    Private Shared Function Store(sServer As String) As cVelocityStore
+        Return JsonConvert.DeserializeObject(Of cVelocityStore)(File.ReadAllText(Path.Combine(sServer, "Velocity.json")))
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.VELOCITY)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.VELOCITY, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"SQLServerInstance", "old"}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtSQLServerInstance", "/srv/velocity"}, {"txtDatabaseName", "Velocity"}, {"txtPassword", "pw"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal("/srv/velocity Velocity pw", String.Join(" ", ht("SQLServerInstance"), ht("DatabaseName"), ht("Password")))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(NewServer()), guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.Equal("1 Ada Lovelace;2 Alan Turing", String.Join(";", Rows("SELECT external_id, first_name, last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal("1001 1 ;1002 2 Deactivated", String.Join(";", Rows("SELECT b.badge_no, u.external_id, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows.Count)
+        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('1','2')").Rows.Count)
+        Assert.Equal("1 Lobby;MASTER_7 All doors", String.Join(";", Rows("SELECT external_id, name FROM groups WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(4, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
+        Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = '1' AND gu.deleted_at IS NULL").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AddActivityReachesTheServerAsAnIntegratedEvent()
+        Dim sServer = NewServer()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer), guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        ' Ada came in (to the door's zone 2) at reader 1.
+        Dim db = modDatabase.GlobalDb()
+        db.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 50, 'Front', 1, 2, id FROM readers WHERE external_id = '1'")
+        db.ExecuteNonQuery("INSERT INTO badge_activities (id, user_id, badge_id, reader_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) " &
+                           "SELECT 77, u.id, b.id, r.id, 50, 1, 2, 1, '2024-05-01 10:00:00' FROM users u JOIN badges b ON b.user_id = u.id, readers r WHERE u.external_id = '1' AND r.external_id = '1'")
+        Dim sErr As String = ""
+        Assert.Equal(ACTIVITY_RESULT.SUCCESS, edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 77, .entry_granted = True, .timestamp = Date.UtcNow}, Nothing, sErr))
+        Dim t = Store(sServer).Transactions.Single()
+        Assert.Equal("54003 Front In Ada Lovelace ENTRY", String.Join(" ", t.EventID, t.Address, t.P1, t.P2))
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAServerThatIsDownOrRefusesThePassword()
+        Dim sServer = NewServer("secret")
+        Dim guid, g2, g3 As Guid
+        Assert.True(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "secret"), guid).GetConnectedStatus(guid, ""))
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "wrong"), g2).GetConnectedStatus(g2, ""))
+        Directory.Delete(sServer, True)
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "secret"), g3).GetConnectedStatus(g3, ""))
+    End Sub
+
+End Class

@@ -1,0 +1,155 @@
+Imports System.IO
+Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports VerkadaStandIn
+Imports XPressEntry
+Imports XPressEntryServicesHost
+Imports Xunit
+
+' A plug-in run as the server runs it: 061's cExternalDataManager finds it through cDataManagePlugin and writes what it
+' syncs into the program's SQLite database, made by the program's schema code.
+Friend Module modPluginTestHost
+    Function StartDataManager(eType As DATAMANAGER_TYPE, ht As Hashtable, ByRef guid As Guid) As cExternalDataManager
+        modDatabase.SetGlobalConnString("Data Source=" & Path.Combine(Path.GetTempPath(), "xpe_dm_" & System.Guid.NewGuid().ToString("N") & ".db3"), modDatabase.DB_TYPES.SQLITE)
+        modXpressEntry.g_Settings = Nothing
+        Dim sErr As String = ""
+        Assert.True(modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        guid = System.Guid.NewGuid()
+        ht("dm_guid") = guid : ht("data_manager_type") = CInt(eType) : ht("enable_data_manager") = True
+        Return New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {ht}, Nothing, 0, 0)
+    End Function
+
+    ' A small photo as outside systems hand them out.
+    Function Jpeg() As Byte()
+        Using bmp As New Bitmap(8, 8), ms As New MemoryStream
+            bmp.Save(ms, Imaging.ImageFormat.Jpeg)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    Function Rows(sSQL As String) As DataTable
+        Dim sErr As String = ""
+        Rows = modDatabase.GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
+        Assert.True(Rows IsNot Nothing, sErr)
+    End Function
+
+    ' Plays the user of a plug-in's setup form: once it shows, fills the named text boxes and clicks the named button.
+    Function RunSetupForm(dm As IDataManager, dicText As Dictionary(Of String, String), sButton As String) As DialogResult
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If f.Modal Then
+                                         tmr.Stop()
+                                         For Each kv In dicText
+                                             f.Controls.Find(kv.Key, True)(0).Text = kv.Value
+                                         Next
+                                         CType(f.Controls.Find(sButton, True)(0), Button).PerformClick()
+                                         Exit For
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+        RunSetupForm = dm.ShowSettingsForm()
+        tmr.Dispose()
+    End Function
+End Module
+
+Public Class VerkadaDataManagerTests
+
+    Private Const PORT As Integer = 41200
+
+    ' Two people with a card each (Ada with a photo), two doors, one access level holding both doors and Ada's group.
+    Private Shared Function Seed() As JObject
+        Return JObject.Parse("{""api_key"":""k-1"",
+            ""access_members"":[
+              {""user_id"":""u1"",""full_name"":""Ada Lovelace"",""email"":""ada@example.org"",""has_profile_photo"":true,""photo"":""" & Convert.ToBase64String(Jpeg()) & """,
+               ""cards"":[{""card_id"":""c1"",""card_number"":""1001"",""facility_code"":""12"",""active"":true}],""access_groups"":[{""group_id"":""g1""}]},
+              {""user_id"":""u2"",""full_name"":""Alan Turing"",""has_profile_photo"":false,
+               ""cards"":[{""card_id"":""c2"",""card_number"":""1002"",""facility_code"":""12"",""active"":false}],""access_groups"":[]}],
+            ""doors"":[{""door_id"":""d1"",""name"":""Front"",""acu_id"":""a1"",""acu_name"":""ACU 1""},{""door_id"":""d2"",""name"":""Back"",""acu_id"":""a1"",""acu_name"":""ACU 2""}],
+            ""access_levels"":[{""access_level_id"":""L1"",""name"":""Staff"",""access_groups"":[""g1""],""doors"":[""d1"",""d2""]}],
+            ""events"":[{""timestamp"":""" & DateTime.UtcNow.AddMinutes(-5).ToString("o") & """,""event_type"":""door_keycard_entered_accepted"",
+                         ""event_info"":{""entityId"":""d1"",""userId"":""u1"",""userName"":""Ada Lovelace"",""accepted"":true,""inputValue"":""12|1001""}}]}")
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"api_host", "http://localhost:" & iPort}, {"api_key", "k-1"}, {"sync_dm_activities", True}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.VERKADA)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.VERKADA, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"api_host", "old.example"}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtAPIHost", "http://localhost:" & PORT}, {"txtAPIKey", "k-9"}, {"txtPageSize", "20"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal("http://localhost:" & PORT, ht("api_host"))
+        Assert.Equal("k-9", ht("api_key"))
+        Assert.Equal("20", ht("page_size"))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabase()
+        Dim host As New cVerkadaStandIn(Seed())
+        host.Start(PORT)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
+            Dim dtBadges = Rows("SELECT b.badge_no, b.invalid, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
+            Assert.Equal("1001 u1;1002 u2", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.external_id = 'u1'").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM doors WHERE external_id IN ('d1','d2')").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('d1','d2')").Rows.Count)
+            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = 'L1'").Rows(0)(0))
+            Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = 'u1'").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
+            ' A second sync with nothing changed at the host leaves the access level's doors untouched.
+            Dim sBefore = String.Join(";", Rows("SELECT updated_at FROM groups_readers ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+            Threading.Thread.Sleep(20)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal(sBefore, String.Join(";", Rows("SELECT updated_at FROM groups_readers WHERE deleted_at IS NULL ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString())))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ActivitySyncBringsTheDoorEventsOfTheCloud()
+        Dim host As New cVerkadaStandIn(Seed())
+        host.Start(PORT + 3)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 3), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id")
+            Assert.Equal(1, dt.Rows.Count)
+            Assert.Equal("u1 d1", dt.Rows(0)("external_id") & " " & dt.Rows(0)("reader").ToString())
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
+        Dim host As New cVerkadaStandIn(Seed())
+        host.Start(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 1), guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store("api_key") = "other"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+        Finally
+            host.Stop()
+        End Try
+        Dim g2 As Guid
+        Assert.False(StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
+    End Sub
+
+End Class

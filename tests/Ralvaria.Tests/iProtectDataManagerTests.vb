@@ -1,0 +1,89 @@
+Imports DataManagerBase
+Imports iProtectStandIn
+Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models.modXPEModelDataTypes
+Imports XPressEntryServicesHost
+Imports Xunit
+
+Public Class iProtectDataManagerTests
+
+    Private Const PORT As Integer = 42610
+
+    ' Areas Outside (1) and Inside (2), reader Front (5) from Outside into Inside in reader group Staff doors (10), key group
+    ' Staff (20) on Inside; Ada (photo, card 1001 valid) and Alan (card 1002 not valid), seeded through the stand-in's SQL.
+    Private Shared Function StartStandIn(iPort As Integer) As ciProtectStandIn
+        Dim host As New ciProtectStandIn("op", "pw")
+        host.Execute("CREATE TABLE IEDATA (VERSION TEXT); INSERT INTO IEDATA VALUES ('8.04');" &
+            "CREATE TABLE PERSON (PERSONID INTEGER PRIMARY KEY, NAME TEXT, FIRSTNAME TEXT, HOMECITY TEXT, HOMEZIP TEXT, VISITOR INTEGER, HOMEADDRESSCOUNTRY TEXT, HOMEADDRESS TEXT, DEPARTMENTID INTEGER, BINARYOBJECTID BLOB);" &
+            "INSERT INTO PERSON VALUES (1, 'Lovelace', 'Ada', 'London', 'N1', 0, 'UK', '12 St James Sq', 3, X'" & BitConverter.ToString(Jpeg()).Replace("-", "") & "');" &
+            "INSERT INTO PERSON VALUES (2, 'Turing', 'Alan', 'Wilmslow', 'SK9', 0, 'UK', '43 Adlington Rd', 3, NULL);" &
+            "CREATE TABLE CARDCLASS (CARDCLASSID INTEGER, CARDCLASSNAME TEXT); INSERT INTO CARDCLASS VALUES (4, 'Staff card');" &
+            "CREATE TABLE ACCESSKEY (ACCESSKEYID INTEGER, RCN TEXT, PERSONID INTEGER, STARTDATE TEXT, ENDDATE TEXT, EXPIRATIONDATE TEXT, CARDCLASSID INTEGER, VALID INTEGER);" &
+            "INSERT INTO ACCESSKEY VALUES (31, '1001', 1, '2024-01-01', '2099-01-01', '2099-01-01', 4, 1), (32, '1002', 2, '2024-01-01', '2024-02-01', '2024-02-01', 4, 0);" &
+            "CREATE TABLE AREA (AREAID INTEGER, NAME TEXT, AREATYPE INTEGER); INSERT INTO AREA VALUES (1, 'Outside', 0), (2, 'Inside', 1);" &
+            "CREATE TABLE READER (READERID INTEGER, NAME TEXT, AREAIN INTEGER, AREAOUT INTEGER, LASTACCESSTRANSID INTEGER); INSERT INTO READER VALUES (5, 'Front', 1, 2, 0);" &
+            "CREATE TABLE READERGROUP (READERGROUPID INTEGER, NAME TEXT); INSERT INTO READERGROUP VALUES (10, 'Staff doors');" &
+            "CREATE TABLE KEYGROUP (KEYGROUPID INTEGER, NAME TEXT); INSERT INTO KEYGROUP VALUES (20, 'Staff');" &
+            "CREATE TABLE RDRGROUPRDR (RDRGROUPRDRID INTEGER, READERID INTEGER, READERGROUPID INTEGER); INSERT INTO RDRGROUPRDR VALUES (100, 5, 10);" &
+            "CREATE TABLE AREAKEYGROUP (AREAKEYGROUPID INTEGER, AREAID INTEGER, KEYGROUPID INTEGER); INSERT INTO AREAKEYGROUP VALUES (200, 2, 20);" &
+            "CREATE TABLE TIMEZONE (TIMEZONEID INTEGER, NAME TEXT, ACTIVE INTEGER); CREATE TABLE HOLIDAY (HOLIDAYID INTEGER, NAME TEXT);")
+        host.Start(iPort)
+        Return host
+    End Function
+
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"ip_address", "http://localhost:" & iPort & "/Webcontrols"}, {"username", "op"}, {"password", "pw"}, {"pagesize", 1}}
+    End Function
+
+    <Fact>
+    Public Sub SetupFormOpensAndSavesItsSettings()
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.IPROTECT)), IDataManager)
+        Dim guid As Guid
+        StartDataManager(DATAMANAGER_TYPE.IPROTECT, New Hashtable, guid)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"ip_address", "http://old.example/Webcontrols"}}, modDatabase.GlobalDb())
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtip_address", "http://localhost:" & PORT & "/Webcontrols"}, {"txtusername", "op"}, {"txtpassword", "pw"}, {"txtpagesize", "50"}}, "btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal("http://localhost:" & PORT & "/Webcontrols", ht("ip_address"))
+        Assert.Equal("op pw 50", ht("username") & " " & ht("password") & " " & ht("pagesize"))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+        Dim host = StartStandIn(PORT + 1)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 1), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
+            Dim dtBadges = Rows("SELECT b.badge_no, u.external_id, bt.name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id LEFT JOIN badge_types bt ON bt.id = b.badge_type_id ORDER BY b.badge_no")
+            Assert.Equal("1001 1 Staff card;1002 2 Staff card", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("name").ToString())))
+            Assert.StartsWith("EXPIRATION DATE EXCEEDED", dtBadges.Rows(1)("invalid").ToString())
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1' AND length(p.picture) > 0").Rows.Count)
+            Assert.Equal("Front", Rows("SELECT name FROM readers WHERE external_id = '5'").Rows(0)(0))
+            Assert.Equal("Staff doors;Staff", String.Join(";", Rows("SELECT name FROM groups WHERE external_id IN ('10','20') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = '5' AND g.external_id = '10'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT gz.id FROM groups_zones gz JOIN zones z ON z.id = gz.zone_id JOIN groups g ON g.id = gz.group_id WHERE z.name = 'Inside' AND g.external_id = '20'").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
+        Dim host = StartStandIn(PORT + 2)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 2), guid)
+        Assert.True(edm.GetConnectedStatus(guid, ""))
+        host.Stop()
+        Assert.False(edm.GetConnectedStatus(guid, ""))
+        Dim host2 = StartStandIn(PORT + 3)
+        Try
+            host2.Password = "other"
+            Dim g2 As Guid
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
+        Finally
+            host2.Stop()
+        End Try
+    End Sub
+
+End Class
