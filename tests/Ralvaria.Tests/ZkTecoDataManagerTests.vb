@@ -65,7 +65,7 @@ Public Class ZkTecoDataManagerTests
         End Try
     End Sub
 
-    <Fact(Skip:="Passes alone; fails inside the whole suite on this machine (order-dependent, not yet found)")>
+    <Fact>
     Public Sub AddActivityRegistersTheDeviceAndReachesTheStandIn()
         Dim host = StartStandIn(PORT + 2)
         Try
