@@ -1,58 +1,15 @@
-Imports System.Globalization
 Imports Ralvaria.Models
 Imports Ralvaria.Utilities
 
 Partial Public Class BoschSyncClass
 
-    ' A row of currentaccessstate: the person (persid) is in the area (areaid) since accesstime; Nothing for an
-    ' area not synced as a zone.
+    ' A row of currentaccessstate and a line of the ACE event distribution are read as 011's Bosch5SyncClass reads them.
     Private Function MapUserLastZone(QUERY As ACEQuery, htZones As Hashtable) As BaseData
-        Dim cvPersId As New ACEColumnValue
-        Dim cvAreaId As New ACEColumnValue
-        Dim cvTime As New ACEColumnValue
-        QUERY.GetRowData("persid", cvPersId)
-        QUERY.GetRowData("areaid", cvAreaId)
-        QUERY.GetRowData("accesstime", cvTime)
-        If String.IsNullOrEmpty(cvPersId.value) OrElse Not htZones.ContainsKey(cvAreaId.value) Then Return Nothing
-        Dim ud As New UserLastZoneData With {.external_id = cvPersId.value, .current_zone_id = CInt(htZones(cvAreaId.value))}
-        If Not String.IsNullOrEmpty(cvTime.value) Then
-            ud.current_zone_timestamp = Date.ParseExact(cvTime.value, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
-            ud.last_seen_timestamp = ud.current_zone_timestamp
-        End If
-        Return ud
+        Return Bosch5SyncClass.MapUserLastZone(QUERY, htZones)
     End Function
 
-    ' An event line of the ACE event distribution: "dd.MM.yy-HH:mm:ss.fff /<kind> key=value|key=value|...".
-    ' The event number (id) moves last_event on (bSuccess); a line naming a card (cardno) on a device (devid)
-    ' becomes a badge activity of its person (persid) and card (cardid), granted when state is 1.
     Private Function MapActivity(sMessage As String, ByRef bSuccess As Boolean) As ActivityData
-        bSuccess = False
-        Dim sLine As String = sMessage.Trim()
-        Dim iSlash As Integer = sLine.IndexOf(" /")
-        If iSlash < 0 Then Return Nothing
-        Dim iSpace As Integer = sLine.IndexOf(" ", iSlash + 2)
-        Dim htValues As New Hashtable(StringComparer.OrdinalIgnoreCase)
-        If iSpace > 0 Then
-            For Each sPair In sLine.Substring(iSpace + 1).Split("|"c)
-                Dim iEq As Integer = sPair.IndexOf("=")
-                If iEq > 0 Then htValues(sPair.Substring(0, iEq).Trim()) = sPair.Substring(iEq + 1).Trim()
-            Next
-        End If
-        Dim lId As Long
-        If Long.TryParse(htValues("id"), lId) AndAlso lId > m_lLastEvent Then
-            m_lLastEvent = lId
-            bSuccess = True
-        End If
-        If String.IsNullOrEmpty(htValues("cardno")) OrElse String.IsNullOrEmpty(htValues("devid")) Then Return Nothing
-        Dim dtTime As Date
-        If Not Date.TryParseExact(sLine.Substring(0, iSlash), "dd.MM.yy-HH:mm:ss.fff", CultureInfo.InvariantCulture, DateTimeStyles.None, dtTime) Then dtTime = Now
-        Dim htUsers = GetTableMappingsIntoHashTable("users")
-        Dim htBadges = GetTableMappingsIntoHashTable("badges")
-        Dim htReaders = GetTableMappingsIntoHashTable("readers")
-        Return New BadgeActivityData With {.external_id = htValues("id"), .badge_no = htValues("cardno"), .timestamp = dtTime,
-                                           .entry_granted = (htValues("state") = "1"), .full_text = sLine,
-                                           .user_id = CInt(htUsers(htValues("persid"))), .badge_id = CInt(htBadges(htValues("cardid"))),
-                                           .reader_id = CInt(htReaders(htValues("devid")))}
+        Return Bosch5SyncClass.MapActivity(sMessage, m_lLastEvent, bSuccess, Function(sTable) GetTableMappingsIntoHashTable(sTable))
     End Function
 
 End Class

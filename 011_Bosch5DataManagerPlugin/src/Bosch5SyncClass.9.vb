@@ -23,8 +23,8 @@ Partial Public Class Bosch5SyncClass
     End Function
 
     ' A row of currentaccessstate: the person (persid) is in the area (areaid) since accesstime; Nothing for an
-    ' area not synced as a zone.
-    Private Function MapUserLastZone(QUERY As ACEQuery, htZones As Hashtable) As BaseData
+    ' area not synced as a zone. 009's BoschSyncClass maps its rows here too.
+    Public Shared Function MapUserLastZone(QUERY As ACEQuery, htZones As Hashtable) As BaseData
         Dim cvPersId As New ACEColumnValue
         Dim cvAreaId As New ACEColumnValue
         Dim cvTime As New ACEColumnValue
@@ -53,6 +53,11 @@ Partial Public Class Bosch5SyncClass
     ' The event number (id) moves last_event on (bSuccess); a line naming a card (cardno) on a device (devid)
     ' becomes a badge activity of its person (persid) and card (cardid), granted when state is 1.
     Private Function MapActivity(sMessage As String, ByRef bSuccess As Boolean) As ActivityData
+        Return MapActivity(sMessage, m_lLastEvent, bSuccess, Function(sTable) GetTableMappingsIntoHashTable(sTable))
+    End Function
+
+    ' The same for 009's BoschSyncClass, with its last event number and table mappings.
+    Public Shared Function MapActivity(sMessage As String, ByRef lLastEvent As Long, ByRef bSuccess As Boolean, getMappings As Func(Of String, Hashtable)) As ActivityData
         bSuccess = False
         Dim sLine As String = sMessage.Trim()
         Dim iSlash As Integer = sLine.IndexOf(" /")
@@ -66,16 +71,16 @@ Partial Public Class Bosch5SyncClass
             Next
         End If
         Dim lId As Long
-        If Long.TryParse(htValues("id"), lId) AndAlso lId > m_lLastEvent Then
-            m_lLastEvent = lId
+        If Long.TryParse(htValues("id"), lId) AndAlso lId > lLastEvent Then
+            lLastEvent = lId
             bSuccess = True
         End If
         If String.IsNullOrEmpty(htValues("cardno")) OrElse String.IsNullOrEmpty(htValues("devid")) Then Return Nothing
         Dim dtTime As Date
         If Not Date.TryParseExact(sLine.Substring(0, iSlash), "dd.MM.yy-HH:mm:ss.fff", CultureInfo.InvariantCulture, DateTimeStyles.None, dtTime) Then dtTime = Now
-        Dim htUsers = GetTableMappingsIntoHashTable("users")
-        Dim htBadges = GetTableMappingsIntoHashTable("badges")
-        Dim htReaders = GetTableMappingsIntoHashTable("readers")
+        Dim htUsers = getMappings("users")
+        Dim htBadges = getMappings("badges")
+        Dim htReaders = getMappings("readers")
         Return New BadgeActivityData With {.external_id = htValues("id"), .badge_no = htValues("cardno"), .timestamp = dtTime,
                                            .entry_granted = (htValues("state") = "1"), .full_text = sLine,
                                            .user_id = CInt(htUsers(htValues("persid"))), .badge_id = CInt(htBadges(htValues("cardid"))),

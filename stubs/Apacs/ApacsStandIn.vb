@@ -8,46 +8,15 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cApacsStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private m_lstSessions As New List(Of String)
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store, True)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim iStatus As Integer = 200, ans As JToken
-        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-        SyncLock Store
-            ans = Answer(ctx.Request, ctx.Response, If(sBody = "", Nothing, JToken.Parse(sBody)), iStatus)
-        End SyncLock
-        Dim body = Text.Encoding.UTF8.GetBytes(If(ans Is Nothing, "", ans.ToString()))
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.ContentType = "application/json"
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
-    Private Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, body As JToken, ByRef iStatus As Integer) As JToken
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
+        Dim body = If(sBody = "", Nothing, JToken.Parse(sBody))
         Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c).Substring("/api".Length)
         Dim sSession = req.Headers("Apacs.Session")
         iStatus = 401

@@ -7,44 +7,13 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cBluvisionStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store, True)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim ans As Object
-        SyncLock Store
-            ans = Answer(ctx.Request)
-        End SyncLock
-        Dim body = Text.Encoding.UTF8.GetBytes(If(TypeOf ans Is JToken, ans.ToString(), ""))
-        ctx.Response.StatusCode = If(ans Is Nothing, 404, If(TypeOf ans Is Integer, CInt(ans), 200))
-        ctx.Response.ContentType = "application/json"
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
-    Private Function Answer(req As HttpListenerRequest) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         If req.Headers("bzid") <> CStr(Store("bzid")) Then Return 401
         Dim sParts = req.Url.AbsolutePath.Trim("/"c).Split("/"c)
         If sParts.Length < 5 OrElse String.Join("/", sParts.Take(4)) <> "portal/papis/v1/projects" Then Return Nothing

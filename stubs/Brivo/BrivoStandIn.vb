@@ -8,52 +8,15 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cBrivoStandIn
+    Inherits cStandInHttpListener
     Private Const API As String = "/v1/api/"
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
     Private m_sToken As String = "", m_sRefresh As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-        Dim iStatus As Integer = 200, body As Byte() = {}
-        SyncLock Store
-            Dim ans As Object = Answer(ctx.Request, sBody, iStatus)
-            If TypeOf ans Is Byte() Then
-                body = ans
-                ctx.Response.ContentType = "image/jpeg"
-            ElseIf ans IsNot Nothing Then
-                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-                ctx.Response.ContentType = "application/json"
-            End If
-        End SyncLock
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
-    Private Function Answer(req As HttpListenerRequest, sBody As String, ByRef iStatus As Integer) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim sPath = req.Url.AbsolutePath
         Dim q = req.QueryString
         If sPath = "/oauth/token" AndAlso req.HttpMethod = "POST" Then
@@ -89,7 +52,7 @@ Public Class cBrivoStandIn
                 Dim lst = CType(data(sKey.Substring(0, Math.Max(i, 0))), JArray)
                 Dim old = lst?.FirstOrDefault(Function(r) CStr(r("id")) = sKey.Substring(i + 1))
                 If old Is Nothing Then iStatus = 404 : Return New JObject From {{"message", "Not found"}}
-                If req.HttpMethod = "DELETE" Then old.Remove() : Return Nothing
+                If req.HttpMethod = "DELETE" Then old.Remove() : Return 200
                 Dim o = JObject.Parse(sBody)
                 o("id") = old("id")
                 old.Replace(o)
@@ -97,7 +60,7 @@ Public Class cBrivoStandIn
         End Select
         Dim t = data(sKey)
         If t Is Nothing Then iStatus = 404 : Return New JObject From {{"message", "Not found"}}
-        If t.Type = JTokenType.String Then Return Convert.FromBase64String(CStr(t))
+        If t.Type = JTokenType.String Then resp.ContentType = "image/jpeg" : Return Convert.FromBase64String(CStr(t))
         If t.Type <> JTokenType.Array Then Return t
         Dim iOffset = If(q("offset") Is Nothing, 0, CInt(q("offset")))
         Dim iSize = If(q("pageSize") Is Nothing, 100, CInt(q("pageSize")))

@@ -7,51 +7,15 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cMultiAccessStandIn
+    Inherits cStandInHttpListener
     Private Const BASE As String = "/CALLARELApi/api/XPEIntegration/"
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
     Private m_sToken As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-        Dim iStatus As Integer = 200, body As Byte() = {}
-        SyncLock Store
-            Dim ans As Object = Answer(ctx.Request, sBody)
-            If TypeOf ans Is Integer Then
-                iStatus = ans
-            Else
-                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-                ctx.Response.ContentType = "application/json"
-            End If
-        End SyncLock
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
-    Private Function Answer(req As HttpListenerRequest, sBody As String) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim sPath = req.Url.AbsolutePath
         If Not sPath.StartsWith(BASE) Then Return 404
         Dim sEntity = sPath.Substring(BASE.Length)

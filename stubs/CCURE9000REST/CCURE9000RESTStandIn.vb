@@ -11,55 +11,23 @@ Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
 
 Public Class cCCURE9000StandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private ReadOnly m_lstSessions As New List(Of String)
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store, True)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
+    ' Every request is answered, a fault with 400 and its message.
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+            Return Route(req, sBody, resp)
         Catch ex As Exception
-            Return
+            iStatus = 400 : Return """" & ex.Message & """"
         End Try
-        ' Every request is answered, a fault with 400 and its message.
-        Dim iStatus As Integer = 200, sOut As String = ""
-        Try
-            Dim sBody As String
-            Using rdr As New IO.StreamReader(ctx.Request.InputStream)
-                sBody = rdr.ReadToEnd()
-            End Using
-            SyncLock Store
-                Dim ans As Object = Answer(ctx.Request, sBody, ctx.Response)
-                If TypeOf ans Is Integer Then iStatus = ans Else sOut = ans.ToString()
-            End SyncLock
-        Catch ex As Exception
-            iStatus = 400 : sOut = """" & ex.Message & """"
-        End Try
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.ContentType = "application/json"
-        Dim b = Text.Encoding.UTF8.GetBytes(sOut)
-        ctx.Response.OutputStream.Write(b, 0, b.Length)
-        ctx.Response.Close()
-    End Sub
+    End Function
 
-    Private Function Answer(req As HttpListenerRequest, sBody As String, resp As HttpListenerResponse) As Object
+    Private Function Route(req As HttpListenerRequest, sBody As String, resp As HttpListenerResponse) As Object
         Dim sPath = req.Url.AbsolutePath
         If sPath = "/api/activity" Then
             If req.Headers("xpe_ccure") <> CStr(Store("connector_key")) Then Return 401

@@ -7,57 +7,18 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cMaxProStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private m_sToken As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store)
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim iStatus As Integer = 200, body As Byte() = {}
-        SyncLock Store
-            Dim ans As Object = Answer(ctx.Request)
-            If ans Is Nothing Then
-                iStatus = 404
-            ElseIf TypeOf ans Is Integer Then
-                iStatus = ans
-            ElseIf TypeOf ans Is Byte() Then
-                body = ans
-            Else
-                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-                ctx.Response.ContentType = "application/json"
-            End If
-        End SyncLock
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
-    Private Function Answer(req As HttpListenerRequest) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c)
         Dim parts = sPath.Split("/"c)
         If sPath = "/oauth/token" AndAlso req.HttpMethod = "POST" Then
-            Dim f = Web.HttpUtility.ParseQueryString(New IO.StreamReader(req.InputStream).ReadToEnd())
+            Dim f = Web.HttpUtility.ParseQueryString(sBody)
             If req.Headers("apikey") <> CStr(Store("apikey")) OrElse f("grant_type") <> "password" OrElse f("username") <> CStr(Store("user")) OrElse
                f("password") <> CStr(Store("password")) OrElse f("client_id") <> CStr(Store("client_id")) OrElse f("client_secret") <> CStr(Store("secret")) Then Return 401
             m_sToken = Guid.NewGuid().ToString("N")

@@ -8,50 +8,23 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cJaldelixStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private m_sToken As String = "", m_sRefresh As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store, True)
+        m_sHosts = {"localhost", "127.0.0.1"}
     End Sub
 
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Prefixes.Add("http://127.0.0.1:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-        Dim iStatus As Integer = 200, res As JToken = Nothing
-        SyncLock Store
-            Dim path = ctx.Request.Url.AbsolutePath.Trim("/"c).Split("/"c)
-            If path(0) = "XMPRest" Then
-                iStatus = Xmp(ctx.Request, path.Skip(1).ToArray(), sBody, res)
-            Else
-                iStatus = Panel(path(0), JObject.Parse(sBody), res)
-            End If
-        End SyncLock
-        Dim b = Text.Encoding.UTF8.GetBytes(If(res Is Nothing, "", res.ToString()))
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.ContentType = "application/json"
-        ctx.Response.OutputStream.Write(b, 0, b.Length)
-        ctx.Response.Close()
-    End Sub
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
+        Dim res As JToken = Nothing, path = req.Url.AbsolutePath.Trim("/"c).Split("/"c)
+        If path(0) = "XMPRest" Then
+            iStatus = Xmp(req, path.Skip(1).ToArray(), sBody, res)
+        Else
+            iStatus = Panel(path(0), JObject.Parse(sBody), res)
+        End If
+        Return res
+    End Function
 
     Private Function Tokens() As JObject
         m_sToken = Guid.NewGuid().ToString("N")

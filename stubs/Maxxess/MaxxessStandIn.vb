@@ -10,27 +10,23 @@ Imports System.Net.Sockets
 Imports Newtonsoft.Json.Linq
 
 Public Class cMaxxessStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private m_events As TcpListener
     Private m_sToken As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store)
     End Sub
 
-    Public Sub Start(iPort As Integer, iEventsPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
+    Public Overloads Sub Start(iPort As Integer, iEventsPort As Integer)
+        MyBase.Start(iPort)
         m_events = New TcpListener(IPAddress.Loopback, iEventsPort)
         m_events.Start()
         m_events.BeginAcceptTcpClient(AddressOf OnEvents, Nothing)
     End Sub
 
-    Public Sub [Stop]()
-        m_listener.Close()
+    Public Overrides Sub [Stop]()
+        MyBase.Stop()
         m_events.Stop()
     End Sub
 
@@ -56,37 +52,11 @@ Public Class cMaxxessStandIn
         End Using
     End Sub
 
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-        Dim iStatus As Integer = 200, body As Byte() = {}
-        SyncLock Store
-            Dim ans As Object = Answer(ctx.Request, sBody)
-            If TypeOf ans Is Integer Then
-                iStatus = ans
-            ElseIf TypeOf ans Is Byte() Then
-                body = ans
-            Else
-                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-                ctx.Response.ContentType = "application/json"
-            End If
-        End SyncLock
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
-    End Sub
-
     Private Shared Function Data(o As JToken, Optional iTotal As Integer = 0) As JObject
         Return New JObject From {{"data", New JObject From {{"modelData", o}, {"itemTotal", iTotal}}}}
     End Function
 
-    Private Function Answer(req As HttpListenerRequest, sBody As String) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim p = req.Url.AbsolutePath.Substring("/API/api/".Length).TrimEnd("/"c).Split("/"c)
         Dim q = req.QueryString
         Select Case String.Join("/", p).ToLower()

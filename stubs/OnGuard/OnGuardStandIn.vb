@@ -10,52 +10,16 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cOnGuardStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private ReadOnly m_hsTokens As New HashSet(Of String)
     Private Const API As String = "/api/access/onguard/openaccess/"
 
     Public Sub New(store As JObject)
-        Me.Store = store
+        MyBase.New(store, True)
         For Each k In {"directories", "executed_methods", "event_subscriptions"}
             If Store(k) Is Nothing Then Store(k) = New JArray
         Next
         If Store("instances") Is Nothing Then Store("instances") = New JObject
-    End Sub
-
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim iStatus As Integer = 200, ans As JObject
-        Try
-            Dim sBody As String = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
-            SyncLock Store
-                ans = Answer(ctx.Request, If(sBody = "", Nothing, JObject.Parse(sBody)), iStatus)
-            End SyncLock
-        Catch ex As Exception
-            iStatus = 400 : ans = Err(ex.Message)
-        End Try
-        Dim body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.ContentType = "application/json"
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
     End Sub
 
     Private Shared Function Err(sMsg As String) As JObject
@@ -99,7 +63,15 @@ Public Class cOnGuardStandIn
                                  {"total_items", lst.Count}, {"count", items.Count()}, {"item_list", New JArray(items)}}
     End Function
 
-    Private Function Answer(req As HttpListenerRequest, body As JObject, ByRef iStatus As Integer) As JObject
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
+        Try
+            Return Route(req, If(sBody = "", Nothing, JObject.Parse(sBody)), iStatus)
+        Catch ex As Exception
+            iStatus = 400 : Return Err(ex.Message)
+        End Try
+    End Function
+
+    Private Function Route(req As HttpListenerRequest, body As JObject, ByRef iStatus As Integer) As JObject
         Dim sPath As String = req.Url.AbsolutePath
         If Not sPath.StartsWith(API) Then iStatus = 404 : Return Err("Not found")
         sPath = sPath.Substring(API.Length)

@@ -7,57 +7,18 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cVerkadaStandIn
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
     Private m_sToken As String = ""
 
     Public Sub New(store As JObject)
-        Me.Store = store
-    End Sub
-
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-    End Sub
-
-    Public Sub [Stop]()
-        m_listener.Close()
-    End Sub
-
-    Private Sub OnRequest(ar As IAsyncResult)
-        Dim ctx As HttpListenerContext
-        Try
-            ctx = m_listener.EndGetContext(ar)
-            m_listener.BeginGetContext(AddressOf OnRequest, Nothing)
-        Catch ex As Exception
-            Return
-        End Try
-        Dim iStatus As Integer = 200, body As Byte() = {}
-        SyncLock Store
-            Dim ans As Object = Answer(ctx.Request)
-            If ans Is Nothing Then
-                iStatus = 404
-            ElseIf TypeOf ans Is Integer Then
-                iStatus = ans
-            ElseIf TypeOf ans Is Byte() Then
-                body = ans
-            Else
-                body = Text.Encoding.UTF8.GetBytes(ans.ToString())
-                ctx.Response.ContentType = "application/json"
-            End If
-        End SyncLock
-        ctx.Response.StatusCode = iStatus
-        ctx.Response.OutputStream.Write(body, 0, body.Length)
-        ctx.Response.Close()
+        MyBase.New(store)
     End Sub
 
     Private Function Member(sID As String) As JObject
         Return Store("access_members").FirstOrDefault(Function(m) CStr(m("user_id")) = sID)
     End Function
 
-    Private Function Answer(req As HttpListenerRequest) As Object
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c)
         If sPath = "/token" AndAlso req.HttpMethod = "POST" Then
             If req.Headers("x-api-key") <> CStr(Store("api_key")) Then Return 401
