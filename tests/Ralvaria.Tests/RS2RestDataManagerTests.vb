@@ -74,7 +74,7 @@ Public Class RS2RestDataManagerTests
         Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
     End Sub
 
-    <Fact(Skip:="Mono: the OWIN HttpListener host of the hub throws on a closed response after it stops and ends the test process")>
+    <Fact>
     Public Sub AMessagePushedThroughTheHubBecomesABadgeActivity()
         Dim host = StartHost(43000)
         host.StartHub(43001)

@@ -78,7 +78,7 @@ Public Class SpicaDataManagerTests
         Assert.False(StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
     End Sub
 
-    <Fact(Skip:="Mono: the OWIN HttpListener host of the hub throws on a closed response after it stops and ends the test process")>
+    <Fact>
     Public Sub AClockingPushedThroughTheHubIsQueuedInTheProgramDatabase()
         Dim host = StartStandIn(43010)
         host.StartHub(43011)
