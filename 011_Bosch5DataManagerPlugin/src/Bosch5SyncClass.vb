@@ -62,9 +62,6 @@ Partial Public Class Bosch5SyncClass
     Private Sub RaiseUDFsUpdated(lBaseData As List(Of BaseData))
         RaiseEvent RaiseUDFsUpdatedEvent(lBaseData)
     End Sub
-    Private Sub RaiseUDFsRemoved(lBaseData As List(Of BaseData))
-        RaiseEvent RaiseUDFsRemovedEvent(lBaseData)
-    End Sub
     Private Sub RaiseReadersUpdated(lBaseData As List(Of BaseData))
         RaiseEvent RaiseReadersUpdatedEvent(lBaseData)
     End Sub

@@ -1067,7 +1067,7 @@ Public Class VerkadaDataManager
     End Function
 
     Private Function BuildBaseAPIRoute() As String
-        Return If(m_sServer.Contains("://"), m_sServer, "https://" & m_sServer)
+        Return "https://" & m_sServer
     End Function
 
     Private Function BuildRestClient() As IRestClient

@@ -4,7 +4,7 @@
 ' terms joined by AND, PageSize/PageNumber, CountOnly), api/v2/objects/PageCollection (ClearanceDoors, a TotalPages
 ' header row first), api/v2/Journal/FindInJournal and api/v2/CHUIDFormats (a header row first), all but Version and
 ' Login with the session-id header; the Connector's /api/activity (xpe_ccure header): GET answers when up, POST keeps
-' the activity and answers {Result, Error}. Answers come from a JSON store: {"login", "version", "connector_key",
+' the activity and answers {Result, Error}. Answers come from a JSON store: {"login", "version", "licensed", "connector_key",
 ' "objects": {"<type>": [...]}, "journal", "CHUIDFormats", "activities"}, seeded from CCURE9000RESTSeed.json.
 Imports System.Net
 Imports System.Text.RegularExpressions
@@ -55,7 +55,7 @@ Public Class cCCURE9000StandIn
                 m_lstSessions.Remove(req.Headers("session-id"))
                 Return "true"
             Case "Generic/IsCCURELicensed"
-                Return "true"
+                Return If(CBool(Store("licensed")), "true", "false")
             Case "v2/CHUIDFormats"
                 Return New JArray(New JObject From {{"Count", Store("CHUIDFormats").Count}}, Store("CHUIDFormats").Children())
             Case "v2/Journal/FindInJournal"

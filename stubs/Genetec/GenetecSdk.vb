@@ -117,7 +117,6 @@ Namespace Genetec.Sdk
     End Class
     Public Class LogonStatusChangedEventArgs
         Inherits EventArgs
-        Public Property Status As ConnectionStateCode
     End Class
     Public Class LogonFailedEventArgs
         Inherits EventArgs
@@ -161,7 +160,6 @@ Namespace Genetec.Sdk
         Public Event LoggedOn As EventHandler(Of LoggedOnEventArgs)
         Public Event LoggedOff As EventHandler(Of LoggedOffEventArgs)
         Public Event LogonFailed As EventHandler(Of LogonFailedEventArgs)
-        Public Event LogonStatusChanged As EventHandler(Of LogonStatusChangedEventArgs)
         Public Event EntitiesAdded As EventHandler(Of EntitiesAddedEventArgs)
         Public Event EntitiesRemoved As EventHandler(Of EntitiesRemovedEventArgs)
         Public Event EntitiesInvalidated As EventHandler(Of EntitiesInvalidatedEventArgs)
@@ -187,7 +185,6 @@ Namespace Genetec.Sdk
                 eCode = ConnectionStateCode.InvalidCredential
             End If
             m_bConnected = (eCode = ConnectionStateCode.Success)
-            RaiseEvent LogonStatusChanged(Me, New LogonStatusChangedEventArgs With {.Status = eCode})
             If m_bConnected Then
                 m_sFile = sServer
                 RaiseEvent LoggedOn(Me, New LoggedOnEventArgs With {.ServerName = sServer})

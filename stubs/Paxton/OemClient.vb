@@ -281,7 +281,7 @@ Namespace Paxton.Net2.OemClientLibrary
         End Property
         Public ReadOnly Property AcuStatus As Integer Implements IEventView.AcuStatus
             Get
-                Return 0
+                Return I("AcuStatus")
             End Get
         End Property
     End Class

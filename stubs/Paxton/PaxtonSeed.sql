@@ -14,7 +14,7 @@ CREATE TABLE AccessLevelDetail (AccessLevelID INT, AreaID INT, TimezoneID INT);
 CREATE TABLE Timezones (TimezoneID INT, Name TEXT);
 CREATE TABLE Timeslots (SlotID INT, TimezoneID INT, DayNo INT, StartTime TEXT, EndTime TEXT);
 CREATE TABLE EventsEx (EventID INTEGER PRIMARY KEY, EventTypeID INT, EventSubTypeID INT, EventTime TEXT, UserID INT, CardNumber INT,
-  SerialNumber INT, SubAddress INT, PeripheralName TEXT, FirstName TEXT, Surname TEXT, EventDetails TEXT);
+  SerialNumber INT, SubAddress INT, PeripheralName TEXT, FirstName TEXT, Surname TEXT, EventDetails TEXT, AcuStatus INT);
 INSERT INTO Operators VALUES (1, 'System engineer', 'net2');
 INSERT INTO Users (UserID, AccessLevelID, FirstName, Surname, ActivationDate, ExpiryDate, LastUpdated) VALUES
   (5, 1, 'Ada', 'Lovelace', '2024-01-01 00:00:00', '2030-01-01 00:00:00', '2024-01-02 03:04:05'),

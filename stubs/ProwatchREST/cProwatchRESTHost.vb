@@ -5,41 +5,14 @@
 ' events it is given in the store's "events" list.
 Imports System.Net
 Imports System.Text
-Imports System.Threading
 Imports Newtonsoft.Json.Linq
 
 Public Class cProwatchRESTHost
-    Public ReadOnly Store As JObject
-    Private m_listener As HttpListener
+    Inherits cStandInHttpListener
 
     Public Sub New(oSeed As JObject)
-        Store = oSeed
+        MyBase.New(oSeed)
         If Store("events") Is Nothing Then Store("events") = New JArray
-    End Sub
-
-    Public Sub Start(iPort As Integer)
-        m_listener = New HttpListener
-        m_listener.Prefixes.Add("http://localhost:" & iPort & "/")
-        m_listener.Start()
-        Dim th As New Thread(AddressOf Listen) With {.IsBackground = True}
-        th.Start(m_listener)
-    End Sub
-
-    Public Sub [Stop]()
-        If m_listener IsNot Nothing Then m_listener.Close()
-        m_listener = Nothing
-    End Sub
-
-    Private Sub Listen(o As Object)
-        Dim lis = CType(o, HttpListener)
-        While lis.IsListening
-            Try
-                Dim ctx = lis.GetContext()
-                ThreadPool.QueueUserWorkItem(Sub() Answer(ctx))
-            Catch ex As Exception
-                Exit While
-            End Try
-        End While
     End Sub
 
     Private Function List(sName As String) As JArray
@@ -47,39 +20,23 @@ Public Class cProwatchRESTHost
         Return If(p Is Nothing, New JArray, CType(p.Value, JArray))
     End Function
 
-    Private Sub Answer(ctx As HttpListenerContext)
-        Dim iStatus = 200
-        Dim oReply As JToken = Nothing
+    Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Try
             Dim sAuth = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(CStr(Store("login")) & ":" & CStr(Store("password"))))
-            Dim a = ctx.Request.Url.AbsolutePath.Trim("/"c).Split("/"c).Select(Function(s) Uri.UnescapeDataString(s).Trim().ToLowerInvariant()).ToArray()
-            If Store("login") IsNot Nothing AndAlso ctx.Request.Headers("Authorization") <> sAuth Then
-                iStatus = 401
-            ElseIf a.Length < 2 OrElse a(0) <> "pwapi" Then
-                iStatus = 404
-            ElseIf ctx.Request.HttpMethod = "POST" AndAlso String.Join("/", a.Skip(1)) = "events/reader" Then
-                Dim sBody = New IO.StreamReader(ctx.Request.InputStream).ReadToEnd()
+            Dim a = req.Url.AbsolutePath.Trim("/"c).Split("/"c).Select(Function(s) Uri.UnescapeDataString(s).Trim().ToLowerInvariant()).ToArray()
+            If Store("login") IsNot Nothing AndAlso req.Headers("Authorization") <> sAuth Then Return 401
+            If a.Length < 2 OrElse a(0) <> "pwapi" Then Return 404
+            If req.HttpMethod = "POST" AndAlso String.Join("/", a.Skip(1)) = "events/reader" Then
                 Dim t = JToken.Parse(sBody)
                 If t.Type = JTokenType.String Then t = JToken.Parse(CStr(t))
-                SyncLock Store
-                    List("events").Add(t)
-                End SyncLock
-                oReply = New JObject
-            Else
-                oReply = Lookup(a.Skip(1).ToArray())
-                If oReply Is Nothing Then iStatus = 404
+                List("events").Add(t)
+                Return New JObject
             End If
+            Return Lookup(a.Skip(1).ToArray())?.ToString(Newtonsoft.Json.Formatting.None)
         Catch ex As Exception
-            iStatus = 500
+            Return 500
         End Try
-        ctx.Response.StatusCode = iStatus
-        If oReply IsNot Nothing Then
-            Dim b = Encoding.UTF8.GetBytes(oReply.ToString(Newtonsoft.Json.Formatting.None))
-            ctx.Response.ContentType = "application/json"
-            ctx.Response.OutputStream.Write(b, 0, b.Length)
-        End If
-        ctx.Response.Close()
-    End Sub
+    End Function
 
     ' a: the path below /pwapi/, lower case.
     Private Function Lookup(a As String()) As JToken

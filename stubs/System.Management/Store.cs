@@ -16,7 +16,7 @@ using System.Threading;
 
 namespace System.Management
 {
-	public enum AuthenticationLevel { Unchanged = -1, Default = 0, None = 1, Connect = 2, Call = 3, Packet = 4, PacketIntegrity = 5, PacketPrivacy = 6 }
+	public enum AuthenticationLevel { Packet = 4 }
 
 	public class ConnectionOptions
 	{
@@ -81,7 +81,7 @@ namespace System.Management
 		internal EventArrivedEventArgs(ManagementBaseObject e) { NewEvent = e; }
 		public ManagementBaseObject NewEvent { get; }
 	}
-	public enum ManagementStatus { NoError = 0, CallCanceled = unchecked((int)0x80041032) }
+	public enum ManagementStatus { CallCanceled = unchecked((int)0x80041032) }
 	public class StoppedEventArgs : ManagementEventArgs
 	{
 		internal StoppedEventArgs(ManagementStatus status) { Status = status; }

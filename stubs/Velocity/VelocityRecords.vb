@@ -62,7 +62,6 @@ Namespace VelocityAdapter.People
         End Sub
     End Class
     Public Interface IPersonGroup
-        ReadOnly Property PersonGroupID As Integer
     End Interface
 
     Public Interface IPerson

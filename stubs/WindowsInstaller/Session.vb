@@ -5,10 +5,7 @@ Namespace Global.Microsoft.Deployment.WindowsInstaller
 
     Public Enum ActionResult
         Success = 0
-        SkipRemainingActions = 1
-        UserExit = 2
         Failure = 3
-        NotExecuted = 4
     End Enum
 
     <AttributeUsage(AttributeTargets.Method)>

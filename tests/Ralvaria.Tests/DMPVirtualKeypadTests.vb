@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Security.Cryptography.X509Certificates
 Imports DataManagerBase
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Models.modXPEModelDataTypes
@@ -23,20 +22,11 @@ Public Class DMPVirtualKeypadTests
         host.Load(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DMPVirtualKeypadSeed.json")))
         host.Start(iPort)
         Environment.SetEnvironmentVariable("https_proxy", "http://127.0.0.1:" & iPort)
-        ' Mono's TLS reads trust from the user's store that cert-sync fills; the entries go again afterwards.
-        Dim cert As New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx"), "")
-        Dim sB64 = Convert.ToBase64String(cert.RawData, Base64FormattingOptions.InsertLineBreaks)
-        Dim sPem = Path.Combine(Path.GetTempPath(), "dmp_standin.pem")
-        File.WriteAllText(sPem, "-----BEGIN CERTIFICATE-----" & vbLf & sB64 & vbLf & "-----END CERTIFICATE-----" & vbLf)
-        Process.Start(New ProcessStartInfo("cert-sync", "--quiet --user " & sPem) With {.UseShellExecute = False}).WaitForExit()
+        TrustStandInCert()
         Try
             Return f()
         Finally
-            Dim sTrust = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".config/.mono")
-            For Each sFile In Directory.GetFiles(sTrust, "*", SearchOption.AllDirectories)
-                If sFile.EndsWith(".0") AndAlso File.ReadAllText(sFile).Replace(vbLf, "").Contains(sB64.Replace(vbCrLf, "").Substring(0, 200)) OrElse
-                   sFile.EndsWith(".cer") AndAlso File.ReadAllBytes(sFile).SequenceEqual(cert.RawData) Then File.Delete(sFile)
-            Next
+            UntrustStandInCert()
             Environment.SetEnvironmentVariable("https_proxy", Nothing)
             host.Stop()
         End Try

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Security.Cryptography.X509Certificates
 Imports DataManagerBase
 Imports Newtonsoft.Json.Linq
 Imports Ralvaria.DatabaseSync
@@ -35,6 +36,27 @@ Friend Module modPluginTestHost
         Assert.True(Rows IsNot Nothing, sErr)
     End Function
 
+    ' Mono's TLS reads trust from the user's store that cert-sync fills: the HTTPS stand-ins' standin.pfx goes in there
+    ' for a test, and its entries go again afterwards.
+    Private Function StandInCert() As X509Certificate2
+        Return New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx"), "")
+    End Function
+
+    Sub TrustStandInCert()
+        Dim sPem = Path.Combine(Path.GetTempPath(), "dm_standin.pem")
+        File.WriteAllText(sPem, "-----BEGIN CERTIFICATE-----" & vbLf & Convert.ToBase64String(StandInCert().RawData, Base64FormattingOptions.InsertLineBreaks) & vbLf & "-----END CERTIFICATE-----" & vbLf)
+        Process.Start(New ProcessStartInfo("cert-sync", "--quiet --user " & sPem) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
+    Sub UntrustStandInCert()
+        Dim baCert = StandInCert().RawData, sB64 = Convert.ToBase64String(baCert)
+        Dim sTrust = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".config/.mono")
+        For Each sFile In Directory.GetFiles(sTrust, "*", SearchOption.AllDirectories)
+            If sFile.EndsWith(".0") AndAlso File.ReadAllText(sFile).Replace(vbLf, "").Contains(sB64.Substring(0, 200)) OrElse
+               sFile.EndsWith(".cer") AndAlso File.ReadAllBytes(sFile).SequenceEqual(baCert) Then File.Delete(sFile)
+        Next
+    End Sub
+
     ' Plays the user of a plug-in's setup form: once it shows, fills the named text boxes and clicks the named button.
     Function RunSetupForm(dm As IDataManager, dicText As Dictionary(Of String, String), sButton As String) As DialogResult
         Dim tmr As New Timer With {.Interval = 200}
@@ -57,8 +79,17 @@ Friend Module modPluginTestHost
 End Module
 
 Public Class VerkadaDataManagerTests
+    Implements IDisposable
 
     Private Const PORT As Integer = 41200
+
+    Public Sub New()
+        TrustStandInCert()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UntrustStandInCert()
+    End Sub
 
     ' Two people with a card each (Ada with a photo), two doors, one access level holding both doors and Ada's group.
     Private Shared Function Seed() As JObject
@@ -75,7 +106,7 @@ Public Class VerkadaDataManagerTests
     End Function
 
     Private Shared Function Settings(iPort As Integer) As Hashtable
-        Return New Hashtable From {{"api_host", "http://localhost:" & iPort}, {"api_key", "k-1"}, {"sync_dm_activities", True}}
+        Return New Hashtable From {{"api_host", "localhost:" & iPort}, {"api_key", "k-1"}, {"sync_dm_activities", True}}
     End Function
 
     <Fact>
