@@ -26,8 +26,8 @@ Public Class cDataManagePlugin
         If lstRealPaths.Count > 0 Then
             Dim sPattern = "*datamanagerplugin*.dll"
             For Each sPath In lstRealPaths
-                ' Subfolders are searched too.
-                lstPaths2Scan.AddRange(IO.Directory.GetFiles(sPath, sPattern, IO.SearchOption.AllDirectories))
+                ' Subfolders are searched too; the pattern is matched on the lower-cased name, so a case-sensitive file system finds them too.
+                lstPaths2Scan.AddRange(IO.Directory.GetFiles(sPath, "*.dll", IO.SearchOption.AllDirectories).Where(Function(f) IO.Path.GetFileName(f).ToLower() Like sPattern))
             Next
         End If
 

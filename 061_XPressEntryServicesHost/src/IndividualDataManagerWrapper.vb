@@ -124,6 +124,9 @@ Public Class IndividualDataManagerWrapper
 
     Public Sub StartRunning()
         If DataManager Is Nothing Then Return
+        ' The status check logs the plug-in in (several do so nowhere else) before it watches or syncs.
+        Dim sErr As String = ""
+        If Not DataManager.GetStatus(sErr) Then RaiseEvent LoggedEvent(Me, "Data Manager Status: " & sErr, LOG_TYPE.ERROR)
         If NullToBoolean(m_htSettings(DM_FIELD_DM_WATCH_TABLES), True) Then DataManager.StartWatchingTables()
         For Each si As SyncInfo In m_Syncs.Values
             si.StartRunning()

@@ -1754,6 +1754,8 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                         If l1.id <= 0 Then
                             l1.id = htDBData(l1.external_id).id
                         End If
+                        ' A user's picture link is set by the pictures sync, not by the source: one the source leaves unset keeps the stored link.
+                        If TypeOf l1 Is UserData AndAlso CType(l1, UserData).picture_id <= 0 Then CType(l1, UserData).picture_id = htDBData(l1.external_id).picture_id
 
                         ' This relies on BaseData's own <> comparison. A record equal to its
                         ' stored copy is dropped here and is never written or reported as changed.

@@ -166,6 +166,7 @@ Public Class ServicesHostTests
         Assert.Equal("SampleDataManager", t.Name)
         Dim dm = DirectCast(Activator.CreateInstance(t), IDataManager)
         Assert.Equal(DATAMANAGER_TYPE.SAMPLE, dm.GetDataManagerType())
+        Assert.Equal(t, XPressEntryServer.cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SAMPLE))
     End Sub
 
 End Class

@@ -53,15 +53,17 @@ Public Class SiPassIntegratedDataManagerTests
         Try
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(42900), guid)
-            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.Start(""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("c1 Ada Lovelace;c2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
             Assert.Equal("7001 c1 ;7002 c2 Void", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
-            Assert.Equal("c1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id"))
+            Assert.Equal("c1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id AND u.picture_id = p.id"))
             Assert.Equal("ap1 Main entrance;ap2 Warehouse", Joined("SELECT external_id || ' ' || name FROM readers WHERE external_id IS NOT NULL ORDER BY 1"))
             Assert.Equal("c1 Staff;c1 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
             Assert.Equal("Staff ap1;Staff ap2;Stores ap2", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
             Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = 'z1'"))
+            edm.Dispose()
         Finally
             hosts(0).Stop() : hosts(1).Stop()
         End Try
