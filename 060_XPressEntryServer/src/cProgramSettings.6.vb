@@ -23,6 +23,7 @@ Partial Public Class cProgramSettings
         If Not SaveSettingToDB("max_log_size", CStr(m_SettingsVariables.IMaxLogSize), sErr, conn, trans) Then Return False
         If Not SaveSettingToDB("max_log_age", CStr(m_SettingsVariables.IMaxLogAge), sErr, conn, trans) Then Return False
         If Not SaveSettingToDB("log_purge_minutes", CStr(m_SettingsVariables.ILogPurgeMinutes), sErr, conn, trans) Then Return False
+        If Not SaveSettingToDB("include_guid_in_dm_log", m_SettingsVariables.IncludeGUIDINDataManagerLog, sErr, conn, trans) Then Return False
 
         Return True
     End Function

@@ -411,6 +411,7 @@ Partial Public Class frmMain
         UpdateMessagesAlert()
         UpdateAlarmsCount()
         ShowImportStatus()
+        DockAddEditAndMusterForms()
         tmrUpdateDisplay.Enabled = True
         tmrCheckin.Enabled = True
         Return True

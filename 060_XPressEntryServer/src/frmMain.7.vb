@@ -528,9 +528,39 @@ Partial Public Class frmMain
 
 #Region "Admin ad-hoc"
 
-    ' The user is edited on the edit tab.
+    ' The user clicked (a muster tile, or a row of the activity views) is edited on the edit tab.
     Private Sub EditUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EditUserToolStripMenuItem.Click, EntryExitEditUserToolStripMenuItem.Click
+        Dim iUserID As Integer = If(sender Is EditUserToolStripMenuItem AndAlso g_frmMuster IsNot Nothing, g_frmMuster.SelectedUserID, m_iSelectedUserID)
         tcMainTabs.SelectedTab = tabEdit
+        If g_frmAddEditInfo IsNot Nothing Then g_frmAddEditInfo.EditUser(iUserID)
+    End Sub
+
+    ''' <summary>
+    ''' Makes the edit and muster forms, once the service client is there, and docks each in its tab's panel; the muster
+    ''' tiles take the muster list menu and Finish Muster is finished here.
+    ''' </summary>
+    Friend Sub DockAddEditAndMusterForms()
+        If g_cXPEAPIServiceClient Is Nothing OrElse g_frmMuster IsNot Nothing Then Exit Sub
+        g_frmAddEditInfo = New frmAddEditInfo(g_cXPEAPIServiceClient, g_Settings.AllVariables)
+        g_frmMuster = New frmMuster(g_cXPEAPIServiceClient, g_Settings.AllVariables) With {.UserContextMenu = cmsMusterList}
+        AddHandler g_frmMuster.FinishMusterClicked, AddressOf FinishMuster
+        For Each kv In {New KeyValuePair(Of Form, Control)(g_frmAddEditInfo, DockPanelAddEdit), New KeyValuePair(Of Form, Control)(g_frmMuster, DockPanelMuster)}
+            kv.Key.TopLevel = False
+            kv.Key.FormBorderStyle = FormBorderStyle.None
+            kv.Key.Dock = DockStyle.Fill
+            kv.Value.Controls.Add(kv.Key)
+            kv.Key.Show()
+        Next
+    End Sub
+
+    ' Finishes the muster of this computer's muster site as a new muster, or adds it to one chosen, by dlgFinishMuster.
+    Private Sub FinishMuster(sender As Object, e As EventArgs)
+        Dim sErr As String = "", md As MusterData = Nothing
+        Using dlg As New dlgFinishMuster
+            If dlg.ShowFinishMusterDialog(g_cXPEAPIServiceClient.GetMusters(sErr), "Muster " & Now.ToString("g"), "", md) <> DialogResult.OK Then Exit Sub
+        End Using
+        If Not g_cXPEAPIServiceClient.FinishMuster(My.Settings.SelectedMusteringGroup, md.id, md.name, md.description, md.id > 0, sErr) Then MsgBox(sErr)
+        g_frmMuster.FillFilteredMuster()
     End Sub
 
     ' Logs out the login in use, or asks for one.

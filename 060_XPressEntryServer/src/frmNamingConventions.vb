@@ -166,9 +166,9 @@ Public Class frmNamingConventions
         dgvBadgeDefinedFields.Rows(0).Cells("colBadgeGlobal").Value = g_Settings.NCBDFWithType1.bShowGlobally
         dgvBadgeDefinedFields.Rows(1).Cells("colBadgeGlobal").Value = g_Settings.NCBDFWithType2.bShowGlobally
         dgvBadgeDefinedFields.Rows(2).Cells("colBadgeGlobal").Value = g_Settings.NCBDFWithType3.bShowGlobally
-        dgvBadgeDefinedFields.Rows(0).Cells("colBadgeType").Value = g_Settings.NCBDFWithType1.iType.ToString
-        dgvBadgeDefinedFields.Rows(1).Cells("colBadgeType").Value = g_Settings.NCBDFWithType2.iType.ToString
-        dgvBadgeDefinedFields.Rows(2).Cells("colBadgeType").Value = g_Settings.NCBDFWithType3.iType.ToString
+        dgvBadgeDefinedFields.Rows(0).Cells("colBadgeType").Value = g_Settings.NCBDFWithType1.iType.ToString("D")
+        dgvBadgeDefinedFields.Rows(1).Cells("colBadgeType").Value = g_Settings.NCBDFWithType2.iType.ToString("D")
+        dgvBadgeDefinedFields.Rows(2).Cells("colBadgeType").Value = g_Settings.NCBDFWithType3.iType.ToString("D")
         ' From here on, user edits raise SetRecordDirty.
         m_bFillingFields = False
     End Sub

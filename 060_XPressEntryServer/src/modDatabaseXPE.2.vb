@@ -445,7 +445,7 @@ Partial Module modDatabaseXPE
         ' not limit it to one digit.
         g_htTableVersions("server_activities") = 2
         g_htTableCreateStatements.Add("server_activities", "(id INTEGER PRIMARY KEY, user_id INTEGER(11),login VARCHAR(255),source_ip VARCHAR(255),source_app VARCHAR(255)," &
-                              "in_or_out BOOLEAN DEFAULT 0,login_type INTEGER(11),success BOOLEAN DEFAULT 0,timestamp TICKS,created_at TICKS,updated_at TICKS,active INTEGER(1))")
+                              "in_or_out BOOLEAN DEFAULT 0,login_type INTEGER(11),success BOOLEAN DEFAULT 0,timestamp TICKS,booted_at TICKS,checked_in_at TICKS,created_at TICKS,updated_at TICKS,active INTEGER(1))")
 
         ' is_hazard_area defaults to 1, so a zone inserted without it is flagged as a hazard area;
         ' the other area flags default to 0. parent_zone_id defaults to NULL, so here "no parent"

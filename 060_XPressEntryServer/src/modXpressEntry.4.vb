@@ -434,8 +434,8 @@ Partial Public Module modXpressEntry
 
                         If Not dr Is Nothing Then
                             If Not dr("tiny") Is DBNull.Value Then
-                                ' read the tiny image directly as a byte stream from the DB
-                                dgvr.Cells(1).Value = dr("tiny")
+                                ' the tiny image from the DB, made an Image for the cell
+                                dgvr.Cells(1).Value = ByteArrayToImage(dr("tiny"))
                             Else
                                 dgvr.Cells(1).Value = My.Resources.small_blank_face
 
@@ -448,7 +448,7 @@ Partial Public Module modXpressEntry
                     End If
                 Else
                     ' A caller that supplies the picture bytes skips the database lookup.
-                    dgvr.Cells(1).Value = pic ' raw byte stream
+                    dgvr.Cells(1).Value = ByteArrayToImage(pic) ' the image cell takes an Image, not the raw bytes
                 End If
 
             End If

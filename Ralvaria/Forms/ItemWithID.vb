@@ -1,8 +1,8 @@
 Namespace Forms
     Public Class ItemWithID
-        ''' <summary>Properties, so that list bindings (DisplayMember "Name", ValueMember "ID") find them.</summary>
+        ''' <summary>Properties, so that list bindings (DisplayMember "Name", ValueMember "ID") find them; the ID is text, as callers join it with "+".</summary>
         Public Property Name As String = ""
-        Public Property ID As Object = Nothing
+        Public Property ID As String = Nothing
 
         Public Sub New()
         End Sub
@@ -23,7 +23,7 @@ Namespace Forms
         End Function
 
         ''' <summary>The ID of the selected item, or oDefault when nothing is selected.</summary>
-        Public Shared Function GetComboIDValue(ByVal cbo As Object, Optional ByVal oDefault As Object = Nothing) As Object
+        Public Shared Function GetComboIDValue(ByVal cbo As Object, Optional ByVal oDefault As Object = Nothing) As String
             Dim item As ItemWithID = TryCast(cbo.SelectedItem, ItemWithID)
             If item Is Nothing Then Return oDefault
             Return item.ID

@@ -106,7 +106,7 @@ Namespace Utilities
             If sHex.Length < 3 OrElse Not modByteFunctions.IsValidHex(sHex) Then Return False
             Dim iBits As Integer = Convert.ToInt32(sHex.Substring(0, 2), 16)
             If iBits <= 0 Then iBits = m_iBits
-            Dim sBin As String = modByteFunctions.HexStringToBinStr(sHex.Substring(2))
+            Dim sBin As String = modByteFunctions.HexStringToBinStr(sHex.Substring(2)).PadLeft(iBits, "0"c)
             If sBin.Length < iBits OrElse m_aFormats Is Nothing Then Return False
             sBin = sBin.Substring(sBin.Length - iBits)
             Format = m_aFormats.FirstOrDefault(Function(f) f IsNot Nothing AndAlso f.Number_Bits = iBits)

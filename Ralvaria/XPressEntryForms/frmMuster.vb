@@ -4,7 +4,8 @@ Namespace Global.XPressEntryForms
 
     ''' <summary>
     ''' Who is in which zone: one tile per person, grouped by the zone they are in (zones marked outside are left out),
-    ''' narrowed by a filter text, kept up to date from the server's activities and zone changes.
+    ''' narrowed by a filter text, kept up to date from the server's activities and zone changes. Finish Muster asks
+    ''' the window that holds it to finish the muster (FinishMusterClicked).
     ''' </summary>
     Public Class frmMuster
         Inherits Ralvaria.Forms.frmRTLBase
@@ -13,6 +14,9 @@ Namespace Global.XPressEntryForms
         Private ReadOnly m_txtFilter As New TextBox With {.Dock = DockStyle.Top}
         Friend ReadOnly m_lsv As New ListView With {.Dock = DockStyle.Fill, .View = View.Tile}
         Private ReadOnly m_dicZones As New Dictionary(Of Integer, ZoneData)
+        Friend ReadOnly m_btnFinish As New Button With {.Dock = DockStyle.Bottom, .Text = "Finish Muster", .Height = 32}
+
+        Public Event FinishMusterClicked As EventHandler
 
         Public Sub New(ByVal oApi As XPressEntry.IXPressEntryAPI, ByVal settings As XPressEntry.cSettingsVariables)
             m_oApi = oApi
@@ -20,9 +24,25 @@ Namespace Global.XPressEntryForms
             Size = New Size(820, 520)
             Controls.Add(m_lsv)
             Controls.Add(m_txtFilter)
+            Controls.Add(m_btnFinish)
             HandleSettingsChanged(settings)
             AddHandler m_txtFilter.TextChanged, Sub() FillFilteredMuster()
+            AddHandler m_btnFinish.Click, Sub() RaiseEvent FinishMusterClicked(Me, EventArgs.Empty)
         End Sub
+
+        ''' <summary>The menu a tile shows on a right click.</summary>
+        Public WriteOnly Property UserContextMenu As ContextMenuStrip
+            Set(value As ContextMenuStrip)
+                m_lsv.ContextMenuStrip = value
+            End Set
+        End Property
+
+        ''' <summary>The person of the tile selected, or -1.</summary>
+        Public ReadOnly Property SelectedUserID As Integer
+            Get
+                Return If(m_lsv.SelectedItems.Count > 0, CInt(m_lsv.SelectedItems(0).Name), -1)
+            End Get
+        End Property
 
         Protected Overrides Sub OnLoad(ByVal e As EventArgs)
             MyBase.OnLoad(e)

@@ -27,19 +27,19 @@ Namespace Global.XPressReports
             Dim btn As New Button With {.Text = "Generate", .Dock = DockStyle.Bottom, .Enabled = False}
             For Each r In lstReports
                 Dim sSection = lstSections.Where(Function(s) s.id = r.parent_section_id).Select(Function(s) s.name).DefaultIfEmpty("N/A").First()
-                lst.Items.Add(New Ralvaria.Forms.ItemWithID(sSection & " - " & r.name, r))
+                lst.Items.Add(New Ralvaria.Forms.ItemWithID(sSection & " - " & r.name, lstReports.IndexOf(r)))
             Next
             AddHandler lst.SelectedIndexChanged, Sub()
                                                     dgv.Rows.Clear()
                                                     Dim item = TryCast(lst.SelectedItem, Ralvaria.Forms.ItemWithID)
                                                     btn.Enabled = item IsNot Nothing
                                                     If item Is Nothing Then Exit Sub
-                                                    For Each f In DirectCast(item.ID, ReportInformation).BuildDefaultReportValues().lstFilterDatas
+                                                    For Each f In lstReports(CInt(item.ID)).BuildDefaultReportValues().lstFilterDatas
                                                         dgv.Rows.Add(f.name, f.sValue)
                                                     Next
                                                 End Sub
             AddHandler btn.Click, Sub()
-                                      Dim ri = DirectCast(DirectCast(lst.SelectedItem, Ralvaria.Forms.ItemWithID).ID, ReportInformation)
+                                      Dim ri = lstReports(CInt(DirectCast(lst.SelectedItem, Ralvaria.Forms.ItemWithID).ID))
                                       Dim values As New XPRReportValues()
                                       For Each row As DataGridViewRow In dgv.Rows
                                           values.lstFilterDatas.Add(New XPRReportFilterValue With {.name = CStr(row.Cells(0).Value), .sValue = If(row.Cells(1).Value, "").ToString()})

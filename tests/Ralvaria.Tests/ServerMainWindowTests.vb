@@ -139,4 +139,112 @@ Public Class ServerMainWindowTests
         End Using
     End Sub
 
+    ' Edit User on a row clicked puts that user in the edit tab's form, whose Save goes through the service (which, behind
+    ' the licence, refuses); the muster tab shows who is in each zone and Finish Muster files the muster by dlgFinishMuster.
+    <Fact>
+    Public Sub EditAndMusterTabsWorkThroughTheService()
+        Dim frm = NewMainWindow()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO muster_activities (user_id, user_name, zone_end_id, status, timestamp) VALUES (9, 'Conway, Cy', 6, 'SCANNED', NOW())", ""))
+        Dim host = ServicesHostTests.NewHost()
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Try
+            frm.DockAddEditAndMusterForms()
+            GetType(frmMain).GetField("m_iSelectedUserID", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, 8)
+            Run(frm, "EditUserToolStripMenuItem_Click")
+            Assert.Same(frm.tabEdit, frm.tcMainTabs.SelectedTab)
+            Assert.Same(frm.DockPanelAddEdit, g_frmAddEditInfo.Parent)
+            Dim edit = g_frmAddEditInfo.Controls.OfType(Of FlowLayoutPanel).Single().Controls
+            Dim txt = edit.OfType(Of TextBox).ToList()
+            Assert.Equal({"Bob", "Babbage"}, {txt(0).Text, txt(1).Text})
+            txt(1).Text = "Byron"
+            edit.OfType(Of Button).Single().PerformClick()
+            Assert.Equal("Service Not Licensed", edit.OfType(Of Label).Last().Text)
+            Assert.Equal("Babbage", modDatabase.GetDataTableBySQL("SELECT last_name FROM users WHERE id = 8").Rows(0)(0))
+
+            Run(frm, "mnuMuster_Click")
+            g_frmMuster.FillFilteredMuster()
+            Dim lsv = g_frmMuster.Controls.OfType(Of ListView).Single()
+            Assert.Equal({"Building (0)", "Plant (2)", "Yard (1)"}, lsv.Groups.Cast(Of ListViewGroup).Select(Function(g) g.Header).OrderBy(Function(s) s))
+            ' The dialog, shown modally, is given a name and confirmed.
+            Dim tmr As New Timer With {.Interval = 200}
+            AddHandler tmr.Tick, Sub()
+                                     For Each dlg In Application.OpenForms.OfType(Of dlgFinishMuster).ToList()
+                                         tmr.Stop()
+                                         dlg.txtMusterName.Text = "Fire drill"
+                                         dlg.OK_Button.PerformClick()
+                                     Next
+                                 End Sub
+            tmr.Start()
+            g_frmMuster.Controls.OfType(Of Button).Single().PerformClick()
+            Dim dt = modDatabase.GetDataTableBySQL("SELECT m.name, a.status FROM musters m JOIN muster_activities a ON a.muster_id = m.id")
+            Assert.Equal({"Fire drill VERIFIED"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)}"))
+        Finally
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            g_frmAddEditInfo = Nothing
+            g_frmMuster = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
+    End Sub
+
+    ' Each settings page saves what it shows: the reset hour 0 (12 AM), the badge fields' types, the GUID log flag, and
+    ' the reader profile's sounds.
+    <Fact>
+    Public Sub SettingsPagesSaveWhatTheyShow()
+        NewMainWindow()
+        g_Settings.UserAccessCountResetTime = 0
+        Dim gen As New frmGeneral()
+        gen.LoadData()
+        gen.SaveData()
+        Assert.Equal(0, g_Settings.UserAccessCountResetTime)
+
+        Dim nc As New frmNamingConventions()
+        nc.LoadData()
+        nc.dgvBadgeDefinedFields.Rows(1).Cells("colBadgeType").Value = CStr(CInt(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox))
+        nc.SaveData()
+        Assert.Equal(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox, g_Settings.NCBDFWithType2.iType)
+
+        Dim lg As New frmLogging(Nothing)
+        lg.LoadData()
+        lg.chkIncludeGUIDInLog.Checked = True
+        lg.SaveData()
+        Assert.Equal("True", modDatabase.GetDataTableBySQL("SELECT value FROM settings WHERE name = 'include_guid_in_dm_log'").Rows(0)(0))
+
+        ' The reader profile pages save in turn, General first: its sounds are joined as text.
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
+        Dim prof As New Ralvaria.Models.ReaderProfileData(dr)
+        Dim rd As New frmRdGeneral()
+        rd.LoadReaderProfile(dr, prof)
+        rd.SaveReaderProfile(Nothing, prof)
+        Assert.Equal("1;2;3;1", prof.reader_validation_sounds)
+    End Sub
+
+    ' With Show Images on, each row's picture (the user's, or the blank face) is an image the grid can paint.
+    <Fact>
+    Public Sub ActivityGridsShowThePictures()
+        Dim frm = NewMainWindow()
+        Dim lstParams As New List(Of Data.Common.DbParameter) From {modDatabase.NewDbParameter("tiny", DbType.Binary, Ralvaria.Forms.modImageProcessing.ImageToByteArray(New Bitmap(6, 6)), -1)}
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO pictures (id, tiny) VALUES (3, @tiny)", lstParams, "", Nothing, Nothing))
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE users SET picture_id = 3 WHERE id = 5", ""))
+        frm.LoadDataGrid(Nothing, frm.dgvRecentAct, Date.Now.AddDays(-1), "", 100, True)
+        Assert.Equal(4, frm.dgvRecentAct.Rows.Count)
+        Assert.All(frm.dgvRecentAct.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.IsAssignableFrom(Of Image)(r.Cells(1).FormattedValue))
+    End Sub
+
+    <Fact>
+    Public Sub CheckinStampsTheLatestServerStart()
+        Dim frm = NewMainWindow()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery(modXpeSql.XPE_SQL_RECORD_SERVER_BOOTUP, ""))
+        Run(frm, "tmrCheckin_Tick")
+        Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM server_activities WHERE checked_in_at IS NOT NULL"))
+    End Sub
+
+    ' The Wiegand formats shipped beside the program (WF.INI) are the settings' default: Test Wiegand reads a 26-bit card.
+    <Fact>
+    Public Sub TestWiegandReadsTheShippedFormats()
+        NewMainWindow()
+        Dim wbi As New Ralvaria.Utilities.cWiegandBadgeInput(Ralvaria.Utilities.cWiegandBadgeInput.DATA_SOURCE.DATA_SOURCE_HID_RFID_READER, "1A1802B2", 26, 1, Ralvaria.Utilities.modWiegandFormats.g_aWF)
+        Assert.Equal("12 345", wbi.FacilityCode & " " & wbi.ToString)
+    End Sub
+
 End Class

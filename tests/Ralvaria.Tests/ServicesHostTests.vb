@@ -46,20 +46,20 @@ Public Class ServicesHostTests
     End Sub
 
     ' A host as its constructor leaves it behind the licence check: logging through the log queue.
-    Private Shared Function NewHost() As cXPEServiceHost
+    Friend Shared Function NewHost() As cXPEServiceHost
         Dim host = DirectCast(FormatterServices.GetUninitializedObject(GetType(cXPEServiceHost)), cXPEServiceHost)
         Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(AddressOf host.ServerLogActivity, modDatabase.GlobalDb(), Nothing)
         Return host
     End Function
 
-    Private Shared Sub StopHost(host As cXPEServiceHost, client As cXPressEntryAPIServiceInterface)
+    Friend Shared Sub StopHost(host As cXPEServiceHost, client As cXPressEntryAPIServiceInterface)
         client.Dispose()
         host.StopServiceHost()
         Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
     End Sub
 
     ' StartServiceHost on its API port with the given session instances; the 008 client connected to it.
-    Private Shared Function StartHostAndConnect(host As cXPEServiceHost) As cXPressEntryAPIServiceInterface
+    Friend Shared Function StartHostAndConnect(host As cXPEServiceHost) As cXPressEntryAPIServiceInterface
         Dim sh As ServiceHost = host.StartServiceHost(29999)
         Assert.NotNull(sh)
         For Each cd As ChannelDispatcher In sh.ChannelDispatchers
