@@ -146,6 +146,8 @@ Public Class ServerMainWindowTests
         Dim frm = NewMainWindow()
         Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO muster_activities (user_id, user_name, zone_end_id, status, timestamp) VALUES (9, 'Conway, Cy', 6, 'SCANNED', NOW())", ""))
         Dim host = ServicesHostTests.NewHost()
+        ' The host's settings, as its start reads them.
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
         Dim client = ServicesHostTests.StartHostAndConnect(host)
         modXPEFormHelpers.g_cXPEAPIServiceClient = client
         Try
@@ -158,7 +160,8 @@ Public Class ServerMainWindowTests
             Dim txt = edit.OfType(Of TextBox).ToList()
             Assert.Equal({"Bob", "Babbage"}, {txt(0).Text, txt(1).Text})
             txt(1).Text = "Byron"
-            edit.OfType(Of Button).Single().PerformClick()
+            ' Save, as its button runs it (the window is not shown, so PerformClick would not).
+            GetType(XPressEntryForms.frmAddEditInfo).GetMethod("SaveUser", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g_frmAddEditInfo, Nothing)
             Assert.Equal("Service Not Licensed", edit.OfType(Of Label).Last().Text)
             Assert.Equal("Babbage", modDatabase.GetDataTableBySQL("SELECT last_name FROM users WHERE id = 8").Rows(0)(0))
 
@@ -176,11 +179,13 @@ Public Class ServerMainWindowTests
                                      Next
                                  End Sub
             tmr.Start()
-            g_frmMuster.Controls.OfType(Of Button).Single().PerformClick()
-            Dim dt = modDatabase.GetDataTableBySQL("SELECT m.name, a.status FROM musters m JOIN muster_activities a ON a.muster_id = m.id")
-            Assert.Equal({"Fire drill VERIFIED"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)}"))
+            Run(frm, "FinishMuster")
+            ' Cy, scanned, is verified in it; Ada and Bob, still in the plant, are filed as unverified.
+            Dim dt = modDatabase.GetDataTableBySQL("SELECT m.name, a.user_id, a.status FROM musters m JOIN muster_activities a ON a.muster_id = m.id ORDER BY a.user_id")
+            Assert.Equal({"Fire drill 5 UNVERIFIED", "Fire drill 8 UNVERIFIED", "Fire drill 9 VERIFIED"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {r(2)}"))
         Finally
             modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
             g_frmAddEditInfo = Nothing
             g_frmMuster = Nothing
             ServicesHostTests.StopHost(host, client)
