@@ -57,7 +57,7 @@ Friend Module modPluginTestHost
         Next
     End Sub
 
-    ' Plays the user of a plug-in's setup form: once it shows, fills the named text boxes and clicks the named button.
+    ' Plays the user of a plug-in's setup form: once it shows, fills the named text boxes and clicks the named buttons ("," between them), in turn.
     Function RunSetupForm(dm As IDataManager, dicText As Dictionary(Of String, String), sButton As String) As DialogResult
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
@@ -67,7 +67,9 @@ Friend Module modPluginTestHost
                                          For Each kv In dicText
                                              f.Controls.Find(kv.Key, True)(0).Text = kv.Value
                                          Next
-                                         CType(f.Controls.Find(sButton, True)(0), Button).PerformClick()
+                                         For Each sBtn In sButton.Split(","c)
+                                             CType(f.Controls.Find(sBtn, True)(0), Button).PerformClick()
+                                         Next
                                          Exit For
                                      End If
                                  Next

@@ -26,9 +26,10 @@ Public Class WINPAKDataManagerTests
     Public Sub SetupFormListsSubAccountsAndSavesItsSettings()
         Dim guid As Guid
         Dim dm = StartDataManager(DATAMANAGER_TYPE.WINPAK, Settings(NewServer()), guid).GetInternalDM(guid)
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtLogin", "ops2"}, {"cmbSubAccount", "South"}}, "btnOK"))
+        ' South is added to the synced sub-accounts beside North.
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtLogin", "ops2"}, {"cmbSubAccount", "South"}}, "btnAddSubAccount,btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"ops2", "Main", "South", "North", "11"}, {ht("username"), ht("accountName"), ht("subaccountName"), ht("sSubAccountNames"), ht("sSubAccountIDs")})
+        Assert.Equal({"ops2", "Main", "South", "North,South", "11,12"}, {ht("username"), ht("accountName"), ht("subaccountName"), ht("sSubAccountNames"), ht("sSubAccountIDs")})
     End Sub
 
     <Fact>
