@@ -630,8 +630,8 @@ Partial Public Class frmMainDatabaseTool
     End Sub
     Private Sub btnCheckCertificate_Click(sender As Object, e As EventArgs) Handles btnCheckCertificate.Click
         If g_Settings Is Nothing Then Exit Sub
-        ' Looks up by ServiceCertFindValue, not by SSLCertThumbprint.
-        Dim cert As X509Certificate2 = modCertificate.GetCertificate(g_Settings.ServiceCertFindValue)
+        ' Looks up the stored store, find type and ServiceCertFindValue, not SSLCertThumbprint.
+        Dim cert As X509Certificate2 = modCertificate.GetCertificate()
         If cert Is Nothing Then
             lblCertificateExists.Text = "Certificate does Not exist.  Please Select a service certificate Or create a self signed XPressEntry Service Certificate"
         Else

@@ -243,10 +243,13 @@ Public Class cStartupImportData
                 End If
 
                 Dim iTableRecordsChanged As Integer = 0
-                ' Naming is reversed here: destConn holds the external connection and goes into
-                ' the source slot, and the local connection in sourceConn goes into the
-                ' destination slot. The local transaction is open from the start for every table.
-                Dim bTableImportSucceeded As Boolean = ImportExportGenericTable(drTable, bImportedData, bTransactionCommitted, destConn, destTrans, sourceConn, sourceTrans, iTableRecordsChanged, lstUpdatedRecords)
+                ' Naming is reversed here: destConn holds the external connection and sourceConn
+                ' the local one. An import reads the external side into the local database, an
+                ' export the local side into the external one, as RunSelectedImport passes them.
+                ' The local transaction is open from the start for every table.
+                Dim bTableImportSucceeded As Boolean = If(CBool(drTable("is_export")),
+                    ImportExportGenericTable(drTable, bImportedData, bTransactionCommitted, sourceConn, sourceTrans, destConn, destTrans, iTableRecordsChanged, lstUpdatedRecords),
+                    ImportExportGenericTable(drTable, bImportedData, bTransactionCommitted, destConn, destTrans, sourceConn, sourceTrans, iTableRecordsChanged, lstUpdatedRecords))
                 ' The first failing table ends the whole run, and the remaining tables are not
                 ' processed.
                 If Not bTableImportSucceeded Then

@@ -76,7 +76,7 @@ Partial Module modDatabaseXPE
     Dim failedTables As String = ""
     Try
       'Get all table names from the database.
-      Dim dtTables As DataTable = GetDataTableBySQL("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES", conn, trans, sErr)
+      Dim dtTables As DataTable = GetDataTableBySQL(If(g_iConnType = DB_TYPES.SQLITE, "SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table'", "SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES"), conn, trans, sErr)
       If dtTables IsNot Nothing AndAlso dtTables.Rows.Count > 0 Then
         For Each drTbl As DataRow In dtTables.Rows
           Dim sTable As String = NullToString(drTbl("TABLE_NAME"), "")
@@ -195,7 +195,7 @@ Partial Module modDatabaseXPE
       trans = conn.BeginTransaction()
 
       'Get all table names from the database.
-      Dim dtTables As DataTable = GetDataTableBySQL("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES", conn, trans, sErr)
+      Dim dtTables As DataTable = GetDataTableBySQL(If(g_iConnType = DB_TYPES.SQLITE, "SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table'", "SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES"), conn, trans, sErr)
       If dtTables IsNot Nothing AndAlso dtTables.Rows.Count > 0 Then
         For Each drTbl As DataRow In dtTables.Rows
           'Check if the current table has an application_id column.
@@ -392,7 +392,7 @@ Partial Module modDatabaseXPE
       End If
 
       ' check if the users_ntid table still exists, which it may not in cases where migrations were not run
-      Dim users_ntidsTableExists As DataRowCollection = GetDataRowsBySQL(String.Format("SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = N'{0}'", "users_ntids"), conn, trans, sErr, -1)
+      Dim users_ntidsTableExists As DataRowCollection = GetDataRowsBySQL(String.Format(If(g_iConnType = DB_TYPES.SQLITE, "SELECT * FROM sqlite_master WHERE type='table' AND name = '{0}'", "SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = N'{0}'"), "users_ntids"), conn, trans, sErr, -1)
       If users_ntidsTableExists.Count > 0 Then
         ' migrate ntids from users_ntids into logins_ntids
         Dim loginNtidsSql As String =

@@ -18,7 +18,7 @@ Public Class DatabaseSyncTests
         Dim sSource As String = "Data Source=" & Path.Combine(sDir, "personnel.db3")
         Using c As New SQLiteConnection(sSource)
             c.Open()
-            For Each s As String In {"CREATE TABLE employees (emp_no TEXT, first TEXT, last TEXT, card TEXT)",
+            For Each s As String In {"CREATE TABLE employees (emp_no TEXT, first TEXT, last TEXT, card TEXT)", "CREATE TABLE roster (id INTEGER PRIMARY KEY, external_id TEXT, first TEXT, last TEXT)",
                                      "INSERT INTO employees VALUES ('E1', 'Ada', 'Lovelace', '1001'), ('E2', 'Alan', 'Turing', '1002')"}
                 Using cmd As New SQLiteCommand(s, c)
                     cmd.ExecuteNonQuery()
@@ -49,6 +49,9 @@ Public Class DatabaseSyncTests
         Assert.Equal(1, ExecuteNonQuery(sTables, {NewDbParameter("order", DbType.Int32, 2), NewDbParameter("table", DbType.String, "badges"),
             NewDbParameter("sql", DbType.String, "SELECT card AS card_id, card, emp_no FROM employees"), NewDbParameter("map", DbType.String, "card_id,external_id,card,badge_no,emp_no,external_data"),
             NewDbParameter("post", DbType.String, "UPDATE badges SET user_id = (SELECT id FROM users WHERE users.external_id = badges.external_data)")}, sErr))
+        ' Then an export back to the source: the program's users as the personnel system's roster.
+        Assert.Equal(1, ExecuteNonQuery("INSERT INTO startup_import_tables (startup_import_id, table_order, table_name, import_sql, mapping, is_export) VALUES (7, 3, 'roster', " &
+            "'SELECT external_id, first_name, last_name FROM users', 'external_id,external_id,first_name,first,last_name,last', 1)", sErr))
 
         Dim oImport As cStartupImportData = modStartupImportHelpers.BuildStartupImportObjectFromSettings(7)
         Dim lstLog As New List(Of String)
@@ -77,6 +80,10 @@ Public Class DatabaseSyncTests
         End Using
         Assert.True(modStartupImportHelpers.BuildStartupImportObjectFromSettings(7).RunFullImport())
         Assert.Equal({"Byron", "Turing"}, GetDataTableBySQL("SELECT last_name FROM users ORDER BY id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        Using c As New SQLiteConnection(sSource)
+            c.Open()
+            Assert.Equal({"E1 Byron", "E2 Turing"}, GetDataTableBySQL("SELECT external_id || ' ' || last FROM roster ORDER BY external_id", c).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        End Using
         Dim dtUpdate As DataTable = GetDataTableBySQL("SELECT data_old, data_new FROM audit_trail WHERE table_name = 'users' AND action = 'UPDATE'")
         Assert.Equal(1, dtUpdate.Rows.Count)
         Assert.Contains("'last_name':'Lovelace'", CStr(dtUpdate.Rows(0)("data_old")))

@@ -56,11 +56,18 @@ Public Class DatabaseToolTests
     Public Sub CreateDatabaseTablesMigratesAnOlderDatabase()
         UseNewSQLiteDb()
         CreateTables()
-        modXpressEntry.g_Settings.DBVersion = modDatabaseXPE.CURRENTMAXDBVERSION - 10
+        ' As version 324 left it: a user, and a column that 334 drops.
+        modDatabase.ExecuteNonQuery("ALTER TABLE users ADD application_id INTEGER")
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Grace', 'Hopper', '')"))
+        modXpressEntry.g_Settings.DBVersion = 324
         modXpressEntry.g_Settings = Nothing
-        Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION - 10, StoredDBVersion())
+        Assert.Equal(324, StoredDBVersion())
         CreateTables()
         Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION, StoredDBVersion())
+        Dim dt = modDatabase.GetDataTableBySQL("SELECT * FROM users WHERE last_name = 'Hopper'")
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.False(dt.Columns.Contains("application_id"))
+        Assert.True(IsDBNull(dt.Rows(0)("external_id")))
     End Sub
 
     <Fact>
@@ -108,8 +115,8 @@ Public Class DatabaseToolTests
         Dim s = modXpressEntry.g_Settings
         s.ServiceCertStoreLocation = StoreLocation.LocalMachine
         s.ServiceCertStoreName = StoreName.My
-        s.ServiceCertX509FindType = X509FindType.FindByThumbprint
-        s.ServiceCertFindValue = cert.Thumbprint
+        s.ServiceCertX509FindType = X509FindType.FindBySubjectName
+        s.ServiceCertFindValue = sName
         ' Plays the user: once the store dialog is up, it takes the certificate it found.
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
@@ -125,7 +132,10 @@ Public Class DatabaseToolTests
         Dim frm As New frmMainDatabaseTool
         Click(frm, "btnSetServiceCertFromStore_Click")
         tmr.Dispose()
-        Assert.Equal(cert.Thumbprint, s.ServiceCertFindValue)
+        ' Check looks the choice up as stored, so it stays chosen.
+        Assert.Equal(sName, s.ServiceCertFindValue)
+        Assert.Equal(CInt(X509FindType.FindBySubjectName), s.ServiceCertX509FindType)
+        Assert.Equal("Certificate Exists: " & sName, frm.lblCertificateExists.Text)
         Assert.Equal(CInt(StoreName.My), s.ServiceCertStoreName)
         Assert.Equal(sName, frm.GetGlobalINIText().Split({vbCrLf}, StringSplitOptions.None)(2))
     End Sub
