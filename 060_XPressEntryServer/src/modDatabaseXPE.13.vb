@@ -265,7 +265,7 @@ Partial Module modDatabaseXPE
     Dim success1 As Boolean = False
     Dim success2 As Boolean = False
     Dim success3 As Boolean = False
-    ' Each dictionary maps an existing column name to its new name and is handed to
+    ' Each dictionary maps a column's new name to its existing one and is handed to
     ' CreateTableIfNecessary to rename that column.
     Dim renameUsersProfileIdColumnToRoleId As New Dictionary(Of String, String) From {{"user_profile_id", "role_id"}}
     Dim renameReaderProfilesVisitorProfileIdColumnToVisitorRoleId As New Dictionary(Of String, String) From {{"visitor_profile_id", "visitor_role_id"}}
@@ -373,9 +373,9 @@ Partial Module modDatabaseXPE
         modDatabaseSplashLogCallback.Invoke("Adding relevant roles to user_profiles table", False)
         ' IDENTITY_INSERT lets each role keep its id as the user_profiles id, so role_id values
         ' already stored in users and logins still point at the same profile. The is_admin value
-        ' from roles becomes is_handheld_admin.
+        ' from roles becomes is_handheld_admin. SQLite takes a given id as it is.
         Dim sSQLSetIdentityInsert As String = "SET IDENTITY_INSERT user_profiles ON"
-        success2 = ExecuteNonQuery(sSQLSetIdentityInsert, sErr, conn, trans, 0) >= 0
+        success2 = g_iConnType = DB_TYPES.SQLITE OrElse ExecuteNonQuery(sSQLSetIdentityInsert, sErr, conn, trans, 0) >= 0
         Dim sSQL As String =
         "INSERT INTO user_profiles (id,name,badge_layout_id,can_login_handheld,is_handheld_admin, created_at,updated_at,deleted_at)
         Select id,name,badge_layout_id,can_login_handheld,is_admin, NOW(),NOW(), NULL FROM roles WHERE deleted_at IS NULL"
@@ -385,7 +385,7 @@ Partial Module modDatabaseXPE
         ' This is turned off whether or not the copy worked, because a session can have
         ' IDENTITY_INSERT on for only one table at a time.
         sSQLSetIdentityInsert = "SET IDENTITY_INSERT user_profiles OFF"
-        ExecuteNonQuery(sSQLSetIdentityInsert, sErr, conn, trans, 0)
+        If g_iConnType <> DB_TYPES.SQLITE Then ExecuteNonQuery(sSQLSetIdentityInsert, sErr, conn, trans, 0)
         If Not success2 Then
           modDatabaseSplashLogCallback.Invoke("Failed to migrate roles to user_profiles table: " & sErr, False)
         End If

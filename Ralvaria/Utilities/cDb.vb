@@ -599,7 +599,7 @@ Namespace Utilities
 
         ''' <summary>
         ''' Creates sTable from its column list when missing. When its stored version is below iVersion the table is
-        ''' rebuilt: the columns it shares with the new layout are copied over (dicRename maps old names to new ones,
+        ''' rebuilt: the columns it shares with the new layout are copied over (dicRename maps new names to old ones,
         ''' dicDefaults gives SQL for new columns), and the new version is stored.
         ''' </summary>
         Public Function CreateTableIfNecessary(sTable As String, sColumns As String, iVersion As Integer, Optional ByRef sErr As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional dicRename As Dictionary(Of String, String) = Nothing, Optional dicDefaults As Dictionary(Of String, String) = Nothing) As Boolean
@@ -619,7 +619,7 @@ Namespace Utilities
                 Dim lstOld As List(Of String) = GetTableFieldsList(sTable, conn, trans)
                 Dim lstTo As New List(Of String), lstFrom As New List(Of String)
                 For Each sCol As String In GetTableFieldsList(sNew, conn, trans)
-                    Dim sOld As String = If(dicRename Is Nothing, Nothing, dicRename.FirstOrDefault(Function(kv) kv.Value.Equals(sCol, StringComparison.OrdinalIgnoreCase)).Key)
+                    Dim sOld As String = If(dicRename Is Nothing, Nothing, dicRename.FirstOrDefault(Function(kv) kv.Key.Equals(sCol, StringComparison.OrdinalIgnoreCase) AndAlso lstOld.Contains(kv.Value, StringComparer.OrdinalIgnoreCase)).Value)
                     If sOld Is Nothing AndAlso lstOld.Contains(sCol, StringComparer.OrdinalIgnoreCase) Then sOld = sCol
                     If sOld Is Nothing AndAlso dicDefaults IsNot Nothing AndAlso dicDefaults.ContainsKey(sCol) Then sOld = dicDefaults(sCol)
                     If sOld Is Nothing Then Continue For
@@ -631,6 +631,9 @@ Namespace Utilities
                 If ExecuteNonQuery(sCopy, Nothing, sErr, conn, trans) < 0 Then Return False
                 If ExecuteNonQuery("DROP TABLE " & sTable, Nothing, sErr, conn, trans) < 0 Then Return False
                 Dim sRename As String = If(iType = DB_TYPES.SQLSERVER, "EXEC sp_rename '" & sNew & "', '" & sTable & "'", "ALTER TABLE " & sNew & " RENAME TO " & sTable)
+                ' SQLite rechecks the views and triggers naming the dropped table at a rename and refuses it; the
+                ' legacy rename leaves them naming the table as it was.
+                If iType = DB_TYPES.SQLITE Then sRename = "PRAGMA legacy_alter_table=ON; " & sRename & "; PRAGMA legacy_alter_table=OFF"
                 If ExecuteNonQuery(sRename, Nothing, sErr, conn, trans) < 0 Then Return False
                 Return SetTableVersion(sTable, iVersion.ToString(), conn, trans, sErr)
             Catch ex As Exception

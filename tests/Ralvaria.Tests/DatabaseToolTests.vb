@@ -56,9 +56,15 @@ Public Class DatabaseToolTests
     Public Sub CreateDatabaseTablesMigratesAnOlderDatabase()
         UseNewSQLiteDb()
         CreateTables()
-        ' As version 324 left it: a user, and a column that 334 drops.
-        modDatabase.ExecuteNonQuery("ALTER TABLE users ADD application_id INTEGER")
-        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Grace', 'Hopper', '')"))
+        ' As version 324 left it: users.role_id (335 renames it, rebuilding users under its view), no user_profiles,
+        ' a column that 334 drops, a role that 335 makes a user profile, and a user.
+        For Each sSQL In {"ALTER TABLE users RENAME COLUMN user_profile_id TO role_id", "UPDATE versions SET version = '13' WHERE name = 'users'",
+                          "DROP TABLE user_profiles", "DELETE FROM versions WHERE name = 'user_profiles'",
+                          "ALTER TABLE users ADD application_id INTEGER", "ALTER TABLE roles ADD badge_layout_id INTEGER", "ALTER TABLE roles ADD can_login_handheld BOOLEAN",
+                          "INSERT INTO roles (id, name, badge_layout_id, can_login_handheld) VALUES (40, 'Guard', 3, 1)",
+                          "INSERT INTO users (first_name, last_name, external_id, role_id) VALUES ('Grace', 'Hopper', '', 40)"}
+            Assert.True(modDatabase.ExecuteNonQuery(sSQL) >= 0, sSQL)
+        Next
         modXpressEntry.g_Settings.DBVersion = 324
         modXpressEntry.g_Settings = Nothing
         Assert.Equal(324, StoredDBVersion())
@@ -68,6 +74,8 @@ Public Class DatabaseToolTests
         Assert.Equal(1, dt.Rows.Count)
         Assert.False(dt.Columns.Contains("application_id"))
         Assert.True(IsDBNull(dt.Rows(0)("external_id")))
+        Assert.Equal(40, CInt(dt.Rows(0)("user_profile_id")))
+        Assert.Equal(3, CInt(modDatabase.ExecuteScalarQuery("SELECT badge_layout_id FROM user_profiles WHERE id = 40 AND name = 'Guard'")))
     End Sub
 
     <Fact>
