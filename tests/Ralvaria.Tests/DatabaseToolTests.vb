@@ -56,11 +56,26 @@ Public Class DatabaseToolTests
     Public Sub CreateDatabaseTablesMigratesAnOlderDatabase()
         UseNewSQLiteDb()
         CreateTables()
-        modXpressEntry.g_Settings.DBVersion = modDatabaseXPE.CURRENTMAXDBVERSION - 10
+        ' As version 324 left it: users.role_id (335 renames it, rebuilding users under its view), no user_profiles,
+        ' a column that 334 drops, a role that 335 makes a user profile, and a user.
+        For Each sSQL In {"ALTER TABLE users RENAME COLUMN user_profile_id TO role_id", "UPDATE versions SET version = '13' WHERE name = 'users'",
+                          "DROP TABLE user_profiles", "DELETE FROM versions WHERE name = 'user_profiles'",
+                          "ALTER TABLE users ADD application_id INTEGER", "ALTER TABLE roles ADD badge_layout_id INTEGER", "ALTER TABLE roles ADD can_login_handheld BOOLEAN",
+                          "INSERT INTO roles (id, name, badge_layout_id, can_login_handheld) VALUES (40, 'Guard', 3, 1)",
+                          "INSERT INTO users (first_name, last_name, external_id, role_id) VALUES ('Grace', 'Hopper', '', 40)"}
+            Assert.True(modDatabase.ExecuteNonQuery(sSQL) >= 0, sSQL)
+        Next
+        modXpressEntry.g_Settings.DBVersion = 324
         modXpressEntry.g_Settings = Nothing
-        Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION - 10, StoredDBVersion())
+        Assert.Equal(324, StoredDBVersion())
         CreateTables()
         Assert.Equal(modDatabaseXPE.CURRENTMAXDBVERSION, StoredDBVersion())
+        Dim dt = modDatabase.GetDataTableBySQL("SELECT * FROM users WHERE last_name = 'Hopper'")
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.False(dt.Columns.Contains("application_id"))
+        Assert.True(IsDBNull(dt.Rows(0)("external_id")))
+        Assert.Equal(40, CInt(dt.Rows(0)("user_profile_id")))
+        Assert.Equal(3, CInt(modDatabase.ExecuteScalarQuery("SELECT badge_layout_id FROM user_profiles WHERE id = 40 AND name = 'Guard'")))
     End Sub
 
     <Fact>
@@ -108,8 +123,8 @@ Public Class DatabaseToolTests
         Dim s = modXpressEntry.g_Settings
         s.ServiceCertStoreLocation = StoreLocation.LocalMachine
         s.ServiceCertStoreName = StoreName.My
-        s.ServiceCertX509FindType = X509FindType.FindByThumbprint
-        s.ServiceCertFindValue = cert.Thumbprint
+        s.ServiceCertX509FindType = X509FindType.FindBySubjectName
+        s.ServiceCertFindValue = sName
         ' Plays the user: once the store dialog is up, it takes the certificate it found.
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
@@ -125,7 +140,10 @@ Public Class DatabaseToolTests
         Dim frm As New frmMainDatabaseTool
         Click(frm, "btnSetServiceCertFromStore_Click")
         tmr.Dispose()
-        Assert.Equal(cert.Thumbprint, s.ServiceCertFindValue)
+        ' Check looks the choice up as stored, so it stays chosen.
+        Assert.Equal(sName, s.ServiceCertFindValue)
+        Assert.Equal(CInt(X509FindType.FindBySubjectName), s.ServiceCertX509FindType)
+        Assert.Equal("Certificate Exists: " & sName, frm.lblCertificateExists.Text)
         Assert.Equal(CInt(StoreName.My), s.ServiceCertStoreName)
         Assert.Equal(sName, frm.GetGlobalINIText().Split({vbCrLf}, StringSplitOptions.None)(2))
     End Sub
