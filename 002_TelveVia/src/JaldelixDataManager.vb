@@ -1463,9 +1463,9 @@ Public Class JaldelixDataManager
         Try
             RaiseLoggedEvent("Begin Update " & tableName, Logging.LOG_TYPE.DEBUG)
             totalCount = JaldelixRESTGetRecordCount(sErr, tableName, dtPartial)
-            ' If the count request fails (-1), CInt(-1 / 500 + 1) gives 1, so only the first
+            ' If the count request fails (-1), Ceiling(-1 / 500) + 1 gives 1, so only the first
             ' page is pulled.
-            If bIsPaginated Then pageCount = CInt((totalCount / pageSize) + 1)
+            If bIsPaginated Then pageCount = CInt(Math.Ceiling(totalCount / pageSize)) + 1
             If tableName = "pictures" Then pageCount = 1
             If tableName = "users" Then
                 ' Obsolete reasons are fetched once per run so that MapUserData can translate

@@ -554,7 +554,7 @@ Partial Public Class BoschSyncClass
         ' A badge is marked deleted only when DATEDELETED holds a real date and invalid is empty,
         ' so a badge with remarks or a lockout is never given deleted_at. The value is stored as
         ' read, without ParseCrappyDateFormat.
-        If data7.value IsNot DBNull.Value AndAlso data7.value <> "00.00.0000 00:00:00" AndAlso String.IsNullOrEmpty(objbadge.invalid) Then
+        If NullToString(data7.value, "") <> "" AndAlso data7.value <> "00.00.0000 00:00:00" AndAlso String.IsNullOrEmpty(objbadge.invalid) Then
             objbadge.deleted_at = data7.value
         End If
 

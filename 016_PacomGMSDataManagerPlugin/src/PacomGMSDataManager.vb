@@ -1548,7 +1548,7 @@ Public Class PacomGMSDataManager
                     badgeDt.badge_no = CStr(draBadgeRow.Item("badge_no"))
                     badgeDt.external_id = CStr(draBadgeRow.Item("external_id"))
                     badgeDt.external_data = CStr(draBadgeRow.Item("external_data"))
-                    htBadges.Item(draBadgeRow.Item("external_data")) = badgeDt
+                    htBadges.Item(draBadgeRow.Item("external_id")) = badgeDt
                 Next
             End If
 

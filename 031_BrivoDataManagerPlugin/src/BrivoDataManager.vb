@@ -869,7 +869,7 @@ Public Class BrivoDataManager
         End Try
 
         If bOK Then
-            Dim colDeleted As List(Of BaseData) = GetDeletedRecords("readers", colReaderResults, True)
+            Dim colDeleted As List(Of BaseData) = GetDeletedRecords("doors", colDoorResults, True)
             If colDeleted.Count > 0 Then
                 RaiseDoorsRemoved(colDeleted)
             End If
@@ -1304,11 +1304,11 @@ Public Class BrivoDataManager
         Dim site As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.JsonConvert.DeserializeObject(NullToString(c("site")))
 
         If actor IsNot Nothing Then
-            activity.user_id = g_dbConn.GetIDFromField(actor("id"), "users", "external_id", -1)
+            activity.user_id = g_dbConn.GetIDFromField(NullToString(actor("id")), "users", "external_id", -1)
             activity.user_name = actor("name")
         End If
         If event_data IsNot Nothing Then
-            activity.badge_id = g_dbConn.GetIDFromField(event_data("credentialObjectId"), "badges", "external_id", -1)
+            activity.badge_id = g_dbConn.GetIDFromField(NullToString(event_data("credentialObjectId")), "badges", "external_id", -1)
             activity.badge_no = g_dbConn.GetFieldFromID(activity.badge_id, "badges", "badge_no")
         End If
         If security IsNot Nothing Then
@@ -1318,10 +1318,10 @@ Public Class BrivoDataManager
             activity.notes = security("action")
         End If
         If event_object IsNot Nothing Then
-            activity.door_id = g_dbConn.GetIDFromField(event_object("id"), "doors", "external_id", -1)
+            activity.door_id = g_dbConn.GetIDFromField(NullToString(event_object("id")), "doors", "external_id", -1)
         End If
         If site IsNot Nothing Then
-            activity.zone_end_id = g_dbConn.GetIDFromField(site("id"), "zones", "external_id", -1)
+            activity.zone_end_id = g_dbConn.GetIDFromField(NullToString(site("id")), "zones", "external_id", -1)
             activity.zone_end_name = site("siteName")
             activity.zone_start_id = -1
         End If
@@ -1343,7 +1343,7 @@ Public Class BrivoDataManager
         End If
 
         If site IsNot Nothing Then
-            item.current_zone_id = g_dbConn.GetIDFromField(site("id"), "zones", "external_id", -1)
+            item.current_zone_id = g_dbConn.GetIDFromField(NullToString(site("id")), "zones", "external_id", -1)
             item.current_zone_timestamp = NullToDate(c("occurred"))
         End If
 

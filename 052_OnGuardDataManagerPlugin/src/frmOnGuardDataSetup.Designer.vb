@@ -607,11 +607,13 @@ Partial Class frmOnGuardDataSetup
         Me.txtLargeDataFailureCount.Name = "txtLargeDataFailureCount"
         Me.txtLargeDataFailureCount.Size = New System.Drawing.Size(130, 20)
         Me.txtLargeDataFailureCount.TabIndex = 139
+        Me.txtLargeDataFailureCount.Text = "3"
         'txtLargeDataStepSize
         Me.txtLargeDataStepSize.Location = New System.Drawing.Point(143, 114)
         Me.txtLargeDataStepSize.Name = "txtLargeDataStepSize"
         Me.txtLargeDataStepSize.Size = New System.Drawing.Size(130, 20)
         Me.txtLargeDataStepSize.TabIndex = 137
+        Me.txtLargeDataStepSize.Text = "20000"
         'Label2
         Me.Label2.AutoSize = True
         Me.Label2.Location = New System.Drawing.Point(14, 34)

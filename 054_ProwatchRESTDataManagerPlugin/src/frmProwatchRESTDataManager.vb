@@ -1,7 +1,7 @@
 Imports Ralvaria.Utilities
 
 ''' <summary>
-''' Setup of the REST data manager: the server address and login it reads in SetSettings, with a
+''' Setup of the REST data manager: the server address, login and page size it reads in SetSettings, with a
 ''' connection test through GetStatus. Keys not shown here are kept as they were.
 ''' </summary>
 Public Class frmProwatchRESTDataManager
@@ -11,6 +11,7 @@ Public Class frmProwatchRESTDataManager
     Friend txtServerPort As New TextBox With {.Text = "8734"}
     Friend txtUserName As New TextBox
     Friend txtPassword As New TextBox With {.UseSystemPasswordChar = True}
+    Friend nudPageSize As New NumericUpDown With {.Minimum = 1, .Maximum = 100000, .Value = 100}
     Friend chkUseHTTPS As New CheckBox With {.Text = "Use HTTPS", .AutoSize = True}
     Friend lblStatus As New Label With {.AutoSize = True}
     Friend WithEvents btnTestConnect As New Button With {.Text = "Test Connection", .AutoSize = True}
@@ -23,7 +24,8 @@ Public Class frmProwatchRESTDataManager
         Text = "Prowatch REST Data Manager"
         Dim tbl As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoSize = True}
         For Each kv In {New KeyValuePair(Of String, Control)("Server", txtServer), New KeyValuePair(Of String, Control)("Port", txtServerPort),
-                        New KeyValuePair(Of String, Control)("User Name", txtUserName), New KeyValuePair(Of String, Control)("Password", txtPassword)}
+                        New KeyValuePair(Of String, Control)("User Name", txtUserName), New KeyValuePair(Of String, Control)("Password", txtPassword),
+                        New KeyValuePair(Of String, Control)("Page Size", nudPageSize)}
             tbl.Controls.Add(New Label With {.Text = kv.Key, .AutoSize = True})
             tbl.Controls.Add(kv.Value)
         Next
@@ -42,6 +44,7 @@ Public Class frmProwatchRESTDataManager
         m_htOptions("login") = txtUserName.Text
         m_htOptions("password") = txtPassword.Text
         m_htOptions("use_https") = chkUseHTTPS.Checked
+        m_htOptions("page_size") = CInt(nudPageSize.Value)
     End Sub
 
     Private Sub btnTestConnect_Click(sender As Object, e As EventArgs) Handles btnTestConnect.Click
@@ -66,6 +69,7 @@ Public Class frmProwatchRESTDataManager
             If htOptions.ContainsKey("login") Then txtUserName.Text = CStr(htOptions("login"))
             If htOptions.ContainsKey("password") Then txtPassword.Text = CStr(htOptions("password"))
             If htOptions.ContainsKey("use_https") Then chkUseHTTPS.Checked = CBool(htOptions("use_https"))
+            If htOptions.ContainsKey("page_size") Then nudPageSize.Value = CDec(htOptions("page_size"))
         End If
         ShowProwatchDataSetup = ShowDialog()
         If ShowProwatchDataSetup = DialogResult.OK Then htOptions = m_htOptions

@@ -323,14 +323,13 @@ Public Class SpicaDataManager
     Private Sub ProcessEventObj(ByVal eventObj As JObject, ByRef lstOut As List(Of BaseData), ByRef bRet As Boolean, ByRef sErr As String)
 
         SyncLock _lockObject
-            bRet = ProcessEvents(eventObj, sErr)
+            bRet = ProcessEvents(eventObj, lstOut, sErr)
 
         End SyncLock
     End Sub
-    Private Function ProcessEvents(ByVal eventData As Newtonsoft.Json.Linq.JObject, sErr As String) As Boolean
+    Private Function ProcessEvents(ByVal eventData As Newtonsoft.Json.Linq.JObject, lstResult As List(Of BaseData), sErr As String) As Boolean
         ProcessEvents = True
         Dim bRet As Boolean = True
-        Dim lstResult As New List(Of BaseData)
         Dim conn As DbConnection = Nothing
         Try
             Dim dtAccessEvent As Date = NullToDate(eventData("DateTime"))
@@ -360,6 +359,7 @@ Public Class SpicaDataManager
             'lookup the badge and user records
             Dim htBadges As New Hashtable
             Dim sSQLBadges As String = "Select top 1 external_id, id, badge_no , user_id FROM badges WHERE external_id Is Not NULL AND deleted_at IS NULL AND badge_no = '" & sBadgeNo.Replace("'", "''") & "'"
+            If g_dbConn.ConnectionType <> "System.Data.SqlClient" Then sSQLBadges = sSQLBadges.Replace("Select top 1", "Select") & " LIMIT 1"
             Dim dtBadges As DataTable = g_dbConn.GetDataTableBySQL(sSQLBadges, conn)
             If dtBadges IsNot Nothing AndAlso dtBadges.Rows.Count > 0 Then
                 For Each row As DataRow In dtBadges.Rows
@@ -396,7 +396,6 @@ Public Class SpicaDataManager
                 lstResult.Add(oActivity)
             End If
 
-            If lstResult.Count > 0 Then RaiseMessageQueueDataChanged(lstResult)
 
         Catch ex As Exception
             bRet = False
@@ -404,6 +403,17 @@ Public Class SpicaDataManager
 
         End Try
 
+        Return bRet
+    End Function
+
+    Public Overrides Sub ProcessSoftwareEvents()
+        MyBase.ProcessSoftwareEvents()
+    End Sub
+
+    Public Overrides Function ProcessSoftwareEvent(obj As Object, lType As LISTS, ByRef lBaseData As List(Of BaseData), bRemoveEvent As Boolean, ByRef sErr As String) As Boolean
+        Dim bRet As Boolean = True
+        ProcessEventObj(CType(obj, JObject), lBaseData, bRet, sErr)
+        If bRet AndAlso lBaseData.Count > 0 Then bRet = RaiseMessageQueueDataChanged(lBaseData)
         Return bRet
     End Function
 

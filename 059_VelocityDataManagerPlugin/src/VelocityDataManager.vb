@@ -427,6 +427,14 @@ Public Class VelocityDataManager
             ' readers.
             bRet = UpdateGenericTable(m_vsFull, AddressOf GetVelocityReaders, "readers", AddressOf MapVelocityReader, Nothing, AddressOf RaiseReadersUpdated, AddressOf RaiseReadersRemoved)
         End If
+        If bRet AndAlso m_bCreateDoorForEachReader Then
+            Dim htReaders As Hashtable = GetTableMappingsIntoHashTable("readers", "external_id", False)
+            Dim htDoors As New Hashtable
+            For Each dr As DataRow In g_dbConn.GetDataTableBySQL("SELECT * FROM doors WHERE external_id IS NOT NULL AND deleted_at IS NULL", Nothing, Nothing, "").Rows
+                htDoors(CStr(dr("external_id"))) = New DoorData(dr)
+            Next
+            bRet = UpdateGenericTable(m_vsFull, AddressOf GetVelocityReaders, "doors", Function(r) MapVelocityDoorFromReader(CType(MapVelocityReader(r), ReaderData), htDoors, htReaders), Nothing, AddressOf RaiseDoorsUpdated, AddressOf RaiseDoorsRemoved)
+        End If
 
         'UPDATE GROUPS AND READER GROUPS
         'We will by default run this on partial and full syncs

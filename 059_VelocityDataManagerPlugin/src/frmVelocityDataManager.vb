@@ -17,6 +17,8 @@ Public Class frmVelocityDataManager
         Dim ht = MyBase.BuildOptions()
         ' The UDF caption to field map; none until one is made.
         If Not TypeOf ht("CustomFields") Is Hashtable Then ht("CustomFields") = New Hashtable
+        ' A count SetSettings reads as a number; an empty box is none.
+        ht("NumTrailing0s") = NullToInteger(ht("NumTrailing0s"), 0)
         Return ht
     End Function
 

@@ -21,7 +21,7 @@ Public Class BoschDataManagerTests
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings(NewAceServer(), 41713), guid)
         edm.GetInternalDM(guid).StartWatchingTables()
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.Equal("5001 Alice Anders Acme;5002 Bob Brandt Acme", WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id ORDER BY b.badge_no", "5001 Alice Anders Acme;5002 Bob Brandt Acme"))
+        Assert.Equal("5001 Alice Anders Acme;5002 Bob Brandt Acme", WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id WHERE b.deleted_at IS NULL ORDER BY b.badge_no", "5001 Alice Anders Acme;5002 Bob Brandt Acme"))
         Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'D1'", "Front"))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub

@@ -77,6 +77,7 @@ Public Class PacomGMSTests
         Directory.CreateDirectory(Path.GetDirectoryName(sEventFile))
         Dim sListener = GetType(PacomGmsListenerForXpe).Assembly.Location
         Dim sConfig = Path.Combine(Path.GetDirectoryName(sListener), "XPEEventLocation.xml")
+        Dim sShipped = File.ReadAllText(sConfig)
         File.WriteAllText(sConfig, "<XPE><enableMSMQ>false</enableMSMQ><eventFilePath>" & sEventFile & "</eventFilePath></XPE>")
         Try
             Dim ht = Settings()
@@ -100,21 +101,27 @@ Public Class PacomGMSTests
             Assert.Equal("1001 81 72 True", sRow)
             dm.StopWatchingTables()
         Finally
-            File.Delete(sConfig)
+            File.WriteAllText(sConfig, sShipped)
         End Try
     End Sub
 
-    ' The server's own activity is sent to GMS as a card read at the door's entry reader: a row of its log.
+    ' The server's own activity is sent to GMS as a card read at the door's entry reader: a row of its log, which the
+    ' activity pull brings back with the badge of its card.
     <Fact>
-    Public Sub AddActivityReachesTheGmsLog()
+    Public Sub AddActivityReachesTheGmsLogAndComesBackWithItsBadge()
         Dim guid As Guid
-        Dim dm = SyncedDataManager(Settings(), guid)
+        Dim ht = Settings()
+        ht("sync_dm_activities") = True
+        Dim dm = SyncedDataManager(ht, guid)
+        modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name) VALUES (71, 'Street'), (72, 'Lab')", "")
         modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 81, 'Lab Door', 71, 72, id FROM readers WHERE external_id = '1_2'", "")
         Dim act As New BadgeActivityData With {.badge_no = "1001", .user_id = 5, .door_id = 81, .zone_end_id = 72, .entry_granted = True, .timestamp = Date.UtcNow, .notes = ""}
         Dim sErr As String = ""
         Assert.Equal(ACTIVITY_RESULT.SUCCESS, dm.AddActivity(act, Nothing, sErr))
         Dim dt = SqlDataAccess.ExecuteDataset(CommandType.Text, "SELECT fn_GetCardnumberFromGmsMsg(D2, D3, D10, D11, D12_15), fc, D1 FROM LOGDATA").Tables(0)
         Assert.Equal("1001 5 0", String.Join(" ", Assert.Single(dt.Rows.Cast(Of DataRow)()).ItemArray))
+        Assert.True(dm.UpdateActivities(Nothing))
+        Assert.Equal("1001", Value("SELECT b.badge_no FROM badge_activities a JOIN badges b ON b.id = a.badge_id"))
     End Sub
 
     <Fact>

@@ -78,28 +78,39 @@ Public Class SpicaDataManagerTests
         Assert.False(StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
     End Sub
 
+    ' A clocking pushed through the hub is queued in the program database (or in the message queue with enable_msmq)
+    ' and becomes a badge activity of Ada's badge, synced before.
     <Fact>
-    Public Sub AClockingPushedThroughTheHubIsQueuedInTheProgramDatabase()
+    Public Sub AClockingPushedThroughTheHubIsQueuedAndBecomesABadgeActivity()
+        For Each bMsmq In {False, True}
         Dim host = StartStandIn(43010)
         host.StartHub(43011)
         Try
             Dim guid As Guid
             Dim ht = Settings(43010)
-            ht("sync_dm_activities") = True
-            Dim dm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid).GetInternalDM(guid)
+            ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
             host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'r1','UserId':'u1','Direction':1}"))
-            Dim sql = "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS)
+            Dim sActivity = "SELECT b.badge_no FROM badge_activities a JOIN badges b ON b.id = a.badge_id"
+            Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS))
             Dim sw = Stopwatch.StartNew()
             While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
-            Dim jClocking = JObject.Parse(CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
-            Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
+            If Not bMsmq Then
+                Dim jClocking = JObject.Parse(CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+                Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
+                dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            End If
+            Assert.Equal("5001", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
         Finally
             host.Stop()
         End Try
+        Next
     End Sub
 
 End Class
