@@ -74,6 +74,10 @@ Public Class BrivoDataManagerPluginTests
             Assert.Equal("Lab staff 1", Value("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
             Assert.Equal("HQ", Value("SELECT name FROM zones WHERE external_id = '1'"))
             Assert.Equal(2, Rows("SELECT id FROM timezone_intervals WHERE deleted_at IS NULL").Rows.Count)
+            ' An access point removed from Brivo takes its door with it on the next sync.
+            CType(host.Store("api")("access-points"), JArray).RemoveAt(1)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Lab Door", Value("SELECT name FROM doors WHERE deleted_at IS NULL AND external_id IS NOT NULL"))
         Finally
             host.Stop()
         End Try
@@ -90,7 +94,8 @@ Public Class BrivoDataManagerPluginTests
             Assert.True(edm.GetConnectedStatus(guid, ""))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
-            Assert.Equal("e1 Ada Lovelace True Access Granted", Value("SELECT external_id, user_name, entry_granted, notes FROM badge_activities"))
+            Assert.Equal("e1 Ada Lovelace True Access Granted 1 1001 Lab Door HQ", Value("SELECT a.external_id, a.user_name, a.entry_granted, a.notes, u.external_id, b.badge_no, d.name, z.name FROM badge_activities a " &
+                                                                                "JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN doors d ON d.id = a.door_id JOIN zones z ON z.id = a.zone_end_id"))
         Finally
             host.Stop()
         End Try

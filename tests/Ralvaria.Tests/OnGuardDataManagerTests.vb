@@ -45,6 +45,7 @@ Public Class OnGuardDataManagerTests
         Dim ht = dm.GetSettings()
         Assert.Equal({"localhost", "sa", "42299", "True", "XPressEntry Plant", "50"},
                      {ht("remote_name"), ht("user"), CStr(ht("open_access_port")), CStr(ht("open_access_login")), ht("subscription_description"), CStr(ht("page_size"))})
+        dm.SetSettings(ht, modDatabase.GlobalDb()) ' saved in OpenAccess mode, the large-data boxes hold their defaults
     End Sub
 
     <Fact>

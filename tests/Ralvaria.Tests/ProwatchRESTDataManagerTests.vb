@@ -77,9 +77,16 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal({"127.0.0.1", "41501", "pw"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
     End Sub
 
+    ' The settings are those the setup form saves (its page size among them).
     <Fact>
     Public Sub FullSyncBringsCardholdersBadgesPicturesGroupsAndReaders()
         Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 2)
+        ht.Remove("page_size")
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.PROWATCH_REST)), IDataManager)
+        dm.SetSettings(ht, modDatabase.GlobalDb())
+        WhenDialogShows(Of ProwatchRESTDataManagerPlugin.frmProwatchRESTDataManager)(Sub(f) f.btnOK.PerformClick())
+        Assert.Equal(DialogResult.OK, dm.ShowSettingsForm())
+        ht = dm.GetSettings()
         Dim host As New cProwatchRESTHost(Seed())
         host.Start(PORT + 2)
         Try

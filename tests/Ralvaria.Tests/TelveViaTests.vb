@@ -13,8 +13,8 @@ Public Class TelveViaTests
 
     Private Const PORT As Integer = 41000
 
-    ' Ada (PIN 0042, a picture and a fingerprint) and Alan (short name only, card lost); one profile "Staff" on readers
-    ' 1-2 that both panel badges hold.
+    ' Ada (PIN 0042, a picture and a fingerprint), Alan (short name only, card lost) and Grace (no card: three people
+    ' make a last page half full); one profile "Staff" on readers 1-2 that both panel badges hold.
     Private Shared Function Seed() As JObject
         Dim ms As New MemoryStream
         Using bmp As New Bitmap(8, 8)
@@ -22,7 +22,8 @@ Public Class TelveViaTests
         End Using
         Return JObject.Parse("{""username"":""ABC"",""password"":""1234"",
             ""Pers"":[{""Badge6"":""100001"",""PersNo"":""E1"",""PreName"":""Ada"",""SurName"":""Lovelace"",""PINCode"":""0042"",""Emergency"":"""",""ObsoleteFlag"":""""},
-                      {""Badge6"":""100002"",""PersNo"":""E2"",""ShortName"":""Turing Alan"",""PINCode"":""7"",""ObsoleteFlag"":""3""}],
+                      {""Badge6"":""100002"",""PersNo"":""E2"",""ShortName"":""Turing Alan"",""PINCode"":""7"",""ObsoleteFlag"":""3""},
+                      {""Badge6"":""100003"",""PersNo"":""E3"",""PreName"":""Grace"",""SurName"":""Hopper"",""PINCode"":""9"",""ObsoleteFlag"":""""}],
             ""ObsoleteReasons"":[{""Reason"":""3"",""AlarmText"":""Card lost""}],
             ""AW146"":[{""RecordID"":1,""Badge14"":""5001"",""Badge6"":""100001""},{""RecordID"":2,""Badge14"":""5002"",""Badge6"":""100002""}],
             ""Bio10"":[{""Badge6"":""100001"",""Templates"":[{""TemplateNumber"":1,""TemplateData"":""AQID""}]}],
@@ -37,7 +38,7 @@ Public Class TelveViaTests
     Private Shared Function Settings(iPort As Integer) As Hashtable
         Dim panel As New JaldelixDataManager.CMMPanel With {.ID = 0, .Name = "North", .IP = "localhost", .Port = iPort, .Master = True}
         Return New Hashtable From {{"server_ip", "localhost"}, {"server_port", iPort}, {"use_https", False}, {"client_id", "ABC"}, {"client_secret", "1234"},
-                                   {"page_size", 1}, {"lang_code", "A"}, {"cmm_list", New Hashtable From {{0, Ralvaria.Utilities.modGeneral.SerializeDatatoB64(panel)}}}}
+                                   {"page_size", 2}, {"lang_code", "A"}, {"cmm_list", New Hashtable From {{0, Ralvaria.Utilities.modGeneral.SerializeDatatoB64(panel)}}}}
     End Function
 
     Private Shared Function Names(dt As DataTable) As String
@@ -65,7 +66,7 @@ Public Class TelveViaTests
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, Settings(PORT + 1), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("100001 Ada Lovelace 42;100002 Alan Turing 7", Names(Rows("SELECT external_id, first_name, last_name, external_data_2 FROM users WHERE external_id IS NOT NULL ORDER BY external_id")))
+            Assert.Equal("100001 Ada Lovelace 42;100002 Alan Turing 7;100003 Grace Hopper 9", Names(Rows("SELECT external_id, first_name, last_name, external_data_2 FROM users WHERE external_id IS NOT NULL ORDER BY external_id")))
             Assert.Equal("5001 100001 ;5002 100002 Card lost", Names(Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")))
             Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '100001'").Rows.Count)
             Assert.Equal(1, Rows("SELECT f.id FROM fingerprints f JOIN users u ON u.id = f.user_id WHERE u.external_id = '100001'").Rows.Count)

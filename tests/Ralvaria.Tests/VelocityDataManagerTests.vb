@@ -53,17 +53,22 @@ Public Class VelocityDataManagerTests
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtSQLServerInstance", "/srv/velocity"}, {"txtDatabaseName", "Velocity"}, {"txtPassword", "pw"}}, "btnOK"))
         Dim ht = dm.GetSettings()
         Assert.Equal("/srv/velocity Velocity pw", String.Join(" ", ht("SQLServerInstance"), ht("DatabaseName"), ht("Password")))
+        dm.SetSettings(ht, modDatabase.GlobalDb()) ' what the form saved loads (its empty boxes among them)
     End Sub
 
+    ' With CreateDoorForEachReader each reader gets a door between the set zones.
     <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(NewServer()), guid)
+        Dim ht = Settings(NewServer())
+        ht("CreateDoorForEachReader") = True : ht("Zone1") = "3" : ht("Zone2") = "4"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Assert.Equal("1 Ada Lovelace;2 Alan Turing", String.Join(";", Rows("SELECT external_id, first_name, last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Assert.Equal("1001 1 ;1002 2 Deactivated", String.Join(";", Rows("SELECT b.badge_no, u.external_id, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows.Count)
         Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('1','2')").Rows.Count)
+        Assert.Equal("Front In 3 4;Front Out 3 4", String.Join(";", Rows("SELECT r.name, d.zone_1_id, d.zone_2_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id ORDER BY r.name").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Assert.Equal("1 Lobby;MASTER_7 All doors", String.Join(";", Rows("SELECT external_id, name FROM groups WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Assert.Equal(4, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
         Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = '1' AND gu.deleted_at IS NULL").Rows.Count)
