@@ -1343,7 +1343,7 @@ Public Class BrivoDataManager
         End If
 
         If site IsNot Nothing Then
-            item.current_zone_id = g_dbConn.GetIDFromField(NullToString(site("id")), "zones", "external_id", -1)
+            item.current_zone_id = g_dbConn.GetIDFromField(site("id"), "zones", "external_id", -1)
             item.current_zone_timestamp = NullToDate(c("occurred"))
         End If
 
