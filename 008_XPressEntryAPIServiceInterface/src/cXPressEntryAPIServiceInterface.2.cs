@@ -827,11 +827,29 @@ namespace XPressEntryAPIServiceInterface
                         m_oClient = new XPressEntryAPIClient(new InstanceContext(this), binding, address);
                         m_oClient.ClientCredentials.UserName.UserName = m_sLogin;
                         m_oClient.ClientCredentials.UserName.Password = m_sPassword;
+                        // Mono's net.tcp carries no user name credentials (it serves SecurityMode.None or Transport): each call carries them in a header the service checks.
+                        m_oClient.Endpoint.Behaviors.Add(new LoginHeaderBehavior { Login = m_sLogin, Password = m_sPassword });
                         if (!m_bValidateCert)
                                 m_oClient.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.None;
                         m_oClient.InnerChannel.Faulted += (s, e) => SetConnectionStatus(CONNECTION_STATUS.SERVICE_NOT_CONNECTED, "The connection to the service faulted");
                         m_oClient.Open();
                         m_oClient.SubscribeClient(m_sAppName);
+                }
+
+                // Adds the login header (name XPELogin, namespace urn:xpressentry:login: user name and password) to each call; 061's cXPEUserAuthentication reads it.
+                private sealed class LoginHeaderBehavior : System.ServiceModel.Description.IEndpointBehavior, System.ServiceModel.Dispatcher.IClientMessageInspector
+                {
+                        public string Login, Password;
+                        public void AddBindingParameters(System.ServiceModel.Description.ServiceEndpoint endpoint, BindingParameterCollection parameters) { }
+                        public void ApplyClientBehavior(System.ServiceModel.Description.ServiceEndpoint endpoint, System.ServiceModel.Dispatcher.ClientRuntime runtime) { runtime.MessageInspectors.Add(this); }
+                        public void ApplyDispatchBehavior(System.ServiceModel.Description.ServiceEndpoint endpoint, System.ServiceModel.Dispatcher.EndpointDispatcher dispatcher) { }
+                        public void Validate(System.ServiceModel.Description.ServiceEndpoint endpoint) { }
+                        public object BeforeSendRequest(ref Message request, IClientChannel channel)
+                        {
+                                request.Headers.Add(MessageHeader.CreateHeader("XPELogin", "urn:xpressentry:login", new[] { Login ?? "", Password ?? "" }));
+                                return null;
+                        }
+                        public void AfterReceiveReply(ref Message reply, object correlationState) { }
                 }
 
                 private void CloseClient()

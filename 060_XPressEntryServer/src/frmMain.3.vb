@@ -433,7 +433,8 @@ Partial Public Class frmMain
     Private Sub AttemptAutoLoginFromSID()
         Dim currentUser As WindowsIdentity = WindowsIdentity.GetCurrent()
         Dim sWindowsUsername As String = currentUser.Name
-        Dim sWindowsUserSID As String = currentUser.User.Value
+        ' Mono's WindowsIdentity has no SID (User throws NotImplementedException): no login matches one there.
+        Dim sWindowsUserSID As String = If(Type.GetType("Mono.Runtime") Is Nothing, currentUser.User.Value, "")
         Dim DBParams = New List(Of DbParameter)
         ' A size of -1 leaves the parameter length unset.
         DBParams.Add(NewDbParameter("sid", DbType.String, sWindowsUserSID, -1))

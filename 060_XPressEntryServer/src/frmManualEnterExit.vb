@@ -420,7 +420,7 @@ Public Class frmManualEnterExit
                             Dim drBadgeUser As DataRow = modDatabase.GetDataRowsBySQL(sSelectUsersSql, Nothing, Nothing, sIgnoredError, -1).Item(0)
 
                             '--- Get the user name
-                            sFullName = GetFieldFromID(iUserID, "users", "name", "", Nothing, Nothing, "id", "", True)
+                            sFullName = GetFieldFromID(iUserID, "users", modDatabase.GetSQLForFullName(), "", Nothing, Nothing, "id", "", True)
 
                             '--- Get the Date
                             If rdbCurrentDate.Checked = False Then
@@ -522,7 +522,7 @@ Public Class frmManualEnterExit
                                         End If
                                     End If
 
-                                    sFullName = GetFieldFromID(iUserID, "users", "name", "", Nothing, Nothing, "id", "", True)
+                                    sFullName = GetFieldFromID(iUserID, "users", modDatabase.GetSQLForFullName(), "", Nothing, Nothing, "id", "", True)
 
                                     Dim oDB As DbConnection = Nothing
 

@@ -74,7 +74,8 @@ Partial Public Class cXPEServiceHost
     Public Function GetLoggedInRole() As LoggedInUserRoleData Implements IXPressEntryAPI.GetLoggedInRole
         Dim username As String = ""
         Try
-            username = OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name
+            ' Without message security (Mono's net.tcp) the login comes in the call's header.
+            username = If(OperationContext.Current.IncomingMessageProperties.Security Is Nothing, m_ServiceAuth.ValidateCallHeader(), OperationContext.Current.ServiceSecurityContext.PrimaryIdentity.Name)
             Return m_ServiceAuth.GetLoginInfo(username)
         Catch ex As Exception
             AddToAppSpecificDatabaseLog($"Error Retrieving Role for Logged in user: '{username}'", LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)

@@ -19,6 +19,9 @@ Public Partial Class cXPEServiceHost
     'Implements IXPressEntryAPI
     'Below are the functions available for the client to call
     Public Sub SubscribeClient(sName As String) Implements IXPressEntryAPI.SubscribeClient
+        ' Without message security (Mono's net.tcp) the login of the call's header is checked as the session's
+        ' first call: a refusal thrown here reaches the client as a fault.
+        If OperationContext.Current.IncomingMessageProperties.Security Is Nothing Then m_ServiceAuth.ValidateCallHeader()
         ' A limit of zero or less means unlimited. With a limit of 5 and 5 clients connected,
         ' 5 + 1 > 5 rejects the sixth.
         If modXPressEntryLicense.g_iMaxNumberClients > 0 Then

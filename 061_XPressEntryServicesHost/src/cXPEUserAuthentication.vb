@@ -36,6 +36,19 @@ Public Class cXPEUserAuthentication
         m_Cache(userName.ToLower) = Tuple.Create(password, Date.UtcNow, role)
     End Sub
 
+    ''' <summary>
+    ''' Where the binding carries no message credentials (Mono's net.tcp serves SecurityMode.None only), 008's
+    ''' client sends the login in a header of each call (XPELogin: user name, password): it is checked here as the
+    ''' binding checks it elsewhere. Returns the header's user name.
+    ''' </summary>
+    Public Function ValidateCallHeader() As String
+        Dim headers = ServiceModel.OperationContext.Current.IncomingMessageHeaders
+        Dim i As Integer = headers.FindHeader("XPELogin", "urn:xpressentry:login")
+        Dim login As String() = If(i < 0, {"", ""}, headers.GetHeader(Of String())(i))
+        Validate(login(0), login(1))
+        Return login(0)
+    End Function
+
     ''' <summary>The role of a login that passed Validate, or Nothing.</summary>
     Public Function GetLoginInfo(userName As String) As LoggedInUserRoleData
         Dim entry As Tuple(Of String, Date, LoggedInUserRoleData) = Nothing

@@ -114,7 +114,7 @@ Partial Public Module modXpressEntry
         ' With the LEFT JOIN, a reader with no rfid_readers row has a NULL rf.deleted_at and still
         ' passes the filter. A reader linked to a soft-deleted RFID reader is dropped.
         Dim dt As DataTable = GetDataTableBySQL("SELECT r.name, r.id AS reader_id, rf.id AS rfid_id, rf.name AS rfid_name,reader_status.last_synced_at,
-                            reader_status.last_sync_version, reader_status.last_ip_address, r.* FROM readers r LEFT JOIN reader_status on reader_status.id=r.id LEFT JOIN rfid_readers rf ON r.rfid_reader_id = rf.id" & _
+                            reader_status.last_sync_version, reader_status.last_ip_address, reader_status.is_online, r.* FROM readers r LEFT JOIN reader_status on reader_status.id=r.id LEFT JOIN rfid_readers rf ON r.rfid_reader_id = rf.id" & _
                                         " WHERE r.deleted_at IS NULL AND rf.deleted_at IS NULL " & sExtra & sExtraHandheld & " ORDER by r.name asc", Nothing, Nothing, sErr)
         If dt IsNot Nothing Then
             dt.TableName = "readers"
@@ -127,6 +127,8 @@ Partial Public Module modXpressEntry
 
         For Each row As DataRow In dt.Rows
             Dim ReaderData As New ReaderData(row)
+            ' A reader with a reader_status row (is_online is NOT NULL there) carries its status.
+            If Not IsDBNull(row("is_online")) Then ReaderData.reader_status = New ReaderStatusData(row)
             readerList.Add(ReaderData)
         Next
 

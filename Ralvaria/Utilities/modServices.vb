@@ -22,6 +22,8 @@ Namespace Utilities
                 Using sc As New ServiceController(sServiceName)
                     Return CType(CInt(sc.Status), ServiceState)
                 End Using
+            Catch ex As NotImplementedException
+                Return MonoServiceState(sServiceName)
             Catch ex As Exception
                 Return ServiceState.Unknown
             End Try
@@ -30,9 +32,27 @@ Namespace Utilities
         Public Shared Function ServiceIsInstalled(sServiceName As String) As Boolean
             Try
                 Return ServiceController.GetServices().Any(Function(s) String.Equals(s.ServiceName, sServiceName, StringComparison.OrdinalIgnoreCase))
+            Catch ex As NotImplementedException
+                Return MonoServiceState(sServiceName) <> ServiceState.NotFound
             Catch ex As Exception
                 Return False
             End Try
+        End Function
+
+        ' Mono has no service controller (it throws NotImplementedException): a service runs there under
+        ' mono-service, whose lock file (/tmp/<name>.lock as its -l: option names it, else /tmp/<name>.exe.lock)
+        ' holds the process id of the running service.
+        Private Shared Function MonoServiceState(sServiceName As String) As ServiceState
+            For Each sLock In {"/tmp/" & sServiceName & ".lock", "/tmp/" & sServiceName & ".exe.lock"}
+                If IO.File.Exists(sLock) Then
+                    Try
+                        Return If(Process.GetProcessById(CInt(IO.File.ReadAllText(sLock).Trim())).HasExited, ServiceState.Stopped, ServiceState.Running)
+                    Catch ex As Exception
+                        Return ServiceState.Stopped
+                    End Try
+                End If
+            Next
+            Return ServiceState.NotFound
         End Function
 
         Public Shared Sub StartService(sServiceName As String)

@@ -42,7 +42,7 @@ Public Class ServiceProgramTests
                 Next
             Next
             Assert.True(modServiceOnly.oXPEService.StartServerAndClasses(sErr), sErr)
-            Using client As New cXPressEntryAPIServiceInterface("localhost", "admin", "", "ServiceProgramTests", False, "", False)
+            Using client As New cXPressEntryAPIServiceInterface("localhost", "admin", "<DEFAULT_ADMIN_PASSWORD>", "ServiceProgramTests", False, "", False)
                 Assert.True(client.CheckServiceConnection(True, sErr) = CONNECTION_STATUS.SERVICE_CONNECTED, sErr)
             End Using
         Finally

@@ -67,7 +67,7 @@ Public Class ServicesHostTests
                 ed.DispatchRuntime.InstanceProvider = New cUnlicensedInstances()
             Next
         Next
-        Dim client As New cXPressEntryAPIServiceInterface("localhost", "admin", "", "ServicesHostTests", False, "", False)
+        Dim client As New cXPressEntryAPIServiceInterface("localhost", "admin", "<DEFAULT_ADMIN_PASSWORD>", "ServicesHostTests", False, "", False)
         Dim sErr As String = ""
         Assert.True(client.CheckServiceConnection(True, sErr) = CONNECTION_STATUS.SERVICE_CONNECTED, sErr)
         Return client

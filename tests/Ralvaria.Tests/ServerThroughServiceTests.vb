@@ -1,0 +1,116 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.ServiceModel.Dispatcher
+Imports Ralvaria.DatabaseSync
+Imports XPressEntry
+Imports XPressEntryServer
+Imports Xunit
+
+Public Class ServerThroughServiceTests
+
+    ' The lock file mono-service keeps for the service it runs (its default, /tmp/<exe>.lock), with its process id.
+    Private Const SERVICE_LOCK As String = "/tmp/XPressEntryService.exe.lock"
+
+    ' In one process, behind the licence: a database made by the program's schema code (with its admin login),
+    ' where zone Hall (11) and zone Street (12) meet at door Front (5) and Grace (21, badge 2021) is in the hall,
+    ' and handheld Scanner (31) last synced from 127.0.0.1; the service host started on its API port as
+    ' ServicesHostTests starts it, under the lock file mono-service would keep; the main window made directly.
+    Private Shared Function StartServiceAndWindow() As XPressEntryServicesHost.cXPEServiceHost
+        Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_svr_" & Guid.NewGuid().ToString("N") & ".db3")
+        modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
+        XPressEntryServer.modXpressEntry.g_Settings = Nothing
+        XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+        Dim sErr As String = ""
+        Assert.True(XPressEntryServer.modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        For Each sSQL In {"INSERT INTO zones (id, name) VALUES (11, 'Hall')", "INSERT INTO zones (id, name) VALUES (12, 'Street')",
+                          "INSERT INTO doors (id, name, zone_1_id, zone_2_id) VALUES (5, 'Front', 11, 12)",
+                          "INSERT INTO users (id, first_name, last_name) VALUES (21, 'Grace', 'Hopper')",
+                          "INSERT INTO badges (id, user_id, badge_no) VALUES (21, 21, '2021')",
+                          "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (21, 11, NOW())",
+                          "INSERT INTO readers (id, name, guid, server_reader) VALUES (31, 'Scanner', 'hh-31', 0)",
+                          "INSERT INTO reader_status (id, last_synced_at, last_sync_version, last_ip_address, is_online) VALUES (31, 638000000000000000, '7', '127.0.0.1', 1)"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, sErr))
+        Next
+        ' The service reads its settings as it starts (modServiceOnly).
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim host = DirectCast(FormatterServices.GetUninitializedObject(GetType(XPressEntryServicesHost.cXPEServiceHost)), XPressEntryServicesHost.cXPEServiceHost)
+        Dim sh = host.StartServiceHost(29999)
+        Assert.NotNull(sh)
+        For Each cd As ChannelDispatcher In sh.ChannelDispatchers
+            For Each ed In cd.Endpoints
+                ed.DispatchRuntime.InstanceProvider = New ServicesHostTests.cUnlicensedInstances()
+            Next
+        Next
+        File.WriteAllText(SERVICE_LOCK, Process.GetCurrentProcess().Id & vbLf)
+        modXPEFormHelpers.g_frmMainReference = New frmMain With {.m_bLoadingForm = False}
+        Return host
+    End Function
+
+    Private Shared Sub StopServiceAndWindow(host As XPressEntryServicesHost.cXPEServiceHost)
+        File.Delete(SERVICE_LOCK)
+        modXPEFormHelpers.g_cXPEAPIServiceClient?.Dispose()
+        modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+        LoggedInUser.ClearLogin()
+        host.StopServiceHost()
+    End Sub
+
+    ' Runs a handler of a window as its control's event would.
+    Private Shared Function Run(frm As Form, sHandler As String) As Object
+        Return frm.GetType().GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, If(sHandler.Contains("_"), {frm, EventArgs.Empty}, Nothing))
+    End Function
+
+    ' The login window's login (what its Log In runs) with this user name and password: True when it passed.
+    Private Shared Function LogIn(sUser As String, sPassword As String) As Boolean
+        Using frm As New frmLogin()
+            Run(frm, "frmLogin_Load")
+            frm.txtUserName.Text = sUser
+            frm.txtPassword.Text = sPassword
+            Return CBool(Run(frm, "AttemptLogin"))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub WindowReachesTheRunningServiceAndLoginChecksThePassword()
+        Dim host = StartServiceAndWindow()
+        Try
+            Assert.True(CBool(Run(modXPEFormHelpers.g_frmMainReference, "RefreshFormAfterSetDBLocation")))
+            Assert.False(LogIn("admin", "wrong"))
+            Assert.Equal(-1, LoggedInUser.LoginID())
+            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            Assert.True(LoggedInUser.LoginID() > 0)
+            Assert.True(LoggedInUser.CanEdit())
+        Finally
+            StopServiceAndWindow(host)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManualExitAndHandheldStatusGoThroughTheService()
+        Dim host = StartServiceAndWindow()
+        Try
+            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            ' Grace leaves the hall for the street through the front door, on the manual entry/exit window.
+            Using frm As New frmManualEnterExit()
+                Run(frm, "frmManualEnterExit_Load")
+                Run(frm, "picExitMode_Click")
+                frm.cboManwaysOrZones.SelectedIndex = frm.cboManwaysOrZones.FindStringExact("Front")
+                frm.txtManualSearch.Text = "2021"
+                Run(frm, "picEnter_Click")
+                Run(frm, "btnManualEnterExit_Click")
+            End Using
+            Dim row = Assert.Single(modDatabase.GetDataTableBySQL("SELECT user_name, zone_start_id, zone_end_id FROM badge_activities").Rows.Cast(Of DataRow))
+            Assert.Equal("Hopper, Grace 11 12", $"{row(0)} {row(1)} {row(2)}")
+            Assert.Equal(12, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 21"))
+            ' The handheld status window shows the handheld's state from reader_status.
+            Run(modXPEFormHelpers.g_frmMainReference, "tsReaderStatuses_Click")
+            Dim item = modXPEFormHelpers.g_frmReaderStatus.Controls.OfType(Of ListView).Single().Items("31")
+            Assert.Equal({"Scanner", "Yes", "127.0.0.1"}, {item.SubItems(0).Text, item.SubItems(2).Text, item.SubItems(4).Text})
+            Assert.NotEqual("", item.SubItems(3).Text)
+            modXPEFormHelpers.g_frmReaderStatus.Close()
+        Finally
+            StopServiceAndWindow(host)
+        End Try
+    End Sub
+
+End Class
