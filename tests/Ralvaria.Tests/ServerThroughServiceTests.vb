@@ -52,6 +52,9 @@ Public Class ServerThroughServiceTests
         modXPEFormHelpers.g_cXPEAPIServiceClient?.Dispose()
         modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
         LoggedInUser.ClearLogin()
+        ' Disposed, the window's timers (started by its start path) stop.
+        modXPEFormHelpers.g_frmMainReference.Dispose()
+        modXPEFormHelpers.g_frmMainReference = Nothing
         host.StopServiceHost()
     End Sub
 
