@@ -569,6 +569,31 @@ namespace XPressEntryAPIServiceInterface
                                 Channel.UDFsUpdated(lUDFs);
                         }
 
+                        public void ClearHTTPServiceCache()
+                        {
+                                Channel.ClearHTTPServiceCache();
+                        }
+
+                        public void DumpHTTPServiceCache(string sTable)
+                        {
+                                Channel.DumpHTTPServiceCache(sTable);
+                        }
+
+                        public void SetDebugHTTPCacheForTable(string sTable, int iLevel, bool bEnabled)
+                        {
+                                Channel.SetDebugHTTPCacheForTable(sTable, iLevel, bEnabled);
+                        }
+
+                        public void DataObjectsUpdated(List<BaseData> lst)
+                        {
+                                Channel.DataObjectsUpdated(lst);
+                        }
+
+                        public void UserLastZoneHasChanged(List<UserLastZoneData> lst)
+                        {
+                                Channel.UserLastZoneHasChanged(lst);
+                        }
+
                         public void AlertEvents(List<AlertData> lstAlerts, int iQueueCount)
                         {
                                 Channel.AlertEvents(lstAlerts, iQueueCount);
@@ -1688,27 +1713,27 @@ namespace XPressEntryAPIServiceInterface
 
                 public void ClearHTTPServiceCache()
                 {
-                        ((IXPressEntryAPICallbacks)m_oClient.InnerChannel).ClearHTTPServiceCache();
+                        m_oClient.ClearHTTPServiceCache();
                 }
 
                 public void DumpHTTPServiceCache(string sTable)
                 {
-                        ((IXPressEntryAPICallbacks)m_oClient.InnerChannel).DumpHTTPServiceCache(sTable);
+                        m_oClient.DumpHTTPServiceCache(sTable);
                 }
 
                 public void SetDebugHTTPCacheForTable(string sTable, int iLevel, bool bEnabled)
                 {
-                        ((IXPressEntryAPICallbacks)m_oClient.InnerChannel).SetDebugHTTPCacheForTable(sTable, iLevel, bEnabled);
+                        m_oClient.SetDebugHTTPCacheForTable(sTable, iLevel, bEnabled);
                 }
 
                 public void DataObjectsUpdated(List<BaseData> lst)
                 {
-                        ((IXPressEntryAPICallbacks)m_oClient.InnerChannel).DataObjectsUpdated(lst);
+                        m_oClient.DataObjectsUpdated(lst);
                 }
 
                 public void UserLastZoneHasChanged(List<UserLastZoneData> lst)
                 {
-                        ((IXPressEntryAPICallbacks)m_oClient.InnerChannel).UserLastZoneHasChanged(lst);
+                        m_oClient.UserLastZoneHasChanged(lst);
                 }
 
                 void IXPressEntryAPICallbacks.OnUserHistoryClicked(string filterString)

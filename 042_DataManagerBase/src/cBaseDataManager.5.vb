@@ -564,9 +564,10 @@ Partial Public MustInherit Class cBaseDataManager
         Else
             StopMessageQueue()
 
-            Dim proc As Process = Process.GetCurrentProcess()
-            ' The timer is started only in these two processes.
-            If proc.ProcessName = "XPressEntryService" OrElse proc.ProcessName = "XPressEntryDataManagerTestApp" Then
+            ' The timer is started only in these two programs (named by the AppDomain: under mono-service the
+            ' process is mono-service).
+            Dim sProgram As String = IO.Path.GetFileNameWithoutExtension(AppDomain.CurrentDomain.FriendlyName)
+            If sProgram = "XPressEntryService" OrElse sProgram = "XPressEntryDataManagerTestApp" Then
                 ' The timer is created only when the derived class declares ProcessSoftwareEvents.
                 If DoesChildDeclareFunction("ProcessSoftwareEvents", Me.GetType) Then
 

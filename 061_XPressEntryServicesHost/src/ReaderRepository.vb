@@ -87,6 +87,12 @@ BEGIN
   END
 END
 "
+                        If g_iConnType = DB_TYPES.SQLITE Then
+                            ' SQLite has no IF/@@ROWCOUNT: the same update, then the insert only where no row has this id.
+                            sSQL = "UPDATE reader_status SET last_synced_at=@last_synced_at, last_sync_version=@last_sync_version, last_ip_address=@last_ip_address, is_online=@is_online, updated_at=@updated_at WHERE id=@id;
+INSERT INTO reader_status (id,last_synced_at,last_sync_version,last_ip_address,is_online,updated_at,created_at)
+    SELECT @id,@last_synced_at,@last_sync_version,@last_ip_address,@is_online,@updated_at,@updated_at WHERE NOT EXISTS (SELECT id FROM reader_status WHERE id=@id)"
+                        End If
 
 
                         ' A reader is added before its statement runs, so the list names every

@@ -187,7 +187,7 @@ Public Class cWebOccupancy
                 Dim sName As String = Ralvaria.Utilities.modGeneral.NullToString(row("name"), "")
 
                 Dim id As Integer = Ralvaria.Utilities.modGeneral.NullToInteger(row("id"), -1)
-                Dim iOccupant As Integer = Ralvaria.Utilities.modGeneral.NullToInteger(row("zone_occupancy"), -1)
+                Dim iOccupant As Integer = modXpressEntry.GetZoneOccupancy(id)
 
                 sSB.Append("<tr><td><a href=""/" & id & "/"">" & System.Net.WebUtility.HtmlEncode(sName) & "</a></td><td>" & iOccupant & "</td></tr>" & vbCrLf)
             Next
@@ -315,7 +315,7 @@ Public Class cWebOccupancy
         If dtz Is Nothing OrElse dtz.Rows.Count = 0 Then
             sHtml = "Invalid Zone ID"
         Else
-            sZone = Ralvaria.Utilities.modGeneral.NullToString(dtz.Rows(0).Item("name"), "") & " (" & Ralvaria.Utilities.modGeneral.NullToString(dtz.Rows(0).Item("zone_occupancy"), "") & ")"
+            sZone = Ralvaria.Utilities.modGeneral.NullToString(dtz.Rows(0).Item("name"), "") & " (" & modXpressEntry.GetZoneOccupancy(iZoneId) & ")"
             sHtml = IO.File.ReadAllText(Ralvaria.Utilities.modGeneral.GetAppPath() & "\web\occupancy\Occupants.html")
 
             Dim sSB As New StringBuilder

@@ -68,6 +68,8 @@ Partial Public Class cXPEServiceHost
         StopHTTPSServer()
         StopTCPIPServer()
         StopWebSocketServer()
+        StopReaderStatusManager()
+        StopWebOccupancy()
         modStartupImportHelpers.StopStartupImport()
 
         If Not g_ExternalDataManager Is Nothing Then

@@ -51,7 +51,7 @@ Partial Public Class cXPEServiceHost
         End Try
         UserLastZoneHasChanged(lst)
     End Sub
-    Public Sub UserLastZoneHasChanged(lst As List(Of UserLastZoneData)) Implements IXPressEntryAPICallbacks.UserLastZoneHasChanged
+    Public Sub UserLastZoneHasChanged(lst As List(Of UserLastZoneData)) Implements IXPressEntryAPICallbacks.UserLastZoneHasChanged, IXPressEntryAPI.UserLastZoneHasChanged
         RecordsAddedOrUpdatedHandler(New List(Of BaseData)(lst))
     End Sub
     Private Sub AddLELog(sMsg As String, Optional type As Logging.LOG_TYPE = LOG_TYPE.DEBUG)

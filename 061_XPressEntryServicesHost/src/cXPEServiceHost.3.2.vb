@@ -97,7 +97,7 @@ Partial Public Class cXPEServiceHost
             Dim nZone2ID As Integer = -1
             Dim sZone2Name As String = ""
             Dim sDoorName As String = ""
-            If Not cAutoExitProcessing.GetReaderDoorInfo(iReaderID, sDoorName, nZone1ID, sZone1Name, nZone2ID, sZone2Name, Nothing, Nothing, sErr) Then
+            If Not cAutoExitProcessing.GetReaderDoorInfo(iReaderID, sZone2Name, nZone2ID, sDoorName, nZone1ID, sZone1Name, Nothing, Nothing, sErr) Then
                 WriteLog("ExitUser Error Getting Reader Door Info: " & sErr, Logging.LOG_TYPE.ERROR)
                 Return False
             ElseIf Not g_Settings.AutoExitWithoutActivity Then
@@ -135,7 +135,7 @@ Partial Public Class cXPEServiceHost
                     End If
                 End If
             Else
-                Dim listLastZoneData As List(Of Ralvaria.Models.UserLastZoneData) = cAutoExitProcessing.ExitUsersNoActivity(New List(Of Integer)({iUserID}), iReaderID, nZone2ID, sReason, AddressOf WriteLog, Nothing, Nothing, sErr)
+                Dim listLastZoneData As List(Of Ralvaria.Models.UserLastZoneData) = cAutoExitProcessing.ExitUsersNoActivity(New List(Of Integer)({iUserID}), iReaderID, nZone1ID, sReason, AddressOf WriteLog, Nothing, Nothing, sErr)
                 If listLastZoneData IsNot Nothing Then
                     UserLastZoneHasChanged(listLastZoneData)
                     Return True

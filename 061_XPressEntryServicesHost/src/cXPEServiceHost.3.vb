@@ -275,7 +275,13 @@ Partial Public Class cXPEServiceHost
 
         ' GET this will be empty. Get the Message Variable And convert
         ' this converts correctly all forms of incoming data (xml, POST, JSON, EncodedURL)
-        If (Not String.IsNullOrEmpty(OperationContext.Current.RequestContext.RequestMessage.ToString)) Then
+        ' Mono's raw message writes no body to XML: it keeps the request body as its Stream.
+        Dim pRawBody = OperationContext.Current.RequestContext.RequestMessage.GetType().GetProperty("Stream", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+        If pRawBody IsNot Nothing Then
+            Dim msBody As New MemoryStream()
+            CType(pRawBody.GetValue(OperationContext.Current.RequestContext.RequestMessage), Stream).CopyTo(msBody)
+            http.Request_Body = msBody.ToArray()
+        ElseIf (Not String.IsNullOrEmpty(OperationContext.Current.RequestContext.RequestMessage.ToString)) Then
             http.Request_Body = OperationContext.Current.RequestContext.RequestMessage.GetBody(Of Byte())()
         End If
 

@@ -93,6 +93,13 @@ BEGIN
   END
 END
 "
+            If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Then
+                ' SQLite has no IF/@@ROWCOUNT: the same update, then the insert only where no row has this id.
+                sql_command = $"UPDATE user_occupancy SET current_zone_id=@current_zone_id, current_zone_timestamp=@current_zone_timestamp, {sqlfields} updated_at=@updated_at
+        WHERE (current_zone_timestamp IS NULL OR current_zone_timestamp<@current_zone_timestamp) AND id=@id;
+INSERT INTO user_occupancy (current_zone_id,current_zone_timestamp,{sqlFieldsNames}id,updated_at)
+    SELECT @current_zone_id,@current_zone_timestamp,{sqlParmNames}@id,@updated_at WHERE NOT EXISTS (SELECT id FROM user_occupancy WHERE id=@id)"
+            End If
 
             ' Only a positive count from the wrapper is success. When the row exists with a newer
             ' or equal timestamp, nothing is written and the method returns False.
@@ -210,6 +217,9 @@ END
     Private Function StartXPressEntryServerAndClasses(bLoading As Boolean, ByRef sErr As String, wld As WriteLogDelegate, db As cDb) As Boolean
         Dim bRet As Boolean = False
 
+        ' The locks of the activity send timers (RunDMSendActivitySync), for a host made without its constructor.
+        o_iActivityTimerSendingLock = If(o_iActivityTimerSendingLock, New Object)
+        o_iImportActivityTimerSendingLock = If(o_iImportActivityTimerSendingLock, New Object)
         ' These four start before the Try. An exception from them reaches the caller instead of
         ' being returned in sErr.
         StartActivityQueueProcessor()
@@ -225,6 +235,8 @@ END
             If bLoading Then UpdateSplashStatus(GetLocalizedResource("modXpressEntry_5608_Starting_TCPIP_Server_for_Handhelds"))
             StartTCPIPServer()
             StartWebSocketServer()
+            StartReaderStatusManager()
+            StartWebOccupancy()
 
             StartLetsEncryptRenewalTimer(True)
 
@@ -294,6 +306,28 @@ END
 
     End Function
 
+    ' The web occupancy pages (cWebOccupancy) on their port, each zone's list for the login's zones.
+    Private Sub StartWebOccupancy()
+        Try
+            If g_Settings.WebOccupancyPort > 0 AndAlso oWebOccupancy Is Nothing Then
+                oWebOccupancy = New cWebOccupancy()
+                AddHandler oWebOccupancy.LoggedEvent, Sub(sEvent, lvl) WriteLog(sEvent, lvl, LOG_SOURCE.SYSTEM)
+                oWebOccupancy.StartHost(g_Settings.WebOccupancyPort, m_ServiceAuth, GetCert())
+            End If
+        Catch ex As Exception
+            oWebOccupancy = Nothing
+            WriteLog("Error starting the web occupancy service: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.SYSTEM)
+        End Try
+    End Sub
+
+    Private Sub StopWebOccupancy()
+        If oWebOccupancy IsNot Nothing Then
+            oWebOccupancy.StopHost()
+            oWebOccupancy = Nothing
+        End If
+    End Sub
+
+    Private Shared oWebOccupancy As cWebOccupancy = Nothing
 
 #End Region
 

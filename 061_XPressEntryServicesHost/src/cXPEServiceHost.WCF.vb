@@ -324,18 +324,18 @@ Partial Public Class cXPEServiceHost
 		End If
 	End Function
 
-	Sub ClearHTTPServiceCache() Implements IXPressEntryAPICallbacks.ClearHTTPServiceCache
+	Sub ClearHTTPServiceCache() Implements IXPressEntryAPICallbacks.ClearHTTPServiceCache, IXPressEntryAPI.ClearHTTPServiceCache
 		WriteLog("Clearing HTTP Service Cache", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
 		XPressEntryHTTPAPI.ClearHttpServiceCache()
 	End Sub
 
-	Sub DumpHTTPServiceCache(sTable As String) Implements IXPressEntryAPICallbacks.DumpHTTPServiceCache
+	Sub DumpHTTPServiceCache(sTable As String) Implements IXPressEntryAPICallbacks.DumpHTTPServiceCache, IXPressEntryAPI.DumpHTTPServiceCache
 		WriteLog("Dumping HTTP Service Cache", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
 		XPressEntryHTTPAPI.DumpHTTPServiceCache(sTable)
 	End Sub
 
 
-	Sub SetDebugHTTPCacheForTable(sTable As String, iLevel As Integer, bEnabled As Boolean) Implements IXPressEntryAPICallbacks.SetDebugHTTPCacheForTable
+	Sub SetDebugHTTPCacheForTable(sTable As String, iLevel As Integer, bEnabled As Boolean) Implements IXPressEntryAPICallbacks.SetDebugHTTPCacheForTable, IXPressEntryAPI.SetDebugHTTPCacheForTable
 		If bEnabled Then
 			WriteLog("Setting DEBUG for HTTP Service Cache table " & sTable & " ", Logging.LOG_TYPE.INFORMATION, Logging.LOG_SOURCE.API)
 		Else
@@ -454,7 +454,7 @@ Partial Public Class cXPEServiceHost
 	End Function
 
 	'external API
-	Sub DataObjectsUpdated(lst As List(Of BaseData)) Implements IXPressEntryAPICallbacks.DataObjectsUpdated
+	Sub DataObjectsUpdated(lst As List(Of BaseData)) Implements IXPressEntryAPICallbacks.DataObjectsUpdated, IXPressEntryAPI.DataObjectsUpdated
 		DataObjectsChangedCallBack(lst)
 	End Sub
 End Class

@@ -68,6 +68,7 @@ Public Class cXPEWebService
         ' A port of zero or below adds no HTTP endpoint.
         If iHTTPPort > 0 Then
             Dim basicBinding As New WebHttpBinding(WebHttpSecurityMode.None) With {
+                    .ContentTypeMapper = New cRawContentTypeMapper(),
                     .MaxBufferSize = Integer.MaxValue,
                     .MaxReceivedMessageSize = 2147483647
                 }
@@ -99,6 +100,7 @@ Public Class cXPEWebService
         ' The default of -1 adds no HTTPS endpoint.
         If iSSLPort > 0 Then
             Dim basicBinding As New WebHttpBinding(WebHttpSecurityMode.Transport) With {
+                    .ContentTypeMapper = New cRawContentTypeMapper(),
                     .MaxReceivedMessageSize = 2147483647
                 }
             basicBinding.Security.Mode = WebHttpSecurityMode.Transport
@@ -235,4 +237,14 @@ Public Class cXPEWebService
         Return New MemoryStream(Encoding.UTF8.GetBytes(ret))
     End Function
 
+End Class
+
+''' <summary>
+''' The handhelds post form, text, octet-stream and JSON bodies: all but XML reach the callback as they came.
+''' </summary>
+Public Class cRawContentTypeMapper
+    Inherits System.ServiceModel.Channels.WebContentTypeMapper
+    Public Overrides Function GetMessageFormatForContentType(contentType As String) As System.ServiceModel.Channels.WebContentFormat
+        Return If(contentType IsNot Nothing AndAlso contentType.Contains("xml"), System.ServiceModel.Channels.WebContentFormat.Xml, System.ServiceModel.Channels.WebContentFormat.Raw)
+    End Function
 End Class

@@ -242,6 +242,11 @@ Namespace Global.XPressEntry
         <OperationContract> Function GetIDScanReaderCount(ByRef sErr As String, Optional iReaderID As Integer = -1) As Integer
         <OperationContract> Function GetIDScanLicense(ByRef sErr As String) As String
         <OperationContract> Function GetIDScanMRZLicense(ByRef sErr As String) As String
+        <OperationContract(IsOneWay:=True)> Sub ClearHTTPServiceCache()
+        <OperationContract(IsOneWay:=True)> Sub DumpHTTPServiceCache(sTable As String)
+        <OperationContract(IsOneWay:=True)> Sub SetDebugHTTPCacheForTable(sTable As String, iLevel As Integer, bEnabled As Boolean)
+        <OperationContract(IsOneWay:=True)> Sub DataObjectsUpdated(lst As List(Of BaseData))
+        <OperationContract(IsOneWay:=True)> Sub UserLastZoneHasChanged(lst As List(Of UserLastZoneData))
         Event OnSyncStatusChange(DMGuid As Guid, st As SyncType, bRunning As Boolean, bupdatedone As Boolean)
         Event OnAlertEvents(lstAlerts As List(Of AlertData), iQueueCount As Integer)
         Event OnDataManagerLoggedEvent(DMGuid As Guid, sEvent As String, lvl As LOG_TYPE)

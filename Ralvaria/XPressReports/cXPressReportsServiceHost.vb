@@ -71,6 +71,9 @@ Namespace Global.XPressReports
         End Function
 
         Public Shared Function GetServiceAddress(sMachine As String, iPort As Integer) As String
+            ' The service host serves the API on the same port. Mono's net.tcp shares no port between two hosts
+            ' of one process, so there the reports take the port below it (both the host and its clients come here).
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then iPort -= 1
             Return "net.tcp://" & sMachine & ":" & iPort & "/xpress_reports/"
         End Function
 

@@ -160,6 +160,99 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' 060's server calls (HTTP cache, data changes) reach the service, whose change comes back to the
+    ' subscribed client; the settings reach the client with a data manager configured.
+    <Fact>
+    Public Sub ClientCallsReachTheServiceAndSettingsComeBack()
+        CreateDatabase()
+        modXpressEntry.g_Settings.DataManagerSettingsList = New List(Of Hashtable) From {New Hashtable From {{"data_manager_type", DATAMANAGER_TYPE.SAMPLE}, {"id_prefix", "S1"}}}
+        Dim host = NewHost()
+        Dim client = StartHostAndConnect(host)
+        Try
+            Dim got As New Threading.ManualResetEventSlim()
+            Dim lstGot As List(Of Ralvaria.Models.BaseData) = Nothing
+            AddHandler client.DataObjectsChanged, Sub(l)
+                                                      lstGot = l
+                                                      got.Set()
+                                                  End Sub
+            client.ClearHTTPServiceCache()
+            client.SetDebugHTTPCacheForTable("zones", 1, True)
+            client.UserLastZoneHasChanged(New List(Of Ralvaria.Models.UserLastZoneData) From {New Ralvaria.Models.UserLastZoneData() With {.id = 5, .current_zone_id = 6}})
+            Assert.True(got.Wait(10000))
+            Assert.Equal(6, DirectCast(Assert.Single(lstGot), Ralvaria.Models.UserLastZoneData).current_zone_id)
+            Assert.Equal(DATAMANAGER_TYPE.SAMPLE, client.GetSettingsData().Settings.DataManagerSettingsList(0)("data_manager_type"))
+        Finally
+            StopHost(host, client)
+        End Try
+    End Sub
+
+    ' A manual exit through the reader's door on SQLite: the exit goes to the door's outside zone, and
+    ' each user's occupancy row is updated, or made when the user had none.
+    <Fact>
+    Public Sub ExitUserMovesUsersToTheOutsideZone()
+        CreateDatabase()
+        For Each sSQL In {"UPDATE zones SET zone_outside = 1 WHERE id = 6", "INSERT INTO doors (id, name, zone_1_id, zone_2_id) VALUES (4, 'North door', 6, 7)",
+                          "UPDATE readers SET door_id = 4 WHERE id = 2", "INSERT INTO users (id, first_name, last_name) VALUES (9, 'Grace', 'Hopper')"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, ""))
+        Next
+        Dim host = NewHost()
+        Try
+            For Each iUser In {5, 9}
+                Dim sErr As String = ""
+                Assert.True(host.ExitUser(iUser, 2, "Manual Exit", sErr), sErr)
+            Next
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+        Dim dt = modDatabase.GetDataTableBySQL("SELECT user_id, door_id, zone_end_id FROM badge_activities ORDER BY user_id")
+        Assert.Equal({5, 4, 6, 9, 4, 6}, dt.Rows.Cast(Of DataRow).SelectMany(Function(r) {CInt(r(0)), CInt(r(1)), CInt(r(2))}))
+        Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM user_occupancy WHERE current_zone_id = 6 AND id IN (5, 9)"))
+    End Sub
+
+    ' The service's start path: handheld activity posted as text and as a form to its web host, the web
+    ' occupancy pages from the views beside the program, a reader stream's status saved to reader_status,
+    ' the data managers' activity send run on its timer.
+    <Fact>
+    Public Sub StartPathServesHandheldsAndOccupancyAndSavesReaderStatus()
+        CreateDatabase()
+        For Each sSQL In {"UPDATE zones SET is_hazard_area = 1 WHERE id = 7", "UPDATE readers SET credential = 'k2' WHERE id = 2"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, ""))
+        Next
+        modXpressEntry.g_Settings.WebOccupancyPort = 29997
+        modXpressEntry.g_Settings.AllowHTTPWhileSSL = True
+        Dim host = NewHost()
+        Dim client = StartHostAndConnect(host)
+        Try
+            Dim sErr As String = ""
+            Assert.True(host.StartServerAndClasses(sErr), sErr)
+            host.ReaderStreamConnected(New Ralvaria.Models.ReaderData With {.id = 2, .name = "Gate handheld"})
+            modServiceOnly.g_ExternalDataManager = New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable), Nothing, 100, 80)
+            host.DataManagerActualSendActivitiesIfAvailable()
+            Using wc As New WebClient()
+                Assert.Contains("<h1>Zones</h1>", wc.DownloadString("http://127.0.0.1:29997/"))
+                Dim sZone = wc.DownloadString("http://127.0.0.1:29997/7/")
+                Assert.Contains("Plant (1)", sZone)
+                Assert.Contains("Lovelace, Ada", sZone)
+                Dim sTypes = {"text/plain", "application/x-www-form-urlencoded"}
+                For i = 0 To 1
+                    wc.Headers(HttpRequestHeader.ContentType) = sTypes(i)
+                    Assert.Equal("OK", wc.UploadString("http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?reader_id=2&credential=k2",
+                                                       $"request=access&user_id=5&badge_no=1001&reader_id=2&zone_start={7 - i}&zone_end={6 + i}&message_content=ALLOW&timestamp=2026-01-05 08:0{i}:00"))
+                Next
+            End Using
+            For i = 1 To 150
+                If modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM reader_status WHERE id = 2 AND is_online <> 0") = 1 AndAlso
+                   modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001'") = 2 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM reader_status WHERE id = 2 AND is_online <> 0"))
+            Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001'"))
+        Finally
+            host.StopXPressEntryServerAndClasses()
+            StopHost(host, client)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DataManagerPluginIsFoundInTheProgramFolder()
         Dim t As Type = cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SAMPLE)
