@@ -23,7 +23,8 @@ Namespace Global.XPressReports
             m_wld = wld
             Dim binding As New NetTcpBinding(SecurityMode.None) With {.MaxReceivedMessageSize = Integer.MaxValue}
             Dim address As EndpointAddress
-            If String.IsNullOrEmpty(sCertIdentity) Then
+            ' Under Mono the reports service is served open (its net.tcp has no message security).
+            If String.IsNullOrEmpty(sCertIdentity) OrElse Type.GetType("Mono.Runtime") IsNot Nothing Then
                 address = New EndpointAddress(cXPressReportsServiceHost.GetServiceAddress(sMachine, iPort))
             Else
                 binding.Security.Mode = SecurityMode.TransportWithMessageCredential

@@ -49,7 +49,8 @@ Namespace Global.XPressReports
             Try
                 m_oHost = New ServiceHost(Me)
                 Dim binding As New NetTcpBinding(SecurityMode.None) With {.MaxReceivedMessageSize = Integer.MaxValue}
-                If cert IsNot Nothing Then
+                ' Mono's WCF serves net.tcp without message security (as the service host's API endpoint there).
+                If cert IsNot Nothing AndAlso Type.GetType("Mono.Runtime") Is Nothing Then
                     binding.Security.Mode = SecurityMode.TransportWithMessageCredential
                     binding.Security.Message.ClientCredentialType = MessageCredentialType.UserName
                     m_oHost.Credentials.ServiceCertificate.Certificate = cert

@@ -111,7 +111,7 @@ Public Class ServicesHostTests
         Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
     End Sub
 
-    ' The handheld HTTP API on the legacy server (Mono's WCF web host takes no raw POST body): the reader
+    ' The handheld HTTP API on the legacy server: the reader
     ' names itself with its setup credential, reads the versions and posts an activity line.
     <Fact>
     Public Sub HandheldPostsActivityOverHttp()
