@@ -224,7 +224,8 @@ Public Class ServicesHostTests
         Dim client = StartHostAndConnect(host)
         Try
             Dim sErr As String = ""
-            Assert.True(host.StartServerAndClasses(sErr), sErr)
+            ' Mono's net.tcp leaves its listener's TransactionScope on the opening thread: the reports service opens on another.
+            Assert.True(Task.Run(Function() host.StartServerAndClasses(sErr)).Result, sErr)
             host.ReaderStreamConnected(New Ralvaria.Models.ReaderData With {.id = 2, .name = "Gate handheld"})
             modServiceOnly.g_ExternalDataManager = New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable), Nothing, 100, 80)
             host.DataManagerActualSendActivitiesIfAvailable()
@@ -248,7 +249,7 @@ Public Class ServicesHostTests
             Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM reader_status WHERE id = 2 AND is_online <> 0"))
             Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001'"))
         Finally
-            host.StopXPressEntryServerAndClasses()
+            Task.Run(AddressOf host.StopXPressEntryServerAndClasses).Wait()
             StopHost(host, client)
         End Try
     End Sub
