@@ -49,7 +49,8 @@ Namespace Global.XPressReports
             Try
                 m_oHost = New ServiceHost(Me)
                 Dim binding As New NetTcpBinding(SecurityMode.None) With {.MaxReceivedMessageSize = Integer.MaxValue}
-                If cert IsNot Nothing Then
+                ' Mono's WCF serves net.tcp without message security (as the service host's API endpoint there).
+                If cert IsNot Nothing AndAlso Type.GetType("Mono.Runtime") Is Nothing Then
                     binding.Security.Mode = SecurityMode.TransportWithMessageCredential
                     binding.Security.Message.ClientCredentialType = MessageCredentialType.UserName
                     m_oHost.Credentials.ServiceCertificate.Certificate = cert
@@ -71,6 +72,9 @@ Namespace Global.XPressReports
         End Function
 
         Public Shared Function GetServiceAddress(sMachine As String, iPort As Integer) As String
+            ' The service host serves the API on the same port. Mono's net.tcp shares no port between two hosts
+            ' of one process, so there the reports take the port below it (both the host and its clients come here).
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then iPort -= 1
             Return "net.tcp://" & sMachine & ":" & iPort & "/xpress_reports/"
         End Function
 
