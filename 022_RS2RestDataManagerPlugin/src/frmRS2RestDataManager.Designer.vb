@@ -173,7 +173,7 @@ Partial Class frmRS2RestDataManager
         Me.nudPageSize.Location = New System.Drawing.Point(104, 255)
         Me.nudPageSize.Margin = New System.Windows.Forms.Padding(2)
         Me.nudPageSize.Maximum = New Decimal(New Integer() {1000, 0, 0, 0})
-        Me.nudPageSize.Minimum = New Decimal(New Integer() {50, 0, 0, 0})
+        Me.nudPageSize.Minimum = New Decimal(New Integer() {0, 0, 0, 0})
         Me.nudPageSize.Name = "nudPageSize"
         Me.nudPageSize.Size = New System.Drawing.Size(90, 20)
         Me.nudPageSize.TabIndex = 155

@@ -218,7 +218,7 @@ Public Class frmRS2RestDataManager
         End If
 
         If nudPageSize.Value > 0 Then
-            ' Stored as the NumericUpDown Decimal, from 50 to 1000 in steps of 50.
+            ' Stored as the NumericUpDown Decimal, up to 1000 in steps of 50.
             m_htOptions("pagesize") = nudPageSize.Value
         Else
             m_htOptions("pagesize") = PAGE_SIZE

@@ -436,10 +436,8 @@ Partial Public Class FeenicsDataManager
             tzInterval.external_id = timeZoneData.external_id + "_" + index.ToString()
             Dim parsedStart As DateTimeOffset = DateTimeOffset.Parse(interval.StartingAt.ToString())
             Dim startingDate As Date = parsedStart.DateTime
-            ' Only the time-of-day part of Duration is added to the start. For example, a
-            ' start of 08:00 and 09:30 give an end of 17:30.
-            Dim parsedDuration As DateTimeOffset = DateTimeOffset.Parse(interval.Duration.ToString())
-            Dim addTime As TimeSpan = parsedDuration.TimeOfDay
+            ' The Duration is added to the start. For example, a start of 08:00 and 09:30 give an end of 17:30.
+            Dim addTime As TimeSpan = interval.Duration
             Dim endingDate As Date = startingDate.Add(addTime)
             tzInterval.start_time = startingDate
             tzInterval.end_time = endingDate

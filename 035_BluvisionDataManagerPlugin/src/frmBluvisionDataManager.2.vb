@@ -237,6 +237,7 @@ Public Class frmBluvisionDataManager
         Dim sError As String
 
         'push these settings in so the test uses the settings from the form instead of what was loaded at start
+        BuildOptionsHashTable()
         CreateOrLoadTestConnect()
 
         If Not IsNothing(m_TestBluvisionDM) Then

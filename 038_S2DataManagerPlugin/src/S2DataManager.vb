@@ -1288,18 +1288,20 @@ Public Class S2DataManager
                         ' failure value, and the portal is skipped.
                         Integer.TryParse(xmlDoor("PORTALKEY").InnerText, iPortalKey)
                         If iPortalKey > 0 Then
+                            ' The door's reader ids are looked up in the readers table as it
+                            ' stands before this pass's readers are raised; each reader then hands
+                            ' its id to the door once it is stored.
+                            Dim d As BaseData = S2MapDoor(xmlDoor, conn, sPartitionID)
                             Dim xmlReaders As XmlNodeList = xmlDoor.GetElementsByTagName("READER")
                             If xmlReaders IsNot Nothing Then
                                 For Each xmlElExtRdr As Object In xmlReaders
                                     Dim r As BaseData = S2MapReader(xmlElExtRdr, iPortalKey)
                                     If r IsNot Nothing Then
                                         lReaders.Add(r)
+                                        r.lstDependencies.Add(New BaseDataDependency(If(xmlElExtRdr("PORTALORDER").InnerText = "1", "external_entry_reader_id", "external_exit_reader_id"), d))
                                     End If
                                 Next
                             End If
-                            ' The door's reader ids are looked up in the readers table as it
-                            ' stands before this pass's readers are raised.
-                            Dim d As BaseData = S2MapDoor(xmlDoor, conn, sPartitionID)
                             If d IsNot Nothing Then
                                 lDoors.Add(d)
                             End If

@@ -296,7 +296,7 @@ Public Class ZkTecoDataManager
                          End Function).Wait()
             End If
             If bRet Then
-                bRet = UpdateReaders()
+                bRet = UpdateReaders(lstUsers)
             End If
             If bRet Then
                 bRet = UpdateGroupsReaders()
@@ -460,9 +460,9 @@ Public Class ZkTecoDataManager
 
     ''' <summary>
     ''' Loads the door mappings so each reader's doorId resolves to a local door id. This has to run
-    ''' after UpdateDoors.
+    ''' after UpdateDoors. The first reader of a door in lstDoors becomes its entry reader, the next its exit reader.
     ''' </summary>
-    Private Function UpdateReaders() As Boolean
+    Private Function UpdateReaders(Optional lstDoors As List(Of BaseData) = Nothing) As Boolean
 
         Dim bRet As Boolean = True
         Dim lstReaders As New List(Of BaseData)
@@ -478,6 +478,8 @@ Public Class ZkTecoDataManager
                 If readersRecords.Count > 0 Then
                     For Each reader As JObject In readersRecords
                         Dim readerData As ReaderData = MapReaders(reader, htdoors)
+                        Dim door As BaseData = lstDoors?.FirstOrDefault(Function(d) readerData IsNot Nothing AndAlso d.external_id = readerData.external_data_2)
+                        If door IsNot Nothing Then readerData.lstDependencies.Add(New BaseDataDependency(If(lstReaders.Any(Function(r) CType(r, ReaderData).external_data_2 = readerData.external_data_2), "external_exit_reader_id", "external_entry_reader_id"), door))
                         If readerData IsNot Nothing Then
                             lstReaders.Add(readerData)
                         End If
@@ -499,6 +501,8 @@ Public Class ZkTecoDataManager
         End If
         If lstReaders.Count > 0 Then
             RaiseReadersUpdated(lstReaders)
+            Dim lstLinked = lstReaders.SelectMany(Function(r) r.lstDependencies.Select(Function(d) d.data)).Distinct().ToList()
+            If lstLinked.Count > 0 Then RaiseDoorsUpdated(lstLinked, New List(Of String)(New String() {"zone_1_id", "zone_2_id"}))
         End If
         Return bRet
     End Function

@@ -19,7 +19,7 @@ Public Class iProtectDataManager
     ''' <summary>
     ''' One row per live door, with the external ids, local ids and names of its entry and exit
     ''' readers, plus both zones' ids and names. The left joins keep doors that lack a reader; those
-    ''' columns are null. MapActivityData filters this table on exitReader and then on entryReader.
+    ''' columns are null. MapActivityData filters this table on exitReaderId and then on entryReaderId.
     ''' </summary>
     Private Const sSQLReadersXPE As String = "select r_exit.external_id as exitReader, r_exit.id as exitReaderId,r_exit.name as exitReaderName," & vbCrLf &
         "      r_entry.external_id as entryReader,r_entry.id as entryReaderId,r_entry.name as entryReaderName," & vbCrLf &
@@ -376,7 +376,7 @@ Public Class iProtectDataManager
                 bdActivity.external_id = sExternalID
 
                 If Not sExitCardReader Is Nothing AndAlso Not dtReaders Is Nothing Then
-                    Dim sFilter As String = "exitReader = '" & CType(iReader, String) & "'"
+                    Dim sFilter As String = "exitReaderId = '" & CType(iReader, String) & "'"
                     Dim ar As DataRow() = dtReaders.Select(sFilter)
                     If ar.Length > 0 Then
                         ' A match on the exit reader means passage from zone 2 into zone 1, so
@@ -389,7 +389,7 @@ Public Class iProtectDataManager
                         bdActivity.zone_start_name = ar(0).Item("zone_2_name")
                         bdActivity.zone_end_name = ar(0).Item("zone_1_name")
                     Else
-                        sFilter = "entryReader = '" & CType(iReader, String) & "'"
+                        sFilter = "entryReaderId = '" & CType(iReader, String) & "'"
                         ar = dtReaders.Select(sFilter)
 
                         If ar.Length > 0 Then
@@ -475,7 +475,7 @@ Public Class iProtectDataManager
 
     ''' <summary>
     ''' Order matters. Each upsert is followed by reloading the external_id to local id map that the
-    ''' next step needs, so rows created moments earlier can be linked: readers before reader
+    ''' next step needs, so rows created moments earlier can be linked: zones before doors, readers before reader
     ''' groups, groups before both group link tables, zones before zone groups, and time zones
     ''' before their intervals. A failed step stops the steps after it, but the method still returns
     ''' True.
@@ -494,6 +494,7 @@ Public Class iProtectDataManager
 
         Dim bSuccess As Boolean = True
 
+        If bSuccess Then bSuccess = UpdateZones(sErr)
         If bSuccess Then bSuccess = UpdateReadersAndDoor(lstReaders, lstDoors, sErr)
         If bSuccess Then
             'get temp reader mapping so keyitems can be mapped correctly.
@@ -511,7 +512,6 @@ Public Class iProtectDataManager
         ' rows.
         If bSuccess Then bSuccess = UpdateGroupsReaders(sErr, htGroups, htReaders)
 
-        If bSuccess Then bSuccess = UpdateZones(sErr)
         If bSuccess Then
             htZones = Me.GetTableMappingsIntoHashTable("zones", "external_id", False, Nothing, Nothing)
         End If
@@ -1119,7 +1119,7 @@ Public Class iProtectDataManager
 
     ''' <summary>
     ''' Each reader yields one door with the reader's external id and the name prefixed "dr_".
-    ''' AREAIN becomes zone 1 and AREAOUT becomes zone 2.
+    ''' The zone whose external id is AREAIN becomes zone 1 and that of AREAOUT zone 2.
     ''' </summary>
     Public Function MapDoorFromReader(dr As DataRow) As DoorData
 
@@ -1132,10 +1132,9 @@ Public Class iProtectDataManager
             do_.external_id = sExtReaderId
             do_.name = "dr_" & sExtName
 
-            ' An empty AREAIN or AREAOUT makes the Integer conversion throw.
-            ' UpdateReadersAndDoor's Catch then ends the whole reader and door pass.
-            do_.zone_1_id = CType(NullToString(dr("AREAIN"), ""), Integer)
-            do_.zone_2_id = CType(NullToString(dr("AREAOUT"), ""), Integer)
+            Dim htZones As Hashtable = GetTableMappingsIntoHashTable("zones", "external_id", False, Nothing, Nothing)
+            do_.zone_1_id = NullToInteger(htZones(GetExternalIDPrefix() & NullToString(dr("AREAIN"), "")), -1)
+            do_.zone_2_id = NullToInteger(htZones(GetExternalIDPrefix() & NullToString(dr("AREAOUT"), "")), -1)
 
             Return do_
         Else

@@ -25,9 +25,9 @@ Namespace Models
             ACT_NO_EXPORT = 0
             ACTIVITY_SEND_SUCCESS_PARSING_SUPPORTED = 0
             ACTIVITY_SEND_SUCCESS_PARSING_NOT_SUPPORTED = 0
-            RESULT_ACCESS_GRANTED_BY_CARD = 0
-            RESULT_ACCESS_DENIED_BY_CARD = 0
-            RESULT_POINT_VISITED = 0
+            RESULT_ACCESS_GRANTED_BY_CARD = 10 ' 10-12: transaction codes 023 sends with an activity, not results
+            RESULT_ACCESS_DENIED_BY_CARD = 11
+            RESULT_POINT_VISITED = 12
             RESULT_SENT_CONFIG = 0
             ' -1/-2: the system or its database could not be reached; the activity is sent again later
             CONNECTION_ERROR = -1

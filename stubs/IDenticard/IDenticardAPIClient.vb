@@ -79,7 +79,7 @@ End Namespace
 Namespace IDenticard.APIClient
 
     ' What one PremiSys server holds. Cards: Cardholder_Card rows (CardHolderID, Card_Number, IssueDate,
-    ' DeactivationDate); Photos: Cardholders rows (CardHolderID, photo, PhotoShare).
+    ' DeactivationDate, IsPrimary); Photos: Cardholders rows (CardHolderID, photo, PhotoShare).
     Public Class cIDenticardServer
         Private Shared ReadOnly s_dicRunning As New Dictionary(Of String, cIDenticardServer)(StringComparer.OrdinalIgnoreCase)
         Public Logins As New Dictionary(Of String, String)
@@ -92,7 +92,7 @@ Namespace IDenticard.APIClient
 
         Public Sub New()
             Full.Tables.Add("Cardholders").Columns.AddRange({New DataColumn("CardHolderID", GetType(Integer)), New DataColumn("photo", GetType(Byte())), New DataColumn("PhotoShare", GetType(String))})
-            Full.Tables.Add("Cardholder_Card").Columns.AddRange({New DataColumn("CardHolderID", GetType(Integer)), New DataColumn("Card_Number", GetType(String)), New DataColumn("IssueDate", GetType(Date)), New DataColumn("DeactivationDate", GetType(Date))})
+            Full.Tables.Add("Cardholder_Card").Columns.AddRange({New DataColumn("CardHolderID", GetType(Integer)), New DataColumn("Card_Number", GetType(String)), New DataColumn("IssueDate", GetType(Date)), New DataColumn("DeactivationDate", GetType(Date)), New DataColumn("IsPrimary", GetType(Boolean))})
         End Sub
 
         Public Sub Start(sHost As String)

@@ -1,7 +1,7 @@
 ' Stand-in for the access-control server that 014_MaxxessDataManagerPlugin calls: REST under /API/api
-' (AuthService/ValidateConnection, CheckSSL, Login -> authToken, which every other GET carries as authToken=) answering
+' (AuthService/ValidateConnection, CheckSSL, Login -> authToken (empty for a wrong login), which every other GET carries as authToken=) answering
 ' lists as {data: {modelData: [...], itemTotal}} (pageId from 1 and pageSize, templateName=, filterBy=field|from,
-' sortBy=field|ASC/DESC), EmpPicture/id/{id} as the picture's bytes, EmpPersonUdf/{i} as one record; and a TCP
+' sortBy=field|ASC/DESC), EmpPicture/id/{id} as the picture's bytes, EmpPersonUdf/{i} as the i-th record (404 past the end); and a TCP
 ' listener on the events port taking <EVENTS><BadgeRead .../></EVENTS>, kept in "Events". Store: {"username",
 ' "password", "ssl", "Department", "Door", "AccessLevel", "Template", "BadgeStatus", "EmpPerson", "EmpBadge",
 ' "EmpPersonUDF": [], "AccessLevelAssign"/"AccessLevelItem": {levelId: []}, "EmpPicture": {personId: base64}, "Events": []}.
@@ -66,7 +66,7 @@ Public Class cMaxxessStandIn
                 Return If(CBool(Store("ssl")), "true", "false")
             Case "authservice/login"
                 Dim o = JObject.Parse(JToken.Parse(sBody).ToString())
-                If CStr(o("username")) <> CStr(Store("username")) OrElse CStr(o("password")) <> CStr(Store("password")) Then Return 401
+                If CStr(o("username")) <> CStr(Store("username")) OrElse CStr(o("password")) <> CStr(Store("password")) Then Return New JObject From {{"authToken", ""}}
                 m_sToken = Guid.NewGuid().ToString("N")
                 Return New JObject From {{"authToken", m_sToken}}
         End Select
@@ -77,6 +77,7 @@ Public Class cMaxxessStandIn
             If s Is Nothing Then Return 404
             Return Convert.FromBase64String(CStr(s))
         ElseIf sName = "EmpPersonUDF" Then
+            If CInt(p(1)) >= Store(sName).Count() Then Return 404
             Return Data(Store(sName)(CInt(p(1))))
         ElseIf sName Is Nothing Then
             Return 404

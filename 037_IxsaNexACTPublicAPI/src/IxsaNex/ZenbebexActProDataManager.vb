@@ -146,8 +146,8 @@ Public Class ZenbebexActProDataManager
             m_logout_zone_name = NullToString(ht("manual_logout_zone_name"), "")
         End If
         ' tz drives every server-to-UTC conversion in activities and occupancy, so it must be set
-        ' before either runs. An unknown zone id makes FindSystemTimeZoneById throw here.
-        tz = TimeZoneInfo.FindSystemTimeZoneById(m_timezoneinfo)
+        ' before either runs. A Windows or IANA id is taken on any system; an unknown one throws here.
+        tz = TimeZoneConverter.TZConvert.GetTimeZoneInfo(m_timezoneinfo)
     End Sub
 
     Public Overrides Function ShowSettingsForm() As DialogResult
