@@ -47,6 +47,33 @@ Public Class BluvisionDataManagerTests
     End Sub
 
     <Fact>
+    Public Sub TheSetupFormsTestButtonUsesTheKeyTypedIn()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 3)
+        Try
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 3, "old"), guid).GetInternalDM(guid)
+            Dim sResult As String = ""
+            Dim tmr As New Timer With {.Interval = 200}
+            AddHandler tmr.Tick, Sub()
+                                     Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Modal)
+                                     If f Is Nothing Then Return
+                                     tmr.Stop()
+                                     f.Controls.Find("txtKey", True)(0).Text = "k-1"
+                                     CType(f.Controls.Find("btnTestConnect", True)(0), Button).PerformClick()
+                                     sResult = f.Controls.Find("txtResults", True)(0).Text
+                                     CType(f.Controls.Find("btnOk", True)(0), Button).PerformClick()
+                                 End Sub
+            tmr.Start()
+            dm.ShowSettingsForm()
+            tmr.Dispose()
+            Assert.Equal("Success", sResult)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FullSyncBringsBadgesReadersDoorsAndZonesIntoTheProgramDatabase()
         Dim host As New cBluvisionStandIn(Seed())
         host.Start(PORT + 1)

@@ -67,6 +67,19 @@ Public Class FeenicsDataManagerTests
     End Sub
 
     <Fact>
+    Public Sub AScheduleOf24HoursBecomesAnIntervalOfADay()
+        Dim sService = NewService()
+        Dim st = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cKeepStore)(File.ReadAllText(sService), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Auto})
+        st.Schedules(0).ScheduleDurations(0).Duration = TimeSpan.FromHours(24)
+        st.Save(sService)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, Settings(sService), guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim r = Rows("SELECT i.start_time, i.end_time FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = 's1'").Rows(0)
+        Assert.Equal(TimeSpan.FromHours(24), CDate(r(1)) - CDate(r(0)))
+    End Sub
+
+    <Fact>
     Public Sub AddActivityReachesTheServiceAsAPublishedEvent()
         Dim sService = NewService()
         Dim guid As Guid

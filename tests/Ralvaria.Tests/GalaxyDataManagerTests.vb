@@ -88,6 +88,10 @@ Public Class GalaxyDataManagerTests
             Assert.Equal("1 11 101 77", String.Join(" ", {"EMPLOYEE_ID", "CARD_ID", "READER_ID", "SEQUENCE_NUMBER"}.Select(Function(k) sent(k))))
             ' The same activity again is refused by the host.
             Assert.NotEqual(ACTIVITY_RESULT.RESULT_SUCCESS, edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 77}, Nothing, sErr))
+            ' A denied activity goes with another transaction code than a granted one.
+            db.ExecuteNonQuery("INSERT INTO badge_activities (id, user_id, badge_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) SELECT 78, user_id, badge_id, door_id, 0, zone_end_id, 0, timestamp FROM badge_activities WHERE id = 77")
+            Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 78}, Nothing, sErr))
+            Assert.NotEqual(sent("TRANSACTION_CODE"), host.Store.Tables("ACTIVITIES").Rows(1)("TRANSACTION_CODE"))
         Finally
             host.Stop()
         End Try

@@ -90,7 +90,9 @@ Public Class IxsaNexACTPublicAPITests
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host = StartStandIn(PORT + 3)
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 3), guid)
+        Dim htNoZone = Settings(PORT + 3)
+        htNoZone.Remove("timezoneinfo")
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, htNoZone, guid)
         Assert.True(edm.GetConnectedStatus(guid, ""))
         host.Stop()
         Assert.False(edm.GetConnectedStatus(guid, ""))

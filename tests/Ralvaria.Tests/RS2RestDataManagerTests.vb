@@ -28,10 +28,10 @@ Public Class RS2RestDataManagerTests
         Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.RS2_REST)), IDataManager)
         Dim guid As Guid
         StartDataManager(DATAMANAGER_TYPE.RS2_REST, New Hashtable, guid)
-        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"serverip", "old.example"}, {"enable_data_protect", False}}, modDatabase.GlobalDb())
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"serverip", "old.example"}, {"enable_data_protect", False}, {"pagesize", 20}, {"timezoneinfo", "UTC"}}, modDatabase.GlobalDb())
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtAPIPort", CStr(PORT)}, {"txtAPIToken", "pk-9"}, {"txtUsername", "api"}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"127.0.0.1", CStr(PORT), "pk-9", "api"}, {ht("serverip"), ht("port"), ht("api_token"), ht("username")})
+        Assert.Equal({"127.0.0.1", CStr(PORT), "pk-9", "api", "20", "UTC"}, {ht("serverip"), ht("port"), ht("api_token"), ht("username"), CStr(ht("pagesize")), ht("timezoneinfo")})
     End Sub
 
     <Fact>

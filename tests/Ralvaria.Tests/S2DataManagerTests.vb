@@ -47,7 +47,7 @@ Public Class S2DataManagerTests
             Assert.Equal("1001 Lovelace ;1002 Turing Lost", Value("SELECT b.badge_no, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
             Assert.Equal("Lovelace", Value("SELECT u.last_name FROM users u JOIN pictures p ON p.id = u.picture_id"))
             Assert.Equal("Back In;Front In", Value("SELECT name FROM readers WHERE deleted_at IS NULL ORDER BY name"))
-            Assert.Equal("Back;Front", Value("SELECT name FROM doors WHERE external_id IS NOT NULL ORDER BY name"))
+            Assert.Equal("Back Back In;Front Front In", Value("SELECT d.name, r.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id IS NOT NULL ORDER BY d.name"))
             Assert.Equal("Staff Lovelace", Value("SELECT g.name, u.last_name FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
             Assert.Contains("Everyone Front In", Value("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY g.name"))
         Finally
@@ -62,8 +62,6 @@ Public Class S2DataManagerTests
         Try
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 1), guid)
-            ' Doors find their readers from the second sync on (the readers of a portal are stored after its door is mapped).
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = edm.GetInternalDM(guid)
             ' The server logs in through its send of pending activities; each activity then goes on that session.

@@ -73,7 +73,7 @@ Public Class ZkTecoDataManagerTests
             Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, Settings(PORT + 2), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim db = modDatabase.GlobalDb()
-            db.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7, external_entry_reader_id = (SELECT id FROM readers WHERE external_id = 'R1') WHERE external_id = 'D1'")
+            db.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE external_id = 'D1'")
             Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.external_id = 'p1' AND d.external_id = 'D1'").Rows(0)
             Dim sErr As String = ""
             Assert.Equal(CInt(ACTIVITY_RESULT.SUCCESS), CInt(edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 77, .user_id = r("user_id"), .badge_id = r("badge_id"), .badge_no = "1001",

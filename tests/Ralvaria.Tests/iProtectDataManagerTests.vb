@@ -60,9 +60,25 @@ Public Class iProtectDataManagerTests
             Assert.StartsWith("EXPIRATION DATE EXCEEDED", dtBadges.Rows(1)("invalid").ToString())
             Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1' AND length(p.picture) > 0").Rows.Count)
             Assert.Equal("Front", Rows("SELECT name FROM readers WHERE external_id = '5'").Rows(0)(0))
+            Assert.Equal("Outside Inside", Rows("SELECT z1.name || ' ' || z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_id = '5'").Rows(0)(0))
             Assert.Equal("Staff doors;Staff", String.Join(";", Rows("SELECT name FROM groups WHERE external_id IN ('10','20') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
             Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = '5' AND g.external_id = '10'").Rows.Count)
             Assert.Equal(1, Rows("SELECT gz.id FROM groups_zones gz JOIN zones z ON z.id = gz.zone_id JOIN groups g ON g.id = gz.group_id WHERE z.name = 'Inside' AND g.external_id = '20'").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ActivityPullFindsTheReaderAndDoorOfAnAccess()
+        Dim host = StartStandIn(PORT + 4)
+        host.Execute("CREATE TABLE TRANSVIEW (TRANSID INTEGER, TEXT TEXT, TRANSTYPE INTEGER, TIME TEXT);" &
+            "INSERT INTO TRANSVIEW VALUES (300, 'Access => Reader: Front, Card: 1001, Person: Lovelace, Card number presentation: Staff card', 1, '2024-06-01 09:30:00');")
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 4), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("Front dr_Front 1001", Rows("SELECT r.name || ' ' || d.name || ' ' || a.badge_no FROM badge_activities a JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0)(0))
         Finally
             host.Stop()
         End Try
