@@ -2,7 +2,8 @@
 ' http://localhost:<port>/ProWatch/DTUService, the part's contract IPwDtuService (006's data contracts, linked here) with
 ' the operations 006's ProwatchDTUDataManager calls. It answers from its store (companies, badge types, areas with their
 ' logical devices, logical devices with hardware, clearance codes with their devices, badges with cards, badge blobs,
-' area occupants), seeded from a JSON file of those lists, and keeps the reader events it is given.
+' area occupants), seeded from a JSON file of those lists, and keeps the reader events it is given. Every call must
+' carry the store's Login and Password as HTTP Basic credentials (TransportCredentialOnly); others are refused.
 Imports System.ServiceModel
 Imports Newtonsoft.Json
 Imports ProwatchDTUDataManagerPlugin.PwDtuServiceReference
@@ -10,6 +11,7 @@ Imports ProwatchDTUDataManagerPlugin.PwDtuServiceReference
 Namespace Global.ProwatchDTUStandIn
 
     Public Class cPwDtuStore
+        Public Login, Password As String
         Public Version As New PwStatusGetVersion
         Public Companies As New List(Of PwCompany)
         Public BadgeTypes As New List(Of PwBadgeType)
@@ -53,7 +55,14 @@ Namespace Global.ProwatchDTUStandIn
 
         Public Sub Start(iPort As Integer)
             m_host = New ServiceHost(New cPwDtuService(Store))
-            m_host.AddServiceEndpoint(GetType(IPwDtuService), New BasicHttpBinding With {.MaxReceivedMessageSize = Int32.MaxValue}, "http://localhost:" & iPort & "/ProWatch/DTUService")
+            Dim b As New BasicHttpBinding(BasicHttpSecurityMode.TransportCredentialOnly) With {.MaxReceivedMessageSize = Int32.MaxValue}
+            b.Security.Transport.ClientCredentialType = HttpClientCredentialType.Basic
+            m_host.AddServiceEndpoint(GetType(IPwDtuService), b, "http://localhost:" & iPort & "/ProWatch/DTUService")
+            Dim sc As New Description.ServiceCredentials
+            sc.UserNameAuthentication.UserNamePasswordValidationMode = ServiceModel.Security.UserNamePasswordValidationMode.Custom
+            sc.UserNameAuthentication.CustomUserNamePasswordValidator = New cLoginCheck(Store)
+            m_host.Description.Behaviors.Remove(Of Description.ServiceCredentials)()
+            m_host.Description.Behaviors.Add(sc)
             m_host.Open()
         End Sub
 
@@ -67,6 +76,20 @@ Namespace Global.ProwatchDTUStandIn
             Console.WriteLine("DTU service stand-in on http://localhost:" & args(0) & "/ProWatch/DTUService; Enter stops it.")
             Console.ReadLine()
             host.Stop()
+        End Sub
+    End Class
+
+    ' Lets a call through only with the store's login as its Basic credentials.
+    Public Class cLoginCheck
+        Inherits System.IdentityModel.Selectors.UserNamePasswordValidator
+        Private ReadOnly m_store As cPwDtuStore
+
+        Public Sub New(store As cPwDtuStore)
+            m_store = store
+        End Sub
+
+        Public Overrides Sub Validate(sUserName As String, sPassword As String)
+            If sUserName <> m_store.Login OrElse sPassword <> m_store.Password Then Throw New FaultException("Invalid login " & sUserName)
         End Sub
     End Class
 

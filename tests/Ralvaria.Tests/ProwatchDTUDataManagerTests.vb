@@ -16,7 +16,7 @@ Public Class ProwatchDTUDataManagerTests
     ' two cardholders with a card each, a photo for each.
     Private Shared Function Seed() As String
         Dim sPhoto = "{'BlobType':{'Description':'Badge Photo'},'BlobValue':'" & ProwatchRESTDataManagerTests.PNG & "'}"
-        Return "{'Version':{'DtuServiceVersion':'2.1','ProWatchVersion':'5.0'},
+        Return "{'Login':'pw','Password':'secret','Version':{'DtuServiceVersion':'2.1','ProWatchVersion':'5.0'},
             'Areas':[{'AreaID':'A1','Description':'Plant','LogDevs':[{'AreaID':'A1','InOut':0,'LogDev':{'LogDevID':'L1','Description':'Gate'}}]},
                      {'AreaID':'A2','Description':'Yard','LogDevs':[{'AreaID':'A2','InOut':1,'LogDev':{'LogDevID':'L1','Description':'Gate'}}]}],
             'LogDevices':[{'LogDevID':'L1','Description':'Gate','LogDevHardware':[{'HardwareType':8,'HardwareID':'H1','HardwareDesc':'Gate reader','DeviceTypeDesc':'Main Reader'}]}],
@@ -91,13 +91,15 @@ Public Class ProwatchDTUDataManagerTests
     End Sub
 
     <Fact>
-    Public Sub GetStatusReportsAServerThatIsDown()
+    Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
         Dim ht = Settings(PORT + 4)
         Dim edm = NewManager(ht)
         Dim host As New cProwatchDTUStandIn(Seed())
         host.Start(PORT + 4)
         Dim sErr As String = ""
         Assert.True(edm.GetConnectedStatus(CType(ht("dm_guid"), Guid), sErr))
+        host.Store.Password = "changed"
+        Assert.False(edm.GetConnectedStatus(CType(ht("dm_guid"), Guid), sErr))
         host.Stop()
         Assert.False(edm.GetConnectedStatus(CType(ht("dm_guid"), Guid), sErr))
     End Sub
