@@ -116,4 +116,24 @@ Public Class ServerThroughServiceTests
         End Try
     End Sub
 
+    ' Print Current Occupancy: the reports service the host starts beside its API (its StartServerAndClasses) is
+    ' reached by the window's reports client made at login, and the report list opens.
+    <Fact>
+    Public Sub PrintCurrentOccupancyOpensTheReportListOfTheRunningService()
+        Dim host = StartServiceAndWindow()
+        XPressEntryServicesHost.modXpressEntry.g_Settings.WebOccupancyPort = 29997
+        Try
+            Dim sErr As String = ""
+            Assert.True(Task.Run(Function() host.StartServerAndClasses(sErr)).Result, sErr)
+            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            Assert.True(XPressReports.modXPressReports.ShowXPressReports(XPressEntryServer.modXpressEntry.g_xpr, LoggedInUser.GetEnabledReports(), "en-US", sErr), sErr)
+            Dim frm = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "XPressReports")
+            Assert.Contains("Muster - Past Muster", frm.Controls.OfType(Of ListBox).Single().Items.Cast(Of Object).Select(Function(i) i.ToString()))
+            frm.Close()
+        Finally
+            Task.Run(AddressOf host.StopXPressEntryServerAndClasses).Wait()
+            StopServiceAndWindow(host)
+        End Try
+    End Sub
+
 End Class
