@@ -462,7 +462,7 @@ Public Class ZkTecoDataManager
     ''' Loads the door mappings so each reader's doorId resolves to a local door id. This has to run
     ''' after UpdateDoors. The first reader of a door in lstDoors becomes its entry reader, the next its exit reader.
     ''' </summary>
-    Private Function UpdateReaders(Optional lstDoors As List(Of BaseData) = Nothing) As Boolean
+    Private Function UpdateReaders(lstDoors As List(Of BaseData)) As Boolean
 
         Dim bRet As Boolean = True
         Dim lstReaders As New List(Of BaseData)
@@ -478,7 +478,7 @@ Public Class ZkTecoDataManager
                 If readersRecords.Count > 0 Then
                     For Each reader As JObject In readersRecords
                         Dim readerData As ReaderData = MapReaders(reader, htdoors)
-                        Dim door As BaseData = lstDoors?.FirstOrDefault(Function(d) readerData IsNot Nothing AndAlso d.external_id = readerData.external_data_2)
+                        Dim door As BaseData = lstDoors.FirstOrDefault(Function(d) readerData IsNot Nothing AndAlso d.external_id = readerData.external_data_2)
                         If door IsNot Nothing Then readerData.lstDependencies.Add(New BaseDataDependency(If(lstReaders.Any(Function(r) CType(r, ReaderData).external_data_2 = readerData.external_data_2), "external_exit_reader_id", "external_entry_reader_id"), door))
                         If readerData IsNot Nothing Then
                             lstReaders.Add(readerData)
