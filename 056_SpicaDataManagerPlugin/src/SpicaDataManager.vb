@@ -387,7 +387,7 @@ Public Class SpicaDataManager
             End If
 
             'Map Readers and Doors to XPE
-            Dim sSQLReaders As String = sSQLReadersXPE & " and(r_exit.external_id = '" & sReaderId.Replace("'", "''") & "' or r_entry.external_data = '" & sReaderId.Replace("'", "''") & "')"
+            Dim sSQLReaders As String = sSQLReadersXPE & " and '" & sReaderId.Replace("'", "''") & "' in (r_exit.external_id, r_exit.external_data, r_entry.external_id, r_entry.external_data)"
             Dim dtReaders As DataTable = g_dbConn.GetDataTableBySQL(sSQLReaders, conn)
 
             'Map Activity Data
@@ -1580,7 +1580,7 @@ Public Class SpicaDataManager
                 If dtReaders IsNot Nothing Then
                     Dim sFilter As String
                     Dim rows As DataRow()
-                    sFilter = "exitReaderIdEx = '" & sReaderID.ToString & "'"
+                    sFilter = "exitReaderIdEx = '" & sReaderID.ToString & "' OR exitReader = '" & sReaderID.ToString & "'"
                     rows = dtReaders.Select(sFilter)
 
                     If rows.Length > 0 Then
@@ -1593,7 +1593,7 @@ Public Class SpicaDataManager
                         oActivity.zone_start_name = NullToString(rows(0)("zone_2_name"), "")
                         oActivity.zone_end_name = NullToString(rows(0)("zone_1_name"), "")
                     Else
-                        sFilter = "entryReaderIdEx = '" & sReaderID.ToString & "'"
+                        sFilter = "entryReaderIdEx = '" & sReaderID.ToString & "' OR entryReader = '" & sReaderID.ToString & "'"
                         rows = dtReaders.Select(sFilter)
 
                         If rows.Length > 0 Then
