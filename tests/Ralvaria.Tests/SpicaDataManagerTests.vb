@@ -79,7 +79,7 @@ Public Class SpicaDataManagerTests
     End Sub
 
     ' A clocking pushed through the hub is queued in the program database (or in the message queue with enable_msmq)
-    ' and becomes a badge activity of Ada's badge, synced before.
+    ' and becomes a badge activity of Ada's badge, synced before, at the synced reader and its door, named by Id or LegacyReaderId.
     <Fact>
     Public Sub AClockingPushedThroughTheHubIsQueuedAndBecomesABadgeActivity()
         For Each bMsmq In {False, True}
@@ -93,8 +93,8 @@ Public Class SpicaDataManagerTests
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
-            host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'r1','UserId':'u1','Direction':1}"))
-            Dim sActivity = "SELECT b.badge_no FROM badge_activities a JOIN badges b ON b.id = a.badge_id"
+            host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'" & If(bMsmq, "101", "r1") & "','UserId':'u1','Direction':1}"))
+            Dim sActivity = "SELECT b.badge_no || ' ' || r.external_id || ' ' || d.name FROM badge_activities a JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
             Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS))
             Dim sw = Stopwatch.StartNew()
             While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
@@ -106,7 +106,7 @@ Public Class SpicaDataManagerTests
                 Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
                 dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
             End If
-            Assert.Equal("5001", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal("5001 r1 dr_Main entrance", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
         Finally
             host.Stop()
         End Try
