@@ -109,6 +109,7 @@ Public Class frmSettings1
         ndRdLiveValidation = AddPage(ndReaderProfile.Nodes, "ndRdLiveValidation", "Live Validation", m_frmRdLiveValidations)
         AddHandler trvSettings.BeforeSelect, AddressOf trvSettings_BeforeSelect
         AddHandler trvSettings.AfterSelect, AddressOf trvSettings_AfterSelect
+        AddHandler m_frmDMAddRemove.ReloadAllDataManagerSubForms, AddressOf LoadDataManagerPages
     End Sub
 
     Private Function AddPage(nodes As TreeNodeCollection, sName As String, sText As String, frm As Form) As TreeNode

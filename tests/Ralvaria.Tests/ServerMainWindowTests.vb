@@ -36,9 +36,9 @@ Public Class ServerMainWindowTests
         Return frm
     End Function
 
-    ' Runs a handler of the main window as its control's event would.
-    Private Shared Sub Run(frm As frmMain, sHandler As String)
-        GetType(frmMain).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm, EventArgs.Empty})
+    ' Runs a handler of a window as its control's event would.
+    Private Shared Sub Run(frm As Form, sHandler As String)
+        frm.GetType().GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm, EventArgs.Empty})
     End Sub
 
     Private Shared Function Column0(dgv As DataGridView) As List(Of String)
@@ -234,6 +234,22 @@ Public Class ServerMainWindowTests
         frm.LoadDataGrid(Nothing, frm.dgvRecentAct, Date.Now.AddDays(-1), "", 100, True)
         Assert.Equal(4, frm.dgvRecentAct.Rows.Count)
         Assert.All(frm.dgvRecentAct.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.IsAssignableFrom(Of Image)(r.Cells(1).FormattedValue))
+    End Sub
+
+    ' A data manager added on the Data Managers page gets its own page under that node when the page is saved.
+    <Fact>
+    Public Sub AddedDataManagerGetsItsPageOnSave()
+        NewMainWindow()
+        Using frm As New frmSettings1()
+            frm.Show()
+            frm.trvSettings.SelectedNode = frm.ndDataManagers
+            Dim dm = frm.m_frmDMAddRemove
+            dm.cboDataManagerType.SelectedIndex = 1
+            dm.txtDMName.Text = "North gate"
+            Run(dm, "btnAdd_Click")
+            Run(frm, "btnSave_Click")
+            Assert.Contains("North gate", frm.ndDataManagers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        End Using
     End Sub
 
     <Fact>
