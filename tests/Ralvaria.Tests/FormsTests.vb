@@ -45,6 +45,13 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub ServerLoginBoxMasksThePassword()
+        Using frm As New XPressEntryServer.frmLogin()
+            Assert.Equal("*"c, frm.txtPassword.PasswordChar)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReportsServiceServesTheDefaultMusterReportOnLoopback()
         Dim sDb = IO.Path.Combine(IO.Path.GetTempPath(), "xpr_test_" & Guid.NewGuid().ToString("N") & ".db")
         Dim sConn = "Data Source=" & sDb
