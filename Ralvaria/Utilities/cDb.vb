@@ -169,7 +169,10 @@ Namespace Utilities
                 Case DB_TYPES.POSTGRESQL : p = New Npgsql.NpgsqlParameter()
                 Case DB_TYPES.ODBC : p = New Odbc.OdbcParameter()
                 Case DB_TYPES.OLEDB : p = New OleDb.OleDbParameter()
-                Case Else : p = New Microsoft.Data.Sqlite.SqliteParameter()
+                Case Else
+                    p = New Microsoft.Data.Sqlite.SqliteParameter()
+                    ' A Guid goes in as its text (Guid.ToString), the form the program's SQL compares it with (dm_guid='...').
+                    If TypeOf oValue Is Guid Then oValue = oValue.ToString()
             End Select
             p.ParameterName = sName
             If iType <> System.Data.DbType.Object Then p.DbType = iType

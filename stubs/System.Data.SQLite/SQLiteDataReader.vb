@@ -1,5 +1,6 @@
 ' Stands in for System.Data.SQLite's SQLiteDataReader: Microsoft.Data.Sqlite's reader, with System.Data.SQLite's
-' typing of declared column types (BOOL/BOOLEAN/BIT/YESNO/LOGICAL as Boolean, DATE/DATETIME/TIMESTAMP/SMALLDATE as DateTime).
+' typing of declared column types (BOOL/BOOLEAN/BIT/YESNO/LOGICAL as Boolean, DATE/DATETIME/TIMESTAMP/SMALLDATE as DateTime,
+' GUID/UNIQUEIDENTIFIER as Guid from its text or its 16 bytes).
 Imports System.Data.Common
 Imports System.Globalization
 
@@ -18,6 +19,7 @@ Namespace Global.System.Data.SQLite
             Select Case If(m_rdr.GetDataTypeName(i), "").Split("("c)(0).Trim().ToUpperInvariant()
                 Case "BOOL", "BOOLEAN", "BIT", "YESNO", "LOGICAL" : Return GetType(Boolean)
                 Case "DATE", "DATETIME", "TIMESTAMP", "SMALLDATE" : Return GetType(DateTime)
+                Case "GUID", "UNIQUEIDENTIFIER" : Return GetType(Guid)
                 Case Else : Return Nothing
             End Select
         End Function
@@ -31,6 +33,7 @@ Namespace Global.System.Data.SQLite
             Dim t As Type = MappedType(i)
             If t Is Nothing OrElse TypeOf o Is DBNull Then Return o
             If t Is GetType(Boolean) Then Return If(TypeOf o Is String, CStr(o) = "1" OrElse String.Equals(CStr(o), "true", StringComparison.OrdinalIgnoreCase), Convert.ToInt64(o) <> 0)
+            If t Is GetType(Guid) Then Return If(TypeOf o Is String, New Guid(CStr(o)), If(TypeOf o Is Byte() AndAlso CType(o, Byte()).Length = 16, New Guid(CType(o, Byte())), o))
             If TypeOf o Is String Then Return DateTime.Parse(CStr(o), CultureInfo.InvariantCulture)
             Return o
         End Function

@@ -33,6 +33,20 @@ Public Class FrontierDataManagerTests
         Assert.Equal({"127.0.0.1:" & PORT, "admin", "pw"}, {ht("ip_address"), ht("username"), ht("password")})
     End Sub
 
+    ' A table state the host saves for a data manager (as on its sync) is read back by the next settings load and by the
+    ' data manager itself.
+    <Fact>
+    Public Sub SavedTableStateIsReadBackByTheSettingsAndTheDataManager()
+        Dim guid As Guid, sErr As String = ""
+        StartDataManager(DATAMANAGER_TYPE.FRONTIER, New Hashtable, guid)
+        modXpressEntry.g_Settings.DataManagerSettingsList = New List(Of Hashtable) From {New Hashtable From {{"dm_guid", guid}}}
+        Assert.True(modDatabaseXPE.SaveDataManagerTableStatus("people_last_version", "2026-03-01T12:00:00Z", guid, Nothing, Nothing, sErr), sErr)
+        Assert.Equal("2026-03-01T12:00:00Z", New cProgramSettings(modDatabase.GlobalDb()).DataManagerSettingsList(0)("people_last_version"))
+        Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.FRONTIER)), IDataManager)
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}}, modDatabase.GlobalDb())
+        Assert.Equal("2026-03-01T12:00:00Z", dm.GetSettings()("people_last_version"))
+    End Sub
+
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsAndAnActivityGoesBack()
         Dim host = StartHost(PORT + 1)
