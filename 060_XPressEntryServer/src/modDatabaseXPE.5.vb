@@ -136,9 +136,9 @@ Partial Module modDatabaseXPE
     Public Sub ExternalUsersTriggersCreate(conn As Common.DbConnection, trans As Common.DbTransaction, ByRef sErr As String)
         Dim sBackEndSQL As String
         Dim res As Integer
-        ' The external_users triggers are created only on SQLite. On other connection types this
+        ' The external_users triggers are created only on SQLite. On other database types this
         ' does nothing.
-        If TypeOf conn Is Data.SQLite.SQLiteConnection Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             sBackEndSQL = ""
             ' With IF NOT EXISTS, an existing trigger keeps its old body. To change a body, run
             ' ExternalUsersTriggersDrop first.
@@ -150,8 +150,8 @@ Partial Module modDatabaseXPE
                           " AND NOT EXISTS (select id from companies where name=NEW.company_name and deleted_at IS NULL); " &
                           " UPDATE companies SET name = NEW.company_name, deleted_at=NULL,updated_at=NOW(), created_at=NOW() WHERE NEW.company_name IS NOT NULL AND NEW.company_name <> '' " &
                           " AND name=NEW.company_name and deleted_at IS NOT NULL; " &
-                          " INSERT INTO users (external_id, first_name, last_name, mi, role_id, company_id, picture_id, updated_at, created_at) SELECT NEW.id, NEW.first_name, NEW.last_name, '',(select id from roles where roles.name=NEW.user_type LIMIT 1),(select id from companies where companies.name=NEW.company_name LIMIT 1), (select id from pictures where pictures.external_id=NEW.id LIMIT 1), NOW(),NOW() WHERE NOT EXISTS (select external_id from users where users.external_id=NEW.id); " &
-                          " UPDATE users SET first_name=NEW.first_name, last_name=NEW.last_name, mi='',role_id = (select id from roles where roles.name=NEW.user_type LIMIT 1),company_id=(select id from companies where companies.name=NEW.company_name LIMIT 1), picture_id=(select id from pictures where pictures.external_id=NEW.id LIMIT 1), updated_at=NOW(),created_at=NOW(),deleted_at=NULL WHERE external_id=NEW.id; " &
+                          " INSERT INTO users (external_id, first_name, last_name, mi, user_profile_id, company_id, picture_id, updated_at, created_at) SELECT NEW.id, NEW.first_name, NEW.last_name, '',(select id from user_profiles where user_profiles.name=NEW.user_type LIMIT 1),(select id from companies where companies.name=NEW.company_name LIMIT 1), (select id from pictures where pictures.external_id=NEW.id LIMIT 1), NOW(),NOW() WHERE NOT EXISTS (select external_id from users where users.external_id=NEW.id); " &
+                          " UPDATE users SET first_name=NEW.first_name, last_name=NEW.last_name, mi='',user_profile_id = (select id from user_profiles where user_profiles.name=NEW.user_type LIMIT 1),company_id=(select id from companies where companies.name=NEW.company_name LIMIT 1), picture_id=(select id from pictures where pictures.external_id=NEW.id LIMIT 1), updated_at=NOW(),created_at=NOW(),deleted_at=NULL WHERE external_id=NEW.id; " &
                           " UPDATE BADGES SET badge_no=NEW.raw_card_scan,raw_badge_data=NEW.raw_card_scan, " &
                           "            invalid=(CASE WHEN NEW.watch_list <> 0 THEN 'on Watch List' ELSE '' END), " &
                           "           user_id=(select id from users where users.external_id=NEW.id LIMIT 1),  " &
@@ -192,7 +192,7 @@ Partial Module modDatabaseXPE
             End If
             sBackEndSQL = "CREATE TRIGGER IF NOT EXISTS external_users_update_role AFTER UPDATE of user_type ON external_users " &
                           " BEGIN " &
-                          " UPDATE users set updated_at=NOW(),role_id=(select id from roles where roles.name=NEW.user_type LIMIT 1) where users.external_id=NEW.id AND NEW.user_type <> OLD.user_type; " &
+                          " UPDATE users set updated_at=NOW(),user_profile_id=(select id from user_profiles where user_profiles.name=NEW.user_type LIMIT 1) where users.external_id=NEW.id AND NEW.user_type <> OLD.user_type; " &
                           " END;"
             res = Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
             If res < 0 Then

@@ -57,9 +57,9 @@ Public Class DatabaseToolTests
         UseNewSQLiteDb()
         CreateTables()
         ' As version 324 left it: users.role_id (335 renames it, rebuilding users under its view), no user_profiles,
-        ' a column that 334 drops, a role that 335 makes a user profile, and a user.
+        ' a column that 334 drops, a role that 335 makes a user profile, and a user; no trigger naming user_profiles.
         For Each sSQL In {"ALTER TABLE users RENAME COLUMN user_profile_id TO role_id", "UPDATE versions SET version = '13' WHERE name = 'users'",
-                          "DROP TABLE user_profiles", "DELETE FROM versions WHERE name = 'user_profiles'",
+                          "DROP TRIGGER external_users_create", "DROP TRIGGER external_users_update_role", "DROP TABLE user_profiles", "DELETE FROM versions WHERE name = 'user_profiles'",
                           "ALTER TABLE users ADD application_id INTEGER", "ALTER TABLE roles ADD badge_layout_id INTEGER", "ALTER TABLE roles ADD can_login_handheld BOOLEAN",
                           "INSERT INTO roles (id, name, badge_layout_id, can_login_handheld) VALUES (40, 'Guard', 3, 1)",
                           "INSERT INTO users (first_name, last_name, external_id, role_id) VALUES ('Grace', 'Hopper', '', 40)"}
@@ -76,6 +76,17 @@ Public Class DatabaseToolTests
         Assert.True(IsDBNull(dt.Rows(0)("external_id")))
         Assert.Equal(40, CInt(dt.Rows(0)("user_profile_id")))
         Assert.Equal(3, CInt(modDatabase.ExecuteScalarQuery("SELECT badge_layout_id FROM user_profiles WHERE id = 40 AND name = 'Guard'")))
+    End Sub
+
+    ' A row written to external_users of a new database becomes its user (profile, company) and badge.
+    <Fact>
+    Public Sub ExternalUsersRowBecomesAUserWithABadge()
+        UseNewSQLiteDb()
+        CreateTables()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO external_users (first_name, last_name, company_name, raw_card_scan, user_type) VALUES ('Ada', 'Lovelace', 'Analytical', '4242', 'Admin')"))
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT u.last_name, p.name, c.name, b.badge_no FROM users u JOIN user_profiles p ON p.id = u.user_profile_id " &
+                                               "JOIN companies c ON c.id = u.company_id JOIN badges b ON b.user_id = u.id WHERE u.external_id IS NOT NULL").Rows(0)
+        Assert.Equal({"Lovelace", "Admin", "Analytical", "4242"}, dr.ItemArray.Select(Function(o) CStr(o)))
     End Sub
 
     <Fact>
