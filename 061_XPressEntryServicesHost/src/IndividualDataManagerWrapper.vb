@@ -65,7 +65,6 @@ Public Class IndividualDataManagerWrapper
             Return
         End If
         DataManager = CType(Activator.CreateInstance(t), IDataManager)
-        AddHandler DataManager.LoggedEvent, Sub(g As Guid, s As String, l As LOG_TYPE) RaiseEvent LoggedEvent(Me, s, l)
     End Sub
 
     Public Sub SetSettings(htSettings As Hashtable, dbConn As cDb)

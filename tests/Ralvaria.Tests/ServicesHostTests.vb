@@ -263,4 +263,16 @@ Public Class ServicesHostTests
         Assert.Equal(t, XPressEntryServer.cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.SAMPLE))
     End Sub
 
+    ' A line the plug-in logs reaches the host (and server_logs) once.
+    <Fact>
+    Public Sub PluginLogLineReachesTheHostOnce()
+        CreateDatabase()
+        Dim g = Guid.NewGuid()
+        Dim edm As New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {New Hashtable From {{"dm_guid", g}, {"data_manager_type", CInt(DATAMANAGER_TYPE.SAMPLE)}, {"enable_data_manager", True}}}, Nothing, 0, 0)
+        Dim lst As New List(Of String)
+        AddHandler edm.LoggedEvent, Sub(dg, s, l) lst.Add(s)
+        DirectCast(edm.GetInternalDM(g), cBaseDataManager).RaiseLoggedEvent("Sample reached", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
+        Assert.Equal({"Sample reached"}, lst)
+    End Sub
+
 End Class
