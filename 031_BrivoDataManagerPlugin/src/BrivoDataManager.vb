@@ -653,7 +653,7 @@ Public Class BrivoDataManager
             For Each drGroup As DataRow In drGroups
                 Dim lGroupID As Integer = NullToInteger(drGroup("id"), -1)
                 Dim sGroupExternalID As String = NullToString(drGroup("external_id"))
-                Dim dtUsers As DataTable = GetAPIData("groups/" & sGroupExternalID & "/users", "", sErr)
+                Dim dtUsers As DataTable = GetAPIData("groups/" & RemoveDMPrefix(sGroupExternalID) & "/users", "", sErr)
                 If dtUsers IsNot Nothing Then
                     For Each drUser As DataRow In dtUsers.Rows
                         Dim gDt As New GroupUserData
@@ -669,7 +669,7 @@ Public Class BrivoDataManager
             dbConn = g_dbConn.CreateDbConnection()
             dbConn.Open()
             For Each gDt As GroupUserData In colResults
-                gDt.user_id = g_dbConn.GetIDFromField(gDt.external_data, "users", "external_id", -1, False, dbConn)
+                gDt.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & gDt.external_data, "users", "external_id", -1, False, dbConn)
             Next
             colDeleted = GetDeletedRecords("groups_users", colResults, True, dbConn)
             bOK = True
@@ -741,7 +741,7 @@ Public Class BrivoDataManager
 
 
                         ' Get all credentials for a users (user can have multiple card with different card types)
-                        Dim dtBadges As DataTable = GetAPIData("users/" & sExtID & "/credentials", "", sErr)
+                        Dim dtBadges As DataTable = GetAPIData("users/" & RemoveDMPrefix(sExtID) & "/credentials", "", sErr)
                         If dtBadges IsNot Nothing Then
                             For Each drBadge As DataRow In dtBadges.Rows
                                 Dim bdgData = CType(MapBadgeData(drBadge, sStatus), BadgeData)
@@ -761,8 +761,8 @@ Public Class BrivoDataManager
                         Dim pd As PictureData = Nothing
                         Dim baImage() As Byte = Nothing
 
-                        RaiseLoggedEvent("Getting User Photo: users/" & sExtID & "/photo", Logging.LOG_TYPE.VERBOSE)
-                        bOK = GetAPIRawData("users/" & sExtID & "/photo", 0, 0, "", sErr, baImage)
+                        RaiseLoggedEvent("Getting User Photo: users/" & RemoveDMPrefix(sExtID) & "/photo", Logging.LOG_TYPE.VERBOSE)
+                        bOK = GetAPIRawData("users/" & RemoveDMPrefix(sExtID) & "/photo", 0, 0, "", sErr, baImage)
                         If bOK Then
                             If baImage IsNot Nothing Then
                                 pd = New PictureData
@@ -783,7 +783,7 @@ Public Class BrivoDataManager
 
             If bOK Then
                 colDeletedBadges = GetDeletedRecords("badges", colUserAuthResults, True, dbConn)
-                colDeletedPictures = GetDeletedRecords("pictures", colUserAuthResults, False, dbConn)
+                colDeletedPictures = GetDeletedRecords("pictures", colImageResults, False, dbConn)
             End If
 
         Catch ex As Exception
@@ -1262,7 +1262,7 @@ Public Class BrivoDataManager
     Private Function MapUserData(ByVal c As Object) As BaseData
 
         Dim item As New UserData
-        item.external_id = c("id")
+        item.external_id = GetExternalIDPrefix() & c("id")
         item.first_name = NullToString(c("firstName"))
         item.last_name = NullToString(c("lastName"))
         item.mi = NullToString(c("middleName"))

@@ -83,6 +83,31 @@ Public Class BrivoDataManagerPluginTests
         End Try
     End Sub
 
+    ' With an id prefix the stored ids carry it: the API paths take them without it, and a repeated sync changes nothing.
+    <Fact>
+    Public Sub FullSyncWithAnIdPrefixBringsBadgesPicturesAndGroupsAndARepeatChangesNothing()
+        Dim host As New cBrivoStandIn(Seed())
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("id_prefix") = "BV"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BRIVO, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim lstChanged As New List(Of Ralvaria.Models.BaseData)
+            AddHandler edm.RecordsAddedOrUpdated, Sub(l) lstChanged.AddRange(l)
+            AddHandler edm.RecordsRemoved, Sub(l) lstChanged.AddRange(l)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Empty(lstChanged)
+            Assert.Equal("1001 BV_1;1002 BV_2", Value("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
+            Assert.Equal("BV_1", Value("SELECT u.external_id FROM users u JOIN pictures p ON p.id = u.picture_id"))
+            Assert.Equal("Lab staff BV_1", Value("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ActivitySyncBringsTheAccessEventsIntoTheProgramDatabase()
         Dim host As New cBrivoStandIn(Seed())
