@@ -851,9 +851,9 @@ Public Class FrontierDataManager
         End If
         If String.IsNullOrEmpty(sGroupID) Then Return Nothing
 
-        If htGroups.ContainsKey(sGroupID) = False Then Return Nothing
-        oRet.group_id = htGroups(sGroupID)
-        oRet.external_id = jObj("credentialID").ToString & "_" & sGroupID
+        If htGroups.ContainsKey(GetExternalIDPrefix() & sGroupID) = False Then Return Nothing
+        oRet.group_id = htGroups(GetExternalIDPrefix() & sGroupID)
+        oRet.external_id = GetExternalIDPrefix() & jObj("credentialID").ToString & "_" & sGroupID
 
         Return oRet
     End Function
@@ -888,7 +888,7 @@ Public Class FrontierDataManager
             If jArrBadges.Count > 0 Then
                 For Each jBadge As JObject In jArrBadges
                     Dim ob As New BadgeData
-                    ob.external_id = jBadge("credentialID")
+                    ob.external_id = GetExternalIDPrefix() & CStr(jBadge("credentialID"))
                     ob.badge_no = jBadge("credentialNumber")
                     ob.activation_date = jBadge("activationDate")
                     ob.expiration_date = jBadge("expirationDate")
@@ -914,7 +914,7 @@ Public Class FrontierDataManager
     Private Function MapUserData(jObj As JObject) As Models.UserData
         If jObj IsNot Nothing Then
             Dim u As New UserData
-            u.external_id = Ralvaria.Utilities.modGeneral.NullToString(jObj("personID"), "")
+            u.external_id = GetExternalIDPrefix() & Ralvaria.Utilities.modGeneral.NullToString(jObj("personID"), "")
             u.external_data = Ralvaria.Utilities.modGeneral.NullToString(jObj("status"), "")
             u.first_name = Ralvaria.Utilities.modGeneral.NullToString(jObj("firstName"), "")
             u.mi = Ralvaria.Utilities.modGeneral.NullToString(jObj("middleName"), "")

@@ -61,6 +61,31 @@ Public Class FrontierDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix users, badges and group links carry it as their stored rows do: a repeated full sync and a
+    ' partial one change and remove nothing, and the picture links stay.
+    <Fact>
+    Public Sub SyncsWithAnIdPrefixKeepPictureLinksBadgesAndGroupsAndARepeatChangesNothing()
+        Dim host = StartHost(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("id_prefix") = "FR"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.FRONTIER, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim lstChanged As New List(Of BaseData)
+            AddHandler edm.RecordsAddedOrUpdated, Sub(l) lstChanged.AddRange(l)
+            AddHandler edm.RecordsRemoved, Sub(l) lstChanged.AddRange(l)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.Empty(lstChanged)
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'FR_101' AND p.picture_size = 70").Rows.Count)
+            Assert.Equal("FR_501 FR_101;FR_502 FR_102", String.Join(";", Rows("SELECT b.external_id, u.external_id AS u FROM badges b JOIN users u ON u.id = b.user_id WHERE b.deleted_at IS NULL ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1))))
+            Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = 'FR_101' AND gu.deleted_at IS NULL").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host = StartHost(PORT + 2)
