@@ -63,7 +63,9 @@ Public Class cJaldelixStandIn
         ElseIf sRoute.StartsWith("Pers/All") OrElse sRoute.StartsWith("AW146/All") Then
             res = Page(Store(p(0)), p)
         ElseIf sRoute.StartsWith("BIO/Bio10/All") Then
-            res = Page(Store("Bio10"), p)
+            ' One record per person, with empty Templates where none is enrolled.
+            res = Page(New JArray(Store("Pers").Select(Function(x) If(Store("Bio10").FirstOrDefault(Function(b) CStr(b("Badge6")) = CStr(x("Badge6"))),
+                                                                    New JObject From {{"Badge6", x("Badge6")}, {"Templates", New JArray}}))), p)
         ElseIf sRoute = "Graphics/MobilePicture/FileList" Then
             Dim dtFrom As Date = If(req.QueryString("from") Is Nothing, Date.MinValue, Date.Parse(req.QueryString("from")))
             res = New JArray(Store("Pictures").Where(Function(f) CDate(f("TimeStamp")) > dtFrom).

@@ -78,6 +78,24 @@ Public Class TelveViaTests
         End Try
     End Sub
 
+    ' No fingerprint enrolled: the server still lists a Bio10 record for each person (counted at /Pers), so the sync ends.
+    <Fact>
+    Public Sub FullSyncEndsWhenNoFingerprintIsEnrolled()
+        Dim jSeed = Seed()
+        jSeed("Bio10") = New JArray
+        Dim host As New cJaldelixStandIn(jSeed)
+        host.Start(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, Settings(PORT + 5), guid)
+            Dim tk = Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(tk.Wait(60000) AndAlso tk.Result)
+            Assert.Equal(3, Rows("SELECT id FROM users WHERE external_id IS NOT NULL").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesThePanelOfTheDoor()
         Dim host As New cJaldelixStandIn(Seed())
