@@ -56,6 +56,12 @@ Public Class cMaxxessStandIn
         Return New JObject From {{"data", New JObject From {{"modelData", o}, {"itemTotal", iTotal}}}}
     End Function
 
+    ' A field of a listed record as the query writes it (dates as yyyy-MM-ddTHH:mm:ss); a UDF record's are its person's.
+    Private Shared Function Field(o As JToken, sName As String) As String
+        Dim v = If(o("empPersonDTO"), o)(sName)
+        Return If(v IsNot Nothing AndAlso v.Type = JTokenType.Date, v.ToObject(Of Date)().ToString("s"), CStr(v))
+    End Function
+
     Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim p = req.Url.AbsolutePath.Substring("/API/api/".Length).TrimEnd("/"c).Split("/"c)
         Dim q = req.QueryString
@@ -76,7 +82,7 @@ Public Class cMaxxessStandIn
             Dim s = Store(sName)(p(2))
             If s Is Nothing Then Return 404
             Return Convert.FromBase64String(CStr(s))
-        ElseIf sName = "EmpPersonUDF" Then
+        ElseIf sName = "EmpPersonUDF" AndAlso p.Length > 1 Then
             If CInt(p(1)) >= Store(sName).Count() Then Return 404
             Return Data(Store(sName)(CInt(p(1))))
         ElseIf sName Is Nothing Then
@@ -87,11 +93,11 @@ Public Class cMaxxessStandIn
         If q("templateName") IsNot Nothing Then lst = lst.Where(Function(o) CStr(o("templateName")) = q("templateName"))
         If q("filterBy") IsNot Nothing Then
             Dim f = q("filterBy").Split("|"c)
-            lst = lst.Where(Function(o) String.CompareOrdinal(CStr(o(f(0))), f(1)) >= 0)
+            lst = lst.Where(Function(o) String.CompareOrdinal(Field(o, f(0)), f(1)) >= 0)
         End If
         If q("sortBy") IsNot Nothing Then
             Dim s = q("sortBy").Split("|"c)
-            lst = If(s(1).ToUpper() = "DESC", lst.OrderByDescending(Function(o) CStr(o(s(0)))), lst.OrderBy(Function(o) CStr(o(s(0)))))
+            lst = If(s(1).ToUpper() = "DESC", lst.OrderByDescending(Function(o) Field(o, s(0))), lst.OrderBy(Function(o) Field(o, s(0))))
         End If
         Dim iTotal = lst.Count()
         If q("pageId") IsNot Nothing Then lst = lst.Skip((CInt(q("pageId")) - 1) * CInt(q("pageSize"))).Take(CInt(q("pageSize")))
