@@ -801,7 +801,7 @@ Partial Public Class MaxxessDataManager
             badgedata.user_id = uData.id
             'This next part checks the allowed field gives allowed == 1.  If it doesn't it marks the badge invalid "User Not Enabled"
             SyncLock Me.m_oUDFLock
-                If String.IsNullOrEmpty(badgedata.invalid) AndAlso htUDFs IsNot Nothing AndAlso htUDFs.Count > 0 AndAlso Udfs.Contains("allowed") Then
+                If String.IsNullOrEmpty(badgedata.invalid) AndAlso htUDFs IsNot Nothing AndAlso htUDFs.Count > 0 Then
                     If htUDFs.Item(Udfs("allowed")) <> "1" Then
                         badgedata.invalid = "User Not Enabled"
                     End If

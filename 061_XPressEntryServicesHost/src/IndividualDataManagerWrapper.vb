@@ -22,8 +22,8 @@ Public Class IndividualDataManagerWrapper
 
     Public Sub New(htSettings As Hashtable, dbConn As cDb)
         m_htSettings = htSettings
+        m_dbConn = dbConn
         If Enabled Then CreateDataManager()
-        SetSettings(htSettings, dbConn)
     End Sub
 
     Public ReadOnly Property GUID As Guid

@@ -1344,6 +1344,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
         AddEventHandlers(hm.DataManager)
         AddHandler hm.LoggedEvent, AddressOf RaiseLoggedEventFromSender
         AddHandler hm.SyncStatusChange, AddressOf RaiseSyncStatusChange
+        hm.SetSettings(htSettings, m_dbConn)
         m_CurrentDataManagers(guid) = hm
     End Sub
 

@@ -32,7 +32,7 @@ Public Class MaxxessTests
             ""BadgeStatus"":[{""value"":""1"",""name"":""Active"",""isAllowed"":true},{""value"":""2"",""name"":""Lost"",""isAllowed"":false}],
             ""EmpBadge"":[{""personId"":""p1"",""badgeId"":""b1"",""modifyDate"":""2024-01-02T03:04:05"",""expireDate"":""2030-01-01T00:00:00"",""badgeNumber"":""1001"",""badgeStatus"":""1"",""badgeType"":0},
                           {""personId"":""p2"",""badgeId"":""b2"",""modifyDate"":""2024-01-02T03:04:05"",""expireDate"":""2030-01-01T00:00:00"",""badgeNumber"":""1002"",""badgeStatus"":""2"",""badgeType"":0}],
-            ""EmpPersonUDF"":[{""empPersonDTO"":{""personId"":""p1"",""firstName"":""Ada""},""udfDTO"":{""udfColumnList"":[{""colName"":""Shift"",""colValue"":""A""}]}}],
+            ""EmpPersonUDF"":[{""empPersonDTO"":{""personId"":""p1"",""firstName"":""Ada"",""allowed"":1},""udfDTO"":{""udfColumnList"":[{""colName"":""Shift"",""colValue"":""A""}]}}],
             ""Events"":[]}")
     End Function
 
@@ -75,11 +75,11 @@ Public Class MaxxessTests
         End Try
     End Sub
 
-    ' UDF sync on, no "allowed" UDF stored yet: each person's UDFs come from the paged UDF list, and the badges still sync.
+    ' UDF sync on: the "allowed" UDF the plug-in asks for at start is stored, each person's UDFs come from the paged UDF list, and the badges sync.
     <Fact>
     Public Sub FullSyncWithUDFsStoresEachPersonsUDFsAndTheBadges()
         Dim jSeed = Seed()
-        CType(jSeed("EmpPersonUDF"), JArray).Add(JObject.Parse("{""empPersonDTO"":{""personId"":""p2""},""udfDTO"":{""udfColumnList"":[{""colName"":""Shift"",""colValue"":""B""}]}}"))
+        CType(jSeed("EmpPersonUDF"), JArray).Add(JObject.Parse("{""empPersonDTO"":{""personId"":""p2"",""allowed"":1},""udfDTO"":{""udfColumnList"":[{""colName"":""Shift"",""colValue"":""B""}]}}"))
         Dim host As New cMaxxessStandIn(jSeed)
         host.Start(PORT + 4, PORT + 54)
         Try
@@ -89,7 +89,7 @@ Public Class MaxxessTests
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.MAXXESS, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("p1 9 A;p2 9 B", String.Join(";", Rows("SELECT u.external_id, uu.udf_id, uu.value FROM users_udfs uu JOIN users u ON u.id = uu.user_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("p1 1 1;p1 9 A;p2 1 1;p2 9 B", String.Join(";", Rows("SELECT u.external_id, uu.udf_id, uu.value FROM users_udfs uu JOIN users u ON u.id = uu.user_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal("1001 p1;1002 p2", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
