@@ -232,6 +232,7 @@ Public Class frmDBInfo
 
     Private Sub BuildSQLiteConnectionString()
         txtDbConnectionString.Text = "Data Source=" + txtSQLiteLocation.Text + ";"
+        txtDbConnectionString.Tag = txtDbConnectionString.Text
     End Sub
 
     Private Sub txtSQLiteLocation_TextChanged(sender As Object, e As EventArgs) Handles txtSQLiteLocation.TextChanged

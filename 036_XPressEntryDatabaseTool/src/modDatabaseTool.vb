@@ -5,7 +5,8 @@ Module modDatabaseTool
     <STAThread()>
     Sub Main()
         Application.EnableVisualStyles()
-        Application.Run(New frmMainDatabaseTool())
+        ' File > Quit ends the window by its DialogResult.
+        Call New frmMainDatabaseTool().ShowDialog()
     End Sub
 End Module
 

@@ -452,7 +452,7 @@ Partial Public Class frmMain
             txtMsgDate.Text = m_timestamp.ToLocalTime.ToString
             txtMsgDoor.Text = dgvMessages.SelectedRows(0).DataBoundItem("door").ToString
             txtMsgHandheld.Text = dgvMessages.SelectedRows(0).DataBoundItem("reader").ToString
-            txtMsgName.Text = dgvMessages.SelectedRows(0).DataBoundItem("reader").ToString
+            txtMsgName.Text = dgvMessages.SelectedRows(0).DataBoundItem("user_name").ToString
 
             ' Selecting rows acknowledges them. Every selected unacknowledged row is updated in
             ' the database and shown in regular font. Its bound field is set to True so
@@ -489,6 +489,14 @@ Partial Public Class frmMain
             txtMsgDoor.Text = ""
             txtMsgHandheld.Text = ""
             txtMsgName.Text = ""
+            If cboMessageType.Items.Count = 0 Then
+                For Each mt In {XPE_CONTROL_MESSAGES.CUSTOM_MESSAGE, XPE_CONTROL_MESSAGES.INSTALL_HH_SOFTWARE, XPE_CONTROL_MESSAGES.RESTART_SOFTWARE, XPE_CONTROL_MESSAGES.RESTART_HH, XPE_CONTROL_MESSAGES.UPLOAD_AND_CHECK_HH_DB, XPE_CONTROL_MESSAGES.VACUUM_HH_DATABASE, XPE_CONTROL_MESSAGES.RUN_SCRIPT, XPE_CONTROL_MESSAGES.REMOTE_CONTROL, XPE_CONTROL_MESSAGES.RUN_SQL, XPE_CONTROL_MESSAGES.RUN_SCALAR_SQL, XPE_CONTROL_MESSAGES.UPLOAD_FILE, XPE_CONTROL_MESSAGES.DB_INTEGRITY_CHECK, XPE_CONTROL_MESSAGES.DB_RESET_AND_UPDATE, XPE_CONTROL_MESSAGES.RESEND_BADGE_ACTIVITIES}
+                    cboMessageType.Items.Add(New ItemWithID(modXPEControlMessages.ConvertMessageTypeToString(mt), mt))
+                Next
+                FillMessagesFileCombo()
+            End If
+            ' Item 0 sends to every reader; a reader list being checked is kept.
+            If clbMessageReaders.CheckedIndices.Count = 0 Then FillComboBoxFromDB(clbMessageReaders, "SELECT id, name FROM readers WHERE deleted_at IS NULL ORDER BY name", "", False, -1, True, "name", Nothing, Nothing, False, False, "Everyone", "DO_NOT_INCLUDE")
 
             sFilterWhere = ""
             ' The stored clause is appended directly after " WHERE" with no space added, so it

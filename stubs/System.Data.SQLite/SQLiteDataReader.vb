@@ -24,8 +24,11 @@ Namespace Global.System.Data.SQLite
             End Select
         End Function
 
+        ' A column that declares no type (an expression, a PRAGMA's) is typed by its first value, and a NULL there reads as
+        ' BLOB: such a column holds any value.
         Public Overrides Function GetFieldType(i As Integer) As Type
-            Return If(MappedType(i), m_rdr.GetFieldType(i))
+            Dim t As Type = If(MappedType(i), m_rdr.GetFieldType(i))
+            Return If(t Is GetType(Byte()), GetType(Object), t)
         End Function
 
         Public Overrides Function GetValue(i As Integer) As Object

@@ -159,4 +159,58 @@ Public Class DatabaseToolTests
         Assert.Equal(sName, frm.GetGlobalINIText().Split({vbCrLf}, StringSplitOptions.None)(2))
     End Sub
 
+    ' Change Database to another SQLite file: the dialog hands back the file typed or browsed to.
+    <Fact>
+    Public Sub ChangeDatabaseDialogHandsBackTheSQLiteFileChosen()
+        UseNewSQLiteDb()
+        Dim sSecond = IO.Path.Combine(IO.Path.GetTempPath(), "xpe_second_" & Guid.NewGuid().ToString("N") & ".db3")
+        Dim sConn = modDatabase.g_sConn, iType = modDatabase.g_iConnType
+        Using dlg As New frmDBInfo
+            AddHandler dlg.Shown, Sub()
+                                      dlg.txtSQLiteLocation.Text = sSecond
+                                      dlg.btnFinished.PerformClick()
+                                  End Sub
+            Assert.Equal(DialogResult.OK, dlg.ShowSetDialogInfo(sConn, iType))
+        End Using
+        Assert.Equal("Data Source=" & sSecond & ";", sConn)
+    End Sub
+
+    ' Set Nginx writes the web folder's nginx.conf from the templates shipped with the tool, with the port set.
+    <Fact>
+    Public Sub SetNginxWritesNginxConfWithThePort()
+        UseNewSQLiteDb()
+        CreateTables()
+        Dim sWeb = IO.Path.Combine(IO.Path.GetTempPath(), "xpe_web_" & Guid.NewGuid().ToString("N")) & "\"
+        IO.Directory.CreateDirectory(sWeb & "nginx\conf")
+        IO.Directory.CreateDirectory(sWeb & "www")
+        IO.File.WriteAllText(sWeb & "nginx\conf\nginx.conf", "")
+        IO.File.WriteAllText(sWeb & "www\.env", "CENTRAL_DOMAIN=gate.example" & vbLf)
+        Dim frm As New frmMainDatabaseTool
+        frm.txtXPEWebPath.Text = sWeb
+        frm.GetType().GetMethod("TestPathAndOpen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {""})
+        frm.chkAllowHttp.Checked = True
+        frm.nudHTTPPort.Value = 8123
+        Click(frm, "btnSetNginx_Click")
+        Dim sConf = IO.File.ReadAllText(sWeb & "nginx\conf\nginx.conf")
+        Assert.Contains("listen 8123;", sConf)
+        Assert.Contains("server_name gate.example;", sConf)
+        Assert.Equal(8123, modXpressEntry.g_Settings.NginxHttpPort)
+    End Sub
+
+    ' Save Import Settings scripts the import tables' rows, whose PRAGMA table_info mixes NULL and text defaults.
+    <Fact>
+    Public Sub SaveImportSettingsScriptsTheImportRows()
+        UseNewSQLiteDb()
+        CreateTables()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO startup_import_databases (name) VALUES ('Payroll')", ""))
+        Dim sFile = IO.Path.GetTempFileName()
+        Using conn = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.SQLITE), writer As New IO.StreamWriter(sFile)
+            conn.Open()
+            Dim dt = modDatabase.GetDataTableBySQL("SELECT name, type, sql FROM sqlite_master WHERE name = 'startup_import_databases'", conn, Nothing)
+            Dim frm As New Ralvaria.DatabaseSync.frmImportExportData
+            frm.GetType().GetMethod("WriteSpecificTableWithOptions", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {writer, dt, conn, False, True})
+        End Using
+        Assert.Contains("'Payroll'", IO.File.ReadAllText(sFile))
+    End Sub
+
 End Class

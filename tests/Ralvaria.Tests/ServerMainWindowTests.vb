@@ -268,4 +268,27 @@ Public Class ServerMainWindowTests
         Assert.Equal("12 345", wbi.FacilityCode & " " & wbi.ToString)
     End Sub
 
+    ' The Messages tab lists the message types and the readers, "everyone" first: Send Canned writes a message for the
+    ' reader checked, or for each reader with "everyone" chosen; a message's name box shows its user.
+    <Fact>
+    Public Sub MessagesTabSendsACannedMessageAndShowsItsUser()
+        Dim frm = NewMainWindow()
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO readers (id, name) VALUES (3, 'Dock reader')", ""))
+        frm.LoadMessagesTab()
+        frm.cboMessageType.SelectedIndex = 0
+        frm.txtMessage.Text = "Fire drill"
+        Assert.Equal("Dock reader", frm.clbMessageReaders.Items(1).ToString())
+        frm.clbMessageReaders.SetItemChecked(1, True)
+        frm.clbMessageReaders.SetSelected(1, True)
+        Run(frm, "btnSendCanned_Click")
+        Assert.Equal("3", String.Join(",", modDatabase.GetDataTableBySQL("SELECT reader_id FROM messages WHERE content = 'Fire drill' ORDER BY reader_id").Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+        frm.clbMessageReaders.SetSelected(0, True)
+        Run(frm, "btnSendCanned_Click")
+        Assert.Equal(1, CInt(modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM messages WHERE content = 'Fire drill' AND reader_id = 2")))
+        modDatabase.ExecuteNonQuery("UPDATE messages SET user_id = 8", "")
+        frm.LoadMessagesTab()
+        frm.dgvMessages.Rows(0).Selected = True
+        Assert.Equal("Babbage, Bob", frm.txtMsgName.Text)
+    End Sub
+
 End Class
