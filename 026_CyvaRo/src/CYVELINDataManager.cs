@@ -127,7 +127,7 @@ namespace CyvaRo {
             base.StartWatchingTables();
 
             string sErr = "";
-            bool success = StartEventServer( ref sErr );
+            bool success = GetStatus( ref sErr );
             if( !success ) {
                 RaiseLoggedEvent( "Error on Login: " + sErr, LOG_TYPE.CRITICAL );
             }

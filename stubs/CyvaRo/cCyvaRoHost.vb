@@ -2,7 +2,8 @@
 ' JwtLookup/createJwt/{user}/{password}/xpressentryuser ([fingerprint, jwt], "[]" for an unknown login), and with the
 ' Bearer jwt XPressEntryLookup/getPagedBadges|getPagedPermits (page, itemsPerPage), getTerminals, getTimeRanges,
 ' getCalendars (replies {"reply": {"objects", "totalPages"}}), processBadgeTransaction|processPermitTransaction (kept
-' in "transactions"; statusId "01" for a known badge id or permit barcode, "03" else). Seeded with CyvaRoSeed.json.
+' in "transactions"; statusId "01" for a known badge id or permit barcode, "03" else), getBadgeDetails|getPermitDetails
+' (badgeId|permitId: {"reply": {"object"}}). Posts events to the plug-in's event endpoint. Seeded with CyvaRoSeed.json.
 Imports System.Web
 Imports Newtonsoft.Json.Linq
 
@@ -43,6 +44,10 @@ Public Class cCyvaRoHost
                 If iSize <= 0 Then iSize = Math.Max(lst.Count(), 1)
                 Dim iPage = Math.Max(CInt(Val(If(q("page"), "1"))), 1)
                 Return Reply(New JObject(New JProperty("objects", New JArray(lst.Skip((iPage - 1) * iSize).Take(iSize).ToArray())), New JProperty("totalPages", CInt(Math.Ceiling(lst.Count() / iSize)))))
+            Case "getBadgeDetails", "getPermitDetails"
+                Dim sKey = If(sOp = "getBadgeDetails", "badgeId", "permitId")
+                Dim jO = Store(If(sOp = "getBadgeDetails", "badges", "permits")).FirstOrDefault(Function(b) b("id").ToString() = q(sKey))
+                Return Reply(New JObject(New JProperty("object", If(jO, JValue.CreateNull()))))
             Case "getTerminals", "getTimeRanges", "getCalendars"
                 Return Reply(New JObject(New JProperty("objects", Store(Char.ToLower(sOp(3)) & sOp.Substring(4)))))
             Case "processBadgeTransaction", "processPermitTransaction"
@@ -56,15 +61,28 @@ Public Class cCyvaRoHost
         End Select
         Return New cReply(404)
     End Function
+
+    ' As CYVELIN tells XPressEntry of a changed badge or permit: {"badgeId": n} or {"permitId": n} posted to its event
+    ' endpoint (http://<server_ip>:<server_port>/api/Event). Gives the endpoint's answer.
+    Public Shared Function PostEvent(sEventUrl As String, sKey As String, iId As Integer) As String
+        Using wc As New Net.WebClient()
+            wc.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+            Return wc.UploadString(sEventUrl, New JObject(New JProperty(sKey, iId)).ToString())
+        End Using
+    End Function
 End Class
 
 Public Module modCyvaRoStandIn
-    ' Usage: CyvaRoStandIn.exe <port> [seed.json]
+    ' Usage: CyvaRoStandIn.exe <port> [seed.json] [event url]; a line "badgeId <n>" or "permitId <n>" posts that event.
     Public Sub Main(args As String())
         Dim host As New cCyvaRoHost(JObject.Parse(IO.File.ReadAllText(If(args.Length > 1, args(1), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CyvaRoSeed.json")))))
         host.Start(CInt(args(0)))
-        Console.WriteLine("CYVELIN stand-in on http://localhost:" & args(0) & "/dwr/jsonp/; Enter stops it")
-        Console.ReadLine()
+        Console.WriteLine("CYVELIN stand-in on http://localhost:" & args(0) & "/dwr/jsonp/; an empty line stops it")
+        Dim sLine = Console.ReadLine()
+        Do While Not String.IsNullOrEmpty(sLine) AndAlso args.Length > 2
+            Console.WriteLine(cCyvaRoHost.PostEvent(args(2), sLine.Split(" "c)(0), CInt(sLine.Split(" "c)(1))))
+            sLine = Console.ReadLine()
+        Loop
         host.Stop()
     End Sub
 End Module

@@ -81,4 +81,30 @@ Public Class CyvaRoTests
         Assert.False(edm2.GetConnectedStatus(CType(ht("dm_guid"), Guid), ""))
     End Sub
 
+    ' Watching runs the plug-in's own event endpoint: a badge CYVELIN posts there is looked up and its holder updated;
+    ' a badge it does not hold is refused.
+    <Fact>
+    Public Sub ABadgeEventPostedToTheEventEndpointUpdatesItsHolder()
+        Dim host = StartStandIn(42922)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(42922)
+            ht("server_ip") = "localhost" : ht("server_port") = "42923"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            Try
+                host.Store("badges")(0)("lastName") = "Byron"
+                Assert.Contains("Badge Update Success", cCyvaRoHost.PostEvent("http://localhost:42923/api/Event", "badgeId", 1))
+                Assert.Throws(Of Net.WebException)(Function() cCyvaRoHost.PostEvent("http://localhost:42923/api/Event", "badgeId", 77))
+            Finally
+                dm.StopWatchingTables()
+            End Try
+            Assert.Equal("Ada Byron", Joined("SELECT first_name || ' ' || last_name FROM users WHERE external_id = 'B_1'"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
 End Class
