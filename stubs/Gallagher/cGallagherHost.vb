@@ -1,7 +1,8 @@
 ' Stands in for the Gallagher Command Centre REST API (https://<hostname>:<port>/api) that 024 calls, with the
 ' "Authorization" header holding its api_key: GET /api (version and the features map of hrefs), the lists
-' (cardholders, access_groups, access_zones, card_types, doors, schedules, personal_data_fields?name=, events) as
-' {results:[...], next:{href}} pages of ?top= records from &pos=, a cardholder's photo
+' (cardholders, access_groups, access_zones, card_types, doors, schedules, personal_data_fields?name=) as
+' {results:[...], next:{href}} pages of ?top= records from &pos=, the feeds events (?type=) and cardholders/changes
+' (the store's "cardholder_changes") from ?pos= (the end without it), each page linking on, a cardholder's photo
 ' (cardholders/<id>/personal_data/<pdf id>), POST events (added to the events list) and POST
 ' cardholders/<id>/update_location (kept as the cardholder's "location"). It answers from its store
 ' (see GallagherSeed.json), where "{base}" in a record stands for https://<host>/api.
@@ -46,6 +47,13 @@ Public Class cGallagherHost
             ElseIf m.Success Then
                 If jHolder("photo") Is Nothing Then Return New cReply(404)
                 Return New cReply(200) With {.sType = "image/jpeg", .baBody = Convert.FromBase64String(CStr(jHolder("photo")))}
+            ElseIf sPath = "events" OrElse sPath = "cardholders/changes" Then
+                ' Feeds: a read without pos starts at the end; a page holds what follows pos (events of the types
+                ' asked) and links on to the end.
+                Dim lst = CType(Store(If(sPath = "events", "events", "cardholder_changes")), JArray)
+                Dim iPos = CInt(If(Param(req, "pos"), CStr(lst.Count)))
+                Dim jPage = lst.Skip(iPos).Where(Function(e) Param(req, "type") Is Nothing OrElse Param(req, "type").Split(","c).Contains(CStr(e.SelectToken("type.id"))))
+                jAns = New JObject(New JProperty(If(sPath = "events", "events", "results"), New JArray(jPage)), New JProperty("next", New JObject(New JProperty("href", "{base}/" & sPath & "?pos=" & lst.Count))))
             ElseIf TypeOf Store(sPath) Is JArray Then
                 Dim lst = Store(sPath).Where(Function(r) Param(req, "name") Is Nothing OrElse CStr(r("name")) = Param(req, "name")).ToList()
                 Dim iTop = CInt(If(Param(req, "top"), "1000")), iPos = CInt(If(Param(req, "pos"), "0"))
