@@ -1,8 +1,8 @@
 ' Stand-in for the access server: its REST API (http://localhost:<restPort>/api/..., access_token: person/getLargestPin,
-' person/list, accLevel/list, reader/accList, PersArea/area/list, answering {"code":0,"data":...}), the device push
+' person/list, accLevel/list, reader/accList, PersArea/area/list, transaction/list, answering {"code":0,"data":...}), the device push
 ' protocol on <pushPort> (/iclock/cdata, /iclock/registry, /iclock/push, /iclock/ping; rtlog records of a registered
 ' device are kept) and its PostgreSQL database (db "standin_zkteco", tables acc_door and acc_level_door). It keeps the
-' persons, levels, readers and areas it is given (a JSON seed: {"persons":[..],"levels":[..],"readers":[..],"areas":[..]}).
+' persons, levels, readers, areas and transactions it is given (a JSON seed: {"persons":[..],"levels":[..],"readers":[..],"areas":[..],"transactions":[..]}).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 Imports Npgsql
@@ -98,6 +98,10 @@ Namespace Global.ZkTecoStandIn
                 Case "/api/acclevel/list" : data = Store("levels")
                 Case "/api/reader/acclist" : data = Store("readers")
                 Case "/api/persarea/area/list" : data = Store("areas")
+                Case "/api/transaction/list"
+                    ' The transactions kept (eventTime "yyyy-MM-dd HH:mm:ss") from startDate (dd-MM-yyyy HH:mm:ss) on, in one page.
+                    Dim dtStart = Date.ParseExact(q("startDate"), "dd-MM-yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+                    data = New JArray(If(Store("transactions"), New JArray()).Where(Function(t) CDate(t("eventTime")) >= dtStart))
                 Case Else
                     Reply(ctx, 404, "{""code"":-1,""message"":""not found""}", "application/json")
                     Return

@@ -86,6 +86,28 @@ Public Class ZkTecoDataManagerTests
         End Try
     End Sub
 
+    ' The activity pull reads the server's transactions of the last hours: Ada's card at reader Front-1 becomes her
+    ' badge activity through the Front door; a repeated pull adds nothing.
+    <Fact>
+    Public Sub ActivityPullStoresTheServersTransactionsOnce()
+        Dim host = StartStandIn(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            host.Store("transactions") = JArray.Parse("[{'id': 'T5', 'cardNo': '1001', 'name': 'Ada', 'lastName': 'Lovelace', 'readerName': 'Front-1', 'eventNumber': 0, 'eventName': 'Normal Verify Open', " &
+                                                      "'eventTime': '" & Date.UtcNow.AddMinutes(-5).ToString("yyyy-MM-dd HH:mm:ss") & "'}]")
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Dim sql = "SELECT u.external_id || ' ' || b.badge_no || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN doors d ON d.id = a.door_id"
+            Assert.Equal("p1 1001 Front", CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheToken()
         Dim host = StartStandIn(PORT + 3, False)
