@@ -99,4 +99,31 @@ Public Class ZenroVelTests
         Assert.False(StartDataManager(DATAMANAGER_TYPE.EVMERIA_APACS, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
     End Sub
 
+    ' Ada's granted access at Front (into Lobby): the activity pull stores it with her badge, reader and door, and
+    ' occupancy puts her in Lobby; both run again on the session they left open.
+    <Fact>
+    Public Sub ActivityPullAndOccupancyReadTheAccessEvents()
+        Dim jSeed = Seed()
+        jSeed("Event") = JArray.Parse("[{'Id': 9, 'Type': 'Access', 'Code': 'AccessGrant', 'Date': '2026-03-02T08:00:00', 'CardId': '4711', 'Person': {'Id': 1001}, 'Source': {'Id': 401}}]")
+        Dim host As New cApacsStandIn(jSeed)
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.EVMERIA_APACS, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = (SELECT id FROM zones WHERE external_id = '701') WHERE external_entry_reader_id = (SELECT id FROM readers WHERE external_id = '401')", "")
+            For i = 1 To 2
+                Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+                Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Next
+            Assert.Equal("1001 4711 Front", CStr(Assert.Single(Rows("SELECT u.external_id || ' ' || b.badge_no || ' ' || r.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                                                                    "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal("Lobby", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = '1001'").Rows(0)(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
 End Class
