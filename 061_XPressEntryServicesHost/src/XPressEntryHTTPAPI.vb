@@ -70,6 +70,10 @@ Namespace Global.XPressReports
     Public Class XPressEntryHTTPAPI
         Private Shared m_oQueue As cActivityQueueProcessing
         Private Shared m_tmrCache As Threading.Timer
+        ' The lists GetUpdatedAtForAllTables names other than their tables: the rows and the column their version is of
+        ' (users_last_zone with the zone_id the handheld's own table names).
+        Private Shared ReadOnly m_dicListSources As New Dictionary(Of String, String()) From {{"roles", {"user_profiles", "updated_at"}}, {"users_offset", {"users", "id"}},
+            {"users_last_zone", {"(SELECT *, current_zone_id AS zone_id FROM user_occupancy) AS l", "updated_at"}}}
 
         Public Shared Event HttpInfo(sActivity As String, lvl As LOG_TYPE)
         Public Shared Event ServerError(sError As String)
@@ -84,11 +88,13 @@ Namespace Global.XPressReports
             m_oQueue = oQueue
         End Sub
 
-        ''' <summary>The reader a request's reader_id and credential name, Nothing when they name none.</summary>
+        ''' <summary>The reader a request's reader_guid (else reader_id) and credential name, Nothing when they name none.</summary>
         Friend Shared Function FindReader(nvc As Specialized.NameValueCollection) As ReaderData
             Dim rData As ReaderData = Nothing
             Dim iReaderID As Integer = modGeneral.NullToInteger(nvc("reader_id"), -1)
-            If Not ReadersHTTPCache.GetRecord(iReaderID, rData) Then
+            If nvc("reader_guid") IsNot Nothing Then
+                If GetReaderFromDBOrCacheByGUID(nvc("reader_guid"), rData) <> cXPressEntryHTTPAPI_eReply.OK Then Return Nothing
+            ElseIf Not ReadersHTTPCache.GetRecord(iReaderID, rData) Then
                 Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * FROM readers WHERE id=@id AND deleted_at IS NULL", {modDatabase.NewDbParameter("id", DbType.Int32, iReaderID)})
                 If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return Nothing
                 rData = New ReaderData(dt.Rows(0))
@@ -124,7 +130,8 @@ Namespace Global.XPressReports
                 For Each sList As String In nvc.AllKeys.Where(Function(k) lstTables.Contains(k))
                     Dim sVersion As String = nvc(sList).Replace("'", "''")
                     sb.AppendLine("#" & sList)
-                    sb.AppendLine(BuildCSVString("SELECT * FROM " & sList & If(sVersion = "", "", " WHERE updated_at > '" & sVersion & "'")))
+                    Dim saSource() As String = If(m_dicListSources.ContainsKey(sList), m_dicListSources(sList), {sList, "updated_at"})
+                    sb.AppendLine(BuildCSVString("SELECT * FROM " & saSource(0) & If(sVersion = "", "", " WHERE " & saSource(1) & " > '" & sVersion & "'")))
                     RaiseEvent AllListsRequestMade(rData.id, sList, http.Request_RemoteIP)
                 Next
                 http.SetResponse(200, sb.ToString(), "text/csv")

@@ -134,6 +134,13 @@ BEGIN
   END
 END
 "
+            If g_iConnType = DB_TYPES.SQLITE Then
+                ' SQLite has no IF/@@ROWCOUNT: the same update, then the insert only where the reader has no row.
+                sQry = "UPDATE reader_locations SET location_lat_lng=@location_lat_lng, timestamp=@timestamp, updated_at=@updated_at
+        WHERE (timestamp IS NULL OR timestamp<@timestamp) AND reader_id=@reader_id;
+INSERT INTO reader_locations (reader_id,location_lat_lng,timestamp,updated_at,created_at)
+    SELECT @reader_id,@location_lat_lng,@timestamp,@updated_at,@updated_at WHERE NOT EXISTS (SELECT id FROM reader_locations WHERE reader_id=@reader_id)"
+            End If
             If ExecuteNonQuery(sQry, params, sErr, conn, trans) >= 0 Then
                 bRet = True
                 locationOut = New ReaderLocationData

@@ -178,8 +178,7 @@ INSERT INTO user_occupancy (current_zone_id,current_zone_timestamp,{sqlFieldsNam
             Dim iCreatedAttachmentID As Integer = ExecuteScalarQuery(SQL_LAST_INSERTED_IDENTITY(conn), g_sConn, conn, trans, "")
             AddActivityAttachments(iCreatedAttachmentID, ActivityType.VERIFY_ACTIVITY, sFullData, conn, trans)
 
-            ' NewActivity goes to the data-manager call and then feeds the occupancy record. With
-            ' no data manager the call is skipped and it stays Nothing.
+            ' NewActivity goes to the data-manager call; with no data manager it stays Nothing.
             Dim NewActivity As ActivityData = Nothing
             If bRet Then
                 g_ExternalDataManager?.InsertActivityForDataManagers(iCreatedAttachmentID, ActivityType.VERIFY_ACTIVITY, NewActivity, conn, trans)
@@ -188,7 +187,7 @@ INSERT INTO user_occupancy (current_zone_id,current_zone_timestamp,{sqlFieldsNam
             If g_Settings.UpdateUserCurrentZoneOnVerify Then
                 'OK, record the current zone on the user user_presence table
                 If bRet AndAlso iZoneID <> -1 Then
-                    Dim ulz As New UserLastZoneData(NewActivity)
+                    Dim ulz As New UserLastZoneData(New VerifyActivityData With {.user_id = iUserID, .reader_id = iReaderID, .entry_granted = bAccessGranted, .zone_end_id = iZoneID, .timestamp = Date.Parse(sUnixTimeStamp, Globalization.CultureInfo.InvariantCulture)})
                     ' An occupancy failure turns the whole result False even though the activity
                     ' row is already written in this transaction.
                     If Not SaveUserOccupancy(ulz, conn, trans, sErr) Then

@@ -219,8 +219,8 @@ Partial Public Module modXpressEntry
             bReturn = False
         Else
             Try
-                ' The badge id is checked here and stored as user_id in the insert below.
-                bSave = ValidateData(iBadgeID, iReaderID, iDoorID, -1, -1, conn, trans, sErr)
+                ' iBadgeID is the message's user (stored as user_id below): only the reader and door are validated.
+                bSave = ValidateData(-1, iReaderID, iDoorID, -1, -1, conn, trans, sErr)
 
                 If bSave Then
                     'Check if duplicate record
@@ -471,10 +471,10 @@ Partial Public Module modXpressEntry
             ' Pieces without exactly one "=", such as "flag" or "a=b=c", are skipped, so an empty
             ' query string returns True.
             If sSplit2.Length = 2 Then
-                ' Bookkeeping keys are ignored. Any other key with a non-empty value makes the
-                ' request non-empty. For example, "reader_id=5&users_offset=0" returns True, and
+                ' Bookkeeping keys are ignored. Any other key with a non-empty value (a list, users_offset
+                ' too) makes the request non-empty. For example, "reader_id=5&credential=k" returns True, and
                 ' "reader_id=5&doors=1" returns False.
-                If sSplit2(0) <> "reader_id" AndAlso sSplit2(0) <> "r" AndAlso sSplit2(0) <> "users_offset" AndAlso sSplit2(0) <> "credential" AndAlso sSplit2(0) <> "reader_guid" AndAlso sSplit2(0) <> "version" Then
+                If sSplit2(0) <> "reader_id" AndAlso sSplit2(0) <> "r" AndAlso sSplit2(0) <> "credential" AndAlso sSplit2(0) <> "reader_guid" AndAlso sSplit2(0) <> "version" Then
                     If Not String.IsNullOrEmpty(sSplit2(1)) Then
                         Return False
                     End If

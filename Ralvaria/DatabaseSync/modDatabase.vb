@@ -227,7 +227,7 @@ Namespace DatabaseSync
             Return GlobalDb().GetFieldFromID(oID, sTable, sField, sDefault, conn, trans, sIDField, sExtraWhere, bIncludeDeleted)
         End Function
 
-        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "external_id", Optional sExtraWhere As String = "") As String
+        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "id", Optional sExtraWhere As String = "") As String
             Return GlobalDb().GetFieldFromField(oValue, sTable, sField, sDefault, conn, trans, sWhereField, sExtraWhere)
         End Function
 

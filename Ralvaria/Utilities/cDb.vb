@@ -385,7 +385,7 @@ Namespace Utilities
         End Function
 
         ''' <summary>sField of the row whose sWhereField equals oValue, as text; sDefault when there is none.</summary>
-        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "external_id", Optional sExtraWhere As String = "") As String
+        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "id", Optional sExtraWhere As String = "") As String
             Return GetFieldFromID(oValue, sTable, sField, sDefault, conn, trans, sWhereField, sExtraWhere, True)
         End Function
 
@@ -440,7 +440,7 @@ Namespace Utilities
                 sErr = "Database insert failed: " & ex.Message
                 Return False
             Finally
-                If (bOwn OrElse bCloseConn) AndAlso conn IsNot Nothing Then
+                If (bOwn OrElse (bCloseConn AndAlso trans Is Nothing)) AndAlso conn IsNot Nothing Then
                     conn.Dispose()
                     conn = Nothing
                 End If
@@ -466,7 +466,7 @@ Namespace Utilities
                 sErr = "Database update failed: " & ex.Message
                 iRowsAffected = -1
             Finally
-                If (bOwn OrElse bCloseConn) AndAlso conn IsNot Nothing Then
+                If (bOwn OrElse (bCloseConn AndAlso trans Is Nothing)) AndAlso conn IsNot Nothing Then
                     conn.Dispose()
                     conn = Nothing
                 End If

@@ -29,8 +29,8 @@ Public Class ServicesHostTests
     End Class
 
     ' A database made by the program's schema code: zone 7 holds Ada (user 5, badge 1001); zone 6 lies
-    ' beside it and handheld reader 2 stands between them.
-    Private Shared Sub CreateDatabase()
+    ' beside it and handheld reader 2 stands between them; saMore are a test's own rows.
+    Private Shared Sub CreateDatabase(ParamArray saMore() As String)
         Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_host_" & Guid.NewGuid().ToString("N") & ".db3")
         modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
         modXpressEntry.g_Settings = Nothing
@@ -40,7 +40,7 @@ Public Class ServicesHostTests
                           "INSERT INTO readers (id, name) VALUES (2, 'Gate handheld')",
                           "INSERT INTO users (id, first_name, last_name) VALUES (5, 'Ada', 'Lovelace')",
                           "INSERT INTO badges (id, user_id, badge_no) VALUES (3, 5, '1001')",
-                          "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (5, 7, NOW())"}
+                          "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (5, 7, NOW())"}.Concat(saMore)
             Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, sErr))
         Next
     End Sub
@@ -111,33 +111,130 @@ Public Class ServicesHostTests
         Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
     End Sub
 
-    ' The handheld HTTP API on the legacy server: the reader
-    ' names itself with its setup credential, reads the versions and posts an activity line.
-    <Fact>
-    Public Sub HandheldPostsActivityOverHttp()
-        CreateDatabase()
-        Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE readers SET credential = 'k2' WHERE id = 2"))
+    ' The legacy handheld server and the queue behind it, as the host starts them; reader 2 names itself with credential k2.
+    Private Shared Function StartLegacyServer() As cXPEServiceHost
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE readers SET credential = 'k2', guid = 'g2' WHERE id = 2"))
         modXpressEntry.g_Settings.UseLegacyHTTPServer = True
         Dim host = NewHost()
-        Dim t As Type = GetType(cXPEServiceHost)
-        t.GetMethod("StartActivityQueueProcessor", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
-        t.GetMethod("StartTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
-        Dim sURL = "http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?reader_id=2&credential=k2"
+        For Each sStart In {"StartActivityQueueProcessor", "StartTCPIPServer"}
+            GetType(cXPEServiceHost).GetMethod(sStart, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+        Next
+        Return host
+    End Function
+
+    Private Shared Sub StopLegacyServer(host As cXPEServiceHost)
+        GetType(cXPEServiceHost).GetMethod("StopTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
+        Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+    End Sub
+
+    Private Shared Function HandheldURL() As String
+        Return "http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?reader_id=2&credential=k2"
+    End Function
+
+    ' One POST of the lines, as the handheld sends them; back when the queue has taken them.
+    Private Shared Sub PostAsHandheld(ParamArray saLines() As String)
+        Using wc As New WebClient()
+            Assert.Equal("OK", wc.UploadString(HandheldURL(), String.Join(vbLf, saLines)))
+        End Using
+        For i = 1 To 100
+            If modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM activity_queue") = 0 Then Return
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(0, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM activity_queue"))
+    End Sub
+
+    ' The lines posted once to a legacy server started for them.
+    Private Shared Sub PostToLegacyServer(ParamArray saLines() As String)
+        Dim host = StartLegacyServer()
+        Try
+            PostAsHandheld(saLines)
+        Finally
+            StopLegacyServer(host)
+        End Try
+    End Sub
+
+    ' The handheld HTTP API on the legacy server: the reader names itself with its setup credential, reads the
+    ' versions, posts an access and an update of its user in one POST (both stay), and reads the lists whose names
+    ' are not their tables, naming itself by its guid.
+    <Fact>
+    Public Sub HandheldPostsActivityOverHttp()
+        CreateDatabase("INSERT INTO user_profiles (id, name, updated_at) VALUES (4, 'Guard', '2026-01-01 00:00:00')")
+        Dim host = StartLegacyServer()
         Try
             Using wc As New WebClient()
-                Assert.StartsWith("readers,reader_profiles,", wc.DownloadString(sURL))
-                Assert.Equal("OK", wc.UploadString(sURL, "request=access&user_id=5&badge_no=1001&reader_id=2&zone_start=7&zone_end=6&message_content=ALLOW&timestamp=2026-01-05 08:00:00"))
-                Dim ex = Assert.Throws(Of WebException)(Function() wc.DownloadString(sURL.Replace("k2", "k3")))
+                Assert.StartsWith("readers,reader_profiles,", wc.DownloadString(HandheldURL()))
+                Dim ex = Assert.Throws(Of WebException)(Function() wc.DownloadString(HandheldURL().Replace("k2", "k3")))
                 Assert.Equal(HttpStatusCode.Unauthorized, CType(ex.Response, HttpWebResponse).StatusCode)
             End Using
-            For i = 1 To 100
-                If modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001' AND zone_end_id = 6") = 1 Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
+            PostAsHandheld("request=access&user_id=5&badge_no=1001&reader_id=2&zone_start=7&zone_end=6&message_content=ALLOW&timestamp=2026-01-05 08:00:00",
+                           "request=update_user&id=5&first_name=Ada&last_name=King&role_id=1&company_id=0&badge_no=1001&reader_id=2&timestamp=2026-01-05 08:01:00")
             Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001' AND zone_end_id = 6"))
+            Assert.Equal("King", modDatabase.GetFieldFromID(5, "users", "last_name"))
+            Using wc As New WebClient()
+                Dim sLists = wc.DownloadString("http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?reader_guid=g2&credential=k2&roles=2025-12-31&users_last_zone=2000-01-01&users_offset=4").Split({vbCrLf, vbLf}, StringSplitOptions.None)
+                Assert.StartsWith("4,Guard,", sLists(Array.IndexOf(sLists, "#roles") + 2))
+                Assert.EndsWith(",zone_id", sLists(Array.IndexOf(sLists, "#users_last_zone") + 1))
+                Assert.EndsWith(",6", sLists(Array.IndexOf(sLists, "#users_last_zone") + 2))
+                Assert.Contains(",King,", sLists(Array.IndexOf(sLists, "#users_offset") + 2))
+            End Using
         Finally
-            t.GetMethod("StopTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
-            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+            StopLegacyServer(host)
+        End Try
+    End Sub
+
+    ' A message line naming its user is saved with that user.
+    <Fact>
+    Public Sub HandheldMessageIsSavedWithItsUser()
+        CreateDatabase()
+        PostToLegacyServer("request=message&user_id=5&reader_id=2&message_type=2&message_content=Gate jammed&timestamp=2026-01-05 08:00:00")
+        Assert.Equal(5, modDatabase.ExecuteScalarQuery("SELECT user_id FROM messages WHERE content = 'Gate jammed'"))
+    End Sub
+
+    ' A verify with update_user_current_zone_on_verify on and no data manager moves the user to the verify's zone.
+    <Fact>
+    Public Sub VerifyMovesTheUserWhenSetTo()
+        CreateDatabase()
+        modXpressEntry.g_Settings.UpdateUserCurrentZoneOnVerify = True
+        PostToLegacyServer("request=verify&user_id=5&badge_no=1001&reader_id=2&zone_id=6&message_content=ALLOW&timestamp=2026-01-05 08:00:00")
+        Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM verify_activities WHERE user_id = 5 AND zone_id = 6"))
+        Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
+    End Sub
+
+    ' A muster line starts from the user's zone (user_occupancy), and finish_muster on the reader of the muster
+    ' site watching that zone files the muster.
+    <Fact>
+    Public Sub MusterStartsFromTheUsersZoneAndFinishFilesIt()
+        CreateDatabase("INSERT INTO muster_sites (id, name) VALUES (1, 'Plant muster')", "INSERT INTO muster_sites_monitored_zones (id, muster_site_id, zone_id) VALUES (1, 1, 7)",
+                       "INSERT INTO reader_profiles (id, name, mustering_group_id) VALUES (3, 'Muster', 1)", "UPDATE readers SET profile_id = 3 WHERE id = 2")
+        PostToLegacyServer("request=muster&user_id=5&badge_no=1001&first_name=Ada&last_name=Lovelace&reader_id=2&zone_id=6&timestamp=2026-01-05 08:00:00",
+                           "request=finish_muster&reader_id=2&timestamp=2026-01-05 08:10:00")
+        Assert.Equal(7, modDatabase.ExecuteScalarQuery("SELECT zone_start_id FROM muster_activities WHERE user_id = 5"))
+        Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM musters WHERE muster_site_id = 1"))
+    End Sub
+
+    ' A reader's /reader_stream on the legacy server stays open: it gets the versions, then the versions the service
+    ' pushes when a reader_location line of the same reader is stored (on SQLite).
+    <Fact>
+    Public Sub LegacyReaderStreamGetsTheVersionsAReaderLocationChanges()
+        CreateDatabase()
+        Dim host = StartLegacyServer()
+        Try
+            Using tcp As New Net.Sockets.TcpClient("localhost", modXpressEntry.g_Settings.ServerPort)
+                Dim ns = tcp.GetStream()
+                Dim ba = Text.Encoding.ASCII.GetBytes("GET /reader_stream?reader_id=2&credential=k2 HTTP/1.1" & vbCrLf & "Host: localhost" & vbCrLf & vbCrLf)
+                ns.Write(ba, 0, ba.Length)
+                Dim rdr As New StreamReader(ns)
+                Assert.Equal("HTTP/1.1 200 OK", rdr.ReadLine())
+                Do Until rdr.ReadLine().StartsWith("readers,")
+                Loop
+                rdr.ReadLine()
+                Assert.Equal("Gate handheld", Assert.Single(host.GetConnectedReaderStreams()).name)
+                PostAsHandheld("request=reader_location&reader_id=2&message_content=51.5,-0.12&timestamp=2026-01-05 08:00:00")
+                Assert.StartsWith("readers,reader_profiles,", rdr.ReadLine())
+            End Using
+            Assert.Equal("51.5,-0.12", modDatabase.GetFieldFromField(2, "reader_locations", "location_lat_lng", "", Nothing, Nothing, "reader_id"))
+        Finally
+            StopLegacyServer(host)
         End Try
     End Sub
 
