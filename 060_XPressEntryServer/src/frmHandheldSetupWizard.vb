@@ -192,7 +192,8 @@ Public Class frmHandheldSetupWizard
             Me.BeginInvoke(New ReaderSetupReceivedDelegate(AddressOf ReaderSetupReceived), rdr)
             Return
         End If
-        'This can be used to update our number as well...
+        RefreshHandheldList()
+        UpdateNumberOfHandhelds()
     End Sub
 
     ''' <summary>

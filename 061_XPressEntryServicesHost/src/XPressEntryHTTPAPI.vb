@@ -88,19 +88,31 @@ Namespace Global.XPressReports
             m_oQueue = oQueue
         End Sub
 
-        ''' <summary>The reader a request's reader_guid (else reader_id) and credential name, Nothing when they name none.</summary>
+        ''' <summary>
+        ''' The reader a request's reader_guid (else reader_id) and credential name, Nothing when they name none. A handheld
+        ''' naming the reader of its setup data (reader_id, credential) with a reader_guid that reader does not hold yet is set
+        ''' up as that reader: the guid is stored and ReaderSetupOccurred raised.
+        ''' </summary>
         Friend Shared Function FindReader(nvc As Specialized.NameValueCollection) As ReaderData
             Dim rData As ReaderData = Nothing
             Dim iReaderID As Integer = modGeneral.NullToInteger(nvc("reader_id"), -1)
-            If nvc("reader_guid") IsNot Nothing Then
-                If GetReaderFromDBOrCacheByGUID(nvc("reader_guid"), rData) <> cXPressEntryHTTPAPI_eReply.OK Then Return Nothing
-            ElseIf Not ReadersHTTPCache.GetRecord(iReaderID, rData) Then
-                Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * FROM readers WHERE id=@id AND deleted_at IS NULL", {modDatabase.NewDbParameter("id", DbType.Int32, iReaderID)})
-                If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return Nothing
-                rData = New ReaderData(dt.Rows(0))
-                ReadersHTTPCache.AddOrUpdateRecords(iReaderID, rData)
+            Dim sGuid As String = nvc("reader_guid")
+            If sGuid Is Nothing OrElse GetReaderFromDBOrCacheByGUID(sGuid, rData) <> cXPressEntryHTTPAPI_eReply.OK Then
+                If Not ReadersHTTPCache.GetRecord(iReaderID, rData) Then
+                    Dim dt As DataTable = modDatabase.GetDataTableBySQL("SELECT * FROM readers WHERE id=@id AND deleted_at IS NULL", {modDatabase.NewDbParameter("id", DbType.Int32, iReaderID)})
+                    If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return Nothing
+                    rData = New ReaderData(dt.Rows(0))
+                    ReadersHTTPCache.AddOrUpdateRecords(iReaderID, rData)
+                End If
+                If sGuid IsNot Nothing AndAlso Not String.IsNullOrEmpty(rData.guid) Then Return Nothing
             End If
             If String.IsNullOrEmpty(rData.credential) OrElse rData.credential <> nvc("credential") Then Return Nothing
+            If sGuid IsNot Nothing AndAlso String.IsNullOrEmpty(rData.guid) Then
+                modDatabase.ExecuteNonQuery("UPDATE readers SET guid=@guid, updated_at=NOW() WHERE id=@id", {modDatabase.NewDbParameter("guid", DbType.String, sGuid), modDatabase.NewDbParameter("id", DbType.Int32, rData.id)})
+                rData.guid = sGuid
+                ReadersHTTPGuidCache.AddOrUpdateRecords(sGuid, rData)
+                RaiseEvent ReaderSetupOccurred(rData)
+            End If
             Return rData
         End Function
 

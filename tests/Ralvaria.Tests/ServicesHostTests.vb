@@ -182,6 +182,30 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' A handheld naming the reader of its setup data with its own guid is set up as that reader: the guid is stored, the
+    ' host tells its windows (the Add Handheld Wizard counts it), and the handheld then names itself by the guid alone;
+    ' another device cannot take the reader over.
+    <Fact>
+    Public Sub HandheldWithItsSetupIsRegisteredByItsGuid()
+        CreateDatabase("INSERT INTO readers (id, name, credential) VALUES (8, 'Dock handheld', 'k8')")
+        Dim host = StartLegacyServer()
+        Dim lstSetUp As New List(Of String)
+        AddHandler host.OnReaderSetupOccurred, Sub(r) lstSetUp.Add(r.name)
+        Try
+            Using wc As New WebClient()
+                Dim sURL = "http://localhost:" & modXpressEntry.g_Settings.ServerPort & "/?"
+                wc.DownloadString(sURL & "reader_id=8&credential=k8&reader_guid=dev-8")
+                Assert.Equal({"Dock handheld"}, lstSetUp)
+                Assert.Equal("dev-8", modDatabase.GetFieldFromID(8, "readers", "guid"))
+                Assert.StartsWith("readers,", wc.DownloadString(sURL & "reader_guid=dev-8&credential=k8"))
+                Dim ex = Assert.Throws(Of WebException)(Function() wc.DownloadString(sURL & "reader_id=8&credential=k8&reader_guid=dev-9"))
+                Assert.Equal(HttpStatusCode.Unauthorized, CType(ex.Response, HttpWebResponse).StatusCode)
+            End Using
+        Finally
+            StopLegacyServer(host)
+        End Try
+    End Sub
+
     ' A message line naming its user is saved with that user.
     <Fact>
     Public Sub HandheldMessageIsSavedWithItsUser()
