@@ -54,6 +54,17 @@ Partial Public Class cProgramSettings
 		End Set
 	End Property
 
+	' The address of the SMS service (the Twilio REST API), e.g. a stand-in on this machine.
+	Public Property TwilioUrl() As String
+		Get
+			Return Me.m_SettingsVariables.STwilioUrl
+		End Get
+		Set(ByVal Value As String)
+			Me.m_SettingsVariables.STwilioUrl = Value
+			Me.SaveSettingToDB("twilio_url", Me.m_SettingsVariables.STwilioUrl)
+		End Set
+	End Property
+
 	Public Property TwilioDownloadScheduleTime() As String
 		Get
 			Return Me.m_SettingsVariables.STwilioDownloadScheduleTime

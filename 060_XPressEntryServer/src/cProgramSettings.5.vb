@@ -182,6 +182,7 @@ Partial Public Class cProgramSettings
                 m_SettingsVariables.STwilioAccountId = LoadSetting("twilio_account_id", "", dtSettings)
                 m_SettingsVariables.STwilioAuthentication = LoadSetting("twilio_auth", "", dtSettings)
                 m_SettingsVariables.STwilioPhoneNumber = LoadSetting("twilio_phone_number", "", dtSettings)
+                m_SettingsVariables.STwilioUrl = LoadSetting("twilio_url", "https://api.twilio.com", dtSettings)
                 m_SettingsVariables.STwilioDownloadScheduleTime = LoadSetting("twilio_download_schedule_time", "", dtSettings)
                 m_SettingsVariables.BTwilioEnableSMSDownload = LoadSetting("twilio_enable_sms_download", False, dtSettings)
                 ' The default muster text tells recipients to reply 'safe' or 'help'. Those words
@@ -198,7 +199,7 @@ Partial Public Class cProgramSettings
                 m_SettingsVariables.IAlertTypeOnMuster = LoadSetting("alert_type_muster", 0, dtSettings)
                 m_SettingsVariables.IAlertTypeOnRFIDError = LoadSetting("alert_type_rfid_error", 0, dtSettings)
                 m_SettingsVariables.IAlertTypeOnDataManagerError = LoadSetting("alert_type_dm_error", 0, dtSettings)
-                m_SettingsVariables.IAlertTypeOnDataManagerError = LoadSetting("alert_type_panic", 0, dtSettings)
+                m_SettingsVariables.IAlertTypeOnPanic = LoadSetting("alert_type_panic", 0, dtSettings)
                 m_SettingsVariables.IRFIDDownloadInterval = LoadSetting("rfid_download_interval", 5, dtSettings)
                 ' The trend interval is in milliseconds, so the default of 3000 is three seconds.
                 m_SettingsVariables.IRFIDTrendIntervalms = LoadSetting("rfid_trend_interval", 3000, dtSettings)

@@ -395,6 +395,9 @@ Partial Public Class cProgramSettings
             If Not SaveSettingToDB("twilio_phone_number", m_SettingsVariables.STwilioPhoneNumber, strMessage, cn, tran) Then
                 Return
             End If
+            If Not SaveSettingToDB("twilio_url", m_SettingsVariables.STwilioUrl, strMessage, cn, tran) Then
+                Return
+            End If
             If Not SaveSettingToDB("twilio_download_schedule_time", m_SettingsVariables.STwilioDownloadScheduleTime, strMessage, cn, tran) Then
                 Return
             End If
@@ -425,7 +428,7 @@ Partial Public Class cProgramSettings
             If Not SaveSettingToDB("alert_type_dm_error", m_SettingsVariables.IAlertTypeOnDataManagerError, strMessage, cn, tran) Then
                 Return
             End If
-            If Not SaveSettingToDB("alert_type_panic", m_SettingsVariables.IAlertTypeOnDataManagerError, strMessage, cn, tran) Then
+            If Not SaveSettingToDB("alert_type_panic", m_SettingsVariables.IAlertTypeOnPanic, strMessage, cn, tran) Then
                 Return
             End If
             If Not SaveSettingToDB("rfid_download_interval", m_SettingsVariables.IRFIDDownloadInterval, strMessage, cn, tran) Then
@@ -724,7 +727,7 @@ Partial Public Class cProgramSettings
             If Not SaveSettingToDB("enable_vehicles", m_SettingsVariables.BEnableVehicles, strMessage, cn, tran) Then
                 Return
             End If
-            If Not SaveSettingToDB("enable_gender_field", m_SettingsVariables.BEnableVehicles, strMessage, cn, tran) Then
+            If Not SaveSettingToDB("enable_gender_field", m_SettingsVariables.BEnableGenderField, strMessage, cn, tran) Then
                 Return
             End If
             ' The web path and the nginx settings below are saved as one group in this

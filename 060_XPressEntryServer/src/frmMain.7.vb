@@ -535,6 +535,39 @@ Partial Public Class frmMain
         If g_frmAddEditInfo IsNot Nothing Then g_frmAddEditInfo.EditUser(iUserID)
     End Sub
 
+    ' Muster User: the tile's user is mustered in the zone they are in, by the server's reader, as a manual muster is.
+    Private Sub MusterUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MusterUserToolStripMenuItem.Click
+        Dim iUserID As Integer = g_frmMuster.SelectedUserID, sErr As String = "", act As ActivityData = Nothing
+        Dim dr As DataRow = modDatabase.GetDataTableBySQL("SELECT uo.current_zone_id, b.id AS badge_id, b.badge_no FROM users u LEFT JOIN user_occupancy uo ON uo.id = u.id " &
+            "LEFT JOIN badges b ON b.user_id = u.id AND b.deleted_at IS NULL WHERE u.id = @id", {modDatabase.NewDbParameter("id", DbType.Int32, iUserID)}).Rows(0)
+        Dim iZoneID As Integer = NullToInteger(dr("current_zone_id"), -1)
+        If Not XPE_MusterUser(My.Settings.SelectedMusteringGroup, iZoneID, iZoneID, modDatabase.UtcNowForDBInsert(), iUserID, modDatabase.GetFieldFromID(iUserID, "users", modDatabase.GetSQLForFullName(), "", Nothing, Nothing, "id", "", True),
+                              NullToInteger(dr("badge_id"), -1), NullToString(dr("badge_no"), ""), FindOrCreateServerReader(Nothing, Nothing, ""), act, sErr) Then MsgBox(sErr)
+    End Sub
+
+    ' Text User: the muster text goes to the tile's user.
+    Private Sub TextUserToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TextUserToolStripMenuItem.Click
+        TextMusterUsers(modDatabase.GetDataTableBySQL("SELECT id AS user_id, telephone_cell FROM users WHERE id = @id", {modDatabase.NewDbParameter("id", DbType.Int32, g_frmMuster.SelectedUserID)}))
+    End Sub
+
+    ' Text Missing Users: the muster text goes to the current muster's missing users who have not answered it.
+    Private Sub mnuTextMissingUsers_Click(sender As Object, e As EventArgs) Handles mnuTextMissingUsers.Click
+        Dim sErr As String = "", dt As New DataTable
+        dt.Columns.Add("user_id", GetType(Integer))
+        dt.Columns.Add("telephone_cell")
+        For Each u In If(g_cXPEAPIServiceClient?.GetMissingMusterUsers(My.Settings.SelectedMusteringGroup, "", Integer.MaxValue, sErr), New List(Of UserData))
+            dt.Rows.Add(u.id, u.telephone_cell)
+        Next
+        TextMusterUsers(dt)
+    End Sub
+
+    ' Sends the muster text to the rows' users (user_id, telephone_cell) on a background worker.
+    Private Sub TextMusterUsers(dt As DataTable)
+        Dim bw As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
+        AddHandler bw.DoWork, Sub() SendMusterTextMessageFromBackgroundWorker(dt.Rows.Cast(Of Object).ToList(), bw)
+        bw.RunWorkerAsync()
+    End Sub
+
     ''' <summary>
     ''' Makes the edit and muster forms, once the service client is there, and docks each in its tab's panel; the muster
     ''' tiles take the muster list menu and Finish Muster is finished here.

@@ -16,7 +16,7 @@ Public Module modTwilio
 
         Dim fReturn As Boolean = False
         If twil Is Nothing Then
-            twil = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication)
+            twil = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication, g_Settings.TwilioUrl)
         End If
 
         ' An empty or blank phone sends nothing and returns False.
@@ -53,7 +53,7 @@ Public Module modTwilio
             ' Last reported percent. Progress is reported only when it rises by more than 5
             ' points, e.g. with 40 users (2.5 each) reports come at 7.5, 15, 22.5 and so on.
             Dim dUpdater As Double = 0
-            Dim twil As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication)
+            Dim twil As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication, g_Settings.TwilioUrl)
 
             Dim i As Integer = 0
             For Each drUser As DataRow In lsUsers
@@ -106,7 +106,7 @@ Public Module modTwilio
         dtAlerted = GetDataTableBySQL(sSql, Nothing, Nothing, sSqlErr)
         If ldrUsers IsNot Nothing Then
             Dim dUpdater As Double = 0
-            Dim twil As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication)
+            Dim twil As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication, g_Settings.TwilioUrl)
 
             Dim i As Integer = 0
             For Each drUser As DataRow In ldrUsers
@@ -163,7 +163,7 @@ Public Module modTwilio
         Dim twil As TwilioRestClient = Nothing
         Dim lst As List(Of SMSMessage) = New List(Of SMSMessage)
         Try
-            twil = New TwilioRestClient(sAccountId, sAuthentication)
+            twil = New TwilioRestClient(sAccountId, sAuthentication, g_Settings.TwilioUrl)
             Dim i As Integer = 1000
             Dim iSkip As Integer = 0
             Dim result As SmsMessageResult = Nothing

@@ -394,7 +394,7 @@ Partial Module modXpressEntry
 
         ' One client, built from the stored account settings, is reused for every number in the
         ' list.
-        Dim oTwilioClient As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication)
+        Dim oTwilioClient As TwilioRestClient = New TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication, g_Settings.TwilioUrl)
 
         For Each sAdmin As String In lsUsers
             bRetVal = SendTextMessage(sAdmin, aData.name & vbCrLf & aData.description, g_Settings.TwilioPhoneNumber, oTwilioClient, sErr)

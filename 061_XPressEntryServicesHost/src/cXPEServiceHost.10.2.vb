@@ -105,7 +105,7 @@ Partial Public Class cXPEServiceHost
     ''' The handler exists only while at least one alert type is set to something other than -1.
     ''' </summary>
     Public Sub EnableOrUpdateAlertQueueManager(db As cDb) Implements IXPressEntryCommonAPI.EnableOrUpdateAlertQueueManager
-        If g_Settings.AlertTypeOnMuster <> -1 Or g_Settings.AlertTypeOnRFIDError <> -1 Or g_Settings.AlertTypeOnDataManagerError <> -1 Then
+        If g_Settings.AlertTypeOnMuster <> -1 Or g_Settings.AlertTypeOnRFIDError <> -1 Or g_Settings.AlertTypeOnDataManagerError <> -1 Or g_Settings.AlertTypeOnPanic <> -1 Then
             ' The handler is built once, so a later call with a different db keeps the first one.
             If g_alertQueueHandler Is Nothing = True Then
                 g_alertQueueHandler = New modAlerts.AlertQueueHandler(db)

@@ -229,7 +229,7 @@ Public Partial Class cXPEServiceHost
         If lvl = LOG_TYPE.ERROR Then
             ' Only ERR events raise an alert, and only when alerting on DataManager errors is
             ' not set to None.
-            If g_Settings.AlertTypeOnDataManagerError <> 0 Then
+            If g_Settings.AlertTypeOnDataManagerError <> -1 Then
                 AddNewAlert("DataManager Error", sEvent, "XPressEntry DataManager", ALERT_SOURCE_TYPES.DATAMANAGER_ERROR)
             End If
         End If

@@ -409,7 +409,7 @@ Partial Public Module modXpressEntry
             Return False
         End If
         ' One client is built per call and shared by every number in the list.
-        Dim twilioClient = New Twilio.TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication)
+        Dim twilioClient = New Twilio.TwilioRestClient(g_Settings.TwilioAccountID, g_Settings.TwilioAuthentication, g_Settings.TwilioUrl)
         For Each sNumber In lsUsers
             bSuccess = modTwilio.SendTextMessage(sNumber, aData.name & vbCrLf & aData.description, g_Settings.TwilioPhoneNumber, twilioClient, sErr)
             If Not bSuccess Then

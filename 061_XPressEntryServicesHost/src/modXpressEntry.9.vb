@@ -187,7 +187,7 @@ Partial Public Module modXpressEntry
         ' header prefixed.
         sMessage = "Alert From Reader- " & sReader & vbCrLf & "Door- " & sDoor & vbCrLf & sMessage
 
-        Return AddNewAlert("RFID Alert", sMessage, sReader, ALERT_SOURCE_TYPES.RFID_ERROR)
+        Return AddNewAlert("RFID Alert", sMessage, sReader, ALERT_SOURCE_TYPES.RFID_ERROR, conn:=conn, trans:=trans)
     End Function
 
     Public Function SavePanicAlert(sReader As String, sDoor As String, ByVal readerGPS As String, sUnixTimeStamp As String, conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "") As Boolean
@@ -205,7 +205,7 @@ Partial Public Module modXpressEntry
         ' The balloon timeout is 5000 ms.
         balloon.ShowBalloonTip(5000, "Panic Alert", balloonText, ToolTipIcon.Info)
 
-        Return AddNewAlert("Panic Alert from reader " & sReader, alertBody, "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT)
+        Return AddNewAlert("Panic Alert from reader " & sReader, alertBody, "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT, conn:=conn, trans:=trans)
     End Function
 
     Public Function SaveMessageActivity(iMessageType As Integer, sMessage As String, iBadgeID As Integer, iReaderID As Integer, iDoorID As Integer, sUnixTimeStamp As String, conn As DbConnection, trans As DbTransaction, Optional ByRef sErr As String = "") As Boolean

@@ -21,8 +21,9 @@ Namespace Alerts
 
         Public g_alertQueueHandler As AlertQueueHandler = Nothing
 
-        ''' <summary>Adds an alert row; an acknowledged one is only recorded, not sent. iUserID, when set, goes to external_id.</summary>
-        Public Function AddNewAlert(sName As String, sDescription As String, sSource As String, iSourceType As ALERT_SOURCE_TYPES, Optional bAcknowledged As Boolean = False, Optional iUserID As Integer = -1) As Boolean
+        ''' <summary>Adds an alert row, on the caller's connection and transaction when given; an acknowledged one is only recorded, not sent. iUserID, when set, goes to external_id.</summary>
+        Public Function AddNewAlert(sName As String, sDescription As String, sSource As String, iSourceType As ALERT_SOURCE_TYPES, Optional bAcknowledged As Boolean = False, Optional iUserID As Integer = -1,
+                                    Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Boolean
             Dim dtNow As DateTime = modDatabase.UtcNowForDBInsert()
             Dim lstCols As New List(Of String) From {"name", "description", "alert_source", "alert_source_type", "acknowledged_flags", "timestamp", "created_at", "updated_at"}
             Dim lstVals As New List(Of Object) From {sName, sDescription, sSource, CInt(iSourceType), If(bAcknowledged, 1, 0), dtNow, dtNow, dtNow}
@@ -31,7 +32,7 @@ Namespace Alerts
                 lstVals.Add(iUserID.ToString())
             End If
             Dim sErr As String = ""
-            Dim bRes As Boolean = modDatabase.InsertRecord(lstCols, lstVals, "alerts", modDatabase.g_sConn, 0, Nothing, Nothing, sErr)
+            Dim bRes As Boolean = modDatabase.InsertRecord(lstCols, lstVals, "alerts", modDatabase.g_sConn, 0, conn, trans, sErr, False)
             If Not bRes Then modDatabase.AddToAppSpecificDatabaseLog("Failed to add alert " & sName & ": " & sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.SYSTEM)
             Return bRes
         End Function

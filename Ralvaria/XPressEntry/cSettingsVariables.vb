@@ -19,7 +19,7 @@ Namespace Global.XPressEntry
         Public ODSServer, ODSUser, ODSPass, ODSHost, NCDoor, NCUser As String
         Public NCZone, NCCompany, NCPluralDoor, NCPluralUser, NCPluralZone, NCPluralCompanies As String
         Public NCFirstName, NCLastName, UDF1, UDF2, LastXPEActivity, SFreedomKey As String
-        Public SMifareKeyA, SMifareKeyB, SMifareSettings As String
+        Public SMifareKeyA, SMifareKeyB, SMifareSettings, STwilioUrl As String
         Public HighlightOccupants, bNginxEasySetup, bNginxAllowHttp, bNginxUseHttps, BUseRNExchange, BEnqueueFreedomRequests As Boolean
         Public BShowDeletedRecords, BShowExternalFlag, BShowExternalIDs, BEmployeeNoUnique, BAllowGUIDSwitching, BShowBadgeTypesCRUD As Boolean
         Public BShowBDF1, BShowBDF2, BShowBDF3, ShowBadgeNumbersInOccupancyAndMuster, BNotificationEnableMuster, BTwilioEnableSMSDownload As Boolean

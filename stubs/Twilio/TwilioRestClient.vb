@@ -1,5 +1,6 @@
 ' Stands in for the Twilio REST helper library of the 2010-04-01 API (TwilioRestClient, SMSMessage, SmsMessageResult,
-' RestException): sends and lists SMS messages over that REST API with HTTP basic authentication.
+' RestException): sends and lists SMS messages over that REST API with HTTP basic authentication, at the address given
+' (the cloud API when none is).
 Imports System.Net.Http
 Imports Newtonsoft.Json.Linq
 
@@ -47,9 +48,10 @@ Namespace Global.Twilio
         Private ReadOnly m_sAccountSid As String
         Private ReadOnly m_http As HttpClient
 
-        Public Sub New(accountSid As String, authToken As String)
+        ''' <summary>sBaseUrl: the service's address (the program's twilio_url setting), the cloud API when not given.</summary>
+        Public Sub New(accountSid As String, authToken As String, Optional sBaseUrl As String = "https://api.twilio.com")
             m_sAccountSid = accountSid
-            m_http = New HttpClient With {.BaseAddress = New Uri("https://api.twilio.com/2010-04-01/Accounts/" & accountSid & "/")}
+            m_http = New HttpClient With {.BaseAddress = New Uri(sBaseUrl.TrimEnd("/"c) & "/2010-04-01/Accounts/" & accountSid & "/")}
             m_http.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Basic",
                 Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(accountSid & ":" & authToken)))
         End Sub

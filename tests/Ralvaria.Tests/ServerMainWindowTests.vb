@@ -236,6 +236,46 @@ Public Class ServerMainWindowTests
         Assert.All(frm.dgvRecentAct.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.IsAssignableFrom(Of Image)(r.Cells(1).FormattedValue))
     End Sub
 
+    ' The Alerts page's Save hands the alert types to the running service, which starts its alert queue with panic alerts
+    ' alone on; a fresh settings object reads each type, and the gender flag beside the vehicles flag, under its own key,
+    ' also after a load that finds a setting missing has saved them all at once.
+    <Fact>
+    Public Sub AlertTypesSavedOnTheirPageReachTheServiceAndReadBack()
+        NewMainWindow()
+        g_Settings.EnableGenderField = True
+        g_Settings.EnableVehicles = False
+        Dim host = ServicesHostTests.NewHost()
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Try
+            Using frm As New frmSettings1()
+                frm.Show()
+                frm.trvSettings.SelectedNode = frm.trvSettings.Nodes.Find("ndAlerts", False)(0)
+                Dim pg = frm.m_frmAlerts
+                ' None for muster, RFID and data manager errors; Text/SMS + Email for panic alerts.
+                For Each kv In {(pg.cboAlertTypeOnMuster, 0), (pg.cboAlertTypeOnRFIDError, 0), (pg.cboAlertTypeOnDataManagerError, 0), (pg.cboAlertTypeOnPanic, 3)}
+                    kv.Item1.SelectedIndex = kv.Item2
+                Next
+                Run(frm, "btnSave_Click")
+            End Using
+            Assert.Equal(3, XPressEntryServicesHost.modXpressEntry.g_Settings.AlertTypeOnPanic)
+            Assert.NotNull(Ralvaria.Alerts.modAlerts.g_alertQueueHandler)
+        Finally
+            Ralvaria.Alerts.modAlerts.g_alertQueueHandler?.Close()
+            Ralvaria.Alerts.modAlerts.g_alertQueueHandler = Nothing
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("DELETE FROM settings WHERE name = 'twilio_url'", ""))
+        For i = 1 To 2
+            Dim fresh As New cProgramSettings(modDatabase.GlobalDb())
+            Assert.Equal({-1, 3}, {fresh.AlertTypeOnDataManagerError, fresh.AlertTypeOnPanic})
+            Assert.True(fresh.EnableGenderField)
+        Next
+    End Sub
+
     ' A data manager added on the Data Managers page gets its own page under that node when the page is saved.
     <Fact>
     Public Sub AddedDataManagerGetsItsPageOnSave()
