@@ -1,8 +1,9 @@
 ' Stand-in for the Twilio SMS REST service (2010-04-01 API) that stubs/Twilio's client calls at the program's twilio_url
-' setting: under /2010-04-01/Accounts/<sid>/ with HTTP basic authentication (account sid and auth token), POST
-' SMS/Messages.json (From, To, Body) keeps the message as sent, GET SMS/Messages.json lists the messages (To, From,
-' DateSent>=yyyy-MM-dd, Page from 0, PageSize). It answers from its store: {"accounts": [{"sid", "auth_token"}],
-' "messages": [...]} in the API's fields; replies from phones are messages in the store (seed file, or added to Store).
+' setting (http://localhost or 127.0.0.1:<port>): under /2010-04-01/Accounts/<sid>/ with HTTP basic authentication
+' (account sid and auth token), POST SMS/Messages.json (From, To, Body) keeps the message as sent, GET SMS/Messages.json
+' lists the messages (To, From, DateSent>=yyyy-MM-dd, Page from 0, PageSize). It answers from its store: {"accounts":
+' [{"sid", "auth_token"}], "messages": [...]} in the API's fields; replies from phones are messages in the store (seed
+' file, or added to Store).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -11,6 +12,7 @@ Public Class cTwilioServiceStandIn
 
     Public Sub New(store As JObject)
         MyBase.New(store, True)
+        m_sHosts = {"localhost", "127.0.0.1"}
         For Each s In {"accounts", "messages"}
             If store(s) Is Nothing Then store(s) = New JArray
         Next

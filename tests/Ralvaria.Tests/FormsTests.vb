@@ -51,32 +51,45 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' The default reports on the program's schema: Past Muster names each muster's people from their user (the rows the
+    ' program files hold no name), Current Occupancy lists who is in each zone (not outside).
     <Fact>
-    Public Sub ReportsServiceServesTheDefaultMusterReportOnLoopback()
+    Public Sub ReportsServiceServesTheDefaultReportsOnLoopback()
         Dim sDb = IO.Path.Combine(IO.Path.GetTempPath(), "xpr_test_" & Guid.NewGuid().ToString("N") & ".db")
         Dim sConn = "Data Source=" & sDb
-        Dim db As New Ralvaria.Utilities.cDb(sConn, "System.Data.SQLite")
-        db.ExecuteNonQuery("CREATE TABLE musters (id INTEGER PRIMARY KEY, name TEXT)")
-        db.ExecuteNonQuery("CREATE TABLE muster_activities (id INTEGER PRIMARY KEY, muster_id INTEGER, user_name TEXT, badge_no TEXT, status TEXT, timestamp TEXT, deleted_at TEXT)")
-        db.ExecuteNonQuery("INSERT INTO musters VALUES (1, 'Fire drill'), (2, 'Evacuation')")
-        db.ExecuteNonQuery("INSERT INTO muster_activities (muster_id, user_name, badge_no, status) VALUES (1, 'Ann Lee', '100', 'SAFE'), (2, 'Bob Ray', '200', 'MISSING')")
+        Dim sErr As String = ""
+        Ralvaria.DatabaseSync.modDatabase.SetGlobalConnString(sConn, Ralvaria.DatabaseSync.modDatabase.DB_TYPES.SQLITE)
+        XPressEntryServer.modXpressEntry.g_Settings = Nothing
+        Assert.True(XPressEntryServer.modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        For Each sSQL In {"INSERT INTO zones (id, name) VALUES (7, 'Plant')", "INSERT INTO zones (id, name, zone_outside) VALUES (6, 'Street', 1)",
+                          "INSERT INTO users (id, first_name, last_name) VALUES (5, 'Ann', 'Lee'), (8, 'Bob', 'Ray')",
+                          "INSERT INTO user_occupancy (id, current_zone_id) VALUES (5, 7), (8, 6)", "INSERT INTO musters (id, name) VALUES (1, 'Fire drill'), (2, 'Evacuation')",
+                          "INSERT INTO muster_activities (muster_id, user_id, badge_no, status) VALUES (1, 5, '100', 'VERIFIED'), (2, 8, '200', 'UNVERIFIED')"}
+            Assert.True(Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sSQL, sErr) > 0, sErr)
+        Next
         Dim host As New XPressReports.cXPressReportsServiceHost(Nothing, Nothing)
         Assert.NotNull(host.StartServiceHost(29999, Nothing, False))
         Try
             Dim client As New XPressReports.XPressReports("127.0.0.1", 29999, "", "", "test", False, "", Nothing, True)
-            Dim sErr As String = ""
             Dim sDefaults = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Reports", "DefaultXPEReportsSQLite.sql")
             Assert.True(client.InitializeXPressReports(sConn, "System.Data.SQLite", sConn, "System.Data.SQLite", False, False, sDefaults, "", "en-US", sErr), sErr)
 
-            Dim report = client.LoadReportByName("Past Muster")
-            Dim values = report.BuildDefaultReportValues()
-            values.lstFilterDatas.First(Function(f) f.name.Contains("muster")).sValue = "2"
-            Dim bData As Byte() = Nothing
-            Assert.True(client.GenerateReport(report, values, XPressReports.GenerationModes.PDF, bData, "", False, sErr), sErr)
-            Dim sPdf = Text.Encoding.GetEncoding(28591).GetString(bData)
+            Dim Generate = Function(sName As String, sMuster As String) As String
+                               Dim report = client.LoadReportByName(sName)
+                               Dim values = report.BuildDefaultReportValues()
+                               If sMuster <> "" Then values.lstFilterDatas.First(Function(f) f.name.Contains("muster")).sValue = sMuster
+                               Dim bData As Byte() = Nothing
+                               Assert.True(client.GenerateReport(report, values, XPressReports.GenerationModes.PDF, bData, "", False, sErr), sErr)
+                               Return Text.Encoding.GetEncoding(28591).GetString(bData)
+                           End Function
+            Dim sPdf = Generate("Past Muster", "2")
             Assert.StartsWith("%PDF", sPdf)
-            Assert.Contains("Bob Ray", sPdf)
-            Assert.DoesNotContain("Ann Lee", sPdf)
+            Assert.Contains("Ray, Bob", sPdf)
+            Assert.DoesNotContain("Lee, Ann", sPdf)
+            sPdf = Generate("Current Occupancy", "")
+            Assert.Contains("Plant", sPdf)
+            Assert.Contains("Lee, Ann", sPdf)
+            Assert.DoesNotContain("Ray, Bob", sPdf)
             Assert.Null(client.LoadReportByName("No such report"))
             client.ShutdownXPressReports()
         Finally

@@ -140,7 +140,8 @@ Public Class ServerMainWindowTests
     End Sub
 
     ' Edit User on a row clicked puts that user in the edit tab's form, whose Save goes through the service (which, behind
-    ' the licence, refuses); the muster tab shows who is in each zone and Finish Muster files the muster by dlgFinishMuster.
+    ' the licence, refuses); the muster tab shows who is in each zone, its menus text the muster's missing users or a
+    ' tile's user (through the Twilio stand-in) and muster a tile's user, and Finish Muster files it by dlgFinishMuster.
     <Fact>
     Public Sub EditAndMusterTabsWorkThroughTheService()
         Dim frm = NewMainWindow()
@@ -148,8 +149,11 @@ Public Class ServerMainWindowTests
         Dim host = ServicesHostTests.NewHost()
         ' The host's settings, as its start reads them.
         XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        GetType(XPressEntryServicesHost.cXPEServiceHost).GetMethod("StartActivityQueueProcessor", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
         Dim client = ServicesHostTests.StartHostAndConnect(host)
         modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Dim sms As New TwilioServiceStandIn.cTwilioServiceStandIn(Newtonsoft.Json.Linq.JObject.Parse("{accounts: [{sid: 'AC9', auth_token: 't9'}]}"))
+        sms.Start(29996)
         Try
             frm.DockAddEditAndMusterForms()
             GetType(frmMain).GetField("m_iSelectedUserID", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, 8)
@@ -169,6 +173,23 @@ Public Class ServerMainWindowTests
             g_frmMuster.FillFilteredMuster()
             Dim lsv = g_frmMuster.Controls.OfType(Of ListView).Single()
             Assert.Equal({"Building (0)", "Plant (2)", "Yard (1)"}, lsv.Groups.Cast(Of ListViewGroup).Select(Function(g) g.Header).OrderBy(Function(s) s))
+            ' Ada and Bob, in the plant, are missing; Cy is texted from his tile, and Bob mustered from his.
+            g_Settings.TwilioAccountID = "AC9" : g_Settings.TwilioAuthentication = "t9" : g_Settings.TwilioPhoneNumber = "+15550109999" : g_Settings.TwilioUrl = "http://localhost:29996"
+            modDatabase.ExecuteNonQuery("UPDATE users SET telephone_cell = '555-010-' || (1000 + id)", "")
+            Run(frm, "mnuTextMissingUsers_Click")
+            ' A tile is selected as a click selects it, once the list has its window.
+            Assert.NotEqual(IntPtr.Zero, lsv.Handle)
+            lsv.Items("9").Selected = True
+            Run(frm, "TextUserToolStripMenuItem_Click")
+            lsv.Items("9").Selected = False
+            lsv.Items("8").Selected = True
+            Run(frm, "MusterUserToolStripMenuItem_Click")
+            For i = 1 To 150
+                If sms.Store("messages").Count = 3 AndAlso modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM muster_activities WHERE user_id = 8 AND zone_end_id = 7") = 1 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal({"+15550101005", "+15550101008", "+15550101009"}, sms.Store("messages").Select(Function(m) CStr(m("to"))).OrderBy(Function(x) x))
+            Assert.All(sms.Store("messages"), Sub(m) Assert.Equal(g_Settings.NotifyMusterBody, CStr(m("body"))))
             ' The dialog, shown modally, is given a name and confirmed.
             Dim tmr As New Timer With {.Interval = 200}
             AddHandler tmr.Tick, Sub()
@@ -180,14 +201,15 @@ Public Class ServerMainWindowTests
                                  End Sub
             tmr.Start()
             Run(frm, "FinishMuster")
-            ' Cy, scanned, is verified in it; Ada and Bob, still in the plant, are filed as unverified.
+            ' Cy and Bob, scanned, are verified in it; Ada, still in the plant, is filed as unverified.
             Dim dt = modDatabase.GetDataTableBySQL("SELECT m.name, a.user_id, a.status FROM musters m JOIN muster_activities a ON a.muster_id = m.id ORDER BY a.user_id")
-            Assert.Equal({"Fire drill 5 UNVERIFIED", "Fire drill 8 UNVERIFIED", "Fire drill 9 VERIFIED"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {r(2)}"))
+            Assert.Equal({"Fire drill 5 UNVERIFIED", "Fire drill 8 VERIFIED", "Fire drill 9 VERIFIED"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {r(2)}"))
         Finally
             modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
             XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
             g_frmAddEditInfo = Nothing
             g_frmMuster = Nothing
+            sms.Stop()
             ServicesHostTests.StopHost(host, client)
         End Try
     End Sub

@@ -117,7 +117,7 @@ Public Class ServerThroughServiceTests
     End Sub
 
     ' Print Current Occupancy: the reports service the host starts beside its API (its StartServerAndClasses) is
-    ' reached by the window's reports client made at login, and the report list opens.
+    ' reached by the window's reports client made at login, and the report list opens with the occupancy report.
     <Fact>
     Public Sub PrintCurrentOccupancyOpensTheReportListOfTheRunningService()
         Dim host = StartServiceAndWindow()
@@ -128,7 +128,9 @@ Public Class ServerThroughServiceTests
             Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
             Assert.True(XPressReports.modXPressReports.ShowXPressReports(XPressEntryServer.modXpressEntry.g_xpr, LoggedInUser.GetEnabledReports(), "en-US", sErr), sErr)
             Dim frm = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "XPressReports")
-            Assert.Contains("Muster - Past Muster", frm.Controls.OfType(Of ListBox).Single().Items.Cast(Of Object).Select(Function(i) i.ToString()))
+            Dim lstItems = frm.Controls.OfType(Of ListBox).Single().Items.Cast(Of Object).Select(Function(i) i.ToString())
+            Assert.Contains("Muster - Past Muster", lstItems)
+            Assert.Contains("Occupancy - Current Occupancy", lstItems)
             frm.Close()
         Finally
             Task.Run(AddressOf host.StopXPressEntryServerAndClasses).Wait()
