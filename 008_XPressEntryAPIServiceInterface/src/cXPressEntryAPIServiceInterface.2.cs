@@ -840,7 +840,7 @@ namespace XPressEntryAPIServiceInterface
                 private void Connect()
                 {
                         string sAddress = "net.tcp://" + m_sMachineName + ":" + SERVICE_PORT + "/xpress_entry_api/";
-                        NetTcpBinding binding = new NetTcpBinding(SecurityMode.None) { MaxReceivedMessageSize = int.MaxValue, OpenTimeout = TimeSpan.FromSeconds(15), SendTimeout = TimeSpan.FromSeconds(30) };
+                        NetTcpBinding binding = new NetTcpBinding(SecurityMode.None) { MaxReceivedMessageSize = int.MaxValue, ReaderQuotas = System.Xml.XmlDictionaryReaderQuotas.Max, OpenTimeout = TimeSpan.FromSeconds(15), SendTimeout = TimeSpan.FromSeconds(30) };
                         EndpointAddress address = new EndpointAddress(sAddress);
                         // With a certificate identity the service's certificate secures the stream (Mono's net.tcp serves Transport security, not TransportWithMessageCredential).
                         if (!string.IsNullOrEmpty(m_sCertIdentity))

@@ -169,6 +169,8 @@ Public Class frmSettings1
         If Not pnlPage.Controls.Contains(frm) Then pnlPage.Controls.Add(frm)
         m_frmShown = frm
         If TypeOf frm Is ISubSettingsForm Then CType(frm, ISubSettingsForm).LoadData()
+        ' A reader profile page opened before the profile list: the list loads (and fills the pages) first.
+        If TypeOf frm Is ISubReaderProfileSettings AndAlso m_frmReaderProfiles.getSelectedItem() Is Nothing Then m_frmReaderProfiles.LoadData()
         frm.Show()
         m_bRecordDirty = False
     End Sub

@@ -41,6 +41,9 @@ Public Class frmSvrGeneral
         txtSSLPort.Text = g_Settings.ServerSSLPort
         chkSSLWebSocket.Checked = g_Settings.WebSocketSSL
         txtWebsocketPushInterval.Text = g_Settings.WebSocketPushInterval
+        ' Port 0 keeps the web occupancy service off (the host starts it on a port above 0).
+        txtWebOccupancyPort.Text = g_Settings.WebOccupancyPort
+        chkEnableWebOccupancy.Checked = g_Settings.WebOccupancyPort > 0
 
         'DEFAULT
         modSSLCommandLineHelpers.CheckSSLPortAndSetButtonInfo(txtSSLPort.Text, btnServerSSLCert, frmSettings1.ToolTip1)
@@ -160,6 +163,7 @@ Public Class frmSvrGeneral
         g_Settings.WebSocketSSL = chkSSLWebSocket.Checked
 
         g_Settings.WebSocketPushInterval = txtWebsocketPushInterval.Text
+        g_Settings.WebOccupancyPort = If(chkEnableWebOccupancy.Checked, CInt(txtWebOccupancyPort.Text), 0)
 
         ' Convert.ToInt32 on a Decimal rounds half to even, so 2.5 becomes 2 and 3.5 becomes 4.
         g_Settings.LetsEncryptCertRenewalPeriod = Convert.ToInt32(nudRenewalInterval.Value)
@@ -191,7 +195,7 @@ Public Class frmSvrGeneral
                                                                             txtServiceCertificateIdentity.TextChanged, txtServiceMachine.TextChanged, chkValidateServiceCert.CheckedChanged,
                                                                             chkEnableRESTHelp.CheckedChanged, chkEnableSSL.CheckedChanged, chkSSLWebSocket.CheckedChanged,
                                                                             chkEnableAuthentication.CheckedChanged, chkUseLegacyHTTPServer.CheckedChanged,
-                                                                            chkEnableREST.CheckedChanged
+                                                                            chkEnableREST.CheckedChanged, chkEnableWebOccupancy.CheckedChanged
 
         If Not m_bFillingFields Then
             RaiseEvent SetRecordDirty(True)

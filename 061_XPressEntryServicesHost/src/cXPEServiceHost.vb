@@ -244,6 +244,8 @@ Partial Public Class cXPEServiceHost
 
         ' 2147483647 is Int32.MaxValue, so a single received message may be up to about 2 GB.
         tcpBinding.MaxReceivedMessageSize = 2147483647
+        ' The reader quotas too: a reader profile's settings text passes the 8,192-character default.
+        tcpBinding.ReaderQuotas = System.Xml.XmlDictionaryReaderQuotas.Max
         ' Mono's WCF serves net.tcp with neither message security nor reliable sessions (its
         ' ReliableSession is Nothing): the nearest binding it has.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then

@@ -20,7 +20,10 @@ Namespace Models
         <DataMember> Public sLookupField As String = ""
         <DataMember> Public sLookupValue As String = ""
 
-        ''' <summary>From the text form; a text that is not one (an older setting) is the field's name.</summary>
+        ''' <summary>
+        ''' From the text form, or the settings' default form "Guid::name::type" (an empty Guid reads as Guid.Empty, so
+        ''' it stays the same on each read); another text (an older setting) is the field's name.
+        ''' </summary>
         Public Sub New(sText As String)
             If String.IsNullOrEmpty(sText) Then Exit Sub
             Dim ht As Dictionary(Of String, Object) = Nothing
@@ -29,7 +32,14 @@ Namespace Models
             Catch ex As ArgumentException
             End Try
             If ht Is Nothing Then
-                sName = sText
+                Dim aParts As String() = sText.Split({"::"}, StringSplitOptions.None)
+                If aParts.Length = 3 AndAlso IsNumeric(aParts(2)) Then
+                    System.Guid.TryParse(aParts(0), Guid)
+                    sName = aParts(1)
+                    iType = CInt(aParts(2))
+                Else
+                    sName = sText
+                End If
                 Exit Sub
             End If
             Guid = New System.Guid(CStr(ht("Guid")))

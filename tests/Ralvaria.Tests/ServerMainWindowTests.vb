@@ -192,8 +192,8 @@ Public Class ServerMainWindowTests
         End Try
     End Sub
 
-    ' Each settings page saves what it shows: the reset hour 0 (12 AM), the badge fields' types, the GUID log flag, and
-    ' the reader profile's sounds.
+    ' Each settings page saves what it shows: the reset hour 0 (12 AM), the web occupancy port, the badge fields' types
+    ' (unset slots keep their default names and Guids), the GUID log flag, and the reader profile's sounds.
     <Fact>
     Public Sub SettingsPagesSaveWhatTheyShow()
         NewMainWindow()
@@ -203,11 +203,26 @@ Public Class ServerMainWindowTests
         gen.SaveData()
         Assert.Equal(0, g_Settings.UserAccessCountResetTime)
 
+        Dim sv As New frmSvrGeneral()
+        sv.LoadData()
+        Assert.Equal("30006", sv.txtWebOccupancyPort.Text)
+        sv.txtWebOccupancyPort.Text = "30116"
+        sv.SaveData()
+        Assert.Equal("30116", modDatabase.GetDataTableBySQL("SELECT value FROM settings WHERE name = 'xpress_entry_web_occupancy_port'").Rows(0)(0))
+
+        ' Unset slots read as their default names, with the same Guid on each read.
+        Assert.Equal("UDF7", g_Settings.NCUDF7.sName)
+        Assert.Equal(g_Settings.NCUDF7.Guid, g_Settings.NCUDF7.Guid)
         Dim nc As New frmNamingConventions()
         nc.LoadData()
+        Assert.Equal("BDF2", nc.dgvBadgeDefinedFields.Rows(1).Cells("colBadgeName").Value)
         nc.dgvBadgeDefinedFields.Rows(1).Cells("colBadgeType").Value = CStr(CInt(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox))
         nc.SaveData()
         Assert.Equal(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox, g_Settings.NCBDFWithType2.iType)
+        Assert.Equal("BDF3", g_Settings.NCBDFWithType3.sName)
+        Assert.Equal(nc.dgvBadgeDefinedFields.Rows(2).Cells("colBadgeGuid").Value, g_Settings.NCBDFWithType3.Guid.ToString)
+        ' Its reset asks in words.
+        Assert.StartsWith("This will reset the Naming Conventions", Ralvaria.Forms.frmRTLBase.GetLocalizedResource("frmSettings_738_This_will_reset_the_Naming_Conventions_to_the_DefaultsUserUsersDoorDoorsZoneZonesCertificateCertificates"))
 
         Dim lg As New frmLogging(Nothing)
         lg.LoadData()
@@ -222,6 +237,42 @@ Public Class ServerMainWindowTests
         rd.LoadReaderProfile(dr, prof)
         rd.SaveReaderProfile(Nothing, prof)
         Assert.Equal("1;2;3;1", prof.reader_validation_sounds)
+    End Sub
+
+    ' A reader profile page opened straight from the tree shows the Default profile, and its Save reaches the service
+    ' (licence flag set past its check): a long image folder takes the profile past the binding's 8,192-character
+    ' default quota, and Key B on the Smartcards page reads back as Key B.
+    <Fact>
+    Public Sub ReaderProfileSavesFromItsPagesThroughTheService()
+        NewMainWindow()
+        Dim host = ServicesHostTests.NewHost()
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Dim fiLicence = GetType(XPressEntryServicesHost.cXPEServiceHost).Assembly.GetType("XPressEntryServicesHost.modXPressEntryLicense").GetField("g_bLicenseValid")
+        fiLicence.SetValue(Nothing, True)
+        ' The window as the main window opens it (its default instance, which the profile pages name).
+        Dim frm = XPressEntryServer.My.MyProject.Forms.frmSettings1
+        Try
+            frm.Show()
+            frm.trvSettings.SelectedNode = frm.trvSettings.Nodes.Find("ndRdGeneral", True)(0)
+            Assert.Equal("Default", frm.m_frmReaderProfiles.getSelectedItem().ToString)
+            frm.m_frmRdGeneral.txtImageStorageLocation.Text = "/media/" & New String("p"c, 1500)
+            Run(frm, "btnSave_Click")
+            frm.trvSettings.SelectedNode = frm.ndRdSmartcardSettings
+            frm.m_frmRdSmartcardSettings.cboSelectedKey.SelectedIndex = 1
+            Run(frm, "btnSave_Click")
+            Dim prof As New Ralvaria.Models.ReaderProfileData(modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0))
+            Assert.Equal(1507, prof.images_storage_location.Length)
+            Assert.Equal("KeyB", prof.mifare_settings.Split(";"c)(7))
+            Assert.Equal("KeyB", frm.m_frmRdSmartcardSettings.cboSelectedKey.Text)
+        Finally
+            frm.Dispose()
+            fiLicence.SetValue(Nothing, False)
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
     End Sub
 
     ' With Show Images on, each row's picture (the user's, or the blank face) is an image the grid can paint.
