@@ -536,15 +536,20 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Makes the edit and muster forms, once the service client is there, and docks each in its tab's panel; the muster
-    ''' tiles take the muster list menu and Finish Muster is finished here.
+    ''' Makes the edit, muster, events, alarms and questionnaire forms, once the service client is there, and docks each in
+    ''' its tab's panel; the muster tiles take the muster list menu and Finish Muster is finished here.
     ''' </summary>
     Friend Sub DockAddEditAndMusterForms()
         If g_cXPEAPIServiceClient Is Nothing OrElse g_frmMuster IsNot Nothing Then Exit Sub
         g_frmAddEditInfo = New frmAddEditInfo(g_cXPEAPIServiceClient, g_Settings.AllVariables)
         g_frmMuster = New frmMuster(g_cXPEAPIServiceClient, g_Settings.AllVariables) With {.UserContextMenu = cmsMusterList}
+        g_frmEvents = New frmEvents(g_cXPEAPIServiceClient, g_Settings.AllVariables)
+        g_frmAlarms = New frmAlarms(g_cXPEAPIServiceClient, g_Settings.AllVariables)
+        g_frmQuestionnaire = New frmQuestionnaire(g_cXPEAPIServiceClient, g_Settings.AllVariables)
         AddHandler g_frmMuster.FinishMusterClicked, AddressOf FinishMuster
-        For Each kv In {New KeyValuePair(Of Form, Control)(g_frmAddEditInfo, DockPanelAddEdit), New KeyValuePair(Of Form, Control)(g_frmMuster, DockPanelMuster)}
+        For Each kv In {New KeyValuePair(Of Form, Control)(g_frmAddEditInfo, DockPanelAddEdit), New KeyValuePair(Of Form, Control)(g_frmMuster, DockPanelMuster),
+                        New KeyValuePair(Of Form, Control)(g_frmEvents, DockPanelEvents), New KeyValuePair(Of Form, Control)(g_frmAlarms, DockPanelAlarms),
+                        New KeyValuePair(Of Form, Control)(g_frmQuestionnaire, DockPanelQuestionnaire)}
             kv.Key.TopLevel = False
             kv.Key.FormBorderStyle = FormBorderStyle.None
             kv.Key.Dock = DockStyle.Fill

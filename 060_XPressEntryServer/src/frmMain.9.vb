@@ -284,7 +284,7 @@ Partial Public Class frmMain
     ' A tab's contents are loaded when it is selected.
     Private Sub tcMainTabs_Selecting(sender As Object, e As TabControlCancelEventArgs) Handles tcMainTabs.Selecting
         If m_bLoadingForm Then Exit Sub
-        If e.TabPage Is tabEdit OrElse e.TabPage Is tabMuster Then DockAddEditAndMusterForms()
+        If {tabEdit, tabMuster, tabEvents, tabAlarms, tabQuestionnaire}.Contains(e.TabPage) Then DockAddEditAndMusterForms()
         If e.TabPage Is tabServerActivity Then
             btnSearchGo_Click(sender, e)
         ElseIf e.TabPage Is tabMessages Then

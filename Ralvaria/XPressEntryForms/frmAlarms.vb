@@ -23,7 +23,8 @@ Namespace Global.XPressEntryForms
             MyBase.OnLoad(e)
             ApplyRTL()
             Dim sErr As String = ""
-            For Each a In If(m_oApi.GetAlarms(New SearchFilterData, sErr), New List(Of AlarmActivityData)).OrderBy(Function(x) x.timestamp)
+            ' No filter: every alarm (a filter of page size 0 lists none).
+            For Each a In If(m_oApi.GetAlarms(Nothing, sErr), New List(Of AlarmActivityData)).OrderBy(Function(x) x.timestamp)
                 ShowAlarm(a)
             Next
         End Sub

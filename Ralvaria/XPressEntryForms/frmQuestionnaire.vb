@@ -30,7 +30,9 @@ Namespace Global.XPressEntryForms
 
         Private Sub LoadHistory()
             Dim sErr As String = ""
-            m_dgv.DataSource = m_oApi.GetQuestionnaireHistory(Nothing, sErr, m_dtpTo.Value, m_dtpFrom.Value)
+            ' The answers to each of the questions (the service lists answers only of the fields it is given).
+            Dim dtFields As DataTable = m_oApi.GetActivityFormFields(False, sErr)
+            m_dgv.DataSource = m_oApi.GetQuestionnaireHistory(dtFields?.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToList, sErr, m_dtpTo.Value, m_dtpFrom.Value)
             Text = If(sErr = "", "Questionnaire", "Questionnaire - " & sErr)
         End Sub
     End Class

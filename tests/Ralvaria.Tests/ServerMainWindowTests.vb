@@ -192,6 +192,55 @@ Public Class ServerMainWindowTests
         End Try
     End Sub
 
+    ' The main window's setup docks the Events, Alarms and Questionnaire forms, which read the service: the events follow
+    ' one deleted, an alarm reported is added and one acknowledged greys, and the answers of the days chosen show.
+    <Fact>
+    Public Sub EventsAlarmsAndQuestionnaireTabsShowTheServicesLists()
+        Dim frm = NewMainWindow()
+        For Each sSQL In {"INSERT INTO events (id, name, start_time, end_time) VALUES (3, 'Open day', NOW(), NOW())",
+                          "INSERT INTO events (id, name, start_time, end_time) VALUES (4, 'Audit', NOW(), NOW())",
+                          "INSERT INTO alarm_activities (id, description, timestamp) VALUES (1, 'Gate held open', NOW())",
+                          "INSERT INTO activity_form_fields (id, name, prompt) VALUES (1, 'temperature', 'Temperature?')",
+                          "INSERT INTO form_field_responses (badge_activity_id, activity_form_field_id, value) SELECT id, 1, '36.6' FROM badge_activities WHERE user_id = 8"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, ""))
+        Next
+        Dim host = ServicesHostTests.NewHost()
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Try
+            frm.DockAddEditAndMusterForms()
+            Assert.Same(frm.DockPanelEvents, g_frmEvents.Parent)
+            ' Each loads as its tab is first shown.
+            For Each f As Form In {g_frmEvents, g_frmAlarms, g_frmQuestionnaire}
+                GetType(Form).GetMethod("OnLoad", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+            Next
+            Dim lsvEvents = g_frmEvents.Controls.OfType(Of ListView).Single()
+            Assert.Equal({"Audit", "Open day"}, lsvEvents.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(s) s))
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE events SET deleted_at = NOW() WHERE id = 4", ""))
+            GetType(modServiceConfigurationHelpers).GetMethod("EventModified", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {4})
+            Assert.Equal({"Open day"}, lsvEvents.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+            Dim lsvAlarms = g_frmAlarms.Controls.OfType(Of ListView).Single()
+            modXPEFormHelpers.AlarmCreatedHandler(New Ralvaria.Models.AlarmActivityData With {.id = 2, .description = "Panic at the dock", .timestamp = Now})
+            Assert.Equal({"Panic at the dock", "Gate held open"}, lsvAlarms.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+            modXPEFormHelpers.AlarmUpdatedHandler(New List(Of Ralvaria.Models.AlarmActivityData) From {New Ralvaria.Models.AlarmActivityData With {.id = 1, .description = "Gate held open", .timestamp = Now}})
+            Assert.Equal(Color.Gray, lsvAlarms.Items("1").ForeColor)
+
+            Dim dgv = g_frmQuestionnaire.Controls.OfType(Of DataGridView).Single()
+            Assert.Equal({"Babbage 36.6"}, dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) $"{r.Cells("last_name").Value} {r.Cells("response_value_1").Value}"))
+        Finally
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+            g_frmAddEditInfo = Nothing
+            g_frmMuster = Nothing
+            g_frmEvents = Nothing
+            g_frmAlarms = Nothing
+            g_frmQuestionnaire = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
+    End Sub
+
     ' Each settings page saves what it shows: the reset hour 0 (12 AM), the web occupancy port, the badge fields' types
     ' (unset slots keep their default names and Guids), the GUID log flag, and the reader profile's sounds.
     <Fact>
