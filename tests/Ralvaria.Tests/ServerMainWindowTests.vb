@@ -214,8 +214,57 @@ Public Class ServerMainWindowTests
         End Try
     End Sub
 
-    ' Each settings page saves what it shows: the reset hour 0 (12 AM), the badge fields' types, the GUID log flag, and
-    ' the reader profile's sounds.
+    ' The main window's setup docks the Events, Alarms and Questionnaire forms, which read the service: the events follow
+    ' one deleted, an alarm reported is added and one acknowledged greys, and the answers of the days chosen show.
+    <Fact>
+    Public Sub EventsAlarmsAndQuestionnaireTabsShowTheServicesLists()
+        Dim frm = NewMainWindow()
+        For Each sSQL In {"INSERT INTO events (id, name, start_time, end_time) VALUES (3, 'Open day', NOW(), NOW())",
+                          "INSERT INTO events (id, name, start_time, end_time) VALUES (4, 'Audit', NOW(), NOW())",
+                          "INSERT INTO alarm_activities (id, description, timestamp) VALUES (1, 'Gate held open', NOW())",
+                          "INSERT INTO activity_form_fields (id, name, prompt) VALUES (1, 'temperature', 'Temperature?')",
+                          "INSERT INTO form_field_responses (badge_activity_id, activity_form_field_id, value) SELECT id, 1, '36.6' FROM badge_activities WHERE user_id = 8"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, ""))
+        Next
+        Dim host = ServicesHostTests.NewHost()
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Try
+            frm.DockAddEditAndMusterForms()
+            Assert.Same(frm.DockPanelEvents, g_frmEvents.Parent)
+            ' Each loads as its tab is first shown.
+            For Each f As Form In {g_frmEvents, g_frmAlarms, g_frmQuestionnaire}
+                GetType(Form).GetMethod("OnLoad", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+            Next
+            Dim lsvEvents = g_frmEvents.Controls.OfType(Of ListView).Single()
+            Assert.Equal({"Audit", "Open day"}, lsvEvents.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(s) s))
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE events SET deleted_at = NOW() WHERE id = 4", ""))
+            GetType(modServiceConfigurationHelpers).GetMethod("EventModified", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {4})
+            Assert.Equal({"Open day"}, lsvEvents.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+            Dim lsvAlarms = g_frmAlarms.Controls.OfType(Of ListView).Single()
+            modXPEFormHelpers.AlarmCreatedHandler(New Ralvaria.Models.AlarmActivityData With {.id = 2, .description = "Panic at the dock", .timestamp = Now})
+            Assert.Equal({"Panic at the dock", "Gate held open"}, lsvAlarms.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+            modXPEFormHelpers.AlarmUpdatedHandler(New List(Of Ralvaria.Models.AlarmActivityData) From {New Ralvaria.Models.AlarmActivityData With {.id = 1, .description = "Gate held open", .timestamp = Now}})
+            Assert.Equal(Color.Gray, lsvAlarms.Items("1").ForeColor)
+
+            Dim dgv = g_frmQuestionnaire.Controls.OfType(Of DataGridView).Single()
+            Assert.Equal({"Babbage 36.6"}, dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) $"{r.Cells("last_name").Value} {r.Cells("response_value_1").Value}"))
+        Finally
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+            g_frmAddEditInfo = Nothing
+            g_frmMuster = Nothing
+            g_frmEvents = Nothing
+            g_frmAlarms = Nothing
+            g_frmQuestionnaire = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
+    End Sub
+
+    ' Each settings page saves what it shows: the reset hour 0 (12 AM), the web occupancy port, the badge fields' types
+    ' (unset slots keep their default names and Guids), the GUID log flag, and the reader profile's sounds.
     <Fact>
     Public Sub SettingsPagesSaveWhatTheyShow()
         NewMainWindow()
@@ -225,11 +274,26 @@ Public Class ServerMainWindowTests
         gen.SaveData()
         Assert.Equal(0, g_Settings.UserAccessCountResetTime)
 
+        Dim sv As New frmSvrGeneral()
+        sv.LoadData()
+        Assert.Equal("30006", sv.txtWebOccupancyPort.Text)
+        sv.txtWebOccupancyPort.Text = "30116"
+        sv.SaveData()
+        Assert.Equal("30116", modDatabase.GetDataTableBySQL("SELECT value FROM settings WHERE name = 'xpress_entry_web_occupancy_port'").Rows(0)(0))
+
+        ' Unset slots read as their default names, with the same Guid on each read.
+        Assert.Equal("UDF7", g_Settings.NCUDF7.sName)
+        Assert.Equal(g_Settings.NCUDF7.Guid, g_Settings.NCUDF7.Guid)
         Dim nc As New frmNamingConventions()
         nc.LoadData()
+        Assert.Equal("BDF2", nc.dgvBadgeDefinedFields.Rows(1).Cells("colBadgeName").Value)
         nc.dgvBadgeDefinedFields.Rows(1).Cells("colBadgeType").Value = CStr(CInt(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox))
         nc.SaveData()
         Assert.Equal(Ralvaria.Models.UDFWithType.UDF_TYPES.CheckBox, g_Settings.NCBDFWithType2.iType)
+        Assert.Equal("BDF3", g_Settings.NCBDFWithType3.sName)
+        Assert.Equal(nc.dgvBadgeDefinedFields.Rows(2).Cells("colBadgeGuid").Value, g_Settings.NCBDFWithType3.Guid.ToString)
+        ' Its reset asks in words.
+        Assert.StartsWith("This will reset the Naming Conventions", Ralvaria.Forms.frmRTLBase.GetLocalizedResource("frmSettings_738_This_will_reset_the_Naming_Conventions_to_the_DefaultsUserUsersDoorDoorsZoneZonesCertificateCertificates"))
 
         Dim lg As New frmLogging(Nothing)
         lg.LoadData()
@@ -244,6 +308,42 @@ Public Class ServerMainWindowTests
         rd.LoadReaderProfile(dr, prof)
         rd.SaveReaderProfile(Nothing, prof)
         Assert.Equal("1;2;3;1", prof.reader_validation_sounds)
+    End Sub
+
+    ' A reader profile page opened straight from the tree shows the Default profile, and its Save reaches the service
+    ' (licence flag set past its check): a long image folder takes the profile past the binding's 8,192-character
+    ' default quota, and Key B on the Smartcards page reads back as Key B.
+    <Fact>
+    Public Sub ReaderProfileSavesFromItsPagesThroughTheService()
+        NewMainWindow()
+        Dim host = ServicesHostTests.NewHost()
+        XPressEntryServicesHost.modXpressEntry.g_Settings = New XPressEntryServicesHost.cProgramSettings(modDatabase.GlobalDb())
+        Dim client = ServicesHostTests.StartHostAndConnect(host)
+        modXPEFormHelpers.g_cXPEAPIServiceClient = client
+        Dim fiLicence = GetType(XPressEntryServicesHost.cXPEServiceHost).Assembly.GetType("XPressEntryServicesHost.modXPressEntryLicense").GetField("g_bLicenseValid")
+        fiLicence.SetValue(Nothing, True)
+        ' The window as the main window opens it (its default instance, which the profile pages name).
+        Dim frm = XPressEntryServer.My.MyProject.Forms.frmSettings1
+        Try
+            frm.Show()
+            frm.trvSettings.SelectedNode = frm.trvSettings.Nodes.Find("ndRdGeneral", True)(0)
+            Assert.Equal("Default", frm.m_frmReaderProfiles.getSelectedItem().ToString)
+            frm.m_frmRdGeneral.txtImageStorageLocation.Text = "/media/" & New String("p"c, 1500)
+            Run(frm, "btnSave_Click")
+            frm.trvSettings.SelectedNode = frm.ndRdSmartcardSettings
+            frm.m_frmRdSmartcardSettings.cboSelectedKey.SelectedIndex = 1
+            Run(frm, "btnSave_Click")
+            Dim prof As New Ralvaria.Models.ReaderProfileData(modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0))
+            Assert.Equal(1507, prof.images_storage_location.Length)
+            Assert.Equal("KeyB", prof.mifare_settings.Split(";"c)(7))
+            Assert.Equal("KeyB", frm.m_frmRdSmartcardSettings.cboSelectedKey.Text)
+        Finally
+            frm.Dispose()
+            fiLicence.SetValue(Nothing, False)
+            modXPEFormHelpers.g_cXPEAPIServiceClient = Nothing
+            XPressEntryServicesHost.modXpressEntry.g_Settings = Nothing
+            ServicesHostTests.StopHost(host, client)
+        End Try
     End Sub
 
     ' With Show Images on, each row's picture (the user's, or the blank face) is an image the grid can paint.
