@@ -746,8 +746,8 @@ Public Class BrivoDataManager
                             For Each drBadge As DataRow In dtBadges.Rows
                                 Dim bdgData = CType(MapBadgeData(drBadge, sStatus), BadgeData)
                                 If bdgData IsNot Nothing Then
-                                    If htBadgeTypes.ContainsKey(drBadge("credentialFormatID")) Then
-                                        bdgData.badge_type_id = htBadgeTypes(drBadge("credentialFormatID"))
+                                    If htBadgeTypes.ContainsKey(GetExternalIDPrefix() & drBadge("credentialFormatID")) Then
+                                        bdgData.badge_type_id = htBadgeTypes(GetExternalIDPrefix() & drBadge("credentialFormatID"))
                                     End If
                                     bdgData.user_id = lBDUserID
                                     colUserAuthResults.Add(bdgData)
@@ -1132,19 +1132,19 @@ Public Class BrivoDataManager
         Dim sTimeZoneID As String = RemoveDMPrefix(NullToString(jsonSchedule("id")))
 
         item.external_id = sID & "_" & sDoorID & "_" & sTimeZoneID
-        If htGroups.ContainsKey(sID) Then
-            item.group_id = htGroups(sID)
+        If htGroups.ContainsKey(GetExternalIDPrefix() & sID) Then
+            item.group_id = htGroups(GetExternalIDPrefix() & sID)
         Else
             Return Nothing
         End If
-        If htReaders.ContainsKey(sDoorID) Then
-            item.reader_id = htReaders(sDoorID)
+        If htReaders.ContainsKey(GetExternalIDPrefix() & sDoorID) Then
+            item.reader_id = htReaders(GetExternalIDPrefix() & sDoorID)
         Else
             Return Nothing
         End If
 
-        If htTimeZones.ContainsKey(sTimeZoneID) Then
-            item.timezone_id = htTimeZones(sTimeZoneID)
+        If htTimeZones.ContainsKey(GetExternalIDPrefix() & sTimeZoneID) Then
+            item.timezone_id = htTimeZones(GetExternalIDPrefix() & sTimeZoneID)
         End If
 
         Return item
@@ -1156,7 +1156,7 @@ Public Class BrivoDataManager
         Dim lsRet As New List(Of BaseData)
 
         Dim jsonSchedule As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(sScheduleJSOnString)
-        Dim lTimeZoneID As Integer = htTimezones(sID)
+        Dim lTimeZoneID As Integer = htTimezones(GetExternalIDPrefix() & sID)
 
         If jsonSchedule("scheduleBlocks") IsNot Nothing Then
 
@@ -1248,7 +1248,7 @@ Public Class BrivoDataManager
         Dim door As New DoorData
 
         Dim sReaderExternalID As String = c("id")
-        Dim lReaderID As Integer = g_dbConn.GetIDFromField(sReaderExternalID, "readers", "external_id", -1)
+        Dim lReaderID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sReaderExternalID, "readers", "external_id", -1)
 
         door.external_id = c("id")
         door.name = NullToString(c("name"))
@@ -1304,11 +1304,11 @@ Public Class BrivoDataManager
         Dim site As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.JsonConvert.DeserializeObject(NullToString(c("site")))
 
         If actor IsNot Nothing Then
-            activity.user_id = g_dbConn.GetIDFromField(NullToString(actor("id")), "users", "external_id", -1)
+            activity.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(actor("id")), "users", "external_id", -1)
             activity.user_name = actor("name")
         End If
         If event_data IsNot Nothing Then
-            activity.badge_id = g_dbConn.GetIDFromField(NullToString(event_data("credentialObjectId")), "badges", "external_id", -1)
+            activity.badge_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(event_data("credentialObjectId")), "badges", "external_id", -1)
             activity.badge_no = g_dbConn.GetFieldFromID(activity.badge_id, "badges", "badge_no")
         End If
         If security IsNot Nothing Then
@@ -1318,10 +1318,10 @@ Public Class BrivoDataManager
             activity.notes = security("action")
         End If
         If event_object IsNot Nothing Then
-            activity.door_id = g_dbConn.GetIDFromField(NullToString(event_object("id")), "doors", "external_id", -1)
+            activity.door_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(event_object("id")), "doors", "external_id", -1)
         End If
         If site IsNot Nothing Then
-            activity.zone_end_id = g_dbConn.GetIDFromField(NullToString(site("id")), "zones", "external_id", -1)
+            activity.zone_end_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(site("id")), "zones", "external_id", -1)
             activity.zone_end_name = site("siteName")
             activity.zone_start_id = -1
         End If
@@ -1408,15 +1408,15 @@ Public Class BrivoDataManager
                 End If
             End If
 
-            activity.user_id = g_dbConn.GetIDFromField(l_UserID, "users", "external_id")
-            activity.door_id = g_dbConn.GetIDFromField(l_DoorID, "doors", "external_id")
-            activity.badge_id = g_dbConn.GetIDFromField(l_BadgeID, "badges", "external_id")
+            activity.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & l_UserID, "users", "external_id")
+            activity.door_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & l_DoorID, "doors", "external_id")
+            activity.badge_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & l_BadgeID, "badges", "external_id")
 
             If activity.badge_id <> -1 Then
                 activity.badge_no = g_dbConn.GetFieldFromID(activity.badge_id, "badges", "badge_no")
             End If
 
-            activity.zone_end_id = g_dbConn.GetIDFromField(l_SiteID, "zones", "external_id")
+            activity.zone_end_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & l_SiteID, "zones", "external_id")
             activity.zone_start_id = -1
 
         Catch ex As Exception

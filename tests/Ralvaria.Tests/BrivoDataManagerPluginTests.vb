@@ -83,9 +83,10 @@ Public Class BrivoDataManagerPluginTests
         End Try
     End Sub
 
-    ' With an id prefix the stored ids carry it: the API paths take them without it, and a repeated sync changes nothing.
+    ' With an id prefix the stored ids carry it: the API paths take them without it, a repeated sync changes nothing, and
+    ' doors, group readers and pulled activities find their rows by the prefixed ids.
     <Fact>
-    Public Sub FullSyncWithAnIdPrefixBringsBadgesPicturesAndGroupsAndARepeatChangesNothing()
+    Public Sub FullSyncWithAnIdPrefixBringsBadgesPicturesGroupsDoorsAndActivitiesAndARepeatChangesNothing()
         Dim host As New cBrivoStandIn(Seed())
         host.Start(PORT + 4)
         Try
@@ -100,9 +101,13 @@ Public Class BrivoDataManagerPluginTests
             AddHandler edm.RecordsRemoved, Sub(l) lstChanged.AddRange(l)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Empty(lstChanged)
-            Assert.Equal("1001 BV_1;1002 BV_2", Value("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
+            Assert.Equal("1001 BV_1 Standard 26 Bit;1002 BV_2 Standard 26 Bit", Value("SELECT b.badge_no, u.external_id, t.name FROM badges b JOIN users u ON u.id = b.user_id JOIN badge_types t ON t.id = b.badge_type_id ORDER BY b.badge_no"))
             Assert.Equal("BV_1", Value("SELECT u.external_id FROM users u JOIN pictures p ON p.id = u.picture_id"))
             Assert.Equal("Lab staff BV_1", Value("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
+            Assert.Equal("Front Door Front Door;Lab Door Lab Door", Value("SELECT d.name, r.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id ORDER BY d.name"))
+            Assert.Equal("Lab staff Lab Door Weekdays", Value("SELECT g.name, r.name, t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id"))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("BV_1 1001 Lab Door HQ", Value("SELECT u.external_id, b.badge_no, d.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN doors d ON d.id = a.door_id JOIN zones z ON z.id = a.zone_end_id"))
         Finally
             host.Stop()
         End Try
