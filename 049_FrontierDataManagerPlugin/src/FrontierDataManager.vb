@@ -271,9 +271,9 @@ Public Class FrontierDataManager
                 Dim htReaders = GetTableMappingsIntoHashTable("readers", "external_id", False, Nothing, Nothing)
                 Dim htDoors = GetTableMappingsIntoHashTable("doors", "external_id", False, Nothing, Nothing)
                 For Each ba As BadgeActivityData In lstBadgeActives
-                    ba.user_id = htPeople(ba.external_data)
-                    ba.reader_id = htReaders(ba.reader_name)
-                    ba.door_id = htDoors(ba.reader_name)
+                    ba.user_id = htPeople(GetExternalIDPrefix() & ba.external_data)
+                    ba.reader_id = htReaders(GetExternalIDPrefix() & ba.reader_name)
+                    ba.door_id = htDoors(GetExternalIDPrefix() & ba.reader_name)
                     Dim sDTString As String = ba.timestamp.ToString("yyyy-MM-ddTHH:mm:ssZ")
                     If String.IsNullOrEmpty(sNewestLastVersion) OrElse sDTString > sNewestLastVersion Then
                         sNewestLastVersion = sDTString

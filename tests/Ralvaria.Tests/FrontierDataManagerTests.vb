@@ -76,14 +76,14 @@ Public Class FrontierDataManagerTests
     End Sub
 
     ' With an id prefix users, badges and group links carry it as their stored rows do: a repeated full sync and a
-    ' partial one change and remove nothing, and the picture links stay.
+    ' partial one change and remove nothing, the picture links stay, and a pulled event finds its user, reader and door.
     <Fact>
     Public Sub SyncsWithAnIdPrefixKeepPictureLinksBadgesAndGroupsAndARepeatChangesNothing()
         Dim host = StartHost(PORT + 4)
         Try
             Dim guid As Guid
             Dim ht = Settings(PORT + 4)
-            ht("id_prefix") = "FR"
+            ht("id_prefix") = "FR" : ht("sync_dm_activities") = True
             Dim edm = StartDataManager(DATAMANAGER_TYPE.FRONTIER, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim lstChanged As New List(Of BaseData)
@@ -95,6 +95,10 @@ Public Class FrontierDataManagerTests
             Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'FR_101' AND p.picture_size = 70").Rows.Count)
             Assert.Equal("FR_501 FR_101;FR_502 FR_102", String.Join(";", Rows("SELECT b.external_id, u.external_id AS u FROM badges b JOIN users u ON u.id = b.user_id WHERE b.deleted_at IS NULL ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1))))
             Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = 'FR_101' AND gu.deleted_at IS NULL").Rows.Count)
+            ' Ada's credential event, pulled, finds her and the Front door's reader and door by the prefixed ids.
+            host.Store("events")(0)("eventDateTime") = Date.UtcNow.AddMinutes(-5).ToString("yyyy-MM-ddTHH:mm:ssZ")
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("FR_101 FR_1 FR_1", String.Join(";", Rows("SELECT u.external_id, r.external_id AS r, d.external_id AS d FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
         End Try
