@@ -591,8 +591,8 @@ Partial Public Class MaxxessDataManager
                 If m_htCustomUserFields.Count > 0 AndAlso htUDFs IsNot Nothing Then
                     Dim htUDFValues As New Hashtable
                     SyncLock Me.m_oUDFLock
-                        If Udfs.Contains("allowed") Then
-                            htUDFValues(Udfs("allowed")) = int
+                        If Udfs.Contains(GetExternalIDPrefix() & "allowed") Then
+                            htUDFValues(Udfs(GetExternalIDPrefix() & "allowed")) = int
                         End If
                     End SyncLock
                     Dim ftype As Type = GetType(Ralvaria.Models.UserData)
@@ -802,7 +802,7 @@ Partial Public Class MaxxessDataManager
             'This next part checks the allowed field gives allowed == 1.  If it doesn't it marks the badge invalid "User Not Enabled"
             SyncLock Me.m_oUDFLock
                 If String.IsNullOrEmpty(badgedata.invalid) AndAlso htUDFs IsNot Nothing AndAlso htUDFs.Count > 0 Then
-                    If htUDFs.Item(Udfs("allowed")) <> "1" Then
+                    If htUDFs.Item(Udfs(GetExternalIDPrefix() & "allowed")) <> "1" Then
                         badgedata.invalid = "User Not Enabled"
                     End If
                 End If

@@ -75,22 +75,24 @@ Public Class MaxxessTests
         End Try
     End Sub
 
-    ' UDF sync on: the "allowed" UDF the plug-in asks for at start is stored, each person's UDFs come from the paged UDF list, and the badges sync.
+    ' UDF sync on, with an id prefix: the "allowed" UDF the plug-in asks for at start is stored (as MX_allowed), each
+    ' person's UDFs come from the paged UDF list, and the badges sync.
     <Fact>
-    Public Sub FullSyncWithUDFsStoresEachPersonsUDFsAndTheBadges()
+    Public Sub FullSyncWithUDFsAndAnIdPrefixStoresEachPersonsUDFsAndTheBadges()
         Dim jSeed = Seed()
         CType(jSeed("EmpPersonUDF"), JArray).Add(JObject.Parse("{""empPersonDTO"":{""personId"":""p2"",""allowed"":1},""udfDTO"":{""udfColumnList"":[{""colName"":""Shift"",""colValue"":""B""}]}}"))
         Dim host As New cMaxxessStandIn(jSeed)
         host.Start(PORT + 4, PORT + 54)
         Try
             Dim ht = Settings(PORT + 4)
-            ht("sync_cardholder_udf") = True
+            ht("sync_cardholder_udf") = True : ht("id_prefix") = "MX"
             ht("custom_fields_users") = New Hashtable From {{"UDF:Shift", "Shift (UDF9)"}}
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.MAXXESS, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("p1 1 1;p1 9 A;p2 1 1;p2 9 B", String.Join(";", Rows("SELECT u.external_id, uu.udf_id, uu.value FROM users_udfs uu JOIN users u ON u.id = uu.user_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-            Assert.Equal("1001 p1;1002 p2", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("MX_p1 1 1;MX_p1 9 A;MX_p2 1 1;MX_p2 9 B", String.Join(";", Rows("SELECT u.external_id, uu.udf_id, uu.value FROM users_udfs uu JOIN users u ON u.id = uu.user_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("MX_allowed", Rows("SELECT external_id FROM udfs WHERE id = 1").Rows(0)(0))
+            Assert.Equal("1001 MX_p1 ;1002 MX_p2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
         End Try
