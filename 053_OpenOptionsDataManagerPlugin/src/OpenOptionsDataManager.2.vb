@@ -289,7 +289,7 @@ Partial Public Class OpenOptionsDataManager
                     ' external_data_2. A value without ':' or with non-numeric parts throws,
                     ' which aborts the whole update.
                     If (NullToString(loadedGroup.Item("external_data"), "") = "level") Then
-                        Dim iGroupId As Integer = CInt(sExternalGroupId.Split(":"c)(0))
+                        Dim iGroupId As Integer = CInt(RemoveDMPrefix(sExternalGroupId).Split(":"c)(0))
                         Dim sControllerId As String = sExternalGroupId.Split(":"c)(1)
 
                         ' This call will not see any new readers coming online... a potential bug and threadline concern
@@ -468,7 +468,7 @@ Partial Public Class OpenOptionsDataManager
                 If userId < 1 OrElse sCredExternalID = "" Then Continue For
 
                 ' get the access groups information
-                Dim lsGroups As List(Of DNAAccessLevelGroup) = GetAccessGroupsAssignedToCredential(CInt(sCredExternalID), flexClient)
+                Dim lsGroups As List(Of DNAAccessLevelGroup) = GetAccessGroupsAssignedToCredential(CInt(RemoveDMPrefix(sCredExternalID)), flexClient)
 
 
                 ' Per-user removals are computed only if both lookups returned a list. A
@@ -494,7 +494,7 @@ Partial Public Class OpenOptionsDataManager
                     bGoodGroupData = False
                 End If
 
-                Dim lsAccessLevels As List(Of DNACardAccessLevel) = GetAccessLevelsAssignedToCredential(CInt(sCredExternalID), flexClient)
+                Dim lsAccessLevels As List(Of DNACardAccessLevel) = GetAccessLevelsAssignedToCredential(CInt(RemoveDMPrefix(sCredExternalID)), flexClient)
                 If lsAccessLevels IsNot Nothing Then
                     For Each hwGroup As DNACardAccessLevel In lsAccessLevels
                         Dim objMap As GroupUserData = MapGroupsUsers(hwGroup, userId, Nothing)

@@ -176,7 +176,7 @@ Partial Public Class OpenOptionsDataManager
 
 #Region "Mapping"
     Private Function LocalID(oExternalID As Object, sTable As String, conn As DbConnection) As Integer
-        Return g_dbConn.GetIDFromField(CStr(oExternalID), sTable, "external_id", -1, False, conn)
+        Return g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(oExternalID), sTable, "external_id", -1, False, conn)
     End Function
 
     Private Function MapCompanies(o As Object) As BaseData
@@ -333,7 +333,7 @@ Partial Public Class OpenOptionsDataManager
     Private Sub bw_DoWorkPictures(sender As Object, e As DoWorkEventArgs)
         For Each sID As String In CType(e.Argument, List(Of String))
             Try
-                Dim ba = Flex().RetrieveCardholderPhoto(CInt(sID))
+                Dim ba = Flex().RetrieveCardholderPhoto(CInt(RemoveDMPrefix(sID)))
                 If ba IsNot Nothing Then
                     SyncLock m_olbd
                         m_lbd.Add(New PictureData With {.external_id = sID, .picture = ba})

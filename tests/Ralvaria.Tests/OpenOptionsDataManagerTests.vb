@@ -31,16 +31,21 @@ Public Class OpenOptionsDataManagerTests
         Assert.Equal({sService, "flex-key", "g:7"}, {ht("APIAddress"), ht("APIKey"), ht("GroupIds")})
     End Sub
 
-    <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase()
+    ' Once without and once with an id prefix (stored ids carry it; the ids parsed for the service's calls do not).
+    <Theory>
+    <InlineData("")>
+    <InlineData("OO_")>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase(p As String)
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, Settings(NewService()), guid)
+        Dim ht = Settings(NewService())
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.Equal("1 Ada Lovelace Acme;2 Alan Turing Acme", String.Join(";", Rows("SELECT u.external_id, u.first_name, u.last_name, c.name FROM users u JOIN companies c ON c.id = u.company_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal("1001 1;1002 2", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
-        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows.Count)
-        Assert.Equal("All staff 1;All staff 2;Staff doors 1", String.Join(";", Rows("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id ORDER BY g.name, u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
-        Assert.Equal("All staff 5_2;All staff 7_2;Staff doors 5_2;Staff doors 7_2", String.Join(";", Rows("SELECT g.name, r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id ORDER BY g.name, r.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+        Assert.Equal(p & "1 Ada Lovelace Acme;" & p & "2 Alan Turing Acme", String.Join(";", Rows("SELECT u.external_id, u.first_name, u.last_name, c.name FROM users u JOIN companies c ON c.id = u.company_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal("1001 " & p & "1;1002 " & p & "2", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '" & p & "1'").Rows.Count)
+        Assert.Equal(String.Format("All staff {0}1;All staff {0}2;Staff doors {0}1", p), String.Join(";", Rows("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id ORDER BY g.name, u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+        Assert.Equal(String.Format("All staff {0}5_2;All staff {0}7_2;Staff doors {0}5_2;Staff doors {0}7_2", p), String.Join(";", Rows("SELECT g.name, r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id ORDER BY g.name, r.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
         Assert.Equal("Front in / Front out Outside Office;Store Outside Office", String.Join(";", Rows("SELECT d.name, z1.name, z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_id IS NOT NULL ORDER BY d.name").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Assert.Equal(1, Rows("SELECT id FROM timezone_intervals WHERE monday AND friday AND NOT sunday").Rows.Count)
     End Sub
