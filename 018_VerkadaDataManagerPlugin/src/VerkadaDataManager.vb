@@ -575,7 +575,7 @@ Public Class VerkadaDataManager
                     Dim userIdExternal As String = NullToString(kvp.Key, "")
                     Dim userId As Integer = kvp.Value
 
-                    Dim jsonBodyObj As JObject = GetAPIDataAsObject($"access/v1/access_users/user?user_id={userIdExternal}")
+                    Dim jsonBodyObj As JObject = GetAPIDataAsObject($"access/v1/access_users/user?user_id={RemoveDMPrefix(userIdExternal)}")
 
                     If jsonBodyObj IsNot Nothing AndAlso jsonBodyObj.ContainsKey("cards") Then
                         Dim jCardArray As JArray = jsonBodyObj("cards")
@@ -693,7 +693,7 @@ Public Class VerkadaDataManager
 
                         RaiseLoggedEvent("Downloading picture " & iProcessed.ToString & "/" & dt.Rows.Count.ToString, LOG_TYPE.DEBUG)
                         Try
-                            Dim bytepict As Byte() = GetPictureData("/access/v1/access_users/user/profile_photo?user_id=" & usrIdEx & "&original=false")
+                            Dim bytepict As Byte() = GetPictureData("/access/v1/access_users/user/profile_photo?user_id=" & RemoveDMPrefix(usrIdEx) & "&original=false")
 
                             Dim pict As PictureData = MapPicture(bytepict, CStr(dr("id")), CStr(dr("external_id")))
                             If pict IsNot Nothing Then
@@ -786,7 +786,7 @@ Public Class VerkadaDataManager
 
             g.external_id = NullToString(groupJsonObject("access_level_id"), "") & "_" & dooridEx
             'get reader id from intid from hashtable
-            g.reader_id = CInt(htDoors(dooridEx))
+            g.reader_id = CInt(htDoors(GetExternalIDPrefix() & dooridEx))
             data = g
 
         Else
@@ -988,9 +988,9 @@ Public Class VerkadaDataManager
 
                 Dim user As UserData
                 If htUsers IsNot Nothing Then
-                    If htUsers.ContainsKey(userID.ToString) Then
+                    If htUsers.ContainsKey(GetExternalIDPrefix() & userID) Then
                         user = New UserData
-                        user = DirectCast(htUsers(userID.ToString), UserData)
+                        user = DirectCast(htUsers(GetExternalIDPrefix() & userID), UserData)
                         If user IsNot Nothing Then
                             data.user_id = user.id
                             data.user_name = userName
@@ -1000,7 +1000,7 @@ Public Class VerkadaDataManager
 
                 If dtReaders IsNot Nothing Then
                     'Find row by exit reader external id
-                    Dim sFilter As String = "exitReader = '" & entityId.ToString.Replace("'", "''") & "'"
+                    Dim sFilter As String = "exitReader = '" & (GetExternalIDPrefix() & entityId).Replace("'", "''") & "'"
                     Dim dRows As DataRow() = dtReaders.Select(sFilter)
                     If dRows.Length > 0 Then
                         data.reader_id = NullToInteger(dRows(0).Item("exitReaderId"), -1)
@@ -1013,7 +1013,7 @@ Public Class VerkadaDataManager
                     Else
                         'const sSQLReadersXPE select also the readers which is not exit reader of a door
                         ' find the respective entry reader in DB
-                        sFilter = "entryReader = '" & entityId.ToString.Replace("'", "''") & "'"
+                        sFilter = "entryReader = '" & (GetExternalIDPrefix() & entityId).Replace("'", "''") & "'"
                         dRows = dtReaders.Select(sFilter)
                         If dRows.Length > 0 Then
                             data.reader_id = NullToInteger(dRows(0).Item("entryReaderId"), -1)

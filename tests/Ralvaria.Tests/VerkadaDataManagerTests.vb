@@ -124,23 +124,28 @@ Public Class VerkadaDataManagerTests
         Assert.Equal("20", ht("page_size"))
     End Sub
 
-    <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabase()
+    ' Once without and once with an id prefix (stored ids carry it; the API's user ids do not).
+    <Theory>
+    <InlineData("", 0)>
+    <InlineData("VK_", 4)>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabase(p As String, iPort As Integer)
         Dim host As New cVerkadaStandIn(Seed())
-        host.Start(PORT)
+        host.Start(PORT + iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT), guid)
+            Dim ht = Settings(PORT + iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
             Dim dtBadges = Rows("SELECT b.badge_no, b.invalid, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
-            Assert.Equal("1001 u1;1002 u2", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.external_id = 'u1'").Rows.Count)
-            Assert.Equal(2, Rows("SELECT id FROM doors WHERE external_id IN ('d1','d2')").Rows.Count)
-            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('d1','d2')").Rows.Count)
-            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = 'L1'").Rows(0)(0))
-            Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = 'u1'").Rows.Count)
-            Assert.Equal(2, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
+            Assert.Equal(String.Format("1001 {0}u1;1002 {0}u2", p), String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.external_id = '" & p & "u1'").Rows.Count)
+            Assert.Equal(2, Rows(String.Format("SELECT id FROM doors WHERE external_id IN ('{0}d1','{0}d2')", p)).Rows.Count)
+            Assert.Equal(2, Rows(String.Format("SELECT id FROM readers WHERE external_id IN ('{0}d1','{0}d2')", p)).Rows.Count)
+            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = '" & p & "L1'").Rows(0)(0))
+            Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = '" & p & "u1'").Rows.Count)
+            Assert.Equal(String.Format("Staff {0}d1;Staff {0}d2", p), String.Join(";", Rows("SELECT g.name, r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY r.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
             ' A second sync with nothing changed at the host leaves the access level's doors untouched.
             Dim sBefore = String.Join(";", Rows("SELECT updated_at FROM groups_readers ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
             Threading.Thread.Sleep(20)
@@ -151,18 +156,22 @@ Public Class VerkadaDataManagerTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub ActivitySyncBringsTheDoorEventsOfTheCloud()
+    <Theory>
+    <InlineData("", 3)>
+    <InlineData("VK_", 5)>
+    Public Sub ActivitySyncBringsTheDoorEventsOfTheCloud(p As String, iPort As Integer)
         Dim host As New cVerkadaStandIn(Seed())
-        host.Start(PORT + 3)
+        host.Start(PORT + iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 3), guid)
+            Dim ht = Settings(PORT + iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
-            Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id")
+            Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader, b.badge_no FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id LEFT JOIN badges b ON b.id = a.badge_id")
             Assert.Equal(1, dt.Rows.Count)
-            Assert.Equal("u1 d1", dt.Rows(0)("external_id") & " " & dt.Rows(0)("reader").ToString())
+            Assert.Equal(String.Format("{0}u1 {0}d1 1001", p), dt.Rows(0)("external_id") & " " & dt.Rows(0)("reader").ToString() & " " & dt.Rows(0)("badge_no").ToString())
         Finally
             host.Stop()
         End Try
