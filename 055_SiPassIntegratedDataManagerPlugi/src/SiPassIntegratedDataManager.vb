@@ -946,13 +946,13 @@ Partial Public Class SiPassIntegratedDataManager
             For Each mapping As DictionaryEntry In htGroupstoken
                 Dim response As JArray = Nothing
                 ' Get the Accessgroup level from API for each group from XPE
-                response = GetAPIDataAsArray("/AccessGroupAccessLevels/" & mapping.Key.ToString, APIType.HRAPI, 0, 0)
+                response = GetAPIDataAsArray("/AccessGroupAccessLevels/" & RemoveDMPrefix(mapping.Key.ToString), APIType.HRAPI, 0, 0)
                 If Not response Is Nothing AndAlso Not response Is Nothing AndAlso response.Count > 0 Then
                     For Each grouprecord As JObject In response
                         'as groupreadermodal only has  readerid and groupid and timezoneid fields,we are using the accesslevel api to get the timezoneid
                         Dim accesslevelresponse As JObject = Nothing
                         accesslevelresponse = GetAPIData("/AccessLevels/" & grouprecord("Id").ToString, APIType.HRAPI)
-                        Dim timezoneid As Integer = CInt(httimezonestoken(accesslevelresponse("TimeScheduleToken").ToString))
+                        Dim timezoneid As Integer = CInt(httimezonestoken(GetExternalIDPrefix() & accesslevelresponse("TimeScheduleToken").ToString))
                         Dim readerrecords As JArray = accesslevelresponse("AccessRule")
                         If Not readerrecords Is Nothing AndAlso readerrecords.Count > 0 Then
                             For Each readerrecord As JObject In readerrecords
@@ -1222,7 +1222,7 @@ Partial Public Class SiPassIntegratedDataManager
         If Not groupUser Is Nothing Then
             Dim groupToken As String = groupUserJsonObject("RuleToken").ToString
             groupUser.external_id = userExternalId & "_" & modGeneral.NullToString(groupUserJsonObject("RuleToken"), "")
-            groupUser.group_id = CType(htGroups(groupToken), Integer)
+            groupUser.group_id = CType(htGroups(GetExternalIDPrefix() & groupToken), Integer)
             Return groupUser
         Else
             Return Nothing
@@ -1237,7 +1237,7 @@ Partial Public Class SiPassIntegratedDataManager
                 groupReader.external_id = groupExternalId & "_" & readerToken
                 groupReader.group_id = groupid
                 groupReader.timezone_id = timezoneid
-                groupReader.reader_id = CType(htreader(readerToken), Integer)
+                groupReader.reader_id = CType(htreader(GetExternalIDPrefix() & readerToken), Integer)
             Else
                 Return Nothing
             End If
@@ -2010,7 +2010,7 @@ Partial Public Class SiPassIntegratedDataManager
             act.badge_no = modGeneral.NullToString(jMessage("CardNumber"), "")
             act.timestamp = modGeneral.NullToDate(jMessage("EventDate")).ToUniversalTime()
             act.external_id = act.badge_no & "_" & act.timestamp.Ticks & "_" & modGeneral.NullToString(jMessage("SourceId"), "")
-            act.reader_id = modGeneral.NullToInteger(GetTableMappingsIntoHashTable("readers", "external_id", False, conn, trans)(modGeneral.NullToString(jMessage("SourceId"), "")), -1)
+            act.reader_id = modGeneral.NullToInteger(GetTableMappingsIntoHashTable("readers", "external_id", False, conn, trans)(GetExternalIDPrefix() & modGeneral.NullToString(jMessage("SourceId"), "")), -1)
             lstOut.Add(act)
         Catch ex As Exception
             sErr = ex.Message

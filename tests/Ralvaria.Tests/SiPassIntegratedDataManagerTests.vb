@@ -47,22 +47,29 @@ Public Class SiPassIntegratedDataManagerTests
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
-    <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
-        Dim hosts = StartStandIns(42900)
+    ' Once without and once with an id prefix (stored ids carry it; the ids sent to the host do not). With the prefix one
+    ' sync: a repeated one loses the users' picture links in the host (issue 39 item 2).
+    <Theory>
+    <InlineData("", 42900, 2)>
+    <InlineData("SP_", 42902, 1)>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase(p As String, iPort As Integer, iSyncs As Integer)
+        Dim hosts = StartStandIns(iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(42900), guid)
+            Dim ht = Settings(iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
             Assert.True(edm.Start(""))
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("c1 Ada Lovelace;c2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
-            Assert.Equal("7001 c1 ;7002 c2 Void", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
-            Assert.Equal("c1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id AND u.picture_id = p.id"))
-            Assert.Equal("ap1 Main entrance;ap2 Warehouse", Joined("SELECT external_id || ' ' || name FROM readers WHERE external_id IS NOT NULL ORDER BY 1"))
-            Assert.Equal("c1 Staff;c1 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
-            Assert.Equal("Staff ap1;Staff ap2;Stores ap2", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
-            Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = 'z1'"))
+            For i = 1 To iSyncs
+                Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Next
+            Assert.Equal(String.Format("{0}c1 Ada Lovelace;{0}c2 Alan Turing", p), Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal(String.Format("7001 {0}c1 ;7002 {0}c2 Void", p), Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
+            Assert.Equal(p & "c1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id AND u.picture_id = p.id"))
+            Assert.Equal(String.Format("{0}ap1 Main entrance;{0}ap2 Warehouse", p), Joined("SELECT external_id || ' ' || name FROM readers WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal(String.Format("{0}c1 Staff;{0}c1 Stores", p), Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
+            Assert.Equal(String.Format("Staff {0}ap1 Office hours;Staff {0}ap2 Office hours;Stores {0}ap2 Office hours", p), Joined("SELECT g.name || ' ' || r.external_id || ' ' || t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
+            Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = '" & p & "z1'"))
             edm.Dispose()
         Finally
             hosts(0).Stop() : hosts(1).Stop()
