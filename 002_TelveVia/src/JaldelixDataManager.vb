@@ -1999,7 +1999,7 @@ Public Class JaldelixDataManager
 
         ' The user is found by Badge6 in users.external_id. PIN and invalid text then come
         ' from that user's row, which is why users are synced before badges.
-        vBadge.user_id = g_dbConn.GetIDFromField(vBadge.external_data, "users", "external_id", 1, , conn, trans, False)
+        vBadge.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vBadge.external_data, "users", "external_id", 1, , conn, trans, False)
 
         vBadge.pin = g_dbConn.GetFieldFromID(vBadge.user_id, "users", "external_data_2", "", conn, trans)
         vBadge.invalid = g_dbConn.GetFieldFromID(vBadge.user_id, "users", "external_data", "", conn, trans)
@@ -2038,7 +2038,7 @@ Public Class JaldelixDataManager
             ' "123456" with template 2 gives "123456_2".
             vPrints.external_id = badge_no & "_" & NullToString(prints("TemplateNumber"))
             vPrints.template = Convert.FromBase64String(NullToString(prints("TemplateData")))
-            vPrints.user_id = g_dbConn.GetIDFromField(badge_no, "users", "external_id", 1, False, conn, trans, False)
+            vPrints.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & badge_no, "users", "external_id", 1, False, conn, trans, False)
             lstPrints.Add(vPrints)
         Next
         Return lstPrints
@@ -2178,12 +2178,12 @@ Public Class JaldelixDataManager
                     ' before "&", so with Readers "-*" on master panel "North" this looks up
                     ' "North_2_0" and "North_2_1". The external ids become
                     ' "<profile>_<line>_2_0" and "..._2_1".
-                    grp_rd.reader_id = g_dbConn.GetIDFromField(m_MasterCMM.Name & "_" & readerNumber + 1 & "_0", "readers", "external_id", 1, False, conn, trans, False)
+                    grp_rd.reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & m_MasterCMM.Name & "_" & readerNumber + 1 & "_0", "readers", "external_id", 1, False, conn, trans, False)
                     matchedTimezone.lstDependencies.Add(New BaseDataDependency("timezone_id", grp_rd, ""))
                     lstReturn.Add(grp_rd)
                     Dim grp_rd2 As New GroupReaderData()
                     grp_rd2.external_id = $"{profileName}_{lineNumber + 1}_{readerNumber + 1}_1"
-                    grp_rd2.reader_id = g_dbConn.GetIDFromField(m_MasterCMM.Name & "_" & readerNumber + 1 & "_1", "readers", "external_id", 1, False, conn, trans, False)
+                    grp_rd2.reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & m_MasterCMM.Name & "_" & readerNumber + 1 & "_1", "readers", "external_id", 1, False, conn, trans, False)
                     matchedTimezone.lstDependencies.Add(New BaseDataDependency("timezone_id", grp_rd2, ""))
                     lstReturn.Add(grp_rd2)
                 End If

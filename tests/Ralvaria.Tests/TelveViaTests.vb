@@ -58,21 +58,27 @@ Public Class TelveViaTests
         Assert.Equal("North", p.Name)
     End Sub
 
-    <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesFingerprintsGroupsAndReadersIntoTheProgramDatabase()
+    ' Once without and once with an id prefix (stored ids carry it): badges, fingerprints, group users and readers find
+    ' their user or reader by the prefixed ids.
+    <Theory>
+    <InlineData("", 1)>
+    <InlineData("TV_", 6)>
+    Public Sub FullSyncBringsUsersBadgesPicturesFingerprintsGroupsAndReadersIntoTheProgramDatabase(p As String, iPort As Integer)
         Dim host As New cJaldelixStandIn(Seed())
-        host.Start(PORT + 1)
+        host.Start(PORT + iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("100001 Ada Lovelace 42;100002 Alan Turing 7;100003 Grace Hopper 9", Names(Rows("SELECT external_id, first_name, last_name, external_data_2 FROM users WHERE external_id IS NOT NULL ORDER BY external_id")))
-            Assert.Equal("5001 100001 ;5002 100002 Card lost", Names(Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")))
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '100001'").Rows.Count)
-            Assert.Equal(1, Rows("SELECT f.id FROM fingerprints f JOIN users u ON u.id = f.user_id WHERE u.external_id = '100001'").Rows.Count)
-            Assert.Equal(8, Rows("SELECT id FROM readers WHERE external_id LIKE 'North_%'").Rows.Count)
-            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.name = 'Staff'").Rows.Count)
-            Assert.Equal(4, Rows("SELECT id FROM groups_readers WHERE external_id LIKE 'Staff_1_%'").Rows.Count)
+            Assert.Equal(String.Format("{0}100001 Ada Lovelace 42;{0}100002 Alan Turing 7;{0}100003 Grace Hopper 9", p), Names(Rows("SELECT external_id, first_name, last_name, external_data_2 FROM users WHERE external_id IS NOT NULL ORDER BY external_id")))
+            Assert.Equal(String.Format("5001 {0}100001 ;5002 {0}100002 Card lost", p), Names(Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '" & p & "100001'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT f.id FROM fingerprints f JOIN users u ON u.id = f.user_id WHERE u.external_id = '" & p & "100001'").Rows.Count)
+            Assert.Equal(8, Rows("SELECT id FROM readers WHERE external_id LIKE '" & p & "North_%'").Rows.Count)
+            Assert.Equal(String.Format("{0}100001;{0}100002", p), Names(Rows("SELECT u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' ORDER BY 1")))
+            Assert.Equal(String.Format("{0}North_1_0;{0}North_1_1;{0}North_2_0;{0}North_2_1", p), Names(Rows("SELECT r.external_id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id WHERE gr.external_id LIKE '" & p & "Staff_1_%' ORDER BY 1")))
         Finally
             host.Stop()
         End Try
