@@ -437,8 +437,8 @@ Partial Public Class CALLARELMultiAccessDataManager
     Public Overrides Function AddActivity(ByVal obj As ActivityData, ByVal oSessionArgument As Object, ByRef sErr As String, Optional ByVal conn As System.Data.Common.DbConnection = Nothing, Optional ByVal trans As System.Data.Common.DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
         'SEND THE ACTIVITY REQUEST
         Dim nActivityResult As modXPEModelDataTypes.ACTIVITY_RESULT
-        obj.badge_id = NullToInteger(g_dbConn.GetFieldFromID(obj.badge_id, "badges", "external_id", "", conn, trans), -1)
-        Dim door_id As Integer = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_id", "", conn, trans), -1)
+        obj.badge_id = NullToInteger(RemoveDMPrefix(g_dbConn.GetFieldFromID(obj.badge_id, "badges", "external_id", "", conn, trans)), -1)
+        Dim door_id As Integer = NullToInteger(RemoveDMPrefix(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_id", "", conn, trans)), -1)
         Dim reader_id As Integer = -1
         'Get the readers for the door and use the one that is not the exit reader. either would do for the activity post ?
         Dim readerEntryId As Integer = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_entry_reader_id", "", conn, trans), -1)
@@ -446,7 +446,7 @@ Partial Public Class CALLARELMultiAccessDataManager
             readerEntryId = NullToInteger(g_dbConn.GetFieldFromID(obj.door_id, "doors", "external_exit_reader_id", "", conn, trans), -1)
         End If
 
-        reader_id = NullToInteger(g_dbConn.GetFieldFromID(readerEntryId, "readers", "external_id", "", conn, trans), -1)
+        reader_id = NullToInteger(RemoveDMPrefix(g_dbConn.GetFieldFromID(readerEntryId, "readers", "external_id", "", conn, trans)), -1)
 
         If door_id <> -1 Then
             obj.door_id = door_id

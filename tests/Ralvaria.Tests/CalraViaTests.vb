@@ -68,17 +68,22 @@ Public Class CalraViaTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub AddActivityReachesTheStandIn()
+    ' Once without and once with an id prefix: the activity carries the ids the panel knows (without it).
+    <Theory>
+    <InlineData("", 1)>
+    <InlineData("CV_", 4)>
+    Public Sub AddActivityReachesTheStandIn(p As String, iPort As Integer)
         Dim host As New cMultiAccessStandIn(Seed())
-        host.Start(PORT + 1)
+        host.Start(PORT + iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.CALLAREL_MULTIACCESS, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CALLAREL_MULTIACCESS, ht, guid)
             ' The server checks the connection (which logs in) before it syncs.
             Assert.True(edm.GetConnectedStatus(guid, ""))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Dim r = Rows("SELECT b.id AS badge_id, d.id AS door_id, d.external_entry_reader_id FROM badges b, doors d WHERE b.badge_no = '1001' AND d.external_id = '31'").Rows(0)
+            Dim r = Rows("SELECT b.id AS badge_id, d.id AS door_id, d.external_entry_reader_id FROM badges b, doors d WHERE b.badge_no = '1001' AND d.external_id = '" & p & "31'").Rows(0)
             Dim act As New BadgeActivityData With {.id = 5, .badge_id = r("badge_id"), .badge_no = "1001", .door_id = r("door_id"), .reader_id = r("external_entry_reader_id"),
                                                    .entry_granted = True, .timestamp = Date.UtcNow, .notes = "handheld"}
             Dim sErr As String = ""
