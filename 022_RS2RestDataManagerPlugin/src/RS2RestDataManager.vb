@@ -339,14 +339,14 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             Dim iCardNumber As String = msg("CardNumber")
             Dim sReaderLocationName As String = msg("Location")
 
-            If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(sUserID) Then
-                Dim iUserID As Integer = CInt(htUsers(sUserID))
+            If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sUserID) Then
+                Dim iUserID As Integer = CInt(htUsers(GetExternalIDPrefix() & sUserID))
                 activityData.user_id = iUserID
                 activityData.user_name = sCardHolder
             End If
 
             If dtReaders IsNot Nothing Then
-                Dim sSearchExp As String = "exitReader = '" & sSourceId & "'"
+                Dim sSearchExp As String = "exitReader = '" & GetExternalIDPrefix() & sSourceId & "'"
                 Dim foundRows() As System.Data.DataRow
                 foundRows = dtReaders.Select(sSearchExp)
                 If foundRows.Length > 0 Then
@@ -358,7 +358,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                     activityData.zone_end_name = NullToString(foundRows(0)("zone_1_name"), "")
                 Else
                     'if we couldn't find any exit doors then search based on entry
-                    sSearchExp = "entryReader = '" & sSourceId & "'"
+                    sSearchExp = "entryReader = '" & GetExternalIDPrefix() & sSourceId & "'"
                     foundRows = dtReaders.Select(sSearchExp)
                     If foundRows.Length > 0 Then
                         activityData.reader_id = NullToInteger(foundRows(0)("entryReaderId"), -1)
@@ -378,9 +378,9 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 RaiseLoggedEvent("Cannot map reader!!", LOG_TYPE.VERBOSE)
             End If
 
-            If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(sBadgeID) Then
+            If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(GetExternalIDPrefix() & sBadgeID) Then
                 activityData.badge_no = iCardNumber
-                activityData.badge_id = CInt(htBadges(sBadgeID))
+                activityData.badge_id = CInt(htBadges(GetExternalIDPrefix() & sBadgeID))
             End If
 
             activityData.notes = msg("Description")
@@ -632,7 +632,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                     sErr = "Activity invalid badges data."
                     Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_RESULT_UNRECOVERABLE
                 End If
-                sCardId = NullToString(rTestCards(0)("external_id"), "")
+                sCardId = RemoveDMPrefix(NullToString(rTestCards(0)("external_id"), ""))
                 iFacilityCode = NullToInteger(rTestCards(0)("facility_code"), -1)
             End If
 
@@ -940,7 +940,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 htTimezones = GetTableMappingsIntoHashTable("timezones", "external_id", False, conn, Nothing)
             End Using
             For Each timezone As DictionaryEntry In htTimezones
-                Dim jrTimezone = GetRS2APIDataAsArray("/Timezones/" & timezone.Key.ToString, 0, 0)
+                Dim jrTimezone = GetRS2APIDataAsArray("/Timezones/" & RemoveDMPrefix(timezone.Key.ToString), 0, 0)
                 If jrTimezone IsNot Nothing AndAlso jrTimezone.Count > 0 Then
                     Dim jsonTimezone As JObject = CType(jrTimezone.Item(0), JObject)
                     If jsonTimezone IsNot Nothing Then
@@ -993,7 +993,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End Using
 
             For Each key In htGroups
-                Dim jrGroupReader = GetRS2APIDataAsArray("/AccessLevels/" + key.Key, 0, 0)
+                Dim jrGroupReader = GetRS2APIDataAsArray("/AccessLevels/" + RemoveDMPrefix(key.Key), 0, 0)
                 If jrGroupReader IsNot Nothing AndAlso TypeOf jrGroupReader Is JArray Then
                     If jrGroupReader.Count > 0 Then
                         Dim jrGroupReaderTimeZones = CType(CType(jrGroupReader(0), JObject)("AccessLevelDetails"), JArray)
@@ -1079,7 +1079,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 If jrMainQueryCardholderAccessLevel IsNot Nothing AndAlso TypeOf jrMainQueryCardholderAccessLevel Is JArray Then
                     If jrMainQueryCardholderAccessLevel.Count > 0 Then
                         Dim jsonUserAccessLevels As JObject = CType(jrMainQueryCardholderAccessLevel(0), JObject)
-                        iUserId = CInt(htUsers(sUserID))
+                        iUserId = CInt(htUsers(GetExternalIDPrefix() & sUserID))
                         Dim jrCardholderAccessLevels = CType(jsonUserAccessLevels("CardholderAccessLevels"), JArray)
                         If jrCardholderAccessLevels.Count > 0 Then
                             'User Access Levels
@@ -1536,8 +1536,8 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             newUser.external_id = userJsonObject("CardholderId")
 
             Dim sId As String = userJsonObject("CompanyId")
-            If sId IsNot Nothing AndAlso htCompanies.Count > 0 AndAlso htCompanies.ContainsKey(sId) Then
-                newUser.company_id = NullToInteger(htCompanies(sId), -1)
+            If sId IsNot Nothing AndAlso htCompanies.Count > 0 AndAlso htCompanies.ContainsKey(GetExternalIDPrefix() & sId) Then
+                newUser.company_id = NullToInteger(htCompanies(GetExternalIDPrefix() & sId), -1)
             End If
 
             Dim iStatus As Integer = CInt(userJsonObject("CardholderStatus"))
@@ -1658,8 +1658,8 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 groupUser.external_id = sGroupUserExternalID
                 groupUser.external_data_2 = sAccessLevelId
                 groupUser.user_id = userId
-                If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(sAccessLevelId) Then
-                    groupUser.group_id = htGroups(sAccessLevelId)
+                If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & sAccessLevelId) Then
+                    groupUser.group_id = htGroups(GetExternalIDPrefix() & sAccessLevelId)
                 End If
             End If
         Catch ex As Exception
@@ -1693,16 +1693,16 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                 Dim sAccessLevelId As String = jsonObject.Item("AccessLevelID")
                 newGroupReader = New GroupReaderData
                 newGroupReader.external_id = jsonObject.Item("AccessLevelDetailID")
-                If htGroups.ContainsKey(sAccessLevelId) Then
-                    newGroupReader.group_id = htGroups(sAccessLevelId)
+                If htGroups.ContainsKey(GetExternalIDPrefix() & sAccessLevelId) Then
+                    newGroupReader.group_id = htGroups(GetExternalIDPrefix() & sAccessLevelId)
                 End If
                 Dim sReaderID As String = jsonObject.Item("ReaderID")
                 Dim sTimeZoneID As String = jsonObject.Item("TimezoneID")
-                If htReaders.ContainsKey(sReaderID) Then
-                    newGroupReader.reader_id = htReaders(sReaderID)
+                If htReaders.ContainsKey(GetExternalIDPrefix() & sReaderID) Then
+                    newGroupReader.reader_id = htReaders(GetExternalIDPrefix() & sReaderID)
                 End If
-                If htTimezones.ContainsKey(sTimeZoneID) Then
-                    newGroupReader.timezone_id = htTimezones(sTimeZoneID)
+                If htTimezones.ContainsKey(GetExternalIDPrefix() & sTimeZoneID) Then
+                    newGroupReader.timezone_id = htTimezones(GetExternalIDPrefix() & sTimeZoneID)
                 End If
                 Return newGroupReader
             Else

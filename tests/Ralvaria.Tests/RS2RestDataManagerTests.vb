@@ -34,19 +34,24 @@ Public Class RS2RestDataManagerTests
         Assert.Equal({"127.0.0.1", CStr(PORT), "pk-9", "api", "20", "UTC"}, {ht("serverip"), ht("port"), ht("api_token"), ht("username"), CStr(ht("pagesize")), ht("timezoneinfo")})
     End Sub
 
-    <Fact>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersAndAnActivityGoesBack()
-        Dim host = StartHost(PORT + 1)
+    ' Once without and once with an id prefix (stored ids carry it; the API paths and the sent event do not).
+    <Theory>
+    <InlineData("", 1)>
+    <InlineData("RR_", 4)>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersAndAnActivityGoesBack(p As String, iPort As Integer)
+        Dim host = StartHost(PORT + iPort)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + iPort)
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace Acme", "Alan Turing "}, Rows("SELECT u.first_name || ' ' || u.last_name || ' ' || IFNULL(c.name, '') AS n FROM users u LEFT JOIN companies c ON c.id = u.company_id WHERE u.external_id IS NOT NULL ORDER BY u.external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("n"))))
-            Assert.Equal("1001 H1 ;1002 H2 INACTIVE BADGE ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') AS invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("invalid"))))
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'H1' AND p.picture_size = 70").Rows.Count)
-            Assert.Equal("H1;H2", String.Join(";", Rows("SELECT u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' ORDER BY u.external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0)))))
-            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.name = 'Front' AND t.name = 'Always'").Rows.Count)
-            Dim dr = Rows("SELECT d.id AS door_id, u.id AS user_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id, users u WHERE r.external_id = 'R1' AND u.external_id = 'H1'").Rows(0)
+            Assert.Equal(String.Format("1001 {0}H1 ;1002 {0}H2 INACTIVE BADGE ", p), String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') AS invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("invalid"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '" & p & "H1' AND p.picture_size = 70").Rows.Count)
+            Assert.Equal(String.Format("{0}H1;{0}H2", p), String.Join(";", Rows("SELECT u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' ORDER BY u.external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0)))))
+            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.name = 'Front' AND g.name = 'Staff' AND t.name = 'Always' AND EXISTS (SELECT 1 FROM timezone_intervals i WHERE i.timezone_id = t.id)").Rows.Count)
+            Dim dr = Rows("SELECT d.id AS door_id, u.id AS user_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id, users u WHERE r.external_id = '" & p & "R1' AND u.external_id = '" & p & "H1'").Rows(0)
 
             ' Ada is let in at the Front reader: the event reaches the stand-in.
             modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & dr("door_id"), "")
@@ -74,27 +79,30 @@ Public Class RS2RestDataManagerTests
         Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
     End Sub
 
-    <Fact>
-    Public Sub AMessagePushedThroughTheHubBecomesABadgeActivity()
-        Dim host = StartHost(43000)
-        host.StartHub(43001)
+    <Theory>
+    <InlineData("", 43000)>
+    <InlineData("RR_", 43002)>
+    Public Sub AMessagePushedThroughTheHubBecomesABadgeActivity(p As String, iPort As Integer)
+        Dim host = StartHost(iPort)
+        host.StartHub(iPort + 1)
         Try
             Dim guid As Guid
-            Dim ht = Settings(43000)
+            Dim ht = Settings(iPort)
             ht("sync_dm_activities") = True
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = edm.GetInternalDM(guid)
             dm.StartWatchingTables()
             host.PushMessage(JObject.Parse("{'MessageId':1,'MessageType':0,'SequenceNumber':41,'Transaction':{'SiteId':'S1','CardholderId':'H1','CardId':'K1','CardNumber':'1001'," &
                                            "'SourceId':'R1','Cardholder':'Ada Lovelace','Location':'Front','Description':'Granted','EventDate':'2026-02-01T08:00:00','EventType':'601'}}"))
-            Dim sql = "SELECT a.badge_no || ' ' || u.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id"
+            Dim sql = "SELECT b.badge_no || ' ' || u.external_id || ' ' || r.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
             Dim sw = Stopwatch.StartNew()
             While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
-            Assert.Equal("1001 H1 41", CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal(String.Format("1001 {0}H1 {0}R1 41", p), CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
         Finally
             host.Stop()
         End Try
