@@ -1489,7 +1489,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                                 ' occupant was last seen at.
                                 If userOccupied.Area IsNot Nothing AndAlso Not String.IsNullOrEmpty(userOccupied.Area.AreaID) Then
                                     'Find the Reader
-                                    Dim drEventDoor As DataRow = CType(htDoorsLocal.Item(userOccupied.LogDevID.ToString), DataRow)
+                                    Dim drEventDoor As DataRow = CType(htDoorsLocal.Item(GetExternalIDPrefix() & userOccupied.LogDevID.ToString), DataRow)
                                     Dim iReaderID As Integer = -1
                                     If drEventDoor IsNot Nothing Then
                                         iReaderID = NullToInteger(drEventDoor.Item("external_entry_reader_id"), -1)
@@ -1567,8 +1567,8 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         If hshtUsersToZones.ContainsKey(u.external_id) Then
                             Dim sZoneExternalID As String = CStr(hshtUsersToZones.Item(u.external_id))
 
-                            If htActivityZones.ContainsKey(sZoneExternalID) Then
-                                u.current_zone_id = CInt(htActivityZones.Item(sZoneExternalID))
+                            If htActivityZones.ContainsKey(GetExternalIDPrefix() & sZoneExternalID) Then
+                                u.current_zone_id = CInt(htActivityZones.Item(GetExternalIDPrefix() & sZoneExternalID))
                             Else
                                 u.current_zone_id = -1
                             End If

@@ -300,10 +300,10 @@ Public Class BoschDataManager
             sErr = "Failed to get user and / or badge from Activity. User id-" & obj.user_id & ". Exiting Activity Push."
             Return ACTIVITY_RESULT.IgnoredRetry
         Else
-            sPersId = NullToString(dt.Rows(0)("user_external"), "")
+            sPersId = RemoveDMPrefix(NullToString(dt.Rows(0)("user_external"), ""))
             sFirstName = NullToString(dt.Rows(0)("first_name"), "")
             sLastName = NullToString(dt.Rows(0)("last_name"), "")
-            sCardID = NullToString(dt.Rows(0)("badge_external"), "")
+            sCardID = RemoveDMPrefix(NullToString(dt.Rows(0)("badge_external"), ""))
             sBadgeNo = NullToString(dt.Rows(0)("badge_no"), "")
             sCustomCode = NullToString(dt.Rows(0)("facility_code"), "")
             ' Left-pads with zeros to 12 characters, so "1234" becomes "000000001234". Longer
@@ -348,13 +348,13 @@ Public Class BoschDataManager
                 If NullToInteger(dtZone.Rows(0)("zone_2_id"), -1) = obj.zone_end_id Then
                     NullToString(dtZone.Rows(0)("reader_1_external"), "")
                     sReaderName = NullToString(dtZone.Rows(0)("reader_1_name"), "")
-                    sAreaID = NullToString(dtZone.Rows(0)("zone_2_external"), "")
+                    sAreaID = RemoveDMPrefix(NullToString(dtZone.Rows(0)("zone_2_external"), ""))
                     sAreaName = NullToString(dtZone.Rows(0)("zone_2_name"), "")
                     sAreaOldName = NullToString(dtZone.Rows(0)("zone_1_name"), "")
                 Else
                     NullToString(dtZone.Rows(0)("reader_2_external"), "")
                     sReaderName = NullToString(dtZone.Rows(0)("reader_2_name"), "")
-                    sAreaID = NullToString(dtZone.Rows(0)("zone_1_external"), "")
+                    sAreaID = RemoveDMPrefix(NullToString(dtZone.Rows(0)("zone_1_external"), ""))
                     sAreaName = NullToString(dtZone.Rows(0)("zone_1_name"), "")
                     sAreaOldName = NullToString(dtZone.Rows(0)("zone_2_name"), "")
                 End If

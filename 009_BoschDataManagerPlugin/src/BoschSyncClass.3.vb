@@ -119,6 +119,7 @@ Partial Public Class BoschSyncClass
     Dim bClientListSync As New Object
 
     Dim htUDFs As Hashtable = New Hashtable
+    Dim m_sIDPrefix As String = ""
 
     ''' <summary>
     ''' Settings are applied immediately, so the fields hold option values before StartThread.
@@ -169,6 +170,7 @@ Partial Public Class BoschSyncClass
         If m_htSettings.ContainsKey("muster_reader_identifier") Then m_sMusterReaderIdentifier = m_htSettings("muster_reader_identifier")
         If m_htSettings.ContainsKey("muster_reader_identifier_starts_with") Then m_bMusterReaderIdentifierStartsWith = m_htSettings("muster_reader_identifier_starts_with")
         If m_htSettings.ContainsKey("mt_events") Then m_bMultiThreadedEvents = m_htSettings("mt_events")
+        If NullToString(m_htSettings("id_prefix"), "") <> "" Then m_sIDPrefix = m_htSettings("id_prefix") & "_"
     End Sub
 
     Public Sub StartThread()

@@ -357,8 +357,8 @@ Partial Public Class BoschSyncClass
                     'mapping users and cards
                     For Each _card As BadgeData In listCards
 
-                        If htUserLookup.ContainsKey(_card.external_data_2) Then
-                            _card.user_id = CType(htUserLookup.Item(_card.external_data_2), Integer)
+                        If htUserLookup.ContainsKey(m_sIDPrefix & _card.external_data_2) Then
+                            _card.user_id = CType(htUserLookup.Item(m_sIDPrefix & _card.external_data_2), Integer)
                         Else
                             ' Badges whose person is not in the local users table keep -1 as their
                             ' user_id.

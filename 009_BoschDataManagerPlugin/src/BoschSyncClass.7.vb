@@ -265,13 +265,13 @@ Partial Public Class BoschSyncClass
 
         ' -1 marks a zone whose AREASRC or AREADEST id was not found in htZones.
         Dim zone_in_id As Integer = -1
-        If htZones.ContainsKey(areascr) Then
-            zone_in_id = htZones(areascr)
+        If htZones.ContainsKey(m_sIDPrefix & areascr) Then
+            zone_in_id = htZones(m_sIDPrefix & areascr)
         End If
 
         Dim zone_out_id As Integer = -1
-        If htZones.ContainsKey(areadest) Then
-            zone_out_id = htZones(areadest)
+        If htZones.ContainsKey(m_sIDPrefix & areadest) Then
+            zone_out_id = htZones(m_sIDPrefix & areadest)
         End If
 
         Dim objDoor As New DoorData
@@ -456,8 +456,8 @@ Partial Public Class BoschSyncClass
 
         ' company_id is set only when the company is in htCompaniesLookup; otherwise it keeps its
         ' default.
-        If htCompaniesLookup.ContainsKey(data5.value) Then
-            objUser.company_id = htCompaniesLookup(data5.value)
+        If htCompaniesLookup.ContainsKey(m_sIDPrefix & data5.value) Then
+            objUser.company_id = htCompaniesLookup(m_sIDPrefix & data5.value)
         End If
 
         If Not String.IsNullOrEmpty(data6.value) Then

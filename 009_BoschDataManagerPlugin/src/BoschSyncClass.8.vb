@@ -130,8 +130,8 @@ Partial Public Class BoschSyncClass
 
         ' MapGroupsReaders later parses this value as an integer timezone id. An unknown tmid
         ' leaves external_data unset.
-        If tzLookup.ContainsKey(colTimezone.value) Then
-            loGroup.external_data = tzLookup(colTimezone.value)
+        If tzLookup.ContainsKey(m_sIDPrefix & colTimezone.value) Then
+            loGroup.external_data = tzLookup(m_sIDPrefix & colTimezone.value)
         End If
 
         'if this is set, don't overwrite it
@@ -167,15 +167,15 @@ Partial Public Class BoschSyncClass
 
 
         'lookup the external IDs for group and user in our system
-        If htUserLookup.ContainsKey(colUserExtId.value) Then
-            loGroup.user_id = htUserLookup.Item(colUserExtId.value)
+        If htUserLookup.ContainsKey(m_sIDPrefix & colUserExtId.value) Then
+            loGroup.user_id = htUserLookup.Item(m_sIDPrefix & colUserExtId.value)
         Else
-            loGroup.user_id = g_dbconn.GetIDFromField(colUserExtId.value, "users", "external_id", 1, False, Nothing, Nothing, False)
+            loGroup.user_id = g_dbconn.GetIDFromField(m_sIDPrefix & colUserExtId.value, "users", "external_id", 1, False, Nothing, Nothing, False)
         End If
-        If htGroupLookup.ContainsKey(colGroupExtId.value) Then
-            loGroup.group_id = htGroupLookup.Item(colGroupExtId.value)
+        If htGroupLookup.ContainsKey(m_sIDPrefix & colGroupExtId.value) Then
+            loGroup.group_id = htGroupLookup.Item(m_sIDPrefix & colGroupExtId.value)
         Else
-            loGroup.group_id = g_dbconn.GetIDFromField(colGroupExtId.value, "groups", "external_id", 1, False, Nothing, Nothing, False)
+            loGroup.group_id = g_dbconn.GetIDFromField(m_sIDPrefix & colGroupExtId.value, "groups", "external_id", 1, False, Nothing, Nothing, False)
         End If
 
         loGroup.external_id = colGroupId.value
@@ -202,8 +202,8 @@ Partial Public Class BoschSyncClass
         ' CInt throws on an empty or non-numeric direction.
         Dim nDirection As Integer = CInt(colDirection.value)
         'If lookup contains reader ... save ID of BOSCH one
-        If htReaderLookup.ContainsKey(colDevId.value) Then
-            Dim reader = CType(htReaderLookup(colDevId.value), ReaderData)
+        If htReaderLookup.ContainsKey(m_sIDPrefix & colDevId.value) Then
+            Dim reader = CType(htReaderLookup(m_sIDPrefix & colDevId.value), ReaderData)
             ' A reader whose external_data is "I" accepts only IN or IO permissions. Every other
             ' reader accepts only OUT or IO.
             Select Case reader.external_data
@@ -221,8 +221,8 @@ Partial Public Class BoschSyncClass
         End If
         ' Do not process if there are no readers
         If group.reader_id < 1 Then Return Nothing
-        If htGroupLookup.ContainsKey(colAuthId.value) Then
-            Dim loGroup = CType(htGroupLookup(colAuthId.value), GroupData)
+        If htGroupLookup.ContainsKey(m_sIDPrefix & colAuthId.value) Then
+            Dim loGroup = CType(htGroupLookup(m_sIDPrefix & colAuthId.value), GroupData)
             group.group_id = loGroup.id
             'get the TImezone
             Dim nTimezoneID As Integer = 0

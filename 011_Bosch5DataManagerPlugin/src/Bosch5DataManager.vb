@@ -435,10 +435,10 @@ Public Class Bosch5DataManager
                 Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORED
             End If
 
-            sUserAccessExtID = NullToString(dt.Rows(0)("user_external"), "")
+            sUserAccessExtID = RemoveDMPrefix(NullToString(dt.Rows(0)("user_external"), ""))
             sFirstName = NullToString(dt.Rows(0)("first_name"), "")
             sLastName = NullToString(dt.Rows(0)("last_name"), "")
-            sCardID = NullToString(dt.Rows(0)("badge_external"), "")
+            sCardID = RemoveDMPrefix(NullToString(dt.Rows(0)("badge_external"), ""))
             sBadgeNumStr = NullToString(dt.Rows(0)("badge_no"), "")
             sEmpIDStr = NullToString(dt.Rows(0)("facility_code"), "")
         End If
@@ -485,13 +485,13 @@ Public Class Bosch5DataManager
                 If NullToInteger(dtDoor.Rows(0)("zone_2_id"), -1) = obj.zone_end_id Then
                     NullToString(dtDoor.Rows(0)("reader_1_external"), "")
                     sReaderNameValue = NullToString(dtDoor.Rows(0)("reader_1_name"), "")
-                    sAreaID = NullToString(dtDoor.Rows(0)("zone_2_external"), "")
+                    sAreaID = RemoveDMPrefix(NullToString(dtDoor.Rows(0)("zone_2_external"), ""))
                     sAreaNameValue = NullToString(dtDoor.Rows(0)("zone_2_name"), "")
                     sAreaOldNameValue = NullToString(dtDoor.Rows(0)("zone_1_name"), "")
                 Else
                     NullToString(dtDoor.Rows(0)("reader_2_external"), "")
                     sReaderNameValue = NullToString(dtDoor.Rows(0)("reader_2_name"), "")
-                    sAreaID = NullToString(dtDoor.Rows(0)("zone_1_external"), "")
+                    sAreaID = RemoveDMPrefix(NullToString(dtDoor.Rows(0)("zone_1_external"), ""))
                     sAreaNameValue = NullToString(dtDoor.Rows(0)("zone_1_name"), "")
                     sAreaOldNameValue = NullToString(dtDoor.Rows(0)("zone_2_name"), "")
                 End If

@@ -144,6 +144,7 @@ Partial Public Class Bosch5SyncClass
     Private bClientListSync As New Object
 
     Private htUDFs As Hashtable = New Hashtable
+    Private m_sIDPrefix As String = ""
 
     ''' <summary>
     ''' The callbacks and the connection are stored before SetSettings runs. SetSettings assigns the
@@ -225,6 +226,7 @@ Partial Public Class Bosch5SyncClass
         If m_htSettings.ContainsKey("mt_events") Then
             m_bMultiThreadedEvents = CBool(m_htSettings("mt_events"))
         End If
+        If NullToString(m_htSettings("id_prefix"), "") <> "" Then m_sIDPrefix = m_htSettings("id_prefix") & "_"
         If m_htSettings.ContainsKey("download_pictures") Then
             m_bDownloadPictures = CBool(m_htSettings("download_pictures"))
         End If

@@ -474,7 +474,7 @@ Partial Public Class Bosch5SyncClass
                             For Each lPerson In lPersons
                                 Dim oPerson = CType(lPerson, UserData)
                                 If oPerson.is_visitor = True Then
-                                    oPerson.host_id = CInt(htUsers(oPerson.external_data))
+                                    oPerson.host_id = CInt(htUsers(m_sIDPrefix & oPerson.external_data))
                                 End If
                             Next
                         End If
@@ -628,8 +628,8 @@ Partial Public Class Bosch5SyncClass
                     If htUserLookup Is Nothing Then htUserLookup = GetTableMappingsIntoHashTable("users")
 
                     For Each oBadge As BadgeData In lCards
-                        If htUserLookup.ContainsKey(oBadge.external_data_2) Then
-                            oBadge.user_id = CInt(htUserLookup(oBadge.external_data_2))
+                        If htUserLookup.ContainsKey(m_sIDPrefix & oBadge.external_data_2) Then
+                            oBadge.user_id = CInt(htUserLookup(m_sIDPrefix & oBadge.external_data_2))
                         Else
                             ' -1 marks a card whose person (external_data_2) has no local user
                             ' mapping.

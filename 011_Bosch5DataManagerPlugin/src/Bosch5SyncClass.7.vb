@@ -417,7 +417,7 @@ Partial Public Class Bosch5SyncClass
                     Dim iCount As Integer = 0
                     Do While (QUERY.FetchNextRow)
                         iCount += 1
-                        Dim userLastZone = MapUserLastZone(QUERY, htZones)
+                        Dim userLastZone = MapUserLastZone(QUERY, htZones, m_sIDPrefix)
                         If (userLastZone IsNot Nothing) Then
                             lUserZones.Add(userLastZone)
                         End If
@@ -549,14 +549,14 @@ Partial Public Class Bosch5SyncClass
         Dim areadest = Me.ParseParameter(sParameters, "AREADEST")
 
         Dim iAreaSrc As Integer = -1
-        If htZones.ContainsKey(areasrc) Then
+        If htZones.ContainsKey(m_sIDPrefix & areasrc) Then
             ' A zone missing from the lookup leaves the id at -1, not Nothing.
-            iAreaSrc = htZones(areasrc)
+            iAreaSrc = htZones(m_sIDPrefix & areasrc)
         End If
 
         Dim iAreaDest As Integer = -1
-        If htZones.ContainsKey(areadest) Then
-            iAreaDest = htZones(areadest)
+        If htZones.ContainsKey(m_sIDPrefix & areadest) Then
+            iAreaDest = htZones(m_sIDPrefix & areadest)
         End If
 
         Dim door As New DoorData
@@ -698,8 +698,8 @@ Partial Public Class Bosch5SyncClass
         End If
 
         ' A company id not in the lookup leaves company_id unset.
-        If (htCompaniesLookup.ContainsKey(cv_companyid.value)) Then
-            xUser.company_id = htCompaniesLookup(cv_companyid.value)
+        If (htCompaniesLookup.ContainsKey(m_sIDPrefix & cv_companyid.value)) Then
+            xUser.company_id = htCompaniesLookup(m_sIDPrefix & cv_companyid.value)
         End If
 
         If (Not String.IsNullOrEmpty(cv_department.value)) Then

@@ -286,10 +286,10 @@ Partial Public Class Bosch5SyncClass
             results.name = results.name + ": " + sName.value
         End If
 
-        If tzLookup.ContainsKey(tmid.value) Then
+        If tzLookup.ContainsKey(m_sIDPrefix & tmid.value) Then
             ' This stores the value found for the group's tmid, which MapGroupsReaders later reads
             ' back as an integer timezone id.
-            results.external_data = tzLookup(tmid.value)
+            results.external_data = tzLookup(m_sIDPrefix & tmid.value)
         End If
 
         results.external_data_2 = getExternalUpdatedOrCreatedAt(QUERY)
@@ -311,15 +311,15 @@ Partial Public Class Bosch5SyncClass
         results.external_data_2 = AuthID.value
         'The rows include: AUTHID (Authorization ID of the group) and PERSID (User which is in that group)
 
-        If htUserLookup.ContainsKey(PersID.value) Then
-            results.user_id = htUserLookup(PersID.value)
+        If htUserLookup.ContainsKey(m_sIDPrefix & PersID.value) Then
+            results.user_id = htUserLookup(m_sIDPrefix & PersID.value)
         Else
-            results.user_id = g_dbconn.GetIDFromField(PersID.value, "users", "external_id", 1, False, Nothing, Nothing, False)
+            results.user_id = g_dbconn.GetIDFromField(m_sIDPrefix & PersID.value, "users", "external_id", 1, False, Nothing, Nothing, False)
         End If
-        If htGroupLookup.ContainsKey(AuthID.value) Then
-            results.group_id = htGroupLookup(AuthID.value)
+        If htGroupLookup.ContainsKey(m_sIDPrefix & AuthID.value) Then
+            results.group_id = htGroupLookup(m_sIDPrefix & AuthID.value)
         Else
-            results.group_id = g_dbconn.GetIDFromField(AuthID.value, "groups", "external_id", 1, False, Nothing, Nothing, False)
+            results.group_id = g_dbconn.GetIDFromField(m_sIDPrefix & AuthID.value, "groups", "external_id", 1, False, Nothing, Nothing, False)
         End If
 
 
@@ -339,8 +339,8 @@ Partial Public Class Bosch5SyncClass
         ' CInt throws when direction is empty or not numeric.
         Dim iDirection = CInt(Direction.value)
 
-        If htReaderLookup.ContainsKey(DevId.value) Then
-            Dim reader As ReaderData = htReaderLookup(DevId.value)
+        If htReaderLookup.ContainsKey(m_sIDPrefix & DevId.value) Then
+            Dim reader As ReaderData = htReaderLookup(m_sIDPrefix & DevId.value)
             Dim reader_is_in As Boolean = reader.external_data = "I"
             ' Direction 1 grants the group only readers whose external_data is "I", direction 2
             ' only the other readers, and 3 grants both. Any other value leaves reader_id unset
@@ -358,11 +358,11 @@ Partial Public Class Bosch5SyncClass
             Return Nothing
         End If
 
-        If htGroupLookup.ContainsKey(AuthId.value) Then
+        If htGroupLookup.ContainsKey(m_sIDPrefix & AuthId.value) Then
             ' Values in this lookup are GroupData objects. Their external_data carries the
             ' timezone id set by MapGroups and is parsed as an integer here. A value that is not
             ' positive leaves timezone_id at its default.
-            Dim grp As GroupData = htGroupLookup(AuthId.value)
+            Dim grp As GroupData = htGroupLookup(m_sIDPrefix & AuthId.value)
             results.group_id = grp.id
             Dim temp_tzid = 0
             Integer.TryParse(grp.external_data, temp_tzid)

@@ -24,15 +24,15 @@ Partial Public Class Bosch5SyncClass
 
     ' A row of currentaccessstate: the person (persid) is in the area (areaid) since accesstime; Nothing for an
     ' area not synced as a zone. 009's BoschSyncClass maps its rows here too.
-    Public Shared Function MapUserLastZone(QUERY As ACEQuery, htZones As Hashtable) As BaseData
+    Public Shared Function MapUserLastZone(QUERY As ACEQuery, htZones As Hashtable, sPrefix As String) As BaseData
         Dim cvPersId As New ACEColumnValue
         Dim cvAreaId As New ACEColumnValue
         Dim cvTime As New ACEColumnValue
         QUERY.GetRowData("persid", cvPersId)
         QUERY.GetRowData("areaid", cvAreaId)
         QUERY.GetRowData("accesstime", cvTime)
-        If String.IsNullOrEmpty(cvPersId.value) OrElse Not htZones.ContainsKey(cvAreaId.value) Then Return Nothing
-        Dim ud As New UserLastZoneData With {.external_id = cvPersId.value, .current_zone_id = CInt(htZones(cvAreaId.value))}
+        If String.IsNullOrEmpty(cvPersId.value) OrElse Not htZones.ContainsKey(sPrefix & cvAreaId.value) Then Return Nothing
+        Dim ud As New UserLastZoneData With {.external_id = sPrefix & cvPersId.value, .current_zone_id = CInt(htZones(sPrefix & cvAreaId.value))}
         If Not String.IsNullOrEmpty(cvTime.value) Then
             ud.current_zone_timestamp = Date.ParseExact(cvTime.value, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
             ud.last_seen_timestamp = ud.current_zone_timestamp
@@ -53,11 +53,11 @@ Partial Public Class Bosch5SyncClass
     ' The event number (id) moves last_event on (bSuccess); a line naming a card (cardno) on a device (devid)
     ' becomes a badge activity of its person (persid) and card (cardid), granted when state is 1.
     Private Function MapActivity(sMessage As String, ByRef bSuccess As Boolean) As ActivityData
-        Return MapActivity(sMessage, m_lLastEvent, bSuccess, Function(sTable) GetTableMappingsIntoHashTable(sTable))
+        Return MapActivity(sMessage, m_lLastEvent, bSuccess, Function(sTable) GetTableMappingsIntoHashTable(sTable), m_sIDPrefix)
     End Function
 
     ' The same for 009's BoschSyncClass, with its last event number and table mappings.
-    Public Shared Function MapActivity(sMessage As String, ByRef lLastEvent As Long, ByRef bSuccess As Boolean, getMappings As Func(Of String, Hashtable)) As ActivityData
+    Public Shared Function MapActivity(sMessage As String, ByRef lLastEvent As Long, ByRef bSuccess As Boolean, getMappings As Func(Of String, Hashtable), sPrefix As String) As ActivityData
         bSuccess = False
         Dim sLine As String = sMessage.Trim()
         Dim iSlash As Integer = sLine.IndexOf(" /")
@@ -83,8 +83,8 @@ Partial Public Class Bosch5SyncClass
         Dim htReaders = getMappings("readers")
         Return New BadgeActivityData With {.external_id = htValues("id"), .badge_no = htValues("cardno"), .timestamp = dtTime,
                                            .entry_granted = (htValues("state") = "1"), .full_text = sLine,
-                                           .user_id = CInt(htUsers(htValues("persid"))), .badge_id = CInt(htBadges(htValues("cardid"))),
-                                           .reader_id = CInt(htReaders(htValues("devid")))}
+                                           .user_id = CInt(htUsers(sPrefix & htValues("persid"))), .badge_id = CInt(htBadges(sPrefix & htValues("cardid"))),
+                                           .reader_id = CInt(htReaders(sPrefix & htValues("devid")))}
     End Function
 
 End Class

@@ -1352,7 +1352,7 @@ Public Class protegeDataManager
 
                             Dim sSQL As String = "SELECT * From doors WHERE external_id = @door AND deleted_at IS NULL"
                             Dim paramsDoor As New List(Of Common.DbParameter)
-                            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, iDoorID))
+                            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, GetExternalIDPrefix() & iDoorID))
                             Dim dtData As DataTable = g_dbConn.GetDataTableBySQL(sSQL, paramsDoor, conn, Nothing, sErr)
                             If Not dtData Is Nothing AndAlso dtData.Rows.Count > 0 Then
                                 If lrdr Is Nothing Then
@@ -1360,7 +1360,7 @@ Public Class protegeDataManager
                                 End If
                                 ' The schedule comes from the door entry itself and is looked up
                                 ' among local timezones by external ID.
-                                Dim iTzID As Integer = g_dbConn.GetIDFromField(modGeneral.NullToString(xDoor.Descendants("Schedule").Value, ""), "timezones", "external_id", 1, False, conn, Nothing, False)
+                                Dim iTzID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & modGeneral.NullToString(xDoor.Descendants("Schedule").Value, ""), "timezones", "external_id", 1, False, conn, Nothing, False)
 
                                 Dim gd As GroupReaderData = Nothing
                                 Dim gdOut As GroupReaderData = Nothing
@@ -1437,7 +1437,7 @@ Public Class protegeDataManager
 
                                     For Each DoorSchedule As KeyValuePair(Of Integer, Integer) In lDoorIDs
                                         Dim iDoorID As Integer = DoorSchedule.Key
-                                        Dim sSQL As String = "SELECT * FROM doors LEFT JOIN readers as rEntry ON rEntry.id = doors.external_entry_reader_id LEFT JOIN readers rExit ON rExit.id = doors.external_exit_reader_id WHERE doors.deleted_at IS NULL AND doors.external_id = '" & iDoorID & "'"
+                                        Dim sSQL As String = "SELECT * FROM doors LEFT JOIN readers as rEntry ON rEntry.id = doors.external_entry_reader_id LEFT JOIN readers rExit ON rExit.id = doors.external_exit_reader_id WHERE doors.deleted_at IS NULL AND doors.external_id = '" & GetExternalIDPrefix() & iDoorID & "'"
                                         Dim dtDoor As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
                                         If Not dtDoor Is Nothing AndAlso dtDoor.Rows.Count > 0 Then
 
@@ -1462,9 +1462,9 @@ Public Class protegeDataManager
                                                 ' the schedule set on the access-level entry applies
                                                 ' to every door in the group.
                                                 If m_bUseDoorGroupSchedule Then
-                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(DoorSchedule.Value, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
+                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & DoorSchedule.Value, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
                                                 Else
-                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(iScheduleID, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
+                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & iScheduleID, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
                                                 End If
 
                                                 groupReaderEntry.group_id = iGroupID
@@ -1489,9 +1489,9 @@ Public Class protegeDataManager
                                                 Dim iReaderExitID As Integer = modGeneral.NullToInteger(dtDoor.Rows(0).Item("external_exit_reader_id"), -1)
                                                 Dim iDoorEntryZoneID As Integer = -1
                                                 If m_bUseDoorGroupSchedule Then
-                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(DoorSchedule.Value, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
+                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & DoorSchedule.Value, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
                                                 Else
-                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(iScheduleID, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
+                                                    iDoorEntryZoneID = modGeneral.NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & iScheduleID, "timezones", "external_id", 1, False, conn, Nothing, False), -1)
                                                 End If
 
                                                 groupReaderExit.group_id = iGroupID
@@ -1690,7 +1690,7 @@ Public Class protegeDataManager
                         Dim gu As New GroupUserData
 
                         gu.user_id = iUserID
-                        gu.group_id = g_dbConn.GetIDFromField(modGeneral.NullToString(xGrpUser.Descendants("UserAccessLevel").Value, ""), "groups", "external_id", 1, False, conn, Nothing, False)
+                        gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & modGeneral.NullToString(xGrpUser.Descendants("UserAccessLevel").Value, ""), "groups", "external_id", 1, False, conn, Nothing, False)
                         gu.external_id = iID & "_" & modGeneral.NullToString(xGrpUser.Descendants("UserAccessLevel").Value, "")
 
                         groups.Add(gu)
@@ -1710,7 +1710,7 @@ Public Class protegeDataManager
                         Dim gu As New GroupUserData
 
                         gu.user_id = iUserID
-                        gu.group_id = g_dbConn.GetIDFromField("AREAS_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, ""), "groups", "external_id", 1, False, conn, Nothing, False)
+                        gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & "AREAS_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, ""), "groups", "external_id", 1, False, conn, Nothing, False)
                         gu.external_id = iID & "_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, "")
 
                         groups.Add(gu)
@@ -1794,8 +1794,8 @@ Public Class protegeDataManager
 
             ' Areas are resolved by server ID among local zones. That is why zones are synced
             ' before doors.
-            bd.zone_2_id = g_dbConn.GetIDFromField(xEl.Descendants("AreaInsideDoor").Value, "zones", "external_id", 1, False, conn, Nothing, False)
-            bd.zone_1_id = g_dbConn.GetIDFromField(xEl.Descendants("AreaOutsideDoor").Value, "zones", "external_id", 1, False, conn, Nothing, False)
+            bd.zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & xEl.Descendants("AreaInsideDoor").Value, "zones", "external_id", 1, False, conn, Nothing, False)
+            bd.zone_1_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & xEl.Descendants("AreaOutsideDoor").Value, "zones", "external_id", 1, False, conn, Nothing, False)
 
             If modGeneral.NullToInteger(bd.zone_2_id, -1) < 1 Or modGeneral.NullToString(bd.zone_1_id, "") < 1 Then
                 'FAILED to get the zone, use the data already in the DB
@@ -1803,7 +1803,7 @@ Public Class protegeDataManager
                 ' When an area cannot be resolved, the zone IDs already stored for this door are
                 ' kept rather than cleared.
                 Dim sSQLDoorZones As String
-                sSQLDoorZones = "SELECT zone_1_id, zone_2_id FROM doors WHERE deleted_at IS NULL AND external_id='" & iID & "'"
+                sSQLDoorZones = "SELECT zone_1_id, zone_2_id FROM doors WHERE deleted_at IS NULL AND external_id='" & GetExternalIDPrefix() & iID & "'"
                 Dim dtDoorZones As DataTable = g_dbConn.GetDataTableBySQL(sSQLDoorZones, conn, Nothing, sErr)
                 If Not dtDoorZones Is Nothing AndAlso dtDoorZones.Rows.Count > 0 Then
                     If modGeneral.NullToInteger(bd.zone_1_id, -1) < 1 Then
@@ -1818,8 +1818,8 @@ Public Class protegeDataManager
             End If
 
             ' Reader IDs come from the rows MapReaders produced for this door on the same page.
-            bd.external_entry_reader_id = g_dbConn.GetIDFromField(iID & "_Entry", "readers", "external_id", 1, False, conn, Nothing, False)
-            bd.external_exit_reader_id = g_dbConn.GetIDFromField(iID & "_Exit", "readers", "external_id", 1, False, conn, Nothing, False)
+            bd.external_entry_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iID & "_Entry", "readers", "external_id", 1, False, conn, Nothing, False)
+            bd.external_exit_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iID & "_Exit", "readers", "external_id", 1, False, conn, Nothing, False)
         End If
 
         Return bd
@@ -1870,7 +1870,7 @@ Public Class protegeDataManager
 
                             Dim gz As New GroupZoneData
                             gz.group_id = iID
-                            gz.zone_id = g_dbConn.GetIDFromField(xAG.Descendants("Area").Value, "zones", "external_id", 1, False, conn, Nothing, False)
+                            gz.zone_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & xAG.Descendants("Area").Value, "zones", "external_id", 1, False, conn, Nothing, False)
 
                             gz.external_id = gz.group_id & "_" & gz.zone_id
 
@@ -1937,7 +1937,7 @@ Public Class protegeDataManager
 
             Dim params As New List(Of Common.DbParameter)
             params.Add(g_dbConn.NewDbParameter("badge", DbType.String, eventData.sBadge))
-            params.Add(g_dbConn.NewDbParameter("user", DbType.String, eventData.sUserID))
+            params.Add(g_dbConn.NewDbParameter("user", DbType.String, GetExternalIDPrefix() & eventData.sUserID))
 
             Dim dtData As DataTable = g_dbConn.GetDataTableBySQL(sql, params, conn, Nothing, sErr)
 
@@ -1970,7 +1970,7 @@ Public Class protegeDataManager
                 Dim doorsSql As String = GetDoorsSQL()
 
                 Dim paramsDoor As New List(Of Common.DbParameter)
-                paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, eventData.sDoorID))
+                paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, GetExternalIDPrefix() & eventData.sDoorID))
 
                 Dim dtDoor As DataTable = g_dbConn.GetDataTableBySQL(doorsSql, paramsDoor, conn, Nothing, sErr)
 
@@ -2115,7 +2115,7 @@ Public Class protegeDataManager
                                     "LEFT JOIN users u ON u.id = ba.user_id" &
                                     " where u.external_id=@user AND ba.timestamp > '" & sTimestampLow & "' AND ba.timestamp < '" & sTimestampHigh & "' "
             Dim paramsDup As New List(Of Common.DbParameter)
-            paramsDup.Add(g_dbConn.NewDbParameter("user", DbType.String, eventData.sUserID))
+            paramsDup.Add(g_dbConn.NewDbParameter("user", DbType.String, GetExternalIDPrefix() & eventData.sUserID))
             Dim dtDup As DataTable = g_dbConn.GetDataTableBySQL(sDupSql, paramsDup, conn, Nothing, sErr)
             Dim iDupCheck As Integer = -1
             If Not dtDup Is Nothing AndAlso dtDup.Rows.Count > 0 Then
@@ -2129,14 +2129,14 @@ Public Class protegeDataManager
             End If
 
             uiz = New UserLastZoneData()
-            uiz.external_id = eventData.sUserID
+            uiz.external_id = GetExternalIDPrefix() & eventData.sUserID
             uiz.current_zone_timestamp = eventData.dtTimestamp
             uiz.last_seen_timestamp = uiz.current_zone_timestamp
 
             Dim doorsSql As String = GetDoorsSQL()
 
             Dim paramsDoor As New List(Of Common.DbParameter)
-            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, eventData.sDoorID))
+            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, GetExternalIDPrefix() & eventData.sDoorID))
 
             Dim dtDoor As DataTable = g_dbConn.GetDataTableBySQL(doorsSql, paramsDoor, conn, Nothing, sErr)
 
@@ -2391,7 +2391,7 @@ Public Class protegeDataManager
                     For Each de As DictionaryEntry In ht
                         ' The interval rows carry the local timezone ID, not the server schedule
                         ' ID. The lookup reads timezones raised just above.
-                        Dim iTimezoneID As Integer = g_dbConn.GetIDFromField(CStr(de.Key), "timezones", "external_id", 1, False, conn, Nothing, False)
+                        Dim iTimezoneID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(de.Key), "timezones", "external_id", 1, False, conn, Nothing, False)
                         Dim lbd As List(Of BaseData) = MapTimezoneIntervals(CType(de.Value, XElement), iTimezoneID, conn)
                         If Not lbd Is Nothing Then
                             lTimezoneIntervals.AddRange(lbd)
@@ -2554,7 +2554,7 @@ Public Class protegeDataManager
 
                             ' The local group ID is looked up after RaiseGroupsUpdated for the
                             ' same page. The group rows raised above are what this lookup reads.
-                            Dim iGroupID As Integer = g_dbConn.GetIDFromField(CStr(de.Key), "groups", "external_id", 1, False, conn, Nothing, False)
+                            Dim iGroupID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(de.Key), "groups", "external_id", 1, False, conn, Nothing, False)
                             Dim lgrTemp As List(Of BaseData) = MapGroupsReaders(CType(de.Value, XElement), iGroupID, conn, htDoorGroup)
 
                             If Not lgrTemp Is Nothing Then
@@ -2684,7 +2684,7 @@ Public Class protegeDataManager
                         conn.Open()
                         For Each de As DictionaryEntry In htZoneGroups
                             'AREAS_
-                            Dim iGroupID As Integer = g_dbConn.GetIDFromField("AREAS_" & CStr(de.Key), "groups", "external_id", 1, False, conn, Nothing, False)
+                            Dim iGroupID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & "AREAS_" & CStr(de.Key), "groups", "external_id", 1, False, conn, Nothing, False)
                             Dim lgrTemp As List(Of BaseData) = MapGroupsZones(CType(de.Value, XElement), iGroupID, conn, htZoneMapping)
                             If Not lgrTemp Is Nothing Then
                                 'Save all the group_zones for deletion lookup
@@ -2849,7 +2849,7 @@ Public Class protegeDataManager
                             ' stays empty for its badges and group rows.
                             Dim sSQLUser As String = "SELECT id, external_data FROM users WHERE external_id=@user AND deleted_at IS NULL"
                             Dim paramsUser As New List(Of Common.DbParameter)
-                            paramsUser.Add(g_dbConn.NewDbParameter("user", DbType.String, CStr(de.Key)))
+                            paramsUser.Add(g_dbConn.NewDbParameter("user", DbType.String, GetExternalIDPrefix() & CStr(de.Key)))
                             Dim dtUser As DataTable = g_dbConn.GetDataTableBySQL(sSQLUser, paramsUser, conn, Nothing, sUserErr)
                             If Not dtUser Is Nothing AndAlso dtUser.Rows.Count > 0 Then
                                 iUserID = modGeneral.NullToInteger(dtUser.Rows(0).Item("id"), -1)
@@ -3199,8 +3199,8 @@ Public Class protegeDataManager
         sUserName = obj.user_name
         ' A user not found locally is still sent, with user ID "0" and the name "User Unknown".
         If dtUserData.Rows.Count > 0 Then
-            sUserID = NullToString(dtUserData.Rows(0).Item("user_id"), "")
-            sGroupID = NullToString(dtUserData.Rows(0).Item("group_id"), "")
+            sUserID = RemoveDMPrefix(NullToString(dtUserData.Rows(0).Item("user_id"), ""))
+            sGroupID = RemoveDMPrefix(NullToString(dtUserData.Rows(0).Item("group_id"), ""))
             sGroupName = NullToString(dtUserData.Rows(0).Item("group_name"), "")
         Else
             sUserName = "User Unknown"
@@ -3239,7 +3239,7 @@ Public Class protegeDataManager
                 Else
                     If dtDoorData.Rows.Count > 0 Then
                         'Door ID found
-                        sDoor = NullToString(dtDoorData.Rows(0).Item("external_id"), "")
+                        sDoor = RemoveDMPrefix(NullToString(dtDoorData.Rows(0).Item("external_id"), ""))
                         sDoorName = NullToString(dtDoorData.Rows(0).Item("external_data"), "")
                         ' The door's external_data_2 holds the SiteID stored by MapDoors. It is
                         ' used both as the site in the event XML and as the site for AddRecord.
@@ -3291,7 +3291,7 @@ Public Class protegeDataManager
                     ' turns "17_Entry" or "17_Exit" back into door ID 17.
                     iCode = AccessGrantedEntry
                     sReaderName = reader.name
-                    sDoor = reader.external_id
+                    sDoor = RemoveDMPrefix(reader.external_id)
                     'Protege WX needs to pair entry and exit readers for credential
                     'input
                     sDoor = sDoor.Replace("_Entry", "")

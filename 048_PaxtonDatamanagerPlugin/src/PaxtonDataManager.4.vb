@@ -161,7 +161,7 @@ Partial Public Class PaxtonDataManager
                 For Each dr As DataRow In dtBadge.Rows
                     ' Keyed by the user's external_id. The value pairs the local user id with
                     ' end_date so MapBadges can link and expire a card.
-                    htExternalExpire(NullToInteger(dr("external_id"), -1)) = New KeyValuePair(Of Integer, DateTime)(NullToInteger(dr("id"), -1), NullToDate(dr("end_date")))
+                    htExternalExpire(NullToInteger(RemoveDMPrefix(dr("external_id")), -1)) = New KeyValuePair(Of Integer, DateTime)(NullToInteger(dr("id"), -1), NullToDate(dr("end_date")))
                 Next
             End If
 
@@ -490,7 +490,7 @@ Partial Public Class PaxtonDataManager
 
 
                 Dim alvs As IAccessLevelDetails = Nothing
-                alvs = GetGroupsReadersFromReader(c, di.Key)
+                alvs = GetGroupsReadersFromReader(c, RemoveDMPrefix(di.Key))
 
                 For Each alv As IAccessLevelDetailView In alvs.AccessLeveldetailsList()
                     Dim model As BaseData = MapGroupReader(alv, CType(htGroups, Hashtable), htDoors, htTimezones)
@@ -675,18 +675,18 @@ Partial Public Class PaxtonDataManager
                     d.name = CStr(dr("PeripheralName"))
                 Case 1
                     ' Stores the local reader id. A reader not yet synced gives Nothing.
-                    d.external_entry_reader_id = htReaders(dr("PeripheralID").ToString)
-                    If m_bMapZonesToDoor Then d.zone_2_id = htZones(dr("ToAreaID").ToString)
+                    d.external_entry_reader_id = htReaders(GetExternalIDPrefix() & dr("PeripheralID").ToString)
+                    If m_bMapZonesToDoor Then d.zone_2_id = htZones(GetExternalIDPrefix() & dr("ToAreaID").ToString)
                 Case 2
-                    d.external_exit_reader_id = htReaders(dr("PeripheralID").ToString)
-                    If m_bMapZonesToDoor Then d.zone_1_id = htZones(dr("ToAreaID").ToString)
+                    d.external_exit_reader_id = htReaders(GetExternalIDPrefix() & dr("PeripheralID").ToString)
+                    If m_bMapZonesToDoor Then d.zone_1_id = htZones(GetExternalIDPrefix() & dr("ToAreaID").ToString)
             End Select
         Next
         ' Zones then come from the local door with the same external_id, keeping zones assigned
         ' locally. A door with no local record gets none.
         If Not m_bMapZonesToDoor Then
             'Hash table was built, not from the paxton doors table, but instead from the DM doors table.
-            Dim ddDM As DoorData = CType(htDoors(di.Key.ToString), DoorData)
+            Dim ddDM As DoorData = CType(htDoors(GetExternalIDPrefix() & di.Key.ToString), DoorData)
             If ddDM IsNot Nothing Then
                 d.zone_1_id = ddDM.zone_1_id
                 d.zone_2_id = ddDM.zone_2_id
@@ -709,7 +709,7 @@ Partial Public Class PaxtonDataManager
             ti.end_time = New DateTime(1970, 1, 1, slot.EndTime.Hour(), slot.EndTime.Minute(), slot.EndTime.Second())
         End If
         ' Nothing when the slot's timezone has no local record.
-        ti.timezone_id = htTimeZones(slot.TimezoneId.ToString)
+        ti.timezone_id = htTimeZones(GetExternalIDPrefix() & slot.TimezoneId.ToString)
         GetDayFromPaxtonDay(ti, slot)
         Return ti
     End Function
@@ -721,9 +721,9 @@ Partial Public Class PaxtonDataManager
     Private Function MapGroupUser(groupdetails As IAccessLevelDetailView, iUserID As Integer, htGroupMapping As Hashtable) As BaseData
         Dim gu As GroupUserData = Nothing
 
-        If htGroupMapping.ContainsKey(groupdetails.AccessLevelId.ToString) Then
+        If htGroupMapping.ContainsKey(GetExternalIDPrefix() & groupdetails.AccessLevelId.ToString) Then
             gu = New GroupUserData()
-            Dim iGroupID As Integer = CType(htGroupMapping(groupdetails.AccessLevelId.ToString), Integer)
+            Dim iGroupID As Integer = CType(htGroupMapping(GetExternalIDPrefix() & groupdetails.AccessLevelId.ToString), Integer)
             gu.group_id = iGroupID
             gu.external_id = iGroupID & "_" & iUserID
             gu.user_id = iUserID
@@ -747,9 +747,9 @@ Partial Public Class PaxtonDataManager
             Dim iTimeZone As Integer = -1
 
             If alv.TimezoneId < 1 Then Return Nothing 'This seems to be due to the Permananent timezone not being selected. Or something. Either way, don't map it as it errors in paxton.  It's as if it's soft deleted in their table.  IT's a problem for now
-            If htGroups.ContainsKey(alv.AccessLevelId.ToString) Then iGroup = CType(htGroups(alv.AccessLevelId.ToString), Integer)
-            If htReaders.ContainsKey(alv.AreaId.ToString) Then iReader = CType(htReaders(alv.AreaId.ToString), Integer)
-            If htTimeZones.ContainsKey(alv.TimezoneId.ToString) Then iTimeZone = CType(htTimeZones(alv.TimezoneId.ToString), Integer)
+            If htGroups.ContainsKey(GetExternalIDPrefix() & alv.AccessLevelId.ToString) Then iGroup = CType(htGroups(GetExternalIDPrefix() & alv.AccessLevelId.ToString), Integer)
+            If htReaders.ContainsKey(GetExternalIDPrefix() & alv.AreaId.ToString) Then iReader = CType(htReaders(GetExternalIDPrefix() & alv.AreaId.ToString), Integer)
+            If htTimeZones.ContainsKey(GetExternalIDPrefix() & alv.TimezoneId.ToString) Then iTimeZone = CType(htTimeZones(GetExternalIDPrefix() & alv.TimezoneId.ToString), Integer)
 
             If iGroup > -1 AndAlso iReader > -1 AndAlso iTimeZone > -1 Then
                 r = New GroupReaderData()
@@ -852,7 +852,7 @@ Partial Public Class PaxtonDataManager
                                                           u.last_name, u.first_name
                                                           FROM users u
                                                           LEFT JOIN badges b ON b.user_id = u.id
-                                                          WHERE u.deleted_at IS NULL AND u.external_id = '" & ev.iUserID & "'
+                                                          WHERE u.deleted_at IS NULL AND u.external_id = '" & GetExternalIDPrefix() & ev.iUserID & "'
                                                           AND b.deleted_at IS NULL AND b.badge_no = '" & ev.iCardNumber & "'"
         dt = g_dbConn.GetDataTableBySQL(sSQL, conn, trans, sErr)
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -906,7 +906,7 @@ Partial Public Class PaxtonDataManager
         End If
 
         ' Keyed by the Paxton user id, not a local id.
-        ulz.external_id = ev.iUserID
+        ulz.external_id = GetExternalIDPrefix() & ev.iUserID
         ulz.current_zone_timestamp = ev.dtEventDateTime.ToUniversalTime
         ulz.last_seen_timestamp = ev.dtEventDateTime.ToUniversalTime
 

@@ -197,12 +197,12 @@ Partial Public Class GenetecDataManager
                     ' Only the first matching row is used.
                     If dtDoor.Rows.Count > 0 Then 'exactly one door with this reader
                         iDoorID = NullToInteger(dtDoor.Rows(0).Item("door_id"), -1)
-                        If NullToString(dtDoor.Rows(0).Item("exit_external"), "") = readerGuid.ToString Then
+                        If NullToString(dtDoor.Rows(0).Item("exit_external"), "") = GetExternalIDPrefix() & readerGuid.ToString Then
                             iReaderID = NullToInteger(dtDoor.Rows(0).Item("exit_id"), -1)
                             'this reader is an "exit" so the entry zone_id will become the start_zone, the exit (1) the end_zone
                             iEndZoneID = NullToInteger(dtDoor.Rows(0).Item("zone_1_id"), -1)
                             iStartZoneID = NullToInteger(dtDoor.Rows(0).Item("zone_2_id"), -1)
-                        ElseIf NullToString(dtDoor.Rows(0).Item("entry_external"), "") = readerGuid.ToString Then
+                        ElseIf NullToString(dtDoor.Rows(0).Item("entry_external"), "") = GetExternalIDPrefix() & readerGuid.ToString Then
                             ' An entry reader moves the user from zone_1 into zone_2, the reverse
                             ' of the exit case above.
                             iReaderID = NullToInteger(dtDoor.Rows(0).Item("entry_id"), -1)

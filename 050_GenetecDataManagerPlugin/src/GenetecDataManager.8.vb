@@ -135,12 +135,12 @@ Partial Public Class GenetecDataManager
                         ' The direction depends on which reader matched. The exit reader moves
                         ' the user from zone 2 to zone 1, and the entry reader from zone 1 to
                         ' zone 2. iExitReaderId holds whichever reader matched.
-                        If NullToString(dtDoor.Rows(0).Item("exit_external"), "") = se.AccessPointGuid Then
+                        If NullToString(dtDoor.Rows(0).Item("exit_external"), "") = GetExternalIDPrefix() & se.AccessPointGuid Then
 
                             iExitReaderId = NullToInteger(dtDoor.Rows(0).Item("exit_id"), -1)
                             iZoneStartId = NullToInteger(dtDoor.Rows(0).Item("zone_2_id"), -1)
                             iZoneEndId = NullToInteger(dtDoor.Rows(0).Item("zone_1_id"), -1)
-                        ElseIf NullToString(dtDoor.Rows(0).Item("entry_external"), "") = se.AccessPointGuid Then
+                        ElseIf NullToString(dtDoor.Rows(0).Item("entry_external"), "") = GetExternalIDPrefix() & se.AccessPointGuid Then
 
                             iExitReaderId = NullToInteger(dtDoor.Rows(0).Item("entry_id"), -1)
                             iZoneStartId = NullToInteger(dtDoor.Rows(0).Item("zone_1_id"), -1)

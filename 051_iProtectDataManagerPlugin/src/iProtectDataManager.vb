@@ -449,7 +449,7 @@ Public Class iProtectDataManager
                 zone.external_id = NullToString(row("external_id"), "")
                 ' A failed query for one zone is logged, and the remaining zones are still
                 ' processed.
-                Dim dt As DataTable = Me.XMLSQLQuery(lsColumns, "ACCESSKEYVIEW", Nothing, sErr, "AREANR=" & ToSqlLiteral(zone.external_id), sInnerJoin)
+                Dim dt As DataTable = Me.XMLSQLQuery(lsColumns, "ACCESSKEYVIEW", Nothing, sErr, "AREANR=" & ToSqlLiteral(RemoveDMPrefix(zone.external_id)), sInnerJoin)
 
                 If dt Is Nothing Then
                     Me.RaiseLoggedEvent("Error making XMLSQL Query: " & sErr, LOG_TYPE.ERROR)
@@ -1271,11 +1271,11 @@ Public Class iProtectDataManager
 
             Dim sExExternalReaderId = NullToString(dr("READERID"), "")
 
-            If htGroups.ContainsKey(gr.external_data) Then
-                gr.group_id = htGroups(gr.external_data)
+            If htGroups.ContainsKey(GetExternalIDPrefix() & gr.external_data) Then
+                gr.group_id = htGroups(GetExternalIDPrefix() & gr.external_data)
             End If
-            If htReaders.ContainsKey(sExExternalReaderId) Then
-                gr.reader_id = htReaders(sExExternalReaderId)
+            If htReaders.ContainsKey(GetExternalIDPrefix() & sExExternalReaderId) Then
+                gr.reader_id = htReaders(GetExternalIDPrefix() & sExExternalReaderId)
             End If
             Return gr
         Else
@@ -1340,11 +1340,11 @@ Public Class iProtectDataManager
 
             Dim sExExternalZoneId = NullToString(dr("AREAID"), "")
 
-            If htGroups.ContainsKey(gz.external_data) Then
-                gz.group_id = htGroups(gz.external_data)
+            If htGroups.ContainsKey(GetExternalIDPrefix() & gz.external_data) Then
+                gz.group_id = htGroups(GetExternalIDPrefix() & gz.external_data)
             End If
-            If htZones.ContainsKey(sExExternalZoneId) Then
-                gz.zone_id = htZones(sExExternalZoneId)
+            If htZones.ContainsKey(GetExternalIDPrefix() & sExExternalZoneId) Then
+                gz.zone_id = htZones(GetExternalIDPrefix() & sExExternalZoneId)
             End If
             Return gz
         Else
@@ -1418,7 +1418,7 @@ Public Class iProtectDataManager
             Dim existingUserLastZoneValue As DateTime = Nothing
 
             ' This runs one local query per occupancy row.
-            Dim dr1 As DataRowCollection = Me.g_dbConn.GetDataRowsBySQL("SELECT id,external_id,last_seen_timestamp from users where external_id = " & ToSqlLiteral(exUser), Nothing, Nothing, "")
+            Dim dr1 As DataRowCollection = Me.g_dbConn.GetDataRowsBySQL("SELECT id,external_id,last_seen_timestamp from users where external_id = " & ToSqlLiteral(GetExternalIDPrefix() & exUser), Nothing, Nothing, "")
             If Not dr1 Is Nothing AndAlso dr1.Count > 0 Then
 
                 existingUserLastZoneValue = NullToDate(dr1(0).Item("last_seen_timestamp"))
@@ -1426,7 +1426,7 @@ Public Class iProtectDataManager
                 ' here.
                 If existingUserLastZoneValue <> DateTime.MinValue AndAlso currentLastSeenValue > existingUserLastZoneValue Then
 
-                    ul.external_id = exUser
+                    ul.external_id = GetExternalIDPrefix() & exUser
                     ul.current_zone_id = NullToInteger(dr("AREANR"), -1)
                     ul.current_zone_timestamp = NullToDate(dr("AREANRTIME")).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
                     'Added last seen reader id to match that of Badge activity reader as all activities are from entry point

@@ -187,7 +187,7 @@ Partial Public Class OnGuardDataManager
 
                 'Reader is the Key and the Area is the Value
                 Dim htLnl_Reader_Entering As New Hashtable 'Table.  ID, External_ID, LNL_READERENTERSAREA.READER
-                Dim dtZones As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READERENTERSAREA.READER from zones INNER JOIN LNL_READERENTERSAREA ON LNL_READERENTERSAREA.AREA = zones.external_id ", conn, dbTrans, sWmiError)
+                Dim dtZones As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READERENTERSAREA.READER from zones INNER JOIN LNL_READERENTERSAREA ON LNL_READERENTERSAREA.AREA = REPLACE(zones.external_id, @prefix, '') ", New List(Of System.Data.Common.DbParameter) From {g_dbConn.NewDbParameter("prefix", DbType.String, GetExternalIDPrefix())}, conn, dbTrans, sWmiError)
                 For Each dr As DataRow In dtZones.Rows
                     ' A reader listed twice keeps the zone from the last row read. A null zone id
                     ' becomes -1.
@@ -196,7 +196,7 @@ Partial Public Class OnGuardDataManager
                 'Reader is the Key and the Area is the Value
                 Dim htLnl_Reader_Exits As New Hashtable 'Table.  ID, External_ID, LNL_READEREXITSAREA.READER
 
-                dtZones = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READEREXITSAREA.READER from zones INNER JOIN LNL_READEREXITSAREA ON LNL_READEREXITSAREA.AREA = zones.external_id ", conn, dbTrans, sWmiError)
+                dtZones = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READEREXITSAREA.READER from zones INNER JOIN LNL_READEREXITSAREA ON LNL_READEREXITSAREA.AREA = REPLACE(zones.external_id, @prefix, '') ", New List(Of System.Data.Common.DbParameter) From {g_dbConn.NewDbParameter("prefix", DbType.String, GetExternalIDPrefix())}, conn, dbTrans, sWmiError)
                 For Each dr As DataRow In dtZones.Rows
                     htLnl_Reader_Exits(dr("READER")) = NullToInteger(dr("id"), -1)
                 Next
@@ -255,7 +255,7 @@ Partial Public Class OnGuardDataManager
 
                         user.current_zone_timestamp = CDate(sEventTime)
                         user.last_seen_timestamp = CDate(sEventTime)
-                        user.external_id = oILBL("PersonID")
+                        user.external_id = GetExternalIDPrefix() & oILBL("PersonID")
                         'now see if the Reader Enters or Exists are in the Hash Tables above and do something about that.
                         Dim sReaderID As String = NullToString(oILBL("ReaderID"), "")
                         ' This key must match the READER values loaded into both reader maps, so
@@ -480,7 +480,7 @@ Partial Public Class OnGuardDataManager
             Dim htLnl_Reader_Entering As New Hashtable 'Table.  ID, External_ID, LNL_READERENTERSAREA.READER
 
             'Reader is the Key and the Area is the Value
-            Dim dtZones As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READERENTERSAREA.READER from zones INNER JOIN LNL_READERENTERSAREA ON LNL_READERENTERSAREA.AREA = zones.external_id ", conn, dbTrans, sError)
+            Dim dtZones As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, LNL_READERENTERSAREA.READER from zones INNER JOIN LNL_READERENTERSAREA ON LNL_READERENTERSAREA.AREA = REPLACE(zones.external_id, @prefix, '') ", New List(Of System.Data.Common.DbParameter) From {g_dbConn.NewDbParameter("prefix", DbType.String, GetExternalIDPrefix())}, conn, dbTrans, sError)
             ' Activities only need the entering map to resolve their zone.
             For Each dr As DataRow In dtZones.Rows
                 htLnl_Reader_Entering(dr("READER")) = NullToInteger(dr("id"), -1)

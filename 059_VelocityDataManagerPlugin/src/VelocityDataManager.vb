@@ -679,7 +679,7 @@ Public Class VelocityDataManager
                 ' with nothing added.
                 If oObj.iEventID = TRANSACTION_EVENTS.ACCESS_GRANTED Then
                     'Add or update occupancy for user who exited
-                    Dim getUsername As String = "SELECT u.external_id FROM badges b LEFT JOIN users u ON u.id = b.user_id WHERE b.deleted_at Is NULL And u.deleted_at Is NULL AND b.external_id =" & oObj.iU1D1
+                    Dim getUsername As String = "SELECT u.external_id FROM badges b LEFT JOIN users u ON u.id = b.user_id WHERE b.deleted_at Is NULL And u.deleted_at Is NULL AND b.external_id ='" & GetExternalIDPrefix() & oObj.iU1D1 & "'"
                     Dim dtUser As DataTable = g_dbConn.GetDataTableBySQL(getUsername, Nothing, Nothing, sErr)
 
                     If dtUser IsNot Nothing AndAlso dtUser.Rows.Count > 0 Then
@@ -1235,13 +1235,13 @@ Public Class VelocityDataManager
                                 If oAccessFunction.GroupType = ObjectTypes.FunctionGroup Then
                                     Dim gu As New GroupUserData()
                                     If indexByIDGroups IsNot Nothing Then
-                                        If indexByIDGroups.ContainsKey(oAccessFunction.GroupId.ToString()) Then
-                                            gu.group_id = CInt(indexByIDGroups(oAccessFunction.GroupId.ToString()))
+                                        If indexByIDGroups.ContainsKey(GetExternalIDPrefix() & oAccessFunction.GroupId.ToString()) Then
+                                            gu.group_id = CInt(indexByIDGroups(GetExternalIDPrefix() & oAccessFunction.GroupId.ToString()))
                                         Else
-                                            gu.group_id = g_dbConn.GetIDFromField(oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
+                                            gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
                                         End If
                                     Else
-                                        gu.group_id = g_dbConn.GetIDFromField(oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
+                                        gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
                                     End If
 
                                     gu.user_id = iUserID
@@ -1256,13 +1256,13 @@ Public Class VelocityDataManager
                                         ' prefix, as set in GetGroupsAndReaderGroups. A master
                                         ' group and a door group with the same ID, such as 5,
                                         ' become "MASTER_5" and "5" and do not collide.
-                                        If indexByIDGroups.ContainsKey("MASTER_" & oAccessFunction.GroupId.ToString()) Then
-                                            gu.group_id = CInt(indexByIDGroups("MASTER_" & oAccessFunction.GroupId.ToString()))
+                                        If indexByIDGroups.ContainsKey(GetExternalIDPrefix() & "MASTER_" & oAccessFunction.GroupId.ToString()) Then
+                                            gu.group_id = CInt(indexByIDGroups(GetExternalIDPrefix() & "MASTER_" & oAccessFunction.GroupId.ToString()))
                                         Else
-                                            gu.group_id = g_dbConn.GetIDFromField("MASTER_" & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
+                                            gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & "MASTER_" & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
                                         End If
                                     Else
-                                        gu.group_id = g_dbConn.GetIDFromField("MASTER_" & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
+                                        gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & "MASTER_" & oAccessFunction.GroupId.ToString(), "groups", "external_id", 1, False, dbConn, Nothing, False)
                                     End If
 
                                     gu.user_id = iUserID
@@ -1512,8 +1512,8 @@ Public Class VelocityDataManager
 
         ' An existing door is reused as it is. A new door gets the configured Zone1/Zone2 and
         ' the entry reader's local id, and a reader missing from htReaders gives 0.
-        If htExistingDoors.ContainsKey(rData.external_id) Then
-            ret = CType(htExistingDoors(rData.external_id), DoorData)
+        If htExistingDoors.ContainsKey(GetExternalIDPrefix() & rData.external_id) Then
+            ret = CType(htExistingDoors(GetExternalIDPrefix() & rData.external_id), DoorData)
         Else
             ret = New DoorData
             ret.external_id = rData.external_id
@@ -1521,7 +1521,7 @@ Public Class VelocityDataManager
 
             ret.zone_1_id = m_iZone1
             ret.zone_2_id = m_iZone2
-            ret.external_entry_reader_id = CInt(htReaders(rData.external_id))
+            ret.external_entry_reader_id = CInt(htReaders(GetExternalIDPrefix() & rData.external_id))
 
         End If
 
@@ -1629,13 +1629,13 @@ Public Class VelocityDataManager
         ' On a partial sync htUsers is Nothing, so every badge looks up its user in the
         ' database.
         If htUsers IsNot Nothing Then
-            If htUsers.ContainsKey(c.PersonID.ToString) Then
-                iXPEUserID = CInt(htUsers(c.PersonID.ToString))
+            If htUsers.ContainsKey(GetExternalIDPrefix() & c.PersonID.ToString) Then
+                iXPEUserID = CInt(htUsers(GetExternalIDPrefix() & c.PersonID.ToString))
             Else
-                iXPEUserID = g_dbConn.GetIDFromField(CStr(c.PersonID), "users", "external_id", 1, False, conn, Nothing, False)
+                iXPEUserID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(c.PersonID), "users", "external_id", 1, False, conn, Nothing, False)
             End If
         Else
-            iXPEUserID = g_dbConn.GetIDFromField(CStr(c.PersonID), "users", "external_id", 1, False, conn, Nothing, False)
+            iXPEUserID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(c.PersonID), "users", "external_id", 1, False, conn, Nothing, False)
         End If
 
         ret.user_id = iXPEUserID
@@ -1663,8 +1663,8 @@ Public Class VelocityDataManager
             ret = New Ralvaria.Models.GroupReaderData()
             ' A group or reader missing from the mapping returns Nothing, which CInt turns
             ' into 0.
-            ret.group_id = CInt(htGroups("MASTER_" & idg.MasterDoorGroupID.ToString()))
-            ret.reader_id = CInt(htReaders(d.Reader.ReaderID.ToString))
+            ret.group_id = CInt(htGroups(GetExternalIDPrefix() & "MASTER_" & idg.MasterDoorGroupID.ToString()))
+            ret.reader_id = CInt(htReaders(GetExternalIDPrefix() & d.Reader.ReaderID.ToString))
             ' For example, master group 5 with reader 12 gives the external_id "MASTER_5_12".
             ret.external_id = "MASTER_" & idg.MasterDoorGroupID & "_" & d.Reader.ReaderID
             ret.external_data = d.Reader.DoorName & "_" & d.Reader.ReaderID
@@ -1681,8 +1681,8 @@ Public Class VelocityDataManager
         Dim ret As Ralvaria.Models.GroupReaderData = Nothing
         If idg IsNot Nothing AndAlso d IsNot Nothing Then
             ret = New Ralvaria.Models.GroupReaderData()
-            ret.group_id = CInt(htGroups(idg.DoorGroupID.ToString()))
-            ret.reader_id = CInt(htReaders(d.Reader.ReaderID.ToString))
+            ret.group_id = CInt(htGroups(GetExternalIDPrefix() & idg.DoorGroupID.ToString()))
+            ret.reader_id = CInt(htReaders(GetExternalIDPrefix() & d.Reader.ReaderID.ToString))
             ' For example, door group 5 with reader 12 gives "5_12". Master groups use a
             ' "MASTER_" prefix, so the two do not overlap.
             ret.external_id = idg.DoorGroupID & "_" & d.Reader.ReaderID
@@ -1838,7 +1838,7 @@ Public Class VelocityDataManager
 
         Dim iBadgeNo As Integer = 0
         ' The badge's external_id must be an Integer, or the activity is rejected.
-        If Not Integer.TryParse(sExternalID, iBadgeNo) Then
+        If Not Integer.TryParse(RemoveDMPrefix(sExternalID), iBadgeNo) Then
             aRet = modXPEModelDataTypes.ACTIVITY_RESULT.HARDWARE_ERROR
             sErr = "Failed to convert externalID to integer"
             Return Nothing

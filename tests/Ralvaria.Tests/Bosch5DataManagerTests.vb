@@ -29,6 +29,10 @@ Public Class Bosch5DataManagerTests
         Return sGot
     End Function
 
+    ' Group users and group readers by their user, group and reader names.
+    Friend Const GroupUsersSQL As String = "SELECT u.first_name, g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE gu.deleted_at IS NULL ORDER BY u.first_name"
+    Friend Const GroupReadersSQL As String = "SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL"
+
     <Fact>
     Public Sub SetupFormOpensAndSavesItsSettings()
         Dim guid As Guid
@@ -41,11 +45,15 @@ Public Class Bosch5DataManagerTests
     <Fact>
     Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings(NewAceServer(), 41703), guid)
+        Dim ht = Settings(NewAceServer(), 41703)
+        ht("id_prefix") = "BF"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Assert.Equal("5001 Alice Anders Acme;5002 Bob Brandt Acme", WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id ORDER BY b.badge_no", "5001 Alice Anders Acme;5002 Bob Brandt Acme"))
-        Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'D1'", "Front"))
+        Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'BF_D1'", "Front"))
+        Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
+        Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub
 

@@ -18,11 +18,15 @@ Public Class BoschDataManagerTests
     <Fact>
     Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings(NewAceServer(), 41713), guid)
+        Dim ht = Settings(NewAceServer(), 41713)
+        ht("id_prefix") = "BA"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Assert.Equal("5001 Alice Anders Acme;5002 Bob Brandt Acme", WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id WHERE b.deleted_at IS NULL ORDER BY b.badge_no", "5001 Alice Anders Acme;5002 Bob Brandt Acme"))
-        Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'D1'", "Front"))
+        Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'BA_D1'", "Front"))
+        Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
+        Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub
 

@@ -73,6 +73,23 @@ Public Class GenetecDataManagerTests
         Assert.Equal({"101", "00000000-0000-0000-0000-0000000000a1", "Cardholder: Ada Lovelace Badge: 1001 Reader: Front : In Door: Front"}, {CStr(ev("custom_event_id")), CStr(ev("source")), CStr(ev("message"))})
     End Sub
 
+    ' With an id prefix: Ada's card granted at the door's "In" side lands on her, her badge, that reader and the door.
+    <Fact>
+    Public Sub PulledDoorActivityCarriesItsUserBadgeReaderAndDoor()
+        Dim sDirectory = NewDirectory()
+        Dim guid As Guid
+        Dim ht = Settings(sDirectory)
+        ht("id_prefix") = "GE" : ht("sync_dm_activities") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim j = JObject.Parse(File.ReadAllText(sDirectory))
+        j("door_activities") = New JArray(New JObject From {{"Timestamp", Now.AddMinutes(-5)}, {"EventType", 1}, {"SourceGuid", "00000000-0000-0000-0000-0000000000d1"},
+            {"APGuid", "00000000-0000-0000-0000-0000000000b1"}, {"CredentialGuid", "00000000-0000-0000-0000-0000000000c1"}, {"CardholderGuid", "00000000-0000-0000-0000-0000000000a1"}})
+        File.WriteAllText(sDirectory, j.ToString())
+        Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+        Assert.Equal("Ada 1001 Front : In Front", String.Join(" ", Rows("SELECT u.first_name, b.badge_no, r.name, d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)().Single().ItemArray))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsADirectoryThatIsDownOrRefusesTheLogon()
         Dim sDirectory = NewDirectory()

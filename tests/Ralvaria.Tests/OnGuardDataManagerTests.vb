@@ -50,14 +50,22 @@ Public Class OnGuardDataManagerTests
 
     <Fact>
     Public Sub FullSyncBringsUsersAndBadgesAndAnActivityReachesTheStandIn()
-        Dim host As New cOnGuardStandIn(Seed())
+        ' With an id prefix; Front enters area Lobby, where Ada's logged event of ten minutes ago puts her.
+        Dim jSeed = Seed()
+        jSeed("instances")("Lnl_Area") = JArray.Parse("[{""ID"":5,""NAME"":""Lobby"",""AREATYPE"":0}]")
+        jSeed("instances")("Lnl_ReaderEntersArea") = JArray.Parse("[{""READER"":""Lnl_Reader.PanelID=1,ReaderID=1"",""AREA"":""Lnl_Area.ID=5""}]")
+        jSeed("instances")("lnl_loggedEvent") = New JArray(New JObject From {{"SERIALNUMBER", 1}, {"PANELID", 1}, {"DEVICEID", 1}, {"ACCESSRESULT", 2}, {"CARDNUMBER", 1001}, {"PERSONID", 1}, {"TIME", Now.AddMinutes(-10).ToString("s")}})
+        Dim host As New cOnGuardStandIn(jSeed)
         host.Start(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "OG" : ht("get_activities") = True : ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
             ' The server's status poll makes the data manager's OpenAccess client before any sync.
             Assert.True(edm.GetConnectedStatus(guid, ""))
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("Ada Front Lobby", String.Join(" ", Rows("SELECT u.first_name, r.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id").Rows.Cast(Of DataRow).Single().ItemArray))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("n"))))
             Assert.Equal("1001 E1 ;1002 E2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.employee_no, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("employee_no") & " " & r("invalid"))))
 

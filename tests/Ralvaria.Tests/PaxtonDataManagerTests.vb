@@ -40,14 +40,17 @@ Public Class PaxtonDataManagerTests
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, Settings(NewServer()), guid)
+        Dim ht = Settings(NewServer())
+        ht("id_prefix") = "PA"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.Equal("5 Ada Lovelace 1;6 Alan Turing 1", String.Join(";", Rows("SELECT external_id, first_name, last_name, external_data FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal("1001 5;1002 6", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
-        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '5'").Rows.Count)
+        Assert.Equal("PA_5 Ada Lovelace 1;PA_6 Alan Turing 1", String.Join(";", Rows("SELECT external_id, first_name, last_name, external_data FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal("1001 PA_5;1002 PA_6", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'PA_5'").Rows.Count)
         Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.name = 'All hours, all doors'").Rows.Count)
-        Assert.Equal(2, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id").Rows.Count)
-        Assert.Equal("Front door 1234567 Office Outside", String.Join(" ", Rows("SELECT d.name, d.external_data_2, z2.name, z1.name FROM doors d JOIN zones z2 ON z2.id = d.zone_2_id JOIN zones z1 ON z1.id = d.zone_1_id WHERE d.external_id IS NOT NULL").Rows(0).ItemArray))
+        Assert.Equal(2, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id JOIN timezones t ON t.id = gr.timezone_id").Rows.Count)
+        Assert.Equal(1, Rows("SELECT ti.id FROM timezone_intervals ti JOIN timezones t ON t.id = ti.timezone_id").Rows.Count)
+        Assert.Equal("Front door 1234567 Office Outside Front in", String.Join(" ", Rows("SELECT d.name, d.external_data_2, z2.name, z1.name, r.name FROM doors d JOIN zones z2 ON z2.id = d.zone_2_id JOIN zones z1 ON z1.id = d.zone_1_id JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id IS NOT NULL").Rows(0).ItemArray))
     End Sub
 
     <Fact>
@@ -72,7 +75,7 @@ Public Class PaxtonDataManagerTests
         Dim sServer = NewServer()
         Dim guid As Guid
         Dim ht = Settings(sServer)
-        ht("sync_dm_activities") = True
+        ht("sync_dm_activities") = True : ht("id_prefix") = "PA"
         Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Dim c As New OemClient(sServer, 8025)

@@ -23,7 +23,8 @@ Public Class ProwatchDTUDataManagerTests
             'Companies':[{'CompanyID':'C1','Description':'Acme'}], 'BadgeTypes':[{'BadgeTypeID':'T1','Description':'Employee'}],
             'ClearCodes':[{'ClearCodeID':'G1','Description':'All doors','LogDevs':[{'ClearCodeID':'G1','LogDev':{'LogDevID':'L1'}}]}],
             'Badges':[" & Person("B1", "Ada", "Lovelace", "1001") & "," & Person("B2", "Alan", "Turing", "1002") & "],
-            'Blobs':[{'BadgeID':'B1','Blobs':[" & sPhoto & "]},{'BadgeID':'B2','Blobs':[" & sPhoto & "]}]}"
+            'Blobs':[{'BadgeID':'B1','Blobs':[" & sPhoto & "]},{'BadgeID':'B2','Blobs':[" & sPhoto & "]}],
+            'Occupants':[{'BadgeID':'B1','LogDevID':'L1','EventTime':'2024-06-01T09:30:00','Area':{'AreaID':'A1'}}]}"
     End Function
 
     Private Shared Function Person(sID As String, sFirst As String, sLast As String, sCard As String) As String
@@ -54,10 +55,13 @@ Public Class ProwatchDTUDataManagerTests
     <Fact>
     Public Sub FullSyncBringsCardholdersBadgesPicturesGroupsAndReaders()
         Dim ht = Settings(PORT + 2)
+        ht("pull_data_manager_occupancy") = True
         Dim host As New cProwatchDTUStandIn(Seed())
         host.Start(PORT + 2)
         Try
-            Assert.True(NewManager(ht).RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
+            Dim edm = NewManager(ht)
+            Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.OccupancySync))
         Finally
             host.Stop()
         End Try
@@ -67,6 +71,7 @@ Public Class ProwatchDTUDataManagerTests
         Assert.Equal(2, CInt(Q("SELECT count(*) FROM users u JOIN pictures p ON p.id = u.picture_id WHERE p.picture_size > 0")))
         Assert.Equal("Gate reader", Q("SELECT name FROM readers WHERE external_data = 'H1'"))
         Assert.Equal(1, CInt(Q("SELECT count(*) FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_data = 'H1' AND g.name = 'All doors'")))
+        Assert.Equal("Ada Plant", Q("SELECT u.first_name || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id"))
         Assert.Equal("Yard>Plant", Q("SELECT z1.name || '>' || z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_data = 'H1'"))
     End Sub
 

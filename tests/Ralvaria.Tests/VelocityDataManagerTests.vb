@@ -56,35 +56,37 @@ Public Class VelocityDataManagerTests
         dm.SetSettings(ht, modDatabase.GlobalDb()) ' what the form saved loads (its empty boxes among them)
     End Sub
 
-    ' With CreateDoorForEachReader each reader gets a door between the set zones.
+    ' With CreateDoorForEachReader each reader gets a door between the set zones; the ids carry the prefix.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersAndDoorsIntoTheProgramDatabase()
         Dim guid As Guid
         Dim ht = Settings(NewServer())
-        ht("CreateDoorForEachReader") = True : ht("Zone1") = "3" : ht("Zone2") = "4"
+        ht("CreateDoorForEachReader") = True : ht("Zone1") = "3" : ht("Zone2") = "4" : ht("id_prefix") = "VE"
         Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.Equal("1 Ada Lovelace;2 Alan Turing", String.Join(";", Rows("SELECT external_id, first_name, last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal("1001 1 ;1002 2 Deactivated", String.Join(";", Rows("SELECT b.badge_no, u.external_id, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows.Count)
-        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('1','2')").Rows.Count)
+        Assert.Equal("VE_1 Ada Lovelace;VE_2 Alan Turing", String.Join(";", Rows("SELECT external_id, first_name, last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal("1001 VE_1 ;1002 VE_2 Deactivated", String.Join(";", Rows("SELECT b.badge_no, u.external_id, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'VE_1'").Rows.Count)
+        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('VE_1','VE_2')").Rows.Count)
         Assert.Equal("Front In 3 4;Front Out 3 4", String.Join(";", Rows("SELECT r.name, d.zone_1_id, d.zone_2_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id ORDER BY r.name").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal("1 Lobby;MASTER_7 All doors", String.Join(";", Rows("SELECT external_id, name FROM groups WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal(4, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
-        Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id WHERE u.external_id = '1' AND gu.deleted_at IS NULL").Rows.Count)
+        Assert.Equal("VE_1 Lobby;VE_MASTER_7 All doors", String.Join(";", Rows("SELECT external_id, name FROM groups WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(4, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL").Rows.Count)
+        Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE u.external_id = 'VE_1' AND gu.deleted_at IS NULL").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub AddActivityReachesTheServerAsAnIntegratedEvent()
         Dim sServer = NewServer()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer), guid)
+        Dim ht = Settings(sServer)
+        ht("id_prefix") = "VE"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         ' Ada came in (to the door's zone 2) at reader 1.
         Dim db = modDatabase.GlobalDb()
-        db.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 50, 'Front', 1, 2, id FROM readers WHERE external_id = '1'")
+        db.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 50, 'Front', 1, 2, id FROM readers WHERE external_id = 'VE_1'")
         db.ExecuteNonQuery("INSERT INTO badge_activities (id, user_id, badge_id, reader_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) " &
-                           "SELECT 77, u.id, b.id, r.id, 50, 1, 2, 1, '2024-05-01 10:00:00' FROM users u JOIN badges b ON b.user_id = u.id, readers r WHERE u.external_id = '1' AND r.external_id = '1'")
+                           "SELECT 77, u.id, b.id, r.id, 50, 1, 2, 1, '2024-05-01 10:00:00' FROM users u JOIN badges b ON b.user_id = u.id, readers r WHERE u.external_id = 'VE_1' AND r.external_id = 'VE_1'")
         Dim sErr As String = ""
         Assert.Equal(ACTIVITY_RESULT.SUCCESS, edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 77, .entry_granted = True, .timestamp = Date.UtcNow}, Nothing, sErr))
         Dim t = Store(sServer).Transactions.Single()

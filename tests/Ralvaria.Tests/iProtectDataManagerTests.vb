@@ -52,18 +52,20 @@ Public Class iProtectDataManagerTests
         Dim host = StartStandIn(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "IP"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
             Dim dtBadges = Rows("SELECT b.badge_no, u.external_id, bt.name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id LEFT JOIN badge_types bt ON bt.id = b.badge_type_id ORDER BY b.badge_no")
-            Assert.Equal("1001 1 Staff card;1002 2 Staff card", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("name").ToString())))
+            Assert.Equal("1001 IP_1 Staff card;1002 IP_2 Staff card", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id") & " " & r("name").ToString())))
             Assert.StartsWith("EXPIRATION DATE EXCEEDED", dtBadges.Rows(1)("invalid").ToString())
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1' AND length(p.picture) > 0").Rows.Count)
-            Assert.Equal("Front", Rows("SELECT name FROM readers WHERE external_id = '5'").Rows(0)(0))
-            Assert.Equal("Outside Inside", Rows("SELECT z1.name || ' ' || z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_id = '5'").Rows(0)(0))
-            Assert.Equal("Staff doors;Staff", String.Join(";", Rows("SELECT name FROM groups WHERE external_id IN ('10','20') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
-            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = '5' AND g.external_id = '10'").Rows.Count)
-            Assert.Equal(1, Rows("SELECT gz.id FROM groups_zones gz JOIN zones z ON z.id = gz.zone_id JOIN groups g ON g.id = gz.group_id WHERE z.name = 'Inside' AND g.external_id = '20'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'IP_1' AND length(p.picture) > 0").Rows.Count)
+            Assert.Equal("Front", Rows("SELECT name FROM readers WHERE external_id = 'IP_5'").Rows(0)(0))
+            Assert.Equal("Outside Inside", Rows("SELECT z1.name || ' ' || z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_id = 'IP_5'").Rows(0)(0))
+            Assert.Equal("Staff doors;Staff", String.Join(";", Rows("SELECT name FROM groups WHERE external_id IN ('IP_10','IP_20') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = 'IP_5' AND g.external_id = 'IP_10'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT gz.id FROM groups_zones gz JOIN zones z ON z.id = gz.zone_id JOIN groups g ON g.id = gz.group_id WHERE z.name = 'Inside' AND g.external_id = 'IP_20'").Rows.Count)
         Finally
             host.Stop()
         End Try
