@@ -148,14 +148,14 @@ Public Class frmSettings1
         Return False
     End Function
 
-    ''' <summary>Saves the page shown, and hands the settings to the running service; a reader profile page saves through the reader profile page.</summary>
+    ''' <summary>Saves the page shown and hands the settings to the running service; a reader profile page saves through the reader profile page.</summary>
     Private Sub SavePage()
         If TypeOf m_frmShown Is ISubReaderProfileSettings Then
             m_frmReaderProfiles.SaveData()
         ElseIf TypeOf m_frmShown Is ISubSettingsForm Then
             CType(m_frmShown, ISubSettingsForm).SaveData()
+            XPE_XPESettingsUpdated()
         End If
-        XPE_XPESettingsUpdated()
         If bTouchAllReaderProfiles Then
             modDatabase.ExecuteNonQuery("UPDATE reader_profiles SET updated_at=NOW() WHERE deleted_at IS NULL")
             bTouchAllReaderProfiles = False
