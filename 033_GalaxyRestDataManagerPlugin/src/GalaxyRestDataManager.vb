@@ -374,7 +374,7 @@ Public Class GalaxyRestDataManager
                Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_INVALID_DATA
             End If
             Dim row As DataRow = readerRows(0)
-            nReaderId = NullToString(row("external_id"), "")
+            nReaderId = RemoveDMPrefix(NullToString(row("external_id"), ""))
          Else
             sErr = "Could not find reader id: " & objReaderId & ":" & sErr
             Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_INVALID_DATA
@@ -400,7 +400,7 @@ Public Class GalaxyRestDataManager
             End If
             ' users.external_id holds the Galaxy PersonID set by MapUser. It must be numeric to
             ' fit the Integer nUserId.
-            nUserId = NullToString(row("external_id"), "")
+            nUserId = RemoveDMPrefix(NullToString(row("external_id"), ""))
          Else
             sErr = "Could not find user id: " & obj.user_id & ":" & sErr
             Return modXPEModelDataTypes.ACTIVITY_RESULT.ACTIVITY_FAILED_FOR_INVALID_DATA
@@ -1955,8 +1955,8 @@ Public Class GalaxyRestDataManager
 
             'badge type
             Dim formatID As String = CStr(JsonObject("DataFormat"))
-            If Not htBadgeTypes Is Nothing AndAlso htBadgeTypes.ContainsKey(formatID) Then
-               badgeData.badge_type_id = CInt(htBadgeTypes(formatID))
+            If Not htBadgeTypes Is Nothing AndAlso htBadgeTypes.ContainsKey(GetExternalIDPrefix() & formatID) Then
+               badgeData.badge_type_id = CInt(htBadgeTypes(GetExternalIDPrefix() & formatID))
             End If
             Dim errBadgeType As String = ""
             ' One query per card. If the badge type is not found locally, neither branch below
@@ -2159,21 +2159,21 @@ Public Class GalaxyRestDataManager
             groupReaderData = New GroupReaderData
             'group
             Dim sGroupExternalId As String = clusterId & ":" & groupNumber
-            If htGroups.ContainsKey(sGroupExternalId) Then
-               groupReaderData.group_id = CInt(htGroups(sGroupExternalId))
+            If htGroups.ContainsKey(GetExternalIDPrefix() & sGroupExternalId) Then
+               groupReaderData.group_id = CInt(htGroups(GetExternalIDPrefix() & sGroupExternalId))
             End If
 
             'reader
             Dim sReaderExternalId As String = jsonObject("DoorId").ToString
-            If htReaders.ContainsKey(sReaderExternalId) Then
-               groupReaderData.reader_id = CInt(htReaders(sReaderExternalId))
+            If htReaders.ContainsKey(GetExternalIDPrefix() & sReaderExternalId) Then
+               groupReaderData.reader_id = CInt(htReaders(GetExternalIDPrefix() & sReaderExternalId))
             End If
 
             'timezone
             Dim sTimeZoneNumber As String = CStr(jsonObject("ScheduleNumber"))
             Dim sTimeZoneExternalId As String = clusterId & ":" & sTimeZoneNumber
-            If htTimezones.ContainsKey(sTimeZoneExternalId) Then
-               groupReaderData.timezone_id = CInt(htTimezones(sTimeZoneExternalId))
+            If htTimezones.ContainsKey(GetExternalIDPrefix() & sTimeZoneExternalId) Then
+               groupReaderData.timezone_id = CInt(htTimezones(GetExternalIDPrefix() & sTimeZoneExternalId))
             End If
 
             groupReaderData.external_id = sGroupExternalId & ":" & sReaderExternalId
@@ -2209,21 +2209,21 @@ Public Class GalaxyRestDataManager
 
                'group
                Dim sGroupExternalId As String = clusterId & ":" & groupNumber
-               If htGroups.ContainsKey(sGroupExternalId) Then
-                  groupZoneData.group_id = CInt(htGroups(sGroupExternalId))
+               If htGroups.ContainsKey(GetExternalIDPrefix() & sGroupExternalId) Then
+                  groupZoneData.group_id = CInt(htGroups(GetExternalIDPrefix() & sGroupExternalId))
                End If
 
                'zone
                Dim sZoneExternalId As String = clusterId & ":" & sZoneNumber
-               If htZones.ContainsKey(sZoneExternalId) Then
-                  groupZoneData.zone_id = CInt(htZones(sZoneExternalId))
+               If htZones.ContainsKey(GetExternalIDPrefix() & sZoneExternalId) Then
+                  groupZoneData.zone_id = CInt(htZones(GetExternalIDPrefix() & sZoneExternalId))
                End If
 
                'timezone
                Dim sTimeZoneNumber As String = CStr(jsonObject("ScheduleNumber"))
                Dim sTimeZoneExternalId As String = clusterId & ":" & sTimeZoneNumber
-               If htTimeZones.ContainsKey(sTimeZoneExternalId) Then
-                  groupZoneData.timezone_id = CInt(htTimeZones(sTimeZoneExternalId))
+               If htTimeZones.ContainsKey(GetExternalIDPrefix() & sTimeZoneExternalId) Then
+                  groupZoneData.timezone_id = CInt(htTimeZones(GetExternalIDPrefix() & sTimeZoneExternalId))
                End If
 
                Return groupZoneData
@@ -2474,9 +2474,9 @@ Public Class GalaxyRestDataManager
          If IsJsonContainsKey(jsonObject, "PersonId") AndAlso IsJsonContainsKey(jsonObject, "DoorId") Then
             Dim sPersonExternalId As String = CStr(jsonObject("PersonId"))
 
-            If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(sPersonExternalId) Then
+            If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sPersonExternalId) Then
                Dim userData As New UserData
-               userData = CType(htUsers(sPersonExternalId), UserData)
+               userData = CType(htUsers(GetExternalIDPrefix() & sPersonExternalId), UserData)
                activityData.user_id = userData.id
                activityData.user_name = userData.last_name & ", " & userData.first_name
             End If
@@ -2486,7 +2486,7 @@ Public Class GalaxyRestDataManager
             ' DoorId is tried as an exit reader first, then as an entry reader. An exit match
             ' reverses the zones (zone_2 to zone_1); an entry match goes zone_1 to zone_2.
             If Not dtReaders Is Nothing Then
-               Dim filterSQL As String = "exitReader = '" & sDoorExternalId & "'"
+               Dim filterSQL As String = "exitReader = '" & GetExternalIDPrefix() & sDoorExternalId & "'"
                Dim resultRows() As DataRow = dtReaders.Select(filterSQL)
                If resultRows.Length > 0 Then
                   activityData.reader_id = NullToInteger(resultRows(0).Item("exitReaderId"), -1)
@@ -2499,7 +2499,7 @@ Public Class GalaxyRestDataManager
                   activityData.zone_start_name = NullToString(resultRows(0).Item("zone_2_name"), "")
                   activityData.zone_end_name = NullToString(resultRows(0).Item("zone_1_name"), "")
                Else
-                  filterSQL = "entryReader = '" & sDoorExternalId & "'"
+                  filterSQL = "entryReader = '" & GetExternalIDPrefix() & sDoorExternalId & "'"
                   resultRows = dtReaders.Select(filterSQL)
                   If resultRows.Length > 0 Then
                      activityData.reader_id = NullToInteger(resultRows(0).Item("entryReaderId"), -1)
@@ -2517,9 +2517,9 @@ Public Class GalaxyRestDataManager
             End If
             ' Same CardID:PersonID key that MapBadgeData gives badges.
             Dim badgeExternalId As String = CStr(jsonObject("CardId")) & ":" & sPersonExternalId
-            If Not htBadges Is Nothing AndAlso htBadges.ContainsKey(badgeExternalId) Then
+            If Not htBadges Is Nothing AndAlso htBadges.ContainsKey(GetExternalIDPrefix() & badgeExternalId) Then
                Dim badgeData As New BadgeData
-               badgeData = CType(htBadges(badgeExternalId), BadgeData)
+               badgeData = CType(htBadges(GetExternalIDPrefix() & badgeExternalId), BadgeData)
                activityData.badge_no = badgeData.badge_no
                activityData.badge_id = badgeData.id
             End If
@@ -2806,8 +2806,8 @@ Public Class GalaxyRestDataManager
       Dim nLoopId As Integer = CInt(jObjectAccessGroup("LoopID"))
 
       Dim sGroupId = nLoopId.ToString() & ":" & nGroupNumber.ToString
-      If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(sGroupId) Then
-         gu.group_id = CInt(htGroups(sGroupId))
+      If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & sGroupId) Then
+         gu.group_id = CInt(htGroups(GetExternalIDPrefix() & sGroupId))
       End If
       gu.external_id = sGroupId & ":" & personID
       If lGroupUserData.Count = 0 Then

@@ -45,38 +45,44 @@ Public Class GalaxyRestDataManagerTests
         Assert.Equal("admin", ht("user_name"))
     End Sub
 
+    ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host As New cGalaxyRestStandIn(Seed())
         host.Start(PORT)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, Settings(PORT), guid)
+            Dim ht = Settings(PORT)
+            ht("id_prefix") = "GX"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('7','8') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('GX_7','GX_8') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             Dim dtBadges = Rows("SELECT b.badge_no, b.facility_code, b.invalid, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
-            Assert.Equal("1001 12  7;1002 12 BADGE DISABLED 8", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("facility_code") & " " & r("invalid").ToString() & " " & r("external_id"))))
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.external_id = '7'").Rows.Count)
-            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('101','102')").Rows.Count)
-            Assert.Equal("Main:Staff", Rows("SELECT name FROM groups WHERE external_id = '1:5'").Rows(0)(0))
-            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = '1:5'").Rows.Count)
-            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id WHERE r.external_id = '101'").Rows.Count)
+            Assert.Equal("1001 12  GX_7;1002 12 BADGE DISABLED GX_8", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("facility_code") & " " & r("invalid").ToString() & " " & r("external_id"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.id = p.user_id WHERE u.external_id = 'GX_7'").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('GX_101','GX_102')").Rows.Count)
+            Assert.Equal("Main:Staff", Rows("SELECT name FROM groups WHERE external_id = 'GX_1:5'").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = 'GX_1:5'").Rows.Count)
+            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = 'GX_101' AND g.external_id = 'GX_1:5'").Rows.Count)
         Finally
             host.Stop()
         End Try
     End Sub
 
+    ' With an id prefix: the ids posted are the host's, and the activity pulled back finds its user, badge, reader and door.
     <Fact>
-    Public Sub AddActivityReachesTheStandIn()
+    Public Sub AddActivityReachesTheStandInAndComesBackWithItsLinks()
         Dim host As New cGalaxyRestStandIn(Seed())
         host.Start(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "GX" : ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             ' The door's zones are set here, as the program's door setup does (the sync leaves them alone).
-            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_1_id = 1, zone_2_id = 2 WHERE external_id = '1:101'", ""))
-            Dim dr = Rows("SELECT d.id AS door_id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = '1:101' AND u.external_id = '7'").Rows(0)
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_1_id = 1, zone_2_id = 2 WHERE external_id = 'GX_1:101'", ""))
+            Dim dr = Rows("SELECT d.id AS door_id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'GX_1:101' AND u.external_id = 'GX_7'").Rows(0)
             Dim act As New BadgeActivityData With {.id = 55, .door_id = dr("door_id"), .user_id = dr("user_id"), .badge_id = dr("badge_id"), .zone_start_id = 1, .zone_end_id = 2,
                                                    .entry_granted = True, .timestamp = Date.UtcNow}
             Dim sErr As String = ""
@@ -87,6 +93,9 @@ Public Class GalaxyRestDataManagerTests
             Assert.NotEqual(ACTIVITY_RESULT.ACK, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
             Assert.Equal("Duplicate event", sErr)
             Assert.Single(host.Store("activities"))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("GX_7 1001 GX_101 GX_1:101", String.Join(" ", Rows("SELECT u.external_id, b.badge_no, r.external_id, d.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0).ItemArray))
         Finally
             host.Stop()
         End Try
