@@ -688,7 +688,7 @@ Public Class DMPVirtualKeypadDataManager
     Private Function MapPicture(uData As UserData, baImage As Byte(), ByRef sErr As String) As PictureData
         Dim pData As New PictureData
 
-        pData.external_id = GetExternalIDPrefix() & uData.external_id
+        pData.external_id = uData.external_id
         pData.picture = baImage
 
 
@@ -794,7 +794,7 @@ Public Class DMPVirtualKeypadDataManager
                 If rData IsNot Nothing Then
                     Dim gRData As New GroupReaderData
                     gRData.reader_id = rData.id
-                    Dim gData As GroupData = lstGroupData.FirstOrDefault(Function(x) x.external_id = CType(jGroup("id"), String))
+                    Dim gData As GroupData = lstGroupData.FirstOrDefault(Function(x) x.external_id = GetExternalIDPrefix() & CType(jGroup("id"), String))
                     If gData IsNot Nothing Then
                         gRData.group_id = gData.id
                         ' The link id is built from the local group and reader ids, as prefix
@@ -818,7 +818,7 @@ Public Class DMPVirtualKeypadDataManager
 
             bData.external_id = GetExternalIDPrefix() & jCredential("id").ToString()
 
-            Dim uData As UserData = lstUserData.FirstOrDefault(Function(x) x.external_id = jCredential("person_id").ToString())
+            Dim uData As UserData = lstUserData.FirstOrDefault(Function(x) x.external_id = GetExternalIDPrefix() & jCredential("person_id").ToString())
             ' A credential whose person is not among the mapped users is rejected, and that
             ' marks the badge pass failed.
             If uData IsNot Nothing Then
@@ -847,7 +847,7 @@ Public Class DMPVirtualKeypadDataManager
 
             ' A user code fills in the badge number and record number of its credential's
             ' badge. A code with no matching badge still contributes its profiles.
-            Dim bData As BadgeData = lstBadgeData.FirstOrDefault(Function(x) x.external_id = jUsercode("credential_id").ToString())
+            Dim bData As BadgeData = lstBadgeData.FirstOrDefault(Function(x) x.external_id = GetExternalIDPrefix() & jUsercode("credential_id").ToString())
             If bData IsNot Nothing Then
                 bData.external_data = nextArray("record_number")
                 bData.badge_no = nextArray("code")

@@ -43,20 +43,24 @@ Public Class DMPVirtualKeypadTests
         Assert.Equal({"dmp.test", "dealer@example.com", "keypadpass", "1001,1002"}, {ht("hostname"), ht("dealer_email"), ht("virtual_keypad_password"), ht("panel_account_numbers")})
     End Sub
 
+    ' With an id prefix the stored ids carry it, the links are found through them, and a second sync adds no rows.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.DMP_Virtual_Keypad, Settings("keypadpass"), guid)
-        Assert.True(WithStandIn(PORT, Function() edm.RunSyncNow(guid, SyncType.FullSync)))
+        Dim ht = Settings("keypadpass")
+        ht("id_prefix") = "DV"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.DMP_Virtual_Keypad, ht, guid)
+        Assert.True(WithStandIn(PORT, Function() edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.FullSync)))
         Assert.Equal({"Ada King Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
         Dim dtBadges = Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
-        Assert.Equal("123456 11;654321 12", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
-        Assert.Equal(2, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id").Rows.Count)
-        Assert.Equal(2, Rows("SELECT id FROM doors WHERE external_id IN ('d1','d2')").Rows.Count)
-        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('d1','d2')").Rows.Count)
+        Assert.Equal("123456 DV_11;654321 DV_12", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
+        Assert.Equal(2, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id AND u.external_id = p.external_id").Rows.Count)
+        Assert.Equal(2, Rows("SELECT id FROM doors WHERE external_id IN ('DV_d1','DV_d2')").Rows.Count)
+        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('DV_d1','DV_d2')").Rows.Count)
         Assert.Equal("Night;Staff", String.Join(";", Rows("SELECT name FROM groups WHERE external_id IS NOT NULL ORDER BY name").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
-        Assert.Equal(3, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
-        Assert.Equal("11 Staff;12 Night;12 Staff", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Assert.Equal(3, Rows("SELECT id FROM groups_readers").Rows.Count)
+        Assert.Equal(3, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL").Rows.Count)
+        Assert.Equal("DV_11 Staff;DV_12 Night;DV_12 Staff", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE gu.deleted_at IS NULL ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
     End Sub
 
     <Fact>
