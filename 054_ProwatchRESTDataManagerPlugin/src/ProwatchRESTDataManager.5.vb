@@ -420,7 +420,7 @@ Partial Public Class ProwatchRESTDataManager
             btPicture.external_id = Me.GetExternalIDPrefix() & NullToString(userExternalId)
             btPicture.picture = jObjBlobData("BlobValue")
             'Not sending download_on/updated back so we can track and do the Datapump ourselves.
-            btPicture.user_id = htUsers(userExternalId)
+            btPicture.user_id = htUsers(Me.GetExternalIDPrefix() & userExternalId)
             Return btPicture
         Else
             Return Nothing
