@@ -373,7 +373,7 @@ Public Class SpicaDataManager
             End If
 
             Dim htUsers As New Hashtable
-            Dim sSQLUsers As String = "Select external_id, id, last_name, first_name FROM users WHERE external_id Is Not NULL  AND deleted_at IS NULL AND external_id = '" & sUserId.Replace("'", "''") & "'"
+            Dim sSQLUsers As String = "Select external_id, id, last_name, first_name FROM users WHERE external_id Is Not NULL  AND deleted_at IS NULL AND external_id = '" & (GetExternalIDPrefix() & sUserId).Replace("'", "''") & "'"
             Dim dtUsers As DataTable = g_dbConn.GetDataTableBySQL(sSQLUsers, conn)
             If dtUsers IsNot Nothing AndAlso dtUsers.Rows.Count > 0 Then
                 For Each row As DataRow In dtUsers.Rows
@@ -387,7 +387,7 @@ Public Class SpicaDataManager
             End If
 
             'Map Readers and Doors to XPE
-            Dim sSQLReaders As String = sSQLReadersXPE & " and '" & sReaderId.Replace("'", "''") & "' in (r_exit.external_id, r_exit.external_data, r_entry.external_id, r_entry.external_data)"
+            Dim sSQLReaders As String = sSQLReadersXPE & " and ('" & sReaderId.Replace("'", "''") & "' in (r_exit.external_data, r_entry.external_data) or '" & (GetExternalIDPrefix() & sReaderId).Replace("'", "''") & "' in (r_exit.external_id, r_entry.external_id))"
             Dim dtReaders As DataTable = g_dbConn.GetDataTableBySQL(sSQLReaders, conn)
 
             'Map Activity Data
@@ -793,7 +793,7 @@ Public Class SpicaDataManager
 
                 For Each itemResult As Newtonsoft.Json.Linq.JObject In jarrayData
                     Dim userId As String = NullToString(itemResult("UserId"), "")
-                    Dim oBadge As BadgeData = MapBadges(itemResult, htUsersExtId(userId))
+                    Dim oBadge As BadgeData = MapBadges(itemResult, htUsersExtId(GetExternalIDPrefix() & userId))
 
                     If oBadge IsNot Nothing Then
                         lstBadges.Add(oBadge)
@@ -853,7 +853,7 @@ Public Class SpicaDataManager
                         RaiseLoggedEvent("Downloading picture " & iCount.ToString & "/" & dtActiveUsers.Rows.Count.ToString, LOG_TYPE.VERBOSE)
 
                         Try
-                            Dim jPictureInfo As JObject = GetAPIData(String.Format("/Users?id={0}", userId))
+                            Dim jPictureInfo As JObject = GetAPIData(String.Format("/Users?id={0}", RemoveDMPrefix(userId)))
 
                             If jPictureInfo IsNot Nothing AndAlso jPictureInfo.ContainsKey("Picture") Then
 
@@ -971,8 +971,8 @@ Public Class SpicaDataManager
 
                         Dim userId As String = htUserBadges(badgeNo)
 
-                        If Not String.IsNullOrEmpty(userId) AndAlso htUsers.ContainsKey(userId) Then
-                            Dim XpeUserId As String = htUsers(userId)
+                        If Not String.IsNullOrEmpty(userId) AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & userId) Then
+                            Dim XpeUserId As String = htUsers(GetExternalIDPrefix() & userId)
 
                             Dim jarrayUserGroups As JArray = itemResult("NamedProfileGroups")
 
@@ -1386,7 +1386,7 @@ Public Class SpicaDataManager
 
                     oGroupUser.user_id = userid
                     oGroupUser.external_id = groupId & "_" & oGroupUser.user_id
-                    oGroupUser.group_id = htgroups(groupId)
+                    oGroupUser.group_id = htgroups(GetExternalIDPrefix() & groupId)
                 Else
                     oGroupUser = Nothing
                 End If
@@ -1442,9 +1442,9 @@ Public Class SpicaDataManager
                 Dim oUserByExtId As UserData
 
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(iPersonId.ToString) Then
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & iPersonId.ToString) Then
                     oUserByExtId = New UserData
-                    oUserByExtId = CType(htUsers(iPersonId.ToString), UserData)
+                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & iPersonId.ToString), UserData)
                     If oUserByExtId IsNot Nothing Then
                         oActivity.user_id = oUserByExtId.id
                         oActivity.user_name = NullToString(oUserByExtId.last_name, "") & ", " & NullToString(oUserByExtId.first_name, "")
@@ -1567,9 +1567,9 @@ Public Class SpicaDataManager
                 oActivity = New BadgeActivityData
                 Dim oUserByExtId As UserData
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(iPersonId.ToString) Then
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & iPersonId.ToString) Then
                     oUserByExtId = New UserData
-                    oUserByExtId = CType(htUsers(iPersonId.ToString), UserData)
+                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & iPersonId.ToString), UserData)
                     If oUserByExtId IsNot Nothing Then
                         oActivity.user_id = oUserByExtId.id
                         oActivity.user_name = NullToString(oUserByExtId.last_name, "") & ", " & NullToString(oUserByExtId.first_name, "")
@@ -1580,7 +1580,7 @@ Public Class SpicaDataManager
                 If dtReaders IsNot Nothing Then
                     Dim sFilter As String
                     Dim rows As DataRow()
-                    sFilter = "exitReaderIdEx = '" & sReaderID.ToString & "' OR exitReader = '" & sReaderID.ToString & "'"
+                    sFilter = "exitReaderIdEx = '" & GetExternalIDPrefix() & sReaderID.ToString & "' OR exitReader = '" & sReaderID.ToString & "'"
                     rows = dtReaders.Select(sFilter)
 
                     If rows.Length > 0 Then
@@ -1593,7 +1593,7 @@ Public Class SpicaDataManager
                         oActivity.zone_start_name = NullToString(rows(0)("zone_2_name"), "")
                         oActivity.zone_end_name = NullToString(rows(0)("zone_1_name"), "")
                     Else
-                        sFilter = "entryReaderIdEx = '" & sReaderID.ToString & "' OR entryReader = '" & sReaderID.ToString & "'"
+                        sFilter = "entryReaderIdEx = '" & GetExternalIDPrefix() & sReaderID.ToString & "' OR entryReader = '" & sReaderID.ToString & "'"
                         rows = dtReaders.Select(sFilter)
 
                         If rows.Length > 0 Then

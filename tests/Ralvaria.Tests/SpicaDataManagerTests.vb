@@ -34,23 +34,26 @@ Public Class SpicaDataManagerTests
         Assert.Equal({"127.0.0.1", CStr(PORT), "xpe", "20"}, {ht("serverip"), ht("spaceApiPort"), ht("username"), CStr(ht("sessionTimeout"))})
     End Sub
 
+    ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabaseAndActivityReachesSpica()
         Dim host = StartStandIn(PORT)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT), guid)
+            Dim ht = Settings(PORT)
+            ht("id_prefix") = "SP"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
-            Assert.Equal("5001 u1;5002 u2", String.Join(";", Rows("SELECT b.badge_no || ' ' || u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
-            Assert.Equal("u1", Rows("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id").Rows(0)(0))
-            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('r1','r2')").Rows.Count)
-            Assert.Equal("Office hours", Rows("SELECT name FROM timezones WHERE external_id = '7'").Rows(0)(0))
-            Assert.Equal(3, Rows("SELECT id FROM groups_readers WHERE deleted_at IS NULL").Rows.Count)
-            Assert.Equal("u1 Staff;u2 Staff;u2 Stores", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("5001 SP_u1;5002 SP_u2", String.Join(";", Rows("SELECT b.badge_no || ' ' || u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("SP_u1", Rows("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('SP_r1','SP_r2')").Rows.Count)
+            Assert.Equal("Office hours", Rows("SELECT name FROM timezones WHERE external_id = 'SP_7'").Rows(0)(0))
+            Assert.Equal(3, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL").Rows.Count)
+            Assert.Equal("SP_u1 Staff;SP_u2 Staff;SP_u2 Stores", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
 
             ' Ada badges in at the main entrance door, whose far side the program maps to zone 7.
-            Dim iDoor = CInt(Rows("SELECT id FROM doors WHERE external_id = 'r1'").Rows(0)(0))
+            Dim iDoor = CInt(Rows("SELECT id FROM doors WHERE external_id = 'SP_r1'").Rows(0)(0))
             Dim sErr As String = ""
             Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & iDoor, sErr))
             Dim act As New BadgeActivityData With {.door_id = iDoor, .zone_end_id = 7, .badge_no = "5001", .timestamp = Date.UtcNow}
@@ -79,7 +82,7 @@ Public Class SpicaDataManagerTests
     End Sub
 
     ' A clocking pushed through the hub is queued in the program database (or in the message queue with enable_msmq)
-    ' and becomes a badge activity of Ada's badge, synced before, at the synced reader and its door, named by Id or LegacyReaderId.
+    ' and becomes a badge activity of Ada and her badge, synced before with an id prefix, at the synced reader and its door, named by Id or LegacyReaderId.
     <Fact>
     Public Sub AClockingPushedThroughTheHubIsQueuedAndBecomesABadgeActivity()
         For Each bMsmq In {False, True}
@@ -88,13 +91,13 @@ Public Class SpicaDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(43010)
-            ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq
+            ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("id_prefix") = "SP"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
             host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'" & If(bMsmq, "101", "r1") & "','UserId':'u1','Direction':1}"))
-            Dim sActivity = "SELECT b.badge_no || ' ' || r.external_id || ' ' || d.name FROM badge_activities a JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
+            Dim sActivity = "SELECT u.external_id || ' ' || b.badge_no || ' ' || r.external_id || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
             Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS))
             Dim sw = Stopwatch.StartNew()
             While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
@@ -106,7 +109,7 @@ Public Class SpicaDataManagerTests
                 Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
                 dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
             End If
-            Assert.Equal("5001 r1 dr_Main entrance", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal("SP_u1 5001 SP_r1 dr_Main entrance", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
         Finally
             host.Stop()
         End Try
