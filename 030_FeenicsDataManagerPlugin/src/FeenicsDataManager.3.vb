@@ -131,8 +131,8 @@ Partial Public Class FeenicsDataManager
                 End If
             Next
 
-            If persKey IsNot Nothing AndAlso htUsers IsNot Nothing AndAlso htUsers.ContainsKey(persKey) Then
-                activityData.user_id = CInt(htUsers(persKey))
+            If persKey IsNot Nothing AndAlso htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & persKey) Then
+                activityData.user_id = CInt(htUsers(GetExternalIDPrefix() & persKey))
                 activityData.user_name = personName
             End If
 
@@ -156,7 +156,7 @@ Partial Public Class FeenicsDataManager
             If dtReaders IsNot Nothing Then
                 ' Single quotes are doubled because the key is placed inside a DataTable
                 ' filter literal.
-                Dim filterExpression As String = "exitReader = '" & redKey.Replace("'", "''") & "'"
+                Dim filterExpression As String = "exitReader = '" & (GetExternalIDPrefix() & redKey).Replace("'", "''") & "'"
                 Dim foundRows() As DataRow
                 foundRows = dtReaders.Select(filterExpression)
                 ' Exit readers are matched first. On an exit reader the zones are reversed:
@@ -172,7 +172,7 @@ Partial Public Class FeenicsDataManager
                 Else
                     ' On an entry reader the person moves from zone_1 to zone_2. If neither
                     ' column matches, the reader and zone fields are left unset.
-                    filterExpression = "entryReader = '" & redKey.Replace("'", "''") & "'"
+                    filterExpression = "entryReader = '" & (GetExternalIDPrefix() & redKey).Replace("'", "''") & "'"
                     foundRows = dtReaders.Select(filterExpression)
                     If foundRows.Length > 0 Then
                         activityData.reader_id = NullToInteger(foundRows(0)("entryReaderId"), -1)
@@ -243,11 +243,11 @@ Partial Public Class FeenicsDataManager
 
                 ' An unknown reader or schedule key leaves that id unset but still returns the
                 ' row.
-                If htReaders.ContainsKey(reader_extid) Then
-                    GrData.reader_id = htReaders(reader_extid)
+                If htReaders.ContainsKey(GetExternalIDPrefix() & reader_extid) Then
+                    GrData.reader_id = htReaders(GetExternalIDPrefix() & reader_extid)
                 End If
-                If htTimezones.ContainsKey(timeZone_extid) Then
-                    GrData.timezone_id = htTimezones(timeZone_extid)
+                If htTimezones.ContainsKey(GetExternalIDPrefix() & timeZone_extid) Then
+                    GrData.timezone_id = htTimezones(GetExternalIDPrefix() & timeZone_extid)
                 End If
 
                 Return GrData
@@ -369,8 +369,8 @@ Partial Public Class FeenicsDataManager
             ' date fields.
             bData.activation_date = CDate(info.ActiveOn.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
             bData.expiration_date = CDate(info.ExpiresOn.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
-            If badgeTypeExternalId IsNot Nothing AndAlso htBadgeTypes IsNot Nothing AndAlso htBadgeTypes.ContainsKey(badgeTypeExternalId) Then
-                bData.badge_type_id = htBadgeTypes(badgeTypeExternalId)
+            If badgeTypeExternalId IsNot Nothing AndAlso htBadgeTypes IsNot Nothing AndAlso htBadgeTypes.ContainsKey(GetExternalIDPrefix() & badgeTypeExternalId) Then
+                bData.badge_type_id = htBadgeTypes(GetExternalIDPrefix() & badgeTypeExternalId)
             End If
             ' Both messages are set only for disabled cards. An expired disabled card gets the
             ' expiry message, which replaces the inactive one.
@@ -490,12 +490,12 @@ Partial Public Class FeenicsDataManager
                 ' Keyed as accessLevelKey_userKey, so each user appears once per access level.
                 GuData.external_id = groupExtId + "_" + userExternlId
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(userExternlId) Then
-                    GuData.user_id = htUsers(userExternlId)
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & userExternlId) Then
+                    GuData.user_id = htUsers(GetExternalIDPrefix() & userExternlId)
                 End If
 
-                If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(groupExtId) Then
-                    GuData.group_id = htGroups(groupExtId)
+                If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & groupExtId) Then
+                    GuData.group_id = htGroups(GetExternalIDPrefix() & groupExtId)
                 End If
                 If userId > -1 Then
                     GuData.user_id = userId

@@ -169,7 +169,7 @@ Partial Public Class FeenicsDataManager
                 Return ACTIVITY_RESULT.FATAL_ERROR
             End If
 
-            Dim readerExternalId As String = NullToString(rowsReaderInfo(0)("external_id"), "")
+            Dim readerExternalId As String = RemoveDMPrefix(NullToString(rowsReaderInfo(0)("external_id"), ""))
             Dim readerCommonName As String = NullToString(rowsReaderInfo(0)("name"), "")
             Dim controllerExternalId As String = NullToString(rowsReaderInfo(0)("external_data"), "")
             Dim readerDisplayName As String = NullToString(rowsReaderInfo(0)("name"), "")
@@ -188,7 +188,7 @@ Partial Public Class FeenicsDataManager
                     sErr = "Invalid User ID:-1"
                     Return ACTIVITY_RESULT.FATAL_ERROR
                 End If
-                userExternalId = NullToString(rowsUserInfo(0)("external_id"), "")
+                userExternalId = RemoveDMPrefix(NullToString(rowsUserInfo(0)("external_id"), ""))
                 ' The name sent is users.external_data, replacing the user_name taken from the
                 ' activity.
                 sUserName = NullToString(rowsUserInfo(0)("external_data"), "")

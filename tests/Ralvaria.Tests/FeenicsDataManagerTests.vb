@@ -52,18 +52,21 @@ Public Class FeenicsDataManagerTests
         Assert.Equal("/srv/keep.json Site ops pw", String.Join(" ", ht("feenics_base_address"), ht("feenics_instance_name"), ht("feenics_user_name"), ht("feenics_password")))
     End Sub
 
+    ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, Settings(NewService()), guid)
+        Dim ht = Settings(NewService())
+        ht("id_prefix") = "FE"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.Equal("p1 Ada Lovelace ada@example.org;p2 Alan Turing ", String.Join(";", Rows("SELECT external_id, first_name, last_name, email FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal("1001 p1 Staff;1002 p2 ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, bt.name FROM badges b JOIN users u ON u.id = b.user_id LEFT JOIN badge_types bt ON bt.id = b.badge_type_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'p1'").Rows.Count)
-        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('r1','r2')").Rows.Count)
-        Assert.Equal("Lobby", Rows("SELECT name FROM groups WHERE external_id = 'al1'").Rows(0)(0))
-        Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE u.external_id = 'p1' AND g.external_id = 'al1'").Rows.Count)
-        Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id WHERE r.external_id = 'r1'").Rows.Count)
+        Assert.Equal("FE_p1 Ada Lovelace ada@example.org;FE_p2 Alan Turing ", String.Join(";", Rows("SELECT external_id, first_name, last_name, email FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal("1001 FE_p1 Staff;1002 FE_p2 ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, bt.name FROM badges b JOIN users u ON u.id = b.user_id LEFT JOIN badge_types bt ON bt.id = b.badge_type_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+        Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'FE_p1'").Rows.Count)
+        Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('FE_r1','FE_r2')").Rows.Count)
+        Assert.Equal("Lobby", Rows("SELECT name FROM groups WHERE external_id = 'FE_al1'").Rows(0)(0))
+        Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE u.external_id = 'FE_p1' AND g.external_id = 'FE_al1'").Rows.Count)
+        Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.external_id = 'FE_r1' AND t.external_id = 'FE_s1'").Rows.Count)
     End Sub
 
     <Fact>
@@ -79,13 +82,16 @@ Public Class FeenicsDataManagerTests
         Assert.Equal(TimeSpan.FromHours(24), CDate(r(1)) - CDate(r(0)))
     End Sub
 
+    ' With an id prefix the event links the ids the service knows.
     <Fact>
     Public Sub AddActivityReachesTheServiceAsAPublishedEvent()
         Dim sService = NewService()
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, Settings(sService), guid)
+        Dim ht = Settings(sService)
+        ht("id_prefix") = "FE"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Dim r = Rows("SELECT d.id, d.zone_2_id, u.id FROM doors d JOIN readers rd ON rd.id = d.external_entry_reader_id, users u WHERE rd.external_id = 'r1' AND u.external_id = 'p1'").Rows(0)
+        Dim r = Rows("SELECT d.id, d.zone_2_id, u.id FROM doors d JOIN readers rd ON rd.id = d.external_entry_reader_id, users u WHERE rd.external_id = 'FE_r1' AND u.external_id = 'FE_p1'").Rows(0)
         Dim sErr As String = ""
         Dim act As New BadgeActivityData With {.door_id = CInt(r(0)), .zone_end_id = Ralvaria.Utilities.NullToInteger(r(1), -1), .user_id = CInt(r(2)), .badge_no = "1001", .entry_granted = True, .timestamp = Date.UtcNow}
         Assert.Equal(ACTIVITY_RESULT.ACCEPTED, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
@@ -104,12 +110,12 @@ Public Class FeenicsDataManagerTests
         st.Save(sService)
         Dim guid As Guid
         Dim ht = Settings(sService)
-        ht("sync_dm_activities") = True
+        ht("sync_dm_activities") = True : ht("id_prefix") = "FE"
         Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
         Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id")
-        Assert.Equal("False p2 r1", String.Join(" ", CBool(dt.Rows.Cast(Of DataRow)().Single()(0)), dt.Rows(0)(1), dt.Rows(0)(2)))
+        Assert.Equal("False FE_p2 FE_r1", String.Join(" ", CBool(dt.Rows.Cast(Of DataRow)().Single()(0)), dt.Rows(0)(1), dt.Rows(0)(2)))
     End Sub
 
     <Fact>
