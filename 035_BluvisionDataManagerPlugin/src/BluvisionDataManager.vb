@@ -953,8 +953,8 @@ Public Class BluvisionDataManager
         If beek IsNot Nothing Then
             bd = New BadgeData
             bd.external_id = "BLU_" & beek.deviceId
-            If htBadges.ContainsKey("BLU_" & beek.deviceId) Then
-                Dim dr = CType(htBadges.Item("BLU_" & beek.deviceId), DataRow)
+            If htBadges.ContainsKey(GetExternalIDPrefix() & "BLU_" & beek.deviceId) Then
+                Dim dr = CType(htBadges.Item(GetExternalIDPrefix() & "BLU_" & beek.deviceId), DataRow)
                 bd.user_id = NullToInteger(dr.Item("user_id"))
             End If
 
@@ -1052,8 +1052,8 @@ Public Class BluvisionDataManager
             If e.newState = "OK" Then Return Nothing
 
 
-            If m_cdZones.ContainsKey(e.policyId.ToString) Then
-                Dim iZoneID As Integer = m_cdZones.Item(e.policyId)
+            If m_cdZones.ContainsKey(GetExternalIDPrefix() & e.policyId.ToString) Then
+                Dim iZoneID As Integer = m_cdZones.Item(GetExternalIDPrefix() & e.policyId)
                 Dim sSQL As String = "SELECT u.id as user_id, u.external_id, u.first_name, u.last_name,
                                   u.picture_id, u.last_name + ', ' + u.first_name as user_name,
                                   b.badge_no, b.id as badge_id,
@@ -1067,7 +1067,7 @@ Public Class BluvisionDataManager
                 Dim lpiParms As New List(Of DbParameter)
                 Dim dt As DataTable
 
-                lpiParms.Add(g_dbConn.NewDbParameter("external_id", DbType.String, "BLU_" & e.uniqueDeviceId.ToString))
+                lpiParms.Add(g_dbConn.NewDbParameter("external_id", DbType.String, GetExternalIDPrefix() & "BLU_" & e.uniqueDeviceId.ToString))
 
                 dt = g_dbConn.GetDataTableBySQL(sSQL, lpiParms, conn, trans, sErr)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -1167,8 +1167,8 @@ Public Class BluvisionDataManager
 
             If e.newState = "OK" Then Return Nothing
 
-            If m_cdDoors.ContainsKey(e.blufiId.ToString) Then
-                Dim doorCache As DoorData = m_cdDoors.Item(e.blufiId)
+            If m_cdDoors.ContainsKey(GetExternalIDPrefix() & e.blufiId.ToString) Then
+                Dim doorCache As DoorData = m_cdDoors.Item(GetExternalIDPrefix() & e.blufiId)
 
                 If doorCache Is Nothing Then Return Nothing
                 Dim sSQL As String = "SELECT u.id as user_id, u.external_id, u.first_name, u.last_name,
@@ -1184,7 +1184,7 @@ Public Class BluvisionDataManager
                 Dim lpiParms As New List(Of DbParameter)
                 Dim dt As DataTable
 
-                lpiParms.Add(g_dbConn.NewDbParameter("external_id", DbType.String, "BLU_" & e.uniqueDeviceId.ToString))
+                lpiParms.Add(g_dbConn.NewDbParameter("external_id", DbType.String, GetExternalIDPrefix() & "BLU_" & e.uniqueDeviceId.ToString))
 
                 dt = g_dbConn.GetDataTableBySQL(sSQL, lpiParms, conn, trans, sErr)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then

@@ -73,45 +73,58 @@ Public Class BluvisionDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix the stored ids carry it, and a tag linked to a person keeps its user through the next sync.
     <Fact>
     Public Sub FullSyncBringsBadgesReadersDoorsAndZonesIntoTheProgramDatabase()
         Dim host As New cBluvisionStandIn(Seed())
         host.Start(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "BV"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("BLU_9001 e1;BLU_9002 e2", String.Join(";", Rows("SELECT external_id, badge_no FROM badges WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
-            Assert.Equal("1487 Location - Kitchen;1596 Location - Production", String.Join(";", Rows("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Dim db = modDatabase.GlobalDb()
+            db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'BV_u1')")
+            db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = 'BV_u1') WHERE external_id = 'BV_BLU_9001'")
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("BV_BLU_9001 BV_u1", String.Join(" ", Rows("SELECT b.external_id, u.external_id FROM badges b JOIN users u ON u.id = b.user_id").Rows(0).ItemArray))
+            Assert.Equal("BV_BLU_9001 e1;BV_BLU_9002 e2", String.Join(";", Rows("SELECT external_id, badge_no FROM badges WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("BV_1487 Location - Kitchen;BV_1596 Location - Production", String.Join(";", Rows("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal(2, Rows("SELECT d.id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id = r.external_id").Rows.Count)
-            Assert.Equal("1328 Production;1329 Kitchen", String.Join(";", Rows("SELECT external_id, name FROM zones WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("BV_1328 Production;BV_1329 Kitchen", String.Join(";", Rows("SELECT external_id, name FROM zones WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
         End Try
     End Sub
 
+    ' With an id prefix: a geofence event moves the holder into the policy zone, a proximity alert is an activity at its BluFi's door.
     <Fact>
-    Public Sub AGeofenceEventOfTheFeedMovesTheBadgeHolderIntoThePolicyZone()
+    Public Sub AGeofenceEventOfTheFeedMovesTheBadgeHolderIntoThePolicyZoneAndAProximityAlertIsAnActivity()
         Dim host As New cBluvisionStandIn(Seed())
         host.Start(PORT + 4)
         Try
             Dim guid As Guid
             Dim ht = Settings(PORT + 4)
-            ht("pull_data_manager_occupancy") = True
+            ht("pull_data_manager_occupancy") = True : ht("sync_dm_activities") = True : ht("id_prefix") = "BV"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim db = modDatabase.GlobalDb()
-            db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'u1')")
-            db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = 'u1') WHERE external_id = 'BLU_9001'")
+            db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'BV_u1')")
+            db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = 'BV_u1') WHERE external_id = 'BV_BLU_9001'")
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
             Dim lst As New List(Of BaseData), sErr As String = ""
             Dim sEvent = "{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180}"
             Assert.True(dm.ProcessSoftwareEvent(sEvent, LISTS.SOFTWARE_EVENTS, lst, False, sErr))
+            Assert.True(dm.ProcessSoftwareEvent(sEvent.Replace("GEOFENCE", "PROXIMITY_ALERT").Replace("""policyId"":1328", """policyId"":1329,""blufiId"":1596"), LISTS.SOFTWARE_EVENTS, lst, False, sErr))
             dm.StopWatchingTables()
-            Dim ulz = DirectCast(lst.Single(), UserLastZoneData)
-            Assert.Equal(CInt(Rows("SELECT id FROM zones WHERE external_id = '1328'").Rows(0)(0)), ulz.current_zone_id)
-            Assert.Equal("u1", ulz.external_id)
+            Dim ulz = DirectCast(lst(0), UserLastZoneData)
+            Assert.Equal(CInt(Rows("SELECT id FROM zones WHERE external_id = 'BV_1328'").Rows(0)(0)), ulz.current_zone_id)
+            Assert.Equal("BV_u1", ulz.external_id)
+            Dim ba = DirectCast(lst(1), BadgeActivityData)
+            Dim dr = Rows("SELECT d.id, d.external_entry_reader_id, u.id, b.id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'BV_1596' AND u.external_id = 'BV_u1'").Rows(0)
+            Assert.Equal(String.Join(" ", dr.ItemArray), String.Join(" ", ba.door_id, ba.reader_id, ba.user_id, ba.badge_id))
         Finally
             host.Stop()
         End Try
