@@ -47,33 +47,42 @@ Public Class IxsaNexACTPublicAPITests
         Assert.Equal("xpe", ht("dbuser"))
     End Sub
 
+    ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host = StartStandIn(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "IX"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('1','2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
-            Assert.Equal("1-1001;2-2002", String.Join(";", Rows("SELECT b.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
-            Assert.Equal(Jpeg().Length, CType(Rows("SELECT p.picture FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows(0)(0), Byte()).Length)
-            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = '3'").Rows(0)(0))
-            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = '3'").Rows.Count)
-            Assert.Equal("21_3;22_3", String.Join(";", Rows("SELECT external_id FROM groups_readers ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
-            Assert.Equal(1, Rows("SELECT i.id FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = '4' AND i.monday = 1 AND i.tuesday = 0").Rows.Count)
+            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('IX_1','IX_2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("IX_1-1001;IX_2-2002", String.Join(";", Rows("SELECT b.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal(Jpeg().Length, CType(Rows("SELECT p.picture FROM pictures p JOIN users u ON u.picture_id = p.id AND p.user_id = u.id WHERE u.external_id = 'IX_1'").Rows(0)(0), Byte()).Length)
+            Assert.Equal("Staff", Rows("SELECT name FROM groups WHERE external_id = 'IX_3'").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.external_id = 'IX_3'").Rows.Count)
+            Assert.Equal("IX_21 IX_3;IX_22 IX_3", String.Join(";", Rows("SELECT r.external_id || ' ' || g.external_id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal(1, Rows("SELECT i.id FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = 'IX_4' AND i.monday = 1 AND i.tuesday = 0").Rows.Count)
         Finally
             host.Stop()
         End Try
     End Sub
 
+    ' With an id prefix: the send names the user the host knows, and a door log pulled finds its user, reader and door.
     <Fact>
-    Public Sub AddActivityReachesTheStandIn()
+    Public Sub AddActivityReachesTheStandInAndADoorLogComesBackWithItsLinks()
         Dim host = StartStandIn(PORT + 2)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, Settings(PORT + 2), guid)
+            Dim ht = Settings(PORT + 2)
+            ht("id_prefix") = "IX" : ht("sync_dm_activities") = True : ht("activity_download_hours") = 1
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Dim dr = Rows("SELECT d.id AS door_id, d.zone_2_id, u.id AS user_id FROM doors d, users u WHERE d.external_id = '21' AND u.external_id = '1'").Rows(0)
+            host.Store.Logs.Add(New LogValueExt With {.EventID = 77, .Door = 21, .UserNumber = 1, .[Event] = 50UI, .[When] = Date.SpecifyKind(Date.Now.AddMinutes(-5), DateTimeKind.Unspecified)})
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("IX_1 IX_21 IX_21", String.Join(" ", Rows("SELECT u.external_id, r.external_id, d.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0).ItemArray))
+            Dim dr = Rows("SELECT d.id AS door_id, d.zone_2_id, u.id AS user_id FROM doors d, users u WHERE d.external_id = 'IX_21' AND u.external_id = 'IX_1'").Rows(0)
             Dim act As New BadgeActivityData With {.door_id = dr("door_id"), .user_id = dr("user_id"), .zone_start_id = -5, .zone_end_id = Ralvaria.Utilities.modGeneral.NullToInteger(dr("zone_2_id"), -1), .entry_granted = True, .timestamp = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc)}
             Dim sErr As String = ""
             Assert.Equal(ACTIVITY_RESULT.SUCCESS, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))

@@ -644,7 +644,7 @@ Public Class ZenbebexActProDataManager
             Else
                 ' external_id must hold an integer user number. Anything else fails at CInt and is
                 ' reported as EXCEPTION_ACTIVITY_INVALID.
-                Dim user_nr = NullToString(drcUser(0)("external_id"), "")
+                Dim user_nr = RemoveDMPrefix(NullToString(drcUser(0)("external_id"), ""))
                 ' Denied activities are not sent to the server and still return SUCCESS.
                 If (activityData.entry_granted) Then
                     Dim ret As Boolean
@@ -875,7 +875,7 @@ Public Class ZenbebexActProDataManager
                 End If
             End If
 
-            Dim actUser As UserData = htUsers(rd.UserNumber.ToString())
+            Dim actUser As UserData = htUsers(GetExternalIDPrefix() & rd.UserNumber.ToString())
 
             ' A second duplicate check looks for the same user at the same UTC time. FFFFFFF drops
             ' trailing zeros, so 09:15:30.5000000 is written as "09:15:30.5".
@@ -969,7 +969,7 @@ Finished:
                     Dim sGLobaldoor As Integer
                     ' Door external ids are the server's integer door numbers; logs are read one
                     ' door at a time over the same window.
-                    sGLobaldoor = CInt(sDoorList)
+                    sGLobaldoor = CInt(RemoveDMPrefix(sDoorList))
                     Dim activitiesList As List(Of LogValueExt) = getLogsPerDoor(sGLobaldoor, dtTime, dtNow)
                     Dim recordsArray As LogValueExt() = activitiesList.ToArray()
                     getActivities(recordsArray, htdoors, conn, False)
@@ -1199,8 +1199,8 @@ Finished:
     Public Function MapPictureData(ByVal userImage As Byte(), ByVal ud As UserData, Optional htUsers As Hashtable = Nothing) As PictureData
         Dim picData As New PictureData()
         picData.external_id = ud.external_id
-        If (htUsers IsNot Nothing AndAlso htUsers.ContainsKey(ud.external_id)) Then
-            picData.user_id = CInt(htUsers(ud.external_id))
+        If (htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & ud.external_id)) Then
+            picData.user_id = CInt(htUsers(GetExternalIDPrefix() & ud.external_id))
         End If
         Dim picByte As Byte() = Nothing
         Try
@@ -1222,12 +1222,12 @@ Finished:
         Dim ud As GroupUserData = Nothing
         Try
             If htGroups IsNot Nothing Then
-                If htGroups.ContainsKey(usr.Group.ToString()) Then
+                If htGroups.ContainsKey(GetExternalIDPrefix() & usr.Group.ToString()) Then
                     ud = New GroupUserData
                     ' One group link per user, with id "user key_group", for example "42_3". A
                     ' user whose group is not stored locally gets no link.
                     ud.external_id = usr.PrimaryKey & "_" & usr.Group.ToString()
-                    ud.group_id = CInt(htGroups(usr.Group.ToString()))
+                    ud.group_id = CInt(htGroups(GetExternalIDPrefix() & usr.Group.ToString()))
                 End If
             End If
 
@@ -1242,13 +1242,13 @@ Finished:
         Dim ud As GroupReaderData = Nothing
         Try
             If htGroups IsNot Nothing Then
-                If htGroups.ContainsKey(usr.UserGroupNumber.ToString()) AndAlso htReaders IsNot Nothing AndAlso htReaders.ContainsKey(DoorId.ToString()) Then
+                If htGroups.ContainsKey(GetExternalIDPrefix() & usr.UserGroupNumber.ToString()) AndAlso htReaders IsNot Nothing AndAlso htReaders.ContainsKey(GetExternalIDPrefix() & DoorId.ToString()) Then
                     ud = New GroupReaderData
                     ' The external id joins door and group numbers, for example door 12 and group
                     ' 3 give "12_3".
                     ud.external_id = DoorId & "_" & usr.UserGroupNumber.ToString()
-                    ud.group_id = CInt(htGroups(usr.UserGroupNumber.ToString()))
-                    ud.reader_id = CInt(htReaders(DoorId.ToString()))
+                    ud.group_id = CInt(htGroups(GetExternalIDPrefix() & usr.UserGroupNumber.ToString()))
+                    ud.reader_id = CInt(htReaders(GetExternalIDPrefix() & DoorId.ToString()))
                 End If
             End If
 
@@ -1277,7 +1277,7 @@ Finished:
 
     Private Function MapActivity(ByVal act As LogValueExt, ByVal htdoors As Hashtable, ByVal htUsers As Hashtable, ByVal htBadges As Hashtable, ByVal dtReaders As DataTable) As BaseData
         Dim ad As ActivityData = Nothing
-        Dim actDoor As DoorData = htdoors(act.Door.ToString())
+        Dim actDoor As DoorData = htdoors(GetExternalIDPrefix() & act.Door.ToString())
         Try
             If act IsNot Nothing Then
                 ad = New BadgeActivityData
@@ -1301,9 +1301,9 @@ Finished:
                 End If
 
                 If htUsers IsNot Nothing Then
-                    If htUsers.ContainsKey(act.UserNumber.ToString()) Then
+                    If htUsers.ContainsKey(GetExternalIDPrefix() & act.UserNumber.ToString()) Then
                         Dim ud As New UserData
-                        ud = htUsers(act.UserNumber.ToString())
+                        ud = htUsers(GetExternalIDPrefix() & act.UserNumber.ToString())
                         ad.user_id = ud.id
                         ad.user_name = ud.last_name & ", " & ud.first_name
                     End If
@@ -1312,9 +1312,9 @@ Finished:
                 ad.timestamp = TimeZoneInfo.ConvertTimeToUtc(act.[When], tz)
 
                 If htBadges IsNot Nothing Then
-                    If htBadges.ContainsKey(act.UserNumber.ToString()) Then
+                    If htBadges.ContainsKey(GetExternalIDPrefix() & act.UserNumber.ToString()) Then
                         Dim bud As New BadgeData
-                        bud = htBadges(act.UserNumber.ToString())
+                        bud = htBadges(GetExternalIDPrefix() & act.UserNumber.ToString())
                         ad.badge_no = bud.badge_no
                         ad.badge_id = bud.id
                     End If
@@ -1346,7 +1346,7 @@ Finished:
                     If m_exit_events.Contains(CType(act.[Event], ZenbebexEventType)) Then
                         ' act.Door is matched against the reader's external_id, which is the
                         ' door's server key as set by MapReaders.
-                        strFilterReader = "exitReader = '" & act.Door & "'"
+                        strFilterReader = "exitReader = '" & GetExternalIDPrefix() & act.Door & "'"
                         Dim dr() As DataRow
                         dr = dtReaders.Select(strFilterReader)
 
@@ -1361,7 +1361,7 @@ Finished:
                             ad.zone_end_name = modGeneral.NullToString(dr(0)("zone_1_name"), "")
                         End If
                     Else
-                        strFilterReader = "entryReader = '" & act.Door & "'"
+                        strFilterReader = "entryReader = '" & GetExternalIDPrefix() & act.Door & "'"
                         Dim dr() As DataRow
                         dr = dtReaders.Select(strFilterReader)
                         If dr.Length > 0 Then
