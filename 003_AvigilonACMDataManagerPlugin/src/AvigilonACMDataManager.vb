@@ -478,7 +478,7 @@ Public Class AvigilonACMDataManager
                         If Not String.IsNullOrEmpty(sReader) Then
                             Integer.TryParse(sReader, iExternalReader)
                         End If
-                        sExternalReaderID = NullToString(dr(0)("external_id"), "")
+                        sExternalReaderID = RemoveDMPrefix(NullToString(dr(0)("external_id"), ""))
                     Else 'This must then be an exit
                         Dim sReader = NullToString(dr(0)("external_exit_reader_id"), "")
                         If Not String.IsNullOrEmpty(sReader) Then
@@ -488,7 +488,7 @@ Public Class AvigilonACMDataManager
                     End If
 
                     If String.IsNullOrEmpty(sExternalReaderID) AndAlso iExternalReader > 0 Then
-                        sExternalReaderID = g_dbConn.GetFieldFromID(iExternalReader, "readers", "external_id", "", conn, trans, "id", "", True)
+                        sExternalReaderID = RemoveDMPrefix(g_dbConn.GetFieldFromID(iExternalReader, "readers", "external_id", "", conn, trans, "id", "", True))
                     End If
 
                 End If
@@ -760,7 +760,7 @@ ORDER BY trxdateutc DESC
         Dim htReaderZones As New Hashtable
         Dim sExtraSQL As String = ""
         If Not String.IsNullOrEmpty(MyBase.GetExternalIDPrefix()) Then
-            sExtraSQL = " and readers.external_id LIKE '" & Replace(MyBase.GetExternalIDPrefix, "'", "''") & "' "
+            sExtraSQL = " and readers.external_id LIKE '" & Replace(MyBase.GetExternalIDPrefix, "'", "''") & "%' "
         End If
         Dim sSQL As String = "SELECT readers.external_id, doors.zone_2_id as zone_id 
                                       from readers 
@@ -806,16 +806,16 @@ ORDER BY trxdateutc DESC
         ad.external_id = NullToString(dr("id"), "")
         ad.timestamp = dt
 
-        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaderZones.ContainsKey(sReaderExternalIdentifier) Then
-            ad.zone_end_id = CInt(htReaderZones(sReaderExternalIdentifier))
+        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaderZones.ContainsKey(GetExternalIDPrefix() & sReaderExternalIdentifier) Then
+            ad.zone_end_id = CInt(htReaderZones(GetExternalIDPrefix() & sReaderExternalIdentifier))
         End If
         'Reader ID
-        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaders.ContainsKey(sReaderExternalIdentifier) Then
-            ad.reader_id = CInt(htReaders(sReaderExternalIdentifier))
+        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaders.ContainsKey(GetExternalIDPrefix() & sReaderExternalIdentifier) Then
+            ad.reader_id = CInt(htReaders(GetExternalIDPrefix() & sReaderExternalIdentifier))
         End If
 
         If Not String.IsNullOrEmpty(sUserExternalIdentifier) Then
-            ad.user_id = CInt(htUsers(sUserExternalIdentifier))
+            ad.user_id = CInt(htUsers(GetExternalIDPrefix() & sUserExternalIdentifier))
         End If
 
         ad.badge_no = (NullToString(dr("cardno"), ""))
@@ -1386,11 +1386,11 @@ ORDER BY trxdateutc DESC
 
             adBadge.user_name = sUser
 
-            adBadge.user_id = g_dbConn.GetIDFromField(sUserExternalID, "users", "external_id", -1, True)
-            adBadge.reader_id = g_dbConn.GetIDFromField(sReaderExternalID, "readers", "external_id", -1, True)
-            adBadge.door_id = g_dbConn.GetIDFromField(sReaderExternalID, "doors", "external_id", -1, True)
-            If htReaderZones.ContainsKey(sReaderExternalID) Then
-                adBadge.zone_end_id = CInt(htReaderZones(sReaderExternalID))
+            adBadge.user_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sUserExternalID, "users", "external_id", -1, True)
+            adBadge.reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sReaderExternalID, "readers", "external_id", -1, True)
+            adBadge.door_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sReaderExternalID, "doors", "external_id", -1, True)
+            If htReaderZones.ContainsKey(GetExternalIDPrefix() & sReaderExternalID) Then
+                adBadge.zone_end_id = CInt(htReaderZones(GetExternalIDPrefix() & sReaderExternalID))
             End If
             adBadge.badge_no = sBadgeNo
             adBadge.badge_id = g_dbConn.GetIDFromField(sBadgeNo, "badges", "badge_no", -1, False)
@@ -1608,9 +1608,9 @@ ORDER BY trxdateutc DESC
                             For Each uga As XmlNode In xrole.SelectSingleNode("plasecroleAccessgroupDNs")
                                 If uga.InnerText IsNot Nothing Then
                                     Dim sExternalID As String = uga.InnerText
-                                    If htGroupMap.ContainsKey(sExternalID) Then
+                                    If htGroupMap.ContainsKey(GetExternalIDPrefix() & sExternalID) Then
                                         Dim gd As New GroupData
-                                        gd.id = CInt(htGroupMap(sExternalID))
+                                        gd.id = CInt(htGroupMap(GetExternalIDPrefix() & sExternalID))
                                         gd.external_id = sExternalID
                                         lst.Add(gd)
                                     End If
@@ -1621,7 +1621,7 @@ ORDER BY trxdateutc DESC
                         'Now create the dummy role group
                         Dim sExternalID1 = xrole("dn").InnerText
                         Dim gd1 As New GroupData
-                        gd1.id = CInt(htGroupMap(sExternalID1))
+                        gd1.id = CInt(htGroupMap(GetExternalIDPrefix() & sExternalID1))
                         gd1.external_id = sExternalID1
                         lst.Add(gd1)
 
@@ -1739,14 +1739,14 @@ ORDER BY trxdateutc DESC
             Dim sZoneExternalID1 As String = xd("plasecdoorApboutareaDN").InnerText
 
             If Not String.IsNullOrEmpty(sZoneExternalID1) Then
-                dD.zone_1_id = g_dbConn.GetIDFromField(sZoneExternalID1, "zones", "external_id", 1)
+                dD.zone_1_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sZoneExternalID1, "zones", "external_id", 1)
             End If
         End If
         If xd("plasecdoorApbinareaDN") IsNot Nothing Then
             Dim sZoneExternalID2 As String = xd("plasecdoorApbinareaDN").InnerText
 
             If Not String.IsNullOrEmpty(sZoneExternalID2) Then
-                dD.zone_2_id = g_dbConn.GetIDFromField(sZoneExternalID2, "zones", "external_id", 1)
+                dD.zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sZoneExternalID2, "zones", "external_id", 1)
             End If
         End If
 

@@ -7,7 +7,7 @@ Imports Xunit
 
 ' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
 ' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
-' badge 5002 lost)) on port 41720 (the sync tests on 43100-43101). The plug-in keeps its REST client for the life of an instance.
+' badge 5002 lost)) on port 41720 (the sync tests on 43100-43103). The plug-in keeps its REST client for the life of an instance.
 Public Class AvigilonACMDataManagerTests
 
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
@@ -51,15 +51,18 @@ Public Class AvigilonACMDataManagerTests
         Assert.False(dm.GetStatus(sErr))
     End Sub
 
-    ' An entry through a door mapped to ACM reader "rdr-7" reaches the gateway found by GetStatus as a transaction (400: granted locally, the default).
+    ' An entry through a door mapped to ACM reader "rdr-7" (stored with the id prefix) reaches the gateway found by GetStatus as a
+    ' transaction naming that reader (400: granted locally, the default).
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
         Dim host = StartStandIn()
         Try
             Dim guid As Guid
-            Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(), guid).GetInternalDM(guid)
+            Dim ht = Settings()
+            ht("id_prefix") = "AV"
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid).GetInternalDM(guid)
             Assert.True(dm.GetStatus(""))
-            Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_id) VALUES (81, 'Lab Door', 1, 2, 'rdr-7')", ""))
+            Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_id) VALUES (81, 'Lab Door', 1, 2, 'AV_rdr-7')", ""))
             Dim sErr As String = ""
             Dim act As New BadgeActivityData With {.door_id = 81, .zone_end_id = 2, .badge_no = "5001", .badge_id = 3, .entry_granted = True, .timestamp = New Date(2026, 1, 2, 3, 4, 5)}
             Assert.Equal(modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS, dm.AddActivity(act, Nothing, sErr))
@@ -70,17 +73,51 @@ Public Class AvigilonACMDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersDoorsAndZonesIntoTheProgramDatabase()
         Dim host = StartStandIn(43100)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(43100), guid)
+            Dim ht = Settings(43100)
+            ht("id_prefix") = "AV"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("Ada Lovelace 5001  1;Alan Turing 5002 Lost 0", Values("SELECT u.first_name, u.last_name, b.badge_no, b.invalid, (SELECT COUNT(*) FROM pictures p WHERE p.id = u.picture_id AND length(p.picture) > 0) FROM users u JOIN badges b ON b.user_id = u.id ORDER BY b.badge_no"))
             Assert.Equal("Lab Door Lab Door Lobby Lab;Lobby Door Lobby Door Lab Lobby", Values("SELECT d.name, r.name, z1.name, z2.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id ORDER BY d.name"))
             Assert.Equal("Lab Access Lab Door", Values("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id"))
             Assert.Equal("Ada Lab Access;Ada Role: Staff", Values("SELECT u.first_name, g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY g.name"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' A granted entry the ACM pushes to the XML events port is queued and becomes a badge activity of Ada at the Lab Door's
+    ' reader and zone, the synced rows carrying an id prefix.
+    <Fact>
+    Public Sub AnXMLEventOfTheEventsPortBecomesABadgeActivity()
+        Dim host = StartStandIn(43102)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(43102)
+            ht("id_prefix") = "AV" : ht("xml_events_port") = "43103" : ht("enable_msmq") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            dm.StartWatchingTables()
+            Threading.Thread.Sleep(500)
+            Using tc As New Net.Sockets.TcpClient("127.0.0.1", 43103)
+                Dim ba = Text.Encoding.ASCII.GetBytes("<EVENT><cn>e1</cn><plasectrxEvtypeaddress>8</plasectrxEvtypeaddress><plasectrxIdentityDN>cn=1001,ou=identities,dc=plasec</plasectrxIdentityDN>" &
+                    "<plasectrxSourceDN>cn=d1,ou=doors,dc=plasec</plasectrxSourceDN><plasectrxCardno>5001</plasectrxCardno><plasectrxPaneldateUTC>20260102030405Z</plasectrxPaneldateUTC></EVENT>")
+                tc.GetStream().Write(ba, 0, ba.Length)
+                Dim sw = Stopwatch.StartNew()
+                While Rows("SELECT id FROM badge_activities").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                    Threading.Thread.Sleep(100)
+                End While
+            End Using
+            dm.StopWatchingTables()
+            Assert.Equal("Lovelace 5001 Lab Door Lab Door Lab", Values("SELECT u.last_name, b.badge_no, r.name, d.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id JOIN zones z ON z.id = a.zone_end_id"))
         Finally
             host.Stop()
         End Try
@@ -97,7 +134,7 @@ Public Class AvigilonACMDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(43101)
-            For Each kv In {"postgre_ip_address=localhost", "postgre_port=5432", "postgre_database=standin_avigilonacm", "postgre_username=standin", "postgre_password=standin", "sync_dm_activities=True"}
+            For Each kv In {"postgre_ip_address=localhost", "postgre_port=5432", "postgre_database=standin_avigilonacm", "postgre_username=standin", "postgre_password=standin", "sync_dm_activities=True", "id_prefix=AV"}
                 ht(kv.Split("="c)(0)) = kv.Split("="c)(1)
             Next
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
