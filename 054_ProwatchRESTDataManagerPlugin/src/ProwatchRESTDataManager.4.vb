@@ -586,7 +586,7 @@ Partial Public Class ProwatchRESTDataManager
                 oGroupReaderData.external_id = NullToString(oReaderData("external_id"), "") & "_" & NullToString(jsonObject.Item("ClearCodeID"), "")
                 ' A TimeZoneID missing from htTimezones makes the lookup return Nothing, which
                 ' CInt turns into 0.
-                oGroupReaderData.timezone_id = CInt(htTimezones.Item(NullToString(jsonObject("TimeZone").Item("TimeZoneID"), "")))
+                oGroupReaderData.timezone_id = CInt(htTimezones.Item(Me.GetExternalIDPrefix() & NullToString(jsonObject("TimeZone").Item("TimeZoneID"), "")))
                 oGroupReaderData.reader_id = NullToInteger(oReaderData("id"), -1)
                 lstGroupReaderData.Add(oGroupReaderData)
             End If

@@ -97,6 +97,7 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal("Ada Lovelace,Alan Turing", Q("SELECT group_concat(first_name || ' ' || last_name) FROM (SELECT * FROM users WHERE external_id LIKE 'PW_%' ORDER BY last_name)"))
         Assert.Equal("1001,1002", Q("SELECT group_concat(badge_no) FROM (SELECT b.badge_no FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no)"))
         Assert.Equal(2, CInt(Q("SELECT count(*) FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.name = 'All doors'")))
+        Assert.Equal("All doors Gate reader Always", Q("SELECT g.name || ' ' || r.name || ' ' || t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id"))
         Assert.Equal(2, CInt(Q("SELECT count(*) FROM users u JOIN pictures p ON p.id = u.picture_id AND p.user_id = u.id WHERE p.picture_size > 0")))
         Assert.Equal("Gate reader", Q("SELECT name FROM readers WHERE external_data = 'H1'"))
         Assert.Equal("Plant", Q("SELECT z.name FROM doors d JOIN zones z ON z.id = d.zone_2_id WHERE d.external_data = 'L1'"))
