@@ -1216,7 +1216,7 @@ Public Class SpicaDataManager
                         oGroupReader.external_id = GetExternalIDPrefix() & groupId & "_" & NullToString(jsonObject("PointId"), "") & "_" & schedule.ToString
                         oGroupReader.reader_id = htReaders(NullToString(jsonObject("PointId"), ""))
 
-                        Dim iTimezoneId As Integer = htTimezones(schedule.ToString())
+                        Dim iTimezoneId As Integer = htTimezones(GetExternalIDPrefix() & schedule.ToString())
                         oGroupReader.timezone_id = iTimezoneId
 
                         If oGroupReader.reader_id < 1 Then

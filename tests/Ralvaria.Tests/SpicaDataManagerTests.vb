@@ -48,7 +48,7 @@ Public Class SpicaDataManagerTests
             Assert.Equal("5001 SP_u1;5002 SP_u2", String.Join(";", Rows("SELECT b.badge_no || ' ' || u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             Assert.Equal("SP_u1", Rows("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id").Rows(0)(0))
             Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('SP_r1','SP_r2')").Rows.Count)
-            Assert.Equal("Office hours", Rows("SELECT name FROM timezones WHERE external_id = 'SP_7'").Rows(0)(0))
+            Assert.Equal("Office hours", Rows("SELECT t.name FROM groups_readers gr JOIN timezones t ON t.id = gr.timezone_id WHERE t.external_id = 'SP_7'").Rows(0)(0))
             Assert.Equal(3, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL").Rows.Count)
             Assert.Equal("SP_u1 Staff;SP_u2 Staff;SP_u2 Stores", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
 
