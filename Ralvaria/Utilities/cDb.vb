@@ -170,7 +170,7 @@ Namespace Utilities
                 Case DB_TYPES.ODBC : p = New Odbc.OdbcParameter()
                 Case DB_TYPES.OLEDB : p = New OleDb.OleDbParameter()
                 Case Else
-                    p = New Microsoft.Data.Sqlite.SqliteParameter()
+                    p = New SQLiteParameter()
                     ' A Guid goes in as its text (Guid.ToString), the form the program's SQL compares it with (dm_guid='...').
                     If TypeOf oValue Is Guid Then oValue = oValue.ToString()
             End Select
@@ -254,6 +254,7 @@ Namespace Utilities
                         pCmd.ParameterName = p.ParameterName
                         pCmd.DbType = p.DbType
                         pCmd.Value = p.Value
+                        If p.Direction <> ParameterDirection.Input Then pCmd.Direction = p.Direction
                     End If
                     cmd.Parameters.Add(pCmd)
                 Next
@@ -291,6 +292,10 @@ Namespace Utilities
                 Using cmd As DbCommand = PrepareCommand(sProcName, lstParams, conn, trans, 0)
                     cmd.CommandType = CommandType.StoredProcedure
                     Dim iRes As Integer = Math.Max(cmd.ExecuteNonQuery(), 0)
+                    ' Output values go back to the caller's parameters (carried over ones too).
+                    For Each pair In If(lstParams, {}).Zip(cmd.Parameters.Cast(Of DbParameter)(), Function(a, b) New With {a, b})
+                        If pair.a IsNot pair.b AndAlso pair.b.Direction <> ParameterDirection.Input Then pair.a.Value = pair.b.Value
+                    Next
                     cmd.Parameters.Clear()
                     Return iRes
                 End Using

@@ -1,10 +1,11 @@
 ' Stands in for the vendor's SMS SDK that 013 cZenbebexSyncClass calls (namespace SMS: SMS_API, its DB, the DBObject
-' records, SMSAPIReturnCode, ExceptionArgs). The SMS database is a SQLite file <db_name>.db3 in the SMS data directory
-' (made by modMain from SMSSeed.sql); DB.SQLConnection is open on it. SendTransaction announces a card history row
-' to the API's OnTransaction subscribers, as the SMS server process does.
+' records, SMSAPIReturnCode, ExceptionArgs). The SMS database is SQL Server's database <db_name> on <db_hostname> (here
+' the SqlServerTds stand-in, whose file <db_name>.db3 modMain makes from SMSSeed.sql); DB.SQLConnection is a SqlClient
+' connection open on it. SendTransaction announces a card history row to the API's OnTransaction subscribers, as the
+' SMS server process does.
 Imports System.Data.Common
 Imports System.IO
-Imports Microsoft.Data.Sqlite
+Imports System.Data.SqlClient
 
 Namespace SMS
 
@@ -60,7 +61,7 @@ Namespace SMS
 
     Public Class DB
         Public commandTimeoutInSeconds As Integer
-        Public SQLConnection As SqliteConnection
+        Public SQLConnection As SqlConnection
 
         Private Function Rows(sSQL As String, ParamArray args As Object()) As List(Of DataRow)
             Using cmd = SQLConnection.CreateCommand()
@@ -85,7 +86,7 @@ Namespace SMS
         End Function
 
         Private Shared Function D(o As Object) As DateTime
-            Return If(IsDBNull(o), DateTime.MinValue, DateTime.Parse(CStr(o)))
+            Return If(IsDBNull(o), DateTime.MinValue, If(TypeOf o Is DateTime, CDate(o), DateTime.Parse(CStr(o))))
         End Function
 
         Public Function GetCardholders(cardholderID As Object, firstName As Object, lastName As Object, blocked As Object, expiration As Object, activation As Object) As List(Of Cardholder)
@@ -136,10 +137,10 @@ Namespace SMS
         Public Event OnTransaction(t As Transaction)
         Public Event OnException(args As ExceptionArgs)
         Public ReadOnly DB As New DB
-        Private ReadOnly m_sFile As String
+        Private ReadOnly m_sConnString As String
 
         Public Sub New(sSPHost As String, sDBHost As String, sDBName As String, sLogin As String, sPassword As String, sDataDirectory As String, bUnused As Boolean, sAppName As String)
-            m_sFile = Path.Combine(If(sDataDirectory, ""), sDBName & ".db3")
+            m_sConnString = New SqlConnectionStringBuilder With {.DataSource = sDBHost, .InitialCatalog = sDBName, .UserID = If(sLogin, ""), .Password = If(sPassword, "")}.ConnectionString
         End Sub
 
         Public Shared Function ReturnCodeToString(r As SMSAPIReturnCode) As String
@@ -147,10 +148,13 @@ Namespace SMS
         End Function
 
         Public Function Connect() As SMSAPIReturnCode
-            If Not File.Exists(m_sFile) Then Return SMSAPIReturnCode.LBAPI_DB_CONNECT_FAILED
-            SQLitePCL.Batteries_V2.Init()
-            DB.SQLConnection = New SqliteConnection("Data Source=" & m_sFile & ";Mode=ReadWrite")
-            DB.SQLConnection.Open()
+            DB.SQLConnection = New SqlConnection(m_sConnString)
+            Try
+                DB.SQLConnection.Open()
+            Catch ex As SqlException
+                DB.SQLConnection = Nothing
+                Return SMSAPIReturnCode.LBAPI_DB_CONNECT_FAILED
+            End Try
             Return SMSAPIReturnCode.LBAPI_SUCCESS
         End Function
 

@@ -1,17 +1,25 @@
 Imports System.IO
 Imports DataManagerBase
+Imports Ralvaria.Models
 Imports Ralvaria.Models.modXPEModelDataTypes
 Imports XPressEntryServicesHost
 Imports Xunit
 
-' 013 against the SMS SDK stand-in (stubs/SMS): the SMS database is a SQLite file <db_name>.db3 in the data directory,
-' seeded from SMSSeed.sql (two cardholders with a badge each, two areas, readers, a timezone, an area access).
-' Its GetStatus reports True by design (the code tests no connection), and its activity send runs the SQL Server
-' stored procedure gsp_InsertCrdHistory, so neither is tested here.
+' 013 against the SMS SDK stand-in (stubs/SMS): the SMS database is SQL Server's, here the SqlServerTds stand-in over
+' <dir>/SMS.db3, seeded from SMSSeed.sql (two cardholders with a badge each, two areas, readers, a timezone, an area
+' access, the procedure gsp_InsertCrdHistory). Its GetStatus reports True by design (the code tests no connection).
 Public Class CalleTraTests
 
-    Private Shared Function Settings(sDir As String) As Hashtable
-        Return New Hashtable From {{"sp_hostname", "localhost"}, {"db_hostname", "localhost"}, {"db_name", "SMS"}, {"data_directory", sDir}}
+    Private Shared Function Settings(sDir As String, Optional iPort As Integer = 0) As Hashtable
+        Return New Hashtable From {{"sp_hostname", "localhost"}, {"db_hostname", "127.0.0.1," & iPort}, {"db_name", "SMS"}, {"data_directory", sDir}}
+    End Function
+
+    ' A SQL Server stand-in over a new folder holding the seeded SMS database.
+    Private Shared Function StartSms(ByRef sDir As String) As SqlServerTds.TdsServer
+        sDir = Path.Combine(Path.GetTempPath(), "sms_" & System.Guid.NewGuid().ToString("N"))
+        Dim server As New SqlServerTds.TdsServer(0, sDir)
+        modMain.CreateDatabase(server.DbFile("SMS"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SMSSeed.sql"))
+        Return server
     End Function
 
     <Fact>
@@ -25,11 +33,10 @@ Public Class CalleTraTests
 
     <Fact>
     Public Sub FullSyncBringsUsersBadgesReadersTimezonesAndUserZonesIntoTheProgramDatabase()
-        Dim sDir = Path.Combine(Path.GetTempPath(), "sms_" & System.Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(sDir)
-        modMain.CreateDatabase(Path.Combine(sDir, "SMS.db3"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SMSSeed.sql"))
+        Dim sDir As String = Nothing
+        Dim server = StartSms(sDir)
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, Settings(sDir), guid)
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, Settings(sDir, server.Port), guid)
         Dim dm = edm.GetInternalDM(guid)
         dm.StartWatchingTables()
         Try
@@ -40,6 +47,44 @@ Public Class CalleTraTests
             Assert.Equal("1", Bosch5DataManagerTests.WaitFor("SELECT COUNT(*) FROM timezone_intervals WHERE monday = 1 AND sunday = 0", "1"))
         Finally
             dm.StopWatchingTables()
+            server.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PartialPullAndSentActivityGoThroughTheSqlServerDatabase()
+        Dim sDir As String = Nothing
+        Dim server = StartSms(sDir)
+        Dim ht = Settings(sDir, server.Port)
+        ht("partial_database_pull") = True
+        ht("download_doors") = True
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, ht, guid)
+        Dim dm = edm.GetInternalDM(guid)
+        dm.StartWatchingTables()
+        Try
+            Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.Equal("1001 Lovelace;1002 Turing", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.last_name FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no", "1001 Lovelace;1002 Turing"))
+            Bosch5DataManagerTests.WaitFor("SELECT COUNT(*) FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE r.name = 'Front Reader'", "1")
+            Dim r = Rows("SELECT u.id AS user_id, d.id AS door_id, d.zone_2_id FROM users u, doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE u.last_name = 'Lovelace' AND r.name = 'Front Reader'").Rows(0)
+            Dim act As New BadgeActivityData With {.id = 9, .user_id = r("user_id"), .user_name = "Ada Lovelace", .badge_no = "1001", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow, .notes = ""}
+            Assert.Equal(ACTIVITY_RESULT.ACTIVITY_RESULT_SUCCESS, dm.AddActivity(act, Nothing, ""))
+            Dim sRow As String = ""
+            For i = 1 To 50
+                Using conn As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & server.DbFile("SMS")), cmd = conn.CreateCommand()
+                    conn.Open()
+                    cmd.CommandText = "SELECT TransactionCodeID, DeviceID, AreaID, CardholderID, EncodedID, CardholderName FROM CrdHistory"
+                    Using rd = cmd.ExecuteReader()
+                        If rd.Read() Then sRow = String.Join(" ", Enumerable.Range(0, rd.FieldCount).Select(Function(c) rd(c)))
+                    End Using
+                End Using
+                If sRow <> "" Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
+            Assert.Equal("1 31 22 3 1001 Ada Lovelace", sRow)
+        Finally
+            dm.StopWatchingTables()
+            server.Dispose()
         End Try
     End Sub
 
