@@ -637,8 +637,7 @@ Public Class S2DataManager
                     ' this is the access level key.
                     htGroupsAll.Item(CInt(dr("id"))) = RemoveDMPrefix(dr("external_id"))
                     If NullToString(dr("external_data"), "").Contains("READER") Then
-                        ' Keyed by access level key. When several rows share one key, only the
-                        ' last row read is kept.
+                        ' Keyed by access level key; the level's row lists all its readers.
                         htGroupsReaders.Item(RemoveDMPrefix(dr("external_id"))) = dr
                     End If
                 Next
@@ -646,25 +645,30 @@ Public Class S2DataManager
             For Each kv As DictionaryEntry In htGroupsReaders
                 Dim r As DataRow = kv.Value
                 If r("external_data").contains("READER:") Then
-                    Dim sGroups As String = r("external_data").replace("READER:", "")
-                    ' A reader key missing from the readers table gives Nothing, which becomes 0
-                    ' as reader_id.
-                    Dim iReader As Integer = htReaders(sGroups)
-                    ' The time spec group named in external_data_2 is tried first, then a single
-                    ' time spec with that key.
-                    Dim iTimezone As Integer = NullToInteger(htTimezones(NullToString(r("external_data_2"), "")), -1)
-                    Dim iReaderTimeZone As Integer = NullToInteger(htTimezones("TS_" & NullToString(r("external_data_2"), "")), -1)
-                    If iTimezone < 0 Then
-                        iTimezone = iReaderTimeZone
-                    End If
-                    Dim gr As New GroupReaderData
-                    gr.group_id = r("id")
-                    gr.reader_id = iReader
-                    gr.timezone_id = iTimezone
-                    gr.external_data = kv.Key.ToString
-                    ' Example: group 12, access level 7 and reader 3 give "12_READER:7_3".
-                    gr.external_id = gr.group_id & "_READER:" & kv.Key & "_" & sGroups
-                    lAllGroupsReaders.Add(gr)
+                    ' One link per reader of the level, with the time spec group at the same place in external_data_2.
+                    Dim aTimeSpecs() As String = NullToString(r("external_data_2"), "").Split(","c)
+                    Dim aReaders() As String = r("external_data").replace("READER:", "").Split(","c)
+                    For i As Integer = 0 To aReaders.Length - 1
+                        Dim sGroups As String = aReaders(i)
+                        ' A reader key missing from the readers table gives Nothing, which becomes 0
+                        ' as reader_id.
+                        Dim iReader As Integer = htReaders(sGroups)
+                        ' The time spec group named in external_data_2 is tried first, then a single
+                        ' time spec with that key.
+                        Dim iTimezone As Integer = NullToInteger(htTimezones(aTimeSpecs(i)), -1)
+                        Dim iReaderTimeZone As Integer = NullToInteger(htTimezones("TS_" & aTimeSpecs(i)), -1)
+                        If iTimezone < 0 Then
+                            iTimezone = iReaderTimeZone
+                        End If
+                        Dim gr As New GroupReaderData
+                        gr.group_id = r("id")
+                        gr.reader_id = iReader
+                        gr.timezone_id = iTimezone
+                        gr.external_data = kv.Key.ToString
+                        ' Example: group 12, access level 7 and reader 3 give "12_READER:7_3".
+                        gr.external_id = gr.group_id & "_READER:" & kv.Key & "_" & sGroups
+                        lAllGroupsReaders.Add(gr)
+                    Next
                 End If
             Next
             ' Stage two reads reader groups per system partition. They are mapped onto groups rows
@@ -1368,14 +1372,21 @@ Public Class S2DataManager
                                 Dim xmlDetails As XmlNodeList = xmlALGResponse.GetElementsByTagName("DETAILS")
                                 If xmlDetails IsNot Nothing AndAlso xmlDetails.Count > 0 Then
                                     RaiseLoggedEvent("Individual Group Node List Count: " & CType(xmlDetails.Count, String), Logging.LOG_TYPE.DATABASE)
+                                    ' Each DETAILS row maps to a record with the level key as external_id. The level's
+                                    ' readers share one record (one groups row): "READER:11,12", their time spec groups
+                                    ' "7,9" in external_data_2.
+                                    Dim gReaders As GroupData = Nothing
                                     For Each xmlEl As XmlElement In xmlDetails
-                                        ' Every DETAILS row becomes its own record with the level
-                                        ' key as external_id. One level can therefore give several
-                                        ' records with the same external id.
                                         Dim lGroupsTemp As List(Of BaseData) = S2MapGroup(xmlEl, iALG)
-                                        If lGroupsTemp IsNot Nothing Then
-                                            lGroups.AddRange(lGroupsTemp)
-                                        End If
+                                        For Each g As GroupData In lGroupsTemp
+                                            If gReaders IsNot Nothing AndAlso g.external_data.StartsWith("READER:") Then
+                                                gReaders.external_data &= "," & g.external_data.Substring(7)
+                                                gReaders.external_data_2 &= "," & g.external_data_2
+                                            Else
+                                                If g.external_data.StartsWith("READER:") Then gReaders = g
+                                                lGroups.Add(g)
+                                            End If
+                                        Next
                                     Next
                                 End If
                             Else

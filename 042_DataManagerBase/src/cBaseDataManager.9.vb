@@ -86,11 +86,11 @@ Partial Public MustInherit Class cBaseDataManager
                 Dim res As Integer
                 Try
                     ' Enum names double as table names, except ACTIVITIES, and USERS_LAST_ZONE
-                    ' and ALL are skipped.
+                    ' and ALL are skipped, as are the lists after VALIDATION_MESSAGES (NONE, SOFTWARE_EVENTS, ...: no tables).
                     For Each list As Int32 In [Enum].GetValues(GetType(LISTS))
                         Dim sTable As String = CType(list, LISTS).ToString
                         If list = LISTS.ACTIVITIES Then sTable = "badge_activities"
-                        If CType(list, LISTS) = LISTS.USERS_LAST_ZONE OrElse CType(list, LISTS) = LISTS.ALL Then Continue For
+                        If CType(list, LISTS) = LISTS.USERS_LAST_ZONE OrElse CType(list, LISTS) = LISTS.ALL OrElse list > LISTS.VALIDATION_MESSAGES Then Continue For
                         Dim sql As String
                         If sOldPrefix = "" Then
                             ' New prefix "HR" turns "123" into "HR_123".

@@ -110,6 +110,7 @@ Public Class frmSettings1
         AddHandler trvSettings.BeforeSelect, AddressOf trvSettings_BeforeSelect
         AddHandler trvSettings.AfterSelect, AddressOf trvSettings_AfterSelect
         AddHandler m_frmDMAddRemove.ReloadAllDataManagerSubForms, AddressOf LoadDataManagerPages
+        AddHandler m_frmDMAddRemove.DataManagerAddedOrRemoved, AddressOf XPE_DataManagerRestartAll
     End Sub
 
     Private Function AddPage(nodes As TreeNodeCollection, sName As String, sText As String, frm As Form) As TreeNode
@@ -201,6 +202,7 @@ Public Class frmSettings1
         Dim db As New cDb(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType))
         For Each ht As Hashtable In modXpressEntry.g_Settings.DataManagerSettingsList
             Dim frm As New frmSingleDataMgr(db, ht)
+            AddHandler frm.EnableOrUpdateDataManager, AddressOf XPE_EnableOrUpdateDataManager
             m_dicDMPages(CType(ht("dm_guid"), Guid)) = frm
             AddPage(ndDataManagers.Nodes, "ndDM" & ht("dm_guid").ToString(), NullToString(ht("data_manager_name")), frm)
         Next

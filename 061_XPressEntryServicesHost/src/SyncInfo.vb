@@ -145,11 +145,9 @@ Public Class SyncInfo
         Catch ex As Exception
             RaiseLoggedEvent("Error in " & m_sSyncName & " : " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
         Finally
-            If Not SyncTimer Is Nothing Then
-                SyncLock SyncTimer
-                    SyncRunning = False
-                End SyncLock
-            End If
+            ' Cleared also where StopRunning dropped the timer meanwhile (the manager disabled during this run): else,
+            ' enabled again, it never syncs.
+            SyncRunning = False
         End Try
 
         ' SyncLastRun moves forward only on a True result. A failed or thrown run keeps the older

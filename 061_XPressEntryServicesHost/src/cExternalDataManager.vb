@@ -1717,11 +1717,11 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                 'Get all the users from this list in one query
                 Dim sXpsEntryUsers = ""
                 For Each user In l
-                    sXpsEntryUsers = sXpsEntryUsers & "'" & Replace(user.external_id, "'", "''") & "',"
+                    sXpsEntryUsers = sXpsEntryUsers & "'" & Replace(GetExternalIDWithPrefix(sender, NullToString(user.external_id, "")), "'", "''") & "',"
                 Next
                 sXpsEntryUsers = sXpsEntryUsers.TrimEnd(",")
-                ' Incoming external ids are used here exactly as they arrive. When the first query
-                ' returns Nothing the whole method returns without writing anything.
+                ' Incoming external ids are looked up as they are stored (with this data manager's prefix). When the
+                ' first query returns Nothing the whole method returns without writing anything.
                 Dim drXpressEntryList = GetDataRowsBySQL("SELECT * FROM " & sTable & " WHERE external_id IN (" & sXpsEntryUsers & ")",,, sErr)
                 'This returns a list of data rows of the list of users and their current value in the data
                 'We need to compare this with the value send from the DM.  What is returned will be updated to the DB.
@@ -1746,21 +1746,24 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                     ' here with only the records to write. Those are the ones with no external_id
                     ' or none found in the database, plus existing ones that differ from their
                     ' stored copy.
-                    If l1.external_id Is Nothing OrElse Not htDBData.ContainsKey(l1.external_id) Then
+                    Dim sStoredID As String = If(l1.external_id Is Nothing, Nothing, GetExternalIDWithPrefix(sender, l1.external_id))
+                    If sStoredID Is Nothing OrElse Not htDBData.ContainsKey(sStoredID) Then
                         lstFromDMLocal.Add(l1)
                     Else
+                        ' The stored copy is compared with the id as the data manager hands it.
+                        htDBData(sStoredID).external_id = l1.external_id
                         ' The stored id is copied onto the incoming record before the comparison
                         ' below. Both sides therefore carry the same id, and later SQL can address
                         ' the existing row.
                         If l1.id <= 0 Then
-                            l1.id = htDBData(l1.external_id).id
+                            l1.id = htDBData(sStoredID).id
                         End If
                         ' A user's picture link is set by the pictures sync, not by the source: one the source leaves unset keeps the stored link.
-                        If TypeOf l1 Is UserData AndAlso CType(l1, UserData).picture_id <= 0 Then CType(l1, UserData).picture_id = htDBData(l1.external_id).picture_id
+                        If TypeOf l1 Is UserData AndAlso CType(l1, UserData).picture_id <= 0 Then CType(l1, UserData).picture_id = htDBData(sStoredID).picture_id
 
                         ' This relies on BaseData's own <> comparison. A record equal to its
                         ' stored copy is dropped here and is never written or reported as changed.
-                        If CType(htDBData(l1.external_id), BaseData) <> l1 Then
+                        If CType(htDBData(sStoredID), BaseData) <> l1 Then
                             lstFromDMLocal.Add(l1)
                         End If
 

@@ -93,7 +93,8 @@ Namespace Utilities
         End Function
 
         ' The program's SQL, written for SQL Server too, also runs on SQLite: the SQL Server functions it uses
-        ' (NOW() and GETUTCDATE() as UTC text like UtcNowForDBInsert, GETDATE() local, DATALENGTH in bytes, LEN) are given to each SQLite
+        ' (NOW() and GETUTCDATE() as UTC text like UtcNowForDBInsert, GETDATE() local, DATALENGTH in bytes, LEN) and MySQL's
+        ' CONCAT (any number of arguments, NULL when one is NULL; SQLite has one only from 3.44) are given to each SQLite
         ' connection, with the PRAGMAs set on the command line (g_sSQLiteDB...).
         Private Shared Sub SQLiteOpened(sender As Object, e As StateChangeEventArgs)
             If e.CurrentState <> ConnectionState.Open Then Return
@@ -102,6 +103,7 @@ Namespace Utilities
             conn.CreateFunction("DATALENGTH", Function(o As Object) If(o Is Nothing OrElse IsDBNull(o), CType(Nothing, Long?), If(TypeOf o Is Byte(), CType(o, Byte()).LongLength, Text.Encoding.UTF8.GetByteCount(o.ToString()))))
             conn.CreateFunction("GETUTCDATE", Function() DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
             conn.CreateFunction("GETDATE", Function() DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF"))
+            conn.CreateFunction(Of String)("CONCAT", Function(a As Object()) If(a.Any(Function(o) o Is Nothing OrElse IsDBNull(o)), Nothing, String.Concat(a.Select(Function(o) Convert.ToString(o, Globalization.CultureInfo.InvariantCulture)))))
             For Each kv In {New KeyValuePair(Of String, String)("journal_mode", g_sSQLiteDBJournalMode), New KeyValuePair(Of String, String)("locking_mode", g_sSQLiteDBLockingMode), New KeyValuePair(Of String, String)("synchronous", g_sSQLiteDBSynchronousMode)}
                 If System.Text.RegularExpressions.Regex.IsMatch(If(kv.Value, ""), "^[A-Za-z0-9]+$") Then
                     Using cmd As DbCommand = conn.CreateCommand()

@@ -78,6 +78,22 @@ Public Class DatabaseToolTests
         Assert.Equal(3, CInt(modDatabase.ExecuteScalarQuery("SELECT badge_layout_id FROM user_profiles WHERE id = 40 AND name = 'Guard'")))
     End Sub
 
+    ' A data manager given a prefix beside another (as Settings > Data Managers does) renames its stored ids on SQLite
+    ' (CONCAT), leaving the ids with the other manager's prefix.
+    <Fact>
+    Public Sub DataManagerPrefixRenamesItsStoredIds()
+        UseNewSQLiteDb()
+        CreateTables()
+        For Each sSQL In {"INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', '7')", "INSERT INTO users (first_name, last_name, external_id) VALUES ('Alan', 'Turing', 'HR_9')",
+                          "INSERT INTO badges (badge_no, external_id) VALUES ('1007', '7')"}
+            Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL))
+        Next
+        Dim db As New cDb(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType))
+        Dim res = Task.Run(Function() DataManagerBase.cBaseDataManager.UpdateDataManagerPrefix("", "N", db, Nothing, Nothing, New List(Of Hashtable) From {New Hashtable From {{"id_prefix", "HR"}}})).Result
+        Assert.True(res.bRet, res.sErr)
+        Assert.Equal({"HR_9", "N_7", "N_7"}, modDatabase.GetDataTableBySQL("SELECT external_id FROM users WHERE external_id IS NOT NULL UNION ALL SELECT external_id FROM badges ORDER BY 1").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
     ' A row written to external_users of a new database becomes its user (profile, company) and badge.
     <Fact>
     Public Sub ExternalUsersRowBecomesAUserWithABadge()

@@ -35,21 +35,32 @@ Public Class S2DataManagerTests
         Assert.Equal({"http://localhost:" & PORT + 9 & "/", "admin", "pw"}, {CStr(ht("server_url")), CStr(ht("username")), CStr(ht("password"))})
     End Sub
 
+    ' With an id prefix, and access level Staff opening the back reader too.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
-        Dim host As New cS2NetBoxStandIn(Seed())
+        Dim doc As XmlDocument = Seed()
+        Dim details As XmlElement = doc.SelectSingleNode("/S2/ACCESSLEVELS/ACCESSLEVEL/DETAILS")
+        CType(details.ParentNode.AppendChild(details.Clone()), XmlElement)("READERKEY").InnerText = "12"
+        Dim host As New cS2NetBoxStandIn(doc)
         host.Start(PORT)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT), guid)
+            Dim ht = Settings(PORT)
+            ht("id_prefix") = "NB"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("Ada Lovelace ada@example.org;Alan Turing ", Value("SELECT first_name, last_name, email FROM users WHERE external_id IS NOT NULL ORDER BY last_name"))
             Assert.Equal("1001 Lovelace ;1002 Turing Lost", Value("SELECT b.badge_no, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
-            Assert.Equal("Lovelace", Value("SELECT u.last_name FROM users u JOIN pictures p ON p.id = u.picture_id"))
             Assert.Equal("Back In;Front In", Value("SELECT name FROM readers WHERE deleted_at IS NULL ORDER BY name"))
             Assert.Equal("Back Back In;Front Front In", Value("SELECT d.name, r.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id IS NOT NULL ORDER BY d.name"))
             Assert.Equal("Staff Lovelace", Value("SELECT g.name, u.last_name FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
-            Assert.Contains("Everyone Front In", Value("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY g.name"))
+            ' S2 hands its ids without the prefix: a repeat changes no user, and Ada keeps her picture link, the level both readers.
+            Dim lstChanged As New List(Of BaseData)
+            AddHandler edm.RecordsAddedOrUpdated, Sub(l) lstChanged.AddRange(l)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Empty(lstChanged.OfType(Of UserData))
+            Assert.Equal("NB_p1", Value("SELECT u.external_id FROM users u JOIN pictures p ON p.id = u.picture_id"))
+            Assert.Equal("Everyone Back In;Everyone Front In;Staff Back In;Staff Front In", Value("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY g.name, r.name"))
         Finally
             host.Stop()
         End Try

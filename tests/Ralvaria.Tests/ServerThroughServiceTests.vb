@@ -116,6 +116,39 @@ Public Class ServerThroughServiceTests
         End Try
     End Sub
 
+    ' Settings > Data Managers: a manager added there reaches the running service's list; its page saved enabled makes
+    ' and starts it in the service, saved disabled tells the service so.
+    <Fact>
+    Public Sub DataManagerSavedInTheSettingsReachesTheRunningService()
+        Dim host = StartServiceAndWindow()
+        Try
+            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            Using frm As New frmSettings1()
+                frm.Show()
+                frm.trvSettings.SelectedNode = frm.ndDataManagers
+                Dim dm = frm.m_frmDMAddRemove
+                dm.cboDataManagerType.SelectedIndex = dm.cboDataManagerType.FindStringExact("S2")
+                dm.txtDMName.Text = "Dock"
+                Run(dm, "btnAdd_Click")
+                Run(frm, "btnSave_Click")
+                Dim htService = Assert.Single(XPressEntryServicesHost.modXpressEntry.g_Settings.DataManagerSettingsList)
+                Assert.Equal("Dock", htService("data_manager_name"))
+                frm.trvSettings.SelectedNode = frm.ndDataManagers.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Dock")
+                Dim page = DirectCast(frm.trvSettings.SelectedNode.Tag, frmSingleDataMgr)
+                For Each bEnabled In {True, False}
+                    page.chkEnableDataManager.Checked = bEnabled
+                    Run(frm, "btnSave_Click")
+                    Assert.Equal(bEnabled, CBool(XPressEntryServicesHost.modXpressEntry.g_Settings.DataManagerSettingsList(0)("enable_data_manager")))
+                Next
+                Assert.IsType(Of S2DataManagerPlugin.S2DataManager)(XPressEntryServicesHost.modServiceOnly.g_ExternalDataManager.GetInternalDM(page.GUID))
+            End Using
+        Finally
+            XPressEntryServicesHost.modServiceOnly.g_ExternalDataManager?.Dispose()
+            XPressEntryServicesHost.modServiceOnly.g_ExternalDataManager = Nothing
+            StopServiceAndWindow(host)
+        End Try
+    End Sub
+
     ' Print Current Occupancy: the reports service the host starts beside its API (its StartServerAndClasses) is
     ' reached by the window's reports client made at login, and the report list opens.
     <Fact>
