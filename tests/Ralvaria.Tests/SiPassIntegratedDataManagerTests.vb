@@ -47,12 +47,11 @@ Public Class SiPassIntegratedDataManagerTests
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
-    ' Once without and once with an id prefix (stored ids carry it; the ids sent to the host do not). With the prefix one
-    ' sync: a repeated one loses the users' picture links in the host (issue 39 item 2).
+    ' Once without and once with an id prefix (stored ids carry it; the ids sent to the host do not), each synced twice.
     <Theory>
-    <InlineData("", 42900, 2)>
-    <InlineData("SP_", 42902, 1)>
-    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase(p As String, iPort As Integer, iSyncs As Integer)
+    <InlineData("", 42900)>
+    <InlineData("SP_", 42902)>
+    Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase(p As String, iPort As Integer)
         Dim hosts = StartStandIns(iPort)
         Try
             Dim guid As Guid
@@ -60,7 +59,7 @@ Public Class SiPassIntegratedDataManagerTests
             If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
             Assert.True(edm.Start(""))
-            For i = 1 To iSyncs
+            For i = 1 To 2
                 Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Next
             Assert.Equal(String.Format("{0}c1 Ada Lovelace;{0}c2 Alan Turing", p), Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
