@@ -1070,16 +1070,16 @@ Public Class PacomGMSDataManager
                 retData.external_id = dr("GrgNo").ToString + "_" + dr("GagNo").ToString + "_" + dr("SiteNo").ToString + "_" + dr("ReaderNo").ToString + "_" + dr("TZoneNo").ToString
                 retData.external_data = dr("GagNo").ToString
 
-                sReaderString = dr("SiteNo").ToString + "_" + dr("ReaderNo").ToString
-                If htGroups.ContainsKey(retData.external_data) Then
-                    retData.group_id = CInt(htGroups.Item(retData.external_data))
+                sReaderString = GetExternalIDPrefix() & dr("SiteNo").ToString + "_" + dr("ReaderNo").ToString
+                If htGroups.ContainsKey(GetExternalIDPrefix() & retData.external_data) Then
+                    retData.group_id = CInt(htGroups.Item(GetExternalIDPrefix() & retData.external_data))
                 End If
                 If htReaders.ContainsKey(sReaderString) Then
                     retData.reader_id = CInt(htReaders.Item(sReaderString))
                 End If
                 If dr.Item("TZoneNo") IsNot Nothing AndAlso dr.Item("TZoneNo") > 0 Then
-                    If htTimezones.ContainsKey(dr.Item("TZoneNo").ToString) Then
-                        retData.timezone_id = CInt(htTimezones.Item(dr.Item("TZoneNo").ToString))
+                    If htTimezones.ContainsKey(GetExternalIDPrefix() & dr.Item("TZoneNo").ToString) Then
+                        retData.timezone_id = CInt(htTimezones.Item(GetExternalIDPrefix() & dr.Item("TZoneNo").ToString))
                     End If
                 End If
             End If
@@ -1118,8 +1118,8 @@ Public Class PacomGMSDataManager
             If Not dr("CardStatus").ToString.Equals("Valid") Then
                 retData.invalid = CStr(dr("CardStatus"))
             End If
-            If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(dr("FormattedCardNumber").ToString) Then
-                retData.user_id = CInt(htUsers.Item(dr("FormattedCardNumber").ToString))
+            If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & dr("FormattedCardNumber").ToString) Then
+                retData.user_id = CInt(htUsers.Item(GetExternalIDPrefix() & dr("FormattedCardNumber").ToString))
             End If
             If htBadgeTypes IsNot Nothing AndAlso dr("CardTypeId") IsNot Nothing AndAlso dr.Item("CardTypeId") > 0 Then
                 If htBadgeTypes.ContainsKey(dr.Item("CardTypeId")) Then
@@ -1140,12 +1140,12 @@ Public Class PacomGMSDataManager
                 retData = New GroupUserData
                 retData.external_id = dr("GAGNo").ToString + "_" + dr("formattedCardNumber").ToString
                 retData.external_data = dr("GAGNo").ToString
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(dr("formattedCardNumber")) Then
-                    retData.user_id = CInt(htUsers.Item(dr("formattedCardNumber")))
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & dr("formattedCardNumber").ToString) Then
+                    retData.user_id = CInt(htUsers.Item(GetExternalIDPrefix() & dr("formattedCardNumber").ToString))
                 End If
                 If htGroups IsNot Nothing AndAlso dr("GAGNo") IsNot Nothing AndAlso dr.Item("GAGNo") > 0 Then
-                    If htGroups.ContainsKey(dr.Item("GAGNo").ToString) Then
-                        retData.group_id = CInt(htGroups.Item(dr.Item("GAGNo").ToString))
+                    If htGroups.ContainsKey(GetExternalIDPrefix() & dr.Item("GAGNo").ToString) Then
+                        retData.group_id = CInt(htGroups.Item(GetExternalIDPrefix() & dr.Item("GAGNo").ToString))
                     End If
                 End If
             End If
@@ -1199,15 +1199,15 @@ Public Class PacomGMSDataManager
                         retData.entry_granted = False
                 End Select
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(sCardNo) Then
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sCardNo) Then
                     Dim userData As New UserData
-                    userData = CType(htUsers.Item(sCardNo), UserData)
+                    userData = CType(htUsers.Item(GetExternalIDPrefix() & sCardNo), UserData)
                     retData.user_id = userData.id
                     retData.user_name = userData.last_name & ", " & userData.first_name
                 End If
-                If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(sCardNo) Then
+                If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(GetExternalIDPrefix() & sCardNo) Then
                     Dim bdgData As New BadgeData
-                    bdgData = CType(htBadges.Item(sCardNo), BadgeData)
+                    bdgData = CType(htBadges.Item(GetExternalIDPrefix() & sCardNo), BadgeData)
 
                     If sCardNo = "" Then
                         sCardNo = bdgData.external_id
@@ -1222,7 +1222,7 @@ Public Class PacomGMSDataManager
                 retData.external_id = sCardNo & "_" & retData.timestamp.Ticks & "_" & sMapReaderID
 
                 If Not dtReaders Is Nothing Then
-                    Dim filter As String = "exitReader = '" & sMapReaderID & "'"
+                    Dim filter As String = "exitReader = '" & GetExternalIDPrefix() & sMapReaderID & "'"
                     Dim drs As DataRow() = dtReaders.Select(filter)
                     If drs.Length > 0 Then
                         retData.reader_id = CInt(drs(0)("exitReaderId"))
@@ -1233,7 +1233,7 @@ Public Class PacomGMSDataManager
                         retData.zone_start_name = CStr(drs(0)("zone_2_name"))
                         retData.zone_end_name = CStr(drs(0)("zone_1_name"))
                     Else
-                        filter = "entryReader = '" & sMapReaderID & "'"
+                        filter = "entryReader = '" & GetExternalIDPrefix() & sMapReaderID & "'"
                         drs = dtReaders.Select(filter)
                         If drs.Length > 0 Then
                             retData.reader_id = CInt(drs(0)("entryReaderId"))
@@ -1265,7 +1265,7 @@ Public Class PacomGMSDataManager
             dtWorkDate = dtWorkDate.ToUniversalTime
             Dim dtTransactionTicks As Long = dtWorkDate.Ticks
             Dim sExternalActivityId As String = eventActivityObject.CardID & "_" & dtTransactionTicks & "_" & CStr(eventActivityObject.SiteNo) & "_" & CStr(eventActivityObject.ReaderNo)
-            Dim sQuery As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & Replace(sExternalActivityId, "'", "''") & "'"
+            Dim sQuery As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & Replace(GetExternalIDPrefix() & sExternalActivityId, "'", "''") & "'"
             Dim dtActivities As DataTable = g_dbConn.GetDataTableBySQL(sQuery, conn, trans, "")
 
             If dtActivities IsNot Nothing AndAlso dtActivities.Rows.Count > 0 Then
@@ -1273,7 +1273,7 @@ Public Class PacomGMSDataManager
                 Return lst
             End If
 
-            Dim sCurrentReader = CStr(eventActivityObject.SiteNo) + "_" + CStr(eventActivityObject.ReaderNo)
+            Dim sCurrentReader = GetExternalIDPrefix() & CStr(eventActivityObject.SiteNo) + "_" + CStr(eventActivityObject.ReaderNo)
 
             Dim sQuery2 As String = "select r_exit.external_id as exitReader, r_exit.id as exitReaderId,r_exit.name as exitReaderName,
       r_entry.external_id as entryReader,r_entry.id as entryReaderId,r_entry.name as entryReaderName,
@@ -1285,7 +1285,7 @@ Public Class PacomGMSDataManager
             Dim dtReaders As DataTable = g_dbConn.GetDataTableBySQL(sQuery2, conn, trans, "")
 
             Dim sQuery3 As String = "SELECT users.id as userId,badges.id as badgeId,users.last_name+', '+users.first_name as userName,badges.badge_no FROM users join badges on badges.user_id=users.id 
-	 where badges.external_id  = '" & Replace(eventActivityObject.CardID, "'", "''") & "'"
+	 where badges.external_id  = '" & Replace(GetExternalIDPrefix() & eventActivityObject.CardID, "'", "''") & "'"
 
             Dim dtUser As DataTable = g_dbConn.GetDataTableBySQL(sQuery3, conn, trans, "")
 

@@ -41,6 +41,8 @@ Public Class PacomGMSTests
         Return String.Join(";", Rows(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
     End Function
 
+    Private Const sActivity = "SELECT b.badge_no, u.first_name, r.name, a.door_id FROM badge_activities a JOIN badges b ON b.id = a.badge_id JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id"
+
     Private Shared Function SyncedDataManager(ht As Hashtable, ByRef guid As Guid) As IDataManager
         SeedGms()
         Dim edm = StartDataManager(DATAMANAGER_TYPE.PACOMGMS, ht, guid)
@@ -57,16 +59,19 @@ Public Class PacomGMSTests
         Assert.Equal({"3", "guard", "/tmp/gms/EventText.txt"}, {ht("WorkstationId"), ht("UserName"), ht("EventLocationFile")})
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links find the stored rows by the prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        SyncedDataManager(Settings(), guid)
-        Assert.Equal("0/1001 Ada Lovelace E1;0/1002 Alan Turing E2", Value("SELECT external_id, first_name, last_name, employee_no FROM users WHERE external_id IS NOT NULL ORDER BY external_id"))
+        Dim ht = Settings()
+        ht("id_prefix") = "GM"
+        SyncedDataManager(ht, guid)
+        Assert.Equal("GM_0/1001 Ada Lovelace E1;GM_0/1002 Alan Turing E2", Value("SELECT external_id, first_name, last_name, employee_no FROM users WHERE external_id IS NOT NULL ORDER BY external_id"))
         Assert.Equal("1001 Ada ;1002 Alan Blocked", Value("SELECT b.badge_no, u.first_name, COALESCE(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
         Assert.Equal("Ada", Value("SELECT u.first_name FROM users u JOIN pictures p ON p.id = u.picture_id"))
         Assert.Equal("Lab staff Ada", Value("SELECT g.name, u.first_name FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id"))
         Assert.Equal("Lab staff Lab In Weekdays", Value("SELECT g.name, r.name, t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id"))
-        Assert.Equal("1_2 Lab In;1_3 Lab Out", Value("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id"))
+        Assert.Equal("GM_1_2 Lab In;GM_1_3 Lab Out", Value("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id"))
     End Sub
 
     ' A card read that the GMS dispatcher hands to 025's listener is written to the event file, which 016 watches:
@@ -82,10 +87,11 @@ Public Class PacomGMSTests
         Try
             Dim ht = Settings()
             ht("EventLocationFile") = sEventFile
+            ht("id_prefix") = "GM"
             Dim guid As Guid
             Dim dm = SyncedDataManager(ht, guid)
             For Each sSQL In {"INSERT INTO zones (id, name) VALUES (71, 'Street'), (72, 'Lab')",
-                              "INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 81, 'Lab Door', 71, 72, id FROM readers WHERE external_id = '1_2'"}
+                              "INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 81, 'Lab Door', 71, 72, id FROM readers WHERE external_id = 'GM_1_2'"}
                 Assert.Equal(If(sSQL.Contains("zones"), 2, 1), modDatabase.ExecuteNonQuery(sSQL, ""))
             Next
             dm.StartWatchingTables()
@@ -94,11 +100,11 @@ Public Class PacomGMSTests
             Assert.True(dispatcher.Dispatch(New GMS_CARDACCESS_EVENT With {.CardID = GMS_CARD_ID.Parse("0/1001"), .SiteNo = 1, .ReaderNo = 2, .TxnType = 0, .TxnTime = DateTime.Now}))
             Dim sRow = ""
             For i = 1 To 50
-                sRow = Value("SELECT b.badge_no, a.door_id, a.zone_end_id, a.entry_granted FROM badge_activities a JOIN badges b ON b.id = a.badge_id")
+                sRow = Value(sActivity.Replace(" FROM", ", a.zone_end_id, a.entry_granted FROM"))
                 If sRow <> "" Then Exit For
                 Thread.Sleep(200)
             Next
-            Assert.Equal("1001 81 72 True", sRow)
+            Assert.Equal("1001 Ada Lab In 81 72 True", sRow)
             dm.StopWatchingTables()
         Finally
             File.WriteAllText(sConfig, sShipped)
@@ -112,16 +118,17 @@ Public Class PacomGMSTests
         Dim guid As Guid
         Dim ht = Settings()
         ht("sync_dm_activities") = True
+        ht("id_prefix") = "GM"
         Dim dm = SyncedDataManager(ht, guid)
         modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name) VALUES (71, 'Street'), (72, 'Lab')", "")
-        modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 81, 'Lab Door', 71, 72, id FROM readers WHERE external_id = '1_2'", "")
+        modDatabase.ExecuteNonQuery("INSERT INTO doors (id, name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 81, 'Lab Door', 71, 72, id FROM readers WHERE external_id = 'GM_1_2'", "")
         Dim act As New BadgeActivityData With {.badge_no = "1001", .user_id = 5, .door_id = 81, .zone_end_id = 72, .entry_granted = True, .timestamp = Date.UtcNow, .notes = ""}
         Dim sErr As String = ""
         Assert.Equal(ACTIVITY_RESULT.SUCCESS, dm.AddActivity(act, Nothing, sErr))
         Dim dt = SqlDataAccess.ExecuteDataset(CommandType.Text, "SELECT fn_GetCardnumberFromGmsMsg(D2, D3, D10, D11, D12_15), fc, D1 FROM LOGDATA").Tables(0)
         Assert.Equal("1001 5 0", String.Join(" ", Assert.Single(dt.Rows.Cast(Of DataRow)()).ItemArray))
         Assert.True(dm.UpdateActivities(Nothing))
-        Assert.Equal("1001", Value("SELECT b.badge_no FROM badge_activities a JOIN badges b ON b.id = a.badge_id"))
+        Assert.Equal("1001 Ada Lab In 81", Value(sActivity))
     End Sub
 
     <Fact>
