@@ -439,15 +439,15 @@ Partial Public Class AeosDataManager
 
             Dim newLstGroupReaders = New List(Of GroupReaderData)
             For Each objGroupReaderToFix As GroupReaderData In lstGroupReaders
-                If htGroups.ContainsKey(objGroupReaderToFix.external_data) Then
-                    objGroupReaderToFix.group_id = CInt(htGroups(objGroupReaderToFix.external_data))
+                If htGroups.ContainsKey(GetExternalIDPrefix() & objGroupReaderToFix.external_data) Then
+                    objGroupReaderToFix.group_id = CInt(htGroups(GetExternalIDPrefix() & objGroupReaderToFix.external_data))
                 End If
-                If htTimezones.ContainsKey(objGroupReaderToFix.external_data_3) Then
-                    objGroupReaderToFix.timezone_id = CInt(htTimezones(objGroupReaderToFix.external_data_3))
+                If htTimezones.ContainsKey(GetExternalIDPrefix() & objGroupReaderToFix.external_data_3) Then
+                    objGroupReaderToFix.timezone_id = CInt(htTimezones(GetExternalIDPrefix() & objGroupReaderToFix.external_data_3))
                 End If
 
                 '// Handle the entry/exit scenario
-                Dim drMappedDoors As DataRow() = dtDoors.Select("external_id='" + objGroupReaderToFix.external_data_2 + "'")
+                Dim drMappedDoors As DataRow() = dtDoors.Select("external_id='" + GetExternalIDPrefix() & objGroupReaderToFix.external_data_2 + "'")
 
                 ' Reader ids are filled in only for exactly one matching door. With zero or
                 ' several matches, reader_id stays unset.

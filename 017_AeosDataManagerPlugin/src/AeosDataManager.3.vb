@@ -135,8 +135,8 @@ Partial Public Class AeosDataManager
                         Dim userIDs As Hashtable = GetTableMappingsIntoHashTable("users", "external_id", False, Nothing, Nothing)
                         Dim groupIDs As Hashtable = GetTableMappingsIntoHashTable("groups", "external_id", False, Nothing, Nothing)
                         For Each pInfo As GroupUserData In lstFoundUsersForGroups
-                            If userIDs.ContainsKey(pInfo.external_data) Then pInfo.user_id = userIDs.Item(pInfo.external_data)
-                            If groupIDs.ContainsKey(pInfo.external_data_2) Then pInfo.group_id = groupIDs.Item(pInfo.external_data_2)
+                            If userIDs.ContainsKey(GetExternalIDPrefix() & pInfo.external_data) Then pInfo.user_id = userIDs.Item(GetExternalIDPrefix() & pInfo.external_data)
+                            If groupIDs.ContainsKey(GetExternalIDPrefix() & pInfo.external_data_2) Then pInfo.group_id = groupIDs.Item(GetExternalIDPrefix() & pInfo.external_data_2)
                         Next
                         RaiseGroupsUsersUpdated(lstFoundUsersForGroups)
                     End If
@@ -303,7 +303,7 @@ Partial Public Class AeosDataManager
                                     ' The carrier id is matched to a local user through its string
                                     ' form. A carrier with no local user passes Nothing to the
                                     ' mapper.
-                                    Dim badge = NedapMapBadge(BadgeCodeNode, htBadgeTypes, htUsers.Item(CarrierId.ToString()), nsManager)
+                                    Dim badge = NedapMapBadge(BadgeCodeNode, htBadgeTypes, htUsers.Item(GetExternalIDPrefix() & CarrierId.ToString()), nsManager)
                                     If badge IsNot Nothing Then
                                         lstUpdatedBadges.Add(badge)
 

@@ -469,7 +469,7 @@ Partial Public Class AeosDataManager
             If dtReaders IsNot Nothing Then
                 ' Set Reader ID , Name
                 ' Set the Rest off by Reader
-                Dim strSelect As String = "exitReader = '" & AccessPointId.Replace("'", "''") & "'"
+                Dim strSelect As String = "exitReader = '" & (GetExternalIDPrefix() & AccessPointId).Replace("'", "''") & "'"
                 drReader = dtReaders.Select(strSelect)
                 If drReader.Length > 0 Then
                     ' Null columns map to -1 or "". When neither lookup matches, the reader, door
@@ -484,7 +484,7 @@ Partial Public Class AeosDataManager
                 Else
                     ' Entry readers are matched only when no exit reader has this access point.
                     ' The zones then run from zone_1 to zone_2.
-                    strSelect = "entryReader = '" & AccessPointId.Replace("'", "''") & "'"
+                    strSelect = "entryReader = '" & (GetExternalIDPrefix() & AccessPointId).Replace("'", "''") & "'"
                     drReader = dtReaders.Select(strSelect)
                     If drReader.Length > 0 Then
                         activity.reader_id = NullToInteger(drReader(0)("entryReaderId"), -1)
@@ -514,9 +514,9 @@ Partial Public Class AeosDataManager
 
             If htBadges IsNot Nothing Then
                 ' The badge table must likewise be keyed by the identifier id text.
-                If htBadges.ContainsKey(IdentifierId) Then
+                If htBadges.ContainsKey(GetExternalIDPrefix() & IdentifierId) Then
                     Dim badgeInfo As New BadgeData
-                    badgeInfo = htBadges(IdentifierId)
+                    badgeInfo = htBadges(GetExternalIDPrefix() & IdentifierId)
                     activity.badge_no = badgeInfo.badge_no
                     activity.badge_id = badgeInfo.id
                 End If

@@ -50,12 +50,16 @@ Public Class AeosDataManagerTests
         Assert.Equal("op pw-9 8036", ht("login") & " " & ht("password") & " " & ht("events_port"))
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links and a pulled event find the stored rows by the
+    ' prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host = NewHost(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "AE" : ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
             Dim dtBadges = Rows("SELECT b.badge_no, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
@@ -65,6 +69,13 @@ Public Class AeosDataManagerTests
             Assert.Equal("Front", Rows("SELECT name FROM doors WHERE external_entry_reader_id > 0 AND external_exit_reader_id <> external_entry_reader_id").Rows(0)(0))
             Assert.Equal({"Main doors", "Staff"}, Rows("SELECT name FROM groups WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
             Assert.Equal({"Lovelace Staff", "Turing Main doors"}, Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY u.last_name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Assert.Equal({"Main doors Front in", "Main doors Front out", "Staff Front in Office hours", "Staff Front out Office hours"}, Rows("SELECT g.name || ' ' || r.name || COALESCE(' ' || t.name, '') FROM groups_readers gr JOIN groups g ON g.id = gr.group_id " &
+                "JOIN readers r ON r.id = gr.reader_id LEFT JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            host.Store.Add(XElement.Parse("<Answer xmlns=""http://www.nedap.com/aeosws/schema"" request=""EventSearchInfo"" list=""EventList""><Event><Id>801</Id><DateTime>" & Date.Now.ToString("s") &
+                                          "</DateTime><EventTypeId>5</EventTypeId><AccesspointId>31</AccesspointId><IdentifierId>301</IdentifierId></Event></Answer>"))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("1001 Front in Front 1", Rows("SELECT b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a JOIN badges b ON b.id = a.badge_id " &
+                                                         "JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0)(0))
         Finally
             host.Stop()
         End Try
