@@ -82,7 +82,7 @@ Public Class GalaxyDataManager
         End If
 
         Try
-            Dim sEmployeeNo As String = Ralvaria.Utilities.modGeneral.NullToString(dr(0)("EMPLOYEE_ID"), "")
+            Dim sEmployeeNo As String = RemoveDMPrefix(Ralvaria.Utilities.modGeneral.NullToString(dr(0)("EMPLOYEE_ID"), ""))
             Dim sExternalId = NullToString(dr(0)("EXTERNAL_ID"), "")
             ' A badge without an external id was never matched to a Galaxy card, so there is
             ' nothing to send.
@@ -93,14 +93,14 @@ Public Class GalaxyDataManager
             ' Badge external ids are built as CARD_ID & "_" & EMPLOYEE_ID, so the first part is
             ' the card. "1234_56" gives 1234. A part that is not numeric throws here and is
             ' reported as an error by the outer Catch.
-            Dim sCardNumber As Integer = sExternalId.Split("_")(0)
+            Dim sCardNumber As Integer = RemoveDMPrefix(sExternalId).Split("_")(0)
             Dim sReaderNumber As Integer = -1
             ' The entry reader is used when the activity ends in the door's second zone; otherwise
             ' the exit reader is used. -1 stands for a missing reader.
             If (NullToInteger(dr(0)("door_zone_2_id"), -1) = NullToInteger(dr(0)("ba_zone_end_id"), -1)) Then
-                sReaderNumber = NullToInteger(dr(0)("entry_reader_external_id"), -1)
+                sReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("entry_reader_external_id"), "")), -1)
             Else
-                sReaderNumber = NullToInteger(dr(0)("exit_reader_external_id"), -1)
+                sReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("exit_reader_external_id"), "")), -1)
             End If
             Dim bRecordGranted As Boolean = Ralvaria.Utilities.modGeneral.NullToBoolean(dr(0)("entry_granted"))
             Dim dtTime As DateTime = NullToDate(dr(0)("timestamp"))
@@ -1674,7 +1674,7 @@ Public Class GalaxyDataManager
         b.external_data_2 = GetRowData(dtGalaxyBadge, "EMPLOYEE_ID")
 
         Dim relatedUserList As New List(Of Data.Common.DbParameter)
-        relatedUserList.Add(g_dbConn.NewDbParameter("external_id", Data.DbType.String, GetRowData(dtGalaxyBadge, "EMPLOYEE_ID")))
+        relatedUserList.Add(g_dbConn.NewDbParameter("external_id", Data.DbType.String, GetExternalIDPrefix() & GetRowData(dtGalaxyBadge, "EMPLOYEE_ID")))
         Dim relatedUser As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, external_data_2 from users where external_id=@external_id LIMIT 1", relatedUserList, conn, Nothing, "")
         If relatedUser Is Nothing OrElse
             relatedUser.Rows Is Nothing OrElse
@@ -1793,7 +1793,7 @@ Public Class GalaxyDataManager
         Dim tz_interval As New List(Of Models.TimezoneIntervalData)
         Dim scheduleNumber As String = GetRowData(drGalaxyTimeZone, "SCHEDULE_NUMBER")
         Dim timezoneExternal As String = GetRowData(drGalaxyTimeZone, "LOOP_ID") & ":" & scheduleNumber
-        Dim timezoneID As String = g_dbConn.GetIDFromField(timezoneExternal, "timezones", "external_id", 1, False, conn, Nothing, False)
+        Dim timezoneID As String = g_dbConn.GetIDFromField(GetExternalIDPrefix() & timezoneExternal, "timezones", "external_id", 1, False, conn, Nothing, False)
         ' Schedule 255 gets one interval covering the whole day on all seven days, with no day
         ' patterns read.
         If scheduleNumber = "255" Then
@@ -1961,16 +1961,16 @@ Public Class GalaxyDataManager
         Dim schedNum As String = GetRowData(drGalaxyGroupUser, "SCHEDULE_NUMBER")
         ' A time zone not found locally falls back to 1, while group and reader lookups fall back
         ' to -1.
-        gr.timezone_id = g_dbConn.GetIDFromField(loop_id & ":" & schedNum, "timezones", "external_id", 1, False, conn, Nothing, False)
+        gr.timezone_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & loop_id & ":" & schedNum, "timezones", "external_id", 1, False, conn, Nothing, False)
 
-        Dim iGroupID As Integer = g_dbConn.GetIDFromField(groupLoopStr, "groups", "external_id", -1, True, conn, trans, False)
+        Dim iGroupID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & groupLoopStr, "groups", "external_id", -1, True, conn, trans, False)
         If (iGroupID = -1) Then
             Return Nothing
         Else
             gr.group_id = iGroupID
         End If
 
-        Dim iReaderId As Integer = g_dbConn.GetIDFromField(drGalaxyGroupUser("READER_ID"), "readers", "external_id", -1, True, conn, trans, False)
+        Dim iReaderId As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & drGalaxyGroupUser("READER_ID"), "readers", "external_id", -1, True, conn, trans, False)
         If (iReaderId = -1) Then
             Return Nothing
         Else
@@ -1995,10 +1995,10 @@ Public Class GalaxyDataManager
         ' groups_users.
         cu.external_data = (dtModif - dt1970).TotalSeconds
 
-        Dim group_id As Integer = g_dbConn.GetIDFromField(groupLoopStr, "groups", "external_id", -1, True, conn, trans, False)
+        Dim group_id As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & groupLoopStr, "groups", "external_id", -1, True, conn, trans, False)
         cu.group_id = group_id
 
-        Dim user_id As Integer = g_dbConn.GetIDFromField(drGalaxyGroupUser("EMPLOYEE_ID").ToString, "users", "external_id", -1, True, conn, trans, False)
+        Dim user_id As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & drGalaxyGroupUser("EMPLOYEE_ID").ToString, "users", "external_id", -1, True, conn, trans, False)
         cu.user_id = user_id
 
         If (group_id = -1) Then
@@ -2016,11 +2016,11 @@ Public Class GalaxyDataManager
 
         Dim gc As New Models.GroupZoneData
         gc.external_id = queryobj("ACCESS_GROUP_NUMBER") & ":" & queryobj("ACCESS_GROUP_LOOP_ID") & ":" & GetRowData(queryobj, "WHOS_IN_AREA_NUMBER")
-        Dim group_id As Integer = g_dbConn.GetIDFromField(queryobj("ACCESS_GROUP_NUMBER") & ":" & queryobj("ACCESS_GROUP_LOOP_ID"), "groups", "external_id", -1, True, conn, trans, False)
+        Dim group_id As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & queryobj("ACCESS_GROUP_NUMBER") & ":" & queryobj("ACCESS_GROUP_LOOP_ID"), "groups", "external_id", -1, True, conn, trans, False)
         gc.group_id = group_id
 
         ' The area's loop and number are joined in the same "loop:area" form as GalaxyMapZone.
-        Dim zone_id As Integer = g_dbConn.GetIDFromField(GetRowData(queryobj, "WHOS_IN_AREA_LOOP_ID") & ":" & GetRowData(queryobj, "WHOS_IN_AREA_NUMBER"), "zones", "external_id", -1, True, conn, trans, False)
+        Dim zone_id As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & GetRowData(queryobj, "WHOS_IN_AREA_LOOP_ID") & ":" & GetRowData(queryobj, "WHOS_IN_AREA_NUMBER"), "zones", "external_id", -1, True, conn, trans, False)
         gc.zone_id = zone_id
 
         If (group_id = -1) Then
@@ -2040,10 +2040,10 @@ Public Class GalaxyDataManager
     ''' </summary>
     Private Function GalaxyMapUserLastZone(ByVal dtGalaxyCardholderLastAccess As DataRow, conn As Data.Common.DbConnection, trans As Data.Common.DbTransaction) As Models.UserLastZoneData
         Dim curZoneData As New Models.UserLastZoneData
-        curZoneData.external_id = GetRowData(dtGalaxyCardholderLastAccess, "EMPLOYEE_ID")
+        curZoneData.external_id = GetExternalIDPrefix() & GetRowData(dtGalaxyCardholderLastAccess, "EMPLOYEE_ID")
 
         Dim lastTimeVal As Object = g_dbConn.GetFieldFromDB("users",
-                                                                  "external_id='" & Replace(CStr(GetRowData(dtGalaxyCardholderLastAccess, "EMPLOYEE_ID")), "'", "''") & "'",
+                                                                  "external_id='" & Replace(curZoneData.external_id, "'", "''") & "'",
                                                                   g_dbConn.ConnectionString, "current_zone_timestamp", Nothing, conn, trans)
 
         Dim dNew As DateTime = New Date(1970, 1, 1)
@@ -2082,7 +2082,7 @@ Public Class GalaxyDataManager
         Dim lastzoneList As String = lastzoneloopid & ":" & lastzonenumber
 
         ' An unknown zone is still sent as -1, unlike the link mappers, which drop the row.
-        Dim currentzone As Integer = g_dbConn.GetIDFromField(lastzoneList, "zones", "external_id", -1, True, conn, trans, False)
+        Dim currentzone As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & lastzoneList, "zones", "external_id", -1, True, conn, trans, False)
         curZoneData.current_zone_id = currentzone
 
         Return curZoneData

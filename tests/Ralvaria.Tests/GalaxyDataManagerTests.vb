@@ -29,6 +29,7 @@ Public Class GalaxyDataManagerTests
         t("ACCESS_GROUP_AREAS").Rows.Add(5, 1, 1, 1)
         t("CARDHOLDER_ACCESS_GROUPS").Rows.Add(1, 5, 1, dtMod)
         t("CARDHOLDER_ACCESS_GROUPS").Rows.Add(2, 5, 1, dtMod)
+        t("LAST_ACCESS").Rows.Add(1, Date.Now.AddHours(-1), 1, 1)
         host.Start(iPort)
         Return host
     End Function
@@ -49,23 +50,30 @@ Public Class GalaxyDataManagerTests
         Assert.Equal("svc", ht("server_username"))
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links and the occupancy find the stored rows by the
+    ' prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host = StartStandIn(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "GX"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('1','2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('GX_1','GX_2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             Dim dtBadges = Rows("SELECT b.badge_no, b.invalid, b.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
-            Assert.Equal("1001  11_1;1002 Disabled 12_2", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("invalid").ToString() & " " & r("external_id"))))
-            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = '1'").Rows.Count)
-            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('101','102')").Rows.Count)
-            Assert.Equal("Staff : Main", Rows("SELECT name FROM groups WHERE external_id = '5:1'").Rows(0)(0))
-            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = '5:1'").Rows.Count)
-            Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id WHERE r.external_id = '101'").Rows.Count)
+            Assert.Equal("1001  GX_11_1;1002 Disabled GX_12_2", String.Join(";", dtBadges.Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("invalid").ToString() & " " & r("external_id"))))
+            Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'GX_1'").Rows.Count)
+            Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('GX_101','GX_102')").Rows.Count)
+            Assert.Equal("Staff : Main", Rows("SELECT name FROM groups WHERE external_id = 'GX_5:1'").Rows(0)(0))
+            Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.external_id = 'GX_5:1'").Rows.Count)
+            Assert.Equal("Office hours", Rows("SELECT t.name FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.external_id = 'GX_101'").Rows(0)(0))
+            Assert.Equal("Main : Lobby", Rows("SELECT z.name FROM groups_zones gz JOIN zones z ON z.id = gz.zone_id JOIN groups g ON g.id = gz.group_id WHERE g.external_id = 'GX_5:1'").Rows(0)(0))
             ' Schedule 1's day mask (quarter hours 08:00-17:00) is one interval on every weekday.
-            Assert.Equal("00000000FFFFFFFFF0000000:1:1:1 True True", String.Join(";", Rows("SELECT i.external_id, i.monday, i.sunday FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = '1:1'").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("GX_00000000FFFFFFFFF0000000:1:1:1 True True", String.Join(";", Rows("SELECT i.external_id, i.monday, i.sunday FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE t.external_id = 'GX_1:1'").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal("Main : Lobby", Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'GX_1'").Rows(0)(0))
         Finally
             host.Stop()
         End Try
@@ -76,12 +84,14 @@ Public Class GalaxyDataManagerTests
         Dim host = StartStandIn(PORT + 2)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY, Settings(PORT + 2), guid)
+            Dim ht = Settings(PORT + 2)
+            ht("id_prefix") = "GX"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim db = modDatabase.GlobalDb()
-            db.ExecuteNonQuery("INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 'Front', 0, z.id, r.id FROM zones z, readers r WHERE z.external_id = '1:1' AND r.external_id = '101'")
+            db.ExecuteNonQuery("INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id) SELECT 'Front', 0, z.id, r.id FROM zones z, readers r WHERE z.external_id = 'GX_1:1' AND r.external_id = 'GX_101'")
             db.ExecuteNonQuery("INSERT INTO badge_activities (id, user_id, badge_id, door_id, zone_start_id, zone_end_id, entry_granted, timestamp) " &
-                               "SELECT 77, u.id, b.id, d.id, 0, d.zone_2_id, 1, '2024-05-01 10:00:00' FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.external_id = '1' AND d.name = 'Front'")
+                               "SELECT 77, u.id, b.id, d.id, 0, d.zone_2_id, 1, '2024-05-01 10:00:00' FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.external_id = 'GX_1' AND d.name = 'Front'")
             Dim sErr As String = ""
             Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, edm.GetInternalDM(guid).AddActivity(New BadgeActivityData With {.id = 77}, Nothing, sErr))
             Dim sent = host.Store.Tables("ACTIVITIES").Rows(0)
