@@ -106,7 +106,7 @@ Public Class ZenbebexDataManager
 		SyncLock m_SyncClassLock
 			' The mapping functions are handed over as delegates, so the sync thread builds
 			' records the same way the message queue path does.
-			m_SyncClass = New cZenbebexSyncClass(m_htSettings, m_bActivitiesToDM, m_bActivitiesFromDM, m_bPullOccupancy, g_dbConn, AddressOf GetDeletedRecords, AddressOf MapBadgeActivity, AddressOf MapUserLastZone)
+			m_SyncClass = New cZenbebexSyncClass(m_htSettings, m_bActivitiesToDM, m_bActivitiesFromDM, m_bPullOccupancy, g_dbConn, AddressOf GetDeletedRecords, AddressOf MapBadgeActivity, AddressOf MapUserLastZone) With {.GetExternalIDPrefix = AddressOf GetExternalIDPrefix, .RemoveDMPrefix = AddressOf RemoveDMPrefix}
 			AddHandler m_SyncClass.RaiseActivitiesAddedEvent, AddressOf RaiseActivitiesAdded
 			AddHandler m_SyncClass.RaiseBadgesUpdatedEvent, AddressOf RaiseBadgesUpdated
 			AddHandler m_SyncClass.RaiseBadgesRemovedEvent, AddressOf RaiseBadgesRemoved
@@ -237,7 +237,7 @@ Public Class ZenbebexDataManager
 			If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(vt.iCardholderID) Then
 				iUserId = htUsers(vt.iCardholderID)
 			Else
-				iUserId = g_dbConn.GetIDFromField(vt.iCardholderID, "users", "external_id", 1, False, conn, Nothing, False)
+				iUserId = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vt.iCardholderID, "users", "external_id", 1, False, conn, Nothing, False)
 			End If
 			If htBadge IsNot Nothing AndAlso htBadge.ContainsKey(vt.sCardNo) Then
 				iBadgeId = htBadge(vt.sCardNo)
@@ -247,12 +247,12 @@ Public Class ZenbebexDataManager
 			If htReader IsNot Nothing AndAlso htReader.ContainsKey(vt.iDeviceID) Then
 				iReaderId = htReader(vt.iDeviceID)
 			Else
-				iReaderId = g_dbConn.GetIDFromField(vt.iDeviceID, "readers", "external_id", 1, False, conn, Nothing, False)
+				iReaderId = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vt.iDeviceID, "readers", "external_id", 1, False, conn, Nothing, False)
 			End If
 			If htZone IsNot Nothing AndAlso htZone.ContainsKey(vt.iAreaID) Then
 				iZoneEndId = htZone(vt.iAreaID)
 			Else
-				iZoneEndId = g_dbConn.GetIDFromField(vt.iAreaID, "zones", "external_id", 1, False, conn, Nothing, False)
+				iZoneEndId = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vt.iAreaID, "zones", "external_id", 1, False, conn, Nothing, False)
 			End If
 
 			' user_name is the last name, a comma and a space, then the first name.
@@ -287,18 +287,18 @@ Public Class ZenbebexDataManager
 			If htReader IsNot Nothing AndAlso htReader.ContainsKey(vt.iDeviceID) Then
 				iReaderId = htReader(vt.iDeviceID)
 			Else
-				iReaderId = g_dbConn.GetIDFromField(vt.iDeviceID, "readers", "external_id", 1, False, conn, Nothing, False)
+				iReaderId = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vt.iDeviceID, "readers", "external_id", 1, False, conn, Nothing, False)
 			End If
 			If htZone IsNot Nothing AndAlso htZone.ContainsKey(vt.iAreaID) Then
 				iZoneEndId = htZone(vt.iAreaID)
 			Else
-				iZoneEndId = g_dbConn.GetIDFromField(vt.iAreaID, "zones", "external_id", 1, False, conn, Nothing, False)
+				iZoneEndId = g_dbConn.GetIDFromField(GetExternalIDPrefix() & vt.iAreaID, "zones", "external_id", 1, False, conn, Nothing, False)
 			End If
 
 			' One transaction sets both the current-zone time and the last-seen time, so the two
 			' are always equal here.
 			userLastZone = New UserLastZoneData With {
-				.external_id = vt.iCardholderID,
+				.external_id = GetExternalIDPrefix() & vt.iCardholderID,
 				.current_zone_id = iZoneEndId,
 				.current_zone_timestamp = vt.timestamp.ToUniversalTime(),
 				.last_seen_timestamp = vt.timestamp.ToUniversalTime(),

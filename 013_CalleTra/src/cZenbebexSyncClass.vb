@@ -237,6 +237,9 @@ Public Class cZenbebexSyncClass
     Private GetDeletedRecords As GetDeletedRecordsCallbackDelegate = Nothing
     Private mapBadgeActivity As mapBadgeActivityDelegate = Nothing
     Private mapUserLastZone As mapUserLastZoneDelegate = Nothing
+    ' The data manager's own GetExternalIDPrefix and RemoveDMPrefix, set by it: stored rows carry its id prefix.
+    Public GetExternalIDPrefix As Func(Of String) = Function() ""
+    Public RemoveDMPrefix As Func(Of String, String) = Function(sId) sId
 
 
     Private bFullSyncRequested As Boolean = False
@@ -698,10 +701,10 @@ Public Class cZenbebexSyncClass
             Dim dtTransDate As Date = actData.timestamp.ToLocalTime
             Dim sName As String = actData.user_name
 
-            Int32.TryParse(sReaderExtId, iDeviceId)
-            Int32.TryParse(sZoneExtId, iAreaId)
+            Int32.TryParse(RemoveDMPrefix(sReaderExtId), iDeviceId)
+            Int32.TryParse(RemoveDMPrefix(sZoneExtId), iAreaId)
             Int32.TryParse(sReaderExtData, iControllerId)
-            Int32.TryParse(sCardHolderExtId, icardholderId)
+            Int32.TryParse(RemoveDMPrefix(sCardHolderExtId), icardholderId)
             sEncodedId = actData.badge_no
             Int64.TryParse(actData.badge_no, lEncodedId)
             ' Checked in this order: granted first, then an unknown user, then "expired" anywhere
@@ -1682,13 +1685,13 @@ Public Class cZenbebexSyncClass
             b.external_id = c.badgeID
             b.badge_no = c.encodedID
 
-            If htUser IsNot Nothing AndAlso htUser.ContainsKey(NullToString(c.cardholderID, "")) Then
-                Dim ud As UserData = htUser(NullToString(c.cardholderID, ""))
+            If htUser IsNot Nothing AndAlso htUser.ContainsKey(GetExternalIDPrefix() & NullToString(c.cardholderID, "")) Then
+                Dim ud As UserData = htUser(GetExternalIDPrefix() & NullToString(c.cardholderID, ""))
                 b.user_id = ud.id
                 b.invalid = IIf(NullToBoolean(ud.external_data_2), "BLOCKED", "")
             Else
-                b.user_id = Me.g_dbconn.GetIDFromField(c.cardholderID.ToString, "users", "external_id", 1, False, conn, Nothing, False)
-                Dim bInvalid As Boolean = NullToBoolean(Me.g_dbconn.GetFieldFromField(c.cardholderID.ToString, "users", "external_data_2", "", conn, Nothing, "external_id", ""))
+                b.user_id = Me.g_dbconn.GetIDFromField(GetExternalIDPrefix() & c.cardholderID.ToString, "users", "external_id", 1, False, conn, Nothing, False)
+                Dim bInvalid As Boolean = NullToBoolean(Me.g_dbconn.GetFieldFromField(GetExternalIDPrefix() & c.cardholderID.ToString, "users", "external_data_2", "", conn, Nothing, "external_id", ""))
                 b.invalid = IIf(bInvalid, "BLOCKED", "")
 
             End If
@@ -1708,15 +1711,15 @@ Public Class cZenbebexSyncClass
             b.badge_no = NullToString(dr("EncodedID"), "")
             b.facility_code = NullToString(dr("IssueCode"), "")
 
-            If htUser IsNot Nothing AndAlso htUser.ContainsKey(NullToString(dr("CardholderID"), "")) Then
-                Dim ud As UserData = htUser(NullToString(dr("CardholderID"), ""))
+            If htUser IsNot Nothing AndAlso htUser.ContainsKey(GetExternalIDPrefix() & NullToString(dr("CardholderID"), "")) Then
+                Dim ud As UserData = htUser(GetExternalIDPrefix() & NullToString(dr("CardholderID"), ""))
                 b.user_id = ud.id
                 b.invalid = IIf(NullToBoolean(ud.external_data_2), "BLOCKED", "")
             Else
                 'We may need to again load the htUsers table
                 'If not found there, then we need to search the database
-                b.user_id = Me.g_dbconn.GetIDFromField(NullToString(dr("CardholderID"), ""), "users", "external_id", 1, False, conn, Nothing, False)
-                Dim bInvalid As Boolean = NullToBoolean(Me.g_dbconn.GetFieldFromField(NullToString(dr("CardholderID"), ""), "users", "external_data_2", "", conn, Nothing, "external_id", ""))
+                b.user_id = Me.g_dbconn.GetIDFromField(GetExternalIDPrefix() & NullToString(dr("CardholderID"), ""), "users", "external_id", 1, False, conn, Nothing, False)
+                Dim bInvalid As Boolean = NullToBoolean(Me.g_dbconn.GetFieldFromField(GetExternalIDPrefix() & NullToString(dr("CardholderID"), ""), "users", "external_data_2", "", conn, Nothing, "external_id", ""))
                 b.invalid = IIf(bInvalid, "BLOCKED", "")
             End If
 
@@ -1764,15 +1767,15 @@ Public Class cZenbebexSyncClass
             door = New DoorData()
             door.name = d.caption & " Door"
             door.external_id = d.deviceID
-            If htReader.ContainsKey(NullToString(d.deviceID, "")) Then
-                door.external_entry_reader_id = htReader(NullToString(d.deviceID, ""))
+            If htReader.ContainsKey(GetExternalIDPrefix() & NullToString(d.deviceID, "")) Then
+                door.external_entry_reader_id = htReader(GetExternalIDPrefix() & NullToString(d.deviceID, ""))
             Else
-                door.external_entry_reader_id = Me.g_dbconn.GetIDFromField(d.deviceID, "readers", "external_id", 1, False, conn, Nothing, False)
+                door.external_entry_reader_id = Me.g_dbconn.GetIDFromField(GetExternalIDPrefix() & d.deviceID, "readers", "external_id", 1, False, conn, Nothing, False)
             End If
-            If htZone.ContainsKey(NullToString(d.areaID, "")) Then
-                door.zone_2_id = htZone(NullToString(d.areaID, ""))
+            If htZone.ContainsKey(GetExternalIDPrefix() & NullToString(d.areaID, "")) Then
+                door.zone_2_id = htZone(GetExternalIDPrefix() & NullToString(d.areaID, ""))
             Else
-                door.zone_2_id = Me.g_dbconn.GetIDFromField(d.areaID, "zones", "external_id", 1, False, conn, Nothing, False)
+                door.zone_2_id = Me.g_dbconn.GetIDFromField(GetExternalIDPrefix() & d.areaID, "zones", "external_id", 1, False, conn, Nothing, False)
             End If
         End If
 
@@ -1791,9 +1794,9 @@ Public Class cZenbebexSyncClass
             If Not aa.blocked Then
                 uz = New UserZoneData
                 uz.external_id = aa.areaAccessID
-                uz.zone_id = htZone(NullToString(aa.areaID, ""))
-                uz.user_id = htUser(NullToString(aa.cardholderID, ""))
-                uz.timezone_id = htTimezones(NullToString(aa.timezoneID, ""))
+                uz.zone_id = htZone(GetExternalIDPrefix() & NullToString(aa.areaID, ""))
+                uz.user_id = htUser(GetExternalIDPrefix() & NullToString(aa.cardholderID, ""))
+                uz.timezone_id = htTimezones(GetExternalIDPrefix() & NullToString(aa.timezoneID, ""))
             End If
 
         End If
@@ -1808,9 +1811,9 @@ Public Class cZenbebexSyncClass
             If Not NullToBoolean(dr("Blocked")) Then
                 uz = New UserZoneData
                 uz.external_id = NullToString(dr("AreaAccessID"), "")
-                uz.zone_id = htZone(NullToString(dr("AreaID"), ""))
-                uz.user_id = htUser(NullToString(dr("CardholderID"), ""))
-                uz.timezone_id = htTimezones(NullToString(dr("TimezoneID"), ""))
+                uz.zone_id = htZone(GetExternalIDPrefix() & NullToString(dr("AreaID"), ""))
+                uz.user_id = htUser(GetExternalIDPrefix() & NullToString(dr("CardholderID"), ""))
+                uz.timezone_id = htTimezones(GetExternalIDPrefix() & NullToString(dr("TimezoneID"), ""))
             End If
 
         End If
@@ -1841,10 +1844,10 @@ Public Class cZenbebexSyncClass
             'we need to first determine the timezone ID for the related timezone
             'to save time, attempt to first get this from the timezones hash, then conn
             Dim iTimezoneId As Integer = -1
-            If htTimezones.ContainsKey(NullToString(dr("TimezoneID"), "")) Then
-                iTimezoneId = htTimezones(NullToString(dr("TimezoneID"), ""))
+            If htTimezones.ContainsKey(GetExternalIDPrefix() & NullToString(dr("TimezoneID"), "")) Then
+                iTimezoneId = htTimezones(GetExternalIDPrefix() & NullToString(dr("TimezoneID"), ""))
             Else
-                iTimezoneId = Me.g_dbconn.GetIDFromField(NullToInteger(dr("TimezoneID"), -1), "timezones", "external_id", 1, False, Nothing, Nothing, False)
+                iTimezoneId = Me.g_dbconn.GetIDFromField(GetExternalIDPrefix() & NullToInteger(dr("TimezoneID"), -1), "timezones", "external_id", 1, False, Nothing, Nothing, False)
             End If
 
             If iTimezoneId > 0 Then

@@ -23,13 +23,19 @@ Public Class CalleTraTests
         Assert.Equal({"localhost", "SMS2", "/tmp/sms2"}, {CStr(ht("sp_hostname")), CStr(ht("db_name")), CStr(ht("data_directory"))})
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links and a pulled card read find the stored rows by the
+    ' prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesReadersTimezonesAndUserZonesIntoTheProgramDatabase()
         Dim sDir = Path.Combine(Path.GetTempPath(), "sms_" & System.Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(sDir)
         modMain.CreateDatabase(Path.Combine(sDir, "SMS.db3"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SMSSeed.sql"))
+        File.AppendAllText(Path.Combine(sDir, "seed.sql"), "INSERT INTO CrdHistory VALUES (71, '" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "', 1, 0, 5, 31, 22, 3, '1001', 1, 0, 0, 0, 0)")
+        modMain.CreateDatabase(Path.Combine(sDir, "SMS.db3"), Path.Combine(sDir, "seed.sql"))
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, Settings(sDir), guid)
+        Dim ht = Settings(sDir)
+        ht("id_prefix") = "CT" : ht("download_doors") = True : ht("sync_dm_activities") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
         dm.StartWatchingTables()
         Try
@@ -37,7 +43,10 @@ Public Class CalleTraTests
             Assert.Equal("1001 Ada Lovelace ;1002 Alan Turing BLOCKED", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.first_name, u.last_name, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no", "1001 Ada Lovelace ;1002 Alan Turing BLOCKED"))
             Assert.Equal("Lab Lovelace Always", Bosch5DataManagerTests.WaitFor("SELECT z.name, u.last_name, t.name FROM users_zones uz JOIN zones z ON z.id = uz.zone_id JOIN users u ON u.id = uz.user_id JOIN timezones t ON t.id = uz.timezone_id", "Lab Lovelace Always"))
             Assert.Equal("Back Reader;Front Reader", Bosch5DataManagerTests.WaitFor("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name", "Back Reader;Front Reader"))
-            Assert.Equal("1", Bosch5DataManagerTests.WaitFor("SELECT COUNT(*) FROM timezone_intervals WHERE monday = 1 AND sunday = 0", "1"))
+            Assert.Equal("1 Always", Bosch5DataManagerTests.WaitFor("SELECT COUNT(*), t.name FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id WHERE monday = 1 AND sunday = 0", "1 Always"))
+            Assert.Equal("Front Reader Door Front Reader Lab", Bosch5DataManagerTests.WaitFor("SELECT d.name, r.name, z.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id JOIN zones z ON z.id = d.zone_2_id WHERE d.external_id = 'CT_31'", "Front Reader Door Front Reader Lab"))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("Lovelace 1001 Front Reader Lab", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, b.badge_no, r.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id", "Lovelace 1001 Front Reader Lab"))
         Finally
             dm.StopWatchingTables()
         End Try
