@@ -156,7 +156,7 @@ Partial Public Class KantechDataManager
                                     ' Keys are boxed Integers, so lookups must also use Integer
                                     ' keys. A Hashtable will not match a Long or String with the
                                     ' same value.
-                                    subParams(NullToInteger(drReader("exit_external"), -1)) = NullToInteger(drReader("zone_1_id"), -1)
+                                    subParams(NullToInteger(RemoveDMPrefix(NullToString(drReader("exit_external"), "")), -1)) = NullToInteger(drReader("zone_1_id"), -1)
 
                                 End If
 
@@ -166,7 +166,7 @@ Partial Public Class KantechDataManager
 
                                 If NullToInteger(drReader("zone_2_id"), -1) > 0 Then
 
-                                    subParams(NullToInteger(drReader("entry_external"), -1)) = NullToInteger(drReader("zone_2_id"), -1)
+                                    subParams(NullToInteger(RemoveDMPrefix(NullToString(drReader("entry_external"), "")), -1)) = NullToInteger(drReader("zone_2_id"), -1)
 
                                 End If
 

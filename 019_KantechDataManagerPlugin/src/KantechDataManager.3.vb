@@ -420,7 +420,7 @@ Partial Public Class KantechDataManager
                             "LEFT JOIN readers rEntry ON d.external_entry_reader_id = rEntry.id " &
                             "LEFT JOIN zones zExit on d.zone_1_id = zExit.id " &
                             "LEFT JOIN zones zEntry on d.zone_2_id = zEntry.id " &
-                            "WHERE (rExit.external_id = " & sReaderExitID & " Or rEntry.external_id = " & sReaderExitID & ")"
+                            "WHERE (rExit.external_id = '" & GetExternalIDPrefix() & sReaderExitID & "' Or rEntry.external_id = '" & GetExternalIDPrefix() & sReaderExitID & "')"
                         Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
                         ' When a reader belongs to several doors, only the first row is used.
                         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -428,14 +428,14 @@ Partial Public Class KantechDataManager
                             sDoorName = dt.Rows(0)("name")
                             ' A read at the door's exit reader moves the user from zone 2 into
                             ' zone 1. At the entry reader the two zones swap.
-                            If NullToInteger(dt.Rows(0)("exit_external"), -1) = sReaderExitID Then
+                            If NullToInteger(RemoveDMPrefix(NullToString(dt.Rows(0)("exit_external"), "")), -1) = sReaderExitID Then
                                 'if reader ID matches exit reader puth zone 1 and zone 2 in their natural places
                                 iZoneID = dt.Rows(0)("zone_1_id")
                                 sZoneName = dt.Rows(0)("zone_1_name")
                                 iPrevZoneID = dt.Rows(0)("zone_2_id")
                                 sPrevZoneName = dt.Rows(0)("zone_2_name")
                                 iReaderID = dt.Rows(0)("external_entry_reader_id")
-                            ElseIf NullToInteger(dt.Rows(0)("entry_external"), -1) = sReaderExitID Then
+                            ElseIf NullToInteger(RemoveDMPrefix(NullToString(dt.Rows(0)("entry_external"), "")), -1) = sReaderExitID Then
                                 'if reader ID matches entry reader, put the zones in opposite places
                                 iZoneID = dt.Rows(0)("zone_2_id")
                                 sZoneName = dt.Rows(0)("zone_2_name")
@@ -449,7 +449,7 @@ Partial Public Class KantechDataManager
                             If bUseActivity Then
                                 Dim bdActivity As New BadgeActivityData
                                 '1. Get user ID by external_id on Users Table
-                                Dim iUserID As Integer = g_dbConn.GetIDFromField(sUserID, "users", "external_id", 1, False, Nothing, Nothing, False)
+                                Dim iUserID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & sUserID, "users", "external_id", 1, False, Nothing, Nothing, False)
                                 '2. Create Model
                                 bdActivity.external_id = hsValues("UUID")
                                 bdActivity.user_id = iUserID
@@ -474,7 +474,7 @@ Partial Public Class KantechDataManager
                                 UserLastZone.current_zone_id = iZoneID
                                 UserLastZone.current_zone_timestamp = timestamp.ToUniversalTime
                                 UserLastZone.last_seen_timestamp = timestamp.ToUniversalTime
-                                UserLastZone.external_id = sUserID
+                                UserLastZone.external_id = GetExternalIDPrefix() & sUserID
                                 LastData = UserLastZone
                             End If
                         End If

@@ -140,7 +140,7 @@ Partial Public Class KantechDataManager
                 For Each oTimezone As TimezoneData In lTimeZones
                     ' The interval is linked to the local timezones row found by external id,
                     ' so schedules need to be stored before this runs.
-                    Dim iScheduleID = g_dbConn.GetIDFromField(oTimezone.external_id, "timezones", "external_id", 1, False, dbConn:=dbConn)
+                    Dim iScheduleID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oTimezone.external_id, "timezones", "external_id", 1, False, dbConn:=dbConn)
                     Dim oTimeZoneSchedulesResponse As XElement
                     oTimeZoneSchedulesResponse = KantechGetScheduleIntervals(oTimezone.external_id, sError, iErrorStatus)
                     If StatusIsValid(iErrorStatus) Then
@@ -234,7 +234,7 @@ Partial Public Class KantechDataManager
 
                 Dim iErrorStatusGLI = -1
                 For Each oGroup As GroupData In lGroups
-                    Dim iGroupID = g_dbConn.GetIDFromField(oGroup.external_id, "groups", "external_id", 1, False, dbConn:=dbConn)
+                    Dim iGroupID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oGroup.external_id, "groups", "external_id", 1, False, dbConn:=dbConn)
                     Dim oGroupReadersResponse As XElement
                     oGroupReadersResponse = KantechGetGroupsReaders(oGroup.external_id, sError, iErrorStatusGLI)
                     If StatusIsValid(iErrorStatusGLI) Then
@@ -246,7 +246,7 @@ Partial Public Class KantechDataManager
                             ' give "12_40".
                             If oGroupReadersResponse.Descendants("AllValid").Value = "True" Then
                                 Dim iGatewaySiteID = CInt(oGroupReadersResponse.Descendants("GatewaySiteID").Value)
-                                Dim iTimezoneID = g_dbConn.GetIDFromField(oGroupReadersResponse.Descendants("AllSchedule").Value, "timezones", "external_id", 1, False, dbConn:=dbConn)
+                                Dim iTimezoneID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oGroupReadersResponse.Descendants("AllSchedule").Value, "timezones", "external_id", 1, False, dbConn:=dbConn)
                                 If htGatewaySiteLinks.ContainsKey(iGatewaySiteID) Then
                                     Dim lRelevantDoors = DirectCast(htGatewaySiteLinks(iGatewaySiteID), List(Of Integer))
                                     If Not lRelevantDoors Is Nothing Then
@@ -350,7 +350,7 @@ Partial Public Class KantechDataManager
                     Dim iErrorStatusCardAccessLevel = -1
                     oUserCardAccessLevel = GetCardWithAccessLevels(sUsername, sError, bGetFullAccessLevels, iErrorStatusCardAccessLevel)
                     If Not oUserCardAccessLevel Is Nothing Then
-                        Dim iUserID = g_dbConn.GetIDFromField(oUser.external_id, "users", "external_id", 1, False, dbConn:=dbConn)
+                        Dim iUserID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & oUser.external_id, "users", "external_id", 1, False, dbConn:=dbConn)
 
                         ' With m_bMusterTablesOnly set, group-user records are never built,
                         ' raised or removed. Last zones and badges are still handled.

@@ -95,7 +95,7 @@ Partial Public Class KantechDataManager
 
                         Dim alGuServer As New List(Of BaseData)
                         'pull the groups users from the card
-                        Dim iUserID As Integer = g_dbConn.GetIDFromField(xCard.Elements("ID").Value, "users", "external_id", 1, False, Nothing, Nothing, False)
+                        Dim iUserID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & xCard.Elements("ID").Value, "users", "external_id", 1, False, Nothing, Nothing, False)
 
                         Dim xnGroup As XElement
                         ' Every CardAccessLevel descendant of the card is considered; empty ones

@@ -249,7 +249,7 @@ Partial Public Class KantechDataManager
                 Dim iEndLoop As Integer = IIf(i < iLoops - 1, (i * iIncrement + iIncrement) - 1, dt.Rows.Count - 1)
                 For iy As Integer = (i * iIncrement) To iEndLoop
                     ' A row without a usable external_id still gets a worker entry, as -1.
-                    lstIds.Add(NullToInteger(dt.Rows(iy)("external_id"), -1))
+                    lstIds.Add(NullToInteger(RemoveDMPrefix(NullToString(dt.Rows(iy)("external_id"), "")), -1))
                 Next
 
 
@@ -553,8 +553,8 @@ Partial Public Class KantechDataManager
         gRet.external_id = sGroupExternalID & "_" & iDoorID & "_" & iTimezoneID
         ' Door and schedule IDs are resolved against the external_id columns of the local readers
         ' and timezones tables.
-        gRet.reader_id = g_dbConn.GetIDFromField(CStr(iDoorID), "readers", "external_id", 1, False, conn, Nothing, False)
-        gRet.timezone_id = g_dbConn.GetIDFromField(CStr(iTimezoneID), "timezones", "external_id", 1, False, conn, Nothing, False)
+        gRet.reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(iDoorID), "readers", "external_id", 1, False, conn, Nothing, False)
+        gRet.timezone_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & CStr(iTimezoneID), "timezones", "external_id", 1, False, conn, Nothing, False)
         gRet.group_id = iGroupID
 
         Return gRet

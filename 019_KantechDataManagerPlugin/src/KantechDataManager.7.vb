@@ -102,7 +102,7 @@ Partial Public Class KantechDataManager
 
         ' With no user slot the id stays -1, and the lookup below is expected to return less than
         ' 1, which drops the row.
-        Dim iUserID As Integer = g_dbConn.GetIDFromField(iUserExternal, "users", "external_id" _
+        Dim iUserID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iUserExternal, "users", "external_id" _
                                                            , 1, False, conn, Nothing, False)
         If iUserID < 1 Then
             RaiseLoggedEvent("User Not mapped for Activity record. Activity data: " & GetDataFromActivityRow(dr), 1)
@@ -119,7 +119,7 @@ Partial Public Class KantechDataManager
 
         Dim iZoneID As Integer = htZoneMapping(iZoneExternal)
 
-        Dim iReaderID As Integer = g_dbConn.GetIDFromField(iZoneExternal, "readers", "external_id" _
+        Dim iReaderID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iZoneExternal, "readers", "external_id" _
                                                            , 1, False, conn, Nothing, False)
 
         ' Badge activity takes precedence over occupancy. With neither flag set the row maps to
@@ -317,7 +317,7 @@ Partial Public Class KantechDataManager
 
         Dim rtn As BadgeData = Nothing
 
-        Dim iUserID As Integer = g_dbConn.GetIDFromField(NullToInteger(ht("PKDATA"), -1), "users", "external_id", 1, False, conn, Nothing, False)
+        Dim iUserID As Integer = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToInteger(ht("PKDATA"), -1), "users", "external_id", 1, False, conn, Nothing, False)
 
         ' Badges for cardholders not yet imported as users are skipped.
         If iUserID <= 0 Then Return Nothing
@@ -459,7 +459,7 @@ Partial Public Class KantechDataManager
         rtn = New GroupUserData
 
         Dim iGroupExternalID As Integer = xEl...<AccessLevelID>.Value
-        rtn.group_id = g_dbConn.GetIDFromField(iGroupExternalID, "groups", "external_id", 1, False, conn, Nothing, False)
+        rtn.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iGroupExternalID, "groups", "external_id", 1, False, conn, Nothing, False)
 
         rtn.user_id = iUserID
         ' The key is built from internal user and group ids, not external ones.

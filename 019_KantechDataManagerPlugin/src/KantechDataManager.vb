@@ -246,7 +246,7 @@ Partial Public Class KantechDataManager
             sErr = "Empty Session Key"
             Return -1
         End If
-        sExtBadgeID = g_dbConn.GetFieldFromID(obj.user_id, "users", "external_id", "", conn, trans, "id", "", True)
+        sExtBadgeID = RemoveDMPrefix(g_dbConn.GetFieldFromID(obj.user_id, "users", "external_id", "", conn, trans, "id", "", True))
         ' An empty external id marks the card unknown. That selects event 204 and sends "-1" as
         ' Param1.
         If String.IsNullOrEmpty(sExtBadgeID) Then

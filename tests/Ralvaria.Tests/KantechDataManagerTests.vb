@@ -39,12 +39,15 @@ Public Class KantechDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links find the stored rows by the prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host = NewHost(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, Settings(PORT + 1), guid)
+            Dim ht = Settings(PORT + 1)
+            ht("id_prefix") = "KT"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
             Dim dtBadges = Rows("SELECT b.badge_no, b.facility_code, b.invalid, u.last_name FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
@@ -52,7 +55,9 @@ Public Class KantechDataManagerTests
             Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.last_name = 'Lovelace'").Rows.Count)
             Assert.Equal({"Back door (D2)", "Front door (D1)"}, Rows("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
             Assert.Equal("Lovelace Staff", Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id").Rows(0)(0))
-            Assert.Equal(2, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id WHERE g.name = 'Staff' AND gr.timezone_id > 0").Rows.Count)
+            Assert.Equal({"Staff Back door (D2) Office hours", "Staff Front door (D1) Office hours"}, Rows("SELECT g.name || ' ' || r.name || ' ' || t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id " &
+                "JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Assert.Equal("Office hours", Rows("SELECT t.name FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id").Rows(0)(0))
             Assert.Equal("Head office", Rows("SELECT name FROM companies WHERE external_id IS NOT NULL").Rows(0)(0))
         Finally
             host.Stop()
@@ -64,7 +69,9 @@ Public Class KantechDataManagerTests
         Dim host = NewHost(PORT + 2)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, Settings(PORT + 2), guid)
+            Dim ht = Settings(PORT + 2)
+            ht("id_prefix") = "KT"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim iReader = CInt(Rows("SELECT id FROM readers WHERE name = 'Front door (D1)'").Rows(0)(0))
             Dim iUser = CInt(Rows("SELECT id FROM users WHERE last_name = 'Lovelace'").Rows(0)(0))
