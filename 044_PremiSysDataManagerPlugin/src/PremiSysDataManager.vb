@@ -478,7 +478,7 @@ Public Class PremiSysDataManager
                 sqlCon = New SqlClient.SqlConnection(m_sPremiSysConnectionString)
                 sqlCon.Open()
                 Dim cmd As New SqlClient.SqlCommand(CStr(sqlstr), sqlCon)
-                cmd.Parameters.AddWithValue("@CardHolderID", de.Key)
+                cmd.Parameters.AddWithValue("@CardHolderID", RemoveDMPrefix(de.Key))
                 Dim reader As SqlClient.SqlDataReader = cmd.ExecuteReader()
                 If Not reader Is Nothing AndAlso reader.HasRows Then
                     While reader.Read
@@ -992,7 +992,7 @@ Public Class PremiSysDataManager
                                 Next
                             End If
                             de.Key = cardholder.CardHolderID
-                            de.Value = htUsers(cardholder.CardHolderID.ToString)
+                            de.Value = htUsers(GetExternalIDPrefix() & cardholder.CardHolderID.ToString)
                             Dim pd As PictureData = MapPictureData(row, de)
                             If Not pd Is Nothing Then
                                 lstPictures.Add(pd)
@@ -1013,7 +1013,7 @@ Public Class PremiSysDataManager
                                 'user group data for user_id and badge_id
                                 Dim grpList As List(Of IDAccessGroup) = _dataAPI.EnumerateAccessGroupsPerCardHolder(m_sUserName, m_sPassword, Integer.Parse(de.Key), Integer.Parse(bd.badge_no))
                                 For Each grp As IDAccessGroup In grpList
-                                    Dim ugd As GroupUserData = MapGroupUserData(grp, bd.external_id, de, htGroups.Item(grp.AccessGroupID.ToString))
+                                    Dim ugd As GroupUserData = MapGroupUserData(grp, bd.external_id, de, htGroups.Item(GetExternalIDPrefix() & grp.AccessGroupID.ToString))
                                     If Not ugd Is Nothing Then
                                         lstGroupsUsers.Add(ugd)
                                     End If
@@ -1135,7 +1135,7 @@ Public Class PremiSysDataManager
         Try
             If Not _queryApi Is Nothing Then
                 For Each zoneName In htTimezones
-                    premiSysTimezoneIntervalDictionary = _queryApi.EnumerateIntervalsForTimeZone(m_sUserName, m_sPassword, zoneName.key)
+                    premiSysTimezoneIntervalDictionary = _queryApi.EnumerateIntervalsForTimeZone(m_sUserName, m_sPassword, RemoveDMPrefix(zoneName.key))
                     Dim timezoneIntervalCount As Integer = 1
                     If Not premiSysTimezoneIntervalDictionary Is Nothing AndAlso premiSysTimezoneIntervalDictionary.Count > 0 Then
                         For Each premiSysTimezoneIntervalAccessObject As KeyValuePair(Of Short, String) In premiSysTimezoneIntervalDictionary
@@ -1200,17 +1200,17 @@ Public Class PremiSysDataManager
                 dr.external_id = id
                 dr.name = name
                 If item.AntiPassbackAreaInId.HasValue AndAlso item.AntiPassbackAreaInId > 0 Then
-                    dr.zone_1_id = htZones.Item(item.AntiPassbackAreaInId.ToString)
+                    dr.zone_1_id = htZones.Item(GetExternalIDPrefix() & item.AntiPassbackAreaInId.ToString)
                 End If
                 If item.AntiPassbackAreaToId.HasValue AndAlso item.AntiPassbackAreaToId > 0 Then
-                    dr.zone_2_id = htZones.Item(item.AntiPassbackAreaToId.ToString)
+                    dr.zone_2_id = htZones.Item(GetExternalIDPrefix() & item.AntiPassbackAreaToId.ToString)
                 End If
                 If item.ReaderReaderId.HasValue AndAlso item.ReaderReaderId > 0 Then
-                    dr.external_entry_reader_id = htReaders.Item(item.ReaderReaderId.ToString)
-                    dr.external_exit_reader_id = htReaders.Item(item.ReaderReaderId.ToString)
+                    dr.external_entry_reader_id = htReaders.Item(GetExternalIDPrefix() & item.ReaderReaderId.ToString)
+                    dr.external_exit_reader_id = htReaders.Item(GetExternalIDPrefix() & item.ReaderReaderId.ToString)
                 End If
                 If item.AltReaderReaderId.HasValue AndAlso item.AltReaderReaderId > 0 Then
-                    dr.external_exit_reader_id = htReaders.Item(item.AltReaderReaderId.ToString)
+                    dr.external_exit_reader_id = htReaders.Item(GetExternalIDPrefix() & item.AltReaderReaderId.ToString)
                 End If
             Else
                 dr = Nothing
@@ -1251,8 +1251,8 @@ Public Class PremiSysDataManager
         If Not dr Is Nothing Then
             gr.external_id = dr("GroupID") & "_" & dr("DoorID") & "_" & dr("TimezoneID")
             gr.reader_id = htReaders(modGeneral.NullToString(dr("DoorID"), ""))
-            gr.group_id = htGroups(modGeneral.NullToString(dr("GroupID"), ""))
-            gr.timezone_id = htTimezones(modGeneral.NullToString(dr("TimezoneID"), ""))
+            gr.group_id = htGroups(GetExternalIDPrefix() & modGeneral.NullToString(dr("GroupID"), ""))
+            gr.timezone_id = htTimezones(GetExternalIDPrefix() & modGeneral.NullToString(dr("TimezoneID"), ""))
         Else
             gr = Nothing
         End If
@@ -1387,7 +1387,7 @@ Public Class PremiSysDataManager
         Dim u As New UserLastZoneData
 
         If Not dr Is Nothing Then
-            u.external_id = dr("CardHolder_ID")
+            u.external_id = GetExternalIDPrefix() & dr("CardHolder_ID")
             Dim accessTime As DateTime?
             Dim lastreaderId As String = dr("ReaderID")
             If Not String.IsNullOrEmpty(lastreaderId) AndAlso Not htReaders Is Nothing AndAlso htReaders.ContainsKey(lastreaderId) Then
@@ -1552,7 +1552,7 @@ Public Class PremiSysDataManager
             Dim universalTime = TimeZoneInfo.ConvertTimeToUtc(DateTime.SpecifyKind(tran.TransactionTime, DateTimeKind.Unspecified), tz)
             Dim ticks As Long = modGeneral.NullToDate(universalTime).Ticks
             Dim externalIdForMessage As String = cardholderDetails.CardNumber & "_" & ticks & "_" & sourceId
-            Dim sSQL As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & externalIdForMessage & "'"
+            Dim sSQL As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & GetExternalIDPrefix() & externalIdForMessage & "'"
             Dim sErr As String = ""
             Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
@@ -1581,7 +1581,7 @@ Public Class PremiSysDataManager
 
         ad.notes = transaction.Description
         Dim cardholderDetails As CardholderDetails = transaction.Cardholder
-        ad.user_id = htUsers.Item(cardholderDetails.CardholderId.ToString)
+        ad.user_id = htUsers.Item(GetExternalIDPrefix() & cardholderDetails.CardholderId.ToString)
         ad.badge_no = cardholderDetails.CardNumber
         ad.badge_id = htBadges.Item(cardholderDetails.CardNumber.ToString)
         ad.user_name = cardholderDetails.FirstName & " " & cardholderDetails.LastName

@@ -1,11 +1,15 @@
 Imports DataManagerBase
+Imports IDenticard.API.Objects
 Imports IDenticard.APIClient
+Imports IDenticard.APIClient.TransactionAPI
+Imports IDenticard.Common.DataContracts
 Imports Ralvaria.DatabaseSync
+Imports Ralvaria.Models.modXPEModelDataTypes
 Imports XPressEntryServicesHost
 Imports Xunit
 
-' 044's sync reads the PremiSys SQL Server database (not available here); its setup form and its link to the PremiSys
-' API (through the IDenticard SDK stand-in) are tested.
+' 044 through the IDenticard SDK stand-in (the PremiSys API); its database connection (SQL Server: group readers,
+' occupancy, journal-driven partial syncs) is not available here.
 Public Class PremiSysDataManagerTests
 
     Private Shared Function Settings() As Hashtable
@@ -23,6 +27,43 @@ Public Class PremiSysDataManagerTests
         Assert.Equal("localhost", ht("server_ip"))
         Assert.Equal("8001", ht("query_port"))
         Assert.Equal("admin", ht("username"))
+    End Sub
+
+    ' A full sync through the API with an id prefix, as a second data manager has: badges, picture, group users and the
+    ' door find their user, group, zones and reader by the prefixed ids, and so does a watched card transaction.
+    <Fact>
+    Public Sub FullSyncWithAnIdPrefixLinksBadgesGroupsDoorsAndTransactions()
+        Dim srv As New cIDenticardServer
+        srv.Logins("admin") = "pw"
+        srv.CardHolders.Add(New IDCardHolder With {.CardHolderID = 7, .FirstName = "Ada", .LastName = "Lovelace"})
+        srv.AccessGroups.Add(New IDAccessGroup With {.AccessGroupID = 3, .Name = "Staff"})
+        srv.CardGroups.Add(Tuple.Create(7, 1001L, 3))
+        srv.Full.Tables("Cardholders").Rows.Add(7, Jpeg(), DBNull.Value)
+        srv.Full.Tables("Cardholder_Card").Rows.Add(7, "1001", Date.Today, DBNull.Value, True)
+        srv.Zones(21) = "Street" : srv.Zones(22) = "Lab" : srv.Readers(31) = "Lab reader"
+        srv.Doors(41) = New Door With {.Node = New Node With {.NodeId = 41, .Name = "Lab door"}, .ReaderReaderId = 31, .AntiPassbackAreaInId = 21, .AntiPassbackAreaToId = 22}
+        srv.Start("premisys.test")
+        Try
+            Dim guid As Guid
+            Dim ht = Settings()
+            ht("id_prefix") = "PS" : ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.PREMISYS, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("1001 Lovelace Lovelace Staff", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.last_name, pu.last_name, g.name FROM badges b JOIN users u ON u.id = b.user_id " &
+                "JOIN pictures p ON p.user_id = u.id JOIN users pu ON pu.picture_id = p.id JOIN groups_users gu ON gu.user_id = u.id JOIN groups g ON g.id = gu.group_id", "1001 Lovelace Lovelace Staff"))
+            Assert.Equal("Street Lab Lab reader", Bosch5DataManagerTests.WaitFor("SELECT z1.name, z2.name, r.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id " &
+                "JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id = 'PS_41'", "Street Lab Lab reader"))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            srv.AddTransaction(New TransactionDetails With {.Cardholder = New CardholderDetails With {.CardholderId = 7, .CardNumber = 1001, .FirstName = "Ada", .LastName = "Lovelace"},
+                               .SourceID = "41", .SourceName = "Lab door", .Description = "Access Granted", .TransactionTime = Date.UtcNow, .GmtTime = Date.UtcNow})
+            Assert.Equal("Lovelace Lab reader Lab", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, r.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                "JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id", "Lovelace Lab reader Lab"))
+            dm.StopWatchingTables()
+        Finally
+            srv.Stop()
+        End Try
     End Sub
 
     <Fact>
