@@ -65,7 +65,7 @@ Partial Public Class BioStarDataManager
         sErr = "Activity invalid doors data."
         Return ACTIVITY_RESULT.InvalidData
       End If
-      iExternalDoorId = NullToInteger(dataRows(0)("external_id"), -1)
+      iExternalDoorId = NullToInteger(RemoveDMPrefix(NullToString(dataRows(0)("external_id"), "")), -1)
 
       If TypeOf obj Is BadgeActivityData Or TypeOf obj Is VerifyActivityData Then
         ' The entry reader is used only when the door's zone_2_id equals the activity's
@@ -98,7 +98,7 @@ Partial Public Class BioStarDataManager
       End If
 
       Dim sReaderDisplayName As String = CStr(dataRows(0)("name"))
-      Dim iReaderDeviceNumber As Integer = dataRows(0)("external_id")
+      Dim iReaderDeviceNumber As Integer = RemoveDMPrefix(dataRows(0)("external_id"))
 
       ' Without a local user, USRID and USRGRUID are written as -1 and only the raw badge number
       ' is logged.
@@ -133,7 +133,7 @@ Partial Public Class BioStarDataManager
           sExDataFromPhotos = NullToString(badgeDataTable.Rows(0)("external_data"), "")
           sSourceZone = NullToString(badgeDataTable.Rows(0)("external_data_2"), "")
 
-          iUserNumber = NullToInteger(badgeDataTable.Rows(0)("external_id"), -1)
+          iUserNumber = NullToInteger(RemoveDMPrefix(NullToString(badgeDataTable.Rows(0)("external_id"), "")), -1)
           iUserGroupID = NullToInteger(badgeDataTable.Rows(0)("external_data"), -1)
 
           sActivity = sActivity.Replace("%FACILITY_CODE%", sFacilityCode)

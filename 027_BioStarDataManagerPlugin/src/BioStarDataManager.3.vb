@@ -515,7 +515,7 @@ and ("
         ' One list is reused for every page and cleared after its contents are copied, so each
         ' RaiseBadgesUpdated call carries one page only.
         Dim lstBadges As List(Of BaseData) = New List(Of BaseData)
-        Do While lstMainBadges.Count < nTotal
+        Do While nOffset < nTotal
             Dim objResponseObject As JObject = Me.GetBioStarAPIData("/cards/assigned?limit=" & iLimit & "&offset=" & nOffset)
 
             If objResponseObject IsNot Nothing Then

@@ -438,8 +438,8 @@ Partial Public Class BioStarDataManager
                                                             Dim doorID As String = rowVal.Item("id")
                                                             ' htDoors is keyed by external_id, as read from the
                                                             ' doors table.
-                                                            Dim door As DoorData = htDoors.Item(doorID)
-                                                            Dim lstMapGroupsReaders As List(Of GroupReaderData) = MapGroupsReaders(door, g_id, htTimezones.Item(scheduleID))
+                                                            Dim door As DoorData = htDoors.Item(GetExternalIDPrefix() & doorID)
+                                                            Dim lstMapGroupsReaders As List(Of GroupReaderData) = MapGroupsReaders(door, g_id, htTimezones.Item(GetExternalIDPrefix() & scheduleID))
                                                             If Not lstMapGroupsReaders Is Nothing Then
                                                                 If lstMapGroupsReaders.Count > 0 Then
                                                                     lstGroupReaders.AddRange(lstMapGroupsReaders)

@@ -169,11 +169,11 @@ Partial Public Class BioStarDataManager
 
             ' Reader ids are only set when htreaders holds the device id, so unknown devices leave
             ' them at their defaults.
-            If htreaders.ContainsKey(entryDeviceId) Then
-                dd.external_entry_reader_id = htreaders.Item(entryDeviceId)
+            If htreaders.ContainsKey(GetExternalIDPrefix() & entryDeviceId) Then
+                dd.external_entry_reader_id = htreaders.Item(GetExternalIDPrefix() & entryDeviceId)
             End If
-            If htreaders.ContainsKey(exitDeviceId) Then
-                dd.external_exit_reader_id = htreaders.Item(exitDeviceId)
+            If htreaders.ContainsKey(GetExternalIDPrefix() & exitDeviceId) Then
+                dd.external_exit_reader_id = htreaders.Item(GetExternalIDPrefix() & exitDeviceId)
             End If
 
             Return dd
@@ -325,7 +325,7 @@ Partial Public Class BioStarDataManager
                         gud.external_id = user_ext_id & "_" & NullToString(jt("id"), "")
                         gud.external_data = NullToString(jt("id"), "")
                         ' group_id is only set when the external group id is known in htGroups.
-                        If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(gud.external_data) Then gud.group_id = htGroups(gud.external_data)
+                        If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & gud.external_data) Then gud.group_id = htGroups(GetExternalIDPrefix() & gud.external_data)
                         bdList.Add(gud)
 
                     End If
@@ -342,7 +342,7 @@ Partial Public Class BioStarDataManager
 
                         gud.external_id = user_ext_id & "_" & NullToString(jt("id"), "")
                         gud.external_data = NullToString(jt("id"), "")
-                        If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(gud.external_data) Then gud.group_id = htGroups(gud.external_data)
+                        If htGroups IsNot Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & gud.external_data) Then gud.group_id = htGroups(GetExternalIDPrefix() & gud.external_data)
                         bdList.Add(gud)
 
                     End If
@@ -533,7 +533,7 @@ Partial Public Class BioStarDataManager
                 ' Nothing.
                 If NullToBoolean(jsonObject("is_assigned")) = True AndAlso jsonObject.ContainsKey("user_id") AndAlso htUsers IsNot Nothing Then
                     Dim sUserExtId As String = NullToString(jsonObject("user_id")("user_id"), "")
-                    Dim ud As UserData = htUsers.Item(sUserExtId)
+                    Dim ud As UserData = htUsers.Item(GetExternalIDPrefix() & sUserExtId)
                     bd.user_id = ud.id
                     If ud.active = True Then
                         bd.invalid = ""

@@ -78,9 +78,9 @@ Partial Public Class BioStarDataManager
 
 
                 If htUsers IsNot Nothing Then
-                    If htUsers.ContainsKey(userId.ToString) Then
+                    If htUsers.ContainsKey(GetExternalIDPrefix() & userId.ToString) Then
                         Dim u As New UserData
-                        u = htUsers.Item(userId.ToString)
+                        u = htUsers.Item(GetExternalIDPrefix() & userId.ToString)
                         If u IsNot Nothing Then
                             eventData.user_id = u.id
                             eventData.user_name = NullToString(u.last_name, "") & ", " & NullToString(u.first_name, "")
@@ -89,7 +89,7 @@ Partial Public Class BioStarDataManager
                 End If
 
                 If dtReaders IsNot Nothing Then
-                    Dim sFilt As String = "exitReader = '" & readerID.ToString & "'"
+                    Dim sFilt As String = "exitReader = '" & GetExternalIDPrefix() & readerID.ToString & "'"
                     Dim R As DataRow() = dtReaders.Select(sFilt)
                     If R.Length > 0 Then
                         eventData.reader_id = NullToInteger(R(0)("exitReaderId"), -1)
@@ -100,7 +100,7 @@ Partial Public Class BioStarDataManager
                         eventData.zone_start_name = NullToString(R(0)("zone_2_name"), "")
                         eventData.zone_end_name = NullToString(R(0)("zone_1_name"), "")
                     Else
-                        sFilt = "entryReader = '" & readerID.ToString & "'"
+                        sFilt = "entryReader = '" & GetExternalIDPrefix() & readerID.ToString & "'"
                         R = dtReaders.Select(sFilt)
                         If R.Length > 0 Then
                             eventData.reader_id = NullToInteger(R(0)("entryReaderId"), -1)

@@ -35,25 +35,30 @@ Public Class BioStarDataManagerTests
         Assert.Equal({"127.0.0.1", CStr(PORT), "biostar2_ac", "admin"}, {dm.GetSettings()("server"), dm.GetSettings()("port"), dm.GetSettings()("dbname"), dm.GetSettings()("userid")})
     End Sub
 
+    ' With an id prefix, as a second data manager has: the links find the stored rows by the prefixed ids and the
+    ' activity reaches BioStar with its ids; a card of a type the program skips does not keep the badge paging going.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabaseAndActivityReachesTheBioStarDatabase()
         Dim host = StartStandIn(42910)
+        CType(host.Store("cards"), JArray).Add(JObject.Parse("{""id"": ""13"", ""card_id"": ""7004"", ""display_card_id"": ""12-7004"", ""card_type"": {""id"": ""9"", ""name"": ""Mobile""}, ""is_assigned"": ""false""}"))
         Dim db As New cBioStarDatabase
         Try
             db.Start(42950)
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, Settings(42910), guid)
+            Dim ht = Settings(42910)
+            ht("id_prefix") = "BS"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("1 Ada Lovelace;2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
-            Assert.Equal("7001 1 ;7002 2 Disabled User", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
-            Assert.Equal("1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id"))
-            Assert.Equal("1 Staff;2 Staff;2 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
-            Assert.Equal("Front 541531001 541531002;Store 541531003 ", Joined("SELECT d.name || ' ' || r1.external_id || ' ' || IFNULL(r2.external_id, '') FROM doors d JOIN readers r1 ON r1.id = d.external_entry_reader_id LEFT JOIN readers r2 ON r2.id = d.external_exit_reader_id WHERE d.external_id IS NOT NULL ORDER BY 1"))
-            Assert.Equal("Staff 541531001;Staff 541531002;Staff 541531003;Stores 541531003", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
-            Assert.Equal("Always", Joined("SELECT name FROM timezones WHERE external_id = '1'"))
+            Assert.Equal("BS_1 Ada Lovelace;BS_2 Alan Turing", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("7001 BS_1 ;7002 BS_2 Disabled User", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
+            Assert.Equal("BS_1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.id = p.user_id"))
+            Assert.Equal("BS_1 Staff;BS_2 Staff;BS_2 Stores", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
+            Assert.Equal("Front BS_541531001 BS_541531002;Store BS_541531003 ", Joined("SELECT d.name || ' ' || r1.external_id || ' ' || IFNULL(r2.external_id, '') FROM doors d JOIN readers r1 ON r1.id = d.external_entry_reader_id LEFT JOIN readers r2 ON r2.id = d.external_exit_reader_id WHERE d.external_id IS NOT NULL ORDER BY 1"))
+            Assert.Equal("Staff BS_541531001;Staff BS_541531002;Staff BS_541531003;Stores BS_541531003", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
+            Assert.Equal("Always", Joined("SELECT name FROM timezones WHERE external_id = 'BS_1'"))
 
             ' Ada badges in at the front door, whose far side the program maps to zone 7: its entry reader logs it.
-            Dim dr = Rows("SELECT d.id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = '1' AND u.external_id = '1'").Rows(0)
+            Dim dr = Rows("SELECT d.id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'BS_1' AND u.external_id = 'BS_1'").Rows(0)
             Dim sErr As String = ""
             Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & dr("id"), sErr))
             Dim act As New BadgeActivityData With {.door_id = CInt(dr("id")), .zone_end_id = 7, .user_id = CInt(dr("user_id")), .badge_id = CInt(dr("badge_id")), .badge_no = "7001", .entry_granted = True, .timestamp = Date.UtcNow}
