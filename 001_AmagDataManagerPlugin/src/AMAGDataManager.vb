@@ -1937,7 +1937,7 @@ Public Class AMAGDataManager
         Dim dtUser As DataTable = g_dbConn.GetDataTableBySQL(qry, conn, Nothing, sErr)
 
         If Not dtUser Is Nothing AndAlso dtUser.Rows.Count > 0 Then
-            loc.external_id = GetExternalIDPrefix() & dtUser.Rows(0).Item("user_external")
+            loc.external_id = dtUser.Rows(0).Item("user_external")
             ' iBadgeId holds the user id here, and the duplicate check below filters on
             ' user_id.
             iBadgeId = dtUser.Rows(0).Item("user_id")

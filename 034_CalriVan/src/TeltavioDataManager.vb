@@ -908,7 +908,7 @@ Public Class TeltavioDataManager
             If m_iCompanyFieldID > 0 Then
                 ' UserInfoDropDownN holds the DropDownID that MapCompanies stored as
                 ' companies.external_id. A null dropdown looks up -1.
-                udData.company_id = CInt(NullToString(g_dbConn.GetIDFromField(NullToInteger(rdr("UserInfoDropDown" + m_iCompanyFieldID.ToString()), -1), "companies", "external_id", 1, False, conn, Nothing, False), ""))
+                udData.company_id = CInt(NullToString(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToInteger(rdr("UserInfoDropDown" + m_iCompanyFieldID.ToString()), -1), "companies", "external_id", 1, False, conn, Nothing, False), ""))
             End If
         End If
         Return udData
@@ -930,7 +930,7 @@ Public Class TeltavioDataManager
                 bData.external_id = NullToString(rdr("UserNumber"), "") + "_" + NullToString(rdr("CardNumber"), "")
                 ' external_data keeps the UserNumber so FixBadgeData can set user_id later.
                 bData.external_data = NullToString(rdr("UserNumber"), "")
-                bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), ""))
+                bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), ""))
                 Dim dInValidOn As Decimal = CDec(NullToDouble(rdr("InValidOn"), 0.0))
                 Dim dValidOn As Decimal = CDec(NullToDouble(rdr("ValidOn"), 0.0))
                 ' InValidOn and ValidOn are OLE date serials. 0 or null means no limit.
@@ -971,7 +971,7 @@ Public Class TeltavioDataManager
             bData.badge_no = NullToString(dr("CardNumber"), "")
             bData.external_id = NullToString(dr("UserNumber"), "") + "_" + NullToString(dr("CardNumber"), "")
             bData.external_data = NullToString(dr("UserNumber"), "")
-            bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(NullToString(dr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), ""))
+            bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(dr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), ""))
             Dim dtLostDate As New DateTime(1899, 12, 30)
             dtLostDate = dtLostDate.AddDays(NullToDouble(dr("DT"), 0.0))
 
@@ -1018,8 +1018,8 @@ Public Class TeltavioDataManager
         If rdr IsNot Nothing Then
             guData = New GroupUserData()
             guData.external_id = NullToString(rdr("UserNumber"), "")
-            guData.user_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), -1)
-            guData.group_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(rdr("AuthorityNumber"), ""), "groups", "external_id", 1, False, conn, Nothing, False), -1)
+            guData.user_id = NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), -1)
+            guData.group_id = NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(rdr("AuthorityNumber"), ""), "groups", "external_id", 1, False, conn, Nothing, False), -1)
         End If
         Return guData
     End Function
@@ -1056,14 +1056,14 @@ Public Class TeltavioDataManager
                 If iDoorZone1 = 31 Then
                     dData.zone_1_id = 2
                 Else
-                    dData.zone_1_id = g_dbConn.GetIDFromField(NullToInteger(dr("Reader1Area"), -1), "zones", "external_id", 1, False, conn, Nothing, False)
+                    dData.zone_1_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToInteger(dr("Reader1Area"), -1), "zones", "external_id", 1, False, conn, Nothing, False)
                 End If
             End If
             If iDoorZone2 > -1 Then
                 If iDoorZone2 = 31 Then
                     dData.zone_2_id = 2
                 Else
-                    dData.zone_2_id = g_dbConn.GetIDFromField(NullToInteger(dr("Reader2Area"), -1), "zones", "external_id", 1, False, conn, Nothing, False)
+                    dData.zone_2_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToInteger(dr("Reader2Area"), -1), "zones", "external_id", 1, False, conn, Nothing, False)
                 End If
             End If
 
@@ -1113,7 +1113,7 @@ Public Class TeltavioDataManager
         If (dr IsNot Nothing) Then
             Dim lStartEndTime As New List(Of StartOrEndTime)
             Dim iScheduleNumber As Integer = NullToInteger(dr("ScheduleNumber"), -1)
-            Dim tzid = g_dbConn.GetIDFromField(iScheduleNumber, "timezones", "external_id", 1, False, conn, Nothing, False)
+            Dim tzid = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iScheduleNumber, "timezones", "external_id", 1, False, conn, Nothing, False)
             For i = 1 To 6 'Teltavio allows up to 6 times per day
                 Dim lDays As New List(Of DayOfWeek)
 
@@ -1364,13 +1364,13 @@ Public Class TeltavioDataManager
             Dim iDescriptionID As Integer = NullToInteger(dr("DescriptionID"), -1)
             Select Case iDescriptionID
                 Case EVENT_DESCRIPTION.GRANTED, EVENT_DESCRIPTION.GRANTED_ESCORTED_ENTRY, EVENT_DESCRIPTION.MASTER_ENTRY, EVENT_DESCRIPTION.GRANTED_DUAL_CUSTODY_ENTRY
-                    uzData.current_zone_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(dr("AreaNumber"), ""), "zones", "external_id", 1, False, conn, Nothing, False), -1)
+                    uzData.current_zone_id = NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(dr("AreaNumber"), ""), "zones", "external_id", 1, False, conn, Nothing, False), -1)
                 Case EVENT_DESCRIPTION.GRANTED_ESCORTED_EXIT, EVENT_DESCRIPTION.MASTER_EXIT, EVENT_DESCRIPTION.GRANTED_EXIT
                     uzData.current_zone_id = 2
             End Select
 
             uzData.external_data = NullToInteger(dr("EventID"), -1)
-            uzData.external_id = NullToInteger(dr("UserNumber"), -1)
+            uzData.external_id = GetExternalIDPrefix() & NullToInteger(dr("UserNumber"), -1)
             Dim dEventTime As Double = NullToDouble(dr("EventDT"), 0.0)
             ' Kept as Unspecified, with no UTC conversion.
             uzData.last_seen_timestamp = DateTime.SpecifyKind(New DateTime(1899, 12, 30).AddDays(dEventTime), DateTimeKind.Unspecified)
@@ -1392,19 +1392,19 @@ Public Class TeltavioDataManager
             baData.badge_no = NullToString(dr("CardNumber"), "")
             ' Uses the same "UserNumber_CardNumber" key that MapBadges stores as
             ' badges.external_id.
-            baData.badge_id = NullToInteger(g_dbConn.GetIDFromField(dr("UserNumber") & "_" & dr("CardNumber"), "badges", "external_id", 1, False, conn, Nothing, False), -1)
-            baData.door_id = NullToInteger(g_dbConn.GetIDFromField(dr("DoorNumber"), "doors", "external_id", 1, False, conn, Nothing, False), -1)
+            baData.badge_id = NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & dr("UserNumber") & "_" & dr("CardNumber"), "badges", "external_id", 1, False, conn, Nothing, False), -1)
+            baData.door_id = NullToInteger(g_dbConn.GetIDFromField(GetExternalIDPrefix() & dr("DoorNumber"), "doors", "external_id", 1, False, conn, Nothing, False), -1)
             baData.entry_granted = True
             baData.notes = "ALLOW"
             Dim iAreaNumber As Integer = -1
             If NullToInteger(dr("AreaNumber"), -1) = 31 Then
                 iAreaNumber = 2
             Else
-                iAreaNumber = g_dbConn.GetIDFromField(dr("AreaNumber"), "zones", "external_id", 1, False, conn, Nothing, False)
+                iAreaNumber = g_dbConn.GetIDFromField(GetExternalIDPrefix() & dr("AreaNumber"), "zones", "external_id", 1, False, conn, Nothing, False)
             End If
             ' Only the first matching undeleted user is used. With none, user_id and user_name
             ' stay unset.
-            Dim dtFindUser As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, first_name || ' ' || last_name as name FROM users WHERE deleted_at IS NULL AND external_id = " + NullToInteger(dr("UserNumber"), -1).ToString(), conn, Nothing, sErr)
+            Dim dtFindUser As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, first_name || ' ' || last_name as name FROM users WHERE deleted_at IS NULL AND external_id = '" & GetExternalIDPrefix() & NullToInteger(dr("UserNumber"), -1) & "'", conn, Nothing, sErr)
             If dtFindUser IsNot Nothing Then
                 If dtFindUser.Rows.Count > 0 Then
                     baData.user_id = NullToInteger(dtFindUser.Rows(0)("id"), -1)
@@ -1423,7 +1423,7 @@ Public Class TeltavioDataManager
 
             baData.external_id = NullToInteger(dr("EventID"), -1)
 
-            Dim sSQL As String = "SELECT zone_1_id, zone_2_id FROM doors WHERE deleted_at IS NULL AND external_id = " + NullToInteger(dr("DoorNumber"), -1).ToString()
+            Dim sSQL As String = "SELECT zone_1_id, zone_2_id FROM doors WHERE deleted_at IS NULL AND external_id = '" & GetExternalIDPrefix() & NullToInteger(dr("DoorNumber"), -1) & "'"
             RaiseLoggedEvent("MapBadgeActivities SQL: " + sSQL, LOG_TYPE.DEBUG)
             Dim dtDoorLookup As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn, Nothing, sErr)
             If dtDoorLookup IsNot Nothing Then

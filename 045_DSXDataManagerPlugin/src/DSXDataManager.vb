@@ -639,8 +639,8 @@ Public Class DSXDataManager
             oUser = New UserData
 
             Dim extId As String = NullToString(dr("company_external_id"), "")
-            If Not htCompanies Is Nothing AndAlso htCompanies.ContainsKey(extId) Then
-                oUser.company_id = CInt(htCompanies(extId))
+            If Not htCompanies Is Nothing AndAlso htCompanies.ContainsKey(GetExternalIDPrefix() & extId) Then
+                oUser.company_id = CInt(htCompanies(GetExternalIDPrefix() & extId))
             End If
             oUser.external_id = NullToString(dr("external_id"), "")
 
@@ -774,8 +774,8 @@ Public Class DSXDataManager
                         oPicture.external_id = NullToString(dr("NameID"), "")
                         oPicture.picture = imageData
 
-                        If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(dr("NameID")) Then
-                            oPicture.user_id = CInt(htUsers(dr("NameID")))
+                        If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & dr("NameID")) Then
+                            oPicture.user_id = CInt(htUsers(GetExternalIDPrefix() & dr("NameID")))
                         End If
                     End If
 
@@ -871,8 +871,8 @@ Public Class DSXDataManager
             badge = New BadgeData
 
             Dim extId As String = NullToString(dr("NameID"), "")
-            If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(extId) Then
-                badge.user_id = CInt(htUsers(extId))
+            If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & extId) Then
+                badge.user_id = CInt(htUsers(GetExternalIDPrefix() & extId))
             End If
             badge.external_id = NullToString(dr("ID"), "")
             badge.external_data = NullToString(dr("Pin"), "")
@@ -1474,12 +1474,12 @@ Public Class DSXDataManager
             doorData.external_data_2 = NullToString(dr("TNA"), "")
             doorData.name = NullToString(dr("name") & " Door", "")
             If Not htReader Is Nothing Then
-                If htReader.ContainsKey(extId) Then
+                If htReader.ContainsKey(GetExternalIDPrefix() & extId) Then
                     Select Case NullToString(dr("TNA"), "")
                         Case "I"
-                            doorData.external_entry_reader_id = CInt(htReader(extId))
+                            doorData.external_entry_reader_id = CInt(htReader(GetExternalIDPrefix() & extId))
                         Case "O"
-                            doorData.external_exit_reader_id = CInt(htReader(extId))
+                            doorData.external_exit_reader_id = CInt(htReader(GetExternalIDPrefix() & extId))
                         Case "N"
                     End Select
                 End If
@@ -1522,8 +1522,8 @@ Public Class DSXDataManager
                         Else
                             Dim timezoneData As TimezoneIntervalData = New TimezoneIntervalData
                             Dim tzID = NullToString(dr("TZ"), "")
-                            If Not htTimeZones Is Nothing AndAlso htTimeZones.ContainsKey(tzID) Then
-                                timezoneData.timezone_id = CInt(htTimeZones(tzID))
+                            If Not htTimeZones Is Nothing AndAlso htTimeZones.ContainsKey(GetExternalIDPrefix() & tzID) Then
+                                timezoneData.timezone_id = CInt(htTimeZones(GetExternalIDPrefix() & tzID))
                             End If
                             timezoneData.external_id = dr("name") & "_" & kvp.Key.ToString()
                             timezoneData.external_data = NullToString(dr("Loc"), "")
@@ -1601,14 +1601,14 @@ Public Class DSXDataManager
                         Dim readerId = NullToString(dr("Dev"), "")
                         Dim tzId = itm.ToString()
                         groupReader.external_id = grpId + "_" + readerId + "_" + tzId
-                        If htGroups.ContainsKey(grpId) Then
-                            groupReader.group_id = CInt(htGroups(grpId))
+                        If htGroups.ContainsKey(GetExternalIDPrefix() & grpId) Then
+                            groupReader.group_id = CInt(htGroups(GetExternalIDPrefix() & grpId))
                         End If
-                        If htReaders.ContainsKey(readerId) Then
-                            groupReader.reader_id = CInt(htReaders(readerId))
+                        If htReaders.ContainsKey(GetExternalIDPrefix() & readerId) Then
+                            groupReader.reader_id = CInt(htReaders(GetExternalIDPrefix() & readerId))
                         End If
-                        If htTimezones.ContainsKey(tzId) Then
-                            groupReader.timezone_id = CInt(htTimezones(tzId))
+                        If htTimezones.ContainsKey(GetExternalIDPrefix() & tzId) Then
+                            groupReader.timezone_id = CInt(htTimezones(GetExternalIDPrefix() & tzId))
                         End If
                         groupReader.external_data = NullToString(dr("Loc"), "")
                         groupReader.external_data_2 = NullToString(dr("AclGrpNameID"), "")
@@ -1631,11 +1631,11 @@ Public Class DSXDataManager
                 Dim grpId = NullToString(dr("GroupId"), "")
                 Dim userId = NullToString(dr("NameID"), "")
                 groupUser.external_id = grpId + "_" + userId
-                If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(grpId) Then
-                    groupUser.group_id = CInt(htGroups(grpId))
+                If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & grpId) Then
+                    groupUser.group_id = CInt(htGroups(GetExternalIDPrefix() & grpId))
                 End If
-                If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(userId) Then
-                    groupUser.user_id = CInt(htUsers(userId))
+                If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & userId) Then
+                    groupUser.user_id = CInt(htUsers(GetExternalIDPrefix() & userId))
                 End If
                 groupUser.external_data = NullToString(dr("LocGrp"), "")
             End If
@@ -1653,11 +1653,11 @@ Public Class DSXDataManager
                 Dim grpId = NullToString(dr("GroupId"), "")
                 Dim zoneId = NullToString(dr("ZoneId"), "")
                 groupZone.external_id = grpId + "_" + zoneId
-                If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(grpId) Then
-                    groupZone.group_id = CInt(htGroups(grpId))
+                If Not htGroups Is Nothing AndAlso htGroups.ContainsKey(GetExternalIDPrefix() & grpId) Then
+                    groupZone.group_id = CInt(htGroups(GetExternalIDPrefix() & grpId))
                 End If
-                If Not htZones Is Nothing AndAlso htZones.ContainsKey(zoneId) Then
-                    groupZone.zone_id = CInt(htZones(zoneId))
+                If Not htZones Is Nothing AndAlso htZones.ContainsKey(GetExternalIDPrefix() & zoneId) Then
+                    groupZone.zone_id = CInt(htZones(GetExternalIDPrefix() & zoneId))
                 End If
 
             End If
@@ -1708,16 +1708,16 @@ Public Class DSXDataManager
 
         strQuery = "SELECT d.id, d.zone_1_id, d.zone_2_id, d.external_entry_reader_id, d.external_exit_reader_id, rExit.external_id as exit_external, rEntry.external_id as entry_external" +
             " FROM doors d LEFT JOIN readers rExit ON d.external_exit_reader_id = rExit.id LEFT JOIN readers rEntry ON d.external_entry_reader_id = rEntry.id" +
-            " WHERE (rExit.external_id = " & dsxReaderId & " OR rEntry.external_id = " & dsxReaderId & ") AND d.deleted_at IS NULL "
+            " WHERE (rExit.external_id = '" & GetExternalIDPrefix() & dsxReaderId & "' OR rEntry.external_id = '" & GetExternalIDPrefix() & dsxReaderId & "') AND d.deleted_at IS NULL "
 
         Dim dTbl1 As DataTable = g_dbConn.GetDataTableBySQL(strQuery, conn, Nothing, Err)
 
         If Not dTbl1 Is Nothing AndAlso dTbl1.Rows.Count > 0 Then
-            If NullToInteger(dTbl1.Rows(0)("exit_external"), -1) = NullToInteger(dsxReaderId, -1) Then
+            If NullToInteger(RemoveDMPrefix(NullToString(dTbl1.Rows(0)("exit_external"), "")), -1) = NullToInteger(dsxReaderId, -1) Then
                 badgeActivity.reader_id = NullToInteger(dTbl1.Rows(0)("external_exit_reader_id"), -1)
                 badgeActivity.zone_start_id = dTbl1.Rows(0)("zone_2_id")
                 badgeActivity.zone_end_id = dTbl1.Rows(0)("zone_1_id")
-            ElseIf NullToInteger(dTbl1.Rows(0)("entry_external"), -1) = NullToInteger(dsxReaderId, -1) Then
+            ElseIf NullToInteger(RemoveDMPrefix(NullToString(dTbl1.Rows(0)("entry_external"), "")), -1) = NullToInteger(dsxReaderId, -1) Then
                 badgeActivity.reader_id = NullToInteger(dTbl1.Rows(0)("external_entry_reader_id"), -1)
                 badgeActivity.zone_end_id = dTbl1.Rows(0)("zone_2_id")
                 badgeActivity.zone_start_id = dTbl1.Rows(0)("zone_1_id")
@@ -1807,15 +1807,15 @@ Public Class DSXDataManager
 
         strQuery = "SELECT d.id, d.zone_1_id, d.zone_2_id, d.external_entry_reader_id, d.external_exit_reader_id, rExit.external_id as exit_external, rEntry.external_id as entry_external" +
                " FROM doors d LEFT JOIN readers rExit ON d.external_exit_reader_id = rExit.id LEFT JOIN readers rEntry ON d.external_entry_reader_id = rEntry.id" +
-               " WHERE (rExit.external_id = " & NullToInteger(readerId, -1) & " OR rEntry.external_id = " & NullToInteger(readerId, -1) & ") AND d.deleted_at IS NULL"
+               " WHERE (rExit.external_id = '" & GetExternalIDPrefix() & NullToInteger(readerId, -1) & "' OR rEntry.external_id = '" & GetExternalIDPrefix() & NullToInteger(readerId, -1) & "') AND d.deleted_at IS NULL"
 
         Dim dTbl1 As DataTable = g_dbConn.GetDataTableBySQL(strQuery, conn, Nothing, Err)
 
         If Not dTbl1 Is Nothing AndAlso dTbl1.Rows.Count > 0 Then
-            If NullToInteger(dTbl1.Rows(0)("exit_external"), -1) = NullToInteger(readerId, -1) Then
+            If NullToInteger(RemoveDMPrefix(NullToString(dTbl1.Rows(0)("exit_external"), "")), -1) = NullToInteger(readerId, -1) Then
                 userLastZoneData.current_zone_id = dTbl1.Rows(0)("zone_1_id")
                 userLastZoneData.last_seen_reader_id = NullToInteger(dTbl1.Rows(0)("external_exit_reader_id"), -1)
-            ElseIf NullToInteger(dTbl1.Rows(0)("entry_external"), -1) = NullToInteger(readerId, -1) Then
+            ElseIf NullToInteger(RemoveDMPrefix(NullToString(dTbl1.Rows(0)("entry_external"), "")), -1) = NullToInteger(readerId, -1) Then
                 userLastZoneData.current_zone_id = dTbl1.Rows(0)("zone_2_id")
                 userLastZoneData.last_seen_reader_id = NullToInteger(dTbl1.Rows(0)("external_entry_reader_id"), -1)
             End If
