@@ -135,7 +135,10 @@ Public Class cS2NetBoxStandIn
         Dim host As New cS2NetBoxStandIn(store)
         host.Start(CInt(args(0)))
         Console.WriteLine("NetBox stand-in on http://localhost:" & args(0) & "/goforms/nbapi; Enter stops it.")
+        Dim board As New cFreedomBoardStandIn(If(args.Length > 3, args(3), "0123456789ABCDEF"))
+        If args.Length > 2 Then board.Start(CInt(args(2)))
         Console.ReadLine()
         host.Stop()
+        If args.Length > 2 Then board.Stop()
     End Sub
 End Class

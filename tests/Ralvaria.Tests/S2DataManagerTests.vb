@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Xml
 Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
 Imports Ralvaria.DatabaseSync
 Imports S2NetBoxStandIn
 Imports Ralvaria.Models
@@ -74,6 +75,28 @@ Public Class S2DataManagerTests
             Assert.Equal("ACCESSGRANTED p1 11 5 1001 26 bit", String.Join(" ", {"ACTIVITYTYPE", "PERSONID", "READERKEY", "PORTALKEY", "ENCODEDNUM", "CARDFORMAT"}.Select(Function(s As String) sent(s).InnerText)))
         Finally
             host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnActivityInFreedomModeGoesAsWiegandToTheDoorsBoard()
+        Dim host As New cS2NetBoxStandIn(Seed()), board As New cFreedomBoardStandIn("K3y!freedom-0042")
+        host.Start(PORT + 4) : board.Start(PORT + 5)
+        Try
+            Dim guid As Guid, ht = Settings(PORT + 4)
+            ht("use_freedom_mode") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE readers SET freedom_ip = 'localhost', freedom_port = '" & PORT + 5 & "', freedom_key = 'K3y!freedom-0042', freedom_relay_sense = 1 WHERE name = 'Front In'", ""))
+            CType(board.Store("granted"), JArray).Add("0x1A02F40DAC")
+            Dim r = Rows("SELECT u.id AS user_id, d.id AS door_id, d.zone_2_id FROM users u, doors d WHERE u.last_name = 'Lovelace' AND d.name = 'Front'").Rows(0)
+            Dim act As New BadgeActivityData With {.id = 9, .user_id = r("user_id"), .badge_no = "1001", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow, .notes = "", .full_text = "scan?raw_badge_data=0x1A02F40DAC"}
+            Dim sErr As String = ""
+            Assert.True(CInt(edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr)) = 0, sErr)
+            Assert.Equal({"entry 0x1A02F40DAC"}, board.Store("reads").Values(Of String))
+            Assert.Null(host.Store.SelectSingleNode("/S2/ACTIVITIES/ACTIVITY"))
+        Finally
+            host.Stop() : board.Stop()
         End Try
     End Sub
 
