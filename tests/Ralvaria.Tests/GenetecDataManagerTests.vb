@@ -74,6 +74,30 @@ Public Class GenetecDataManagerTests
     End Sub
 
     <Fact>
+    Public Sub AnActivityWithRIOEnabledGoesToTheRIOServerAsAnOfflineDecision()
+        Dim rio As New GenetecRIOStandIn.cGenetecRIOStandIn(JObject.Parse("{""users"":[{""name"":""rio"",""password"":""riopw""}],""interfaces"":[""Front""],""updates"":[]}"))
+        rio.Start(42510)
+        TrustStandInCert()
+        Try
+            Dim guid As Guid, ht = Settings(NewDirectory())
+            ht("rio_enabled") = True : ht("rio_server") = "localhost:42510" : ht("rio_username") = "rio" : ht("rio_password") = "riopw"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim r = Rows("SELECT u.id, b.id, d.id, d.external_entry_reader_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Ada' AND d.external_id IS NOT NULL").Rows(0)
+            ht("rio_door_list") = CStr(r(2))
+            edm.GetInternalDM(guid).SetSettings(ht, modDatabase.GlobalDb())
+            Dim sErr = ""
+            Dim act As New BadgeActivityData With {.user_id = CInt(r(0)), .badge_id = CInt(r(1)), .badge_no = "1001", .door_id = CInt(r(2)), .reader_id = CInt(r(3)), .entry_granted = True, .timestamp = Date.UtcNow, .full_text = "scan?enter_exit=1&raw_badge_data=0x1A0307D3"}
+            Assert.Equal(ACTIVITY_RESULT.ADDED_ACTIVITY, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+            Dim x = XElement.Parse(CStr(rio.Store("updates").Single()))
+            Assert.Equal({"Front", "R1", "26", "000307D3", "True"}, {"Interface", "Reader", "BitCount", "CardCode", "Granted"}.Select(Function(s) x.Descendants(s).Single().Value))
+        Finally
+            UntrustStandInCert()
+            rio.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetStatusReportsADirectoryThatIsDownOrRefusesTheLogon()
         Dim sDirectory = NewDirectory()
         Dim guid, g2 As Guid
