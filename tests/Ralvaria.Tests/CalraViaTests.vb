@@ -91,6 +91,31 @@ Public Class CalraViaTests
     End Sub
 
     <Fact>
+    Public Sub AnEventPushedThroughTheHubSyncsTheChangedCardholder()
+        Dim host As New cMultiAccessStandIn(Seed())
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CALLAREL_MULTIACCESS, Settings(PORT + 4), guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            host.Store("cardholder")(0)("lastName") = "Byron"
+            Dim sql = "SELECT last_name FROM users WHERE external_id = '1' AND last_name = 'Byron'"
+            Dim sw = Stopwatch.StartNew()
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 15000
+                host.PushEvent(JObject.Parse("{'EventType':'update','Entity':'cardholder','UserId':1}"))
+                Threading.Thread.Sleep(1000)
+            End While
+            dm.StopWatchingTables()
+            Assert.Equal(1, Rows(sql).Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheSecret()
         Dim host As New cMultiAccessStandIn(Seed())
         host.Start(PORT + 2)
