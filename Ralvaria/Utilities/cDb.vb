@@ -391,8 +391,8 @@ Namespace Utilities
             Return If(o Is Nothing, sDefault, o.ToString())
         End Function
 
-        ''' <summary>sField of the row whose sWhereField equals oValue, as text; sDefault when there is none.</summary>
-        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "id", Optional sExtraWhere As String = "") As String
+        ''' <summary>sField of the row whose sWhereField (external_id for the plug-ins, which omit it) equals oValue, as text; sDefault when there is none.</summary>
+        Public Function GetFieldFromField(oValue As Object, sTable As String, sField As String, Optional sDefault As String = "", Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing, Optional sWhereField As String = "external_id", Optional sExtraWhere As String = "") As String
             Return GetFieldFromID(oValue, sTable, sField, sDefault, conn, trans, sWhereField, sExtraWhere, True)
         End Function
 
