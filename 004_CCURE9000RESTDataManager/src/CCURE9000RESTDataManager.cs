@@ -686,8 +686,7 @@ namespace CCURE9000RESTDataManager
                     {
                         hub.CookieContainer = new System.Net.CookieContainer();
                     }
-                    var httpPrefix = m_bUseHTTPS ? "https://" : "http://";
-                    var removeHint = ApiGenerator.BasePath.Replace("/victorwebservice", "").Replace(httpPrefix, "");
+                    var removeHint = new Uri(ApiGenerator.BasePath).Host;
                     var newCookie = new System.Net.Cookie("hint", ApiGenerator.SessionId, "/", removeHint);
                     // In System.Net.Cookie, an Expires value of DateTime.MinValue marks a session
                     // cookie with no expiry time.

@@ -6,6 +6,9 @@
 ' Login with the session-id header; the Connector's /api/activity (xpe_ccure header): GET answers when up, POST keeps
 ' the activity and answers {Result, Error}. Answers come from a JSON store: {"login", "version", "licensed", "connector_key",
 ' "objects": {"<type>": [...]}, "journal", "CHUIDFormats", "activities"}, seeded from CCURE9000RESTSeed.json.
+' Its SignalR 2 hub "TypeNotificationHub" (/victorwebservice/signalr, cStandInHub) takes subscribeForNotifications and
+' unsubscribeForNotifications (a session and a type's full name) and pushes each notification it is given
+' (PushNotification: its NotificationDSO also goes into the store) as notifyTypeMessage to that DSO's ClassType.
 Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
@@ -13,9 +16,31 @@ Imports Newtonsoft.Json.Linq
 Public Class cCCURE9000StandIn
     Inherits cStandInHttpListener
     Private ReadOnly m_lstSessions As New List(Of String)
+    Private ReadOnly m_hub As New cStandInHub
 
     Public Sub New(store As JObject)
         MyBase.New(store, True)
+    End Sub
+
+    Public Overloads Sub Start(iPort As Integer)
+        MyBase.Start(iPort)
+        m_hub.Start("http://localhost:" & iPort & "/victorwebservice/signalr/")
+    End Sub
+
+    Public Overrides Sub [Stop]()
+        MyBase.Stop()
+        m_hub.Stop()
+    End Sub
+
+    ' Keeps the notification's object in the store (in place of the one of its ObjectID) and pushes it to its type.
+    Public Sub PushNotification(jNote As JObject)
+        Dim jDso = CType(jNote("NotificationDSO"), JObject), sType = CStr(jDso("ClassType"))
+        SyncLock Store
+            Dim jList = CType(Store("objects")(sType.Substring(sType.LastIndexOf("."c) + 1)), JArray)
+            Dim jOld = jList.FirstOrDefault(Function(o) CStr(o("ObjectID")) = CStr(jDso("ObjectID")))
+            If jOld IsNot Nothing Then jOld.Replace(jDso.DeepClone()) Else jList.Add(jDso.DeepClone())
+        End SyncLock
+        m_hub.Push(Of TypeNotificationHub)(sType, "notifyTypeMessage", jNote)
     End Sub
 
     ' Every request is answered, a fault with 400 and its message.
@@ -124,4 +149,16 @@ Public Class cCCURE9000StandIn
         Console.ReadLine()
         host.Stop()
     End Sub
+End Class
+
+Public Class TypeNotificationHub
+    Inherits Microsoft.AspNet.SignalR.Hub
+
+    Public Function SubscribeForNotifications(sSession As String, sType As String) As Task
+        Return cStandInHub.Join(Me, sType)
+    End Function
+
+    Public Function UnsubscribeForNotifications(sSession As String, sType As String) As Task
+        Return cStandInHub.Leave(Me, sType)
+    End Function
 End Class

@@ -22,7 +22,8 @@ Public Class cRS2RestHost
     End Sub
 
     Public Sub StartHub(iPort As Integer)
-        m_hub.Start(Me, iPort)
+        m_hub.Start("http://127.0.0.1:" & iPort & "/signalr/")
+        iHubPort = iPort
     End Sub
 
     Public Shadows Sub [Stop]()

@@ -1,6 +1,8 @@
-' Stands in for the SignalR 2 hub side of the outside REST hosts (022 RS2 "MessageHub", 056 Spica "NotificationHub"):
-' the served ASP.NET SignalR 2 server (Microsoft.AspNet.SignalR.Core on OWIN's HttpListener) on http://127.0.0.1:<port>/,
-' reached through the stand-in's HTTPS front, which hands it the requests under /signalr.
+' Stands in for the SignalR 2 hub side of the outside REST hosts (022 RS2 "MessageHub", 056 Spica "NotificationHub",
+' 004 CCURE "TypeNotificationHub", 052 OnGuard's event bridge, 054 Pro-Watch "PWEventService", 055 SiPass "MessageHub"):
+' the served ASP.NET SignalR 2 server (Microsoft.AspNet.SignalR.Core on OWIN's HttpListener) at an HttpListener prefix
+' ending in /signalr/, on its own loopback port behind an HTTPS front (which hands it the requests under /signalr) or
+' beside a plain-HTTP stand-in on that one's port. Each serves only the hubs of its own stand-in's assembly.
 Imports Microsoft.AspNet.SignalR
 Imports Microsoft.AspNet.SignalR.Hubs
 Imports Microsoft.AspNet.SignalR.Infrastructure
@@ -21,10 +23,17 @@ Public Class cStandInHub
         Return hub.Groups.Remove(hub.Context.ConnectionId, sGroup)
     End Function
 
-    Public Sub Start(front As cStandInHttps, iPort As Integer)
+    Private Class cOwnAssembly
+        Implements IAssemblyLocator
+        Public Function GetAssemblies() As IList(Of Reflection.Assembly) Implements IAssemblyLocator.GetAssemblies
+            Return {GetType(cStandInHub).Assembly}
+        End Function
+    End Class
+
+    Public Sub Start(sUrl As String)
         m_resolver = New DefaultDependencyResolver()
-        m_app = Microsoft.Owin.Hosting.WebApp.Start("http://127.0.0.1:" & iPort & "/", Sub(app As IAppBuilder) app.MapSignalR(New HubConfiguration With {.Resolver = m_resolver}))
-        front.iHubPort = iPort
+        m_resolver.Register(GetType(IAssemblyLocator), Function() New cOwnAssembly)
+        m_app = Microsoft.Owin.Hosting.WebApp.Start(sUrl, Sub(app As IAppBuilder) app.RunSignalR(New HubConfiguration With {.Resolver = m_resolver}))
     End Sub
 
     ' Calls sMethod(args) on the clients of hub THub that joined group sGroup (waiting up to 5 s for one to join).

@@ -17,7 +17,8 @@ Public Class cSpicaHost
     Private m_hub As New cStandInHub
 
     Public Sub StartHub(iPort As Integer)
-        m_hub.Start(Me, iPort)
+        m_hub.Start("http://127.0.0.1:" & iPort & "/signalr/")
+        iHubPort = iPort
     End Sub
 
     Public Shadows Sub [Stop]()

@@ -92,4 +92,27 @@ Public Class CCURE9000RESTDataManagerTests
         Assert.False(Within(Function() edm.GetConnectedStatus(guid, "")))
     End Sub
 
+    <Fact>
+    Public Sub APersonChangedThroughTheHubIsSynced()
+        Dim host = StartStandIn(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CCURE9000REST, Settings(PORT + 5), guid)
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            host.PushNotification(JObject.Parse("{'NotificationType':'ObjectChanged','ChangedProps':[{'_property':'LastName','_newValue':'Lovelace-King'}],'NotificationDSO':{'ObjectID':5001," &
+                                                "'ClassType':'SoftwareHouse.NextGen.Common.SecurityObjects.Personnel','FirstName':'Ada','LastName':'Lovelace-King','MiddleName':''," &
+                                                "'GUID':'a0000000-0000-4000-8000-000000005001','Disabled':false,'PersonnelTypeID':1,'CanHost':true,'LastModifiedTime':'2024-06-01T10:00:00'}}"))
+            Dim sql = "SELECT last_name FROM users WHERE external_id = '5001'"
+            Dim sw = Stopwatch.StartNew()
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            Assert.Equal("Lovelace-King", Rows(sql).Rows(0)(0))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
 End Class
