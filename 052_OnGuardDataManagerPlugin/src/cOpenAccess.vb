@@ -262,6 +262,7 @@ Public Class cOpenAccess
         m_oSubscriber = New WebEventSubscriber(m_sBaseUrl & "eventbridge", mainSessionToken, APPLICATION_ID, j.ToObject(Of EventSubscription)(), Me,
                                                If(m_bTrace, Microsoft.AspNet.SignalR.Client.TraceLevels.All, Microsoft.AspNet.SignalR.Client.TraceLevels.None))
         AddHandler m_oSubscriber.WebEventError, Sub(s, i) RaiseEvent WebEventErrorReceived(s, i)
+        AddHandler m_oSubscriber.OnBusinessEventReceivedEvent, AddressOf OnBusinessEventReceived
         If Not m_oSubscriber.StartReceiving() Then Return False
         sHeartbeatTimestamp = Now
         RaiseEvent SubscriptionConnectionEstablished()

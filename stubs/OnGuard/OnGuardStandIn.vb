@@ -4,8 +4,10 @@
 ' people holding a badge that matches badge_filter), execute_method (kept in "executed_methods") and
 ' event_subscriptions. It answers from its store: {"user_name", "password", "directories": [{ID, Name}],
 ' "instances": {"<type>": [{property: value}]}, "executed_methods": [], "event_subscriptions": []}, given as a
-' JSON seed file or object. Filters are the host's WMI-like expressions (NAME = "x" AND ID > 3). The SignalR
-' event bridge is not served.
+' JSON seed file or object. Filters are the host's WMI-like expressions (NAME = "x" AND ID > 3). Its event bridge,
+' the SignalR 2 hub "Outbound" (<api>/eventbridge/signalr, cStandInHub), takes ModifySubscription (answering the
+' subscription), ConnectionHeartbeat and StopSubscription, and pushes each business event it is given (PushEvent, also
+' kept in "business_events") as OnBusinessEventReceived.
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -13,6 +15,7 @@ Public Class cOnGuardStandIn
     Inherits cStandInHttpListener
     Private ReadOnly m_hsTokens As New HashSet(Of String)
     Private Const API As String = "/api/access/onguard/openaccess/"
+    Private ReadOnly m_hub As New cStandInHub
 
     Public Sub New(store As JObject)
         MyBase.New(store, True)
@@ -20,6 +23,24 @@ Public Class cOnGuardStandIn
             If Store(k) Is Nothing Then Store(k) = New JArray
         Next
         If Store("instances") Is Nothing Then Store("instances") = New JObject
+    End Sub
+
+    Public Overloads Sub Start(iPort As Integer)
+        MyBase.Start(iPort)
+        m_hub.Start("http://localhost:" & iPort & API & "eventbridge/signalr/")
+    End Sub
+
+    Public Overrides Sub [Stop]()
+        MyBase.Stop()
+        m_hub.Stop()
+    End Sub
+
+    Public Sub PushEvent(jEvent As JObject)
+        SyncLock Store
+            If Store("business_events") Is Nothing Then Store("business_events") = New JArray
+            CType(Store("business_events"), JArray).Add(jEvent)
+        End SyncLock
+        m_hub.Push(Of Outbound)("subscribers", "OnBusinessEventReceived", jEvent)
     End Sub
 
     Private Shared Function Err(sMsg As String) As JObject
@@ -129,6 +150,21 @@ Public Class cOnGuardStandIn
         End Select
         iStatus = 404
         Return Err("Not found")
+    End Function
+End Class
+
+Public Class Outbound
+    Inherits Microsoft.AspNet.SignalR.Hub
+
+    Public Function ModifySubscription(connectionInfo As JObject, subscription As JObject) As Task(Of JObject)
+        Return cStandInHub.Join(Me, "subscribers").ContinueWith(Function(t) subscription)
+    End Function
+
+    Public Sub ConnectionHeartbeat(connectionInfo As JObject, subscription As JObject)
+    End Sub
+
+    Public Function StopSubscription() As Task
+        Return cStandInHub.Leave(Me, "subscribers")
     End Function
 End Class
 

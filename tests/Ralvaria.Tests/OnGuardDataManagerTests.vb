@@ -78,6 +78,34 @@ Public Class OnGuardDataManagerTests
         End Try
     End Sub
 
+    ' A hardware event pushed through the event bridge is queued and becomes a badge activity of Ada's badge at the synced
+    ' reader (the plug-in names no door for it).
+    <Fact>
+    Public Sub AnEventPushedThroughTheEventBridgeBecomesABadgeActivity()
+        Dim host As New cOnGuardStandIn(Seed())
+        host.Start(PORT + 3)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 3)
+            ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            dm.StartWatchingTables()
+            host.PushEvent(JObject.Parse("{'business_event_class':'hardware_event','serial_number':77,'controller_id':1,'device_id':1,'access_granted_entry_made':true,'badge_id':1001,'timestamp':1769932800000}"))
+            Dim sw = Stopwatch.StartNew()
+            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("1001 E1 Front 77_1", CStr(Assert.Single(Rows("SELECT a.badge_no || ' ' || u.employee_no || ' ' || r.name || ' ' || a.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id").Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cOnGuardStandIn(Seed())
