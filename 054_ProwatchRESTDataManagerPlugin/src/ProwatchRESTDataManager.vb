@@ -488,8 +488,9 @@ Partial Public Class ProwatchRESTDataManager
             End If
         End Try
 
-        ' The result comes from post-processing lBaseData. bRet only decides whether an error is
-        ' logged.
+        ' What the event mapped is raised (as the message queue's path does); the result comes from post-processing
+        ' lBaseData.
+        If bRet Then RaiseMessageQueueDataChanged(lBaseData)
         Return PostProcessMessageQueueEvents(lBaseData)
 
     End Function

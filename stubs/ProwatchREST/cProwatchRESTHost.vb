@@ -2,7 +2,8 @@
 ' occupants, companies, badge types, clearance codes, logical devices, time zones, badge fields, badges with cards
 ' (paged), badge photos (one by one, and paged as "blobs"), and reader events posted to events/reader. It answers from the JSON store it is seeded with
 ' (a seed file: an object holding those lists, "photos" by badge ID, optional "login"/"password") and keeps the
-' events it is given in the store's "events" list.
+' events it is given in the store's "events" list. Its live events (PWEventService, cPWEventsHub) are served on the same
+' port under /pwevents/signalr.
 Imports System.Net
 Imports System.Text
 Imports Newtonsoft.Json.Linq
@@ -10,9 +11,21 @@ Imports Newtonsoft.Json.Linq
 Public Class cProwatchRESTHost
     Inherits cStandInHttpListener
 
+    Public ReadOnly LiveEvents As New cPWEventsHub
+
     Public Sub New(oSeed As JObject)
         MyBase.New(oSeed)
         If Store("events") Is Nothing Then Store("events") = New JArray
+    End Sub
+
+    Public Overloads Sub Start(iPort As Integer)
+        MyBase.Start(iPort)
+        LiveEvents.Start("http://localhost:" & iPort & "/")
+    End Sub
+
+    Public Overrides Sub [Stop]()
+        MyBase.Stop()
+        LiveEvents.Stop()
     End Sub
 
     Private Function List(sName As String) As JArray

@@ -82,15 +82,7 @@ Public Class cRS2RestHost
 End Class
 
 Public Class MessageHub
-    Inherits Microsoft.AspNet.SignalR.Hub
-
-    Public Function Subscribe() As Task
-        Return cStandInHub.Join(Me, "subscribers")
-    End Function
-
-    Public Function Unsubscribe() As Task
-        Return cStandInHub.Leave(Me, "subscribers")
-    End Function
+    Inherits cSubscribersHub
 End Class
 
 Public Module modRS2RestStandIn

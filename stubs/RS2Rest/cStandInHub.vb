@@ -30,7 +30,9 @@ Public Class cStandInHub
         End Function
     End Class
 
+    ' A new server has no clients yet: counts left by an earlier one in this process are dropped.
     Public Sub Start(sUrl As String)
+        s_dicMembers.Clear()
         m_resolver = New DefaultDependencyResolver()
         m_resolver.Register(GetType(IAssemblyLocator), Function() New cOwnAssembly)
         m_app = Microsoft.Owin.Hosting.WebApp.Start(sUrl, Sub(app As IAppBuilder) app.RunSignalR(New HubConfiguration With {.Resolver = m_resolver}))
@@ -50,4 +52,17 @@ Public Class cStandInHub
         If m_app IsNot Nothing Then m_app.Dispose()
         m_app = Nothing
     End Sub
+End Class
+
+' A hub whose clients call subscribe/unsubscribe for what is pushed to the group "subscribers".
+Public MustInherit Class cSubscribersHub
+    Inherits Hub
+
+    Public Function Subscribe() As Task
+        Return cStandInHub.Join(Me, "subscribers")
+    End Function
+
+    Public Function Unsubscribe() As Task
+        Return cStandInHub.Leave(Me, "subscribers")
+    End Function
 End Class
