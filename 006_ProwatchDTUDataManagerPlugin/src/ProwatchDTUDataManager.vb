@@ -403,6 +403,7 @@ Public Class ProwatchDTUDataManager
 
         End Try
 
+        If bRet Then RaiseMessageQueueDataChanged(lBaseData) ' as the message queue's path does
         Return PostProcessMessageQueueEvents(lBaseData)
 
     End Function

@@ -4,6 +4,7 @@
 ' logical devices, logical devices with hardware, clearance codes with their devices, badges with cards, badge blobs,
 ' area occupants), seeded from a JSON file of those lists, and keeps the reader events it is given. Every call must
 ' carry the store's Login and Password as HTTP Basic credentials (TransportCredentialOnly); others are refused.
+' Its live events (SignalR 2 "PWEventService", 054's cPWEventsHub) are served on the same port under /pwevents/signalr.
 Imports System.ServiceModel
 Imports Newtonsoft.Json
 Imports ProwatchDTUDataManagerPlugin.PwDtuServiceReference
@@ -47,6 +48,7 @@ Namespace Global.ProwatchDTUStandIn
 
     Public Class cProwatchDTUStandIn
         Public ReadOnly Store As cPwDtuStore
+        Public ReadOnly LiveEvents As New ProwatchDTUDataManagerPlugin.cPWEventsHub
         Private m_host As ServiceHost
 
         Public Sub New(Optional sSeedJson As String = "{}")
@@ -64,10 +66,12 @@ Namespace Global.ProwatchDTUStandIn
             m_host.Description.Behaviors.Remove(Of Description.ServiceCredentials)()
             m_host.Description.Behaviors.Add(sc)
             m_host.Open()
+            LiveEvents.Start("http://*:" & iPort & "/") ' WCF listens on every address of the port
         End Sub
 
         Public Sub [Stop]()
             m_host.Abort()
+            LiveEvents.Stop()
         End Sub
 
         Public Shared Sub Main(args As String())

@@ -11,6 +11,7 @@ Imports Owin
 Public Class cStandInHub
     Private m_resolver As DefaultDependencyResolver
     Private m_app As IDisposable
+    Private m_iOpen As Integer ' requests in progress
     ' How many clients are in each group (joined through Join/Leave by the hubs of this process).
     Private Shared ReadOnly s_dicMembers As New Concurrent.ConcurrentDictionary(Of String, Integer)
 
@@ -35,8 +36,21 @@ Public Class cStandInHub
         s_dicMembers.Clear()
         m_resolver = New DefaultDependencyResolver()
         m_resolver.Register(GetType(IAssemblyLocator), Function() New cOwnAssembly)
-        m_app = Microsoft.Owin.Hosting.WebApp.Start(sUrl, Sub(app As IAppBuilder) app.RunSignalR(New HubConfiguration With {.Resolver = m_resolver}))
+        m_app = Microsoft.Owin.Hosting.WebApp.Start(sUrl, Sub(app As IAppBuilder)
+                                                               AppBuilderUseExtensions.Use(app, AddressOf Counted)
+                                                               app.RunSignalR(New HubConfiguration With {.Resolver = m_resolver})
+                                                           End Sub)
     End Sub
+
+    ' Counts the requests in progress, so Stop can wait for them.
+    Private Async Function Counted(ctx As Microsoft.Owin.IOwinContext, nxt As Func(Of Task)) As Task
+        Threading.Interlocked.Increment(m_iOpen)
+        Try
+            Await nxt()
+        Finally
+            Threading.Interlocked.Decrement(m_iOpen)
+        End Try
+    End Function
 
     ' Calls sMethod(args) on the clients of hub THub that joined group sGroup (waiting up to 5 s for one to join).
     Public Sub Push(Of THub As IHub)(sGroup As String, sMethod As String, ParamArray args As Object())
@@ -48,7 +62,12 @@ Public Class cStandInHub
         CType(ctx.Clients.Group(sGroup), IClientProxy).Invoke(sMethod, args).Wait()
     End Sub
 
+    ' Waits (3 s at most) for the requests in progress to end: the OWIN listener fails the process when one is cut off.
     Public Sub [Stop]()
+        Dim sw = Stopwatch.StartNew()
+        While m_iOpen > 0 AndAlso sw.ElapsedMilliseconds < 3000
+            Threading.Thread.Sleep(50)
+        End While
         If m_app IsNot Nothing Then m_app.Dispose()
         m_app = Nothing
     End Sub

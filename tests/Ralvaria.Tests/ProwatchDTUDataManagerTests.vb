@@ -1,4 +1,5 @@
 Imports DataManagerBase
+Imports Newtonsoft.Json.Linq
 Imports ProwatchDTUStandIn
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Models
@@ -88,6 +89,24 @@ Public Class ProwatchDTUDataManagerTests
         End Try
         Dim ev = Assert.Single(host.Store.Events)
         Assert.Equal("1001 H1 HOST_GRANT", ev.CardNumber & " " & ev.HardwareID & " " & ev.EventType.ToString())
+    End Sub
+
+    ' An event of a watched code pushed through PWEventService (beside the DTU service) is queued and becomes Ada's
+    ' badge activity at the gate reader and its door.
+    <Fact>
+    Public Sub AnEventPushedThroughTheEventServiceBecomesABadgeActivity()
+        Dim ht = Settings(PORT + 5)
+        ht("signalr_events_port") = CStr(PORT + 5) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("signalr_data_changes_enabled") = False
+        Dim host As New cProwatchDTUStandIn(Seed())
+        host.Start(PORT + 5)
+        Try
+            Dim dm = ProwatchRESTDataManagerTests.WatchWhile(ht, Sub() host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E7','EventCode':1,'EventDate':'2026-03-01T09:30:00','HardwareID':'H1'," &
+                                                   "'Badge':{'BadgeID':'B2','FirstName':'Alan','LastName':'Turing'},'Card':{'CardNumber':'1002'}}")), "SELECT id FROM software_event_queue")
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("1002 Turing Gate reader H1", Q(ProwatchRESTDataManagerTests.ACTIVITY))
+        Finally
+            host.Stop()
+        End Try
     End Sub
 
     <Fact>

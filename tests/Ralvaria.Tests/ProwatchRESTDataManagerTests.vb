@@ -123,6 +123,24 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal({"1001", "H1"}, {CStr(ev("CardNumber")), CStr(ev("HardwareID"))})
     End Sub
 
+    Friend Const ACTIVITY As String = "SELECT a.badge_no || ' ' || u.last_name || ' ' || r.name || ' ' || d.external_data FROM badge_activities a " &
+                                      "JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
+
+    ' Syncs, and watches while pushEvent runs until sWaitSQL finds a row (10 s at most); the plug-in.
+    Friend Shared Function WatchWhile(ht As Hashtable, pushEvent As Action, sWaitSQL As String) As cBaseDataManager
+        Dim edm = NewManager(ht)
+        Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
+        Dim dm = DirectCast(edm.GetInternalDM(CType(ht("dm_guid"), Guid)), cBaseDataManager)
+        dm.StartWatchingTables()
+        pushEvent()
+        Dim sw = Stopwatch.StartNew()
+        While modDatabase.GetDataRowsBySQL(sWaitSQL).Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+            Threading.Thread.Sleep(100)
+        End While
+        dm.StopWatchingTables()
+        Return dm
+    End Function
+
     ' An event of a watched code pushed through PWEventService (on the stand-in's port) is queued in the program database
     ' (or the message queue with enable_msmq) and becomes Ada's badge activity at the gate reader and its door.
     <Fact>
@@ -133,20 +151,10 @@ Public Class ProwatchRESTDataManagerTests
         Dim host As New cProwatchRESTHost(Seed())
         host.Start(PORT + 5)
         Try
-            Dim edm = NewManager(ht)
-            Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
-            Dim dm = DirectCast(edm.GetInternalDM(CType(ht("dm_guid"), Guid)), cBaseDataManager)
-            dm.StartWatchingTables()
-            host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E9','EventCode':1,'EventDate':'2026-02-01T08:00:00','HardwareID':'H1','Badge':{'BadgeID':'B1','FirstName':'Ada','LastName':'Lovelace'},'Card':{'CardNumber':'1001'}}"))
-            Dim sql = "SELECT a.badge_no || ' ' || u.last_name || ' ' || r.name || ' ' || d.external_data FROM badge_activities a " &
-                      "JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
-            Dim sw = Stopwatch.StartNew()
-            While modDatabase.GetDataRowsBySQL(If(bMsmq, sql, "SELECT id FROM software_event_queue")).Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
-                Threading.Thread.Sleep(100)
-            End While
-            dm.StopWatchingTables()
+            Dim dm = WatchWhile(ht, Sub() host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E9','EventCode':1,'EventDate':'2026-02-01T08:00:00','HardwareID':'H1'," &
+                                                                        "'Badge':{'BadgeID':'B1','FirstName':'Ada','LastName':'Lovelace'},'Card':{'CardNumber':'1001'}}")), If(bMsmq, ACTIVITY, "SELECT id FROM software_event_queue"))
             If Not bMsmq Then dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
-            Assert.Equal("1001 Lovelace Gate reader L1", Q(sql))
+            Assert.Equal("1001 Lovelace Gate reader L1", Q(ACTIVITY))
         Finally
             host.Stop()
         End Try
