@@ -1963,7 +1963,8 @@ Partial Public Class SiPassIntegratedDataManager
             End If
         End Try
 
-        ' Call the post processing items
+        ' Call the post processing items (what was mapped is raised, as the message queue's path does)
+        If bRet Then RaiseMessageQueueDataChanged(lBaseData)
         bRet = PostProcessMessageQueueEvents(lBaseData)
         Return bRet
     End Function

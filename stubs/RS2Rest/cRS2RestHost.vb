@@ -9,26 +9,15 @@ Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
 
 Public Class cRS2RestHost
-    Inherits cStandInHttps
+    Inherits cStandInHttpsHub
 
     Public Store As JObject
-    Private m_hub As New cStandInHub
     Private Shared ReadOnly s_dicKeys As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"sites", "SiteID"}, {"accesslevels", "AccessLevelID"}, {"readers", "ReaderID"}, {"companies", "CompanyId"},
         {"timezones", "TimezoneId"}, {"cardholders", "CardholderId"}, {"cards", "CardId"}, {"messages", "MessageId"}}
 
     Public Sub New(jStore As JObject)
         Store = jStore
-    End Sub
-
-    Public Sub StartHub(iPort As Integer)
-        m_hub.Start("http://127.0.0.1:" & iPort & "/signalr/")
-        iHubPort = iPort
-    End Sub
-
-    Public Shadows Sub [Stop]()
-        MyBase.Stop()
-        m_hub.Stop()
     End Sub
 
     Public Sub PushMessage(jMsg As JObject)

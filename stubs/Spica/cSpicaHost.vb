@@ -9,22 +9,11 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 Public Class cSpicaHost
-    Inherits cStandInHttps
+    Inherits cStandInHttpsHub
 
     Public Store As New JObject
     Private m_lstTokens As New List(Of String)
 
-    Private m_hub As New cStandInHub
-
-    Public Sub StartHub(iPort As Integer)
-        m_hub.Start("http://127.0.0.1:" & iPort & "/signalr/")
-        iHubPort = iPort
-    End Sub
-
-    Public Shadows Sub [Stop]()
-        MyBase.Stop()
-        m_hub.Stop()
-    End Sub
 
     Public Sub PushClocking(jClocking As JObject)
         m_hub.Push(Of NotificationHub)("clocking", "clocking", jClocking)

@@ -81,4 +81,41 @@ Public Class SiPassIntegratedDataManagerTests
         End Try
     End Sub
 
+    ' While watching, a cardholder change pushed by the HR host's hub and a card read pushed by the management host's are
+    ' queued and processed (the renamed user, a badge activity at the access point); the occupancy pull then puts the
+    ' user in the zone of the cardholder's last anti-passback area.
+    <Fact>
+    Public Sub MessagesPushedThroughTheHubsAreSyncedAndOccupancyFollows()
+        Dim hosts = StartStandIns(42970)
+        hosts(0).StartHub(42972) : hosts(1).StartHub(42973)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(42970)
+            ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
+            Assert.True(edm.Start(""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            dm.StartWatchingTables()
+            Dim jAda = hosts(0).Store("Cardholders")(0)
+            jAda("LastName") = "King"
+            jAda("TraceDetails") = JObject.Parse("{'LastApbLocation':'Lobby','PointName':'Main entrance','CardLastUsed':'1-2-2026 08:00:00'}")
+            hosts(0).PushMessage(JObject.Parse("{'EmployeeEventsInfo':{'type':1,'Id':'c1'}}"))
+            hosts(1).PushMessage(JArray.Parse("[{'CardNumber':'7001','CardId':'7001','EventDate':'2026-02-01T08:00:00','SourceId':'ap1'}]"))
+            Dim sw = Stopwatch.StartNew()
+            While Rows("SELECT id FROM software_event_queue").Rows.Count < 2 AndAlso sw.ElapsedMilliseconds < 10000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("Ada King", Joined("SELECT first_name || ' ' || last_name FROM users WHERE external_id = 'c1'"))
+            Assert.Equal("7001 ap1", Joined("SELECT a.badge_no || ' ' || r.external_id FROM badge_activities a JOIN readers r ON r.id = a.reader_id"))
+            Assert.True(dm.UpdateOccupancy(Nothing))
+            Assert.Equal("Lobby", Joined("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'c1'"))
+            edm.Dispose()
+        Finally
+            hosts(0).Stop() : hosts(1).Stop()
+        End Try
+    End Sub
+
 End Class
