@@ -9,25 +9,15 @@ Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
 
 Public Class cRS2RestHost
-    Inherits cStandInHttps
+    Inherits cStandInHttpsHub
 
     Public Store As JObject
-    Private m_hub As New cStandInHub
     Private Shared ReadOnly s_dicKeys As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"sites", "SiteID"}, {"accesslevels", "AccessLevelID"}, {"readers", "ReaderID"}, {"companies", "CompanyId"},
         {"timezones", "TimezoneId"}, {"cardholders", "CardholderId"}, {"cards", "CardId"}, {"messages", "MessageId"}}
 
     Public Sub New(jStore As JObject)
         Store = jStore
-    End Sub
-
-    Public Sub StartHub(iPort As Integer)
-        m_hub.Start(Me, iPort)
-    End Sub
-
-    Public Shadows Sub [Stop]()
-        MyBase.Stop()
-        m_hub.Stop()
     End Sub
 
     Public Sub PushMessage(jMsg As JObject)
@@ -81,15 +71,7 @@ Public Class cRS2RestHost
 End Class
 
 Public Class MessageHub
-    Inherits Microsoft.AspNet.SignalR.Hub
-
-    Public Function Subscribe() As Task
-        Return cStandInHub.Join(Me, "subscribers")
-    End Function
-
-    Public Function Unsubscribe() As Task
-        Return cStandInHub.Leave(Me, "subscribers")
-    End Function
+    Inherits cSubscribersHub
 End Class
 
 Public Module modRS2RestStandIn
