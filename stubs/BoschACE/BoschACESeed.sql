@@ -25,7 +25,7 @@ INSERT INTO ace_logins VALUES ('ACE_API', 'ace');
 INSERT INTO companies VALUES ('C1', 'Acme', '01.02.2024 10:00:00', '01.02.2024 10:00:00');
 INSERT INTO areas VALUES ('A1', 'Lobby Area', 'Main lobby', NULL, '01.02.2024 10:00:00', '01.02.2024 10:00:00');
 INSERT INTO devices VALUES ('D1', '/DEVDIRCT=I', 'Front reader', 'Front', 'R1', 'AC', '01.02.2024 10:00:00', '01.02.2024 10:00:00', NULL);
-INSERT INTO devicegroups VALUES ('G1', 'Front door', 'DOOR', 'Front door', 'Front door', '', '01.02.2024 10:00:00', '01.02.2024 10:00:00', 3, 1);
+INSERT INTO devicegroups VALUES ('G1', 'Front door', 'DOOR', 'Front door', 'Front door', '/AREADEST=A1', '01.02.2024 10:00:00', '01.02.2024 10:00:00', 3, 1);
 INSERT INTO devicesingroup VALUES ('G1', 'D1');
 INSERT INTO persons VALUES ('P1', 'Alice', 'Anders', '1001', 'C1', 'Sales', '01.02.2024 10:00:00', '01.02.2024 10:00:00', NULL);
 INSERT INTO persons VALUES ('P2', 'Bob', 'Brandt', '1002', 'C1', 'Support', '01.02.2024 10:00:00', '01.02.2024 10:00:00', NULL);

@@ -1,7 +1,7 @@
 // Stands in for Microsoft SQL Server as the plug-ins' SqlClient reaches it: a TDS 7.4 endpoint on this machine
 // (pre-login without encryption, login, SQL batches, RPC calls of sp_executesql and of stored procedures,
-// transactions). Each database (the login's Initial Catalog) is a SQLite file <folder>/<database>.db3; the T-SQL
-// sent is put into SQLite's forms (TsqlToSqlite.cs). A stored procedure is a row of the database's sys_procedures
+// transactions). Each database (the login's Initial Catalog) is a SQLite file <folder>/<database>.db3 (the
+// folder's others attached under their names); the T-SQL sent is put into SQLite's forms (TsqlToSqlite.cs). A stored procedure is a row of the database's sys_procedures
 // table (name, body): its body is SQLite SQL over the @parameters; a result column named "@x" sets output
 // parameter @x. Start: SqlServerTdsStandIn.exe <port> <folder> [<database> <seed.sql>]...
 using System;
@@ -167,6 +167,9 @@ namespace SqlServerTds
             m_db = new SqliteConnection("Data Source=" + file);
             m_db.Open();
             TsqlToSqlite.AddFunctions(m_db);
+            // The folder's other databases are attached under their names, for the SQL that names them (db.schema.name).
+            foreach (var other in Directory.GetFiles(Path.GetDirectoryName(file), "*.db3").Where(f => f != file))
+                using (var cmd = m_db.CreateCommand()) { cmd.CommandText = "ATTACH DATABASE @f AS \"" + Path.GetFileNameWithoutExtension(other) + "\""; cmd.Parameters.AddWithValue("@f", other); cmd.ExecuteNonQuery(); }
             EnvChange(1, database, "master");
             EnvChange(4, m_packetSize.ToString(), "4096");
             EnvBytes(7, TdsValues.Collation, new byte[0]);

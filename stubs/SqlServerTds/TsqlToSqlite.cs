@@ -1,7 +1,7 @@
 // Part of the SQL Server stand-in (TdsServer.cs): the T-SQL forms the plug-ins send, put into SQLite's
 // ([names], dbo., N'...', TOP n, OFFSET/FETCH, ISNULL, CONVERT, DATEADD/DATEDIFF/DATEPART, SCOPE_IDENTITY,
-// WITH (NOLOCK), SET NOCOUNT), and SQL Server's functions (GETDATE, GETUTCDATE, LEN, CHARINDEX, NEWID, ...)
-// given to each connection.
+// WITH (NOLOCK), SET NOCOUNT, OBJECT_ID(.., 'P'), IF .. SELECT .. ELSE SELECT, db.schema.name, + of strings),
+// and SQL Server's functions (GETDATE, GETUTCDATE, LEN, CHARINDEX, NEWID, ...) given to each connection.
 using System;
 using System.Globalization;
 using System.Text;
@@ -43,7 +43,12 @@ namespace SqlServerTds
             sql = Regex.Replace(sql, @"\bAS\s+(SMALL)?DATETIME2?\s*(\(\s*\d+\s*\))?\s*\)", "AS TEXT)", I);
             sql = Regex.Replace(sql, @"\bAS\s+BIT\s*\)", "AS INTEGER)", I);
             sql = Regex.Replace(sql, @"\bOFFSET\s+(\S+)\s+ROWS?\s+FETCH\s+(NEXT|FIRST)\s+(\S+)\s+ROWS?\s+ONLY", "LIMIT $3 OFFSET $1", I);
-            return Top(sql);
+            // A procedure's existence is its row in sys_procedures; IF c SELECT a ELSE SELECT b as a CASE.
+            sql = Regex.Replace(sql, @"\bOBJECT_ID\s*\(\s*'(?:[^']*[.\[])?(\w+)\]?'\s*,\s*'P'\s*\)", "(SELECT name FROM sys_procedures WHERE name = '$1' COLLATE NOCASE)", I);
+            sql = Regex.Replace(sql, @"^\s*IF\s+(.+?)\s+SELECT\s+(.+?)\s+ELSE\s+SELECT\s+(.+?)\s*;?\s*$", "SELECT CASE WHEN $1 THEN $2 ELSE $3 END", I | RegexOptions.Singleline);
+            // db.schema.name of a schema other than dbo: the table "schema.name", found in its attached database.
+            sql = Regex.Replace(sql, @"(?<![\w"".'])(?:[A-Za-z_]\w*|""\w+"")\.(?:([A-Za-z_]\w*)|""(\w+)"")\.(?:([A-Za-z_]\w*)|""(\w+)"")(?![\w""(])", "\"$1$2.$3$4\"");
+            return Joins(Top(sql));
         }
 
         // SELECT [DISTINCT] TOP n / TOP (n) ... as SELECT ... LIMIT n, the query ending where its parenthesis closes,
@@ -66,6 +71,22 @@ namespace SqlServerTds
                 sql = sql.Substring(0, m.Index) + "SELECT " + m.Groups[1].Value + sql.Substring(m.Index + m.Length, end - m.Index - m.Length).TrimEnd() + " LIMIT " + n + " " + sql.Substring(end);
             }
             return sql;
+        }
+
+        // A + outside literals with a string literal beside it joins strings: ||.
+        static string Joins(string sql)
+        {
+            var sb = new StringBuilder(sql);
+            bool q = false; int lastEnd = -2;
+            for (int i = 0; i < sb.Length; i++)
+            {
+                if (sb[i] == '\'') { if (q && i + 1 < sb.Length && sb[i + 1] == '\'') { i++; continue; } q = !q; if (!q) lastEnd = i; continue; }
+                if (q || sb[i] != '+') continue;
+                int j = i + 1; while (j < sb.Length && char.IsWhiteSpace(sb[j])) j++;
+                int k = i - 1; while (k >= 0 && char.IsWhiteSpace(sb[k])) k--;
+                if (k == lastEnd || j < sb.Length && sb[j] == '\'') { sb.Remove(i, 1).Insert(i, "||"); i++; }
+            }
+            return sb.ToString();
         }
 
         static DateTime D(object o) => o is DateTime d ? d : DateTime.Parse(Convert.ToString(o, CultureInfo.InvariantCulture), CultureInfo.InvariantCulture);

@@ -29,6 +29,30 @@ Public Class Bosch5DataManagerTests
         Return sGot
     End Function
 
+    ' A SQL Server stand-in over a new folder holding the named databases, each seeded from SqlServerTds' Seeds/<name>.sql.
+    Friend Shared Function StartSqlServer(ParamArray sDatabases As String()) As SqlServerTds.TdsServer
+        Dim server As New SqlServerTds.TdsServer(0, Path.Combine(Path.GetTempPath(), "sqlsrv_" & Guid.NewGuid().ToString("N")))
+        For Each sDb In sDatabases
+            server.Seed(sDb, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Seeds", sDb & ".sql"))
+        Next
+        Return server
+    End Function
+
+    Friend Shared Function SqlConnString(server As SqlServerTds.TdsServer, sDb As String) As String
+        Return "Server=127.0.0.1," & server.Port & ";Database=" & sDb & ";User Id=sa;Password=@Password;Connect Timeout=5"
+    End Function
+
+    ' The rows of sSQL on a stand-in database's file, as WaitFor gives them.
+    Friend Shared Function SqlRows(server As SqlServerTds.TdsServer, sDb As String, sSQL As String) As String
+        Using conn As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & server.DbFile(sDb)), cmd = conn.CreateCommand()
+            conn.Open()
+            cmd.CommandText = sSQL
+            Dim dt As New DataTable()
+            dt.Load(cmd.ExecuteReader())
+            Return String.Join(";", dt.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+        End Using
+    End Function
+
     ' Group users and group readers by their user, group and reader names.
     Friend Const GroupUsersSQL As String = "SELECT u.first_name, g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE gu.deleted_at IS NULL ORDER BY u.first_name"
     Friend Const GroupReadersSQL As String = "SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL"
@@ -55,6 +79,58 @@ Public Class Bosch5DataManagerTests
         Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
         Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
         edm.GetInternalDM(guid).StopWatchingTables()
+    End Sub
+
+    ' The form's database tests: with the event log database missing, both are tested and only that one fails.
+    <Fact>
+    Public Sub FormTestsBothSqlServerDatabases()
+        Dim server = StartSqlServer("acedb")
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 41705), guid).GetInternalDM(guid)
+        Dim sResult As String = ""
+        Using SQLImportDataManagerTests.WhenShown(Of Form)(
+            Sub(f)
+                Dim c = Function(sName As String) f.Controls.Find(sName, True)(0)
+                c("txtACEDbConnectionString").Text = SqlConnString(server, "acedb")
+                c("txtEventLogDbConnectionString").Text = SqlConnString(server, "BISEventLog")
+                CType(c("btnTestACEDb"), Button).PerformClick()
+                sResult = c("txtResult").Text
+                CType(c("btnTestBothDBs"), Button).PerformClick()
+                sResult &= "|" & c("txtResult").Text
+                CType(c("btnClose"), Button).PerformClick()
+            End Sub)
+            Assert.Equal(DialogResult.OK, dm.ShowSettingsForm())
+        End Using
+        server.Dispose()
+        Assert.StartsWith("Successfully connected to ACEDB!|" & vbCrLf & "Failed to connect to EventLog database with error:", sResult)
+        Assert.Contains("Cannot open database ""BISEventLog""", sResult)
+    End Sub
+
+    ' The SQL Server side (acedb, BISEventLog): the full sync pulls the photos of persons not deleted, and a granted
+    ' activity writes its event and the person's new area through the two procedures.
+    <Fact>
+    Public Sub PicturesAndASentActivityGoThroughTheSqlServerDatabases()
+        Dim server = StartSqlServer("acedb", "BISEventLog")
+        Dim guid As Guid
+        Dim ht = Settings(NewAceServer(), 41704)
+        ht("ACEDbConnectionString") = SqlConnString(server, "acedb") : ht("ACEDbConnStringPassword") = "ace"
+        ht("EventLogDbConnectionString") = SqlConnString(server, "BISEventLog") : ht("EventLogDbConnStringPassword") = "ace"
+        ht("download_pictures") = True : ht("sync_xpe_activities") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
+        Dim dm = edm.GetInternalDM(guid)
+        dm.StartWatchingTables()
+        Try
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Alice 287", WaitFor("SELECT u.first_name, p.picture_size FROM pictures p JOIN users u ON u.picture_id = p.id", "Alice 287"))
+            Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Alice' AND d.external_id = 'G1'").Rows(0)
+            Dim act As New Ralvaria.Models.BadgeActivityData With {.user_id = r("user_id"), .badge_id = r("badge_id"), .badge_no = "5001", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow}
+            Assert.Equal(ACTIVITY_RESULT.OK, dm.AddActivity(act, Nothing, ""))
+            Assert.Equal("AccessEngine.Devices.Front.Event 1 Alice Anders K1 P1 000000005001 Lobby Area A1", SqlRows(server, "BISEventLog", "SELECT address, accessGranted, firstName, lastName, cardId, persId, cardNo, areaName, areaId FROM Events"))
+            Assert.Equal("P1 A1", SqlRows(server, "acedb", "SELECT PERSID, AREAID FROM ""bsuser.currentaccessstate"" WHERE AREAID IS NOT NULL"))
+        Finally
+            dm.StopWatchingTables()
+            server.Dispose()
+        End Try
     End Sub
 
 End Class
