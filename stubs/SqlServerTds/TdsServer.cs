@@ -1,8 +1,8 @@
 // Stands in for Microsoft SQL Server as the plug-ins' SqlClient reaches it: a TDS 7.4 endpoint on this machine
 // (pre-login without encryption, login, SQL batches, RPC calls of sp_executesql and of stored procedures,
 // transactions). Each database (the login's Initial Catalog) is a SQLite file <folder>/<database>.db3 (the
-// folder's others attached under their names); the T-SQL sent is put into SQLite's forms (TsqlToSqlite.cs). A stored procedure is a row of the database's sys_procedures
-// table (name, body): its body is SQLite SQL over the @parameters; a result column named "@x" sets output
+// folder's others attached under their names); the T-SQL sent is put into SQLite's forms (TsqlToSqlite.cs).
+// A stored procedure is a row of the database's sys_procedures table (name, body): its body is SQLite SQL over the @parameters; a result column named "@x" sets output
 // parameter @x. Start: SqlServerTdsStandIn.exe <port> <folder> [<database> <seed.sql>]...
 using System;
 using System.Collections.Generic;
@@ -225,8 +225,11 @@ namespace SqlServerTds
             {
                 cmd.CommandText = sql; cmd.Transaction = m_tran;
                 foreach (var kv in pars)
-                    if (System.Text.RegularExpressions.Regex.IsMatch(sql, "@" + kv.Key.TrimStart('@') + "\\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase))
-                        cmd.Parameters.AddWithValue("@" + kv.Key.TrimStart('@'), kv.Value ?? DBNull.Value);
+                {
+                    // Named as the SQL spells it: SQL Server's parameter names ignore case, SQLite's do not.
+                    var used = System.Text.RegularExpressions.Regex.Match(sql, "@" + kv.Key.TrimStart('@') + "\\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+                    if (used.Success) cmd.Parameters.AddWithValue(used.Value, kv.Value ?? DBNull.Value);
+                }
                 using (var r = cmd.ExecuteReader())
                 {
                     do

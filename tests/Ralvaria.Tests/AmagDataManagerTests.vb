@@ -2,8 +2,8 @@ Imports DataManagerBase
 Imports Xunit
 Imports Ralvaria.Tests.SQLImportDataManagerTests
 
-' The AMAG host is a SQL Server (T-SQL on its own databases), which does not run here: the form and the status
-' check run for real, against a SQL Server address where nothing listens.
+' The AMAG host is a SQL Server (T-SQL on its own databases): the form and the status check run against a SQL Server
+' address where nothing listens, the full sync and AddActivity against the SqlServerTds stand-in.
 Public Class AmagDataManagerTests
 
     Private Const S_DOWN As String = "Server=127.0.0.1,41611;Database=multiMAX;User Id=xpe;Password=@Password;Connect Timeout=3"
@@ -37,6 +37,34 @@ Public Class AmagDataManagerTests
         Dim sErr As String = ""
         Assert.False(dm.GetStatus(sErr))
         Assert.Contains("Failed to connect to database", sErr)
+    End Sub
+
+    ' On the SqlServerTds stand-in (multiMAX, multiMaxImport; Seeds/*.sql): the full sync brings the cardholders
+    ' with cards not lost, their badges, companies, readers (device type 82), time codes and groups, and a sent
+    ' activity lands in multiMaxImport's TxnImportTable.
+    <Fact>
+    Public Sub FullSyncAndSentActivityGoThroughTheSqlServerDatabases()
+        Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
+        Dim guid As Guid
+        Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2}}
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, ht, guid)
+        Dim dm = edm.GetInternalDM(guid)
+        dm.StartWatchingTables()
+        Try
+            Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.FullSync))
+            Assert.Equal("4401 Grace Hopper Northwind", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id WHERE b.deleted_at IS NULL", "4401 Grace Hopper Northwind"))
+            Assert.Equal("Gate In;Gate Out", Bosch5DataManagerTests.WaitFor("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name", "Gate In;Gate Out"))
+            ' The door is the program's own: its entry reader is the synced Gate In.
+            Rows("UPDATE doors SET external_entry_reader_id = (SELECT id FROM readers WHERE name = 'Gate In') WHERE name = 'Test Door'")
+            Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE d.name = 'Test Door'").Rows(0)
+            Dim act As New Ralvaria.Models.BadgeActivityData With {.user_id = r("user_id"), .badge_id = r("badge_id"), .badge_no = "4401", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow, .notes = ""}
+            Dim sErr As String = ""
+            Assert.True(Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS = dm.AddActivity(act, Nothing, sErr), sErr)
+            Assert.Equal("Gate In Grace Hopper 11", Bosch5DataManagerTests.SqlRows(server, "multiMaxImport", "SELECT WhereField, FirstName, LastName, DeviceID FROM TxnImportTable"))
+        Finally
+            dm.StopWatchingTables()
+            server.Dispose()
+        End Try
     End Sub
 
 End Class

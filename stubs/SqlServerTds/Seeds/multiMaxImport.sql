@@ -1,0 +1,3 @@
+-- Seed of the AMAG multiMaxImport database (001): the transactions and cardholder imports the plug-in writes.
+CREATE TABLE IF NOT EXISTS TxnImportTable (TxnDateTime TEXT, WhatField TEXT, WhereField TEXT, FirstName TEXT, LastName TEXT, TimeZone TEXT, AlarmColour INTEGER, AlarmPriority INTEGER, Alarm INTEGER, CompanyID INTEGER, DeviceID INTEGER, DeviceType INTEGER, ResponseMnemonic INTEGER, CardNumber INTEGER, CredentialNumber INTEGER, CredentialIssueLevel INTEGER, CustomerCode INTEGER);
+CREATE TABLE IF NOT EXISTS DataImportTable (LastName TEXT, FirstName TEXT, CardNumber INTEGER, CompanyID INTEGER, PIN TEXT, PersonalData1 TEXT, RecordRequest INTEGER, RecordStatus INTEGER, CustomerCode INTEGER, ImportNow INTEGER, IDSCode TEXT, AccessCodeID INTEGER);
