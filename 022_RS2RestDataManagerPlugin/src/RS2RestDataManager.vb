@@ -1480,7 +1480,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             '' Grab the readers, go from firstLast as this will be used by Last_Seen
             dtReaders = g_dbConn.GetDataTableBySQL(sSQLReadersXPE, conn, Nothing, "")
             For Each drUser As DictionaryEntry In htXPEUsers
-                Dim jrReaders As JArray = GetRS2APIDataAsArray(String.Format("/cardholders/{0}/Cards", drUser.Key), 0, 0)
+                Dim jrReaders As JArray = GetRS2APIDataAsArray(String.Format("/cardholders/{0}/Cards", RemoveDMPrefix(drUser.Key)), 0, 0)
                 If jrReaders IsNot Nothing AndAlso TypeOf jrReaders Is JArray Then
                     bSuccess = True
                     Dim userLZ As UserLastZoneData = Nothing
@@ -1849,7 +1849,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                                     htReaders As Hashtable, htZone As Hashtable, dtReaders As DataTable) As UserLastZoneData
         Dim userLZ As New UserLastZoneData
         If jsonObject IsNot Nothing Then
-            userLZ.external_id = jsonObject.Item("CardholderId")
+            userLZ.external_id = GetExternalIDPrefix() & CStr(jsonObject.Item("CardholderId"))
 
             Dim iUseCount As Integer = jsonObject.Item("UseCount")
             Dim sLastPlaceUsed As String = jsonObject.Item("LastPlaceUsed")

@@ -1,8 +1,8 @@
 ' Stands in for the RS2 Access It! REST API (https://<serverip>:<port>/v1.0/) that 022 calls, with the "PublicKey"
 ' header and Basic credentials of its store: GET SystemInformation, the lists Sites, AccessLevels, Readers, Companies,
 ' Timezones, cardholders, cards (pages by the pgsize/offset headers, offset counting pages; ?filter= clauses
-' "<field> eq|gt '<value>'" joined by AND), one record as a one-item list (<list>/<id>), a site's list
-' (Sites/<id>/<list>), Messages[/<after id>] and POST Events (kept under "events"). It answers from its store
+' "<field> eq|gt '<value>'" joined by AND), one record as a one-item list (<list>/<id>), a record's list
+' (Sites/<id>/<list>, cardholders/<id>/Cards), Messages[/<after sequence number>] and POST Events (kept under "events"). It answers from its store
 ' (see RS2RestSeed.json). Its SignalR 2 hub "MessageHub" (/signalr, cStandInHub) pushes each message it is given
 ' (PushMessage, also kept under "messages") to the clients that called subscribe.
 Imports System.Text.RegularExpressions
@@ -63,12 +63,12 @@ Public Class cRS2RestHost
                 Return New cReply(201, "{}")
             End If
             If p(0) = "SystemInformation" Then Return New cReply(200, Store("system_information").ToString())
-            Dim sList = If(p.Length = 3 AndAlso p(0) = "Sites", p(2), p(0)).ToLower()
+            Dim sList = If(p.Length = 3, p(2), p(0)).ToLower()
             If Not s_dicKeys.ContainsKey(sList) Then Return New cReply(404)
             Dim lst As IEnumerable(Of JToken) = Store(sList).ToList()
-            If p.Length = 3 Then lst = lst.Where(Function(r) Field(r, "SiteID") = p(1))
+            If p.Length = 3 Then lst = lst.Where(Function(r) Field(r, s_dicKeys(p(0))) = p(1))
             If sList = "messages" Then
-                Return New cReply(200, New JObject(New JProperty("Messages", New JArray(lst.Where(Function(r) p.Length = 1 OrElse CInt(Field(r, "MessageId")) > CInt(p(1)))))).ToString())
+                Return New cReply(200, New JObject(New JProperty("Messages", New JArray(lst.Where(Function(r) p.Length = 1 OrElse CInt(Field(r, "SequenceNumber")) > CInt(p(1)))))).ToString())
             End If
             If p.Length = 2 Then Return New cReply(200, New JArray(lst.Where(Function(r) Field(r, s_dicKeys(sList)) = p(1))).ToString())
             Dim mf = Regex.Match(req.sQuery, "filter=([^&]*)")

@@ -108,4 +108,34 @@ Public Class RS2RestDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix: the message pull stores a message after the last one read with its user, badge and reader;
+    ' occupancy asks each cardholder's cards and puts them in the zone beyond the reader their card was last let in at.
+    <Fact>
+    Public Sub MessagePullAndOccupancyReadTheMessagesAndTheCardsLastPlaceUsed()
+        Dim host = StartHost(PORT + 6)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 6)
+            ht("id_prefix") = "RR" : ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True : ht("last_activity") = 40
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name) VALUES (71, 'Lab')", "")
+            modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 71", "")
+            SyncLock host.Store
+                For Each n In {40, 41}
+                    CType(host.Store("messages"), JArray).Add(JObject.Parse("{'MessageId':" & n & ",'MessageType':0,'SequenceNumber':" & n & ",'Transaction':{'SiteId':'S1','CardholderId':'H2','CardId':'K2'," &
+                                                                           "'CardNumber':'1002','SourceId':'R2','Location':'Back','EventDate':'2026-02-0" & (n - 38) & "T08:00:00','EventType':'601'}}"))
+                Next
+                Dim jCard = CType(host.Store("cards")(0), JObject)
+                jCard("UseCount") = 3 : jCard("LastPlaceUsed") = "Back" : jCard("LastActivity") = "Access Granted" : jCard("LastTimeUsed") = "2026-02-03T09:00:00"
+            End SyncLock
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("1002 RR_H2 RR_R2 41", CStr(Assert.Single(Rows("SELECT b.badge_no || ' ' || u.external_id || ' ' || r.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id").Rows.Cast(Of DataRow)())(0)))
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal("Lab", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'RR_H1'").Rows(0)(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
 End Class
