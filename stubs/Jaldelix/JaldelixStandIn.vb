@@ -3,7 +3,7 @@
 ' Pers/ObsoleteReasons; Graphics/MobilePicture/FileList and Graphics/ByFilename/{f}; Alarm/Texts/{lang};
 ' Logbook/Access/List) and the panel's POST /{door} (Command GetTotals/GetProfiles/GetBadges, or a badge activity,
 ' which it keeps in "Activities"). Store: {"username","password","Pers":[],"ObsoleteReasons":[],"AW146":[],"Bio10":[],
-' "Pictures":[{Name,TimeStamp,Image}],"AlarmTexts":{lang:[]},"Prof2":[],"Badges":[],"Logbook":[],"Activities":[]}.
+' "Pictures":[{Name,TimeStamp,Image}],"AlarmTexts":{lang:[]},"Prof2":[],"Badges":[],"Logbook":[{Record,...}],"Activities":[]}.
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -78,14 +78,17 @@ Public Class cJaldelixStandIn
             res = Store("AlarmTexts")(p(2))
             If res Is Nothing Then Return 404
         ElseIf sRoute.StartsWith("Logbook/Access/List") Then
-            ' Entry i of the logbook; record/r/offset/o starts at entry r + o.
-            Dim lst = CType(Store("Logbook"), JArray)
-            Dim iFrom = If(p.Length > 8, CInt(p(4)) + CInt(p(6)), 0), iNum = If(p.Length > 8, CInt(p(8)), lst.Count)
+            ' Entries in logbook order, each in its "Record"; record/r/offset/o starts at entry o of record r. Each entry
+            ' tells where the next stands (NextRecord, Offset); the last has no NextRecord.
+            Dim lst = Store("Logbook").ToList()
             Dim arr As New JArray
-            For i = iFrom To Math.Min(lst.Count, iFrom + iNum) - 1
-                Dim e = CType(lst(i).DeepClone(), JObject)
-                e("NextRecord") = If(i + 1 < lst.Count, CType(i + 1, JToken), JValue.CreateNull())
-                e("Offset") = 0
+            For i = 0 To lst.Count - 1
+                Dim r = CInt(lst(i)("Record")), k = lst.Take(i).Count(Function(x) CInt(x("Record")) = r)
+                If p.Length > 8 AndAlso (r < CInt(p(4)) OrElse r = CInt(p(4)) AndAlso k < CInt(p(6))) Then Continue For
+                If p.Length > 8 AndAlso arr.Count = CInt(p(8)) Then Exit For
+                Dim e = CType(lst(i).DeepClone(), JObject), bLast = i + 1 = lst.Count OrElse CInt(lst(i + 1)("Record")) <> r
+                e("NextRecord") = If(i + 1 < lst.Count, If(bLast, lst(i + 1)("Record"), r), JValue.CreateNull())
+                e("Offset") = If(bLast, 0, k + 1)
                 arr.Add(e)
             Next
             res = arr

@@ -149,6 +149,32 @@ Public Class TelveViaTests
         End Try
     End Sub
 
+    ' Occupancy walks the access logbook from the saved position, a record a run: record 0 puts Ada in the Lobby and Alan
+    ' in the Lab, the next run reads record 1 and moves Ada to the Lab.
+    <Fact>
+    Public Sub OccupancyPutsEachPersonInTheRoomOfTheirLogbookEntries()
+        Dim jSeed = Seed()
+        jSeed("Logbook") = JArray.Parse("[{'Record':0,'Badge6':'100001','EntryDateTime':'2024-03-04T08:00:00','RoomName':'Lobby'},{'Record':0,'Badge6':'100002','EntryDateTime':'2024-03-04T08:05:00','RoomName':'Lab'}," &
+                                        "{'Record':1,'Badge6':'100001','EntryDateTime':'2024-03-04T09:00:00','RoomName':'Lab'}]")
+        Dim host As New cJaldelixStandIn(jSeed)
+        host.Start(PORT + 7)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 7)
+            ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name) VALUES (71, 'Lobby'), (72, 'Lab')", "")
+            Dim sql = "SELECT u.external_id, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id ORDER BY 1"
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal("100001 Lobby;100002 Lab", Names(Rows(sql)))
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal("100001 Lab;100002 Lab", Names(Rows(sql)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDown()
         Dim host As New cJaldelixStandIn(Seed())
