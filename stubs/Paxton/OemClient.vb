@@ -392,7 +392,10 @@ Namespace Paxton.Net2.OemClientLibrary
             Return CStr(dt.Rows(0)(0))
         End Function
 
+        ' A quoted date is read as SQL Server reads it against a date column (in the client's culture here): as a date.
         Public Function QueryDb(sSQL As String) As DataSet
+            Dim d As Date
+            sSQL = System.Text.RegularExpressions.Regex.Replace(sSQL, "'([^']*)'", Function(m) If(Date.TryParse(m.Groups(1).Value, d), d.ToString("\'yyyy-MM-dd HH:mm:ss\'"), m.Value))
             Dim dt = Run(sSQL.Replace("[Net2].[sdk].", ""), True)
             If dt Is Nothing Then Return Nothing
             Dim ds As New DataSet

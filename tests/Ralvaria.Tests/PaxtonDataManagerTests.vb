@@ -70,12 +70,15 @@ Public Class PaxtonDataManagerTests
         Assert.Equal("Front in", ev.DeviceName)
     End Sub
 
-    <Fact>
-    Public Sub ActivitiesPulledFromTheEventViewLandAsBadgeActivities()
+    ' From the event view, and from a query of the events view (lookup_activities_as_query).
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ActivitiesPulledFromTheEventViewLandAsBadgeActivities(bQuery As Boolean)
         Dim sServer = NewServer()
         Dim guid As Guid
         Dim ht = Settings(sServer)
-        ht("sync_dm_activities") = True : ht("id_prefix") = "PA"
+        ht("sync_dm_activities") = True : ht("id_prefix") = "PA" : ht("lookup_activities_as_query") = bQuery
         Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Dim c As New OemClient(sServer, 8025)
