@@ -1674,7 +1674,7 @@ Public Class protegeDataManager
     ''' <summary>
     ''' Access levels and area groups both become groups_users rows. The group is looked up locally:
     ''' access levels by their plain ID, area groups with the "AREAS_" prefix. The external ID is
-    ''' "&lt;user&gt;_&lt;server group ID&gt;".
+    ''' "&lt;user&gt;_&lt;server group ID&gt;", for an area group "&lt;user&gt;_AREAS_&lt;server group ID&gt;".
     ''' </summary>
     Private Function MapGroupsUsers(xEl As XElement, iID As Integer, iUserID As Integer, conn As Common.DbConnection) As List(Of BaseData)
         Dim groups As List(Of BaseData) = Nothing
@@ -1711,7 +1711,7 @@ Public Class protegeDataManager
 
                         gu.user_id = iUserID
                         gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & "AREAS_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, ""), "groups", "external_id", 1, False, conn, Nothing, False)
-                        gu.external_id = iID & "_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, "")
+                        gu.external_id = iID & "_AREAS_" & modGeneral.NullToString(xArea.Descendants("UserAreaGroup").Value, "")
 
                         groups.Add(gu)
                     Next

@@ -34,6 +34,9 @@ Namespace Global.ProtegeStandIn
 
         Private Const ACCESS_DENIED As Long = 5, NOT_FOUND As Long = 11
         Public Const EVENTS_TABLE As Long = 503, IMAGES_TABLE As Long = 501
+        ' The flags of a table: access levels, schedules (a day of each of the eight slots, "Sunday", "Sunday1" ...), area groups.
+        Private Shared ReadOnly FLAGS As New Dictionary(Of Long, String()) From {{101, {"IncludeAllDoors"}}, {112, {"IncludeAllAreas"}},
+            {107, (From i In Enumerable.Range(0, 8) From d In [Enum].GetNames(GetType(DayOfWeek)) Select d & If(i = 0, "", CStr(i))).ToArray()}}
         ' Table id -> record id -> record XML.
         Public ReadOnly Tables As New Dictionary(Of Long, SortedDictionary(Of Long, XElement))
         Public UserName As String, Password As String
@@ -86,6 +89,10 @@ Namespace Global.ProtegeStandIn
                 Return False
             End Try
             If xEl.Element("SiteID") Is Nothing Then xEl.Add(New XElement("SiteID", nSiteID))
+            ' The server keeps every field of a record: a flag not given is false.
+            For Each sFlag In If(FLAGS.ContainsKey(nTableID), FLAGS(nTableID), {})
+                If xEl.Element(sFlag) Is Nothing Then xEl.Add(New XElement(sFlag, False))
+            Next
             Dim t = Table(nTableID)
             nNewID = If(t.Count = 0, 1, t.Keys.Max() + 1)
             t(nNewID) = xEl
