@@ -436,7 +436,7 @@ Public Class iProtectDataManager
         Dim lsColumns As New List(Of String)({"AREANR", "PERSONID", "LASTCARDUSAGE", "AREANRTIME", "R.READERID"})
         ' The clause starts with a space because XMLSQLQuery appends it straight after the table
         ' name. It supplies R.READERID, which MapUserLastZoneData reads under that exact name.
-        Dim sInnerJoin As String = " inner join READERACCESSKEY R on ACCESSKEYID = R.ACCESSKEYID" 'added inner join for getting last_seen_reader_id , the badge read reader here is the entry point of the VMS
+        Dim sInnerJoin As String = " inner join READERACCESSKEY R on ACCESSKEYVIEW.ACCESSKEYID = R.ACCESSKEYID" 'added inner join for getting last_seen_reader_id , the badge read reader here is the entry point of the VMS
 
 
         Dim lstUserLastZoneValues As New List(Of BaseData)
@@ -456,8 +456,9 @@ Public Class iProtectDataManager
                 Else
                     Me.RaiseLoggedEvent("Success making XMLSQL Query " & CType(dt.Rows.Count, String) & " returned", LOG_TYPE.DEBUG)
                     For Each drLastZone As DataRow In dt.Rows
-                        Dim bd As BaseData = MapUserLastZoneData(drLastZone)
+                        Dim bd As UserLastZoneData = MapUserLastZoneData(drLastZone)
                         If Not bd Is Nothing Then
+                            bd.current_zone_id = CInt(row("id"))
                             lstUserLastZoneValues.Add(bd)
                         End If
                     Next
@@ -1405,9 +1406,9 @@ Public Class iProtectDataManager
     End Function
 
     ''' <summary>
-    ''' Returns an update only for a user who exists locally, has a stored last_seen_timestamp other
-    ''' than DateTime.MinValue, and whose LASTCARDUSAGE is later than it. Otherwise it returns
-    ''' Nothing, and the caller skips the row.
+    ''' Returns an update only for a user who exists locally and whose LASTCARDUSAGE is later than
+    ''' the stored last_seen_timestamp (or who has none). Otherwise it returns Nothing, and the
+    ''' caller skips the row. The caller sets the local zone.
     ''' </summary>
     Public Function MapUserLastZoneData(dr As DataRow) As UserLastZoneData
         Dim ul As New UserLastZoneData
@@ -1418,13 +1419,12 @@ Public Class iProtectDataManager
             Dim existingUserLastZoneValue As DateTime = Nothing
 
             ' This runs one local query per occupancy row.
-            Dim dr1 As DataRowCollection = Me.g_dbConn.GetDataRowsBySQL("SELECT id,external_id,last_seen_timestamp from users where external_id = " & ToSqlLiteral(GetExternalIDPrefix() & exUser), Nothing, Nothing, "")
+            Dim dr1 As DataRowCollection = Me.g_dbConn.GetDataRowsBySQL("SELECT u.id,u.external_id,o.last_seen_timestamp from users u LEFT JOIN user_occupancy o ON o.id = u.id where u.external_id = " & ToSqlLiteral(GetExternalIDPrefix() & exUser), Nothing, Nothing, "")
             If Not dr1 Is Nothing AndAlso dr1.Count > 0 Then
 
                 existingUserLastZoneValue = NullToDate(dr1(0).Item("last_seen_timestamp"))
-                ' A stored value of MinValue never passes this test, so such users are not updated
-                ' here.
-                If existingUserLastZoneValue <> DateTime.MinValue AndAlso currentLastSeenValue > existingUserLastZoneValue Then
+                ' A user not seen before (MinValue) is updated too.
+                If existingUserLastZoneValue = DateTime.MinValue OrElse currentLastSeenValue > existingUserLastZoneValue Then
 
                     ul.external_id = GetExternalIDPrefix() & exUser
                     ul.current_zone_id = NullToInteger(dr("AREANR"), -1)

@@ -86,6 +86,25 @@ Public Class iProtectDataManagerTests
         End Try
     End Sub
 
+    ' Occupancy asks each zone's area for the keys in it: Ada's key is Inside since 09:30.
+    <Fact>
+    Public Sub OccupancyPutsUsersInTheAreaTheirKeyIsIn()
+        Dim host = StartStandIn(PORT + 5)
+        host.Execute("CREATE TABLE ACCESSKEYVIEW (ACCESSKEYID INTEGER, PERSONID INTEGER, AREANR INTEGER, AREANRTIME TEXT, LASTCARDUSAGE TEXT);" &
+            "INSERT INTO ACCESSKEYVIEW VALUES (31, 1, 2, '2024-06-01 09:30:00', '2024-06-01 09:30:00'), (32, 2, 3, '2024-06-01 09:00:00', '2024-06-01 09:00:00');" &
+            "CREATE TABLE READERACCESSKEY (ACCESSKEYID INTEGER, READERID INTEGER); INSERT INTO READERACCESSKEY VALUES (31, 5), (32, 5);")
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5)
+            ht("id_prefix") = "IP" : ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal("IP_1 Inside", String.Join(";", Rows("SELECT u.external_id || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host = StartStandIn(PORT + 2)
