@@ -4,6 +4,7 @@
 ' v1/api/: GET <path>?offset=&pageSize= of a list -> {data, count}, of a record -> the record, of users/<id>/photo -> the
 ' picture's bytes; POST/PUT/DELETE event-subscriptions[/<id>]. It answers from its store {"client_id", "client_secret",
 ' "api_key", "username", "password", "api": {"<path>": list, record or base64 photo}}, given as a JSON seed file or object.
+' PushEvent keeps an access event and posts it to the url of each event subscription.
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -71,6 +72,21 @@ Public Class cBrivoStandIn
         End If
         Return New JObject From {{"data", New JArray(rows.Skip(iOffset).Take(iSize))}, {"count", rows.Count()}}
     End Function
+
+    ' An access event: kept under events/access and posted as JSON to the url of each event subscription.
+    Public Sub PushEvent(jEvent As JObject)
+        Dim lstUrls As List(Of String)
+        SyncLock Store
+            CType(Store("api")("events/access"), JArray).Add(jEvent)
+            lstUrls = Store("api")("event-subscriptions").Select(Function(s) CStr(s("url"))).ToList()
+        End SyncLock
+        For Each sUrl In lstUrls
+            Using wc As New WebClient
+                wc.Headers(HttpRequestHeader.ContentType) = "application/json"
+                wc.UploadString(sUrl, jEvent.ToString())
+            End Using
+        Next
+    End Sub
 End Class
 
 Module modMain

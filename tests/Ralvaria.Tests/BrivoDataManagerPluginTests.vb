@@ -131,6 +131,32 @@ Public Class BrivoDataManagerPluginTests
         End Try
     End Sub
 
+    ' Watching serves the webhook and subscribes it; an access event the stand-in posts there becomes a badge activity;
+    ' stopping removes the subscription.
+    <Fact>
+    Public Sub WatchingSubscribesTheWebhookAndAPostedEventBecomesABadgeActivity()
+        Dim host As New cBrivoStandIn(Seed())
+        host.Start(PORT + 6)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 6)
+            ht("event_server_port") = CStr(PORT + 7) : ht("event_server_route") = "brivo" : ht("event_server_external_name") = "http://localhost:" & (PORT + 7) & "/"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BRIVO, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, "") AndAlso edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            Assert.Equal("http://localhost:" & (PORT + 7) & "/brivo", CStr(Assert.Single(host.Store("api")("event-subscriptions"))("url")))
+            host.PushEvent(JObject.Parse("{'uuid':'e2','objectType':'ACCESS_POINT','occurred':'" & Date.UtcNow.ToString("o") & "','actor':{'id':1,'name':'Ada Lovelace'},'eventData':{'credentialObjectId':11}," &
+                                         "'securityAction':{'securityActionId':2004,'exception':false,'action':'Access Granted'},'eventObject':{'id':32},'site':{'id':1}}"))
+            Dim sGot = Bosch5DataManagerTests.WaitFor("SELECT u.last_name, d.name, a.badge_no, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN doors d ON d.id = a.door_id", "Lovelace Front Door 1001 True")
+            dm.StopWatchingTables()
+            Assert.Equal("Lovelace Front Door 1001 True", sGot)
+            Assert.Empty(host.Store("api")("event-subscriptions"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cBrivoStandIn(Seed())
