@@ -758,8 +758,7 @@ Public Class DSXDataManager
             If Not dr Is Nothing AndAlso Not dr("FileName") Is Nothing Then
                 Dim imageData As Byte() = Nothing
                 Try
-                    If Not m_userImageDirectoryPath.EndsWith("\") Then m_userImageDirectoryPath += "\"
-                    Dim fullImagePath As String = m_userImageDirectoryPath + NullToString(dr("FileName"), "")
+                    Dim fullImagePath As String = Path.Combine(m_userImageDirectoryPath, NullToString(dr("FileName"), ""))
 
                     If Not File.Exists(fullImagePath) Then
                         RaiseLoggedEvent("Image file not exists: " & fullImagePath, LOG_TYPE.CRITICAL)
@@ -774,8 +773,8 @@ Public Class DSXDataManager
                         oPicture.external_id = NullToString(dr("NameID"), "")
                         oPicture.picture = imageData
 
-                        If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(dr("NameID")) Then
-                            oPicture.user_id = CInt(htUsers(dr("NameID")))
+                        If Not htUsers Is Nothing AndAlso htUsers.ContainsKey(oPicture.external_id) Then
+                            oPicture.user_id = CInt(htUsers(oPicture.external_id))
                         End If
                     End If
 
