@@ -930,7 +930,7 @@ Public Class TeltavioDataManager
                 bData.external_id = NullToString(rdr("UserNumber"), "") + "_" + NullToString(rdr("CardNumber"), "")
                 ' external_data keeps the UserNumber so FixBadgeData can set user_id later.
                 bData.external_data = NullToString(rdr("UserNumber"), "")
-                bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), ""))
+                bData.user_id = CInt(NullToString(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", -1, False, conn, Nothing, False), ""))
                 Dim dInValidOn As Decimal = CDec(NullToDouble(rdr("InValidOn"), 0.0))
                 Dim dValidOn As Decimal = CDec(NullToDouble(rdr("ValidOn"), 0.0))
                 ' InValidOn and ValidOn are OLE date serials. 0 or null means no limit.
@@ -1018,7 +1018,7 @@ Public Class TeltavioDataManager
         If rdr IsNot Nothing Then
             guData = New GroupUserData()
             guData.external_id = NullToString(rdr("UserNumber"), "")
-            guData.user_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", 1, False, conn, Nothing, False), -1)
+            guData.user_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(rdr("UserNumber"), ""), "users", "external_id", -1, False, conn, Nothing, False), -1)
             guData.group_id = NullToInteger(g_dbConn.GetIDFromField(NullToString(rdr("AuthorityNumber"), ""), "groups", "external_id", 1, False, conn, Nothing, False), -1)
         End If
         Return guData
