@@ -21,6 +21,25 @@ Public Class RS2DataManagerTests
         Assert.Equal({"1", "-1", "rs2host", "2", "1"}, {"full_import_name", "partial_import_name", "server", "sites", "companies"}.Select(Function(s) CStr(ht(s))))
     End Sub
 
+    ' The form's site and company lists read the full import's source, here SQL Server's.
+    <Fact>
+    Public Sub SetupFormListsTheSitesAndCompaniesOfASqlServerSource()
+        Using server = AddSqlServerImport(SQLImportDataManagerTests.NewDatabases())
+            Dim dm = NewDataManager(DATAMANAGER_TYPE.RS2, New Hashtable From {{"full_import_name", 3}})
+            Dim lstItems As New List(Of String)
+            Using WhenShown(Of RS2DataManagerPlugin.frmRS2DataManager)(
+                Sub(f)
+                    f.btnFillSites.PerformClick()
+                    f.btnFillCompanies.PerformClick()
+                    lstItems.AddRange(f.clbSites.Items.Cast(Of Object).Concat(f.clbCompanies.Items.Cast(Of Object)).Select(Function(o) o.ToString()))
+                    f.btnOK.PerformClick()
+                End Sub)
+                Assert.Equal(DialogResult.OK, dm.ShowSettingsForm())
+            End Using
+            Assert.Equal({"Main", "North", "Acme", "Globex"}, lstItems)
+        End Using
+    End Sub
+
     ' Site 1 and company 1 hold Ada, her card and the front door; the other site's and company's records stay out.
     <Fact>
     Public Sub FullSyncBringsOnlyTheChosenSitesAndCompanies()

@@ -30,6 +30,13 @@ Public Class SQLImportDataManagerTests
         Return rs2
     End Function
 
+    ' Import 3 reads the same source as SQL Server's, through the SqlServerTds stand-in over the source's folder.
+    Friend Shared Function AddSqlServerImport(rs2 As cRS2Database) As SqlServerTds.TdsServer
+        Dim server As New SqlServerTds.TdsServer(0, Path.GetDirectoryName(rs2.FileName))
+        AddImport(3, "SQLServer", "Server=127.0.0.1," & server.Port & ";Database=rs2;User Id=sa;Password=x")
+        Return server
+    End Function
+
     ' An import as the import screen stores it: users, their cards (joined to them by post_sql) and readers.
     Private Shared Sub AddImport(iID As Integer, sType As String, sConn As String)
         Dim sErr As String = ""
@@ -96,6 +103,15 @@ Public Class SQLImportDataManagerTests
         Assert.True(dm.UpdateTables(Nothing))
         Assert.Equal({"1001 Ada Lovelace", "1002 Alan Turing"}, RowTexts("SELECT b.badge_no, u.first_name, u.last_name FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
         Assert.Equal({"1 Front Door", "2 Dock Door"}, RowTexts("SELECT external_id, name FROM readers WHERE external_id IS NOT NULL ORDER BY external_id"))
+    End Sub
+
+    <Fact>
+    Public Sub FullSyncReadsASqlServerSource()
+        Using server = AddSqlServerImport(NewDatabases())
+            Dim dm = NewDataManager(DATAMANAGER_TYPE.SQL_IMPORT, New Hashtable From {{"full_import_name", 3}})
+            Assert.True(dm.UpdateTables(Nothing))
+            Assert.Equal({"1001 Ada Lovelace", "1002 Alan Turing"}, RowTexts("SELECT b.badge_no, u.first_name, u.last_name FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
+        End Using
     End Sub
 
     <Fact>
