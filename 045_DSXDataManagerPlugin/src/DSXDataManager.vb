@@ -758,8 +758,7 @@ Public Class DSXDataManager
             If Not dr Is Nothing AndAlso Not dr("FileName") Is Nothing Then
                 Dim imageData As Byte() = Nothing
                 Try
-                    If Not m_userImageDirectoryPath.EndsWith("\") Then m_userImageDirectoryPath += "\"
-                    Dim fullImagePath As String = m_userImageDirectoryPath + NullToString(dr("FileName"), "")
+                    Dim fullImagePath As String = Path.Combine(m_userImageDirectoryPath, NullToString(dr("FileName"), ""))
 
                     If Not File.Exists(fullImagePath) Then
                         RaiseLoggedEvent("Image file not exists: " & fullImagePath, LOG_TYPE.CRITICAL)
