@@ -1,7 +1,10 @@
 ' Stands in for the EntraPass SmartLink service that 019 KantechDataManager talks to (http://<host>:<port>/SmartService/):
 ' Login (plain or EncryptUtil-encrypted credentials) hands out session keys, Logout ends them, every other call needs a
 ' live sdKey (else a StandardFault "Error Code = 62"); GET <path> answers the <Route path="..."> of its store, GetFind
-' pages the card rows by PKDATA, POST LogAndEvents/0 keeps the posted LogEventInfo in lstLoggedEvents.
+' pages the card rows by PKDATA, POST LogAndEvents/0 keeps the posted LogEventInfo in lstLoggedEvents. EventsAndStayAlive
+' hands a session the <Events> rows added since its last poll (or its login), after the rows of its QuickReportMessages
+' (the stored events of the asked period, then a row whose SRC is minus the report number); ListModifiedSince lists the
+' routes of the asked component modified since the asked time.
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -10,7 +13,10 @@ Imports System.Web
 Public Class cKantechStandIn
     Public Store As XElement
     Public ReadOnly lstLoggedEvents As New List(Of XElement)
-    Private ReadOnly m_lstSessions As New List(Of String)
+    ' Per session key: how many <Events> rows it has read, and its report rows still to hand out.
+    Private ReadOnly m_dicSessions As New Dictionary(Of String, Integer)
+    Private ReadOnly m_dicReportRows As New Dictionary(Of String, List(Of XElement))
+    Private m_iLastReport As Integer
     Private m_listener As HttpListener
 
     Public Sub New(xSeed As XElement)
@@ -70,12 +76,26 @@ Public Class cKantechStandIn
             End If
             If q("userName") <> sUser OrElse q("password") <> sPass Then Return Fault("Invalid user name or password.", 1)
             Dim sKey = Guid.NewGuid().ToString("N")
-            SyncLock m_lstSessions : m_lstSessions.Add(sKey) : End SyncLock
+            SyncLock m_dicSessions : m_dicSessions(sKey) = Store.Elements("Events").Elements().Count() : m_dicReportRows(sKey) = New List(Of XElement) : End SyncLock
             Return New XElement("LoginResult", New XElement("SessionKey", sKey))
         End If
-        SyncLock m_lstSessions
-            If Not m_lstSessions.Contains(q("sdKey")) Then Return Fault("Session key is not valid.", 62)
-            If sPath = "Logout" Then m_lstSessions.Remove(q("sdKey")) : Return New XElement("Result", "OK")
+        SyncLock m_dicSessions
+            Dim sKey = q("sdKey")
+            If sKey Is Nothing OrElse Not m_dicSessions.ContainsKey(sKey) Then Return Fault("Session key is not valid.", 62)
+            If sPath = "Logout" Then m_dicSessions.Remove(sKey) : Return New XElement("Result", "OK")
+            Dim lstEvents = Store.Elements("Events").Elements().ToList()
+            If sPath = "EventsAndStayAlive" Then
+                Dim xRows As New XElement("ArrayOfSmartLinkDataRow", m_dicReportRows(sKey), lstEvents.Skip(m_dicSessions(sKey)))
+                m_dicSessions(sKey) = lstEvents.Count : m_dicReportRows(sKey).Clear()
+                Return xRows
+            End If
+            If sPath = "QuickReportMessages" Then
+                Dim dtFrom = Date.ParseExact(q("StartDate") & q("StartTime"), "yyyyMMddHH:mm:ss", Nothing), dtTo = Date.ParseExact(q("EndDate") & q("EndTime"), "yyyyMMddHH:mm:ss", Nothing)
+                m_iLastReport += 1
+                m_dicReportRows(sKey).AddRange(lstEvents.Where(Function(r) Date.Parse(RowValue(r, "DT", "Value")) >= dtFrom AndAlso Date.Parse(RowValue(r, "DT", "Value")) <= dtTo))
+                m_dicReportRows(sKey).Add(<SmartLinkDataRow><item><key><string>SRC</string></key><Value><%= -m_iLastReport %></Value></item></SmartLinkDataRow>)
+                Return New XElement("int", m_iLastReport)
+            End If
         End SyncLock
         If req.HttpMethod = "POST" Then
             If sPath <> "LogAndEvents/0" Then Return Nothing
@@ -84,13 +104,23 @@ Public Class cKantechStandIn
             End Using
             Return New XElement("Result", "OK")
         End If
+        If sPath = "ListModifiedSince" Then
+            Dim dtSince = Date.ParseExact(q("TagDate") & q("TagTime"), "yyyyMMddHH:mm", Nothing)
+            Return New XElement("ArrayOfComponentInfo", Store.Elements("Route").Where(Function(r) r.@component = q("ComponentID") AndAlso Date.Parse(r.@modified) >= dtSince).
+                Select(Function(r) <ComponentInfo><PkData><%= r.@path.Split("/"c).Last() %></PkData><StateInfo><%= If(r.@state, "Defined") %></StateInfo></ComponentInfo>))
+        End If
         Dim xRoute = Store.Elements("Route").FirstOrDefault(Function(r) r.@path = sPath)
         If xRoute Is Nothing Then Return Fault("No record found.", 2)
         If sPath <> "GetFind" Then Return xRoute.Elements().First()
         ' Card rows after the PKDATA given, as many as asked for.
         Dim iStart = CInt(q("ListStartValue")), iCount = CInt(q("numberToRead"))
         Dim xList = xRoute.Elements().First()
-        Return New XElement(xList.Name, xList.Elements().Where(Function(r) CInt(r.Elements("item").First(Function(i) i.<key>.<string>.Value = "PKDATA").<value>.Value) > iStart).Take(iCount))
+        Return New XElement(xList.Name, xList.Elements().Where(Function(r) CInt(RowValue(r, "PKDATA", "value")) > iStart).Take(iCount))
+    End Function
+
+    ' The value of a SmartLinkDataRow's item named sName (card rows keep it in <value>, event rows in <Value>).
+    Private Shared Function RowValue(xRow As XElement, sName As String, sValueElement As String) As String
+        Return xRow.Elements("item").First(Function(i) i.<key>.<string>.Value = sName).Element(sValueElement).Value
     End Function
 
     Public Shared Sub Main(args As String())

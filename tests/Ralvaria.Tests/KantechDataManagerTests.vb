@@ -4,6 +4,7 @@ Imports KantechStandIn
 Imports Ralvaria.DatabaseSync
 Imports Ralvaria.Models
 Imports Ralvaria.Models.modXPEModelDataTypes
+Imports Ralvaria.Utilities
 Imports XPressEntryServicesHost
 Imports Xunit
 
@@ -82,6 +83,110 @@ Public Class KantechDataManagerTests
             Assert.Equal(ACTIVITY_RESULT.DMA_SUCCESS, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
             Dim x = host.lstLoggedEvents.Single()
             Assert.Equal("203 101 11 Access Granted", x.<Event>.Value & " " & x.<Param1>.Value & " " & x.<Param2>.Value & " " & x.<Informations>.Value)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' An access event as the SmartLink service logs it: card 101 (Ada) at door 11 (the Front door) of site 1.
+    Private Shared Function DoorEvent(dt As Date, sUUID As String) As XElement
+        Dim dic As New Dictionary(Of String, String) From {{"ENUM", "203"}, {"SITE", "1"}, {"P1OBJ", "5"}, {"P1ID", "101"}, {"P1TXT", "Ada Lovelace"},
+            {"P2OBJ", "12"}, {"P2ID", "11"}, {"P2TXT", "Front door (D1)"}, {"DT", dt.ToString("s")}, {"UUID", sUUID}}
+        Return <SmartLinkDataRow><%= dic.Select(Function(kv) <item><key><string><%= kv.Key %></string></key><Value><%= kv.Value %></Value></item>) %></SmartLinkDataRow>
+    End Function
+
+    ' A full sync, then the door a site sets up on the program's side: the Front door reader leads into the Lobby.
+    Private Shared Function SyncAndAddFrontDoor(iPort As Integer, htMore As Hashtable) As KeyValuePair(Of Guid, cExternalDataManager)
+        Dim guid As Guid
+        Dim ht = Settings(iPort)
+        ht("event_ids_to_process") = "203"
+        For Each k In htMore.Keys : ht(k) = htMore(k) : Next
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim iReader = Rows("SELECT id FROM readers WHERE name = 'Front door (D1)'").Rows(0)(0)
+        Rows("INSERT INTO zones (id, name) VALUES (51, 'Lobby'), (52, 'Street'); INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id, external_exit_reader_id) VALUES ('Front', 51, 52, " & iReader & ", " & iReader & "); SELECT 1")
+        Return New KeyValuePair(Of Guid, cExternalDataManager)(guid, edm)
+    End Function
+
+    ' Runs the activity pull; its one stored activity as "id user badge reader door".
+    Private Shared Function PullTheActivity(kv As KeyValuePair(Of Guid, cExternalDataManager)) As String
+        Assert.True(kv.Value.RunSyncNow(kv.Key, SyncType.DMActivitySync))
+        Dim dt = Rows("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN badges b ON b.id = a.badge_id " &
+                      "JOIN readers r ON r.id = a.reader_id LEFT JOIN doors d ON d.id = a.door_id")
+        Return String.Join(" ", Assert.Single(dt.Rows.Cast(Of DataRow)()).ItemArray)
+    End Function
+
+    ' The watch reads the events the service logs from now on: Ada's card at the Front door puts her in the Lobby.
+    <Fact>
+    Public Sub WatchPutsTheCardholderInTheZoneOfTheDoorEvent()
+        Dim host = NewHost(PORT + 4)
+        Try
+            Dim kv = SyncAndAddFrontDoor(PORT + 4, New Hashtable)
+            kv.Value.GetInternalDM(kv.Key).StartWatchingTables()
+            host.Store.<Events>.First().Add(DoorEvent(Date.Now, "E-1"))
+            Assert.Equal("Lovelace Lobby", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id", "Lovelace Lobby"))
+            kv.Value.GetInternalDM(kv.Key).StopWatchingTables()
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' The activity pull asks for a report of the last hours and reads its events until the report's end.
+    <Fact>
+    Public Sub ActivityPullStoresTheReportedEventsWithUserReaderAndDoor()
+        Dim host = NewHost(PORT + 5)
+        Try
+            host.Store.<Events>.First().Add(DoorEvent(Date.Now.AddHours(-1), "E-2"), DoorEvent(Date.Now.AddHours(-9), "E-3"))
+            Assert.Equal("E-2 Lovelace  Front door (D1) Front", PullTheActivity(SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OccupancySyncPutsTheCardholderInTheZoneOfTheReportedEvent()
+        Dim host = NewHost(PORT + 6)
+        Try
+            host.Store.<Events>.First().Add(DoorEvent(Date.Now.AddMinutes(-20), "E-4"))
+            Dim kv = SyncAndAddFrontDoor(PORT + 6, New Hashtable From {{"pull_data_manager_occupancy", True}})
+            Assert.True(kv.Value.RunSyncNow(kv.Key, SyncType.OccupancySync))
+            Assert.Equal("Lobby", Rows("SELECT z.name FROM user_occupancy o JOIN zones z ON z.id = o.current_zone_id").Rows(0)(0))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' With the Advantage data source the activity pull reads the archive view with the site's query instead (here a
+    ' SQLite file through the Advantage stand-in); rows before the last day stay out.
+    <Fact>
+    Public Sub ActivityPullReadsTheArchiveThroughTheAdvantageProvider()
+        Dim host = NewHost(PORT + 8)
+        Try
+            Dim sFile = Path.Combine(Path.GetTempPath(), "kantech_archive_" & Guid.NewGuid().ToString("N") & ".db3")
+            Dim db As New cDb("Data Source=" & sFile, "System.Data.SQLite")
+            db.ExecuteNonQuery("CREATE TABLE vwArchive (PkSequence INTEGER, DateTime TEXT, Data1Object INTEGER, FkData1 INTEGER, Data2Object INTEGER, FkData2 INTEGER)")
+            db.ExecuteNonQuery("INSERT INTO vwArchive VALUES (7001, '" & Date.Now.AddMinutes(-30).ToString("yyyy-MM-dd HH:mm:ss") & "', 5, 102, 12, 11), (7000, '" & Date.Now.AddDays(-2).ToString("yyyy-MM-dd HH:mm:ss") & "', 5, 101, 12, 11)")
+            Assert.Equal("7001 Turing 1002 Front door (D1) ", PullTheActivity(SyncAndAddFrontDoor(PORT + 8, New Hashtable From {{"sync_dm_activities", True}, {"use_advantage_data_source", True},
+                {"odbc_connection_string", "Data Source=" & sFile}, {"activity_sql", "SELECT * FROM vwArchive WHERE Data1Object = 5 AND Data2Object = 12 AND DateTime > '{0}'"}})))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' The partial sync asks which cards changed since the last sync and brings only those.
+    <Fact>
+    Public Sub PartialSyncBringsTheCardsModifiedSinceTheLastSync()
+        Dim host = NewHost(PORT + 7)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, Settings(PORT + 7), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            For Each xCard In host.Store.<Route>.Where(Function(r) r.@path.StartsWith("Cards/"))
+                xCard.<Card>.<UserName>.Value &= "-Smith"
+            Next
+            host.Store.<Route>.First(Function(r) r.@path = "Cards/102").@modified = Date.Now.ToString("s")
+            Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.Equal("Lovelace;Turing-Smith", String.Join(";", Rows("SELECT last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Finally
             host.Stop()
         End Try
