@@ -271,8 +271,8 @@ Partial Public Class BioStarDataManager
             Dim headers As IList(Of Parameter) = resp1.Headers
             If resp1.Cookies.Count > 0 Then
                 m_sApacsSession = resp1.Cookies(0).Value
-            ElseIf resp1.Headers.Count > 0 Then
-                m_sApacsSSLSession = CStr(resp1.Headers(1).Value)
+            ElseIf resp1.Headers.Any(Function(h) h.Name = "bs-session-id") Then
+                m_sApacsSSLSession = CStr(resp1.Headers.First(Function(h) h.Name = "bs-session-id").Value)
             End If
             JSONObject = JObject.Parse(resp1.Content)
             If m_bOverlyVerboseAPIData Then

@@ -1,6 +1,7 @@
 ' Stands in for the BioStar 2 REST API under https://<server>:<port>/api that 027 calls: POST /login (session in the
 ' bs-session-id header), GET users[/{id}] (with photos), cards/assigned, access_groups, access_levels, devices, doors,
-' schedules, holiday_groups as "<Name>Collection" {total, rows} pages (limit/offset, limit 0 = all).
+' schedules, holiday_groups as "<Name>Collection" {total, rows} pages (limit/offset, limit 0 = all); POST events/search
+' pages the stored events that meet the query's conditions, in its order.
 ' Answers come from the store (one list per route), seeded with BioStarSeed.json.
 ' cBioStarDatabase stands in for BioStar's MariaDB (biostar2_ac, where 027 writes activity logs): a throwaway
 ' mariadbd of the installed MariaDB on loopback, any user accepted.
@@ -37,6 +38,7 @@ Public Class cBioStarHost
             Return rep
         End If
         If Not m_lstSessions.Contains(CStr(If(req.htHeaders("bs-session-id"), ""))) Then Return New cReply(401)
+        If req.sMethod = "POST" AndAlso req.sPath = "/api/events/search" Then Return SearchEvents(JToken.Parse(req.sBody))
         If req.sMethod <> "GET" OrElse Store(a(0)) Is Nothing Then Return New cReply(404)
         If a(0) = "users" AndAlso a.Length > 1 Then
             Dim jUser = Store("users").FirstOrDefault(Function(u) u("user_id").ToString() = a(1))
@@ -46,8 +48,29 @@ Public Class cBioStarHost
         Dim q = HttpUtility.ParseQueryString(req.sQuery)
         Dim iLimit = CInt(Val(If(q("limit"), "0"))), iOffset = CInt(Val(If(q("offset"), "0")))
         Dim sName = String.Concat(a(0).TrimEnd("s"c).Split("_"c).Select(Function(w) Char.ToUpper(w(0)) & w.Substring(1))) & "Collection"
+        Return Page(sName, lst, iLimit, iOffset)
+    End Function
+
+    Private Shared Function Page(sName As String, lst As List(Of JToken), iLimit As Integer, iOffset As Integer) As cReply
         Return Json(New JObject(New JProperty(sName, New JObject(New JProperty("total", lst.Count.ToString()),
                                 New JProperty("rows", New JArray(lst.Skip(iOffset).Take(If(iLimit > 0, iLimit, lst.Count)).ToArray()))))))
+    End Function
+
+    ' The stored events whose column (a path such as "event_type_id.code") is, by the condition's operator, 3: between
+    ' its two values, 7: one of its values; sorted by the first order.
+    Private Function SearchEvents(jBody As JToken) As cReply
+        If jBody.Type = JTokenType.String Then jBody = JToken.Parse(jBody.ToString())
+        Dim jQuery = jBody("Query")
+        Dim lst = Store("events").Where(Function(ev) jQuery("conditions").All(Function(c)
+                    Dim v = CType(ev.SelectToken(c("column").ToString()), JValue), jValues = c("values").Cast(Of JValue)().ToList()
+                    Return v IsNot Nothing AndAlso If(CInt(c("operator")) = 3, v.CompareTo(jValues(0)) >= 0 AndAlso v.CompareTo(jValues(1)) <= 0, jValues.Any(Function(x) x.ToString() = v.ToString()))
+                End Function)).ToList()
+        Dim jOrder = jQuery("orders")?.FirstOrDefault()
+        If jOrder IsNot Nothing Then
+            Dim fKey = Function(ev As JToken) CType(ev.SelectToken(jOrder("column").ToString()), JValue)
+            lst = If(CBool(jOrder("descending")), lst.OrderByDescending(fKey), lst.OrderBy(fKey)).ToList()
+        End If
+        Return Page("EventCollection", lst, CInt(jQuery("limit")), CInt(jQuery("offset")))
     End Function
 End Class
 

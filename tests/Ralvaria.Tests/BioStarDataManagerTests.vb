@@ -76,6 +76,29 @@ Public Class BioStarDataManagerTests
         End Try
     End Sub
 
+    ' The activity pull searches the granted and denied events of the last 24 hours: Ada's card at the Front door's entry
+    ' reader becomes her activity through that door; an older event stays out.
+    <Fact>
+    Public Sub ActivityPullStoresTheSearchedEventsWithUserBadgeReaderAndDoor()
+        Dim host = StartStandIn(42912)
+        Try
+            For Each dt In {Date.UtcNow.AddHours(-2), Date.UtcNow.AddHours(-30)}
+                CType(host.Store("events"), JArray).Add(New JObject From {{"id", dt.Ticks.ToString()}, {"datetime", dt}, {"device_id", New JObject From {{"id", "541531001"}}},
+                    {"user_id", New JObject From {{"user_id", "1"}}}, {"event_type_id", New JObject From {{"code", "4096"}}}})
+            Next
+            Dim guid As Guid
+            Dim ht = Settings(42912)
+            ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("Lovelace 7001 Front in Front", Joined("SELECT u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                                                              "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
         Dim host = StartStandIn(42911)
