@@ -34,6 +34,11 @@ Public Class cAeosStandIn
         Dim lstCrit = xReq.Descendants().Where(Function(e) Not e.HasElements AndAlso e.Value <> "" AndAlso e.Parent.Name <> NS + "SearchRange").Select(Function(e) Tuple.Create(e.Name, e.Value)).ToList()
         If Not xReq.HasElements Then lstCrit.Add(Tuple.Create(NS + "CarrierId", xReq.Value))
         Dim items = xAns.Elements().Where(Function(it) lstCrit.All(Function(c)
+                                                                       ' From<Field> bounds the item's <Field> from below (ISO times compare as text).
+                                                                       If c.Item1.LocalName.StartsWith("From") AndAlso c.Item1.LocalName.Length > 4 Then
+                                                                           Dim xField = it.Element(NS + c.Item1.LocalName.Substring(4))
+                                                                           Return xField Is Nothing OrElse String.CompareOrdinal(xField.Value, c.Item2) >= 0
+                                                                       End If
                                                                        Dim x = it.DescendantsAndSelf(c.Item1).FirstOrDefault()
                                                                        Return x Is Nothing OrElse x.Value = c.Item2
                                                                    End Function))

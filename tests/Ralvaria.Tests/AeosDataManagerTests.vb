@@ -71,11 +71,29 @@ Public Class AeosDataManagerTests
             Assert.Equal({"Lovelace Staff", "Turing Main doors"}, Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY u.last_name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
             Assert.Equal({"Main doors Front in", "Main doors Front out", "Staff Front in Office hours", "Staff Front out Office hours"}, Rows("SELECT g.name || ' ' || r.name || COALESCE(' ' || t.name, '') FROM groups_readers gr JOIN groups g ON g.id = gr.group_id " &
                 "JOIN readers r ON r.id = gr.reader_id LEFT JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
-            host.Store.Add(XElement.Parse("<Answer xmlns=""http://www.nedap.com/aeosws/schema"" request=""EventSearchInfo"" list=""EventList""><Event><Id>801</Id><DateTime>" & Date.Now.ToString("s") &
-                                          "</DateTime><EventTypeId>5</EventTypeId><AccesspointId>31</AccesspointId><IdentifierId>301</IdentifierId></Event></Answer>"))
+            ' The activity pull asks for the events from the last hours on: the seed's older event stays out.
+            host.Store.Elements().First(Function(a) a.@request = "EventSearchInfo").Add(XElement.Parse("<Event xmlns=""http://www.nedap.com/aeosws/schema""><Id>801</Id><DateTime>" & Date.UtcNow.ToString("s") &
+                                          "</DateTime><EventTypeId>5</EventTypeId><AccesspointId>31</AccesspointId><IdentifierId>301</IdentifierId></Event>"))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
-            Assert.Equal("1001 Front in Front 1", Rows("SELECT b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a JOIN badges b ON b.id = a.badge_id " &
-                                                         "JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0)(0))
+            Assert.Equal("AE_801 1001 Front in Front 1", Assert.Single(Rows("SELECT a.external_id || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a JOIN badges b ON b.id = a.badge_id " &
+                                                         "JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)())(0))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' Occupancy asks, zone by zone, who is present there now.
+    <Fact>
+    Public Sub OccupancyPutsEachCarrierInTheZoneTheServerReports()
+        Dim host = NewHost(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5)
+            ht("pull_data_manager_occupancy") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal({"Lovelace Office", "Turing Outside"}, Rows("SELECT u.last_name || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
         Finally
             host.Stop()
         End Try
