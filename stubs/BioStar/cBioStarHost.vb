@@ -1,13 +1,17 @@
 ' Stands in for the BioStar 2 REST API under https://<server>:<port>/api that 027 calls: POST /login (session in the
 ' bs-session-id header), GET users[/{id}] (with photos), cards/assigned, access_groups, access_levels, devices, doors,
 ' schedules, holiday_groups as "<Name>Collection" {total, rows} pages (limit/offset, limit 0 = all); POST events/search
-' pages the stored events that meet the query's conditions, in its order.
+' pages the stored events that meet the query's conditions, in its order. The /wsapi web socket: its first message names
+' the session ("bs-session-id=<id>"); once POST events/start came with that session, each event AddEvent stores is sent
+' to it as {"Event": {...}}.
 ' Answers come from the store (one list per route), seeded with BioStarSeed.json.
 ' cBioStarDatabase stands in for BioStar's MariaDB (biostar2_ac, where 027 writes activity logs): a throwaway
 ' mariadbd of the installed MariaDB on loopback, any user accepted.
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Net.Sockets
+Imports System.Security.Cryptography
+Imports System.Text
 Imports System.Web
 Imports Newtonsoft.Json.Linq
 
@@ -16,6 +20,8 @@ Public Class cBioStarHost
 
     Public Store As JObject
     Private m_lstSessions As New List(Of String)
+    Private ReadOnly m_lstStarted As New List(Of String)
+    Private ReadOnly m_dicSockets As New Dictionary(Of String, Stream)
 
     Public Sub New(jStore As JObject)
         Store = jStore
@@ -38,6 +44,10 @@ Public Class cBioStarHost
             Return rep
         End If
         If Not m_lstSessions.Contains(CStr(If(req.htHeaders("bs-session-id"), ""))) Then Return New cReply(401)
+        If req.sMethod = "POST" AndAlso req.sPath = "/api/events/start" Then
+            SyncLock m_dicSockets : m_lstStarted.Add(CStr(req.htHeaders("bs-session-id"))) : End SyncLock
+            Return Json(New JObject(New JProperty("Response", New JObject(New JProperty("code", "0")))))
+        End If
         If req.sMethod = "POST" AndAlso req.sPath = "/api/events/search" Then Return SearchEvents(JToken.Parse(req.sBody))
         If req.sMethod <> "GET" OrElse Store(a(0)) Is Nothing Then Return New cReply(404)
         If a(0) = "users" AndAlso a.Length > 1 Then
@@ -54,6 +64,55 @@ Public Class cBioStarHost
     Private Shared Function Page(sName As String, lst As List(Of JToken), iLimit As Integer, iOffset As Integer) As cReply
         Return Json(New JObject(New JProperty(sName, New JObject(New JProperty("total", lst.Count.ToString()),
                                 New JProperty("rows", New JArray(lst.Skip(iOffset).Take(If(iLimit > 0, iLimit, lst.Count)).ToArray()))))))
+    End Function
+
+    ' Stores the event and sends it to every web socket whose session started events.
+    Public Sub AddEvent(jEvent As JObject)
+        CType(Store("events"), JArray).Add(jEvent)
+        Dim ba = Encoding.UTF8.GetBytes(New JObject(New JProperty("Event", jEvent)).ToString())
+        Dim baFrame = {CByte(&H81)}.Concat(If(ba.Length < 126, {CByte(ba.Length)}, {CByte(126), CByte(ba.Length >> 8), CByte(ba.Length And 255)})).Concat(ba).ToArray()
+        SyncLock m_dicSockets
+            For Each kv In m_dicSockets.Where(Function(k) m_lstStarted.Contains(k.Key))
+                kv.Value.Write(baFrame, 0, baFrame.Length) : kv.Value.Flush()
+            Next
+        End SyncLock
+    End Sub
+
+    ' The web socket upgrade of /wsapi; reads the client's frames (the session message first) until it closes.
+    Protected Overrides Function TakeOver(req As cRequest, s As Stream) As Boolean
+        If req.sPath <> "/wsapi" Then Return False
+        Dim sAccept = Convert.ToBase64String(SHA1.Create().ComputeHash(Encoding.ASCII.GetBytes(CStr(req.htHeaders("Sec-WebSocket-Key")) & "258EAFA5-E914-47DA-95CA-C5AB0DC85B11")))
+        Dim baHead = Encoding.ASCII.GetBytes("HTTP/1.1 101 Switching Protocols" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Connection: Upgrade" & vbCrLf & "Sec-WebSocket-Accept: " & sAccept & vbCrLf & vbCrLf)
+        s.Write(baHead, 0, baHead.Length) : s.Flush()
+        Dim sSession As String = Nothing
+        Try
+            Do
+                Dim baHdr = ReadBytes(s, 2), iOp = baHdr(0) And 15, lLen As Long = baHdr(1) And 127
+                If lLen = 126 Then lLen = BitConverter.ToUInt16(ReadBytes(s, 2).Reverse().ToArray(), 0)
+                If lLen = 127 Then lLen = BitConverter.ToInt64(ReadBytes(s, 8).Reverse().ToArray(), 0)
+                Dim baMask = If((baHdr(1) And 128) <> 0, ReadBytes(s, 4), {0, 0, 0, 0}), baData = ReadBytes(s, CInt(lLen))
+                For i = 0 To baData.Length - 1 : baData(i) = baData(i) Xor baMask(i Mod 4) : Next
+                If iOp = 8 Then Exit Do
+                Dim sText = Encoding.UTF8.GetString(baData)
+                If iOp = 1 AndAlso sSession Is Nothing AndAlso sText.StartsWith("bs-session-id=") AndAlso m_lstSessions.Contains(sText.Substring(14)) Then
+                    sSession = sText.Substring(14)
+                    SyncLock m_dicSockets : m_dicSockets(sSession) = s : End SyncLock
+                End If
+            Loop
+        Catch ex As IOException
+        End Try
+        If sSession IsNot Nothing Then SyncLock m_dicSockets : m_dicSockets.Remove(sSession) : End SyncLock
+        Return True
+    End Function
+
+    Private Shared Function ReadBytes(s As Stream, iCount As Integer) As Byte()
+        Dim ba(iCount - 1) As Byte, iRead = 0
+        While iRead < iCount
+            Dim n = s.Read(ba, iRead, iCount - iRead)
+            If n <= 0 Then Throw New IOException("closed")
+            iRead += n
+        End While
+        Return ba
     End Function
 
     ' The stored events whose column (a path such as "event_type_id.code") is, by the condition's operator, 3: between

@@ -33,6 +33,11 @@ Public MustInherit Class cStandInHttps
 
     Protected MustOverride Function Answer(req As cRequest) As cReply
 
+    ' A stand-in that keeps the connection for itself (a web socket upgrade) serves it here and returns True.
+    Protected Overridable Function TakeOver(req As cRequest, s As Stream) As Boolean
+        Return False
+    End Function
+
     Public Sub Start(iPort As Integer)
         Dim sPfx = Path.Combine(Path.GetDirectoryName(GetType(cStandInHttps).Assembly.Location), "standin.pfx")
         m_cert = New X509Certificate2(sPfx, "")
@@ -99,6 +104,7 @@ Public MustInherit Class cStandInHttps
                     iRead += n
                 End While
                 req.sBody = Encoding.UTF8.GetString(baBody, 0, iRead)
+                If TakeOver(req, s) Then Return
                 If iHubPort > 0 AndAlso req.sPath.StartsWith("/signalr", StringComparison.OrdinalIgnoreCase) Then
                     PipeToHub(s, lstHead, baBody, iRead)
                     Return

@@ -76,6 +76,34 @@ Public Class BioStarDataManagerTests
         End Try
     End Sub
 
+    ' An access granted (code 4096) to user 1 (Ada) at the given device.
+    Private Shared Function AccessEvent(dt As Date, sDevice As String) As JObject
+        Return New JObject From {{"id", dt.Ticks.ToString()}, {"datetime", dt}, {"device_id", New JObject From {{"id", sDevice}}},
+            {"user_id", New JObject From {{"user_id", "1"}}}, {"event_type_id", New JObject From {{"code", "4096"}}}}
+    End Function
+
+    Private Const ActivitySQL As String = "SELECT u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+                                          "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
+
+    ' The watch opens the /wsapi web socket, starts the events of its session, and stores each event sent on it.
+    <Fact>
+    Public Sub WatchStoresTheEventsSentOnTheWebSocket()
+        Dim host = StartStandIn(42913)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(42913)
+            ht("sync_dm_activities") = True : ht("ssl_cert") = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx")
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            edm.GetInternalDM(guid).StartWatchingTables()
+            host.AddEvent(AccessEvent(Date.UtcNow, "541531003"))
+            Assert.Equal("Lovelace 7001 Store in Store", Bosch5DataManagerTests.WaitFor(ActivitySQL, "Lovelace 7001 Store in Store"))
+            edm.GetInternalDM(guid).StopWatchingTables()
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' The activity pull searches the granted and denied events of the last 24 hours: Ada's card at the Front door's entry
     ' reader becomes her activity through that door; an older event stays out.
     <Fact>
@@ -83,8 +111,7 @@ Public Class BioStarDataManagerTests
         Dim host = StartStandIn(42912)
         Try
             For Each dt In {Date.UtcNow.AddHours(-2), Date.UtcNow.AddHours(-30)}
-                CType(host.Store("events"), JArray).Add(New JObject From {{"id", dt.Ticks.ToString()}, {"datetime", dt}, {"device_id", New JObject From {{"id", "541531001"}}},
-                    {"user_id", New JObject From {{"user_id", "1"}}}, {"event_type_id", New JObject From {{"code", "4096"}}}})
+                CType(host.Store("events"), JArray).Add(AccessEvent(dt, "541531001"))
             Next
             Dim guid As Guid
             Dim ht = Settings(42912)
@@ -92,8 +119,7 @@ Public Class BioStarDataManagerTests
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
-            Assert.Equal("Lovelace 7001 Front in Front", Joined("SELECT u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id " &
-                                                              "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"))
+            Assert.Equal("Lovelace 7001 Front in Front", Joined(ActivitySQL))
         Finally
             host.Stop()
         End Try
