@@ -31,13 +31,15 @@ Public Class cAeosStandIn
         If xAns Is Nothing Then Return Reply(New XElement(SOAP + "Fault", New XElement("faultstring", "Unknown request " & xReq.Name.LocalName)), 500)
 
         ' Criteria: every filled leaf of the request (outside its SearchRange); a bare CarrierId* request names a carrier.
-        Dim lstCrit = xReq.Descendants().Where(Function(e) Not e.HasElements AndAlso e.Value <> "" AndAlso e.Parent.Name <> NS + "SearchRange").Select(Function(e) Tuple.Create(e.Name, e.Value)).ToList()
-        If Not xReq.HasElements Then lstCrit.Add(Tuple.Create(NS + "CarrierId", xReq.Value))
+        Dim lstCrit = xReq.Descendants().Where(Function(e) Not e.HasElements AndAlso e.Value <> "" AndAlso e.Parent.Name <> NS + "SearchRange").Select(Function(e) Tuple.Create(e.Name, e.Value, e.Parent.Name.LocalName)).ToList()
+        If Not xReq.HasElements Then lstCrit.Add(Tuple.Create(NS + "CarrierId", xReq.Value, ""))
         Dim items = xAns.Elements().Where(Function(it) lstCrit.All(Function(c)
-                                                                       ' From<Field> bounds the item's <Field> from below (ISO times compare as text).
-                                                                       If c.Item1.LocalName.StartsWith("From") AndAlso c.Item1.LocalName.Length > 4 Then
-                                                                           Dim xField = it.Element(NS + c.Item1.LocalName.Substring(4))
-                                                                           Return xField Is Nothing OrElse String.CompareOrdinal(xField.Value, c.Item2) >= 0
+                                                                       ' From<Field> bounds the item's <Field> from below, the From and Until of a <Field>Range
+                                                                       ' from below and above (ISO times compare as text).
+                                                                       Dim sName = c.Item1.LocalName, bRange = c.Item3.EndsWith("Range") AndAlso (sName = "From" OrElse sName = "Until")
+                                                                       If bRange OrElse sName.StartsWith("From") AndAlso sName.Length > 4 Then
+                                                                           Dim xField = it.Descendants(NS + If(bRange, c.Item3.Substring(0, c.Item3.Length - 5), sName.Substring(4))).FirstOrDefault()
+                                                                           Return xField Is Nothing OrElse String.CompareOrdinal(xField.Value, c.Item2) * If(sName = "Until", -1, 1) >= 0
                                                                        End If
                                                                        Dim x = it.DescendantsAndSelf(c.Item1).FirstOrDefault()
                                                                        Return x Is Nothing OrElse x.Value = c.Item2

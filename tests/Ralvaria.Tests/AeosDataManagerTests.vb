@@ -99,6 +99,24 @@ Public Class AeosDataManagerTests
         End Try
     End Sub
 
+    ' A visitor's profile update, as the event socket hands it on: with the visitor filter the visitor is looked up by
+    ' name among those modified within the minutes after the event, and that one is stored.
+    <Fact>
+    Public Sub VisitorProfileEventBringsTheVisitorModifiedInItsWindow()
+        Dim host = NewHost(PORT + 6)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 6)
+            ht("process_profile_update_events") = True : ht("enable_user_event_filter") = True : ht("user_event_filter") = "Visitor" : ht("modification_date_filter_mins") = 10
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+            Dim sErr = ""
+            Assert.True(DirectCast(edm.GetInternalDM(guid), AeosDataManager).ProcessSoftwareEvent("Event:GE|1|2|3|Front in|1416|20260105|101200|system|Update|Hopper, Grace|Profile|", LISTS.SOFTWARE_EVENTS, Nothing, False, sErr))
+            Assert.Equal("501 Grace Hopper", CStr(Assert.Single(Rows("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL").Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheStandInThroughTheSocketInterface()
         Dim host = NewHost(PORT + 2)
