@@ -79,6 +79,27 @@ Public Class GalaxyDataManagerTests
         End Try
     End Sub
 
+    ' As master the program pushes its own people up before it syncs: a person entered on the program's side becomes a
+    ' Galaxy cardholder (by the common id, the user's id) with her card.
+    <Fact>
+    Public Sub FullSyncAsMasterPushesTheProgramsUsersAndBadgesToGalaxy()
+        Dim host = StartStandIn(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5)
+            ht("is_master") = True : ht("fc_to_send") = "12"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY, ht, guid)
+            Dim iUser = Rows("INSERT INTO users (first_name, last_name) VALUES ('Grace', 'Hopper'); SELECT last_insert_rowid()").Rows(0)(0)
+            Rows("INSERT INTO badges (user_id, badge_no, facility_code) VALUES (" & iUser & ", '2001', 12); SELECT 1")
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim holder = host.Store.Tables("CARDHOLDERS").Select("COMMON_ID = '" & iUser & "'").Single()
+            Assert.Equal("Grace Hopper", holder("FIRST_NAME") & " " & holder("LAST_NAME"))
+            Assert.Equal("2001 12", String.Join(";", host.Store.Tables("CARDS").Select("EMPLOYEE_ID = " & holder("EMPLOYEE_ID")).Select(Function(r) r("ID_CODE_26W") & " " & r("FACILITY_CODE"))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
         Dim host = StartStandIn(PORT + 2)
