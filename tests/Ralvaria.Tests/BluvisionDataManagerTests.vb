@@ -1,3 +1,8 @@
+Imports System.IO
+Imports Amazon
+Imports Amazon.Kinesis
+Imports Amazon.Kinesis.Model
+Imports Amazon.Runtime
 Imports BluvisionStandIn
 Imports DataManagerBase
 Imports DataManagerBase.modDataManagerEnums
@@ -98,21 +103,26 @@ Public Class BluvisionDataManagerTests
         End Try
     End Sub
 
+    ' The plug-in after a full sync, with Ada holding the badge sBadge as user sUser.
+    Private Shared Function SyncedWithAHolder(ht As Hashtable, sUser As String, sBadge As String) As cBaseDataManager
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim db = modDatabase.GlobalDb()
+        db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', '" & sUser & "')")
+        db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = '" & sUser & "') WHERE external_id = '" & sBadge & "'")
+        Return DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+    End Function
+
     ' With an id prefix: a geofence event moves the holder into the policy zone, a proximity alert is an activity at its BluFi's door.
     <Fact>
     Public Sub AGeofenceEventOfTheFeedMovesTheBadgeHolderIntoThePolicyZoneAndAProximityAlertIsAnActivity()
         Dim host As New cBluvisionStandIn(Seed())
         host.Start(PORT + 4)
         Try
-            Dim guid As Guid
             Dim ht = Settings(PORT + 4)
             ht("pull_data_manager_occupancy") = True : ht("sync_dm_activities") = True : ht("id_prefix") = "BV"
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.BLUVISION, ht, guid)
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Dim db = modDatabase.GlobalDb()
-            db.ExecuteNonQuery("INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'BV_u1')")
-            db.ExecuteNonQuery("UPDATE badges SET user_id = (SELECT id FROM users WHERE external_id = 'BV_u1') WHERE external_id = 'BV_BLU_9001'")
-            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            Dim dm = SyncedWithAHolder(ht, "BV_u1", "BV_BLU_9001")
             dm.StartWatchingTables()
             Dim lst As New List(Of BaseData), sErr As String = ""
             Dim sEvent = "{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180}"
@@ -126,6 +136,44 @@ Public Class BluvisionDataManagerTests
             Dim dr = Rows("SELECT d.id, d.external_entry_reader_id, u.id, b.id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'BV_1596' AND u.external_id = 'BV_u1'").Rows(0)
             Assert.Equal(String.Join(" ", dr.ItemArray), String.Join(" ", ba.door_id, ba.reader_id, ba.user_id, ba.badge_id))
         Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' The AWS feed: a geofence event put on the Kinesis stand-in (kinesalite, reached through the SDK's
+    ' AWS_ENDPOINT_URL_KINESIS) while the host watches is queued, and processing it moves the holder into the policy zone.
+    <Fact>
+    Public Sub AGeofenceEventPutOnTheKinesisStreamWhileWatchingMovesTheHolderIntoThePolicyZone()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 5)
+        Dim kinesis = Process.Start(New ProcessStartInfo("node", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/Kinesis/server.js") & " --port " & (PORT + 6) & " --createStreamMs 0") With {.UseShellExecute = False})
+        Environment.SetEnvironmentVariable("AWS_ENDPOINT_URL_KINESIS", "http://localhost:" & (PORT + 6))
+        Try
+            Dim client As New AmazonKinesisClient(New BasicAWSCredentials("ak", "sk"), RegionEndpoint.USEast1)
+            For i = 1 To 50
+                Try
+                    client.CreateStream(New CreateStreamRequest With {.StreamName = "bz", .ShardCount = 1})
+                    Exit For
+                Catch ex As Exception When i < 50 AndAlso Not TypeOf ex Is AmazonKinesisException
+                    Threading.Thread.Sleep(200)
+                End Try
+            Next
+            Dim ht = Settings(PORT + 5)
+            ht("pull_data_manager_occupancy") = True : ht("event_provider") = "AWS" : ht("aws_stream_name") = "bz" : ht("aws_access_key") = "ak" : ht("aws_secret_key") = "sk" : ht("aws_region") = "us-east-1"
+            ht("last_timestamp") = Now.AddMinutes(-1) ' as saved by an earlier run: the stream is read on from there
+            Dim dm = SyncedWithAHolder(ht, "u1", "BLU_9002")
+            dm.StartWatchingTables()
+            client.PutRecord(New PutRecordRequest With {.StreamName = "bz", .PartitionKey = "9002", .Data = New MemoryStream(Text.Encoding.UTF8.GetBytes("{""metricType"":""GEOFENCE"",""policyId"":1329,""uniqueDeviceId"":9002,""newState"":""ALERT"",""timestamp"":1630353490180}"))})
+            Dim sw = Stopwatch.StartNew()
+            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("Kitchen", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'u1'").Rows(0)(0)))
+        Finally
+            Environment.SetEnvironmentVariable("AWS_ENDPOINT_URL_KINESIS", Nothing)
+            kinesis.Kill()
             host.Stop()
         End Try
     End Sub
