@@ -504,10 +504,10 @@ Partial Public Class GenetecDataManager
                 Return
             End If
         Else
-            For Each oEvent As Object In lstEvents
+            For Each oEvent As GenetecMSMQEvent In lstEvents
                 ' The removal flag is the inverse of bAddOrUpdate. Failures are logged per event
                 ' and the rest continue.
-                If Not InsertSoftwareEventObjectIntoDatabase(oEvent, LISTS.BADGES, Not bAddOrUpdate, sErr, "", False) Then
+                If Not InsertSoftwareEventObjectIntoDatabase(oEvent.o, oEvent.lType, Not bAddOrUpdate, sErr, "", False) Then
                     RaiseLoggedEvent("Failed to insert software event into database- " & sErr, LOG_TYPE.ERROR)
                 End If
             Next

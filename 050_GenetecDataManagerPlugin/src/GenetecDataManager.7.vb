@@ -343,6 +343,7 @@ Partial Public Class GenetecDataManager
 
             If bRet Then
                 trans.Commit()
+                If lBaseData.Count > 0 Then bRet = RaiseMessageQueueDataChanged(lBaseData)
             Else
                 trans.Rollback()
             End If

@@ -2,7 +2,8 @@
 ' its logon and entity events, GetEntity/GetEntityType/CreateEntity, the entities it reads (cardholders, visitors,
 ' credentials and their formats, access rules, cardholder groups, schedules, areas, access points, doors, the system
 ' configuration with its custom fields and custom events), the report queries (entity configuration, door activity)
-' and events raised through event transactions. The Directory is a JSON file that the logon's server name names:
+' and events raised through event transactions; Engine.Push raises an event of the Directory (an entity changed, an
+' access event) on the engines logged on to it. The Directory is a JSON file that the logon's server name names:
 ' {"users":[{"name","password"}], "entities":[{"guid","type",...}], "custom_events":[{"id","name"}],
 '  "door_activities":[{column: value}]}; committed events are added to its "raised_events". A missing file is a
 ' Directory that is down.
@@ -150,6 +151,7 @@ Namespace Genetec.Sdk
 
     Public Class Engine
         Private Shared ReadOnly s_oStoreLock As New Object
+        Private Shared ReadOnly s_lstEngines As New List(Of Engine)
         Private m_sFile As String = ""
         Private m_bConnected As Boolean
         Public Property ClientCertificate As String
@@ -187,6 +189,9 @@ Namespace Genetec.Sdk
             m_bConnected = (eCode = ConnectionStateCode.Success)
             If m_bConnected Then
                 m_sFile = sServer
+                SyncLock s_lstEngines
+                    If Not s_lstEngines.Contains(Me) Then s_lstEngines.Add(Me)
+                End SyncLock
                 RaiseEvent LoggedOn(Me, New LoggedOnEventArgs With {.ServerName = sServer})
             Else
                 RaiseEvent LogonFailed(Me, New LogonFailedEventArgs With {.FailureCode = eCode, .ServerName = sServer, .FormattedErrorMessage = "Logon to " & sServer & " failed: " & eCode.ToString()})
@@ -236,6 +241,33 @@ Namespace Genetec.Sdk
             RaiseEvent EntitiesAdded(Me, New EntitiesAddedEventArgs With {.Entities = New ReadOnlyCollection(Of EntityUpdateInfo)({New EntityUpdateInfo With {.EntityGuid = e.Guid, .EntityType = eType}})})
             Return e
         End Function
+        ' The Directory sServer pushes an event to the engines logged on to it: {"entity": guid} is a change of that entity
+        ' of the store (EntitiesInvalidated); {"type": EventType name, "source", "timestamp", and for AccessGranted
+        ' "access_point", "door_side", "credentials": [guid]} an event (EventReceived).
+        Public Shared Sub Push(sServer As String, j As JObject)
+            Dim lst As List(Of Engine)
+            SyncLock s_lstEngines
+                lst = s_lstEngines.Where(Function(e) e.m_sFile = sServer AndAlso e.IsConnected).ToList()
+            End SyncLock
+            For Each eng In lst
+                eng.RaisePushed(j)
+            Next
+        End Sub
+
+        Private Sub RaisePushed(j As JObject)
+            If j("entity") IsNot Nothing Then
+                Dim g = New Guid(CStr(j("entity")))
+                RaiseEvent EntitiesInvalidated(Me, New EntitiesInvalidatedEventArgs With {.Entities = New ReadOnlyCollection(Of EntityUpdateInfo)({New EntityUpdateInfo With {.EntityGuid = g, .EntityType = GetEntityType(g)}})})
+                Return
+            End If
+            Dim eType = CType([Enum].Parse(GetType(EventType), CStr(j("type"))), EventType)
+            Dim ev = If(eType = EventType.AccessGranted, New Events.Cardholder.CardholderAccessGrantedEvent With {.AccessPoint = New Guid(CStr(j("access_point"))),
+                .DoorSide = New Guid(CStr(j("door_side"))), .Credentials = j("credentials").Select(Function(c) New Guid(CStr(c))).ToList()}, New [Event]())
+            ev.EventType = eType
+            ev.SourceEntity = New Guid(CStr(j("source")))
+            ev.Timestamp = CDate(j("timestamp"))
+            RaiseEvent EventReceived(Me, New EventReceivedEventArgs With {.EventType = eType, .[Event] = ev, .SourceGuid = ev.SourceEntity})
+        End Sub
     End Class
 
     Public Class QueryCompletedEventArgs

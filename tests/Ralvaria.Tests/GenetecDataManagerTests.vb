@@ -90,6 +90,29 @@ Public Class GenetecDataManagerTests
         Assert.Equal("Ada 1001 Front : In Front", String.Join(" ", Rows("SELECT u.first_name, b.badge_no, r.name, d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)().Single().ItemArray))
     End Sub
 
+    ' While the host watches: Alan's card granted at the door's "Out" side, pushed by the Directory, is queued and becomes
+    ' his activity at that reader; Ada renamed in the Directory and pushed as changed is queued and synced.
+    <Fact>
+    Public Sub EventsPushedByTheDirectoryWhileWatchingAreQueuedAndLandAsActivityAndChangedUser()
+        Dim sDirectory = NewDirectory()
+        Dim guid As Guid
+        Dim ht = Settings(sDirectory)
+        ht("sync_dm_activities") = True : ht("cardholder_events") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+        dm.StartWatchingTables()
+        Genetec.Sdk.Engine.Push(sDirectory, JObject.Parse("{'type':'AccessGranted','source':'00000000-0000-0000-0000-0000000000a2','timestamp':'" & Now.AddMinutes(-1).ToString("o") & "',
+            'access_point':'00000000-0000-0000-0000-0000000000b2','door_side':'00000000-0000-0000-0000-0000000000b2','credentials':['00000000-0000-0000-0000-0000000000c2']}"))
+        File.WriteAllText(sDirectory, File.ReadAllText(sDirectory).Replace("""last_name"":""Lovelace""", """last_name"":""King"""))
+        Genetec.Sdk.Engine.Push(sDirectory, JObject.Parse("{'entity':'00000000-0000-0000-0000-0000000000a1'}"))
+        dm.StopWatchingTables()
+        Assert.Equal({CInt(LISTS.ACTIVITIES), CInt(LISTS.USERS)}, Rows("SELECT type FROM software_event_queue ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))))
+        dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+        Assert.Equal("Alan 1234ABCD Front : Out Front", String.Join(" ", Rows("SELECT u.first_name, b.badge_no, r.name, d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)().Single().ItemArray))
+        Assert.Equal("King", CStr(Rows("SELECT last_name FROM users WHERE first_name = 'Ada'").Rows(0)(0)))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsADirectoryThatIsDownOrRefusesTheLogon()
         Dim sDirectory = NewDirectory()
