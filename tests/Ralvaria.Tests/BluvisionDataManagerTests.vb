@@ -3,7 +3,9 @@ Imports Amazon
 Imports Amazon.Kinesis
 Imports Amazon.Kinesis.Model
 Imports Amazon.Runtime
+Imports Azure.Storage.Blobs
 Imports BluvisionStandIn
+Imports EventHubsStandIn
 Imports DataManagerBase
 Imports DataManagerBase.modDataManagerEnums
 Imports Newtonsoft.Json.Linq
@@ -146,7 +148,7 @@ Public Class BluvisionDataManagerTests
     Public Sub AGeofenceEventPutOnTheKinesisStreamWhileWatchingMovesTheHolderIntoThePolicyZone()
         Dim host As New cBluvisionStandIn(Seed())
         host.Start(PORT + 5)
-        Dim kinesis = Process.Start(New ProcessStartInfo("node", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/Kinesis/server.js") & " --port " & (PORT + 6) & " --createStreamMs 0") With {.UseShellExecute = False})
+        Dim kinesis = StartNode("Kinesis/server.js", "--port " & (PORT + 6) & " --createStreamMs 0")
         Environment.SetEnvironmentVariable("AWS_ENDPOINT_URL_KINESIS", "http://localhost:" & (PORT + 6))
         Try
             Dim client As New AmazonKinesisClient(New BasicAWSCredentials("ak", "sk"), RegionEndpoint.USEast1)
@@ -177,6 +179,46 @@ Public Class BluvisionDataManagerTests
             host.Stop()
         End Try
     End Sub
+
+    ' The Azure feed: a geofence event pushed to the Event Hubs stand-in while the host watches is queued and checkpointed
+    ' in the blob container (azurite), and processing it moves the holder into the policy zone.
+    <Fact>
+    Public Sub AGeofenceEventOfTheEventHubWhileWatchingIsCheckpointedAndMovesTheHolderIntoThePolicyZone()
+        Dim host As New cBluvisionStandIn(Seed())
+        host.Start(PORT + 7)
+        Dim hub As New cEventHubsStandIn("bz-hub")
+        hub.Start(PORT + 8)
+        Dim blobs = StartNode("Azurite/node_modules/azurite/dist/src/blob/main.js", "--blobPort " & (PORT + 9) & " --inMemoryPersistence --skipApiVersionCheck --silent")
+        Try
+            ' azurite's well-known development account
+            Dim sStorage = "DefaultEndpointsProtocol=http;AccountName=devstoreaccount1;AccountKey=Eby8vdM02xNOcqFlqUwJPLlmEtlCDXJ1OUzFT50uSRZ6IFsuFq2UVErCz4I6tq/K1SZFPTOtr/KBHBeksoGMGw==;BlobEndpoint=http://127.0.0.1:" & (PORT + 9) & "/devstoreaccount1;"
+            Dim container As New BlobContainerClient(sStorage, "checkpoints")
+            container.CreateIfNotExists()
+            Dim ht = Settings(PORT + 7)
+            ht("pull_data_manager_occupancy") = True : ht("event_provider") = "AZURE" : ht("event_hub_name") = "bz-hub" : ht("storage_connection_string") = sStorage : ht("container_name") = "checkpoints"
+            ht("event_hub_connection_string") = "Endpoint=sb://localhost:" & (PORT + 8) & ";SharedAccessKeyName=k;SharedAccessKey=eA==;UseDevelopmentEmulator=true"
+            Dim dm = SyncedWithAHolder(ht, "u1", "BLU_9001")
+            dm.StartWatchingTables()
+            hub.Push("{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180}")
+            Dim sw = Stopwatch.StartNew()
+            While Not container.GetBlobs(New Azure.Storage.Blobs.Models.GetBlobsOptions With {.Prefix = "localhost/bz-hub/$default/checkpoint/"}).Any() AndAlso sw.ElapsedMilliseconds < 30000
+                Threading.Thread.Sleep(200)
+            End While
+            dm.StopWatchingTables()
+            Assert.Equal(CInt(LISTS.OCCUPANCY), CInt(Rows("SELECT type FROM software_event_queue").Rows(0)(0)))
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("Production", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'u1'").Rows(0)(0)))
+        Finally
+            blobs.Kill()
+            hub.Stop()
+            host.Stop()
+        End Try
+    End Sub
+
+    ' A stand-in under the repository's stubs/ that node serves.
+    Private Shared Function StartNode(sScript As String, sArgs As String) As Process
+        Return Process.Start(New ProcessStartInfo("node", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs", sScript) & " " & sArgs) With {.UseShellExecute = False})
+    End Function
 
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
