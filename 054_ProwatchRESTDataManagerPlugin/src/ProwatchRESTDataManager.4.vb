@@ -181,7 +181,8 @@ Partial Public Class ProwatchRESTDataManager
         Dim lstUserData As New List(Of BaseData)
         Dim lstUserGroupData As New List(Of BaseData)
         ' Seeded with the page size only so the loop is entered. The loop ends on an empty
-        ' page or when a page comes back as Nothing, which also marks failure.
+        ' page, after the one unpaged answer of a partial run, or when a page comes back as
+        ' Nothing, which also marks failure.
         Dim iTotalUsers As Integer = m_iPageSize
         Dim iPageNo As Integer = 1
         Dim htCompaniesExternalID As New Hashtable
@@ -348,6 +349,7 @@ Partial Public Class ProwatchRESTDataManager
                     lstUserData.Clear()
                     lstBadgeData.Clear()
                     lstUserGroupData.Clear()
+                    If bPartial Then Exit While
                 Else
                     iTotalUsers = 0
                     bRet = False

@@ -1,6 +1,6 @@
 ' Stands in for the access-control server's REST API under /pwapi/ (basic authentication): version, areas and their
 ' occupants, companies, badge types, clearance codes, logical devices, time zones, badge fields, badges with cards
-' (paged), badge photos (one by one, and paged as "blobs"), and reader events posted to events/reader. It answers from the JSON store it is seeded with
+' (paged, or those whose LastModified lies between two times), badge photos (one by one, and paged as "blobs"), and reader events posted to events/reader. It answers from the JSON store it is seeded with
 ' (a seed file: an object holding those lists, "photos" by badge ID, optional "login"/"password") and keeps the
 ' events it is given in the store's "events" list.
 Imports System.Net
@@ -55,6 +55,9 @@ Public Class cProwatchRESTHost
                 If a.Length = 5 AndAlso a(2) = "paging" Then
                     Dim iSize = CInt(a(3)), iPage = CInt(a(4))
                     Return New JArray(List(If(a(1) = "blobs", "blobs", "badges")).Skip((iPage - 1) * iSize).Take(iSize))
+                ElseIf a.Length = 4 AndAlso a(1) = "modified" Then
+                    Dim dtFrom = Date.Parse(a(2).ToUpperInvariant()), dtTo = Date.Parse(a(3).ToUpperInvariant())
+                    Return New JArray(List("badges").Where(Function(x) x("LastModified") IsNot Nothing AndAlso x.Value(Of Date)("LastModified") >= dtFrom AndAlso x.Value(Of Date)("LastModified") <= dtTo))
                 ElseIf a.Length = 3 AndAlso a(2) = "photo" Then
                     Dim p = CType(Store("photos"), JObject)?.Properties().FirstOrDefault(Function(x) x.Name.ToLowerInvariant() = a(1))
                     Return If(p Is Nothing, Nothing, p.Value)

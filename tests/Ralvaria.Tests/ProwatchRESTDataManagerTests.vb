@@ -124,6 +124,21 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal({"1001", "H1"}, {CStr(ev("CardNumber")), CStr(ev("HardwareID"))})
     End Sub
 
+    ' A partial sync asks once for the badges modified since the last sync, and brings only those.
+    <Fact>
+    Public Sub PartialSyncBringsTheBadgesModifiedSinceTheLastSync()
+        Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 5)
+        ht("last_changed_sync") = Now.AddDays(-1)
+        Dim oSeed = Seed()
+        oSeed("badges")(1)("LastModified") = Now.AddHours(-1).ToString("s")
+        Dim host As New cProwatchRESTHost(oSeed)
+        host.Start(PORT + 5)
+        Dim bSynced = NewManager(ht).RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.PartialDataSync)
+        host.Stop()
+        Assert.True(bSynced)
+        Assert.Equal("Alan Turing", Q("SELECT group_concat(first_name || ' ' || last_name) FROM users WHERE external_id LIKE 'PW_%'"))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDown()
         Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 4)
