@@ -5,7 +5,8 @@
 ' Store (XML, S2NetBoxSeed.xml): <S2 username password version pagesize> with PARTITIONS, CARDFORMATS, PORTALS,
 ' READERS, ACCESSLEVELS (KEY, NAME, DETAILS...), ACCESSLEVELGROUPS (KEY, NAME, ACCESSLEVEL/KEY), TIMESPECGROUPS,
 ' TIMESPECS, READERGROUPS, PEOPLE (PERSON with PARTITIONKEY, LASTMOD, DELETED), PICTURES (PICTURE PERSONID=),
-' ACCESSES (ACCESS LOGID); InsertActivity adds an ACTIVITY of its PARAMS to ACTIVITIES.
+' ACCESSES (ACCESS LOGID); InsertActivity adds an ACTIVITY of its PARAMS to ACTIVITIES. GET upload/pics/<PICTUREURL>
+' serves a person's picture file (its PICTURES text) to a session.
 Imports System.IO
 Imports System.Net
 Imports System.Xml
@@ -51,6 +52,12 @@ Public Class cS2NetBoxStandIn
                 body = Text.Encoding.UTF8.GetBytes(Answer(req).OuterXml)
             End SyncLock
             ctx.Response.ContentType = "text/xml"
+        ElseIf ctx.Request.Url.AbsolutePath.StartsWith("/upload/pics/") Then
+            Dim sPic As String = Nothing
+            SyncLock Store
+                ctx.Response.StatusCode = PictureFile(Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath.Substring(13)), ctx.Request.Headers("Cookie"), sPic)
+            End SyncLock
+            body = Text.Encoding.ASCII.GetBytes(If(sPic, ""))
         Else
             ctx.Response.StatusCode = 404
         End If
@@ -115,6 +122,15 @@ Public Class cS2NetBoxStandIn
         resp.PrependChild(doc.CreateElement("CODE")).InnerText = If(sErr = "", "SUCCESS", "FAIL")
         If sErr <> "" Then Add("ERRMSG", sErr) Else CType(root, XmlElement).SetAttribute("sessionid", sSession)
         Return doc
+    End Function
+
+    ' upload/pics/<PICTUREURL> to a session's ".sessionId" cookie: the picture of the person with that PICTUREURL, as the
+    ' base64 text kept in PICTURES.
+    Private Function PictureFile(sName As String, sCookie As String, ByRef sPic As String) As Integer
+        If Not m_dicSessions.ContainsKey(If(sCookie, "").Replace(".sessionId=", "").Trim()) Then Return 401
+        Dim person = Store.SelectSingleNode("/S2/PEOPLE/PERSON[PICTUREURL='" & sName & "']")
+        sPic = Store.SelectSingleNode("/S2/PICTURES/PICTURE[@PERSONID='" & person?("PERSONID")?.InnerText & "']")?.InnerText
+        Return If(sPic Is Nothing, 404, 200)
     End Function
 
     ' The filters a list command takes: persons by DELETED, partition (ALLPARTITIONS FALSE) and OLDESTLASTMOD; history after AFTERLOGID.

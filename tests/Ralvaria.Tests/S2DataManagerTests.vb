@@ -66,6 +66,22 @@ Public Class S2DataManagerTests
         End Try
     End Sub
 
+    ' large_picture: each picture is the file upload/pics/<PICTUREURL>, fetched on the session.
+    <Fact>
+    Public Sub FullSyncWithLargePictureFetchesEachPictureFile()
+        Dim host As New cS2NetBoxStandIn(Seed())
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("large_picture") = True
+            Assert.True(StartDataManager(DATAMANAGER_TYPE.S2, ht, guid).RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Lovelace 286", Value("SELECT u.last_name, length(p.picture) FROM users u JOIN pictures p ON p.id = u.picture_id"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
         Dim host As New cS2NetBoxStandIn(Seed())
