@@ -2422,15 +2422,15 @@ Public Class GalaxyRestDataManager
    Public Function MapUserLastZone(loopClusterID As String, areaNumber As String, jsonObject As JObject, htReaders As Hashtable, htZone As Hashtable) As UserLastZoneData
       Dim zoneData As New UserLastZoneData
       If Not jsonObject Is Nothing Then
-         zoneData.external_id = CStr(jsonObject("PersonID"))
+         zoneData.external_id = GetExternalIDPrefix() & CStr(jsonObject("PersonID"))
 
          'reader id
-         Dim sReaderExternalId = loopClusterID & ":" & jsonObject("ReaderID").ToString
+         Dim sReaderExternalId = GetExternalIDPrefix() & jsonObject("ReaderID").ToString
          If Not htReaders Is Nothing AndAlso htReaders.ContainsKey(sReaderExternalId) Then
             zoneData.last_seen_reader_id = CInt(htReaders(sReaderExternalId))
          End If
          'set current zone id
-         Dim sZoneExternalId = loopClusterID & ":" & areaNumber
+         Dim sZoneExternalId = GetExternalIDPrefix() & loopClusterID & ":" & areaNumber
          If Not htZone Is Nothing AndAlso htZone.ContainsKey(sZoneExternalId) Then
             zoneData.current_zone_id = CInt(htZone(sZoneExternalId))
          End If

@@ -1,8 +1,9 @@
 ' Stand-in for the Galaxy access-control REST API under /api that 033_GalaxyRestDataManagerPlugin calls: POST user/signon
 ' (gives a TokenGuid), then with parameters.userTokenGuid: cluster/get, customer/getlist, person/carddataformatlist,
-' area/getlist, accessgroup/get(summarylist), door/getdoorlistbasic, schedules/listwithdetails, schedules/specialdates,
-' person/getpersonslist (paged), door/getactivitiespage (paged, from a date), POST door/ralvariaevent (kept as an
-' activity) and POST person/setcarddisabledstatus. It answers from its store: {"users", "clusters", "customers",
+' area/getlist, area/getoccupancy (an area's "People": PersonID, ReaderID, LastAccessTime), accessgroup/get(summarylist),
+' door/getdoorlistbasic, schedules/listwithdetails, schedules/specialdates, person/getpersonslist (paged),
+' door/getactivitiespage (paged, from a date), POST door/ralvariaevent (kept as an activity) and POST
+' person/setcarddisabledstatus. It answers from its store: {"users", "clusters", "customers",
 ' "card_formats", "areas", "access_groups", "doors", "schedules", "special_dates", "people", "activities"}, the
 ' per-cluster lists keyed by LoopClusterID; given as a JSON seed file or object.
 Imports System.Net
@@ -47,6 +48,9 @@ Public Class cGalaxyRestStandIn
             Case "/api/customer/getlist" : Return Store("customers")
             Case "/api/person/carddataformatlist" : Return Store("card_formats")
             Case "/api/area/getlist" : Return ByCluster("areas", sCluster)
+            Case "/api/area/getoccupancy"
+                Return New JArray(ByCluster("areas", sCluster).Where(Function(a) CStr(a("AreaNumber")) = q("parameters.areaNumber")).Select(Function(a) _
+                    New JObject From {{"LoopClusterID", a("LoopClusterID")}, {"AreaNumber", a("AreaNumber")}, {"People", If(a("People"), New JArray)}}))
             Case "/api/accessgroup/get", "/api/accessgroup/getsummarylist" : Return ByCluster("access_groups", sCluster)
             Case "/api/door/getdoorlistbasic" : Return Store("doors")
             Case "/api/schedules/listwithdetails" : Return ByCluster("schedules", sCluster)

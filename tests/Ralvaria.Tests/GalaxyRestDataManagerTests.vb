@@ -101,6 +101,24 @@ Public Class GalaxyRestDataManagerTests
         End Try
     End Sub
 
+    ' With an id prefix: the person the host counts in an area is put in that area's zone, seen at its reader.
+    <Fact>
+    Public Sub OccupancySyncPutsEachPersonInTheZoneOfTheirArea()
+        Dim oSeed = Seed()
+        oSeed("areas")(0)("People") = JArray.Parse("[{""PersonID"":""8"",""ReaderID"":102,""LastAccessTime"":""2024-05-01T08:00:00""}]")
+        Dim host As New cGalaxyRestStandIn(oSeed)
+        host.Start(PORT + 4)
+        Dim guid As Guid
+        Dim ht = Settings(PORT + 4)
+        ht("id_prefix") = "GX" : ht("pull_data_manager_occupancy") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, ht, guid)
+        Dim bSynced = edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync)
+        host.Stop()
+        Assert.True(bSynced)
+        Assert.Equal("GX_8 GX_1:1 GX_102", String.Join(" ", Rows("SELECT u.external_id, z.external_id, r.external_id FROM user_occupancy o JOIN users u ON u.id = o.id " &
+            "JOIN zones z ON z.id = o.current_zone_id JOIN readers r ON r.id = o.last_seen_reader_id").Rows(0).ItemArray))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cGalaxyRestStandIn(Seed())
