@@ -95,6 +95,46 @@ Public Class IxsaNexACTPublicAPITests
         End Try
     End Sub
 
+    ' With an id prefix: a person the host tracks at a door is put in that door's zone, seen at its reader.
+    <Fact>
+    Public Sub OccupancySyncPutsEachTrackedPersonInTheZoneOfTheirDoor()
+        Dim host = StartStandIn(PORT + 5)
+        host.Store.Tracks.Add(New UserTrackValueExt With {.UserNumber = 2, .GlobalDoor = 22, .[When] = Date.SpecifyKind(Date.Now.AddMinutes(-1), DateTimeKind.Unspecified)})
+        Dim guid As Guid
+        Dim ht = Settings(PORT + 5)
+        ht("id_prefix") = "IX" : ht("pull_data_manager_occupancy") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, ht, guid)
+        Dim bSynced = edm.RunSyncNow(guid, SyncType.FullSync)
+        ' The door's zones are set here, as the program's door setup does (the sync leaves them alone).
+        modDatabase.ExecuteNonQuery("UPDATE doors SET zone_1_id = 2, zone_2_id = 1 WHERE external_id = 'IX_22'", "")
+        bSynced = bSynced AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync)
+        host.Stop()
+        Assert.True(bSynced)
+        Assert.Equal("IX_2 2 IX_22", String.Join(" ", Rows("SELECT u.external_id, o.current_zone_id, r.external_id FROM user_occupancy o JOIN users u ON u.id = o.id " &
+            "JOIN readers r ON r.id = o.last_seen_reader_id").Rows(0).ItemArray))
+    End Sub
+
+    ' The log-event watch: a door event the host pushes is stored with its user, reader and door.
+    <Fact>
+    Public Sub ADoorEventPushedToTheWatchBecomesABadgeActivity()
+        Dim host = StartStandIn(PORT + 6)
+        Dim guid As Guid
+        Dim ht = Settings(PORT + 6)
+        ht("id_prefix") = "IX" : ht("sync_dm_activities") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, ht, guid)
+        Dim bSynced = edm.RunSyncNow(guid, SyncType.FullSync)
+        edm.GetInternalDM(guid).StartWatchingTables()
+        ' A call on the same session after the one-way registration: the host has registered the watch by its answer.
+        bSynced = bSynced AndAlso edm.GetConnectedStatus(guid, "")
+        host.AddLogEvent(New LogValueExt With {.EventID = 78, .Door = 22, .UserNumber = 2, .[Event] = 50UI, .[When] = Date.SpecifyKind(Date.Now, DateTimeKind.Unspecified)})
+        Dim sGot = Bosch5DataManagerTests.WaitFor("SELECT u.external_id, r.external_id, d.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id " &
+            "JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", "IX_2 IX_22 IX_22")
+        edm.GetInternalDM(guid).StopWatchingTables()
+        host.Stop()
+        Assert.True(bSynced)
+        Assert.Equal("IX_2 IX_22 IX_22", sGot)
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host = StartStandIn(PORT + 3)

@@ -1392,8 +1392,8 @@ Finished:
     Public Function MapUserLastZone(ByVal userLocation As UserTrackValueExt, ByVal htReaders As Hashtable, ByVal htDoors As Hashtable) As UserLastZoneData
         Dim ulzd As New UserLastZoneData()
         If userLocation IsNot Nothing Then
-            ulzd.external_id = userLocation.UserNumber
-            Dim GlobalDoor = userLocation.GlobalDoor.ToString()
+            ulzd.external_id = GetExternalIDPrefix() & userLocation.UserNumber
+            Dim GlobalDoor = GetExternalIDPrefix() & userLocation.GlobalDoor.ToString()
             If htReaders IsNot Nothing AndAlso htReaders.ContainsKey(GlobalDoor) Then
 
                 ulzd.last_seen_reader_id = CType(htReaders(GlobalDoor), Integer)
