@@ -118,6 +118,30 @@ Public Class FeenicsDataManagerTests
         Assert.Equal("False FE_p2 FE_r1", String.Join(" ", CBool(dt.Rows.Cast(Of DataRow)().Single()(0)), dt.Rows(0)(1), dt.Rows(0)(2)))
     End Sub
 
+    ' The live-event listener: an event the service keeps after the watch starts is queued in the program database, and
+    ' the software-event run stores it with its user and reader (with an id prefix).
+    <Fact>
+    Public Sub AnEventRaisedToTheListenerIsQueuedAndBecomesABadgeActivity()
+        Dim ht = Settings(NewService())
+        ht("sync_dm_activities") = True : ht("id_prefix") = "FE"
+        Dim sService = CStr(ht("feenics_base_address")), guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+        dm.StartWatchingTables()
+        Dim st = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cKeepStore)(File.ReadAllText(sService), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Auto})
+        st.Events.Add(New EventMessageData With {.EventTypeKey = "et1", .OccurredOn = Date.UtcNow, .MessageLong = "granted",
+                      .ObjectLinks = {New ObjectLinkItem With {.Relation = "Reader", .LinkedObjectKey = "r2"}, New ObjectLinkItem With {.Relation = "Person", .LinkedObjectKey = "p1", .CommonName = "Ada Lovelace"},
+                                      New ObjectLinkItem With {.Relation = "PublishingEventType", .CommonName = "Access Granted", .LinkedObjectKey = "et1"}}})
+        st.Save(sService)
+        Dim sQueued = Bosch5DataManagerTests.WaitFor("SELECT count(*) FROM software_event_queue", "1")
+        dm.StopWatchingTables()
+        dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+        Assert.Equal("1", sQueued)
+        Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id")
+        Assert.Equal("True FE_p1 FE_r2", String.Join(" ", CBool(dt.Rows.Cast(Of DataRow)().Single()(0)), dt.Rows(0)(1), dt.Rows(0)(2)))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAServiceThatIsDownOrRefusesTheLogin()
         Dim sService = NewService()
