@@ -88,7 +88,7 @@ Public Class Bosch5DataManagerTests
         Dim guid As Guid
         Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 41705), guid).GetInternalDM(guid)
         Dim sResult As String = ""
-        Using SQLImportDataManagerTests.WhenShown(Of Form)(
+        Using SQLImportDataManagerTests.WhenShown(Of Bosch5DataManagerPlugin.frmBosch5DataManager)(
             Sub(f)
                 Dim c = Function(sName As String) f.Controls.Find(sName, True)(0)
                 c("txtACEDbConnectionString").Text = SqlConnString(server, "acedb")
