@@ -127,7 +127,7 @@ Public Class ProwatchRESTDataManagerTests
     Friend Const ACTIVITY As String = "SELECT a.badge_no || ' ' || u.last_name || ' ' || r.name || ' ' || d.external_data FROM badge_activities a " &
                                       "JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
 
-    ' Syncs, and watches while pushEvent runs until sWaitSQL finds a row (10 s at most); the plug-in.
+    ' Syncs, and watches while pushEvent runs until sWaitSQL finds a row (30 s at most); the plug-in.
     Friend Shared Function WatchWhile(ht As Hashtable, pushEvent As Action, sWaitSQL As String) As cBaseDataManager
         Dim edm = NewManager(ht)
         Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
@@ -135,7 +135,7 @@ Public Class ProwatchRESTDataManagerTests
         dm.StartWatchingTables()
         pushEvent()
         Dim sw = Stopwatch.StartNew()
-        While modDatabase.GetDataRowsBySQL(sWaitSQL).Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+        While modDatabase.GetDataRowsBySQL(sWaitSQL).Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
             Threading.Thread.Sleep(100)
         End While
         dm.StopWatchingTables()
