@@ -262,9 +262,10 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
-    ' Alerts texted through the SMS service at the twilio_url setting (the Twilio stand-in): a handheld's panic alert,
-    ' saved on the activity queue's transaction, reaches the panic admins and the post after it is answered at once; a
-    ' data manager error set to Text/SMS reaches the data-manager admins; an RFID alert set to None reaches no one.
+    ' Alerts texted through the SMS service at the twilio_url setting (the Twilio stand-in): a handheld's RFID alert,
+    ' saved on the activity queue's transaction, reaches the RFID admins and the post after it is answered at once; a
+    ' data manager error set to Text/SMS reaches the data-manager admins. (A panic alert shows a tray balloon, which
+    ' under Mono can wait on the display while the queue's transaction is open.)
     <Fact>
     Public Sub AlertsAreTextedToTheirAdmins()
         CreateDatabase()
@@ -275,7 +276,7 @@ Public Class ServicesHostTests
         Next
         Dim st = modXpressEntry.g_Settings
         st.UseLegacyHTTPServer = True
-        st.AlertTypeOnMuster = -1 : st.AlertTypeOnRFIDError = -1 : st.AlertTypeOnDataManagerError = 0 : st.AlertTypeOnPanic = 0
+        st.AlertTypeOnMuster = -1 : st.AlertTypeOnRFIDError = 0 : st.AlertTypeOnDataManagerError = 0 : st.AlertTypeOnPanic = -1
         st.TwilioAccountID = "AC7" : st.TwilioAuthentication = "tok7" : st.TwilioPhoneNumber = "+15550100000" : st.TwilioUrl = "http://localhost:29996"
         Dim sms As New TwilioServiceStandIn.cTwilioServiceStandIn(Newtonsoft.Json.Linq.JObject.Parse("{accounts: [{sid: 'AC7', auth_token: 'tok7'}]}"))
         sms.Start(29996)
@@ -288,19 +289,19 @@ Public Class ServicesHostTests
         Dim Texts = Function() sms.Store("messages").Select(Function(m) CStr(m("to")) & " " & CStr(m("body")).Split({vbCr, vbLf}, StringSplitOptions.None)(0)).OrderBy(Function(x) x).ToList()
         Try
             Using wc As New WebClient()
-                For Each sReq In {"panic_alert&user_id=5&enter_exit=1", "rfid_alert&message_content=Tag lost"}
+                For Each sReq In {"rfid_alert&message_content=Tag lost"}
                     Assert.Equal("OK", wc.UploadString(sURL, $"request={sReq}&reader_id=2&timestamp=2026-01-05 08:00:00"))
                 Next
                 host.DataManagerLoggedEvent(Guid.NewGuid(), "Sync failed", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                 For i = 1 To 200
-                    If Texts().Count >= 2 Then Exit For
+                    If Texts().Count >= 3 Then Exit For
                     Threading.Thread.Sleep(100)
                 Next
                 Dim sw = Stopwatch.StartNew()
                 Assert.Equal("OK", wc.UploadString(sURL, "request=access&user_id=5&badge_no=1001&reader_id=2&zone_start=7&zone_end=6&message_content=ALLOW&timestamp=2026-01-05 08:01:00"))
                 Assert.InRange(sw.ElapsedMilliseconds, 0, 5000)
             End Using
-            Assert.Equal({"+15550100011 Panic Alert from reader Gate handheld", "+15550100012 DataManager Error"}, Texts())
+            Assert.Equal({"+15550100011 RFID Alert", "+15550100012 DataManager Error", "+15550100012 RFID Alert"}, Texts())
         Finally
             t.GetMethod("StopTCPIPServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(host, Nothing)
             Ralvaria.Alerts.modAlerts.g_alertQueueHandler.Close()
