@@ -96,6 +96,12 @@ Public Class BioStarDataManagerTests
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             edm.GetInternalDM(guid).StartWatchingTables()
+            ' Live events go only to a socket whose session has POSTed events/start, which the plug-in does once it is open.
+            Dim lstStarted = CType(host.GetType().GetField("m_lstStarted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(host), ICollection)
+            For i = 1 To 150
+                If lstStarted.Count > 0 Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
             host.AddEvent(AccessEvent(Date.UtcNow, "541531003"))
             Assert.Equal("Lovelace 7001 Store in Store", Bosch5DataManagerTests.WaitFor(ActivitySQL, "Lovelace 7001 Store in Store"))
             edm.GetInternalDM(guid).StopWatchingTables()
