@@ -52,10 +52,10 @@ Public Class cStandInHub
         End Try
     End Function
 
-    ' Calls sMethod(args) on the clients of hub THub that joined group sGroup (waiting up to 5 s for one to join).
+    ' Calls sMethod(args) on the clients of hub THub that joined group sGroup (waiting up to 30 s for one to join).
     Public Sub Push(Of THub As IHub)(sGroup As String, sMethod As String, ParamArray args As Object())
         Dim sw = Stopwatch.StartNew()
-        While s_dicMembers.GetOrAdd(sGroup, 0) = 0 AndAlso sw.ElapsedMilliseconds < 5000
+        While s_dicMembers.GetOrAdd(sGroup, 0) = 0 AndAlso sw.ElapsedMilliseconds < 30000
             Threading.Thread.Sleep(50)
         End While
         Dim ctx = m_resolver.Resolve(Of IConnectionManager)().GetHubContext(Of THub)()

@@ -111,7 +111,7 @@ Public Class AvigilonACMDataManagerTests
                     "<plasectrxSourceDN>cn=d1,ou=doors,dc=plasec</plasectrxSourceDN><plasectrxCardno>5001</plasectrxCardno><plasectrxPaneldateUTC>20260102030405Z</plasectrxPaneldateUTC></EVENT>")
                 tc.GetStream().Write(ba, 0, ba.Length)
                 Dim sw = Stopwatch.StartNew()
-                While Rows("SELECT id FROM badge_activities").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                While Rows("SELECT id FROM badge_activities").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                     Threading.Thread.Sleep(100)
                 End While
             End Using

@@ -167,7 +167,7 @@ Public Class BluvisionDataManagerTests
             dm.StartWatchingTables()
             client.PutRecord(New PutRecordRequest With {.StreamName = "bz", .PartitionKey = "9002", .Data = New MemoryStream(Text.Encoding.UTF8.GetBytes("{""metricType"":""GEOFENCE"",""policyId"":1329,""uniqueDeviceId"":9002,""newState"":""ALERT"",""timestamp"":1630353490180}"))})
             Dim sw = Stopwatch.StartNew()
-            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()

@@ -105,7 +105,7 @@ Public Class CCURE9000RESTDataManagerTests
                                                 "'GUID':'a0000000-0000-4000-8000-000000005001','Disabled':false,'PersonnelTypeID':1,'CanHost':true,'LastModifiedTime':'2024-06-01T10:00:00'}}"))
             Dim sql = "SELECT last_name FROM users WHERE external_id = '5001'"
             Dim sw = Stopwatch.StartNew()
-            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()

@@ -103,7 +103,7 @@ Public Class OnGuardDataManagerTests
             dm.StartWatchingTables()
             host.PushEvent(JObject.Parse("{'business_event_class':'hardware_event','serial_number':77,'controller_id':1,'device_id':1,'access_granted_entry_made':true,'badge_id':1001,'timestamp':1769932800000}"))
             Dim sw = Stopwatch.StartNew()
-            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()

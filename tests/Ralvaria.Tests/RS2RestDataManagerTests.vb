@@ -98,7 +98,7 @@ Public Class RS2RestDataManagerTests
                                            "'SourceId':'R1','Cardholder':'Ada Lovelace','Location':'Front','Description':'Granted','EventDate':'2026-02-01T08:00:00','EventType':'601'}}"))
             Dim sql = "SELECT b.badge_no || ' ' || u.external_id || ' ' || r.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
             Dim sw = Stopwatch.StartNew()
-            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()

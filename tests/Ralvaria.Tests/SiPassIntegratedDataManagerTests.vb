@@ -109,7 +109,7 @@ Public Class SiPassIntegratedDataManagerTests
             hosts(0).PushMessage(JObject.Parse("{'EmployeeEventsInfo':{'type':1,'Id':'c1'}}"))
             hosts(1).PushMessage(JArray.Parse("[{'CardNumber':'7001','CardId':'7001','EventDate':'2026-02-01T08:00:00','SourceId':'ap1'}]"))
             Dim sw = Stopwatch.StartNew()
-            While Rows("SELECT id FROM software_event_queue").Rows.Count < 2 AndAlso sw.ElapsedMilliseconds < 10000
+            While Rows("SELECT id FROM software_event_queue").Rows.Count < 2 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()

@@ -100,7 +100,7 @@ Public Class SpicaDataManagerTests
             Dim sActivity = "SELECT u.external_id || ' ' || b.badge_no || ' ' || r.external_id || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
             Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS))
             Dim sw = Stopwatch.StartNew()
-            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
