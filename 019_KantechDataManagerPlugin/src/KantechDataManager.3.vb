@@ -453,6 +453,8 @@ Partial Public Class KantechDataManager
                                 '2. Create Model
                                 bdActivity.external_id = hsValues("UUID")
                                 bdActivity.user_id = iUserID
+                                bdActivity.badge_id = g_dbConn.GetIDFromField(iUserID, "badges", "user_id", -1, False, conn)
+                                bdActivity.badge_no = g_dbConn.GetFieldFromID(bdActivity.badge_id, "badges", "badge_no", "", conn)
                                 bdActivity.user_name = sUserName
                                 bdActivity.reader_id = iReaderID
                                 bdActivity.reader_name = sReaderName

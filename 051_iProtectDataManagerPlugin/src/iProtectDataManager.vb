@@ -435,7 +435,7 @@ Public Class iProtectDataManager
 
         Dim lsColumns As New List(Of String)({"AREANR", "PERSONID", "LASTCARDUSAGE", "AREANRTIME", "R.READERID"})
         ' The clause starts with a space because XMLSQLQuery appends it straight after the table
-        ' name. It supplies R.READERID, which MapUserLastZoneData reads under that exact name.
+        ' name. It supplies R.READERID, which the reply names READERID.
         Dim sInnerJoin As String = " inner join READERACCESSKEY R on ACCESSKEYVIEW.ACCESSKEYID = R.ACCESSKEYID" 'added inner join for getting last_seen_reader_id , the badge read reader here is the entry point of the VMS
 
 
@@ -1430,7 +1430,7 @@ Public Class iProtectDataManager
                     ul.current_zone_id = NullToInteger(dr("AREANR"), -1)
                     ul.current_zone_timestamp = NullToDate(dr("AREANRTIME")).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF")
                     'Added last seen reader id to match that of Badge activity reader as all activities are from entry point
-                    ul.last_seen_reader_id = NullToInteger(dr("R.READERID"), -1)
+                    ul.last_seen_reader_id = Me.g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(dr("READERID"), ""), "readers", "external_id")
                     ul.last_seen_timestamp = currentLastSeenValue
                     Return ul
                 End If
@@ -2016,11 +2016,11 @@ Public Class iProtectDataManager
                 Else
                     ' Every requested column is declared before reading. This makes dr("NAME")
                     ' lookups in the mappers find the column even when a row omits it; the value
-                    ' is then DBNull. The names must match the select list exactly, including
-                    ' prefixed names such as "R.READERID".
+                    ' is then DBNull. A qualified name such as "R.READERID" is declared by its
+                    ' column name, as the reply names it.
                     For Each column In lsColumns
 
-                        MyData.Columns.Add(column)
+                        MyData.Columns.Add(column.Substring(column.IndexOf(".") + 1))
 
                     Next
 

@@ -131,13 +131,14 @@ Public Class KantechDataManagerTests
         End Try
     End Sub
 
-    ' The activity pull asks for a report of the last hours and reads its events until the report's end.
+    ' The activity pull asks for a report of the last hours and reads its events until the report's end; the event's card
+    ' is the cardholder, whose badge the activity carries.
     <Fact>
-    Public Sub ActivityPullStoresTheReportedEventsWithUserReaderAndDoor()
+    Public Sub ActivityPullStoresTheReportedEventsWithUserBadgeReaderAndDoor()
         Dim host = NewHost(PORT + 5)
         Try
             host.Store.<Events>.First().Add(DoorEvent(Date.Now.AddHours(-1), "E-2"), DoorEvent(Date.Now.AddHours(-9), "E-3"))
-            Assert.Equal("E-2 Lovelace  Front door (D1) Front", PullTheActivity(SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})))
+            Assert.Equal("E-2 Lovelace 1001 Front door (D1) Front", PullTheActivity(SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})))
         Finally
             host.Stop()
         End Try

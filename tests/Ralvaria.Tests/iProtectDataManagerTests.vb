@@ -7,7 +7,7 @@ Imports Xunit
 
 Public Class iProtectDataManagerTests
 
-    Private Const PORT As Integer = 42610
+    Private Const PORT As Integer = 28610
 
     ' Areas Outside (1) and Inside (2), reader Front (5) from Outside into Inside in reader group Staff doors (10), key group
     ' Staff (20) on Inside; Ada (photo, card 1001 valid) and Alan (card 1002 not valid), seeded through the stand-in's SQL.
@@ -86,7 +86,7 @@ Public Class iProtectDataManagerTests
         End Try
     End Sub
 
-    ' Occupancy asks each zone's area for the keys in it: Ada's key is Inside since 09:30.
+    ' Occupancy asks each zone's area for the keys in it: Ada's key is Inside since 09:30, last read at the Front reader.
     <Fact>
     Public Sub OccupancyPutsUsersInTheAreaTheirKeyIsIn()
         Dim host = StartStandIn(PORT + 5)
@@ -99,7 +99,8 @@ Public Class iProtectDataManagerTests
             ht("id_prefix") = "IP" : ht("pull_data_manager_occupancy") = True
             Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync))
-            Assert.Equal("IP_1 Inside", String.Join(";", Rows("SELECT u.external_id || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+            Assert.Equal("IP_1 Inside Front", String.Join(";", Rows("SELECT u.external_id || ' ' || z.name || ' ' || r.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id " &
+                "JOIN readers r ON r.id = o.last_seen_reader_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
         Finally
             host.Stop()
         End Try
