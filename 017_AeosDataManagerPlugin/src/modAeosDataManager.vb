@@ -314,7 +314,7 @@ Partial Public Class AeosDataManager
             Dim iZone2Id As Integer = -1
             Dim lDoorInfo As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT * FROM doors where id=" & obj.door_id, conn, trans, sErr)
             If lDoorInfo IsNot Nothing AndAlso lDoorInfo.Count > 0 Then
-                iZone2Id = NullToString(lDoorInfo(0)("zone_2_id"), "")
+                iZone2Id = NullToInteger(lDoorInfo(0)("zone_2_id"), -1)
             End If
 
             Dim sCheck As String = "ENTRY"

@@ -1,7 +1,9 @@
 ' Stands in for the AEOS server that 017 AeosDataManager talks to: its SOAP web service (POST https://<host>:<port>/aeosws,
 ' Basic auth, namespace http://www.nedap.com/aeosws/schema) answering each *SearchInfo / CarrierId* request from the
 ' <Answer request="..."> lists of its store (filtered by the request's criteria, paged by its SearchRange), and its
-' TCP event socket (greeting, login, subscribeEvents, createEvent(...) kept in lstCreatedEvents, logout).
+' TCP event socket (greeting, login, subscribeEvents, createEvent(...) kept in lstCreatedEvents, logout; each event
+' line given to AddEvent is kept and sent to the subscribed clients, with a heartbeat), and an IP badge reader port
+' (StartIPBadgeReader: the card number of each framed badge is kept in lstIPBadges).
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -16,7 +18,10 @@ Public Class cAeosStandIn
     Private Shared ReadOnly SOAP As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
     Public Store As XElement
     Public ReadOnly lstCreatedEvents As New List(Of String)
-    Private m_tcp As TcpListener
+    Public ReadOnly lstEvents As New List(Of String)
+    Public ReadOnly lstIPBadges As New List(Of String)
+    Public ReadOnly lstSubscribers As New List(Of NetworkStream)
+    Private ReadOnly m_lstTcp As New List(Of TcpListener)
 
     Public Sub New(xSeed As XElement)
         Store = xSeed
@@ -57,14 +62,33 @@ Public Class cAeosStandIn
 
     ' The event socket: one thread per client, commands end with ';' and replies go back per read.
     Public Sub StartEvents(iPort As Integer)
-        m_tcp = New TcpListener(IPAddress.Loopback, iPort)
-        m_tcp.Start()
-        Dim lis = m_tcp
+        Listen(iPort, AddressOf ServeEvents)
+    End Sub
+
+    ' An IP badge reader's port: each connection writes one frame (STX, length, card data, XOR of length and data, ETX);
+    ' the card number (the data as ASCII text, or as hex digits) is kept.
+    Public Sub StartIPBadgeReader(iPort As Integer, bASCII As Boolean)
+        Listen(iPort, Sub(o)
+                          Using cli = DirectCast(o, TcpClient), ms As New MemoryStream
+                              cli.GetStream().CopyTo(ms)
+                              Dim ba = ms.ToArray()
+                              If ba.Length < 4 OrElse ba(0) <> 2 OrElse ba(1) <> ba.Length - 4 OrElse ba(ba.Length - 1) <> 3 Then Return
+                              Dim baCard = ba.Skip(2).Take(ba(1)).ToArray()
+                              If baCard.Aggregate(ba(1), Function(x, b) x Xor b) <> ba(ba.Length - 2) Then Return
+                              SyncLock lstIPBadges : lstIPBadges.Add(If(bASCII, Encoding.ASCII.GetString(baCard), BitConverter.ToString(baCard).Replace("-", ""))) : End SyncLock
+                          End Using
+                      End Sub)
+    End Sub
+
+    Private Sub Listen(iPort As Integer, serve As Action(Of Object))
+        Dim lis As New TcpListener(IPAddress.Loopback, iPort)
+        lis.Start()
+        SyncLock m_lstTcp : m_lstTcp.Add(lis) : End SyncLock
         Dim th As New Thread(Sub()
                                  Try
                                      While True
                                          Dim cli = lis.AcceptTcpClient()
-                                         Dim thc As New Thread(AddressOf ServeEvents) With {.IsBackground = True}
+                                         Dim thc As New Thread(Sub(o) serve(o)) With {.IsBackground = True}
                                          thc.Start(cli)
                                      End While
                                  Catch ex As Exception
@@ -74,14 +98,27 @@ Public Class cAeosStandIn
     End Sub
 
     Public Sub StopEvents()
-        If m_tcp IsNot Nothing Then m_tcp.Stop()
-        m_tcp = Nothing
+        SyncLock m_lstTcp
+            m_lstTcp.ForEach(Sub(l) l.Stop())
+            m_lstTcp.Clear()
+        End SyncLock
+    End Sub
+
+    ' Keeps an event line as the socket sends it (Event:GE|<fields>|) and sends it to each subscribed client.
+    Public Sub AddEvent(sEvent As String)
+        SyncLock lstSubscribers
+            lstEvents.Add(sEvent)
+            For Each nsSub In lstSubscribers.ToList()
+                Send(nsSub, sEvent & ";")
+            Next
+        End SyncLock
     End Sub
 
     Private Sub ServeEvents(o As Object)
+        Dim tmBeat As Timer = Nothing
         Using cli = DirectCast(o, TcpClient)
+            Dim ns = cli.GetStream()
             Try
-                Dim ns = cli.GetStream()
                 Send(ns, "Status:connected to AEOS" & vbCrLf)
                 Dim bLoggedIn = False
                 Dim ba(4095) As Byte
@@ -100,11 +137,17 @@ Public Class cAeosStandIn
                                 If bLoggedIn Then SyncLock lstCreatedEvents : lstCreatedEvents.Add(sArgs) : End SyncLock
                                 sb.Append("Response:" & bLoggedIn.ToString().ToLower() & ";")
                             Case "unsubscribeEvents"
+                                SyncLock lstSubscribers : lstSubscribers.Remove(ns) : End SyncLock
                                 sb.Append("Response: acknowledgement=off;")
                             Case "logout"
                                 Send(ns, "Response:;")
-                                Exit Sub
+                                Exit While
                             Case "subscribeEvents", "setEventGenerateConnection", "setRmiEventConnection", "setRmiEventFilter"
+                                ' A subscriber gets the events added from now on, and a line break each heartbeat (ms).
+                                If sCmd.StartsWith("subscribeEvents(") AndAlso bLoggedIn AndAlso tmBeat Is Nothing Then
+                                    SyncLock lstSubscribers : lstSubscribers.Add(ns) : End SyncLock
+                                    tmBeat = New Timer(Sub() Send(ns, vbCrLf), Nothing, CInt(sArgs), CInt(sArgs))
+                                End If
                                 If Not sb.ToString().Contains("Response:") Then sb.Append("Response:" & bLoggedIn.ToString().ToLower() & ";")
                         End Select
                     Next
@@ -112,12 +155,21 @@ Public Class cAeosStandIn
                 End While
             Catch ex As Exception
             End Try
+            If tmBeat IsNot Nothing Then tmBeat.Dispose()
+            SyncLock lstSubscribers : lstSubscribers.Remove(ns) : End SyncLock
         End Using
     End Sub
 
-    Private Shared Sub Send(ns As NetworkStream, s As String)
+    ' Writes under one lock, so replies, events and heartbeats don't interleave; a client gone is dropped.
+    Private Sub Send(ns As NetworkStream, s As String)
         Dim ba = Encoding.ASCII.GetBytes(s)
-        ns.Write(ba, 0, ba.Length)
+        SyncLock lstSubscribers
+            Try
+                ns.Write(ba, 0, ba.Length)
+            Catch ex As Exception
+                lstSubscribers.Remove(ns)
+            End Try
+        End SyncLock
     End Sub
 
     Public Shared Sub Main(args As String())
@@ -125,6 +177,7 @@ Public Class cAeosStandIn
         Dim host As New cAeosStandIn(XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AeosSeed.xml")))
         host.Start(iPort)
         host.StartEvents(If(args.Length > 1, CInt(args(1)), 8035))
+        If args.Length > 2 Then host.StartIPBadgeReader(CInt(args(2)), True)
         Console.WriteLine("AEOS stand-in on https://localhost:" & iPort & "/aeosws; press Enter to stop")
         Console.ReadLine()
         host.StopEvents()

@@ -117,36 +117,92 @@ Public Class AeosDataManagerTests
         End Try
     End Sub
 
+    ' After a full sync, sets under sKey the interface that mk makes for the row of badge 1001 (id, badge_type_id) and the
+    ' Front door (door_id, zone_2_id), and adds that badge's entry through the door.
+    Private Shared Function AddEntryThrough(ht As Hashtable, sKey As String, mk As Func(Of DataRow, Object)) As ACTIVITY_RESULT
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim r = Rows("SELECT b.id, b.badge_type_id, d.id AS door_id, d.zone_2_id FROM badges b, doors d WHERE b.badge_no = '1001' AND d.external_id IS NOT NULL").Rows(0)
+        Dim oModel = mk(r)
+        Using sw As New StringWriter
+            Call New XmlSerializer(oModel.GetType()).Serialize(sw, oModel)
+            ht(sKey) = sw.ToString() & vbBack
+        End Using
+        Dim dm = edm.GetInternalDM(guid)
+        dm.SetSettings(ht, modDatabase.GlobalDb())
+        Dim act As New BadgeActivityData With {.badge_id = CInt(r("id")), .badge_no = "1001", .door_id = CInt(r("door_id")), .zone_end_id = NullToInteger(r("zone_2_id"), -1), .entry_granted = True, .timestamp = Date.UtcNow}
+        Dim sErr = ""
+        AddEntryThrough = dm.AddActivity(act, Nothing, sErr)
+        ht("sync_xpe_activities") = False
+        dm.SetSettings(ht, modDatabase.GlobalDb())
+    End Function
+
     <Fact>
     Public Sub AddActivityReachesTheStandInThroughTheSocketInterface()
         Dim host = NewHost(PORT + 2)
         host.StartEvents(PORT + 3)
-        Dim dm As IDataManager = Nothing
-        Dim ht = Settings(PORT + 2)
         Try
-            Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Dim r = Rows("SELECT b.id, b.badge_type_id, d.id AS door_id, d.zone_2_id FROM badges b, doors d WHERE b.badge_no = '1001' AND d.external_id IS NOT NULL").Rows(0)
-            Dim oSocket As New SocketInterfaceModel("localhost", "AEPU1", CStr(PORT + 3), "admin", "aeos-pw", "C", CStr(r("badge_type_id")))
-            Using sw As New StringWriter
-                Call New XmlSerializer(GetType(SocketInterfaceModel)).Serialize(sw, oSocket)
-                ht("socket_interface_settings") = sw.ToString() & vbBack
-            End Using
+            Dim ht = Settings(PORT + 2)
             ht("sync_xpe_activities") = True
-            dm = edm.GetInternalDM(guid)
-            dm.SetSettings(ht, modDatabase.GlobalDb())
-            Dim act As New BadgeActivityData With {.badge_id = CInt(r("id")), .badge_no = "1001", .door_id = CInt(r("door_id")), .zone_end_id = NullToInteger(r("zone_2_id"), -1), .entry_granted = True, .timestamp = Date.UtcNow}
-            Dim sErr = ""
-            Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, dm.AddActivity(act, Nothing, sErr))
+            Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, AddEntryThrough(ht, "socket_interface_settings", Function(r) New SocketInterfaceModel("localhost", "AEPU1", CStr(PORT + 3), "admin", "aeos-pw", "C", CStr(r("badge_type_id")))))
             Dim sEvent = host.lstCreatedEvents.Single()
             Assert.StartsWith("AEOS|210|AEPU1:Front|1015|", sEvent)
             Assert.Contains("|C1001|", sEvent)
         Finally
-            If dm IsNot Nothing Then
-                ht("sync_xpe_activities") = False
-                dm.SetSettings(ht, modDatabase.GlobalDb())
-            End If
+            host.StopEvents()
+            host.Stop()
+        End Try
+    End Sub
+
+    ' The watch logs in on the event socket and subscribes: an access event the server sends there is queued, and becomes
+    ' the carrier's badge activity at its reader and door, into the door's zone.
+    <Fact>
+    Public Sub WatchStoresTheAccessEventsSentOnTheEventSocket()
+        Dim host = NewHost(PORT + 7)
+        host.StartEvents(PORT + 57)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 7)
+            ht("sync_dm_activities") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            ' The door leads from Outside into the Office, as set on the doors screen.
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_1_id = (SELECT id FROM zones WHERE name = 'Outside'), zone_2_id = (SELECT id FROM zones WHERE name = 'Office') WHERE name = 'Front'", ""))
+            Assert.True(edm.Start(""))
+            For i = 1 To 150
+                If host.lstSubscribers.Count > 0 Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
+            host.AddEvent("Event:GE|7|1|0|AEPU1:Front in|1015|20260105|101200|Card 0001001|Lovelace, Ada||1|101|")
+            Assert.Equal("1", Bosch5DataManagerTests.WaitFor("SELECT count(*) FROM software_event_queue", "1"))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), AeosDataManager)
+            dm.StopWatchingTables()
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("Lovelace 1001 Front in Front Office", CStr(Assert.Single(Rows("SELECT u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || z.name FROM badge_activities a " &
+                "JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id JOIN zones z ON z.id = a.zone_end_id").Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.StopEvents()
+            host.Stop()
+        End Try
+    End Sub
+
+    ' With IP badges on, an activity goes as a badge frame to the IP badge reader mapped to its door, direction and badge
+    ' type, with the mapping's prefix and zero padding.
+    <Fact>
+    Public Sub AddActivitySendsTheBadgeToTheIPBadgeReaderOfItsDoor()
+        Dim host = NewHost(PORT + 8)
+        host.StartIPBadgeReader(PORT + 9, True)
+        Try
+            Dim ht = Settings(PORT + 8)
+            ht("use_ip_badge") = True
+            Assert.Equal(ACTIVITY_RESULT.RESULT_SUCCESS, AddEntryThrough(ht, "ip_badge_settings", Function(r) New IPBadgeInterfaceModel("ENTRY", CStr(r("door_id")), True, "localhost", CStr(PORT + 9), CStr(r("badge_type_id")), "C", 6)))
+            For i = 1 To 50
+                If host.lstIPBadges.Count > 0 Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
+            Assert.Equal("C001001", Assert.Single(host.lstIPBadges))
+        Finally
             host.StopEvents()
             host.Stop()
         End Try
