@@ -3,8 +3,8 @@
 ' (header DIT_XPE_TKACC) GET cardholder|badge|reader|zone|door|timezone|accessRule|badgeRule|activity?page=&size=
 ' [&userId=&badgeId=&ruleId=] -> {data, pagingInfo {pageNo, pageSize, pageCount, totalRecordCount}} and POST activity.
 ' It answers from its store {"client_id", "client_secret", "<entity>": [records as the panel sends them]}, a JSON seed.
-' Its ASP.NET Core SignalR hub /CALLARELApi/api/messages/xpehub (JSON hub protocol on the long-polling transport:
-' POST negotiate, GET polls, POST sends, DELETE closes) pushes each event given to PushEvent as "RalvariaEvents".
+' Its ASP.NET Core SignalR hub /CALLARELApi/api/messages/xpehub (cStandInCoreHub: JSON hub protocol on the long-polling
+' transport) pushes each event given to PushEvent as "RalvariaEvents".
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -13,16 +13,16 @@ Public Class cMultiAccessStandIn
     Private Const BASE As String = "/CALLARELApi/api/XPEIntegration/"
     Private Const HUB_PATH As String = "/CALLARELApi/api/messages/xpehub"
     Private m_sToken As String = ""
-    Private ReadOnly m_setOpen As New HashSet(Of String) ' negotiated connection tokens
-    Private ReadOnly m_dicPolls As New Dictionary(Of String, Text.StringBuilder) ' token after its handshake -> frames not yet polled
+    Private ReadOnly m_hub As cStandInCoreHub
 
     Public Sub New(store As JObject)
         MyBase.New(store)
+        m_hub = New cStandInCoreHub(store)
     End Sub
 
     Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim sPath = req.Url.AbsolutePath
-        If sPath.StartsWith(HUB_PATH) Then Return Hub(req, sBody)
+        If sPath.StartsWith(HUB_PATH) Then Return m_hub.Answer(req, sBody)
         If Not sPath.StartsWith(BASE) Then Return 404
         Dim sEntity = sPath.Substring(BASE.Length)
         If req.HttpMethod = "POST" AndAlso sEntity = "getAccessToken/XPE" Then
@@ -53,46 +53,9 @@ Public Class cMultiAccessStandIn
                                      {"pageCount", CInt(Math.Ceiling(lst.Count / iSize))}, {"totalRecordCount", lst.Count}}}}
     End Function
 
-    ' Runs under the store's lock; a poll waits on it (released) up to 10 s for frames.
-    Private Function Hub(req As HttpListenerRequest, sBody As String) As Object
-        Dim sId = req.QueryString("id")
-        If req.Url.AbsolutePath.EndsWith("/negotiate") Then
-            sId = Guid.NewGuid().ToString("N")
-            m_setOpen.Add(sId)
-            Return New JObject From {{"negotiateVersion", 1}, {"connectionId", sId}, {"connectionToken", sId},
-                {"availableTransports", New JArray(New JObject From {{"transport", "LongPolling"}, {"transferFormats", New JArray("Text")}})}}
-        End If
-        If sId Is Nothing OrElse Not m_setOpen.Contains(sId) Then Return 404
-        Select Case req.HttpMethod
-            Case "DELETE"
-                m_setOpen.Remove(sId) : m_dicPolls.Remove(sId)
-                Threading.Monitor.PulseAll(Store)
-                Return 202
-            Case "POST" ' the handshake is answered; pings and other frames are taken
-                If sBody.Contains("""protocol""") Then m_dicPolls(sId) = New Text.StringBuilder("{}" & ChrW(&H1E))
-                Threading.Monitor.PulseAll(Store)
-                Return ""
-        End Select
-        If Not m_dicPolls.ContainsKey(sId) Then Return "" ' polls before the handshake end at once
-        Dim dtEnd = Date.UtcNow.AddSeconds(10)
-        While m_setOpen.Contains(sId) AndAlso m_dicPolls(sId).Length = 0 AndAlso Date.UtcNow < dtEnd
-            Threading.Monitor.Wait(Store, 500)
-        End While
-        If Not m_setOpen.Contains(sId) Then Return 204
-        Dim sFrames = m_dicPolls(sId).ToString()
-        m_dicPolls(sId).Clear()
-        Return Text.Encoding.UTF8.GetBytes(sFrames)
-    End Function
-
     ' Sends an event (the panel's SCSMAEventData JSON) to every hub connection.
     Public Sub PushEvent(jEvent As JObject)
-        Dim sFrame = New JObject From {{"type", 1}, {"target", "RalvariaEvents"}, {"arguments", New JArray(jEvent.ToString(Newtonsoft.Json.Formatting.None))}}.ToString(Newtonsoft.Json.Formatting.None) & ChrW(&H1E)
-        SyncLock Store
-            For Each sb In m_dicPolls.Values
-                sb.Append(sFrame)
-            Next
-            Threading.Monitor.PulseAll(Store)
-        End SyncLock
+        m_hub.Push("RalvariaEvents", New JArray(jEvent.ToString(Newtonsoft.Json.Formatting.None)))
     End Sub
 End Class
 

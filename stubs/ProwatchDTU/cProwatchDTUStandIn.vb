@@ -4,7 +4,9 @@
 ' logical devices, logical devices with hardware, clearance codes with their devices, badges with cards, badge blobs,
 ' area occupants), seeded from a JSON file of those lists, and keeps the reader events it is given. Every call must
 ' carry the store's Login and Password as HTTP Basic credentials (TransportCredentialOnly); others are refused.
-' Its live events (SignalR 2 "PWEventService", 054's cPWEventsHub) are served on the same port under /pwevents/signalr.
+' Its live events (SignalR 2 "PWEventService", 054's cPWEventsHub) are served on the same port under /pwevents/signalr;
+' its data changes (cPWDataService, /PWDataService) on a port of their own: a badge given to ChangeBadge replaces the
+' one with its BadgeID (or is added) and goes to the subscribers as a change of BADGE.
 Imports System.ServiceModel
 Imports Newtonsoft.Json
 Imports ProwatchDTUDataManagerPlugin.PwDtuServiceReference
@@ -49,13 +51,15 @@ Namespace Global.ProwatchDTUStandIn
     Public Class cProwatchDTUStandIn
         Public ReadOnly Store As cPwDtuStore
         Public ReadOnly LiveEvents As New ProwatchDTUDataManagerPlugin.cPWEventsHub
+        Public ReadOnly DataChanges As New ProwatchDTUDataManagerPlugin.cPWDataService
         Private m_host As ServiceHost
 
         Public Sub New(Optional sSeedJson As String = "{}")
             Store = JsonConvert.DeserializeObject(Of cPwDtuStore)(sSeedJson)
         End Sub
 
-        Public Sub Start(iPort As Integer)
+        ' iDataChangePort: the data-change service's port (0: not served).
+        Public Sub Start(iPort As Integer, Optional iDataChangePort As Integer = 0)
             m_host = New ServiceHost(New cPwDtuService(Store))
             Dim b As New BasicHttpBinding(BasicHttpSecurityMode.TransportCredentialOnly) With {.MaxReceivedMessageSize = Int32.MaxValue}
             b.Security.Transport.ClientCredentialType = HttpClientCredentialType.Basic
@@ -67,16 +71,26 @@ Namespace Global.ProwatchDTUStandIn
             m_host.Description.Behaviors.Add(sc)
             m_host.Open()
             LiveEvents.Start("http://*:" & iPort & "/") ' WCF listens on every address of the port
+            If iDataChangePort <> 0 Then DataChanges.Start(iDataChangePort)
         End Sub
 
         Public Sub [Stop]()
             m_host.Abort()
             LiveEvents.Stop()
+            DataChanges.Stop()
+        End Sub
+
+        ' sBadgeJson: a badge of the store's Badges list, as the seed gives it.
+        Public Sub ChangeBadge(sBadgeJson As String)
+            Dim b = JsonConvert.DeserializeObject(Of PwBadge)(sBadgeJson)
+            Store.Badges.RemoveAll(Function(x) x.BadgeID = b.BadgeID)
+            Store.Badges.Add(b)
+            DataChanges.Changed("BADGE", b.BadgeID)
         End Sub
 
         Public Shared Sub Main(args As String())
             Dim host As New cProwatchDTUStandIn(If(args.Length > 1, IO.File.ReadAllText(args(1)), "{}"))
-            host.Start(CInt(args(0)))
+            host.Start(CInt(args(0)), If(args.Length > 2, CInt(args(2)), 0))
             Console.WriteLine("DTU service stand-in on http://localhost:" & args(0) & "/ProWatch/DTUService; Enter stops it.")
             Console.ReadLine()
             host.Stop()

@@ -3,7 +3,8 @@
 ' (paged, or those whose LastModified lies between two times), badge photos (one by one, and paged as "blobs"), and reader events posted to events/reader. It answers from the JSON store it is seeded with
 ' (a seed file: an object holding those lists, "photos" by badge ID, optional "login"/"password") and keeps the
 ' events it is given in the store's "events" list. Its live events (PWEventService, cPWEventsHub) are served on the same
-' port under /pwevents/signalr.
+' port under /pwevents/signalr; its data changes (cPWDataService, /PWDataService) on a port of their own: a badge given
+' to ChangeBadge replaces the one with its BadgeID (or is added) and goes to the subscribers as a change of BADGE.
 Imports System.Net
 Imports System.Text
 Imports Newtonsoft.Json.Linq
@@ -12,20 +13,33 @@ Public Class cProwatchRESTHost
     Inherits cStandInHttpListener
 
     Public ReadOnly LiveEvents As New cPWEventsHub
+    Public ReadOnly DataChanges As New cPWDataService
 
     Public Sub New(oSeed As JObject)
         MyBase.New(oSeed)
         If Store("events") Is Nothing Then Store("events") = New JArray
     End Sub
 
-    Public Overloads Sub Start(iPort As Integer)
+    ' iDataChangePort: the data-change service's port (0: not served).
+    Public Overloads Sub Start(iPort As Integer, Optional iDataChangePort As Integer = 0)
         MyBase.Start(iPort)
         LiveEvents.Start("http://localhost:" & iPort & "/")
+        If iDataChangePort <> 0 Then DataChanges.Start(iDataChangePort)
     End Sub
 
     Public Overrides Sub [Stop]()
         MyBase.Stop()
         LiveEvents.Stop()
+        DataChanges.Stop()
+    End Sub
+
+    Public Sub ChangeBadge(jBadge As JObject)
+        SyncLock Store
+            Dim lst = List("badges")
+            lst.Where(Function(x) CStr(x("BadgeID")) = CStr(jBadge("BadgeID"))).ToList().ForEach(Sub(x) x.Remove())
+            lst.Add(jBadge)
+        End SyncLock
+        DataChanges.Changed("BADGE", CStr(jBadge("BadgeID")))
     End Sub
 
     Private Function List(sName As String) As JArray
@@ -74,6 +88,8 @@ Public Class cProwatchRESTHost
                 ElseIf a.Length = 3 AndAlso a(2) = "photo" Then
                     Dim p = CType(Store("photos"), JObject)?.Properties().FirstOrDefault(Function(x) x.Name.ToLowerInvariant() = a(1))
                     Return If(p Is Nothing, Nothing, p.Value)
+                ElseIf a.Length = 3 Then ' badges/<BadgeID>/<with cards>
+                    Return New JArray(List("badges").Where(Function(x) CStr(x("BadgeID")).ToLowerInvariant() = a(1)))
                 End If
                 Return List("badges")
             Case Else
@@ -86,7 +102,7 @@ End Class
 Public Module modMain
     Public Sub Main(args As String())
         Dim host As New cProwatchRESTHost(JObject.Parse(IO.File.ReadAllText(args(1))))
-        host.Start(CInt(args(0)))
+        host.Start(CInt(args(0)), If(args.Length > 2, CInt(args(2)), 0))
         Console.WriteLine("Listening on http://localhost:" & args(0) & "/pwapi/ - Enter to stop")
         Console.ReadLine()
         host.Stop()

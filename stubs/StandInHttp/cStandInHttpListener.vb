@@ -28,7 +28,7 @@ Public MustInherit Class cStandInHttpListener
     End Sub
 
     Public Overridable Sub [Stop]()
-        m_listener.Close()
+        m_listener?.Close()
     End Sub
 
     Private Sub OnRequest(ar As IAsyncResult)

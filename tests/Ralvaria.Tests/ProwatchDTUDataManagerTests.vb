@@ -97,18 +97,23 @@ Public Class ProwatchDTUDataManagerTests
     End Sub
 
     ' An event of a watched code pushed through PWEventService (beside the DTU service) is queued and becomes Ada's
-    ' badge activity at the gate reader and its door.
+    ' badge activity at the gate reader and its door; a badge changed in the server's store, pushed by its data-change
+    ' service (/PWDataService on signalr_data_change_port), is queued and synced: its cardholder and badge land.
     <Fact>
-    Public Sub AnEventPushedThroughTheEventServiceBecomesABadgeActivity()
+    Public Sub AnEventAndADataChangePushedWhileWatchingLand()
         Dim ht = Settings(PORT + 5)
-        ht("signalr_events_port") = CStr(PORT + 5) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("signalr_data_changes_enabled") = False
+        ht("signalr_events_port") = CStr(PORT + 5) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("signalr_data_change_port") = CStr(PORT + 6)
         Dim host As New cProwatchDTUStandIn(Seed())
-        host.Start(PORT + 5)
+        host.Start(PORT + 5, PORT + 6)
         Try
-            Dim dm = ProwatchRESTDataManagerTests.WatchWhile(ht, Sub() host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E7','EventCode':1,'EventDate':'2026-03-01T09:30:00','HardwareID':'H1'," &
-                                                   "'Badge':{'BadgeID':'B2','FirstName':'Alan','LastName':'Turing'},'Card':{'CardNumber':'1002'}}")), "SELECT id FROM software_event_queue")
+            Dim dm = ProwatchRESTDataManagerTests.WatchWhile(ht, Sub()
+                                                                     host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E7','EventCode':1,'EventDate':'2026-03-01T09:30:00','HardwareID':'H1'," &
+                                                                         "'Badge':{'BadgeID':'B2','FirstName':'Alan','LastName':'Turing'},'Card':{'CardNumber':'1002'}}"))
+                                                                     host.ChangeBadge(Person("0x4233", "Grace", "Hopper", "1003"))
+                                                                 End Sub, "SELECT 1 WHERE (SELECT count(*) FROM software_event_queue) = 2")
             dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
             Assert.Equal("1002 Turing Gate reader H1", Q(ProwatchRESTDataManagerTests.ACTIVITY))
+            Assert.Equal("Hopper 1003", Q(ProwatchRESTDataManagerTests.CHANGED))
         Finally
             host.Stop()
         End Try

@@ -162,6 +162,25 @@ Public Class ProwatchRESTDataManagerTests
         Next
     End Sub
 
+    ' A badge changed in the server's store is pushed by its data-change service (/PWDataService on signalr_data_change_port),
+    ' queued in the program database and synced: its cardholder and badge land.
+    <Fact>
+    Public Sub ABadgeChangePushedThroughTheDataServiceIsSynced()
+        Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 8)
+        ht("signalr_data_change_port") = CStr(PORT + 9) : ht("signalr_events_enabled") = False : ht("sync_dm_activities") = True
+        Dim host As New cProwatchRESTHost(Seed())
+        host.Start(PORT + 8, PORT + 9)
+        Try
+            Dim dm = WatchWhile(ht, Sub() host.ChangeBadge(JObject.Parse(Person("0x4233", "Grace", "Hopper", "1003"))), "SELECT id FROM software_event_queue")
+            dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
+            Assert.Equal("Hopper 1003", Q(CHANGED))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    Friend Const CHANGED As String = "SELECT u.last_name || ' ' || b.badge_no FROM users u JOIN badges b ON b.user_id = u.id WHERE u.first_name = 'Grace'"
+
     ' A partial sync asks once for the badges modified since the last sync, and brings only those.
     <Fact>
     Public Sub PartialSyncBringsTheBadgesModifiedSinceTheLastSync()
