@@ -88,7 +88,7 @@ Public Class cProwatchRESTHost
                 ElseIf a.Length = 3 AndAlso a(2) = "photo" Then
                     Dim p = CType(Store("photos"), JObject)?.Properties().FirstOrDefault(Function(x) x.Name.ToLowerInvariant() = a(1))
                     Return If(p Is Nothing, Nothing, p.Value)
-                ElseIf a.Length = 3 Then ' badges/<BadgeID>/<with cards>
+                ElseIf a.Length = 3 AndAlso (a(2) = "true" OrElse a(2) = "false") Then ' badges/<BadgeID>/<with cards>
                     Return New JArray(List("badges").Where(Function(x) CStr(x("BadgeID")).ToLowerInvariant() = a(1)))
                 End If
                 Return List("badges")
