@@ -41,12 +41,14 @@ Public Class AmagDataManagerTests
 
     ' On the SqlServerTds stand-in (multiMAX, multiMaxImport; Seeds/*.sql): the full sync brings the cardholders
     ' with cards not lost, their badges, companies, readers (device type 82), time codes and groups, and a sent
-    ' activity lands in multiMaxImport's TxnImportTable.
+    ' activity lands in multiMaxImport's TxnImportTable; the activity pull runs the site's query over the transactions
+    ' of the last hours after the highest TxnID: a card's entry at the door's reader lands, a card without badge not.
     <Fact>
-    Public Sub FullSyncAndSentActivityGoThroughTheSqlServerDatabases()
+    Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases()
         Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
         Dim guid As Guid
-        Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2}}
+        Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2},
+            {"sync_dm_activities", True}, {"HoursOfActivitiesDownload", 24}, {"ActivityPullQuery", "SELECT TxnID, DateTimeOfTxn, CardID, DeviceID, ResponseMnemonic FROM [multiMAX].[dbo].[ViewTxnTable] WHERE TxnID > {0} AND DateTimeOfTxn > DATEADD(hour, -{1}, GETDATE()) ORDER BY TxnID"}}
         Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
         dm.StartWatchingTables()
@@ -61,8 +63,27 @@ Public Class AmagDataManagerTests
             Dim sErr As String = ""
             Assert.True(Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS = dm.AddActivity(act, Nothing, sErr), sErr)
             Assert.Equal("Gate In Grace Hopper 11", Bosch5DataManagerTests.SqlRows(server, "multiMaxImport", "SELECT WhereField, FirstName, LastName, DeviceID FROM TxnImportTable"))
+            Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.DMActivitySync))
+            Assert.Equal("2 Hopper 4401 Gate In Test Door True", Bosch5DataManagerTests.WaitFor("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", "2 Hopper 4401 Gate In Test Door True"))
         Finally
             dm.StopWatchingTables()
+            server.Dispose()
+        End Try
+    End Sub
+
+    ' The partial sync reads the cardholders multiMAXExport's DataExportTable stamped since the last partial sync
+    ' (within a day) and brings those, with their badges, and the rest of the lists; it keeps the newest stamp.
+    <Fact>
+    Public Sub PartialSyncBringsTheCardholdersExportedSinceTheLastSync()
+        Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMAXExport")
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"SoftwareEdition", 2}, {"UsersPerQuery", 50}}, guid)
+        Try
+            Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.PartialDataSync))
+            Assert.Equal("4401 Grace Hopper Northwind", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id", "4401 Grace Hopper Northwind"))
+            Assert.Equal("Gate In;Gate Out", Bosch5DataManagerTests.WaitFor("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name", "Gate In;Gate Out"))
+            Assert.True(CDate(edm.GetInternalDM(guid).GetSettings()("last_partial_sync")) > Date.Now.AddHours(-2))
+        Finally
             server.Dispose()
         End Try
     End Sub

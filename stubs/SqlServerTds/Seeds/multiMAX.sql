@@ -1,10 +1,12 @@
 -- Seed of the AMAG multiMAX database (001): companies, cardholders with their cards (dbo views), readers (device
 -- type 82), time codes with daily intervals, reader groups and access codes with their readers, and the access
--- rights of cardholders (schema Reporting), a face image. Two cardholders: one with a lost card.
+-- rights of cardholders (schema Reporting), a face image, the transactions (ViewTxnTable, what a site's activity
+-- pull query reads; ResponseMnemonic 17238 is an entry). Two cardholders: one with a lost card.
 CREATE TABLE IF NOT EXISTS ViewCompany (CompanyID INTEGER, CompanyName TEXT);
 CREATE TABLE IF NOT EXISTS ViewCardHolderTable (CardID INTEGER, FirstName TEXT, LastName TEXT, InitLet TEXT, CompanyID INTEGER, Visitor INTEGER, PersonIdentifier TEXT);
 CREATE TABLE IF NOT EXISTS ViewCardInfoTable (CardInfoID INTEGER, CardID INTEGER, CardNumber INTEGER, ActiveDateTime TEXT, InactiveDateTime TEXT, ExpirationDateTime TEXT, Inactive INTEGER, ForcedInactive INTEGER, IndividualForcedInactive INTEGER, Lost INTEGER, StopBadge INTEGER, PINNumber TEXT, IDSCode TEXT, CardUsageRemaining INTEGER, CustomerCodeNumber INTEGER, CardIssueLevel INTEGER, SystemCode INTEGER);
-CREATE TABLE IF NOT EXISTS ViewVisitorTable (CardID INTEGER, Status INTEGER);
+CREATE TABLE IF NOT EXISTS ViewVisitorTable (CardID INTEGER, Status INTEGER, LastSignInDateTime DATETIME, LastSignOutDateTime DATETIME);
+CREATE TABLE IF NOT EXISTS ViewTxnTable (TxnID INTEGER, DateTimeOfTxn DATETIME, CardID INTEGER, DeviceID INTEGER, ResponseMnemonic INTEGER);
 CREATE TABLE IF NOT EXISTS AllDevicesInfoView (DeviceID INTEGER, DeviceName TEXT, DeviceType INTEGER);
 CREATE TABLE IF NOT EXISTS "Reporting.CardHolderImage" (CardId INTEGER, FaceImage BLOB);
 CREATE TABLE IF NOT EXISTS "Reporting.Readers" (ReaderID INTEGER, ReaderName TEXT);
@@ -34,3 +36,5 @@ INSERT INTO "Reporting.AccessCodesReaderGroups" VALUES (31, 21, 3);
 INSERT INTO "Reporting.CardHolderAccessRightsReaderGroups" VALUES (101, 21, 'Gates', 3);
 INSERT INTO "Reporting.CardHolderAccessRightsReaders" VALUES (101, 11, 3);
 INSERT INTO "Reporting.CardHolderAccessRightsAccessCodes" VALUES (101, 31);
+INSERT INTO ViewTxnTable VALUES (1, strftime('%Y-%m-%d %H:%M:%S', 'now', 'localtime', '-3 days'), 101, 11, 17238),
+  (2, strftime('%Y-%m-%d %H:%M:%S', 'now', 'localtime', '-1 hours'), 101, 11, 17238), (3, strftime('%Y-%m-%d %H:%M:%S', 'now', 'localtime', '-50 minutes'), 102, 11, 17238);
