@@ -7,6 +7,8 @@ Imports System.Reflection
 ' - Mono's System.Web (reached through HttpUtility, which RestSharp calls) swaps ConfigurationManager over to its web
 '   configuration, which does not hold this assembly's config: a WCF binding named there (006's) is then not found.
 ' Each test ends with no ambient transaction and with the configuration the test run started with.
+' The thread pool starts with at least 32 threads: on a two-core machine Mono's pool starts with two and adds more slowly
+' than the stand-ins' listeners and the plug-ins' watchers take them, so later tests' timers and callbacks waited too long.
 <Assembly: MonoStateReset>
 
 <AttributeUsage(AttributeTargets.Assembly)>
@@ -18,6 +20,7 @@ Public Class MonoStateResetAttribute
 
     Public Overrides Sub Before(methodUnderTest As MethodInfo)
         If s_oConfigSystem Is Nothing AndAlso s_fldConfigSystem IsNot Nothing Then s_oConfigSystem = s_fldConfigSystem.GetValue(Nothing)
+        Threading.ThreadPool.SetMinThreads(Math.Max(32, Environment.ProcessorCount), Math.Max(32, Environment.ProcessorCount))
     End Sub
 
     Public Overrides Sub After(methodUnderTest As MethodInfo)
