@@ -108,7 +108,8 @@ namespace System.Messaging
 		public IAsyncResult BeginPeek()
 		{
 			var token = _cts.Token;
-			var task = Task.Run(() =>
+			// On a thread of its own: a peek waits as long as the queue stays empty and would hold a pool thread all that time.
+			var task = Task.Factory.StartNew(() =>
 			{
 				while (true)
 				{
@@ -120,7 +121,7 @@ namespace System.Messaging
 					}
 					Thread.Sleep(50);
 				}
-			}, token);
+			}, token, TaskCreationOptions.LongRunning, TaskScheduler.Default);
 			task.ContinueWith(t => PeekCompleted?.Invoke(this, new PeekCompletedEventArgs(t)), TaskContinuationOptions.OnlyOnRanToCompletion);
 			return task;
 		}
