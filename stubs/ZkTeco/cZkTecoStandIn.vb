@@ -51,7 +51,8 @@ Namespace Global.ZkTecoStandIn
                                                  Try
                                                      serve(l.GetContext())
                                                  Catch ex As Exception
-                                                     If Not l.IsListening Then Return
+                                                     ' Mono's closed listener still says it is listening; its GetContext throws ObjectDisposedException.
+                                                     If Not l.IsListening OrElse TypeOf ex Is ObjectDisposedException Then Return
                                                  End Try
                                              End While
                                          End Sub)
