@@ -1,7 +1,7 @@
 ' Stand-in for the access server: its REST API (http://localhost:<restPort>/api/..., access_token: person/getLargestPin,
 ' person/list, accLevel/list, reader/accList, PersArea/area/list, transaction/list, answering {"code":0,"data":...}), the device push
-' protocol on <pushPort> (/iclock/cdata, /iclock/registry, /iclock/push, /iclock/ping; rtlog records of a registered
-' device are kept) and its PostgreSQL database (db "standin_zkteco", tables acc_door and acc_level_door). It keeps the
+' protocol on <pushPort> (/iclock/cdata, /iclock/registry, /iclock/push, /iclock/ping; rtlog records and pings of a
+' registered device are kept) and its PostgreSQL database (db "standin_zkteco", tables acc_door and acc_level_door). It keeps the
 ' persons, levels, readers, areas and transactions it is given (a JSON seed: {"persons":[..],"levels":[..],"readers":[..],"areas":[..],"transactions":[..]}).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
@@ -15,6 +15,7 @@ Namespace Global.ZkTecoStandIn
         ' Device serial no. -> registry code and session id; the rtlog lines each device sent.
         Public ReadOnly Devices As New Dictionary(Of String, String())
         Public ReadOnly RtLogs As New List(Of String)
+        Public ReadOnly Pings As New List(Of String) ' serial numbers of the registered devices' pings, in turn
         Private ReadOnly m_lstListeners As New List(Of HttpListener)
 
         Public Sub New(sAccessToken As String, seed As JObject)
@@ -145,6 +146,7 @@ Namespace Global.ZkTecoStandIn
                             Reply(ctx, 200, "OK", "text/plain")
                         End If
                     Case "/iclock/ping"
+                        If bKnown Then Pings.Add(sSN)
                         Reply(ctx, If(bKnown, 200, 406), If(bKnown, "OK", "406"), "text/plain")
                     Case Else
                         Reply(ctx, 404, "", "text/plain")

@@ -81,6 +81,9 @@ Public Class ZkTecoDataManagerTests
             Dim sLog = String.Join(vbTab, host.RtLogs)
             Assert.Contains("time=2024-05-01 10:00:00" & vbTab & "pin=101" & vbTab & "cardno=3E9" & vbTab & "eventaddr=1", sLog)
             Assert.Contains("index=77", sLog)
+            ' The heartbeat the plug-in's timer runs pings as the registered device.
+            Assert.True(DirectCast(edm.GetInternalDM(guid), ZkTecoDataManagerPlugin.ZkTecoDataManager).GetHeartBeat())
+            Assert.Equal({"DEV1"}, host.Pings)
         Finally
             host.Stop()
         End Try
