@@ -7,7 +7,7 @@ Imports Xunit
 
 ' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
 ' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
-' badge 5002 lost)) on port 41720 (the sync tests on 43100-43103). The plug-in keeps its REST client for the life of an instance.
+' badge 5002 lost)) on port 41720 (the sync tests on 43100-43102, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
 Public Class AvigilonACMDataManagerTests
 
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
@@ -100,13 +100,13 @@ Public Class AvigilonACMDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(43102)
-            ht("id_prefix") = "AV" : ht("xml_events_port") = "43103" : ht("enable_msmq") = True
+            ht("id_prefix") = "AV" : ht("xml_events_port") = "28703" : ht("enable_msmq") = True : ht("msmq_name") = ".\Private$\" & System.Guid.NewGuid().ToString("N")
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
             Threading.Thread.Sleep(500)
-            Using tc As New Net.Sockets.TcpClient("127.0.0.1", 43103)
+            Using tc As New Net.Sockets.TcpClient("127.0.0.1", 28703)
                 Dim ba = Text.Encoding.ASCII.GetBytes("<EVENT><cn>e1</cn><plasectrxEvtypeaddress>8</plasectrxEvtypeaddress><plasectrxIdentityDN>cn=1001,ou=identities,dc=plasec</plasectrxIdentityDN>" &
                     "<plasectrxSourceDN>cn=d1,ou=doors,dc=plasec</plasectrxSourceDN><plasectrxCardno>5001</plasectrxCardno><plasectrxPaneldateUTC>20260102030405Z</plasectrxPaneldateUTC></EVENT>")
                 tc.GetStream().Write(ba, 0, ba.Length)

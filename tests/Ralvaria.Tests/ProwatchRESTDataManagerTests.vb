@@ -148,7 +148,7 @@ Public Class ProwatchRESTDataManagerTests
     Public Sub AnEventPushedThroughTheEventServiceBecomesABadgeActivity()
         For Each bMsmq In {False, True}
         Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 5)
-        ht("signalr_events_port") = CStr(PORT + 5) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("signalr_data_changes_enabled") = False
+        ht("signalr_events_port") = CStr(PORT + 5) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("signalr_data_changes_enabled") = False : ht("msmq_name") = ".\Private$\" & Guid.NewGuid().ToString("N")
         Dim host As New cProwatchRESTHost(Seed())
         host.Start(PORT + 5)
         Try

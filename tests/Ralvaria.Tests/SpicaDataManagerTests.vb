@@ -91,7 +91,7 @@ Public Class SpicaDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(43010)
-            ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("id_prefix") = "SP"
+            ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("id_prefix") = "SP" : ht("msmq_name") = ".\Private$\" & System.Guid.NewGuid().ToString("N")
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
