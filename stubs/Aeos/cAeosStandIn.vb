@@ -2,7 +2,7 @@
 ' Basic auth, namespace http://www.nedap.com/aeosws/schema) answering each *SearchInfo / CarrierId* request from the
 ' <Answer request="..."> lists of its store (filtered by the request's criteria, paged by its SearchRange), and its
 ' TCP event socket (greeting, login, subscribeEvents, createEvent(...) kept in lstCreatedEvents, logout; each event
-' line given to AddEvent is kept and sent to the subscribed clients, with a heartbeat), and an IP badge reader port
+' line given to AddEvent is sent to the subscribed clients, with a heartbeat), and an IP badge reader port
 ' (StartIPBadgeReader: the card number of each framed badge is kept in lstIPBadges).
 Imports System.IO
 Imports System.Net
@@ -18,7 +18,6 @@ Public Class cAeosStandIn
     Private Shared ReadOnly SOAP As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
     Public Store As XElement
     Public ReadOnly lstCreatedEvents As New List(Of String)
-    Public ReadOnly lstEvents As New List(Of String)
     Public ReadOnly lstIPBadges As New List(Of String)
     Public ReadOnly lstSubscribers As New List(Of NetworkStream)
     Private ReadOnly m_lstTcp As New List(Of TcpListener)
@@ -104,10 +103,9 @@ Public Class cAeosStandIn
         End SyncLock
     End Sub
 
-    ' Keeps an event line as the socket sends it (Event:GE|<fields>|) and sends it to each subscribed client.
+    ' Sends an event line as the socket sends it (Event:GE|<fields>|) to each subscribed client.
     Public Sub AddEvent(sEvent As String)
         SyncLock lstSubscribers
-            lstEvents.Add(sEvent)
             For Each nsSub In lstSubscribers.ToList()
                 Send(nsSub, sEvent & ";")
             Next

@@ -289,9 +289,7 @@ Public Class ServicesHostTests
         Dim Texts = Function() sms.Store("messages").Select(Function(m) CStr(m("to")) & " " & CStr(m("body")).Split({vbCr, vbLf}, StringSplitOptions.None)(0)).OrderBy(Function(x) x).ToList()
         Try
             Using wc As New WebClient()
-                For Each sReq In {"rfid_alert&message_content=Tag lost"}
-                    Assert.Equal("OK", wc.UploadString(sURL, $"request={sReq}&reader_id=2&timestamp=2026-01-05 08:00:00"))
-                Next
+                Assert.Equal("OK", wc.UploadString(sURL, "request=rfid_alert&message_content=Tag lost&reader_id=2&timestamp=2026-01-05 08:00:00"))
                 host.DataManagerLoggedEvent(Guid.NewGuid(), "Sync failed", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                 For i = 1 To 200
                     If Texts().Count >= 3 Then Exit For
