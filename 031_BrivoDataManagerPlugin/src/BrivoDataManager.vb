@@ -1337,13 +1337,13 @@ Public Class BrivoDataManager
         Dim actor As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.JsonConvert.DeserializeObject(NullToString(c("actor")))
 
         If actor IsNot Nothing AndAlso actor.ContainsKey("id") Then
-            item.external_id = actor("id")
+            item.external_id = GetExternalIDPrefix() & NullToString(actor("id"))
         Else
             Return Nothing
         End If
 
         If site IsNot Nothing Then
-            item.current_zone_id = g_dbConn.GetIDFromField(site("id"), "zones", "external_id", -1)
+            item.current_zone_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & NullToString(site("id")), "zones", "external_id", -1)
             item.current_zone_timestamp = NullToDate(c("occurred"))
         End If
 

@@ -131,6 +131,25 @@ Public Class BrivoDataManagerPluginTests
         End Try
     End Sub
 
+    ' Occupancy reads the access events: each actor goes into the zone of the event's site; with an id prefix as without.
+    <Fact>
+    Public Sub OccupancySyncPutsEachActorInTheZoneOfTheEventsSite()
+        Dim host As New cBrivoStandIn(Seed())
+        host.Start(24100)
+        Try
+            For Each sPrefix In {"", "BV"}
+                Dim guid As Guid
+                Dim ht = Settings(24100)
+                ht("id_prefix") = sPrefix
+                Dim edm = StartDataManager(DATAMANAGER_TYPE.BRIVO, ht, guid)
+                Assert.True(edm.GetConnectedStatus(guid, "") AndAlso edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync))
+                Assert.Equal("Lovelace HQ", Value("SELECT u.last_name, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id"))
+            Next
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' Watching serves the webhook and subscribes it; an access event the stand-in posts there becomes a badge activity;
     ' stopping removes the subscription.
     <Fact>
