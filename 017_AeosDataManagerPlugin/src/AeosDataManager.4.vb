@@ -450,9 +450,6 @@ Partial Public Class AeosDataManager
             If String.IsNullOrEmpty(AccessPointId) Then
                 Return Nothing
             End If
-            If Not String.IsNullOrEmpty(CarrierId) Then
-                Return Nothing
-            End If
 
             ' Set External ID
             activity.external_id = id
@@ -504,9 +501,9 @@ Partial Public Class AeosDataManager
             If htUsers IsNot Nothing Then
                 ' The Hashtable is keyed by string, so the user table must use the carrier id text
                 ' as its key, not a number.
-                If htUsers.ContainsKey(CarrierId) Then
+                If htUsers.ContainsKey(GetExternalIDPrefix() & CarrierId) Then
                     Dim usrData As New UserData
-                    usrData = htUsers(CarrierId)
+                    usrData = htUsers(GetExternalIDPrefix() & CarrierId)
                     activity.user_id = usrData.id
                     activity.user_name = usrData.last_name & ", " & usrData.first_name
                 End If
@@ -549,7 +546,7 @@ Partial Public Class AeosDataManager
             Dim direction As String = If(directionNode Is Nothing, "", directionNode.InnerText)
 
             ' Set External ID
-            userLoc.external_id = carrierId
+            userLoc.external_id = GetExternalIDPrefix() & carrierId
             ' A missing Timestamp leaves an empty string, which DateTime.Parse rejects with an
             ' exception.
             Dim dtCurrZoneTimestamp As DateTime = DateTime.Parse(timestamp)

@@ -50,8 +50,8 @@ Public Class AeosDataManagerTests
         Assert.Equal("op pw-9 8036", ht("login") & " " & ht("password") & " " & ht("events_port"))
     End Sub
 
-    ' With an id prefix, as a second data manager has: the links and a pulled event find the stored rows by the
-    ' prefixed ids.
+    ' With an id prefix, as a second data manager has: the links and a pulled event (its carrier, badge and reader) find
+    ' the stored rows by the prefixed ids.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase()
         Dim host = NewHost(PORT + 1)
@@ -73,27 +73,29 @@ Public Class AeosDataManagerTests
                 "JOIN readers r ON r.id = gr.reader_id LEFT JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
             ' The activity pull asks for the events from the last hours on: the seed's older event stays out.
             host.Store.Elements().First(Function(a) a.@request = "EventSearchInfo").Add(XElement.Parse("<Event xmlns=""http://www.nedap.com/aeosws/schema""><Id>801</Id><DateTime>" & Date.UtcNow.ToString("s") &
-                                          "</DateTime><EventTypeId>5</EventTypeId><AccesspointId>31</AccesspointId><IdentifierId>301</IdentifierId></Event>"))
+                                          "</DateTime><EventTypeId>5</EventTypeId><AccesspointId>31</AccesspointId><CarrierId>101</CarrierId><IdentifierId>301</IdentifierId></Event>"))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
-            Assert.Equal("AE_801 1001 Front in Front 1", Assert.Single(Rows("SELECT a.external_id || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a JOIN badges b ON b.id = a.badge_id " &
-                                                         "JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)())(0))
+            Assert.Equal("AE_801 Lovelace 1001 Front in Front 1", Assert.Single(Rows("SELECT a.external_id || ' ' || u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a " &
+                                                         "JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)())(0))
         Finally
             host.Stop()
         End Try
     End Sub
 
-    ' Occupancy asks, zone by zone, who is present there now.
+    ' Occupancy asks, zone by zone, who is present there now; with an id prefix as without.
     <Fact>
     Public Sub OccupancyPutsEachCarrierInTheZoneTheServerReports()
         Dim host = NewHost(PORT + 5)
         Try
-            Dim guid As Guid
-            Dim ht = Settings(PORT + 5)
-            ht("pull_data_manager_occupancy") = True
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
-            Assert.Equal({"Lovelace Office", "Turing Outside"}, Rows("SELECT u.last_name || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            For Each sPrefix In {"", "AE"}
+                Dim guid As Guid
+                Dim ht = Settings(PORT + 5)
+                ht("pull_data_manager_occupancy") = True : ht("id_prefix") = sPrefix
+                Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
+                Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+                Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+                Assert.Equal({"Lovelace Office", "Turing Outside"}, Rows("SELECT u.last_name || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Next
         Finally
             host.Stop()
         End Try
