@@ -607,7 +607,7 @@ Partial Public Class frmMain
             LoggedInUser.ClearLogin()
             SetLoginInfoToForm(False)
         Else
-            frmLogin.ShowFormLogin(AddressOf SetLoginInfoToForm)
+            If frmLogin.ShowFormLogin(AddressOf SetLoginInfoToForm) <> 0 Then DockAddEditAndMusterForms()
         End If
     End Sub
 

@@ -14,8 +14,8 @@ Public Class ServerThroughServiceTests
 
     ' In one process, behind the licence: a database made by the program's schema code (with its admin login),
     ' where zone Hall (11) and zone Street (12) meet at door Front (5) and Grace (21, badge 2021) is in the hall,
-    ' and handheld Scanner (31) last synced from 127.0.0.1; the service host started on its API port as
-    ' ServicesHostTests starts it, under the lock file mono-service would keep; the main window made directly.
+    ' handheld Scanner (31) last synced from 127.0.0.1 and event Fire drill (41) is planned; the service host started on
+    ' its API port as ServicesHostTests starts it, under the lock file mono-service would keep; the main window made directly.
     Private Shared Function StartServiceAndWindow() As XPressEntryServicesHost.cXPEServiceHost
         Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_svr_" & Guid.NewGuid().ToString("N") & ".db3")
         modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
@@ -29,7 +29,8 @@ Public Class ServerThroughServiceTests
                           "INSERT INTO badges (id, user_id, badge_no) VALUES (21, 21, '2021')",
                           "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (21, 11, NOW())",
                           "INSERT INTO readers (id, name, guid, server_reader) VALUES (31, 'Scanner', 'hh-31', 0)",
-                          "INSERT INTO reader_status (id, last_synced_at, last_sync_version, last_ip_address, is_online) VALUES (31, 638000000000000000, '7', '127.0.0.1', 1)"}
+                          "INSERT INTO reader_status (id, last_synced_at, last_sync_version, last_ip_address, is_online) VALUES (31, 638000000000000000, '7', '127.0.0.1', 1)",
+                          "INSERT INTO events (id, name, start_time, end_time) VALUES (41, 'Fire drill', NOW(), NOW())"}
             Assert.Equal(1, modDatabase.ExecuteNonQuery(sSQL, sErr))
         Next
         ' The service reads its settings as it starts (modServiceOnly).
@@ -55,6 +56,7 @@ Public Class ServerThroughServiceTests
         ' Disposed, the window's timers (started by its start path) stop.
         modXPEFormHelpers.g_frmMainReference.Dispose()
         modXPEFormHelpers.g_frmMainReference = Nothing
+        g_frmAddEditInfo = Nothing : g_frmMuster = Nothing : g_frmEvents = Nothing : g_frmAlarms = Nothing : g_frmQuestionnaire = Nothing
         host.StopServiceHost()
     End Sub
 
@@ -73,16 +75,33 @@ Public Class ServerThroughServiceTests
         End Using
     End Function
 
+    ' The window, shown with its Events tab first, logs in by its Log In box, which lists the service's events at once.
     <Fact>
     Public Sub WindowReachesTheRunningServiceAndLoginChecksThePassword()
         Dim host = StartServiceAndWindow()
+        Dim frm = modXPEFormHelpers.g_frmMainReference
         Try
-            Assert.True(CBool(Run(modXPEFormHelpers.g_frmMainReference, "RefreshFormAfterSetDBLocation")))
+            Assert.True(CBool(Run(frm, "RefreshFormAfterSetDBLocation")))
+            ' Shown as its Load leaves it (the setup above, behind the licence check).
+            RemoveHandler frm.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), frm, "frmMain_Load"), EventHandler)
+            frm.Show()
             Assert.False(LogIn("admin", "wrong"))
             Assert.Equal(-1, LoggedInUser.LoginID())
-            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            Dim tmr As New Timer With {.Interval = 200}
+            AddHandler tmr.Tick, Sub()
+                                     For Each box In Application.OpenForms.OfType(Of frmLogin).ToList()
+                                         tmr.Stop()
+                                         box.txtUserName.Text = "admin"
+                                         box.txtPassword.Text = "<DEFAULT_ADMIN_PASSWORD>"
+                                         box.btnLogin.PerformClick()
+                                     Next
+                                 End Sub
+            tmr.Start()
+            Run(frm, "mnuLogin_Click")
             Assert.True(LoggedInUser.LoginID() > 0)
             Assert.True(LoggedInUser.CanEdit())
+            Assert.Same(frm.tabEvents, frm.tcMainTabs.SelectedTab)
+            Assert.Equal({"Fire drill"}, g_frmEvents?.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
         Finally
             StopServiceAndWindow(host)
         End Try
