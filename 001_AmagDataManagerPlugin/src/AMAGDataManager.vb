@@ -2484,7 +2484,7 @@ Public Class AMAGDataManager
 
     ''' <summary>
     ''' Flattens four kinds of reader rights into rows of (access code, group, reader, time
-    ''' code, type), all typed as strings.
+    ''' code, type), all typed as strings but the type, an Integer as in the groups' table.
     ''' </summary>
     Private Function GetAmagGroupsReaders() As DataTable
         RaiseLoggedEvent("Downloading GroupsReaders", Logging.LOG_TYPE.INFORMATION)
@@ -2495,7 +2495,7 @@ Public Class AMAGDataManager
         dt.Columns.Add("group_id")
         dt.Columns.Add("reader_id")
         dt.Columns.Add("time_code_id")
-        dt.Columns.Add("group_type_id")
+        dt.Columns.Add("group_type_id", GetType(Integer))
 
         Dim sErr As String = ""
         Dim conn As DbConnection = Nothing
@@ -2627,7 +2627,7 @@ Public Class AMAGDataManager
         dt.Columns.Add("group_id")
         dt.Columns.Add("reader_id")
         dt.Columns.Add("time_code_id")
-        dt.Columns.Add("group_type_id")
+        dt.Columns.Add("group_type_id", GetType(Integer))
         Dim sErr As String = ""
         Dim conn As DbConnection = Nothing
 

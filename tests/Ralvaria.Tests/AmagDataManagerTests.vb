@@ -43,6 +43,7 @@ Public Class AmagDataManagerTests
     ' with cards not lost, their badges, companies, readers (device type 82), time codes and groups, and a sent
     ' activity lands in multiMaxImport's TxnImportTable; the activity pull runs the site's query over the transactions
     ' of the last hours after the highest TxnID: a card's entry at the door's reader lands, a card without badge not.
+    ' Group users and readers link their groups.
     <Fact>
     Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases()
         Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
@@ -56,6 +57,9 @@ Public Class AmagDataManagerTests
             Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.FullSync))
             Assert.Equal("4401 Grace Hopper Northwind", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id WHERE b.deleted_at IS NULL", "4401 Grace Hopper Northwind"))
             Assert.Equal("Gate In;Gate Out", Bosch5DataManagerTests.WaitFor("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name", "Gate In;Gate Out"))
+            Assert.Equal("Grace Gate In Weekdays;Grace Gates Weekdays;Grace Staff", Bosch5DataManagerTests.WaitFor(Bosch5DataManagerTests.GroupUsersSQL & ", g.name", "Grace Gate In Weekdays;Grace Gates Weekdays;Grace Staff"))
+            Const sGroupReaders = "Gate In Weekdays Gate In;Gates Weekdays Gate In;Gates Weekdays Gate Out;Staff Gate In;Staff Gate Out"
+            Assert.Equal(sGroupReaders, Bosch5DataManagerTests.WaitFor(Bosch5DataManagerTests.GroupReadersSQL & " ORDER BY g.name, r.name", sGroupReaders))
             ' The door is the program's own: its entry reader is the synced Gate In.
             Rows("UPDATE doors SET external_entry_reader_id = (SELECT id FROM readers WHERE name = 'Gate In') WHERE name = 'Test Door'")
             Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE d.name = 'Test Door'").Rows(0)
