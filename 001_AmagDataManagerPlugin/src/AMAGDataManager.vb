@@ -2805,8 +2805,8 @@ Public Class AMAGDataManager
 
         Dim user As New UserData
 
-        If NullToInteger(rdr.Item("CompanyID"), -1) > -1 AndAlso htCompanies.ContainsKey(NullToString(rdr.Item("CompanyID"), "")) Then
-            user.company_id = htCompanies(NullToString(rdr.Item("CompanyID"), ""))
+        If NullToInteger(rdr.Item("CompanyID"), -1) > -1 AndAlso htCompanies.ContainsKey(GetExternalIDPrefix() & NullToString(rdr.Item("CompanyID"), "")) Then
+            user.company_id = htCompanies(GetExternalIDPrefix() & NullToString(rdr.Item("CompanyID"), ""))
         End If
 
         user.is_visitor = NullToBoolean(rdr.Item("Visitor"))

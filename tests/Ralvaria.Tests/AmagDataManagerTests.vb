@@ -43,13 +43,16 @@ Public Class AmagDataManagerTests
     ' with cards not lost, their badges, companies, readers (device type 82), time codes and groups, and a sent
     ' activity lands in multiMaxImport's TxnImportTable; the activity pull runs the site's query over the transactions
     ' of the last hours after the highest TxnID: a card's entry at the door's reader lands, a card without badge not.
-    ' Group users and readers link their groups.
-    <Fact>
-    Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases()
+    ' Once without and once with an id prefix: users keep their company, group users and readers their groups.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PX_")>
+    Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases(p As String)
         Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
         Dim guid As Guid
         Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2},
             {"sync_dm_activities", True}, {"HoursOfActivitiesDownload", 24}, {"ActivityPullQuery", "SELECT TxnID, DateTimeOfTxn, CardID, DeviceID, ResponseMnemonic FROM [multiMAX].[dbo].[ViewTxnTable] WHERE TxnID > {0} AND DateTimeOfTxn > DATEADD(hour, -{1}, GETDATE()) ORDER BY TxnID"}}
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
         Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
         dm.StartWatchingTables()
@@ -68,7 +71,7 @@ Public Class AmagDataManagerTests
             Assert.True(Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS = dm.AddActivity(act, Nothing, sErr), sErr)
             Assert.Equal("Gate In Grace Hopper 11", Bosch5DataManagerTests.SqlRows(server, "multiMaxImport", "SELECT WhereField, FirstName, LastName, DeviceID FROM TxnImportTable"))
             Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.DMActivitySync))
-            Assert.Equal("2 Hopper 4401 Gate In Test Door True", Bosch5DataManagerTests.WaitFor("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", "2 Hopper 4401 Gate In Test Door True"))
+            Assert.Equal(p & "2 Hopper 4401 Gate In Test Door True", Bosch5DataManagerTests.WaitFor("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", p & "2 Hopper 4401 Gate In Test Door True"))
         Finally
             dm.StopWatchingTables()
             server.Dispose()
