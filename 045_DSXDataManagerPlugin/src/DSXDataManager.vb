@@ -1929,7 +1929,7 @@ Public Class DSXDataManager
                 Return modXPEModelDataTypes.ACTIVITY_RESULT.RES_ERROR
             End If
 
-            reader_external_id = NullToString(readerTbl(0)("external_id"), "")
+            reader_external_id = RemoveDMPrefix(NullToString(readerTbl(0)("external_id"), ""))
             reader_name = NullToString(readerTbl(0)("name"), "")
             dsxLocation = NullToString(readerTbl(0)("external_data"), "")
 

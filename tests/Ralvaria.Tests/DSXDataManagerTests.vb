@@ -43,8 +43,11 @@ Public Class DSXDataManagerTests
         Assert.Contains("Failed to connect to database", sErr)
     End Sub
 
-    <Fact>
-    Public Sub FullSyncActivitiesAndAddActivityGoThroughTheDsxDatabases()
+    ' Once without and once with an id prefix: the sent activity carries the reader's number.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PX")>
+    Public Sub FullSyncActivitiesAndAddActivityGoThroughTheDsxDatabases(p As String)
         Dim sDir = Path.Combine(Path.GetTempPath(), "dsx_" & System.Guid.NewGuid().ToString("N"))
         Dim server As New SqlServerTds.TdsServer(0, sDir)
         Dim sSeeds = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Seeds")
@@ -53,6 +56,7 @@ Public Class DSXDataManagerTests
         File.WriteAllBytes(Path.Combine(sDir, "ada.png"), Jpeg())
         Dim ht As New Hashtable From {{"DSXDbConnectionString", "Server=127.0.0.1," & server.Port & ";Database=AcsData;User Id=xpe;Password=@Password"}, {"DSXConnStringPassword", "secret"},
             {"DSXDownloadDoors", True}, {"DSXDownloadPictures", True}, {"DSXImageDirectory", sDir}, {"DSXHoursOfActivitiesDownload", 24}, {"sync_dm_activities", True}}
+        If p <> "" Then ht("id_prefix") = p
         Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.DSX, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
