@@ -623,7 +623,7 @@ Public Class TeltavioDataManager
             End If
 
             ' Built after all users are raised, so users new in this run appear in it. It is keyed
-            ' by users.external_id, which is the source UserNumber.
+            ' by users.external_id, which is the source UserNumber after the id prefix.
             Dim htUserMapping As Hashtable = GetTableMappingsIntoHashTable("users", "external_id", False, dbConnection, Nothing)
             If lBadgeUdata IsNot Nothing AndAlso lBadgeUdata.Count > 0 Then
                 FixBadgeData(lBadgeUdata, htUserMapping)
@@ -1459,15 +1459,15 @@ Public Class TeltavioDataManager
     End Function
 
     ''' <summary>
-    ''' Fills user_id only where it is still unset, by looking up external_data (the UserNumber) in
-    ''' the users map. A UserNumber missing from the map gives CInt(Nothing), which is 0.
+    ''' Fills user_id only where it is still unset, by looking up external_data (the UserNumber) with
+    ''' the id prefix in the users map. A UserNumber missing from the map gives CInt(Nothing), which is 0.
     ''' </summary>
     Private Sub FixBadgeData(ByRef lBData As List(Of BaseData), ByVal htUsers As Hashtable)
         If lBData IsNot Nothing Then
             For i = 0 To lBData.Count - 1
                 Dim badgeData As BadgeData = CType(lBData(i), BadgeData)
                 If NullToInteger(badgeData.user_id, -1) = -1 Then
-                    badgeData.user_id = CInt(htUsers(badgeData.external_data))
+                    badgeData.user_id = CInt(htUsers(GetExternalIDPrefix() & badgeData.external_data))
                     lBData(i) = badgeData
                 End If
             Next
@@ -1483,7 +1483,7 @@ Public Class TeltavioDataManager
             For i = 0 To lGUData.Count - 1
                 Dim guData As GroupUserData = CType(lGUData(i), GroupUserData)
                 If NullToInteger(guData.user_id, -1) = -1 Then
-                    guData.user_id = CInt(htUsers(guData.external_id))
+                    guData.user_id = CInt(htUsers(GetExternalIDPrefix() & guData.external_id))
                     lGUData(i) = guData
                 End If
             Next

@@ -42,11 +42,15 @@ Public Class CalriVanTests
         Assert.Contains("Failed to connect to database", sErr)
     End Sub
 
-    <Fact>
-    Public Sub FullSyncAndEventPullReadTheDirectorViews()
+    ' Once without and once with an id prefix: the first full sync links badges and group users to their users.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PX")>
+    Public Sub FullSyncAndEventPullReadTheDirectorViews(p As String)
         Dim server As New SqlServerTds.TdsServer(0, Path.Combine(Path.GetTempPath(), "director_" & System.Guid.NewGuid().ToString("N")))
         server.Seed("Director", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Seeds", "Teltavio_Director.sql"))
         Dim ht As New Hashtable From {{"connection_string", "Server=127.0.0.1," & server.Port & ";Database=Director;User Id=xpe;Password=x"}, {"pull_schedules", True}, {"save_badge_activities", True}, {"pull_data_manager_occupancy", True}}
+        If p <> "" Then ht("id_prefix") = p
         Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.TELTAVIO, ht, guid)
         Try
