@@ -43,12 +43,16 @@ Public Class AmagDataManagerTests
     ' with cards not lost, their badges, companies, readers (device type 82), time codes and groups, and a sent
     ' activity lands in multiMaxImport's TxnImportTable; the activity pull runs the site's query over the transactions
     ' of the last hours after the highest TxnID: a card's entry at the door's reader lands, a card without badge not.
-    <Fact>
-    Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases()
+    ' Once without and once with an id prefix: users keep their company, group users and readers their groups.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PX_")>
+    Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases(p As String)
         Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
         Dim guid As Guid
         Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2},
             {"sync_dm_activities", True}, {"HoursOfActivitiesDownload", 24}, {"ActivityPullQuery", "SELECT TxnID, DateTimeOfTxn, CardID, DeviceID, ResponseMnemonic FROM [multiMAX].[dbo].[ViewTxnTable] WHERE TxnID > {0} AND DateTimeOfTxn > DATEADD(hour, -{1}, GETDATE()) ORDER BY TxnID"}}
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
         Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
         dm.StartWatchingTables()
@@ -56,6 +60,9 @@ Public Class AmagDataManagerTests
             Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.FullSync))
             Assert.Equal("4401 Grace Hopper Northwind", Bosch5DataManagerTests.WaitFor("SELECT b.badge_no, u.first_name, u.last_name, c.name FROM badges b JOIN users u ON u.id = b.user_id JOIN companies c ON c.id = u.company_id WHERE b.deleted_at IS NULL", "4401 Grace Hopper Northwind"))
             Assert.Equal("Gate In;Gate Out", Bosch5DataManagerTests.WaitFor("SELECT name FROM readers WHERE external_id IS NOT NULL ORDER BY name", "Gate In;Gate Out"))
+            Assert.Equal("Grace Gate In Weekdays;Grace Gates Weekdays;Grace Staff", Bosch5DataManagerTests.WaitFor(Bosch5DataManagerTests.GroupUsersSQL & ", g.name", "Grace Gate In Weekdays;Grace Gates Weekdays;Grace Staff"))
+            Const sGroupReaders = "Gate In Weekdays Gate In;Gates Weekdays Gate In;Gates Weekdays Gate Out;Staff Gate In;Staff Gate Out"
+            Assert.Equal(sGroupReaders, Bosch5DataManagerTests.WaitFor(Bosch5DataManagerTests.GroupReadersSQL & " ORDER BY g.name, r.name", sGroupReaders))
             ' The door is the program's own: its entry reader is the synced Gate In.
             Rows("UPDATE doors SET external_entry_reader_id = (SELECT id FROM readers WHERE name = 'Gate In') WHERE name = 'Test Door'")
             Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE d.name = 'Test Door'").Rows(0)
@@ -64,7 +71,7 @@ Public Class AmagDataManagerTests
             Assert.True(Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS = dm.AddActivity(act, Nothing, sErr), sErr)
             Assert.Equal("Gate In Grace Hopper 11", Bosch5DataManagerTests.SqlRows(server, "multiMaxImport", "SELECT WhereField, FirstName, LastName, DeviceID FROM TxnImportTable"))
             Assert.True(edm.RunSyncNow(guid, Ralvaria.Models.modXPEModelDataTypes.SyncType.DMActivitySync))
-            Assert.Equal("2 Hopper 4401 Gate In Test Door True", Bosch5DataManagerTests.WaitFor("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", "2 Hopper 4401 Gate In Test Door True"))
+            Assert.Equal(p & "2 Hopper 4401 Gate In Test Door True", Bosch5DataManagerTests.WaitFor("SELECT a.external_id, u.last_name, b.badge_no, r.name, d.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id", p & "2 Hopper 4401 Gate In Test Door True"))
         Finally
             dm.StopWatchingTables()
             server.Dispose()
