@@ -434,14 +434,14 @@ Partial Public Class KantechDataManager
                                 sZoneName = dt.Rows(0)("zone_1_name")
                                 iPrevZoneID = dt.Rows(0)("zone_2_id")
                                 sPrevZoneName = dt.Rows(0)("zone_2_name")
-                                iReaderID = dt.Rows(0)("external_entry_reader_id")
+                                iReaderID = dt.Rows(0)("external_exit_reader_id")
                             ElseIf NullToInteger(RemoveDMPrefix(NullToString(dt.Rows(0)("entry_external"), "")), -1) = sReaderExitID Then
                                 'if reader ID matches entry reader, put the zones in opposite places
                                 iZoneID = dt.Rows(0)("zone_2_id")
                                 sZoneName = dt.Rows(0)("zone_2_name")
                                 iPrevZoneID = dt.Rows(0)("zone_1_id")
                                 sPrevZoneName = dt.Rows(0)("zone_1_name")
-                                iReaderID = dt.Rows(0)("external_exit_reader_id")
+                                iReaderID = dt.Rows(0)("external_entry_reader_id")
                             End If
                         End If
                         ' An event whose reader resolves to no door produces no record.

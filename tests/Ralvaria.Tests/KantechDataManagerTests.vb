@@ -95,7 +95,8 @@ Public Class KantechDataManagerTests
         Return <SmartLinkDataRow><%= dic.Select(Function(kv) <item><key><string><%= kv.Key %></string></key><Value><%= kv.Value %></Value></item>) %></SmartLinkDataRow>
     End Function
 
-    ' A full sync, then the door a site sets up on the program's side: the Front door reader leads into the Lobby.
+    ' A full sync, then the door a site sets up on the program's side: its exit reader, the Front door one, leads into the
+    ' Lobby, its entry reader the Back door one.
     Private Shared Function SyncAndAddFrontDoor(iPort As Integer, htMore As Hashtable) As KeyValuePair(Of Guid, cExternalDataManager)
         Dim guid As Guid
         Dim ht = Settings(iPort)
@@ -104,7 +105,8 @@ Public Class KantechDataManagerTests
         Dim edm = StartDataManager(DATAMANAGER_TYPE.KANTECH, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Dim iReader = Rows("SELECT id FROM readers WHERE name = 'Front door (D1)'").Rows(0)(0)
-        Rows("INSERT INTO zones (id, name) VALUES (51, 'Lobby'), (52, 'Street'); INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id, external_exit_reader_id) VALUES ('Front', 51, 52, " & iReader & ", " & iReader & "); SELECT 1")
+        Rows("INSERT INTO zones (id, name) VALUES (51, 'Lobby'), (52, 'Street'); INSERT INTO doors (name, zone_1_id, zone_2_id, external_entry_reader_id, external_exit_reader_id) " &
+             "SELECT 'Front', 51, 52, id, " & iReader & " FROM readers WHERE name = 'Back door (D2)'; SELECT 1")
         Return New KeyValuePair(Of Guid, cExternalDataManager)(guid, edm)
     End Function
 
@@ -132,13 +134,14 @@ Public Class KantechDataManagerTests
     End Sub
 
     ' The activity pull asks for a report of the last hours and reads its events until the report's end; the event's card
-    ' is the cardholder, whose badge the activity carries.
+    ' is the cardholder, whose badge the activity carries, and its reader the one read, also as the cardholder's last seen.
     <Fact>
     Public Sub ActivityPullStoresTheReportedEventsWithUserBadgeReaderAndDoor()
         Dim host = NewHost(PORT + 5)
         Try
             host.Store.<Events>.First().Add(DoorEvent(Date.Now.AddHours(-1), "E-2"), DoorEvent(Date.Now.AddHours(-9), "E-3"))
             Assert.Equal("E-2 Lovelace 1001 Front door (D1) Front", PullTheActivity(SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})))
+            Assert.Equal("Front door (D1)", Rows("SELECT r.name FROM user_occupancy o JOIN readers r ON r.id = o.last_seen_reader_id").Rows(0)(0))
         Finally
             host.Stop()
         End Try
