@@ -78,6 +78,7 @@ Partial Public Class GenetecDataManager
         m_iPageSize = NullToInteger(ht("page_size"), m_iPageSize)
         m_dtLastActivitySync = modGeneral.NullToDate(ht("last_activity_sync"), m_dtLastActivitySync)
         customUserFields = ht("CustomFields")
+        KillDoorOnlineThreads()
         m_dictRIODevices.Clear()
         If m_bRIOEnabled AndAlso m_sRIOServerIP <> "" Then
             Dim dev As New RIODevice With {.ID = 1, .Server = m_sRIOServerIP, .Username = m_sRIOLogin, .Password = m_sRIOPassword, .AcceptUntrustedCert = m_bAcceptUntrustedCert, .DoorList = m_sGenetecDoorList, .AllDoorsOnline = m_bAllDoorsOnline}
@@ -97,12 +98,14 @@ Partial Public Class GenetecDataManager
         MyBase.StartWatchingTables()
         m_bWatchingTables = True
         If _sdk.IsConnected Then StartEventListener()
+        StartDoorOnlineThreads(m_iRIOReaderTimeout)
     End Sub
 
     Public Overrides Sub StopWatchingTables()
         MyBase.StopWatchingTables()
         m_bWatchingTables = False
         StopEventListener()
+        KillDoorOnlineThreads()
     End Sub
 
     ''' <summary>

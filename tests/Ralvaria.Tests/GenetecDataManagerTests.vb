@@ -137,6 +137,39 @@ Public Class GenetecDataManagerTests
         End Try
     End Sub
 
+    ' Started by the host with RIO on, the plug-in posts each door of rio_door_list to RIO as connected, a round a second
+    ' (rio_reader_timeout 0), until the host stops it.
+    <Fact>
+    Public Sub WithRIOEnabledTheRunningPluginPostsItsDoorsAsConnectedUntilStopped()
+        Dim rio As New GenetecRIOStandIn.cGenetecRIOStandIn(JObject.Parse("{""users"":[{""name"":""rio"",""password"":""riopw""}],""interfaces"":[""Front""],""updates"":[]}"))
+        Dim Updates = Function()
+                          SyncLock rio.Store
+                              Return rio.Store("updates").Values(Of String)().ToArray()
+                          End SyncLock
+                      End Function
+        rio.Start(24700)
+        TrustStandInCert()
+        Try
+            Dim guid As Guid, ht = Settings(NewDirectory())
+            ht("rio_enabled") = True : ht("rio_server") = "localhost:24700" : ht("rio_username") = "rio" : ht("rio_password") = "riopw" : ht("rio_all_doors_online") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            ht("rio_door_list") = CStr(Rows("SELECT id FROM doors WHERE external_id IS NOT NULL").Rows(0)(0))
+            edm.SettingsList = New List(Of Hashtable) From {ht}
+            edm.Start("")
+            Dim sw = Stopwatch.StartNew()
+            While Updates().Length = 0 AndAlso sw.ElapsedMilliseconds < 10000 : Threading.Thread.Sleep(100) : End While
+            edm.Dispose()
+            Assert.Equal("<Request><BusUpdate><SetConnected><Interface>Front</Interface><IsConnected>True</IsConnected></SetConnected></BusUpdate></Request>", Updates().FirstOrDefault())
+            Dim iPosted = Updates().Length
+            Threading.Thread.Sleep(2500)
+            Assert.Equal(iPosted, Updates().Length)
+        Finally
+            UntrustStandInCert()
+            rio.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsADirectoryThatIsDownOrRefusesTheLogon()
         Dim sDirectory = NewDirectory()
