@@ -1049,7 +1049,7 @@ Partial Public Class SiPassIntegratedDataManager
             iCount = iCount + 1
             Try
                 If Not String.IsNullOrEmpty(CStr(user.Key)) Then
-                    Dim strAPI = "/Cardholders?id=" & user.Key
+                    Dim strAPI = "/Cardholders?id=" & RemoveDMPrefix(CStr(user.Key))
                     Dim temp = GetAPIData(strAPI, APIType.HRAPI)
                     If Not temp Is Nothing AndAlso temp.ContainsKey("TraceDetails") Then
                         bRet = True

@@ -89,15 +89,19 @@ Public Class SiPassIntegratedDataManagerTests
 
     ' While watching, a cardholder change pushed by the HR host's hub and a card read pushed by the management host's are
     ' queued and processed (the renamed user, a badge activity at the access point); the occupancy pull then puts the
-    ' user in the zone of the cardholder's last anti-passback area.
-    <Fact>
-    Public Sub MessagesPushedThroughTheHubsAreSyncedAndOccupancyFollows()
-        Dim hosts = StartStandIns(42970)
-        hosts(0).StartHub(42972) : hosts(1).StartHub(42973)
+    ' user in the zone of the cardholder's last anti-passback area. Once without and once with an id prefix (the host is
+    ' asked for the cardholder without it).
+    <Theory>
+    <InlineData("", 42970)>
+    <InlineData("PX_", 24500)>
+    Public Sub MessagesPushedThroughTheHubsAreSyncedAndOccupancyFollows(p As String, iPort As Integer)
+        Dim hosts = StartStandIns(iPort)
+        hosts(0).StartHub(iPort + 2) : hosts(1).StartHub(iPort + 3)
         Try
             Dim guid As Guid
-            Dim ht = Settings(42970)
+            Dim ht = Settings(iPort)
             ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True
+            If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
             Assert.True(edm.Start(""))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -114,10 +118,10 @@ Public Class SiPassIntegratedDataManagerTests
             End While
             dm.StopWatchingTables()
             dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
-            Assert.Equal("Ada King", Joined("SELECT first_name || ' ' || last_name FROM users WHERE external_id = 'c1'"))
-            Assert.Equal("7001 ap1", Joined("SELECT a.badge_no || ' ' || r.external_id FROM badge_activities a JOIN readers r ON r.id = a.reader_id"))
-            Assert.True(dm.UpdateOccupancy(Nothing))
-            Assert.Equal("Lobby", Joined("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'c1'"))
+            Assert.Equal("Ada King", Joined("SELECT first_name || ' ' || last_name FROM users WHERE external_id = '" & p & "c1'"))
+            Assert.Equal("7001 " & p & "ap1", Joined("SELECT a.badge_no || ' ' || r.external_id FROM badge_activities a JOIN readers r ON r.id = a.reader_id"))
+            Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
+            Assert.Equal(p & "c1 Lobby", Joined("SELECT u.external_id || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id"))
             edm.Dispose()
         Finally
             hosts(0).Stop() : hosts(1).Stop()
