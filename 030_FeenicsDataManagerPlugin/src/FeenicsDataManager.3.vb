@@ -32,7 +32,7 @@ Partial Public Class FeenicsDataManager
         Dim user_id As Integer = -1
 
         If personInfo IsNot Nothing Then
-            Dim userExternIt As String = personInfo.Key
+            Dim userExternIt As String = GetExternalIDPrefix() & personInfo.Key
             userLastZoneData.external_id = userExternIt
             If userExternIt IsNot Nothing Then
                 If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(userExternIt) Then
@@ -40,8 +40,8 @@ Partial Public Class FeenicsDataManager
                 End If
 
             End If
-            If htZone IsNot Nothing AndAlso htZone.ContainsKey(currentAreaId) Then
-                userLastZoneData.current_zone_id = htZone(currentAreaId)
+            If htZone IsNot Nothing AndAlso htZone.ContainsKey(GetExternalIDPrefix() & currentAreaId) Then
+                userLastZoneData.current_zone_id = htZone(GetExternalIDPrefix() & currentAreaId)
             End If
 
             ' CardAssignments must not be Nothing. Each assignment with a LastUsed entry
@@ -71,7 +71,7 @@ Partial Public Class FeenicsDataManager
                         Return Nothing
                     End If
 
-                    Dim readerExtId As String = lastUsedItem.Reader
+                    Dim readerExtId As String = GetExternalIDPrefix() & lastUsedItem.Reader
                     If htReaders IsNot Nothing AndAlso htReaders.ContainsKey(readerExtId) Then
                         userLastZoneData.last_seen_reader_id = htReaders(readerExtId)
                     End If

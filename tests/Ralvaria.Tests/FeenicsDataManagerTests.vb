@@ -118,6 +118,24 @@ Public Class FeenicsDataManagerTests
         Assert.Equal("False FE_p2 FE_r1", String.Join(" ", CBool(dt.Rows.Cast(Of DataRow)().Single()(0)), dt.Rows(0)(1), dt.Rows(0)(2)))
     End Sub
 
+    ' With an id prefix: the occupancy pull puts each person the service lists in a local area in that area's zone, last
+    ' seen at the reader of the card's last use.
+    <Fact>
+    Public Sub OccupancySyncPutsEachPersonInTheLocalAreaOfTheService()
+        Dim sService = NewService()
+        Dim st = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cKeepStore)(File.ReadAllText(sService), New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Auto})
+        st.People(0).ObjectLinks = st.People(0).ObjectLinks.Append(New ObjectLinkItem With {.Relation = "LocalArea", .LinkedObjectKey = "la1"}).ToArray()
+        st.People(0).CardAssignments(0).LastUsed = New LastUsedItem With {.LastUsedOn = Date.UtcNow.AddMinutes(-5), .Reader = "r2"}
+        st.Save(sService)
+        Dim guid As Guid
+        Dim ht = Settings(sService)
+        ht("pull_data_manager_occupancy") = True : ht("id_prefix") = "FE"
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.FEENICS, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.OccupancySync))
+        Assert.Equal("FE_p1 Inside FE_r2", String.Join(";", Rows("SELECT u.external_id, z.name, r.external_id FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id " &
+            "LEFT JOIN readers r ON r.id = o.last_seen_reader_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+    End Sub
+
     ' The live-event listener: an event the service keeps after the watch starts is queued in the program database, and
     ' the software-event run stores it with its user and reader (with an id prefix).
     <Fact>
