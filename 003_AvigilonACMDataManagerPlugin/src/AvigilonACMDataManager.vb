@@ -838,16 +838,16 @@ ORDER BY trxdateutc DESC
         ud.last_seen_timestamp = dt
 
         'Zone  ID
-        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaderZones.ContainsKey(sReaderExternalIdentifier) Then
-            ud.current_zone_id = CInt(htReaderZones(sReaderExternalIdentifier))
+        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaderZones.ContainsKey(GetExternalIDPrefix() & sReaderExternalIdentifier) Then
+            ud.current_zone_id = CInt(htReaderZones(GetExternalIDPrefix() & sReaderExternalIdentifier))
         End If
         'Reader ID
-        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaders.ContainsKey(sReaderExternalIdentifier) Then
-            ud.last_seen_reader_id = CInt(htReaders(sReaderExternalIdentifier))
+        If Not String.IsNullOrEmpty(sReaderExternalIdentifier) AndAlso htReaders.ContainsKey(GetExternalIDPrefix() & sReaderExternalIdentifier) Then
+            ud.last_seen_reader_id = CInt(htReaders(GetExternalIDPrefix() & sReaderExternalIdentifier))
         End If
 
         If Not String.IsNullOrEmpty(sUserExternalIdentifier) Then
-            ud.external_id = sUserExternalIdentifier
+            ud.external_id = GetExternalIDPrefix() & sUserExternalIdentifier
         End If
 
 

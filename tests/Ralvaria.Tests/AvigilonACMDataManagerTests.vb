@@ -7,7 +7,7 @@ Imports Xunit
 
 ' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
 ' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
-' badge 5002 lost)) on port 41720 (the sync tests on 43100-43102, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
+' badge 5002 lost)) on port 41720 (the sync tests on 43100-43102 and 24510, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
 Public Class AvigilonACMDataManagerTests
 
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
@@ -123,27 +123,41 @@ Public Class AvigilonACMDataManagerTests
         End Try
     End Sub
 
-    ' Needs the local PostgreSQL with role standin/standin (CREATEDB), as .ci/run sets up. Granted entries (evtypeaddress 8)
-    ' of the last day become badge activities at the reader's zone; a denied one (7) does not.
-    <Fact>
-    Public Sub TransactionsInRptTrxBecomeBadgeActivities()
-        cAvigilonACMStandIn.CreateTransactionDatabase(PG, "INSERT INTO rpt_trx (id, evtypeaddress, trxdateutc, loggeddateutc, identitydn, sourcedn, cardno, fullname) " &
-            "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 60 * i, extract(epoch from now())::bigint - 60 * i, 'cn=100' || i || ',ou=identities,dc=plasec', " &
-            "'cn=d' || i || ',ou=doors,dc=plasec', '500' || i, 'Person ' || i FROM generate_series(1, 3) i")
-        Dim host = StartStandIn(43101)
+    ' The ACM with an id prefix and its transaction database (rpt_trx, with the rows of sRows), fully synced, then st run.
+    ' Needs the local PostgreSQL with role standin/standin (CREATEDB), as .ci/run sets up.
+    Private Shared Sub SyncWithTransactions(iPort As Integer, sRows As String, st As SyncType)
+        cAvigilonACMStandIn.CreateTransactionDatabase(PG, "INSERT INTO rpt_trx (id, evtypeaddress, trxdateutc, trxdate, lastacc, loggeddateutc, identitydn, sourcedn, cardno, fullname) " & sRows)
+        Dim host = StartStandIn(iPort)
         Try
             Dim guid As Guid
-            Dim ht = Settings(43101)
-            For Each kv In {"postgre_ip_address=localhost", "postgre_port=5432", "postgre_database=standin_avigilonacm", "postgre_username=standin", "postgre_password=standin", "sync_dm_activities=True", "id_prefix=AV"}
+            Dim ht = Settings(iPort)
+            For Each kv In {"postgre_ip_address=localhost", "postgre_port=5432", "postgre_database=standin_avigilonacm", "postgre_username=standin", "postgre_password=standin",
+                            "sync_dm_activities=True", "pull_data_manager_occupancy=True", "id_prefix=AV"}
                 ht(kv.Split("="c)(0)) = kv.Split("="c)(1)
             Next
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            edm.GetInternalDM(guid).UpdateActivities(Nothing)
-            Assert.Equal("5001 Lovelace Lab Door Lab True;5002 Turing Lobby Door Lobby True", Values("SELECT a.badge_no, u.last_name, r.name, z.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id ORDER BY a.badge_no"))
+            edm.RunSyncNow(guid, st)
         Finally
             host.Stop()
         End Try
+    End Sub
+
+    ' Granted entries (evtypeaddress 8) of the last day become badge activities at the reader's zone; a denied one (7) does not.
+    <Fact>
+    Public Sub TransactionsInRptTrxBecomeBadgeActivities()
+        SyncWithTransactions(43101, "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 60 * i, NULL, NULL, extract(epoch from now())::bigint - 60 * i, " &
+            "'cn=100' || i || ',ou=identities,dc=plasec', 'cn=d' || i || ',ou=doors,dc=plasec', '500' || i, 'Person ' || i FROM generate_series(1, 3) i", SyncType.DMActivitySync)
+        Assert.Equal("5001 Lovelace Lab Door Lab True;5002 Turing Lobby Door Lobby True", Values("SELECT a.badge_no, u.last_name, r.name, z.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id ORDER BY a.badge_no"))
+    End Sub
+
+    ' The occupancy pull puts each identity in the zone its door leads into, by its latest granted entry (Ada: Lobby Door,
+    ' then Lab Door); a denied one (7, Alan) places nobody.
+    <Fact>
+    Public Sub OccupancySyncPutsEachIdentityInTheZoneOfItsLatestEntry()
+        SyncWithTransactions(24510, "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 600 * (4 - i), i, i, 0, 'cn=100' || (1 + i / 3) || ',ou=identities,dc=plasec', " &
+            "'cn=d' || (1 + i % 2) || ',ou=doors,dc=plasec', '', '' FROM generate_series(1, 3) i", SyncType.OccupancySync)
+        Assert.Equal("Lovelace Lab Lab Door", Values("SELECT u.last_name, z.name, r.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id JOIN readers r ON r.id = o.last_seen_reader_id"))
     End Sub
 
 End Class
