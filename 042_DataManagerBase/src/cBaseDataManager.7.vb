@@ -578,7 +578,7 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		' Get list of parentIDs
 		Dim sIDs As String = ""
 		For Each ba In lstParentRecords
-			sIDs = sIDs & FormatParentIDLiteral(NullToString(ba.external_id, ""), bParentFieldQuotes) & ","
+			sIDs = sIDs & FormatParentIDLiteral(GetExternalIDPrefix() & RemoveDMPrefix(NullToString(ba.external_id, "")), bParentFieldQuotes) & ","
 		Next
 		sIDs = sIDs.TrimEnd(",")
 
@@ -595,9 +595,8 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 		If drs IsNot Nothing Then
 			For Each ba In lstData
 				If ba IsNot Nothing Then
-					' IDs are compared as given, without a prefix, so lstData must hold IDs in
-					' their stored form.
-					ht.Add(ba.external_id)
+					' Compared in their stored, prefixed form, as the parents above are looked up.
+					ht.Add(GetExternalIDPrefix() & RemoveDMPrefix(NullToString(ba.external_id, "")))
 				End If
 			Next
 			For Each dr As DataRow In drs
