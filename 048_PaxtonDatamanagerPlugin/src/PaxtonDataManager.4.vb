@@ -390,11 +390,11 @@ Partial Public Class PaxtonDataManager
                 If lUsers.Count = 0 Then
                     Return True
                 Else
-                    ' External ids 7 and 9 give " AND external_id IN (7,9)". Trim drops the
-                    ' trailing comma.
+                    ' External ids 7 and 9 give " AND external_id IN ('PX_7','PX_9')" with prefix PX. Trim
+                    ' drops the trailing comma.
                     sWhere = " AND external_id IN ("
                     For Each bd In lUsers
-                        sWhere += bd.external_id & ","
+                        sWhere += "'" & GetExternalIDPrefix() & bd.external_id & "',"
                     Next
                     sWhere = sWhere.Trim(",")
                     sWhere &= ")"

@@ -53,6 +53,27 @@ Public Class PaxtonDataManagerTests
         Assert.Equal("Front door 1234567 Office Outside Front in", String.Join(" ", Rows("SELECT d.name, d.external_data_2, z2.name, z1.name, r.name FROM doors d JOIN zones z2 ON z2.id = d.zone_2_id JOIN zones z1 ON z1.id = d.zone_1_id JOIN readers r ON r.id = d.external_entry_reader_id WHERE d.external_id IS NOT NULL").Rows(0).ItemArray))
     End Sub
 
+    ' The partial sync brings the users changed since the last one: a rename, another access level, a card swapped.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PA_")>
+    Public Sub PartialSyncBringsTheUsersChangedSinceTheLastSync(p As String)
+        Dim sServer = NewServer()
+        Dim guid As Guid
+        Dim ht = Settings(sServer)
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Using conn As New SqliteConnection("Data Source=" & sServer & ";Pooling=False"), cmd = conn.CreateCommand()
+            conn.Open()
+            cmd.CommandText = "INSERT INTO AccessLevels VALUES (2, 'Office hours'); INSERT INTO AccessLevelDetail VALUES (2, 101, 1); UPDATE Cards SET CardNumber = 2002 WHERE UserID = 6;" &
+                "UPDATE Users SET AccessLevelID = 2, Surname = 'Turing-Smith', LastUpdated = '" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "' WHERE UserID = 6"
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+        Assert.Equal("Turing-Smith 2002 Office hours", String.Join(";", Rows("SELECT u.last_name, b.badge_no, g.name FROM users u JOIN badges b ON b.user_id = u.id AND b.deleted_at IS NULL JOIN groups_users gu ON gu.user_id = u.id AND gu.deleted_at IS NULL JOIN groups g ON g.id = gu.group_id WHERE u.external_id = '" & p & "6'").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
         Dim sServer = NewServer()
