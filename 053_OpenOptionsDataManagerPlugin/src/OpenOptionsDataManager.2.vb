@@ -425,7 +425,7 @@ Partial Public Class OpenOptionsDataManager
             Dim sId As String = ""
 
             For Each UData As BaseData In lUData
-                sId = sId & "'" & ("" & UData.external_id).Replace("'", "''") & "',"
+                sId = sId & "'" & (GetExternalIDPrefix() & UData.external_id).Replace("'", "''") & "',"
             Next
 
             If sId.Length > 0 Then
@@ -619,9 +619,9 @@ Partial Public Class OpenOptionsDataManager
             Dim sId As String = ""
 
             For Each UData As BaseData In lUData
-                ' Same quoting as the other partial fetches: quotes are doubled and a Nothing
-                ' id becomes ''.
-                sId = sId & "'" & ("" & UData.external_id).Replace("'", "''") & "',"
+                ' Same quoting as the other partial fetches: stored (prefixed) ids, quotes doubled,
+                ' and a Nothing id becomes the prefix alone.
+                sId = sId & "'" & (GetExternalIDPrefix() & UData.external_id).Replace("'", "''") & "',"
             Next
 
             If sId.Length > 0 Then

@@ -268,7 +268,7 @@ Partial Public Class OpenOptionsDataManager
     End Function
     ''' <summary>The user's stored group links that lstCurrent no longer holds.</summary>
     Private Function GetDeletedGroupsUserRecords(lstCurrent As List(Of BaseData), iUserID As Integer, conn As DbConnection) As List(Of BaseData)
-        Dim hs = New HashSet(Of String)(lstCurrent.Select(Function(b) b.external_id))
+        Dim hs = New HashSet(Of String)(lstCurrent.Select(Function(b) GetExternalIDPrefix() & b.external_id))
         Dim dt = g_dbConn.GetDataTableBySQL("SELECT external_id FROM groups_users WHERE deleted_at IS NULL AND external_id IS NOT NULL AND user_id = @id",
                                             {g_dbConn.NewDbParameter("id", DbType.Int32, iUserID)}, conn, Nothing, "")
         Return dt.Rows.Cast(Of DataRow)().Where(Function(r) Not hs.Contains(CStr(r(0)))).Select(Function(r) New BaseData With {.external_id = CStr(r(0))}).ToList()
@@ -284,7 +284,7 @@ Partial Public Class OpenOptionsDataManager
         Dim dr = dt.Rows(0)
         Dim iZone = NullToInteger(If(NullToInteger(dr("external_entry_reader_id"), -1) = iReader, dr("zone_2_id"), dr("zone_1_id")), -1)
         If iZone < 1 Then Return Nothing
-        Return New UserLastZoneData With {.external_id = ev.CardholderID, .current_zone_id = iZone, .last_seen_reader_id = iReader,
+        Return New UserLastZoneData With {.external_id = GetExternalIDPrefix() & ev.CardholderID, .current_zone_id = iZone, .last_seen_reader_id = iReader,
             .current_zone_timestamp = ev.EventTime.ToUniversalTime(), .last_seen_timestamp = ev.EventTime.ToUniversalTime()}
     End Function
     ' Moves the last_event checkpoint past every event read.

@@ -61,14 +61,40 @@ Public Class OpenOptionsDataManagerTests
         Assert.Equal(2, Rows("SELECT id FROM groups_users").Rows.Count)
     End Sub
 
-    <Fact>
-    Public Sub AccessEventsMoveTheCardholderIntoTheDoorsZone()
+    ' The partial sync brings a new cardholder with its card and group, and a card's dropped level goes.
+    <Theory>
+    <InlineData("")>
+    <InlineData("OO_")>
+    Public Sub PartialSyncBringsChangedCardholdersWithTheirGroups(p As String)
+        Dim sService = NewService()
+        Dim guid As Guid
+        Dim ht = Settings(sService)
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim o = JObject.Parse(File.ReadAllText(sService)), sNow = Date.Now.AddSeconds(1).ToString("s")
+        CType(o("cardholders"), JArray).Add(JObject.Parse("{""ID"": 3, ""FirstName"": ""Grace"", ""LastName"": ""Hopper"", ""CompanyID"": 1, ""Active"": true, ""LastModified"": """ & sNow & """}"))
+        CType(o("credentials"), JArray).Add(JObject.Parse("{""ID"": 12, ""CardholderID"": 3, ""CardNumber"": ""1003"", ""Active"": true, ""LastModified"": """ & sNow & """}"))
+        o("cardholders")(0)("LastModified") = sNow
+        o("credential_groups")("12") = JArray.Parse("[7]") : o("credential_levels")("10") = New JArray()
+        File.WriteAllText(sService, o.ToString())
+        Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+        Assert.Equal("1003 " & p & "3", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id WHERE b.badge_no = '1003'").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+        Assert.Equal(String.Format("All staff {0}1;All staff {0}2;All staff {0}3", p), String.Join(";", Rows("SELECT g.name, u.external_id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE gu.deleted_at IS NULL ORDER BY g.name, u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
+    End Sub
+
+    <Theory>
+    <InlineData("")>
+    <InlineData("OO_")>
+    Public Sub AccessEventsMoveTheCardholderIntoTheDoorsZone(p As String)
         Dim sService = NewService(Sub(o) o("events") = JArray.Parse("[{""ID"": 100, ""Category"": 2, ""EventTime"": """ & Date.Now.ToString("s") & """, ""CardholderID"": 1, ""CredentialID"": 10, ""DoorID"": 5, ""Controller"": 2, ""Granted"": true}]"))
         Dim guid As Guid
-        Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, Settings(sService), guid)
+        Dim ht = Settings(sService)
+        If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-        Assert.True(edm.GetInternalDM(guid).UpdateActivities(Nothing))
-        Assert.Equal("Office", Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = '1'").Rows(0)(0))
+        Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+        Assert.Equal("Office", Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = '" & p & "1'").Rows(0)(0))
         Assert.Equal("100", CStr(edm.GetInternalDM(guid).GetSettings()("last_event")))
     End Sub
 
