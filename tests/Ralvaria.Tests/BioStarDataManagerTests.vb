@@ -18,8 +18,9 @@ Public Class BioStarDataManagerTests
         Return host
     End Function
 
+    ' The server named as its certificate names it: once that certificate is trusted, Mono's TLS check reports an IP as a name mismatch.
     Private Shared Function Settings(iPort As Integer) As Hashtable
-        Return New Hashtable From {{"server", "127.0.0.1"}, {"port", CStr(iPort)}, {"userid", "admin"}, {"password", "biostar"}, {"download_fingerprints", False},
+        Return New Hashtable From {{"server", "localhost"}, {"port", CStr(iPort)}, {"userid", "admin"}, {"password", "biostar"}, {"download_fingerprints", False},
                                    {"dbserver", "127.0.0.1"}, {"dbport", "42950"}, {"dbuser", "root"}, {"dbpassword", ""}, {"dbname", "biostar2_ac"}}
     End Function
 
