@@ -105,9 +105,19 @@ Public Class AccessEngine
         m_EventThread = Nothing
     End Sub
 
+    ' Connects to the listener, again every 200 ms while it is not up yet (until stopped), then sends.
     Private Sub SendEvents(sFile As String, lLast As Long, sIP As String, iPort As Integer)
+        Dim cli As TcpClient = Nothing
+        Do While cli Is Nothing AndAlso m_bDistributing
+            Try
+                cli = New TcpClient(sIP, iPort)
+            Catch ex As SocketException
+                Thread.Sleep(200)
+            End Try
+        Loop
+        If cli Is Nothing Then Return
         Try
-            Using tcp As New TcpClient(sIP, iPort), conn As New SqliteConnection("Data Source=" & sFile & ";Mode=ReadOnly")
+            Using tcp = cli, conn As New SqliteConnection("Data Source=" & sFile & ";Mode=ReadOnly")
                 conn.Open()
                 Dim ns = tcp.GetStream()
                 Do While m_bDistributing

@@ -15,11 +15,13 @@ Public Class BoschDataManagerTests
         Assert.Equal({"/tmp/ace.db3", "ACE_API", "41712"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
     End Sub
 
+    ' The watch takes the ACE server's event lines as they come: Bob's card at the Front reader, after the sync.
     <Fact>
-    Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
+    Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabaseAndTheWatchStoresACEEvents()
         Dim guid As Guid
-        Dim ht = Settings(NewAceServer(), 41713)
-        ht("id_prefix") = "BA"
+        Dim sAce = NewAceServer()
+        Dim ht = Settings(sAce, 41713)
+        ht("id_prefix") = "BA" : ht("sync_dm_activities") = True
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -27,6 +29,13 @@ Public Class BoschDataManagerTests
         Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'BA_D1'", "Front"))
         Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
         Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
+        Using conn As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & sAce), cmd = conn.CreateCommand()
+            conn.Open()
+            cmd.CommandText = "INSERT INTO ace_events VALUES (7, '05.03.24-10:15:00.000 /acev id=7|persid=P2|cardid=K2|cardno=5002|devid=D1|state=1')"
+            cmd.ExecuteNonQuery()
+        End Using
+        Const ActivitySQL = "SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
+        Assert.Equal("Bob 5002 Front True", WaitFor(ActivitySQL, "Bob 5002 Front True"))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub
 
