@@ -1,7 +1,7 @@
 ' Stand-in for the access server: its REST API (http://localhost:<restPort>/api/..., access_token: person/getLargestPin,
 ' person/list, accLevel/list, reader/accList, PersArea/area/list, transaction/list, answering {"code":0,"data":...}), the device push
 ' protocol on <pushPort> (/iclock/cdata, /iclock/registry, /iclock/push, /iclock/ping; rtlog records and pings of a
-' registered device are kept) and its PostgreSQL database (db "standin_zkteco", tables acc_door and acc_level_door). It keeps the
+' registered device are kept) and its PostgreSQL database (db "standin_zkteco_<id>", one per start, tables acc_door and acc_level_door). It keeps the
 ' persons, levels, readers, areas and transactions it is given (a JSON seed: {"persons":[..],"levels":[..],"readers":[..],"areas":[..],"transactions":[..]}).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
@@ -17,22 +17,23 @@ Namespace Global.ZkTecoStandIn
         Public ReadOnly RtLogs As New List(Of String)
         Public ReadOnly Pings As New List(Of String) ' serial numbers of the registered devices' pings, in turn
         Private ReadOnly m_lstListeners As New List(Of HttpListener)
+        ' This start's database (so two starts on one machine do not share one) and the connection string that made it.
+        Public Database As String
+        Private m_sConn As String
 
         Public Sub New(sAccessToken As String, seed As JObject)
             AccessToken = sAccessToken : Store = seed
         End Sub
 
-        ' Makes the database and its tables anew, keyed as the server keeps them; sConn names a role that may create databases.
-        Public Shared Sub CreateDatabase(sConn As String, sSQL As String)
-            ' Connections pooled to the dropped database are gone with it.
-            NpgsqlConnection.ClearAllPools()
+        ' Makes this start's database and its tables, keyed as the server keeps them; sConn names a role that may create databases.
+        Public Sub CreateDatabase(sConn As String, sSQL As String)
+            Database = "standin_zkteco_" & Guid.NewGuid().ToString("N") : m_sConn = sConn
             Using conn As New NpgsqlConnection(sConn & ";Pooling=false;Enlist=false;Database=postgres")
                 conn.Open()
-                Dim cmd = New NpgsqlCommand("DROP DATABASE IF EXISTS standin_zkteco WITH (FORCE)", conn)
+                Dim cmd = New NpgsqlCommand("CREATE DATABASE " & Database, conn)
                 cmd.ExecuteNonQuery()
-                cmd.CommandText = "CREATE DATABASE standin_zkteco" : cmd.ExecuteNonQuery()
             End Using
-            Using conn As New NpgsqlConnection(sConn & ";Pooling=false;Enlist=false;Database=standin_zkteco")
+            Using conn As New NpgsqlConnection(sConn & ";Pooling=false;Enlist=false;Database=" & Database)
                 conn.Open()
                 Dim cmd = New NpgsqlCommand("CREATE TABLE acc_door (id varchar(50) PRIMARY KEY, company_id varchar(50), door_no int, name varchar(100), dev_id varchar(50));" &
                                             "CREATE TABLE acc_level_door (id varchar(50) PRIMARY KEY, level_id varchar(50), door_id varchar(50));" & sSQL, conn)
@@ -67,6 +68,13 @@ Namespace Global.ZkTecoStandIn
             m_lstListeners.Clear()
             ' The database goes down with the host: its pooled connections are closed.
             NpgsqlConnection.ClearAllPools()
+            If Database Is Nothing Then Return
+            Using conn As New NpgsqlConnection(m_sConn & ";Pooling=false;Enlist=false;Database=postgres")
+                conn.Open()
+                Dim cmd = New NpgsqlCommand("DROP DATABASE IF EXISTS " & Database & " WITH (FORCE)", conn)
+                cmd.ExecuteNonQuery()
+            End Using
+            Database = Nothing
         End Sub
 
         Private Shared Sub Reply(ctx As HttpListenerContext, iStatus As Integer, sBody As String, sType As String)
@@ -156,10 +164,10 @@ Namespace Global.ZkTecoStandIn
 
         ' ZkTecoStandIn.exe <restPort> <pushPort> <access_token> <seed.json> "<Host=..;Username=..;Password=..>" [doors.sql]
         Public Shared Sub Main(args() As String)
-            CreateDatabase(args(4), If(args.Length > 5, IO.File.ReadAllText(args(5)), ""))
             Dim host As New cZkTecoStandIn(args(2), JObject.Parse(IO.File.ReadAllText(args(3))))
+            host.CreateDatabase(args(4), If(args.Length > 5, IO.File.ReadAllText(args(5)), ""))
             host.Start(CInt(args(0)), CInt(args(1)))
-            Console.WriteLine("ZkTeco stand-in: REST on " & args(0) & ", push on " & args(1) & ", database standin_zkteco; Enter stops it.")
+            Console.WriteLine("ZkTeco stand-in: REST on " & args(0) & ", push on " & args(1) & ", database " & host.Database & "; Enter stops it.")
             Console.ReadLine()
             host.Stop()
         End Sub

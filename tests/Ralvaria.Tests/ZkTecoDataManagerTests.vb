@@ -16,19 +16,19 @@ Public Class ZkTecoDataManagerTests
     ' Access level Staff (L1) on door Front (D1, device DEV1) with reader R1; Ada (pin 101, card 1001, photo, Staff) and
     ' Alan (pin 102, card 1002).
     Private Shared Function StartStandIn(iPort As Integer, Optional bDatabase As Boolean = True) As cZkTecoStandIn
-        If bDatabase Then cZkTecoStandIn.CreateDatabase(PG, "INSERT INTO acc_door VALUES ('D1', '1', 1, 'Front', 'DEV1'); INSERT INTO acc_level_door VALUES ('LD1', 'L1', 'D1');")
         Dim host As New cZkTecoStandIn("tok", JObject.Parse("{""persons"":[
             {""id"":""p1"",""pin"":""101"",""name"":""Ada"",""lastName"":""Lovelace"",""email"":""ada@example.org"",""cardNo"":""1001"",""accStartTime"":""2024-01-01 00:00:00"",""accEndTime"":""2099-01-01 00:00:00"",""accLevelIds"":""L1"",""authAreaId"":""A1"",""personPhoto"":""" & Convert.ToBase64String(Jpeg()) & """},
             {""id"":""p2"",""pin"":""102"",""name"":""Alan"",""lastName"":""Turing"",""cardNo"":""1002"",""accLevelIds"":"""",""authAreaId"":""A1""}],
             ""levels"":[{""id"":""L1"",""name"":""Staff""}],""readers"":[{""id"":""R1"",""name"":""Front-1"",""readerNo"":1,""doorId"":""D1""}],""areas"":[{""id"":""A1"",""name"":""HQ""}]}"))
+        If bDatabase Then host.CreateDatabase(PG, "INSERT INTO acc_door VALUES ('D1', '1', 1, 'Front', 'DEV1'); INSERT INTO acc_level_door VALUES ('LD1', 'L1', 'D1');")
         host.Start(iPort, iPort + 50)
         Return host
     End Function
 
-    Private Shared Function Settings(iPort As Integer) As Hashtable
+    Private Shared Function Settings(iPort As Integer, Optional sDbName As String = "") As Hashtable
         Return New Hashtable From {{"hostURL", "localhost"}, {"restAPIPort", CStr(iPort)}, {"pushAPIPort", CStr(iPort + 50)}, {"deviceNo", "DEV1"}, {"username", "op"}, {"password", "pw"},
             {"access_token", "tok"}, {"timezoneinfo", "UTC"}, {"enabledbconnection", True}, {"dbserver", "localhost"}, {"dbport", "5432"}, {"dbuser", "standin"},
-            {"dbpassword", "standin"}, {"dbname", "standin_zkteco"}, {"get_photos", True}, {"rest_timeout", 5}}
+            {"dbpassword", "standin"}, {"dbname", sDbName}, {"get_photos", True}, {"rest_timeout", 5}}
     End Function
 
     <Fact>
@@ -52,7 +52,7 @@ Public Class ZkTecoDataManagerTests
         Dim host = StartStandIn(PORT + 1)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, Settings(PORT + 1), guid)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, Settings(PORT + 1, host.Database), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal({"Ada Lovelace 101", "Alan Turing 102"}, Rows("SELECT first_name || ' ' || last_name || ' ' || employee_no AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("n"))))
             Assert.Equal("1001 p1;1002 p2", String.Join(";", Rows("SELECT b.badge_no, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r("badge_no") & " " & r("external_id"))))
@@ -70,7 +70,7 @@ Public Class ZkTecoDataManagerTests
         Dim host = StartStandIn(PORT + 2)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, Settings(PORT + 2), guid)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, Settings(PORT + 2, host.Database), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim db = modDatabase.GlobalDb()
             db.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE external_id = 'D1'")
@@ -96,7 +96,7 @@ Public Class ZkTecoDataManagerTests
         Dim host = StartStandIn(PORT + 4)
         Try
             Dim guid As Guid
-            Dim ht = Settings(PORT + 4)
+            Dim ht = Settings(PORT + 4, host.Database)
             ht("sync_dm_activities") = True
             Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
