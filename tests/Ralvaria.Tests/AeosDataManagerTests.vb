@@ -17,7 +17,7 @@ Imports Xunit
 Public Class AeosDataManagerTests
     Implements IDisposable
 
-    Private Const PORT As Integer = 42700
+    Private Const PORT As Integer = 22700
 
     Public Sub New()
         ServicePointManager.ServerCertificateValidationCallback = Function(a, b, c, d) True

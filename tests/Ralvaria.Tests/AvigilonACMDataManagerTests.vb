@@ -7,19 +7,19 @@ Imports Xunit
 
 ' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
 ' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
-' badge 5002 lost)) on port 41720 (the sync tests on 43100-43102 and 24510, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
+' badge 5002 lost)) on port 21720 (the sync tests on 23100-23102 and 24510, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
 Public Class AvigilonACMDataManagerTests
 
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
 
-    Private Shared Function StartStandIn(Optional iPort As Integer = 41720) As cAvigilonACMStandIn
+    Private Shared Function StartStandIn(Optional iPort As Integer = 21720) As cAvigilonACMStandIn
         Dim host As New cAvigilonACMStandIn(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AvigilonACMSeed"), "admin", "secret")
         host.Start(iPort)
         Return host
     End Function
 
-    Private Shared Function Settings(Optional iPort As Integer = 41720) As Hashtable
-        Return New Hashtable From {{"server_ip", "localhost"}, {"server_port", CStr(iPort)}, {"use_ssl", False}, {"username", "admin"}, {"password", "secret"}, {"xml_events_port", "41721"}}
+    Private Shared Function Settings(Optional iPort As Integer = 21720) As Hashtable
+        Return New Hashtable From {{"server_ip", "localhost"}, {"server_port", CStr(iPort)}, {"use_ssl", False}, {"username", "admin"}, {"password", "secret"}, {"xml_events_port", "21721"}}
     End Function
 
     Private Shared Function Values(sSQL As String) As String
@@ -32,9 +32,9 @@ Public Class AvigilonACMDataManagerTests
         Try
             Dim guid As Guid
             Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(), guid).GetInternalDM(guid)
-            Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerPort", "41722"}, {"txtPostGREDatabase", "acm"}}, "btnOK"))
+            Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerPort", "21722"}, {"txtPostGREDatabase", "acm"}}, "btnOK"))
             Dim ht = dm.GetSettings()
-            Assert.Equal({"localhost", "41722", "acm"}, {CStr(ht("server_ip")), CStr(ht("server_port")), CStr(ht("postgre_database"))})
+            Assert.Equal({"localhost", "21722", "acm"}, {CStr(ht("server_ip")), CStr(ht("server_port")), CStr(ht("postgre_database"))})
         Finally
             host.Stop()
         End Try
@@ -76,10 +76,10 @@ Public Class AvigilonACMDataManagerTests
     ' With an id prefix the stored ids carry it, and the links are found through them.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsReadersDoorsAndZonesIntoTheProgramDatabase()
-        Dim host = StartStandIn(43100)
+        Dim host = StartStandIn(23100)
         Try
             Dim guid As Guid
-            Dim ht = Settings(43100)
+            Dim ht = Settings(23100)
             ht("id_prefix") = "AV"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -96,10 +96,10 @@ Public Class AvigilonACMDataManagerTests
     ' reader and zone, the synced rows carrying an id prefix.
     <Fact>
     Public Sub AnXMLEventOfTheEventsPortBecomesABadgeActivity()
-        Dim host = StartStandIn(43102)
+        Dim host = StartStandIn(23102)
         Try
             Dim guid As Guid
-            Dim ht = Settings(43102)
+            Dim ht = Settings(23102)
             ht("id_prefix") = "AV" : ht("xml_events_port") = "28703" : ht("enable_msmq") = True : ht("msmq_name") = ".\Private$\" & System.Guid.NewGuid().ToString("N")
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -146,7 +146,7 @@ Public Class AvigilonACMDataManagerTests
     ' Granted entries (evtypeaddress 8) of the last day become badge activities at the reader's zone; a denied one (7) does not.
     <Fact>
     Public Sub TransactionsInRptTrxBecomeBadgeActivities()
-        SyncWithTransactions(43101, "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 60 * i, NULL, NULL, extract(epoch from now())::bigint - 60 * i, " &
+        SyncWithTransactions(23101, "SELECT i, CASE WHEN i = 3 THEN 7 ELSE 8 END, extract(epoch from now())::bigint - 60 * i, NULL, NULL, extract(epoch from now())::bigint - 60 * i, " &
             "'cn=100' || i || ',ou=identities,dc=plasec', 'cn=d' || i || ',ou=doors,dc=plasec', '500' || i, 'Person ' || i FROM generate_series(1, 3) i", SyncType.DMActivitySync)
         Assert.Equal("5001 Lovelace Lab Door Lab True;5002 Turing Lobby Door Lobby True", Values("SELECT a.badge_no, u.last_name, r.name, z.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id ORDER BY a.badge_no"))
     End Sub

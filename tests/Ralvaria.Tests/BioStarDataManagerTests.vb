@@ -10,7 +10,7 @@ Imports Xunit
 ' 027 against stubs/BioStar: the https REST host (seeded with two people) and a throwaway MariaDB biostar2_ac.
 Public Class BioStarDataManagerTests
 
-    Private Const PORT As Integer = 42120
+    Private Const PORT As Integer = 22120
 
     Private Shared Function StartStandIn(iPort As Integer) As cBioStarHost
         Dim host As New cBioStarHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BioStarSeed.json"))))
@@ -21,7 +21,7 @@ Public Class BioStarDataManagerTests
     ' The server named as its certificate names it: once that certificate is trusted, Mono's TLS check reports an IP as a name mismatch.
     Private Shared Function Settings(iPort As Integer) As Hashtable
         Return New Hashtable From {{"server", "localhost"}, {"port", CStr(iPort)}, {"userid", "admin"}, {"password", "biostar"}, {"download_fingerprints", False},
-                                   {"dbserver", "127.0.0.1"}, {"dbport", "42950"}, {"dbuser", "root"}, {"dbpassword", ""}, {"dbname", "biostar2_ac"}}
+                                   {"dbserver", "127.0.0.1"}, {"dbport", "22950"}, {"dbuser", "root"}, {"dbpassword", ""}, {"dbname", "biostar2_ac"}}
     End Function
 
     Private Shared Function Joined(sSQL As String) As String
@@ -40,13 +40,13 @@ Public Class BioStarDataManagerTests
     ' activity reaches BioStar with its ids; a card of a type the program skips does not keep the badge paging going.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabaseAndActivityReachesTheBioStarDatabase()
-        Dim host = StartStandIn(42910)
+        Dim host = StartStandIn(22910)
         CType(host.Store("cards"), JArray).Add(JObject.Parse("{""id"": ""13"", ""card_id"": ""7004"", ""display_card_id"": ""12-7004"", ""card_type"": {""id"": ""9"", ""name"": ""Mobile""}, ""is_assigned"": ""false""}"))
         Dim db As New cBioStarDatabase
         Try
-            db.Start(42950)
+            db.Start(22950)
             Dim guid As Guid
-            Dim ht = Settings(42910)
+            Dim ht = Settings(22910)
             ht("id_prefix") = "BS"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -64,7 +64,7 @@ Public Class BioStarDataManagerTests
             Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE doors SET zone_2_id = 7 WHERE id = " & dr("id"), sErr))
             Dim act As New BadgeActivityData With {.door_id = CInt(dr("id")), .zone_end_id = 7, .user_id = CInt(dr("user_id")), .badge_id = CInt(dr("badge_id")), .badge_no = "7001", .entry_granted = True, .timestamp = Date.UtcNow}
             Assert.Equal(ACTIVITY_RESULT.AlreadySent, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
-            Using conn As New MySqlConnector.MySqlConnection("server=127.0.0.1;port=42950;uid=root;pwd=;database=biostar2_ac")
+            Using conn As New MySqlConnector.MySqlConnection("server=127.0.0.1;port=22950;uid=root;pwd=;database=biostar2_ac")
                 conn.Open()
                 Using rdr = New MySqlConnector.MySqlCommand("SELECT USRID, DEVUID, EVT, DRUID FROM t_lg" & Now.ToString("yyyyMM"), conn).ExecuteReader()
                     Assert.True(rdr.Read())
@@ -89,10 +89,10 @@ Public Class BioStarDataManagerTests
     ' The watch opens the /wsapi web socket, starts the events of its session, and stores each event sent on it.
     <Fact>
     Public Sub WatchStoresTheEventsSentOnTheWebSocket()
-        Dim host = StartStandIn(42913)
+        Dim host = StartStandIn(22913)
         Try
             Dim guid As Guid
-            Dim ht = Settings(42913)
+            Dim ht = Settings(22913)
             ht("sync_dm_activities") = True : ht("ssl_cert") = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx")
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -115,13 +115,13 @@ Public Class BioStarDataManagerTests
     ' reader becomes her activity through that door; an older event stays out.
     <Fact>
     Public Sub ActivityPullStoresTheSearchedEventsWithUserBadgeReaderAndDoor()
-        Dim host = StartStandIn(42912)
+        Dim host = StartStandIn(22912)
         Try
             For Each dt In {Date.UtcNow.AddHours(-2), Date.UtcNow.AddHours(-30)}
                 CType(host.Store("events"), JArray).Add(AccessEvent(dt, "541531001"))
             Next
             Dim guid As Guid
-            Dim ht = Settings(42912)
+            Dim ht = Settings(22912)
             ht("sync_dm_activities") = True
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -134,10 +134,10 @@ Public Class BioStarDataManagerTests
 
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
-        Dim host = StartStandIn(42911)
+        Dim host = StartStandIn(22911)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, Settings(42911), guid)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, Settings(22911), guid)
             Assert.True(edm.GetConnectedStatus(guid, ""))
             host.Store("account")("password") = "changed"
             Assert.False(edm.GetConnectedStatus(guid, ""))

@@ -17,7 +17,7 @@ Imports Xunit
 
 Public Class BluvisionDataManagerTests
 
-    Private Const PORT As Integer = 42400
+    Private Const PORT As Integer = 22400
 
     ' Project 42 with two beacons (badges), two BluFis (readers) and two policies (zones).
     Private Shared Function Seed() As JObject

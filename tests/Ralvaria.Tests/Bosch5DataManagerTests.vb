@@ -60,16 +60,16 @@ Public Class Bosch5DataManagerTests
     <Fact>
     Public Sub SetupFormOpensAndSavesItsSettings()
         Dim guid As Guid
-        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 41701), guid).GetInternalDM(guid)
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "/tmp/ace.db3"}, {"txtEventPort", "41702"}}, "btnClose"))
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 21701), guid).GetInternalDM(guid)
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "/tmp/ace.db3"}, {"txtEventPort", "21702"}}, "btnClose"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"/tmp/ace.db3", "ACE_API", "41702"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
+        Assert.Equal({"/tmp/ace.db3", "ACE_API", "21702"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
     End Sub
 
     <Fact>
     Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim ht = Settings(NewAceServer(), 41703)
+        Dim ht = Settings(NewAceServer(), 21703)
         ht("id_prefix") = "BF"
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
@@ -86,7 +86,7 @@ Public Class Bosch5DataManagerTests
     Public Sub FormTestsBothSqlServerDatabases()
         Dim server = StartSqlServer("acedb")
         Dim guid As Guid
-        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 41705), guid).GetInternalDM(guid)
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, Settings("acehost", 21705), guid).GetInternalDM(guid)
         Dim sResult As String = ""
         Using SQLImportDataManagerTests.WhenShown(Of Bosch5DataManagerPlugin.frmBosch5DataManager)(
             Sub(f)
@@ -112,7 +112,7 @@ Public Class Bosch5DataManagerTests
     Public Sub PicturesAndASentActivityGoThroughTheSqlServerDatabases()
         Dim server = StartSqlServer("acedb", "BISEventLog")
         Dim guid As Guid
-        Dim ht = Settings(NewAceServer(), 41704)
+        Dim ht = Settings(NewAceServer(), 21704)
         ht("ACEDbConnectionString") = SqlConnString(server, "acedb") : ht("ACEDbConnStringPassword") = "ace"
         ht("EventLogDbConnectionString") = SqlConnString(server, "BISEventLog") : ht("EventLogDbConnStringPassword") = "ace"
         ht("download_pictures") = True : ht("sync_xpe_activities") = True

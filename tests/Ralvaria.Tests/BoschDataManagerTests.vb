@@ -9,10 +9,10 @@ Public Class BoschDataManagerTests
     <Fact>
     Public Sub SetupFormOpensAndSavesItsSettings()
         Dim guid As Guid
-        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings("acehost", 41711), guid).GetInternalDM(guid)
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "/tmp/ace.db3"}, {"txtEventPort", "41712"}}, "btnClose"))
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, Settings("acehost", 21711), guid).GetInternalDM(guid)
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "/tmp/ace.db3"}, {"txtEventPort", "21712"}}, "btnClose"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"/tmp/ace.db3", "ACE_API", "41712"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
+        Assert.Equal({"/tmp/ace.db3", "ACE_API", "21712"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
     End Sub
 
     ' The watch takes the ACE server's event lines as they come: Bob's card at the Front reader, after the sync.
@@ -20,7 +20,7 @@ Public Class BoschDataManagerTests
     Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabaseAndTheWatchStoresACEEvents()
         Dim guid As Guid
         Dim sAce = NewAceServer()
-        Dim ht = Settings(sAce, 41713)
+        Dim ht = Settings(sAce, 21713)
         ht("id_prefix") = "BA" : ht("sync_dm_activities") = True
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
@@ -44,7 +44,7 @@ Public Class BoschDataManagerTests
     Public Sub SentActivityIsWrittenByTheEventLogProcedure()
         Dim server = StartSqlServer("BISEventLog")
         Dim guid As Guid
-        Dim ht = Settings(NewAceServer(), 41714)
+        Dim ht = Settings(NewAceServer(), 21714)
         ht("DbConnectionString") = SqlConnString(server, "BISEventLog") : ht("ConnStringPassword") = "ace" : ht("sync_xpe_activities") = True
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_ACE, ht, guid)
         Dim dm = edm.GetInternalDM(guid)

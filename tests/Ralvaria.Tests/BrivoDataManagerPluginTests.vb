@@ -10,7 +10,7 @@ Imports Xunit
 
 Public Class BrivoDataManagerPluginTests
 
-    Private Const PORT As Integer = 41410
+    Private Const PORT As Integer = 21410
 
     ' Two users with a card each (Ada with a photo, Alan suspended), one site, two access points, a weekday
     ' schedule, one group (Ada) opening the lab door on that schedule, and one granted access event.

@@ -10,7 +10,7 @@ Imports Xunit
 
 Public Class CCURE9000RESTDataManagerTests
 
-    Private Const PORT As Integer = 41800
+    Private Const PORT As Integer = 21800
 
     Private Shared Function StartStandIn(iPort As Integer) As cCCURE9000StandIn
         Dim host As New cCCURE9000StandIn(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CCURE9000RESTSeed.json"))))

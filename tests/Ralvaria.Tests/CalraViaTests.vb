@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class CalraViaTests
 
-    Private Const PORT As Integer = 41400
+    Private Const PORT As Integer = 21400
 
     ' Two cardholders of one company with a badge each, two zones joined by a door with an entry and an exit reader,
     ' a weekday timezone and one access rule (entry reader, inner zone) given to Ada's badge.

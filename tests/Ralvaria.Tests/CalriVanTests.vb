@@ -18,7 +18,7 @@ Public Class CalriVanTests
             Sub(f)
                 f.txtSQLServerName.Text = "127.0.0.1"
                 f.txtSQLServerInstance.Text = ""
-                f.txtSQLServerPort.Text = "41612"
+                f.txtSQLServerPort.Text = "21612"
                 f.txtDatabaseName.Text = "Director"
                 f.chkPullSchedules.Checked = False
                 f.btnTestConnect.PerformClick()
@@ -30,13 +30,13 @@ Public Class CalriVanTests
         Assert.StartsWith("Failed to connect", sResult)
         Dim ht = dm.GetSettings()
         Assert.Equal({"50", "False"}, {CStr(ht("users_per_query")), CStr(ht("pull_schedules"))})
-        Assert.Contains("127.0.0.1,41612", CStr(ht("connection_string")))
+        Assert.Contains("127.0.0.1,21612", CStr(ht("connection_string")))
     End Sub
 
     <Fact>
     Public Sub GetStatusReportsADatabaseThatIsDown()
         NewDatabases()
-        Dim dm = NewDataManager(DATAMANAGER_TYPE.TELTAVIO, New Hashtable From {{"connection_string", "Server=127.0.0.1,41612;Database=Director;User Id=xpe;Password=x;Connect Timeout=3"}})
+        Dim dm = NewDataManager(DATAMANAGER_TYPE.TELTAVIO, New Hashtable From {{"connection_string", "Server=127.0.0.1,21612;Database=Director;User Id=xpe;Password=x;Connect Timeout=3"}})
         Dim sErr As String = ""
         Assert.False(dm.GetStatus(sErr))
         Assert.Contains("Failed to connect to database", sErr)

@@ -10,7 +10,7 @@ Imports Xunit
 ' 026 (CYVELIN REST) against stubs/CyvaRo, seeded with two badge holders and one permit holder.
 Public Class CyvaRoTests
 
-    Private Const PORT As Integer = 42160
+    Private Const PORT As Integer = 22160
 
     Private Shared Function StartStandIn(iPort As Integer) As cCyvaRoHost
         Dim host As New cCyvaRoHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CyvaRoSeed.json"))))
@@ -37,10 +37,10 @@ Public Class CyvaRoTests
 
     <Fact>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabaseAndActivityReachesCyvelin()
-        Dim host = StartStandIn(42920)
+        Dim host = StartStandIn(22920)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(42920), guid)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(22920), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("B_1 Ada Lovelace;B_2 Alan Turing;P_9 Grace Hopper", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
             Assert.Equal("5001 B_1 ;5002 B_2 DISABLED;P9009 P_9 ", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
@@ -64,11 +64,11 @@ Public Class CyvaRoTests
 
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
-        Dim host = StartStandIn(42921)
+        Dim host = StartStandIn(22921)
         host.Store("account")("password") = "changed"
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(42921), guid)
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(22921), guid)
             Assert.False(edm.GetConnectedStatus(guid, ""))
             host.Store("account")("password") = "cyvelinpass"
             Assert.True(edm.GetConnectedStatus(guid, ""))
@@ -85,19 +85,19 @@ Public Class CyvaRoTests
     ' a badge it does not hold is refused.
     <Fact>
     Public Sub ABadgeEventPostedToTheEventEndpointUpdatesItsHolder()
-        Dim host = StartStandIn(42922)
+        Dim host = StartStandIn(22922)
         Try
             Dim guid As Guid
-            Dim ht = Settings(42922)
-            ht("server_ip") = "localhost" : ht("server_port") = "42923"
+            Dim ht = Settings(22922)
+            ht("server_ip") = "localhost" : ht("server_port") = "22923"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = edm.GetInternalDM(guid)
             dm.StartWatchingTables()
             Try
                 host.Store("badges")(0)("lastName") = "Byron"
-                Assert.Contains("Badge Update Success", cCyvaRoHost.PostEvent("http://localhost:42923/api/Event", "badgeId", 1))
-                Assert.Throws(Of Net.WebException)(Function() cCyvaRoHost.PostEvent("http://localhost:42923/api/Event", "badgeId", 77))
+                Assert.Contains("Badge Update Success", cCyvaRoHost.PostEvent("http://localhost:22923/api/Event", "badgeId", 1))
+                Assert.Throws(Of Net.WebException)(Function() cCyvaRoHost.PostEvent("http://localhost:22923/api/Event", "badgeId", 77))
             Finally
                 dm.StopWatchingTables()
             End Try

@@ -10,7 +10,7 @@ Imports Xunit
 ' (the program's default proxy, https_proxy), its certificate trusted by the user's root store for the test.
 Public Class DMPVirtualKeypadTests
 
-    Private Const PORT As Integer = 41300
+    Private Const PORT As Integer = 21300
 
     Private Shared Function Settings(sPassword As String) As Hashtable
         Return New Hashtable From {{"hostname", "dmp.test"}, {"dealer_email", "dealer@example.com"}, {"dealer_password", "dealerpass"},

@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class FrontierDataManagerTests
 
-    Private Const PORT As Integer = 41100
+    Private Const PORT As Integer = 21100
 
     ' The stand-in's seed (two people, one with a photo and a card in the Staff group; two doors), paged one record a time.
     Private Shared Function StartHost(iPort As Integer) As cFrontierHost

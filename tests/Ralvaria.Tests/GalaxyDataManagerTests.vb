@@ -8,7 +8,7 @@ Imports Xunit
 
 Public Class GalaxyDataManagerTests
 
-    Private Const PORT As Integer = 41900
+    Private Const PORT As Integer = 21900
 
     ' Loop 1 with area 1, readers 101/102 and access group 5 (reader 101 on schedule 1, 08:00-17:00); Ada (card 11, photo,
     ' in group 5, last seen in area 1) and Alan (card 12, disabled).

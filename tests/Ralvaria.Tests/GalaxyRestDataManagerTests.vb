@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class GalaxyRestDataManagerTests
 
-    Private Const PORT As Integer = 41210
+    Private Const PORT As Integer = 21210
 
     ' Cluster 1 with one area, doors 101/102 and access group 5 (door 101 on schedule 1); Ada (card 31, photo, in group 5)
     ' and Alan (card 32, disabled); the 26-bit card format reads the badge number from CardParts.

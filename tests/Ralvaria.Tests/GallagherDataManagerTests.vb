@@ -11,7 +11,7 @@ Imports Xunit
 Public Class GallagherDataManagerTests
     Implements IDisposable
 
-    Private Const PORT As Integer = 41110
+    Private Const PORT As Integer = 21110
 
     ' The machine trusts the stand-in's self-signed certificate, as a site trusts its server's.
     Public Sub New()

@@ -116,11 +116,11 @@ Public Class GenetecDataManagerTests
     <Fact>
     Public Sub AnActivityWithRIOEnabledGoesToTheRIOServerAsAnOfflineDecision()
         Dim rio As New GenetecRIOStandIn.cGenetecRIOStandIn(JObject.Parse("{""users"":[{""name"":""rio"",""password"":""riopw""}],""interfaces"":[""Front""],""updates"":[]}"))
-        rio.Start(42510)
+        rio.Start(22510)
         TrustStandInCert()
         Try
             Dim guid As Guid, ht = Settings(NewDirectory())
-            ht("rio_enabled") = True : ht("rio_server") = "localhost:42510" : ht("rio_username") = "rio" : ht("rio_password") = "riopw"
+            ht("rio_enabled") = True : ht("rio_server") = "localhost:22510" : ht("rio_username") = "rio" : ht("rio_password") = "riopw"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.GENETEC, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim r = Rows("SELECT u.id, b.id, d.id, d.external_entry_reader_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Ada' AND d.external_id IS NOT NULL").Rows(0)

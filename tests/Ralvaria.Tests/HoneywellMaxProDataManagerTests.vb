@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class HoneywellMaxProDataManagerTests
 
-    Private Const PORT As Integer = 42800
+    Private Const PORT As Integer = 22800
 
     ' Two sites; Ada (photo, card 1001) and Alan (card 1002, inactive) at site S1, Grace at S2.
     Private Shared Function Seed() As JObject

@@ -6,7 +6,7 @@ Imports Xunit
 
 Public Class KabaExosTests
 
-    Private Const PORT As Integer = 41010
+    Private Const PORT As Integer = 21010
 
     ' Ada (picture, badge 1001, last seen in grid "Plant") and Alan (badge 1002); profile "Staff" holding grid "Plant"
     ' (listed after it: the plug-in links a profile only to grids it has already read).

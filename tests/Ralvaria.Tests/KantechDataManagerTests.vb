@@ -11,7 +11,7 @@ Imports Xunit
 ' 019 KantechDataManager against stubs/Kantech (the SmartLink service), logging in with EncryptUtil-encrypted credentials.
 Public Class KantechDataManagerTests
 
-    Private Const PORT As Integer = 42720
+    Private Const PORT As Integer = 22720
 
     Private Shared Function NewHost(iPort As Integer) As cKantechStandIn
         Dim host As New cKantechStandIn(XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "KantechSeed.xml")))

@@ -7,7 +7,7 @@ Imports Xunit
 
 Public Class MaxxessTests
 
-    Private Const PORT As Integer = 41040
+    Private Const PORT As Integer = 21040
 
     ' Ada (department Research, picture, badge 1001 active) and Alan (badge 1002 lost) on template "Standard";
     ' access level "Staff" on doors Front and Back, assigned to Ada.

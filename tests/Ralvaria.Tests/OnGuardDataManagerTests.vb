@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class OnGuardDataManagerTests
 
-    Private Const PORT As Integer = 42200
+    Private Const PORT As Integer = 22200
 
     ' Two cardholders with an employee badge each (Alan's is lost; Ada's opens the Staff level's Front reader), the
     ' OpenAccess sign-in and one directory.
@@ -39,11 +39,11 @@ Public Class OnGuardDataManagerTests
         Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.ONGUARD)), IDataManager)
         Dim guid As Guid
         StartDataManager(DATAMANAGER_TYPE.ONGUARD, New Hashtable, guid)
-        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"remote_name", "old.example"}, {"open_access_port", 42299}, {"open_access_login", True},
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"remote_name", "old.example"}, {"open_access_port", 22299}, {"open_access_login", True},
                                           {"subscription_description", "XPressEntry Plant"}, {"page_size", 50}}, modDatabase.GlobalDb())
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtRemoteName", "localhost"}, {"txtUsername", "sa"}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"localhost", "sa", "42299", "True", "XPressEntry Plant", "50"},
+        Assert.Equal({"localhost", "sa", "22299", "True", "XPressEntry Plant", "50"},
                      {ht("remote_name"), ht("user"), CStr(ht("open_access_port")), CStr(ht("open_access_login")), ht("subscription_description"), CStr(ht("page_size"))})
         dm.SetSettings(ht, modDatabase.GlobalDb()) ' saved in OpenAccess mode, the large-data boxes hold their defaults
     End Sub

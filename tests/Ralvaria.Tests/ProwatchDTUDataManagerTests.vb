@@ -11,7 +11,7 @@ Imports Xunit
 ' 006 talks SOAP (BasicHttp, binding "prowatchDTUHttpBinding" from this assembly's config) to the ProwatchDTU stand-in.
 Public Class ProwatchDTUDataManagerTests
 
-    Private Const PORT As Integer = 42100
+    Private Const PORT As Integer = 22100
 
     ' Two areas joined by one gate (logical device L1, reader H1: In to Plant, Out to Yard), a clearance code on it,
     ' two cardholders with a card each, a photo for each.
@@ -49,8 +49,8 @@ Public Class ProwatchDTUDataManagerTests
     Public Sub SetupFormSavesTheServerSettings()
         Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.PROWATCH_DTU)), IDataManager)
         dm.SetSettings(Settings(PORT), modDatabase.GlobalDb())
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "127.0.0.1"}, {"txtServerPort", "42101"}, {"txtUserName", "dtu"}}, "btnOK"))
-        Assert.Equal({"127.0.0.1", "42101", "dtu"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "127.0.0.1"}, {"txtServerPort", "22101"}, {"txtUserName", "dtu"}}, "btnOK"))
+        Assert.Equal({"127.0.0.1", "22101", "dtu"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
     End Sub
 
     <Fact>

@@ -12,7 +12,7 @@ Imports Xunit
 
 Public Class ProwatchRESTDataManagerTests
 
-    Private Const PORT As Integer = 41500
+    Private Const PORT As Integer = 21500
     Friend Const PNG As String = "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg=="
 
     ' Two areas joined by one gate (reader H1), a clearance code on it, two cardholders with a card each.
@@ -70,11 +70,11 @@ Public Class ProwatchRESTDataManagerTests
         dm.SetSettings(NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT), modDatabase.GlobalDb())
         WhenDialogShows(Of ProwatchRESTDataManagerPlugin.frmProwatchRESTDataManager)(Sub(f)
                                                                                        f.txtServer.Text = "127.0.0.1"
-                                                                                       f.txtServerPort.Text = "41501"
+                                                                                       f.txtServerPort.Text = "21501"
                                                                                        f.btnOK.PerformClick()
                                                                                    End Sub)
         Assert.Equal(DialogResult.OK, dm.ShowSettingsForm())
-        Assert.Equal({"127.0.0.1", "41501", "pw"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
+        Assert.Equal({"127.0.0.1", "21501", "pw"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
     End Sub
 
     ' The settings are those the setup form saves (its page size among them).

@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class RS2RestDataManagerTests
 
-    Private Const PORT As Integer = 41120
+    Private Const PORT As Integer = 21120
 
     ' The stand-in's seed: Ada (photo, card 1001, access level Staff) and Alan (inactive, card 1002 with Staff); readers Front and Back.
     Private Shared Function StartHost(iPort As Integer) As cRS2RestHost
@@ -80,8 +80,8 @@ Public Class RS2RestDataManagerTests
     End Sub
 
     <Theory>
-    <InlineData("", 43000)>
-    <InlineData("RR_", 43002)>
+    <InlineData("", 23000)>
+    <InlineData("RR_", 23002)>
     Public Sub AMessagePushedThroughTheHubBecomesABadgeActivity(p As String, iPort As Integer)
         Dim host = StartHost(iPort)
         host.StartHub(iPort + 1)

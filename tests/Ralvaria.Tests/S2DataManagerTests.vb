@@ -12,7 +12,7 @@ Imports Xunit
 ' 038 against stubs/S2NetBox (NetBox XML API on loopback), seeded from S2NetBoxSeed.xml (paged one record at a time).
 Public Class S2DataManagerTests
 
-    Private Const PORT As Integer = 42300
+    Private Const PORT As Integer = 22300
 
     Private Shared Function Seed() As XmlDocument
         Seed = New XmlDocument

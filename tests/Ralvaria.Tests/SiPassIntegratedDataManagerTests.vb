@@ -9,7 +9,7 @@ Imports Xunit
 ' 055 against stubs/SiPass (HR and management hosts on two ports, one store seeded with two cardholders).
 Public Class SiPassIntegratedDataManagerTests
 
-    Private Const PORT As Integer = 41360
+    Private Const PORT As Integer = 21360
 
     Private Shared Function StartStandIns(iPort As Integer) As cSiPassHost()
         Dim hr As New cSiPassHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SiPassSeed.json"))))
@@ -49,8 +49,8 @@ Public Class SiPassIntegratedDataManagerTests
 
     ' Once without and once with an id prefix (stored ids carry it; the ids sent to the host do not), each synced twice.
     <Theory>
-    <InlineData("", 42900)>
-    <InlineData("SP_", 42902)>
+    <InlineData("", 22900)>
+    <InlineData("SP_", 22902)>
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndReadersIntoTheProgramDatabase(p As String, iPort As Integer)
         Dim hosts = StartStandIns(iPort)
         Try
@@ -77,11 +77,11 @@ Public Class SiPassIntegratedDataManagerTests
 
     <Fact>
     Public Sub GetStatusReportsHostsThatRefuseTheLogin()
-        Dim hosts = StartStandIns(42902)
+        Dim hosts = StartStandIns(22902)
         hosts(0).Store("account")("password") = "changed"
         Try
             Dim guid As Guid
-            Assert.False(StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(42902), guid).GetConnectedStatus(guid, ""))
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, Settings(22902), guid).GetConnectedStatus(guid, ""))
         Finally
             hosts(0).Stop() : hosts(1).Stop()
         End Try
@@ -92,7 +92,7 @@ Public Class SiPassIntegratedDataManagerTests
     ' user in the zone of the cardholder's last anti-passback area. Once without and once with an id prefix (the host is
     ' asked for the cardholder without it).
     <Theory>
-    <InlineData("", 42970)>
+    <InlineData("", 22970)>
     <InlineData("PX_", 24500)>
     Public Sub MessagesPushedThroughTheHubsAreSyncedAndOccupancyFollows(p As String, iPort As Integer)
         Dim hosts = StartStandIns(iPort)

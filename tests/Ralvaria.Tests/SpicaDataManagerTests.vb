@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class SpicaDataManagerTests
 
-    Private Const PORT As Integer = 41330
+    Private Const PORT As Integer = 21330
 
     Private Shared Function StartStandIn(iPort As Integer) As cSpicaHost
         Dim host As New cSpicaHost
@@ -86,11 +86,11 @@ Public Class SpicaDataManagerTests
     <Fact>
     Public Sub AClockingPushedThroughTheHubIsQueuedAndBecomesABadgeActivity()
         For Each bMsmq In {False, True}
-        Dim host = StartStandIn(43010)
-        host.StartHub(43011)
+        Dim host = StartStandIn(23010)
+        host.StartHub(23011)
         Try
             Dim guid As Guid
-            Dim ht = Settings(43010)
+            Dim ht = Settings(23010)
             ht("sync_dm_activities") = True : ht("enable_msmq") = bMsmq : ht("id_prefix") = "SP" : ht("msmq_name") = ".\Private$\" & System.Guid.NewGuid().ToString("N")
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SPICA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))

@@ -11,7 +11,7 @@ Imports Xunit
 
 Public Class TelveViaTests
 
-    Private Const PORT As Integer = 41000
+    Private Const PORT As Integer = 21000
 
     ' Ada (PIN 0042, a picture and a fingerprint), Alan (short name only, card lost) and Grace (no card: three people
     ' make a last page half full); one profile "Staff" on readers 1-2 that both panel badges hold.

@@ -83,7 +83,7 @@ End Module
 Public Class VerkadaDataManagerTests
     Implements IDisposable
 
-    Private Const PORT As Integer = 41200
+    Private Const PORT As Integer = 21200
 
     Public Sub New()
         TrustStandInCert()

@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class ZenroVelTests
 
-    Private Const PORT As Integer = 41220
+    Private Const PORT As Integer = 21220
 
     ' Ada (card 4711, photo, access level Staff) and Alan (card 4712, inactive); Staff opens reader 401 on time zone Always.
     Private Shared Function Seed() As JObject

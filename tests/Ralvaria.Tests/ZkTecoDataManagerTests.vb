@@ -10,7 +10,7 @@ Imports ZkTecoStandIn
 ' Needs the local PostgreSQL with role standin/standin (CREATEDB), as .ci/run sets up.
 Public Class ZkTecoDataManagerTests
 
-    Private Const PORT As Integer = 42620
+    Private Const PORT As Integer = 22620
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
 
     ' Access level Staff (L1) on door Front (D1, device DEV1) with reader R1; Ada (pin 101, card 1001, photo, Staff) and
