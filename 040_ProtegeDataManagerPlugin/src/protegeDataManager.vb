@@ -632,6 +632,8 @@ Public Class protegeDataManager
 
             If bRet Then
                 'Success
+                ' The server answers bNoMoreRows; the caller searches again only while rows are left.
+                bMoreRows = Not bMoreRows
                 Dim iTotal As Integer = devices.RecordData.Length
 
                 RaiseLoggedEvent("Downloaded " & iTotal & " " & sTableName, LOG_TYPE.DEBUG)

@@ -83,6 +83,25 @@ Public Class ProtegeDataManagerTests
         End Try
     End Sub
 
+    ' The partial sync finds the users modified since the last sync (Ada) and brings only those, and ends.
+    <Fact>
+    Public Sub PartialSyncBringsTheUsersModifiedSinceTheLastSync()
+        Dim host = StartStandIn(24300)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.PROTEGE, Settings(24300), guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            host.Tables(100)(2).Element("LastName").Value = "Smith"
+            host.Tables(100)(1).Element("LastName").Value = "Byron"
+            host.Tables(100)(1).Add(New XElement("LastModified", Date.Now.AddMinutes(-1).ToString("s")))
+            Dim sync = Task.Run(Function() edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.True(sync.Wait(60000) AndAlso sync.Result)
+            Assert.Equal("Byron;Turing", String.Join(";", Rows("SELECT last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' With an id prefix the event carries the server's ids, and pulled back it lands on the user and door.
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
