@@ -116,9 +116,10 @@ Public Class cIxsaNexACTStandIn
         Return Store.Tracks.Where(Function(t) t.UserNumber >= startUser).Take(maxCount).ToArray()
     End Function
 
+    ' The door's logs after startWhen, up to endWhen: the plug-in starts its next window at the last log it stored.
     Public Function GetLogsOfGlobalDoor(startWhen As Date, endWhen As Date, GlobalDoor As Integer, start As Integer, maxCount As Integer, order As Boolean) As LogValueExt() Implements IActStandInAPI.GetLogsOfGlobalDoor
         SyncLock Store
-            Return Store.Logs.Where(Function(l) l.Door = GlobalDoor AndAlso l.When >= startWhen AndAlso l.When <= endWhen).OrderBy(Function(l) l.When).Skip(start).Take(maxCount).ToArray()
+            Return Store.Logs.Where(Function(l) l.Door = GlobalDoor AndAlso l.When > startWhen AndAlso l.When <= endWhen).OrderBy(Function(l) l.When).Skip(start).Take(maxCount).ToArray()
         End SyncLock
     End Function
 

@@ -69,7 +69,8 @@ Public Class IxsaNexACTPublicAPITests
         End Try
     End Sub
 
-    ' With an id prefix: the send names the user the host knows, and a door log pulled finds its user, reader and door.
+    ' With an id prefix: the send names the user the host knows, and a door log pulled finds its user, reader and door;
+    ' a log added after a pull comes with the next pulls.
     <Fact>
     Public Sub AddActivityReachesTheStandInAndADoorLogComesBackWithItsLinks()
         Dim host = StartStandIn(PORT + 2)
@@ -82,6 +83,10 @@ Public Class IxsaNexACTPublicAPITests
             host.Store.Logs.Add(New LogValueExt With {.EventID = 77, .Door = 21, .UserNumber = 1, .[Event] = 50UI, .[When] = Date.SpecifyKind(Date.Now.AddMinutes(-5), DateTimeKind.Unspecified)})
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
             Assert.Equal("IX_1 IX_21 IX_21", String.Join(" ", Rows("SELECT u.external_id, r.external_id, d.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows(0).ItemArray))
+            ' A newer log, added after that pull, comes with the next pulls (each starts at the last log stored), once.
+            host.Store.Logs.Add(New LogValueExt With {.EventID = 79, .Door = 21, .UserNumber = 2, .[Event] = 50UI, .[When] = Date.SpecifyKind(Date.Now.AddMinutes(-2), DateTimeKind.Unspecified)})
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync) AndAlso edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal("IX_77 IX_1;IX_79 IX_2", String.Join(";", Rows("SELECT a.external_id, u.external_id FROM badge_activities a JOIN users u ON u.id = a.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1))))
             Dim dr = Rows("SELECT d.id AS door_id, d.zone_2_id, u.id AS user_id FROM doors d, users u WHERE d.external_id = 'IX_21' AND u.external_id = 'IX_1'").Rows(0)
             Dim act As New BadgeActivityData With {.door_id = dr("door_id"), .user_id = dr("user_id"), .zone_start_id = -5, .zone_end_id = Ralvaria.Utilities.modGeneral.NullToInteger(dr("zone_2_id"), -1), .entry_granted = True, .timestamp = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc)}
             Dim sErr As String = ""

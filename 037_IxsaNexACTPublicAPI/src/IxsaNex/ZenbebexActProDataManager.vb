@@ -865,7 +865,7 @@ Public Class ZenbebexActProDataManager
             Dim eventId As String = CStr(rd.EventID)
             Dim dtTimeUtc = TimeZoneInfo.ConvertTimeToUtc(rd.[When], tz)
             ' An event already stored under the same server event id is not imported again.
-            Dim sSQL As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & eventId & "'"
+            Dim sSQL As String = "SELECT * FROM badge_activities WHERE deleted_at IS NULL AND external_id = '" & GetExternalIDPrefix() & eventId & "'"
             Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQL, conn)
             If dt IsNot Nothing Then
                 If (dt.Rows.Count > 0) Then
