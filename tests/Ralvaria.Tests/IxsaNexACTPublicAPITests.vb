@@ -9,7 +9,7 @@ Imports Xunit
 
 Public Class IxsaNexACTPublicAPITests
 
-    Private Const PORT As Integer = 41910
+    Private Const PORT As Integer = 21910
 
     ' User group 3 (door group 1: doors 21/22, time zone 4 08:00-17:00 on weekdays); Ada (user 1, card 1001, photo in
     ' 100-byte pieces) and Alan (user 2, one-to-one card 2002), both in group 3.

@@ -8,7 +8,7 @@ Imports Xunit
 
 Public Class ProtegeDataManagerTests
 
-    Private Const PORT As Integer = 42600
+    Private Const PORT As Integer = 22600
 
     ' Site 1 with areas Outside (1) and Inside (2), doors Front (1) and Back (2) from Outside into Inside, schedule Office
     ' hours (1: weekdays 08-17 and Saturday 09-12), door group Rear (1: Back on Office hours), access level Staff (1) with
