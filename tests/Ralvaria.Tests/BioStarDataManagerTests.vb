@@ -87,9 +87,13 @@ Public Class BioStarDataManagerTests
                                           "JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
 
     ' The watch opens the /wsapi web socket, starts the events of its session, and stores each event sent on it.
+    ' The server's certificate is trusted, as the watch needs it to be once another plug-in in the process has set
+    ' ServicePointManager's callback: the web socket's TLS check then asks that callback alone (Spica's and Prowatch
+    ' DTU's refuse this socket an untrusted certificate).
     <Fact>
     Public Sub WatchStoresTheEventsSentOnTheWebSocket()
         Dim host = StartStandIn(22913)
+        TrustStandInCert()
         Try
             Dim guid As Guid
             Dim ht = Settings(22913)
@@ -108,6 +112,7 @@ Public Class BioStarDataManagerTests
             edm.GetInternalDM(guid).StopWatchingTables()
         Finally
             host.Stop()
+            UntrustStandInCert()
         End Try
     End Sub
 
