@@ -51,8 +51,10 @@ Public Class BoschDataManagerTests
         dm.StartWatchingTables()
         Try
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            WaitFor("SELECT COUNT(*) FROM doors WHERE external_id = 'G1'", "1")
-            Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Bob' AND d.external_id = 'G1'").Rows(0)
+            ' The sync runs on its own thread: wait for Bob's badge and the door both.
+            Const BobAndDoorSQL = "FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Bob' AND d.external_id = 'G1'"
+            WaitFor("SELECT COUNT(*) " & BobAndDoorSQL, "1")
+            Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id " & BobAndDoorSQL).Rows(0)
             Dim act As New Ralvaria.Models.BadgeActivityData With {.user_id = r("user_id"), .badge_id = r("badge_id"), .badge_no = "5002", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = False, .timestamp = Date.UtcNow}
             Assert.Equal(ACTIVITY_RESULT.Success, dm.AddActivity(act, Nothing, ""))
             Assert.Equal("AccessEngine.Devices.Front.Event 0 Bob Brandt K2 P2 000000005002 Lobby Area A1", SqlRows(server, "BISEventLog", "SELECT address, accessGranted, firstName, lastName, cardId, persId, cardNo, areaName, areaId FROM Events"))
