@@ -176,7 +176,7 @@ Public Class ServerThroughServiceTests
         XPressEntryServicesHost.modXpressEntry.g_Settings.WebOccupancyPort = 29997
         Try
             Dim sErr As String = ""
-            Assert.True(Task.Run(Function() host.StartServerAndClasses(sErr)).Result, sErr)
+            Assert.True(Task.Factory.StartNew(Function() host.StartServerAndClasses(sErr), TaskCreationOptions.LongRunning).Result, sErr)
             Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
             Assert.True(XPressReports.modXPressReports.ShowXPressReports(XPressEntryServer.modXpressEntry.g_xpr, LoggedInUser.GetEnabledReports(), "en-US", sErr), sErr)
             Dim frm = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "XPressReports")
@@ -185,7 +185,7 @@ Public Class ServerThroughServiceTests
             Assert.Contains("Occupancy - Current Occupancy", lstItems)
             frm.Close()
         Finally
-            Task.Run(AddressOf host.StopXPressEntryServerAndClasses).Wait()
+            Task.Factory.StartNew(AddressOf host.StopXPressEntryServerAndClasses, TaskCreationOptions.LongRunning).Wait()
             StopServiceAndWindow(host)
         End Try
     End Sub

@@ -252,6 +252,8 @@ Public Class ServicesHostTests
                 Do Until rdr.ReadLine().StartsWith("readers,")
                 Loop
                 rdr.ReadLine()
+                ' The server writes the versions, then keeps the stream.
+                Threading.SpinWait.SpinUntil(Function() host.GetConnectedReaderStreams().Count > 0, 5000)
                 Assert.Equal("Gate handheld", Assert.Single(host.GetConnectedReaderStreams()).name)
                 PostAsHandheld("request=reader_location&reader_id=2&message_content=51.5,-0.12&timestamp=2026-01-05 08:00:00")
                 Assert.StartsWith("readers,reader_profiles,", rdr.ReadLine())
@@ -392,8 +394,9 @@ Public Class ServicesHostTests
         Dim client = StartHostAndConnect(host)
         Try
             Dim sErr As String = ""
-            ' Mono's net.tcp leaves its listener's TransactionScope on the opening thread: the reports service opens on another.
-            Assert.True(Task.Run(Function() host.StartServerAndClasses(sErr)).Result, sErr)
+            ' Mono's net.tcp leaves its listener's TransactionScope on the opening thread: the reports service opens (and closes) on
+            ' a thread of its own, which ends with it (a pool thread would hand the scope on to later tasks' database connections).
+            Assert.True(Task.Factory.StartNew(Function() host.StartServerAndClasses(sErr), TaskCreationOptions.LongRunning).Result, sErr)
             host.ReaderStreamConnected(New Ralvaria.Models.ReaderData With {.id = 2, .name = "Gate handheld"})
             modServiceOnly.g_ExternalDataManager = New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable), Nothing, 100, 80)
             host.DataManagerActualSendActivitiesIfAvailable()
@@ -417,7 +420,7 @@ Public Class ServicesHostTests
             Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM reader_status WHERE id = 2 AND is_online <> 0"))
             Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM badge_activities WHERE badge_no = '1001'"))
         Finally
-            Task.Run(AddressOf host.StopXPressEntryServerAndClasses).Wait()
+            Task.Factory.StartNew(AddressOf host.StopXPressEntryServerAndClasses, TaskCreationOptions.LongRunning).Wait()
             StopHost(host, client)
         End Try
     End Sub
