@@ -89,7 +89,8 @@ Public Class ServerThroughServiceTests
             Assert.Equal(-1, LoggedInUser.LoginID())
             Dim tmr As New Timer With {.Interval = 200}
             AddHandler tmr.Tick, Sub()
-                                     For Each box In Application.OpenForms.OfType(Of frmLogin).ToList()
+                                     ' Once the box can take the click (listed before it shows, its button's click did nothing).
+                                     For Each box In Application.OpenForms.OfType(Of frmLogin).Where(Function(f) f.btnLogin.CanSelect).ToList()
                                          tmr.Stop()
                                          box.txtUserName.Text = "admin"
                                          box.txtPassword.Text = "<DEFAULT_ADMIN_PASSWORD>"
