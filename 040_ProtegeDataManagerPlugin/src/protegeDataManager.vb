@@ -3412,14 +3412,15 @@ Public Class protegeDataManager
         'Get a list of user we updated in this sync
 
         For Each ud As BaseData In lstDataUsers
-            sExtIDs = sExtIDs & ud.external_id & ","
+            sExtIDs = sExtIDs & "'" & Replace(GetExternalIDPrefix() & ud.external_id, "'", "''") & "',"
         Next
 
         If Not String.IsNullOrEmpty(sExtIDs) Then
             sExtIDs = sExtIDs.Trim(","c)
 
-            ' The IDs are joined into an unquoted list, for example IN (12,15,40). The
-            ' b.external_id conditions also drop users with no badges from the LEFT JOIN.
+            ' The IDs are joined in their stored, prefixed form into a quoted list, for example
+            ' IN ('PX_12','PX_15'). The b.external_id conditions also drop users with no badges
+            ' from the LEFT JOIN.
             Dim sSQLDelete As String = "SELECT b.external_id FROM users u LEFT JOIN badges b ON b.user_id = u.id " &
                                        "WHERE u.external_id IN (" & sExtIDs & ") " &
                                        "AND b.deleted_at IS NULL " &
@@ -3436,7 +3437,7 @@ Public Class protegeDataManager
                 'Add the IDs to our hashMap
                 For Each ba As BaseData In lstDataBadges
                     If Not ba Is Nothing Then
-                        hsBadges.Add(ba.external_id)
+                        hsBadges.Add(GetExternalIDPrefix() & ba.external_id)
                     End If
                 Next
 
@@ -3473,7 +3474,7 @@ Public Class protegeDataManager
         'Get a list of user we updated in this sync
 
         For Each ud As BaseData In lstDataUsers
-            sExtIDs = sExtIDs & ud.external_id & ","
+            sExtIDs = sExtIDs & "'" & Replace(GetExternalIDPrefix() & ud.external_id, "'", "''") & "',"
         Next
 
         If Not String.IsNullOrEmpty(sExtIDs) Then
@@ -3494,7 +3495,7 @@ Public Class protegeDataManager
                 'Add the IDs to our hashMap
                 For Each DBA As BaseData In lstDataGroupsUsers
                     If Not DBA Is Nothing Then
-                        hsGroupsUsers.Add(DBA.external_id)
+                        hsGroupsUsers.Add(GetExternalIDPrefix() & DBA.external_id)
                     End If
                 Next
 

@@ -83,20 +83,29 @@ Public Class ProtegeDataManagerTests
         End Try
     End Sub
 
-    ' The partial sync finds the users modified since the last sync (Ada) and brings only those, and ends.
-    <Fact>
-    Public Sub PartialSyncBringsTheUsersModifiedSinceTheLastSync()
-        Dim host = StartStandIn(24300)
+    ' The partial sync finds the users modified since the last sync (Ada) and brings only those, and ends; Ada's replaced
+    ' card and dropped access level go, with an id prefix or without.
+    <Theory>
+    <InlineData("")>
+    <InlineData("PX")>
+    Public Sub PartialSyncBringsTheUsersModifiedSinceTheLastSync(sPrefix As String)
+        Dim host = StartStandIn(24300 + sPrefix.Length)
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.PROTEGE, Settings(24300), guid)
+            Dim ht = Settings(24300 + sPrefix.Length)
+            ht("id_prefix") = sPrefix
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.PROTEGE, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             host.Tables(100)(2).Element("LastName").Value = "Smith"
             host.Tables(100)(1).Element("LastName").Value = "Byron"
+            host.Tables(100)(1).Descendants("CardNumber").Single().Value = "1003"
+            host.Tables(100)(1).Element("UserAccessLevelGroupData").Remove()
             host.Tables(100)(1).Add(New XElement("LastModified", Date.Now.AddMinutes(-1).ToString("s")))
             Dim sync = Task.Run(Function() edm.RunSyncNow(guid, SyncType.PartialDataSync))
             Assert.True(sync.Wait(60000) AndAlso sync.Result)
             Assert.Equal("Byron;Turing", String.Join(";", Rows("SELECT last_name FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("1002;1003", String.Join(";", Rows("SELECT badge_no FROM badges WHERE deleted_at IS NULL ORDER BY badge_no").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+            Assert.Equal("Floor", String.Join(";", Rows("SELECT g.name FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE gu.deleted_at IS NULL").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Finally
             host.Stop()
         End Try
