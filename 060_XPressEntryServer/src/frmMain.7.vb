@@ -568,12 +568,21 @@ Partial Public Class frmMain
         bw.RunWorkerAsync()
     End Sub
 
+    ' The service client the docked forms were made with.
+    Private m_oDockedClient As cXPressEntryAPIServiceInterface = Nothing
+
     ''' <summary>
-    ''' Makes the edit, muster, events, alarms and questionnaire forms, once the service client is there, and docks each in
-    ''' its tab's panel; the muster tiles take the muster list menu and Finish Muster is finished here.
+    ''' Makes the edit, muster, events, alarms and questionnaire forms, once the service client is connected, and docks each in
+    ''' its tab's panel (anew for a new client: the Log In box disposes the old one); the muster tiles take the muster list menu
+    ''' and Finish Muster is finished here.
     ''' </summary>
     Friend Sub DockAddEditAndMusterForms()
-        If g_cXPEAPIServiceClient Is Nothing OrElse g_frmMuster IsNot Nothing Then Exit Sub
+        Dim sErr As String = ""
+        If g_cXPEAPIServiceClient Is Nothing OrElse g_cXPEAPIServiceClient Is m_oDockedClient OrElse g_cXPEAPIServiceClient.CheckServiceConnection(False, sErr) <> modXPEDataTypes.CONNECTION_STATUS.SERVICE_CONNECTED Then Exit Sub
+        For Each frm As Form In {g_frmAddEditInfo, g_frmMuster, g_frmEvents, g_frmAlarms, g_frmQuestionnaire}
+            frm?.Dispose()
+        Next
+        m_oDockedClient = g_cXPEAPIServiceClient
         g_frmAddEditInfo = New frmAddEditInfo(g_cXPEAPIServiceClient, g_Settings.AllVariables)
         g_frmMuster = New frmMuster(g_cXPEAPIServiceClient, g_Settings.AllVariables) With {.UserContextMenu = cmsMusterList}
         g_frmEvents = New frmEvents(g_cXPEAPIServiceClient, g_Settings.AllVariables)

@@ -75,11 +75,26 @@ Public Class ServerThroughServiceTests
         End Using
     End Function
 
-    ' The window, shown with its Events tab first, logs in by its Log In box, which lists the service's events at once.
+    ' The window, shown with its Events tab first, logs in by its Log In box, which lists the service's events at once (tabs
+    ' picked after a refused Log In too), and again after Log Out and Log In, with no error box.
     <Fact>
     Public Sub WindowReachesTheRunningServiceAndLoginChecksThePassword()
         Dim host = StartServiceAndWindow()
         Dim frm = modXPEFormHelpers.g_frmMainReference
+        Dim tmr As New Timer With {.Interval = 200}, iErrorBoxes As Integer = 0
+        AddHandler tmr.Tick, Sub()
+                                 ' Once the box can take the click (listed before it shows, its button's click did nothing).
+                                 For Each box In Application.OpenForms.OfType(Of frmLogin).Where(Function(f) f.btnLogin.CanSelect).ToList()
+                                     box.txtUserName.Text = "admin"
+                                     box.txtPassword.Text = "<DEFAULT_ADMIN_PASSWORD>"
+                                     box.btnLogin.PerformClick()
+                                 Next
+                                 ' An error box (the window's thread's errors) is counted and closed.
+                                 For Each box In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                     iErrorBoxes += 1
+                                     box.Close()
+                                 Next
+                             End Sub
         Try
             Assert.True(CBool(Run(frm, "RefreshFormAfterSetDBLocation")))
             ' Shown as its Load leaves it (the setup above, behind the licence check).
@@ -87,23 +102,35 @@ Public Class ServerThroughServiceTests
             frm.Show()
             Assert.False(LogIn("admin", "wrong"))
             Assert.Equal(-1, LoggedInUser.LoginID())
-            Dim tmr As New Timer With {.Interval = 200}
-            AddHandler tmr.Tick, Sub()
-                                     ' Once the box can take the click (listed before it shows, its button's click did nothing).
-                                     For Each box In Application.OpenForms.OfType(Of frmLogin).Where(Function(f) f.btnLogin.CanSelect).ToList()
-                                         tmr.Stop()
-                                         box.txtUserName.Text = "admin"
-                                         box.txtPassword.Text = "<DEFAULT_ADMIN_PASSWORD>"
-                                         box.btnLogin.PerformClick()
-                                     Next
-                                 End Sub
             tmr.Start()
+            ' Tabs picked after the refused Log In (its client is not connected).
+            frm.tcMainTabs.SelectedTab = frm.tabAlarms
+            frm.tcMainTabs.SelectedTab = frm.tabEvents
             Run(frm, "mnuLogin_Click")
             Assert.True(LoggedInUser.LoginID() > 0)
             Assert.True(LoggedInUser.CanEdit())
             Assert.Same(frm.tabEvents, frm.tcMainTabs.SelectedTab)
             Assert.Equal({"Fire drill"}, g_frmEvents?.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+            ' Log Out, then Log In again (on a new client): the Events tab follows a rename by another client.
+            Run(frm, "mnuLogin_Click")
+            Run(frm, "mnuLogin_Click")
+            Using other As New XPressEntryAPIServiceInterface.cXPressEntryAPIServiceInterface("localhost", "admin", "<DEFAULT_ADMIN_PASSWORD>", "Other", False, "", False)
+                Dim sErr As String = ""
+                Assert.True(other.CheckServiceConnection(True, sErr) = CONNECTION_STATUS.SERVICE_CONNECTED, sErr)
+                Dim ev = other.LoadEvent(41, sErr)
+                ev.name = "Fire alarm test"
+                Assert.True(other.SaveEvent(ev, sErr), sErr)
+            End Using
+            Dim lsv = g_frmEvents.Controls.OfType(Of ListView).Single()
+            For i = 1 To 50
+                Application.DoEvents()
+                If lsv.Items(0).Text <> "Fire drill" Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal({"Fire alarm test"}, lsv.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+            Assert.Equal(0, iErrorBoxes)
         Finally
+            tmr.Dispose()
             StopServiceAndWindow(host)
         End Try
     End Sub
