@@ -130,13 +130,12 @@ Public Class MaxxessTests
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cMaxxessStandIn(Seed())
         host.Start(PORT + 3, PORT + 53)
-        Dim guid, g2 As Guid
+        Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.MAXXESS, Settings(PORT + 3), guid)
-        Dim ht = Settings(PORT + 3)
-        ht("password") = "wrong"
         Try
             Assert.True(edm.GetConnectedStatus(guid, ""))
-            Assert.False(StartDataManager(DATAMANAGER_TYPE.MAXXESS, ht, g2).GetConnectedStatus(g2, ""))
+            host.Store("password") = "other"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
         Finally
             host.Stop()
         End Try

@@ -17,8 +17,8 @@ Public Class OpenOptionsDataManagerTests
         Return sFile
     End Function
 
-    Private Shared Function Settings(sService As String, Optional sKey As String = "flex-key") As Hashtable
-        Return New Hashtable From {{"APIAddress", sService}, {"APIKey", sKey}, {"sync_dm_activities", True}}
+    Private Shared Function Settings(sService As String) As Hashtable
+        Return New Hashtable From {{"APIAddress", sService}, {"APIKey", "flex-key"}, {"sync_dm_activities", True}}
     End Function
 
     <Fact>
@@ -101,10 +101,11 @@ Public Class OpenOptionsDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAServiceThatIsDownOrRefusesTheKey()
         Dim sService = NewService()
-        Dim guid, g2 As Guid
+        Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, Settings(sService), guid)
         Assert.True(edm.GetConnectedStatus(guid, ""))
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.OPEN_OPTIONS, Settings(sService, "other"), g2).GetConnectedStatus(g2, ""))
+        File.WriteAllText(sService, File.ReadAllText(sService).Replace("flex-key", "other"))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
         File.Delete(sService)
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub

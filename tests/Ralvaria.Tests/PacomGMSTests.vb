@@ -33,8 +33,8 @@ Public Class PacomGMSTests
         End Using
     End Sub
 
-    Private Shared Function Settings(Optional sPassword As String = "pw") As Hashtable
-        Return New Hashtable From {{"WorkstationId", "3"}, {"UserName", "op"}, {"Password", sPassword}}
+    Private Shared Function Settings() As Hashtable
+        Return New Hashtable From {{"WorkstationId", "3"}, {"UserName", "op"}, {"Password", "pw"}}
     End Function
 
     Private Shared Function Value(sSQL As String) As String
@@ -135,10 +135,12 @@ Public Class PacomGMSTests
     Public Sub GetStatusReportsAGmsThatIsDownOrRefusesTheOperator()
         SeedGms()
         Dim guid As Guid, sErr As String = ""
-        Assert.True(StartDataManager(DATAMANAGER_TYPE.PACOMGMS, Settings(), guid).GetConnectedStatus(guid, sErr), sErr)
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.PACOMGMS, Settings("other"), guid).GetConnectedStatus(guid, ""))
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.PACOMGMS, Settings(), guid)
+        Assert.True(edm.GetConnectedStatus(guid, sErr), sErr)
+        SqlDataAccess.ExecuteScalar(CommandType.Text, "UPDATE OPERATORS SET Password = 'other'")
+        Assert.False(edm.GetConnectedStatus(guid, ""))
         Environment.SetEnvironmentVariable("GMS_DATABASE", "/nonexistent/gms.db3")
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.PACOMGMS, Settings(), guid).GetConnectedStatus(guid, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
 End Class

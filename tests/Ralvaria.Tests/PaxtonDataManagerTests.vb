@@ -22,8 +22,8 @@ Public Class PaxtonDataManagerTests
         Return sFile
     End Function
 
-    Private Shared Function Settings(sServer As String, Optional sPassword As String = "net2") As Hashtable
-        Return New Hashtable From {{"address", sServer}, {"username", "System engineer"}, {"password", sPassword}}
+    Private Shared Function Settings(sServer As String) As Hashtable
+        Return New Hashtable From {{"address", sServer}, {"username", "System engineer"}, {"password", "net2"}}
     End Function
 
     <Fact>
@@ -112,10 +112,15 @@ Public Class PaxtonDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim sServer = NewServer()
-        Dim guid, g2 As Guid
+        Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, Settings(sServer), guid)
         Assert.True(edm.GetConnectedStatus(guid, ""))
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.PAXTON, Settings(sServer, "wrong"), g2).GetConnectedStatus(g2, ""))
+        Using conn As New SqliteConnection("Data Source=" & sServer & ";Pooling=False"), cmd = conn.CreateCommand()
+            conn.Open()
+            cmd.CommandText = "UPDATE Operators SET Password = 'other'"
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.False(edm.GetConnectedStatus(guid, ""))
         File.Delete(sServer)
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub

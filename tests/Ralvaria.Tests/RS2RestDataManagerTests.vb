@@ -18,8 +18,8 @@ Public Class RS2RestDataManagerTests
         Return host
     End Function
 
-    Private Shared Function Settings(iPort As Integer, Optional sToken As String = "pk-1") As Hashtable
-        Return New Hashtable From {{"serverip", "127.0.0.1"}, {"port", CStr(iPort)}, {"api_token", sToken}, {"username", "api"}, {"password", "secret"},
+    Private Shared Function Settings(iPort As Integer) As Hashtable
+        Return New Hashtable From {{"serverip", "127.0.0.1"}, {"port", CStr(iPort)}, {"api_token", "pk-1"}, {"username", "api"}, {"password", "secret"},
                                    {"enable_data_protect", False}, {"validate_ssl", False}, {"pagesize", 1}, {"timezoneinfo", "UTC"}}
     End Function
 
@@ -68,15 +68,16 @@ Public Class RS2RestDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
         Dim host = StartHost(PORT + 2)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 2), guid)
         Try
-            Dim guid As Guid
-            Assert.True(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 2), guid).GetConnectedStatus(guid, ""))
-            Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 2, "pk-2"), guid).GetConnectedStatus(guid, ""))
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            host.Store("public_key") = "pk-2"
+            Assert.False(edm.GetConnectedStatus(guid, ""))
         Finally
             host.Stop()
         End Try
-        Dim g2 As Guid
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.RS2_REST, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
     <Theory>

@@ -131,9 +131,9 @@ Public Class S2DataManagerTests
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cS2NetBoxStandIn(Seed())
         host.Start(PORT + 2)
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 2), guid).GetInternalDM(guid)
         Try
-            Dim guid As Guid
-            Dim dm = StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 2), guid).GetInternalDM(guid)
             Dim sErr As String = ""
             Assert.True(dm.GetStatus(sErr), sErr)
             host.Store.DocumentElement.SetAttribute("password", "other")
@@ -141,8 +141,7 @@ Public Class S2DataManagerTests
         Finally
             host.Stop()
         End Try
-        Dim g2 As Guid
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.S2, Settings(PORT + 3), g2).GetInternalDM(g2).GetStatus(""))
+        Assert.False(dm.GetStatus(""))
     End Sub
 
 End Class

@@ -77,8 +77,7 @@ Public Class SpicaDataManagerTests
         Finally
             host.Stop()
         End Try
-        Dim g2 As Guid
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.SPICA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
     ' A clocking pushed through the hub is queued in the program database (or in the message queue with enable_msmq)

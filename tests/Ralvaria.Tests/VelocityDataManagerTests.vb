@@ -96,11 +96,14 @@ Public Class VelocityDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDownOrRefusesThePassword()
         Dim sServer = NewServer("secret")
-        Dim guid, g2, g3 As Guid
-        Assert.True(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "secret"), guid).GetConnectedStatus(guid, ""))
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "wrong"), g2).GetConnectedStatus(g2, ""))
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "secret"), guid)
+        Assert.True(edm.GetConnectedStatus(guid, ""))
+        Dim sFile = Path.Combine(sServer, "Velocity.json")
+        File.WriteAllText(sFile, File.ReadAllText(sFile).Replace("""secret""", """other"""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
         Directory.Delete(sServer, True)
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.VELOCITY, Settings(sServer, "secret"), g3).GetConnectedStatus(g3, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
 End Class

@@ -181,17 +181,16 @@ Public Class VerkadaDataManagerTests
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheKey()
         Dim host As New cVerkadaStandIn(Seed())
         host.Start(PORT + 1)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 1), guid)
         Try
-            Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 1), guid)
             Assert.True(edm.GetConnectedStatus(guid, ""))
             host.Store("api_key") = "other"
             Assert.False(edm.GetConnectedStatus(guid, ""))
         Finally
             host.Stop()
         End Try
-        Dim g2 As Guid
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.VERKADA, Settings(PORT + 2), g2).GetConnectedStatus(g2, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
 End Class

@@ -18,8 +18,8 @@ Public Class WINPAKDataManagerTests
         Return sDir
     End Function
 
-    Private Shared Function Settings(sDir As String, Optional sPassword As String = "pw") As Hashtable
-        Return New Hashtable From {{"username", "ops"}, {"password", sPassword}, {"directory", sDir}, {"accountID", 1}, {"sSubAccountNames", "North"}, {"sSubAccountIDs", "11"}}
+    Private Shared Function Settings(sDir As String) As Hashtable
+        Return New Hashtable From {{"username", "ops"}, {"password", "pw"}, {"directory", sDir}, {"accountID", 1}, {"sSubAccountNames", "North"}, {"sSubAccountIDs", "11"}}
     End Function
 
     <Fact>
@@ -64,10 +64,12 @@ Public Class WINPAKDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAServerThatIsDownOrRefusesTheLogin()
         Dim sDir = NewServer()
-        Dim guid, g2 As Guid
+        Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.WINPAK, Settings(sDir), guid)
         Assert.True(edm.GetConnectedStatus(guid, ""))
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.WINPAK, Settings(sDir, "wrong"), g2).GetConnectedStatus(g2, ""))
+        Dim sFile = Path.Combine(sDir, "winpak.json")
+        File.WriteAllText(sFile, File.ReadAllText(sFile).Replace("""ops"":""pw""", """ops"":""other"""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
         Directory.Delete(sDir, True)
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub

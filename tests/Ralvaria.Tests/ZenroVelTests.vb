@@ -86,17 +86,16 @@ Public Class ZenroVelTests
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cApacsStandIn(Seed())
         host.Start(PORT + 2)
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.EVMERIA_APACS, Settings(PORT + 2), guid)
         Try
-            Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.EVMERIA_APACS, Settings(PORT + 2), guid)
             Assert.True(edm.GetConnectedStatus(guid, ""))
             host.Store("users")(0)("Password") = "changed"
             Assert.False(edm.GetConnectedStatus(guid, ""))
         Finally
             host.Stop()
         End Try
-        Dim g2 As Guid
-        Assert.False(StartDataManager(DATAMANAGER_TYPE.EVMERIA_APACS, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
     ' Ada's granted access at Front (into Lobby): the activity pull stores it with her badge, reader and door, and

@@ -111,17 +111,15 @@ Public Class iProtectDataManagerTests
         Dim host = StartStandIn(PORT + 2)
         Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 2), guid)
-        Assert.True(edm.GetConnectedStatus(guid, ""))
-        host.Stop()
-        Assert.False(edm.GetConnectedStatus(guid, ""))
-        Dim host2 = StartStandIn(PORT + 3)
         Try
-            host2.Password = "other"
-            Dim g2 As Guid
-            Assert.False(StartDataManager(DATAMANAGER_TYPE.IPROTECT, Settings(PORT + 3), g2).GetConnectedStatus(g2, ""))
+            host.Password = "other" ' first: a session once open stays open
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+            host.Password = "pw"
+            Assert.True(edm.GetConnectedStatus(guid, ""))
         Finally
-            host2.Stop()
+            host.Stop()
         End Try
+        Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
 End Class
