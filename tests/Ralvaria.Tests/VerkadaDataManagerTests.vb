@@ -12,11 +12,18 @@ Imports Xunit
 ' A plug-in run as the server runs it: 061's cExternalDataManager finds it through cDataManagePlugin and writes what it
 ' syncs into the program's SQLite database, made by the program's schema code.
 Friend Module modPluginTestHost
+    ' The schema code builds the first database of a run (seconds: hundreds of statements, each synced to disk); later
+    ' ones start as a copy of it, which the same code then finds up to date.
+    Private s_sBuiltDb As String
+
     Function StartDataManager(eType As DATAMANAGER_TYPE, ht As Hashtable, ByRef guid As Guid) As cExternalDataManager
-        modDatabase.SetGlobalConnString("Data Source=" & Path.Combine(Path.GetTempPath(), "xpe_dm_" & System.Guid.NewGuid().ToString("N") & ".db3"), modDatabase.DB_TYPES.SQLITE)
+        Dim sFile = Path.Combine(Path.GetTempPath(), "xpe_dm_" & System.Guid.NewGuid().ToString("N") & ".db3")
+        If s_sBuiltDb IsNot Nothing Then File.Copy(s_sBuiltDb, sFile)
+        modDatabase.SetGlobalConnString("Data Source=" & sFile, modDatabase.DB_TYPES.SQLITE)
         modXpressEntry.g_Settings = Nothing
         Dim sErr As String = ""
         Assert.True(modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
+        If s_sBuiltDb Is Nothing Then s_sBuiltDb = sFile & ".built" : File.Copy(sFile, s_sBuiltDb)
         guid = System.Guid.NewGuid()
         ht("dm_guid") = guid : ht("data_manager_type") = CInt(eType) : ht("enable_data_manager") = True
         Return New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {ht}, Nothing, 0, 0)
