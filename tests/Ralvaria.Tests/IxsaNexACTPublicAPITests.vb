@@ -148,6 +148,8 @@ Public Class IxsaNexACTPublicAPITests
         htNoZone.Remove("timezoneinfo")
         Dim edm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEXACTPRO, htNoZone, guid)
         Assert.True(edm.GetConnectedStatus(guid, ""))
+        ' Under Mono the open session does not see the stand-in close it: the next call waits out its timeout (a minute).
+        DirectCast(edm.GetInternalDM(guid), IxsaNex.ZenbebexActProDataManager).connection.InnerChannel.OperationTimeout = TimeSpan.FromSeconds(1)
         host.Stop()
         Assert.False(edm.GetConnectedStatus(guid, ""))
         Dim ht = Settings(PORT + 4)
