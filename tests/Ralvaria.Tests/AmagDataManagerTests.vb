@@ -6,7 +6,7 @@ Imports Ralvaria.Tests.SQLImportDataManagerTests
 ' address where nothing listens, the full sync and AddActivity against the SqlServerTds stand-in.
 Public Class AmagDataManagerTests
 
-    Private Const S_DOWN As String = "Server=127.0.0.1,21611;Database=multiMAX;User Id=xpe;Password=@Password;Connect Timeout=3"
+    Private Const S_DOWN As String = "Server=127.0.0.1,21611;Database=multiMAX;User Id=xpe;Password=@Password;Connect Timeout=1"
 
     <Fact>
     Public Sub SetupFormTestsTheConnectionAndSavesTheSettings()

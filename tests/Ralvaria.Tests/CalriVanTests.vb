@@ -36,7 +36,7 @@ Public Class CalriVanTests
     <Fact>
     Public Sub GetStatusReportsADatabaseThatIsDown()
         NewDatabases()
-        Dim dm = NewDataManager(DATAMANAGER_TYPE.TELTAVIO, New Hashtable From {{"connection_string", "Server=127.0.0.1,21612;Database=Director;User Id=xpe;Password=x;Connect Timeout=3"}})
+        Dim dm = NewDataManager(DATAMANAGER_TYPE.TELTAVIO, New Hashtable From {{"connection_string", "Server=127.0.0.1,21612;Database=Director;User Id=xpe;Password=x;Connect Timeout=1"}})
         Dim sErr As String = ""
         Assert.False(dm.GetStatus(sErr))
         Assert.Contains("Failed to connect to database", sErr)

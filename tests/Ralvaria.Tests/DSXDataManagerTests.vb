@@ -10,7 +10,7 @@ Imports Ralvaria.Tests.SQLImportDataManagerTests
 ' also run against an address where nothing listens.
 Public Class DSXDataManagerTests
 
-    Private Const S_DOWN As String = "Server=127.0.0.1,22390;Database=AcsData;User Id=xpe;Password=@Password;Connect Timeout=3"
+    Private Const S_DOWN As String = "Server=127.0.0.1,22390;Database=AcsData;User Id=xpe;Password=@Password;Connect Timeout=1"
 
     <Fact>
     Public Sub SetupFormTestsTheConnectionAndSavesTheSettings()
