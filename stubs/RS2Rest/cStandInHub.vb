@@ -19,9 +19,12 @@ Public Class cStandInHub
         Return hub.Groups.Add(hub.Context.ConnectionId, sGroup).ContinueWith(Sub(t) s_dicMembers.AddOrUpdate(sGroup, 1, Function(k, n) n + 1))
     End Function
 
+    ' Answered at once: a client that stops right after asking (as 055 does) has aborted its connection before the
+    ' removal is acknowledged, and the request would stay open until Stop gives up on it.
     Public Shared Function Leave(hub As Hub, sGroup As String) As Task
         s_dicMembers.AddOrUpdate(sGroup, 0, Function(k, n) Math.Max(n - 1, 0))
-        Return hub.Groups.Remove(hub.Context.ConnectionId, sGroup)
+        hub.Groups.Remove(hub.Context.ConnectionId, sGroup)
+        Return Task.FromResult(0)
     End Function
 
     Private Class cOwnAssembly

@@ -5,8 +5,8 @@ Imports Xunit
 Imports Ralvaria.Tests.SQLImportDataManagerTests
 
 ' The Director host is a SQL Server (T-SQL views): the SqlServerTds stand-in, seeded from
-' stubs/SqlServerTds/Seeds/Teltavio_Director.sql. The form and the status check also run against an address where
-' nothing listens.
+' stubs/SqlServerTds/Seeds/Teltavio_Director.sql. The form also runs against a port that hangs up, the status
+' check against an address where nothing listens.
 Public Class CalriVanTests
 
     <Fact>
@@ -14,6 +14,10 @@ Public Class CalriVanTests
         NewDatabases()
         Dim dm = NewDataManager(DATAMANAGER_TYPE.TELTAVIO, New Hashtable From {{"users_per_query", 50}})
         Dim sResult As String = ""
+        ' The port hangs up on the connection (where nothing listens, SqlClient retries until its 15 s connect timeout).
+        Dim lsn As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 21612)
+        lsn.Start()
+        lsn.AcceptTcpClientAsync().ContinueWith(Sub(t) t.Result.Close())
         Using WhenShown(Of CalriVan.frmTeltavioDataManager)(
             Sub(f)
                 f.txtSQLServerName.Text = "127.0.0.1"
@@ -27,6 +31,7 @@ Public Class CalriVanTests
             End Sub)
             Assert.Equal(DialogResult.OK, dm.ShowSettingsForm())
         End Using
+        lsn.Stop()
         Assert.StartsWith("Failed to connect", sResult)
         Dim ht = dm.GetSettings()
         Assert.Equal({"50", "False"}, {CStr(ht("users_per_query")), CStr(ht("pull_schedules"))})

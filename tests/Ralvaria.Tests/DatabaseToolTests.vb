@@ -108,9 +108,12 @@ Public Class DatabaseToolTests
     <Fact>
     Public Sub ImportDatabaseListsTheSQLiteTablesAndFollowsToSQLServer()
         Dim sSource = UseNewSQLiteDb()
-        CreateTables()
+        ' Three of the program's tables, not all: the form logs each table by rewriting its whole log box, which Mono measures anew each time.
+        For Each sTable In {"users", "badges", "readers"}
+            Assert.Equal(0, modDatabase.ExecuteNonQuery("CREATE TABLE " & sTable & " (id INTEGER PRIMARY KEY)"))
+        Next
         ' The import copies into the SQL Server database the tool is set to; none answers here.
-        modDatabase.g_sConn = "Server=127.0.0.1,1;Database=XPressEntry;User Id=sa;Password=x;Connect Timeout=2"
+        modDatabase.g_sConn = "Server=127.0.0.1,1;Database=XPressEntry;User Id=sa;Password=x;Connect Timeout=1"
         modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER
         Dim frm As New frmImportDatabase
         Dim lstTables As New List(Of String), sLog As String = ""

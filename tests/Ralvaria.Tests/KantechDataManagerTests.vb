@@ -123,7 +123,7 @@ Public Class KantechDataManagerTests
     Public Sub WatchPutsTheCardholderInTheZoneOfTheDoorEvent()
         Dim host = NewHost(PORT + 4)
         Try
-            Dim kv = SyncAndAddFrontDoor(PORT + 4, New Hashtable)
+            Dim kv = SyncAndAddFrontDoor(PORT + 4, New Hashtable From {{"time_between_watcher_check", 200}})
             kv.Value.GetInternalDM(kv.Key).StartWatchingTables()
             host.Store.<Events>.First().Add(DoorEvent(Date.Now, "E-1"))
             Assert.Equal("Lovelace Lobby", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id", "Lovelace Lobby"))

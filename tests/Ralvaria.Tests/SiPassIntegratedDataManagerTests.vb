@@ -100,7 +100,8 @@ Public Class SiPassIntegratedDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(iPort)
-            ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True
+            ' The test starts the watch itself: a second one started by the data manager's thread would stay connected to the hubs, whose stop then waits on it.
+            ht("sync_dm_activities") = True : ht("pull_data_manager_occupancy") = True : ht("dm_watch_tables") = False
             If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
             Assert.True(edm.Start(""))
