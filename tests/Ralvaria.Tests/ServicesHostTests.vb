@@ -293,12 +293,6 @@ Public Class ServicesHostTests
             Using wc As New WebClient()
                 Assert.Equal("OK", wc.UploadString(sURL, "request=rfid_alert&message_content=Tag lost&reader_id=2&timestamp=2026-01-05 08:00:00"))
                 host.DataManagerLoggedEvent(Guid.NewGuid(), "Sync failed", Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
-                ' Once both alerts are saved, the queue's poll (every 5 s) runs at once.
-                For i = 1 To 200
-                    If CInt(modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM alerts")) >= 2 Then Exit For
-                    Threading.Thread.Sleep(100)
-                Next
-                GetType(Ralvaria.Alerts.modAlerts.AlertQueueHandler).GetMethod("Poll", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ralvaria.Alerts.modAlerts.g_alertQueueHandler, {Nothing})
                 For i = 1 To 200
                     If Texts().Count >= 3 Then Exit For
                     Threading.Thread.Sleep(100)
