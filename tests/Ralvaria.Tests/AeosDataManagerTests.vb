@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net
 Imports System.Xml.Linq
 Imports System.Xml.Serialization
 Imports AeosDataManagerPlugin
@@ -12,19 +11,20 @@ Imports Ralvaria.Utilities.modGeneral
 Imports XPressEntryServicesHost
 Imports Xunit
 
-' 017 AeosDataManager against stubs/Aeos: the SOAP service over HTTPS (the stand-in's self-signed certificate is
-' trusted here as a site would trust its server's) and the TCP event socket the socket interface pushes to.
+' 017 AeosDataManager against stubs/Aeos: the SOAP service over HTTPS (the stand-in's self-signed certificate, made out
+' to localhost, is trusted here as a site would trust its server's: so the check passes whatever certificate callback
+' another plug-in in the process has set) and the TCP event socket the socket interface pushes to.
 Public Class AeosDataManagerTests
     Implements IDisposable
 
     Private Const PORT As Integer = 22700
 
     Public Sub New()
-        ServicePointManager.ServerCertificateValidationCallback = Function(a, b, c, d) True
+        TrustStandInCert()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ServicePointManager.ServerCertificateValidationCallback = Nothing
+        UntrustStandInCert()
     End Sub
 
     Private Shared Function NewHost(iPort As Integer) As cAeosStandIn

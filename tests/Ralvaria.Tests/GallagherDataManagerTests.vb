@@ -1,4 +1,3 @@
-Imports System.Net
 Imports DataManagerBase
 Imports GallagherStandIn
 Imports Newtonsoft.Json.Linq
@@ -13,13 +12,13 @@ Public Class GallagherDataManagerTests
 
     Private Const PORT As Integer = 21110
 
-    ' The machine trusts the stand-in's self-signed certificate, as a site trusts its server's.
+    ' The machine trusts the stand-in's self-signed certificate (made out to localhost), as a site trusts its server's.
     Public Sub New()
-        ServicePointManager.ServerCertificateValidationCallback = Function(a, b, c, d) True
+        TrustStandInCert()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ServicePointManager.ServerCertificateValidationCallback = Nothing
+        UntrustStandInCert()
     End Sub
 
     ' The stand-in's seed: Ada (photo, card 1001, group Staff) and Alan (disabled card 1002); door Front from Outside into Plant.
@@ -30,7 +29,7 @@ Public Class GallagherDataManagerTests
     End Function
 
     Private Shared Function Settings(iPort As Integer, Optional sKey As String = "GGL-API-KEY 1111") As Hashtable
-        Return New Hashtable From {{"hostname", "127.0.0.1"}, {"port", iPort}, {"apiKey", sKey}, {"paginationSize", 1}, {"photoFieldName", "Photo"}}
+        Return New Hashtable From {{"hostname", "localhost"}, {"port", iPort}, {"apiKey", sKey}, {"paginationSize", 1}, {"photoFieldName", "Photo"}}
     End Function
 
     <Fact>
@@ -104,7 +103,7 @@ Public Class GallagherDataManagerTests
             Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
             SyncLock host.Store
                 CType(host.Store("cardholder_changes"), JArray).Add(JObject.Parse("{'type': 'add', 'item': {'href': '{base}/cardholders/103'}, 'newValues': {'firstName': 'Grace', 'lastName': 'Hopper', " &
-                                                                                  "'cards': [{'href': '{base}/cardholders/103/cards/c3', 'number': '1003', 'status': {'type': 'active'}}]}}".Replace("{base}", "https://127.0.0.1:" & (PORT + 5) & "/api")))
+                                                                                  "'cards': [{'href': '{base}/cardholders/103/cards/c3', 'number': '1003', 'status': {'type': 'active'}}]}}".Replace("{base}", "https://localhost:" & (PORT + 5) & "/api")))
                 CType(host.Store("events"), JArray).Add(JObject.Parse("{'type': {'id': '20001'}, 'time': '2026-03-02T08:00:00', 'cardholder': {'id': '102'}, 'entryAccessZone': {'id': '302'}}"))
             End SyncLock
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
