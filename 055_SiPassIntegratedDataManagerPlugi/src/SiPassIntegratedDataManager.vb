@@ -2009,6 +2009,8 @@ Partial Public Class SiPassIntegratedDataManager
             If checkDuplicateMessage(jMessage, conn) Then Return bRet
             Dim act As New BadgeActivityData
             act.badge_no = modGeneral.NullToString(jMessage("CardNumber"), "")
+            act.badge_id = g_dbConn.GetIDFromField(act.badge_no, "badges", "badge_no", act.badge_id, False, conn, trans)
+            act.user_id = modGeneral.NullToInteger(g_dbConn.GetFieldFromID(act.badge_id, "badges", "user_id", "", conn, trans), act.user_id)
             act.timestamp = modGeneral.NullToDate(jMessage("EventDate")).ToUniversalTime()
             act.external_id = act.badge_no & "_" & act.timestamp.Ticks & "_" & modGeneral.NullToString(jMessage("SourceId"), "")
             act.reader_id = modGeneral.NullToInteger(GetTableMappingsIntoHashTable("readers", "external_id", False, conn, trans)(GetExternalIDPrefix() & modGeneral.NullToString(jMessage("SourceId"), "")), -1)

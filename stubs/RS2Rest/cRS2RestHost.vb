@@ -3,7 +3,7 @@
 ' Timezones, cardholders, cards (pages by the pgsize/offset headers, offset counting pages; ?filter= clauses
 ' "<field> eq|gt '<value>'" joined by AND), one record as a one-item list (<list>/<id>), a record's list
 ' (Sites/<id>/<list>, cardholders/<id>/Cards), Messages[/<after sequence number>] and POST Events (kept under "events"). It answers from its store
-' (see RS2RestSeed.json). Its SignalR 2 hub "MessageHub" (/signalr, cStandInHub) pushes each message it is given
+' (see RS2RestSeed.json). Its SignalR 2 hub "MessageHub" (/signalr, cStandInHub; the same credentials) pushes each message it is given
 ' (PushMessage, also kept under "messages") to the clients that called subscribe.
 Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
@@ -42,10 +42,26 @@ Public Class cRS2RestHost
         Return True
     End Function
 
-    Protected Overrides Function Answer(req As cRequest) As cReply
+    ' True when the request's Basic credentials are an account's user name and password.
+    Private Function Known(req As cRequest) As Boolean
         Dim sAuth = CStr(If(req.htHeaders("Authorization"), "")).Replace("Basic ", "")
         Dim a = Text.Encoding.UTF8.GetString(Convert.FromBase64String(sAuth)).Split({":"c}, 2)
-        If CStr(req.htHeaders("PublicKey")) <> CStr(Store("public_key")) OrElse CStr(Store("accounts")(a(0))) <> a(1) Then Return New cReply(401)
+        Return a.Length = 2 AndAlso CStr(Store("accounts")(a(0))) = a(1)
+    End Function
+
+    ' The hub takes only the clients the REST side would: the others are asked for Basic credentials (a client with
+    ' credentials sends them when asked) and refused.
+    Protected Overrides Function TakeOver(req As cRequest, s As IO.Stream) As Boolean
+        If Not req.sPath.StartsWith("/signalr", StringComparison.OrdinalIgnoreCase) OrElse Known(req) Then Return False
+        Dim ba = Text.Encoding.ASCII.GetBytes("HTTP/1.1 401 Unauthorized" & vbCrLf & "WWW-Authenticate: Basic realm=""MessageHub""" & vbCrLf &
+                                              "Content-Length: 0" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+        s.Write(ba, 0, ba.Length)
+        s.Close()
+        Return True
+    End Function
+
+    Protected Overrides Function Answer(req As cRequest) As cReply
+        If CStr(req.htHeaders("PublicKey")) <> CStr(Store("public_key")) OrElse Not Known(req) Then Return New cReply(401)
         Dim p = req.sPath.Substring(req.sPath.IndexOf("/v1.0/") + 6).Trim("/"c).Split("/"c)
         SyncLock Store
             If req.sMethod = "POST" AndAlso p(0) = "Events" Then

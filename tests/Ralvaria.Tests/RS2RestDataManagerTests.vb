@@ -94,15 +94,22 @@ Public Class RS2RestDataManagerTests
             Dim edm = StartDataManager(DATAMANAGER_TYPE.RS2_REST, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Dim dm = edm.GetInternalDM(guid)
+            ' While the host refuses the data manager's password, its hub takes no subscriber and nothing is stored; once
+            ' the password is taken again, the reconnected data manager gets the message.
+            host.Store("accounts")("api") = "changed"
             dm.StartWatchingTables()
-            host.PushMessage(JObject.Parse("{'MessageId':1,'MessageType':0,'SequenceNumber':41,'Transaction':{'SiteId':'S1','CardholderId':'H1','CardId':'K1','CardNumber':'1001'," &
-                                           "'SourceId':'R1','Cardholder':'Ada Lovelace','Location':'Front','Description':'Granted','EventDate':'2026-02-01T08:00:00','EventType':'601'}}"))
+            Dim tPush = Task.Run(Sub() host.PushMessage(JObject.Parse("{'MessageId':1,'MessageType':0,'SequenceNumber':41,'Transaction':{'SiteId':'S1','CardholderId':'H1','CardId':'K1','CardNumber':'1001'," &
+                                           "'SourceId':'R1','Cardholder':'Ada Lovelace','Location':'Front','Description':'Granted','EventDate':'2026-02-01T08:00:00','EventType':'601'}}")))
+            Threading.Thread.Sleep(3000)
+            Assert.Equal(0, Rows("SELECT id FROM badge_activities").Rows.Count)
+            host.Store("accounts")("api") = "secret"
             Dim sql = "SELECT b.badge_no || ' ' || u.external_id || ' ' || r.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
             Dim sw = Stopwatch.StartNew()
             While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
+            tPush.Wait()
             Assert.Equal(String.Format("1001 {0}H1 {0}R1 41", p), CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
         Finally
             host.Stop()

@@ -87,10 +87,10 @@ Public Class SiPassIntegratedDataManagerTests
         End Try
     End Sub
 
-    ' While watching, a cardholder change pushed by the HR host's hub and a card read pushed by the management host's are
-    ' queued and processed (the renamed user, a badge activity at the access point); the occupancy pull then puts the
-    ' user in the zone of the cardholder's last anti-passback area. Once without and once with an id prefix (the host is
-    ' asked for the cardholder without it).
+    ' While watching, a cardholder change pushed by the HR host's hub and two card reads pushed by the management host's
+    ' are queued and processed (the renamed user; badge activities at the access points, with the card and its holder, and
+    ' for a card nobody holds without them); the occupancy pull then puts the user in the zone of the cardholder's last
+    ' anti-passback area. Once without and once with an id prefix (the host is asked for the cardholder without it).
     <Theory>
     <InlineData("", 22970)>
     <InlineData("PX_", 24500)>
@@ -112,15 +112,16 @@ Public Class SiPassIntegratedDataManagerTests
             jAda("LastName") = "King"
             jAda("TraceDetails") = JObject.Parse("{'LastApbLocation':'Lobby','PointName':'Main entrance','CardLastUsed':'1-2-2026 08:00:00'}")
             hosts(0).PushMessage(JObject.Parse("{'EmployeeEventsInfo':{'type':1,'Id':'c1'}}"))
-            hosts(1).PushMessage(JArray.Parse("[{'CardNumber':'7001','CardId':'7001','EventDate':'2026-02-01T08:00:00','SourceId':'ap1'}]"))
+            hosts(1).PushMessage(JArray.Parse("[{'CardNumber':'7001','CardId':'7001','EventDate':'2026-02-01T08:00:00','SourceId':'ap1'}," &
+                                              "{'CardNumber':'7999','CardId':'7999','EventDate':'2026-02-01T08:01:00','SourceId':'ap2'}]"))
             Dim sw = Stopwatch.StartNew()
-            While Rows("SELECT id FROM software_event_queue").Rows.Count < 2 AndAlso sw.ElapsedMilliseconds < 30000
+            While Rows("SELECT id FROM software_event_queue").Rows.Count < 3 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
             dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
             Assert.Equal("Ada King", Joined("SELECT first_name || ' ' || last_name FROM users WHERE external_id = '" & p & "c1'"))
-            Assert.Equal("7001 " & p & "ap1", Joined("SELECT a.badge_no || ' ' || r.external_id FROM badge_activities a JOIN readers r ON r.id = a.reader_id"))
+            Assert.Equal(String.Format("7001 {0}ap1 {0}c1 7001;7999 {0}ap2  ", p), Joined("SELECT a.badge_no || ' ' || r.external_id || ' ' || IFNULL(u.external_id, '') || ' ' || IFNULL(b.badge_no, '') FROM badge_activities a JOIN readers r ON r.id = a.reader_id LEFT JOIN users u ON u.id = a.user_id LEFT JOIN badges b ON b.id = a.badge_id ORDER BY 1"))
             Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
             Assert.Equal(p & "c1 Lobby", Joined("SELECT u.external_id || ' ' || z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id"))
             edm.Dispose()
