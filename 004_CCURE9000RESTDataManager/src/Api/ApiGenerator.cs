@@ -89,11 +89,19 @@ namespace CCURE9000RESTDataManager.Api
             }               
         }
 
+        private static RestClient NewUnauthenticatedClient()
+        {
+            var new_client = new RestClient(BasePath);
+            new_client.RemoveDefaultParameter("Accept");
+            new_client.AddDefaultHeader("Accept", "application/json");
+            return new_client;
+        }
+
         // returns true on successful session, false otherwise
         public static bool CheckActiveSession(ref string sErr)
         {
-            // Returns true when no base path is set, which also ends the wait loop in
-            // AuthenticateLogin straight away.
+            // Returns true when no base path is set; AuthenticateLogin checks the base path
+            // before waiting on this.
             if (string.IsNullOrEmpty(BasePath))
             {
                 sErr = "CCURE REST API client not initialized. Please check settings.";
@@ -142,7 +150,7 @@ namespace CCURE9000RESTDataManager.Api
             }
 
             string resource = "/api/Generic/Version";
-            CreateClient(false);  // basic unauthenticated client
+            var client = NewUnauthenticatedClient();  // basic unauthenticated client
             RestRequest request = new RestRequest(resource, Method.POST);
             IRestResponse response = client.Execute(request);
 
@@ -176,6 +184,11 @@ namespace CCURE9000RESTDataManager.Api
             // second, for the winning thread's session to become usable.
             if (Monitor.TryEnter(_lockObject) == false)
             {
+                if (string.IsNullOrEmpty(BasePath))
+                {
+                    sErr = "Please provide a base path in order to log in.";
+                    return false;
+                }
                 DateTime loginTimeOut = DateTime.UtcNow.AddSeconds(10);
                 while (!CheckActiveSession(ref sErr)) // just check that we have session from another thread
                 {
@@ -215,8 +228,11 @@ namespace CCURE9000RESTDataManager.Api
 
             // Kept so RetryRequest can log in again with the same credentials after a session is
             // lost.
-            ApiGenerator.loginObj = loginObj;
-            CreateClient(false);  // basic unauthenticated client
+            if (!temp)
+            {
+                ApiGenerator.loginObj = loginObj;
+            }
+            var client = NewUnauthenticatedClient();  // basic unauthenticated client
 
             RestRequest request = new RestRequest(resource, Method.POST);
             request.AddJsonBody(loginObjects);
@@ -251,8 +267,11 @@ namespace CCURE9000RESTDataManager.Api
             }
             else
             {
-                // Any failed login clears the stored session, even a test login.
-                SessionId = "";
+                // A failed login clears the stored session, unless it is a test login.
+                if (!temp)
+                {
+                    SessionId = "";
+                }
                 if (loginResponse.StatusCode == HttpStatusCode.Forbidden)
                 {
                     sErr = "Forbidden endpoint at address: " + BasePath + request.Resource;
@@ -418,7 +437,7 @@ namespace CCURE9000RESTDataManager.Api
 
         /// <summary>
         /// Returns default(T) on any failure except a successful retry, so callers get null for
-        /// objects and 0 for counts, which is not -1.
+        /// objects and for nullable counts.
         /// </summary>
         public static T HandleRequestError<T>(IRestResponse response, ref string sErr, RestRequest request)
         {
@@ -549,7 +568,7 @@ namespace CCURE9000RESTDataManager.Api
             }
             else
             {
-                retCount = HandleRequestError<int>(response, ref sErr, request);
+                retCount = HandleRequestError<int?>(response, ref sErr, request) ?? -1;
             }
 
             return retCount;
