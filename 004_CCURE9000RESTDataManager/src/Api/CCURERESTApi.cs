@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using CCURE9000RESTDataManager.Model;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
@@ -46,10 +47,15 @@ namespace CCURE9000RESTDataManager.Api
             var response = (IRestResponse)this.client.Execute(request);
             if (response.IsSuccessful)
             {
-                // The session token is read from whichever header sits at index 5 of the response
-                // headers, so any change in header order or count on the server changes what is
-                // stored or throws.
-                ApiGenerator.SessionId = response.Headers[5].Value.ToString();
+                // The session token is read from the response header named session-id, whatever
+                // its position among the response headers.
+                var sessionHeader = response.Headers.FirstOrDefault(h => String.Equals(h.Name, "session-id", StringComparison.OrdinalIgnoreCase));
+                if (sessionHeader == null || sessionHeader.Value == null)
+                {
+                    sErr = "Login succeeded but no session-id header was returned.";
+                    return false;
+                }
+                ApiGenerator.SessionId = sessionHeader.Value.ToString();
                 // The old session header is replaced, not appended, so only the newest token is
                 // sent.
                 this.client.RemoveDefaultParameter("session-id");
