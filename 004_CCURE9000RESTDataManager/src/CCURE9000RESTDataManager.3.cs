@@ -285,9 +285,9 @@ namespace CCURE9000RESTDataManager
                             var badges = ApiGenerator.ObjectCollector("Credential", null, ref sErr, false, "PersonnelID = " + objectId, m_lBadgeDisplayProperties);
                             if (badges == null)
                             {
-                                // If the credential lookup fails, the loop ends here and any
-                                // remaining changed properties for this user are not processed.
-                                break;
+                                // If the credential lookup fails, this property is skipped and the
+                                // remaining changed properties for this user are still processed.
+                                continue;
                             }
                             foreach (JObject badge in badges)
                             {
@@ -370,7 +370,7 @@ namespace CCURE9000RESTDataManager
             {
                 // Deletion is stamped only on a record the mapper already put in the list for this
                 // object ID; if the mapper added nothing, no delete is sent. The timestamp here
-                // uses DateTime.ToString, not the ISO 8601 format used for photo removals.
+                // uses the same ISO 8601 format used for photo removals.
                 BaseData obj1 = eventXPEData.Where(x => x.GetType() == eventType && x.external_id == (GetExternalIDPrefix() + objectId)).FirstOrDefault();
                 if (obj1 == null && eventType == typeof(PictureData))
                 {
@@ -380,7 +380,7 @@ namespace CCURE9000RESTDataManager
                 }
                 if (obj1 != null)
                 {
-                    obj1.deleted_at = DateTime.UtcNow.ToString();
+                    obj1.deleted_at = DateTime.UtcNow.ToString(ISO_8601_FORMAT);
                 }
             }
             // Always returns true, even for unrecognized types or a type that was skipped, so the
