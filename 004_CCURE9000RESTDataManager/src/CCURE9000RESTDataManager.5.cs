@@ -157,10 +157,10 @@ namespace CCURE9000RESTDataManager
             if (bPartial == true)
             {
                 // Unlike the generic path, this uses a strict ">" so records equal to the mark are
-                // not fetched again. DateTime.ToString() follows the current culture.
-                lastModifiedString = "LastModifiedTime > '" + dLastModifiedDate.ToString() + "'";
+                // not fetched again. The mark is written in ISO 8601 form.
+                lastModifiedString = "LastModifiedTime > '" + dLastModifiedDate.ToString(ISO_8601_FORMAT) + "'";
                 filterString = filterString == "" ? lastModifiedString : filterString + " AND " + lastModifiedString;
-                pages = ApiGenerator.ObjectTypePageCounter("Personnel", filterString, dLastModifiedDate.ToString(), ref sErr);
+                pages = ApiGenerator.ObjectTypePageCounter("Personnel", filterString, dLastModifiedDate.ToString(ISO_8601_FORMAT), ref sErr);
             }
             else
             {
@@ -431,7 +431,7 @@ namespace CCURE9000RESTDataManager
                 }
                 else
                 {
-                    string lastModifiedString = "LastModifiedTime >= '" + dLastModifiedDate.ToString() + "'";
+                    string lastModifiedString = "LastModifiedTime >= '" + dLastModifiedDate.ToString(ISO_8601_FORMAT) + "'";
                     whereClause = string.IsNullOrEmpty(whereClause) ? lastModifiedString : whereClause + " AND " + lastModifiedString;
                     pages = ApiGenerator.ObjectTypePageCounter(objectTypeName, whereClause, null, ref sErr);
                 }
@@ -535,7 +535,7 @@ namespace CCURE9000RESTDataManager
                     }
                 }
                 //Do not update LMD times when pulling individual clearance related tables
-                if (bUpdateLMD && groupId == null)
+                if (bRet && bUpdateLMD && groupId == null)
                 {
                     m_dlastModifiedTimes[lastModString] = dLastModifiedDate;
                     m_htSettings[lastModString] = m_dlastModifiedTimes[lastModString];
