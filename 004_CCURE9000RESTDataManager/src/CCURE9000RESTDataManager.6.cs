@@ -277,7 +277,7 @@ namespace CCURE9000RESTDataManager
                 // if parent is deleted, we need to send deleted badges to server.
                 if (fromSE)
                 {
-                    badData.deleted_at = DateTime.UtcNow.ToString();
+                    badData.deleted_at = DateTime.UtcNow.ToString(ISO_8601_FORMAT);
                     lstBadges.Add(badData);
                 }
 
