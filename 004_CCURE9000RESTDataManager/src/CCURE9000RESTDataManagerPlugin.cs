@@ -103,9 +103,9 @@ namespace CCURE9000RESTDataManager
                     RaiseLoggedEvent("Unable to get live updates from CCURE, " + sErr, LOG_TYPE.ERROR);
                 }
             }
-            // Success needs both a connected hub and empty error text; any message collected above
-            // forces a false result.
-            if (hub.State == ConnectionState.Connected && sErr == "")
+            // Success needs a completed registration, a connected hub and empty error text; any message
+            // collected above forces a false result.
+            if (success && hub != null && hub.State == ConnectionState.Connected && sErr == "")
             {
                 return true;
             }
