@@ -406,11 +406,14 @@ namespace CCURE9000RESTDataManager
             this.lblStatus.Text = System.DateTime.Now.ToLongTimeString() + " : " + sStatus;
             Color c = this.lblStatus.BackColor;
             this.lblStatus.BackColor = Color.Cyan;
-            this.lblStatus.Font = new Font(this.lblStatus.Font.FontFamily, this.lblStatus.Font.Size, FontStyle.Bold);
+            Font fOriginal = this.lblStatus.Font;
+            Font fBold = new Font(fOriginal.FontFamily, fOriginal.Size, FontStyle.Bold);
+            this.lblStatus.Font = fBold;
             Thread.Sleep(200);
             this.Update();
             this.lblStatus.BackColor = c;
-            this.lblStatus.Font = new Font(this.lblStatus.Font.FontFamily, this.lblStatus.Font.Size, FontStyle.Regular);
+            this.lblStatus.Font = fOriginal;
+            fBold.Dispose();
         }
 
         private void btnTestClient_Click(object sender, EventArgs e)
