@@ -216,7 +216,7 @@ namespace CustomActionDM
                     eConnType = (DB_TYPES)iConnType;
 
                     // Try to connect for 5 seconds.
-                    strConnString = $@"{strConnString}Connection Timeout=5;";
+                    strConnString = $@"{strConnString}{(strConnString.TrimEnd().EndsWith(";") ? "" : ";")}Connection Timeout=5;";
 
                     cProgramSettings setPgm = new cProgramSettings(new cDb(strConnString, cDb.GetDbConnNameType(eConnType)));
 
