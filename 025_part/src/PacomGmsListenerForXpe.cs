@@ -87,12 +87,14 @@ public class PacomGmsListenerForXpe: IListener
         {
             Trace.WriteLine("Inserting objects to message queue... ");
 
-            MessageQueue myMq = cMessageQueueWrapper.CreateOrModifyMessageQueue(m_sMessageQueueName, true);
-            Message MyMessage = new Message(sSerialized);
-            MyMessage.AppSpecific = 0;
-            MyMessage.Formatter = new BinaryMessageFormatter();
+            using (MessageQueue myMq = cMessageQueueWrapper.CreateOrModifyMessageQueue(m_sMessageQueueName, true))
+            using (Message MyMessage = new Message(sSerialized))
+            {
+                MyMessage.AppSpecific = 0;
+                MyMessage.Formatter = new BinaryMessageFormatter();
 
-            myMq.Send(MyMessage);
+                myMq.Send(MyMessage);
+            }
         }
         else
             Trace.WriteLine("Blank Object Cannot be added into the queue!");

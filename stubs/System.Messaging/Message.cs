@@ -7,12 +7,14 @@ using System.Xml.Serialization;
 
 namespace System.Messaging
 {
-	public class Message
+	public class Message : IDisposable
 	{
 		private object _body;
 
 		public Message() { }
 		public Message(object body) { _body = body; }
+		// Holds no handle of its own here.
+		public void Dispose() { }
 
 		internal byte[] Data;
 		public IMessageFormatter Formatter { get; set; } = new XmlMessageFormatter();

@@ -16,7 +16,7 @@ namespace System.Messaging
 		public IAsyncResult AsyncResult { get; }
 	}
 
-	public class MessageQueue
+	public class MessageQueue : IDisposable
 	{
 		private readonly string _dir;
 		private CancellationTokenSource _cts = new CancellationTokenSource();
@@ -143,5 +143,7 @@ namespace System.Messaging
 			_cts.Cancel();
 			_cts = new CancellationTokenSource();
 		}
+
+		public void Dispose() => Close();
 	}
 }
