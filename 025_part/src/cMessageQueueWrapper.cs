@@ -14,7 +14,7 @@ public class cMessageQueueWrapper
         if (bAllPermissions)
         {
             AccessControlList lst = new AccessControlList();
-            AccessControlEntry ace = new AccessControlEntry(new Trustee("Everyone"), GenericAccessRights.All, StandardAccessRights.All, AccessControlEntryType.Allow);
+            AccessControlEntry ace = new MessageQueueAccessControlEntry(new Trustee("Everyone"), MessageQueueAccessRights.WriteMessage | MessageQueueAccessRights.GetQueueProperties, AccessControlEntryType.Allow);
             lst.Add(ace);
             objMQ.SetPermissions(lst);
 

@@ -26,6 +26,20 @@ namespace System.Messaging
 		public AccessControlEntryType EntryType { get; }
 	}
 
+	[Flags]
+	public enum MessageQueueAccessRights { WriteMessage = 4, GetQueueProperties = 32 }
+
+	// An entry of queue-specific rights; it grants no generic or standard rights.
+	public class MessageQueueAccessControlEntry : AccessControlEntry
+	{
+		public MessageQueueAccessControlEntry(Trustee trustee, MessageQueueAccessRights rights, AccessControlEntryType entryType)
+			: base(trustee, 0, 0, entryType)
+		{
+			MessageQueueAccessRights = rights;
+		}
+		public MessageQueueAccessRights MessageQueueAccessRights { get; set; }
+	}
+
 	public class AccessControlList : CollectionBase
 	{
 		public int Add(AccessControlEntry entry) => List.Add(entry);
