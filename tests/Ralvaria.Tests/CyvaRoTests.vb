@@ -68,9 +68,11 @@ Public Class CyvaRoTests
         host.Store("account")("password") = "changed"
         Try
             Dim guid As Guid
-            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(22921), guid)
+            Dim htLogin = Settings(22921)
+            htLogin("password") = "cyvelin/pass?#1"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, htLogin, guid)
             Assert.False(edm.GetConnectedStatus(guid, ""))
-            host.Store("account")("password") = "cyvelinpass"
+            host.Store("account")("password") = "cyvelin/pass?#1"
             Assert.True(edm.GetConnectedStatus(guid, ""))
         Finally
             host.Stop()

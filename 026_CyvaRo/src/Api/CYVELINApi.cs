@@ -80,7 +80,7 @@ namespace CyvaRo.Api
                 restClient.CookieContainer = new CookieContainer();
             }
 
-            string controllerPath = "JwtLookup/createJwt/" + CYVELINApiHelper.Username + "/" + CYVELINApiHelper.Password + "/xpressentryuser";
+            string controllerPath = "JwtLookup/createJwt/" + Uri.EscapeDataString(CYVELINApiHelper.Username) + "/" + Uri.EscapeDataString(CYVELINApiHelper.Password) + "/xpressentryuser";
             string requestPath = CYVELINApiHelper.BaseUrl + controllerPath;
 
             RestRequest request = new RestRequest(requestPath, Method.GET);
@@ -301,7 +301,7 @@ namespace CyvaRo.Api
             }
             else
             {
-                if (response.ErrorException is TimeoutException)
+                if (response.ResponseStatus == ResponseStatus.TimedOut || response.ErrorException is TimeoutException)
                 {
                     sErr = "Request timed out";
                     result = ACTIVITY_RESULT.ACTIVITY_UNKNOWN;
