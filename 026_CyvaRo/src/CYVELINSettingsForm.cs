@@ -159,19 +159,20 @@ namespace CyvaRo
          statusLabel.Text = System.DateTime.Now.ToLongTimeString() + " : " + sStatus;
 
          Color originalBackColor = statusLabel.BackColor;
-         statusLabel.BackColor = Color.Cyan;
-         statusLabel.Font = new Font(statusLabel.Font.FontFamily,
-            statusLabel.Font.Size,
+         Font originalFont = statusLabel.Font;
+         Font boldFont = new Font(originalFont.FontFamily,
+            originalFont.Size,
             FontStyle.Bold);
+         statusLabel.BackColor = Color.Cyan;
+         statusLabel.Font = boldFont;
          // The UI thread is blocked for 200 ms. Update() repaints with the highlight on, and the
          // restored colour and font appear on the next normal paint.
-         Thread.Sleep(200);
          Update();
+         Thread.Sleep(200);
 
          statusLabel.BackColor = originalBackColor;
-         statusLabel.Font = new Font(statusLabel.Font.FontFamily,
-            statusLabel.Font.Size,
-            FontStyle.Regular);
+         statusLabel.Font = originalFont;
+         boldFont.Dispose();
       }
 
       private void btnConnect_Click(object sender, System.EventArgs e)
@@ -212,8 +213,7 @@ namespace CyvaRo
       private bool CheckServerSettings()
       {
          bool bRet = false;
-         if (!Uri.TryCreate(txt_eventIp.Text, UriKind.Absolute, out Uri result)
-                || (result.Scheme != Uri.UriSchemeHttp && result.Scheme != Uri.UriSchemeHttps))
+         if (Uri.CheckHostName(txt_eventIp.Text) == UriHostNameType.Unknown)
          {
             statusLabel.Text = "Please enter an valid IP for the event server.";
          }
