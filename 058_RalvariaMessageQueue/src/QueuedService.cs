@@ -305,6 +305,27 @@ namespace Ralvaria.MessageQueue
 
 		#region Helpers
 
+		// Sends a message as part of the given transaction; returns false if the send fails.
+		private bool SendInTransaction(object request, int appSpecific, MessageQueueTransaction transaction)
+		{
+			try
+			{
+				_queue.Send(new Message
+				{
+					Body = request,
+					Recoverable = true,
+					AppSpecific = appSpecific,
+					Formatter = _queue.Formatter
+				}, transaction);
+				return true;
+			}
+			catch (Exception ex)
+			{
+				_logger("Error sending message: " + ex, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
+				return false;
+			}
+		}
+
 		//Process a *single* message
 		private void HandleSingleMessagePeek(Object sender, PeekCompletedEventArgs args)
 		{
@@ -352,14 +373,20 @@ namespace Ralvaria.MessageQueue
 					default:
 						Transaction.Abort();
 						break;
-					// The message is resent in a separate transaction with AppSpecific raised by
+					// The message is resent in the same transaction with AppSpecific raised by
 					// one, so a message received with 2 is sent back with 3. The received copy is
-					// then committed as consumed. RetryLimit is not checked here.
+					// then committed as consumed; if the resend fails, the transaction is aborted.
+					// RetryLimit is not checked here.
 					case MessageProcessingResult.Retry:
 						if (objData != null)
 						{
 							iAppSpecific++;
-							Send(objData, iAppSpecific);
+							if (!SendInTransaction(objData, iAppSpecific, Transaction))
+							{
+								Transaction.Abort();
+								eResult = MessageProcessingResult.Failed;
+								break;
+							}
 						}
 						Transaction.Commit();
 						break;
@@ -446,9 +473,16 @@ namespace Ralvaria.MessageQueue
 							// peek.
 							for (; iIndex < m_iEventProcessingLoopLimit; ++iIndex)
 							{
-								// This waits up to 5 seconds for a message and returns null when
-								// none arrives, which ends the batch early.
-								msg = enumerator.RemoveCurrent(TimeSpan.FromSeconds(5), MSMQTrans);
+								// This waits up to 5 seconds for a message; when none arrives the
+								// timeout ends the batch early.
+								try
+								{
+									msg = enumerator.RemoveCurrent(TimeSpan.FromSeconds(5), MSMQTrans);
+								}
+								catch (MessageQueueException mqe) when (mqe.MessageQueueErrorCode == MessageQueueErrorCode.IOTimeout)
+								{
+									msg = null;
+								}
 								if (msg == null)
 									break;
 
@@ -496,18 +530,27 @@ namespace Ralvaria.MessageQueue
 						}
 						MSMQTrans.Abort();
 						break;
-					// Retry commits the removals and the database work, then resends only the last
-					// message read, with AppSpecific raised by one, outside both transactions.
+					// Retry resends only the last message read, with AppSpecific raised by one, in
+					// the MSMQ transaction, then commits the removals and the database work.
 					case MessageProcessingResult.Retry:
+						if (objData != null)
+						{
+							iAppSpecific++;
+							if (!SendInTransaction(objData, iAppSpecific, MSMQTrans))
+							{
+								if (DBTrans != null)
+								{
+									DBTrans.Rollback();
+								}
+								MSMQTrans.Abort();
+								eResult = MessageProcessingResult.Failed;
+								break;
+							}
+						}
 						MSMQTrans.Commit();
 						if (DBTrans != null)
 						{
 							DBTrans.Commit();
-						}
-						if (objData != null)
-						{
-							iAppSpecific++;
-							Send(objData, iAppSpecific);
 						}
 						break;
 					case MessageProcessingResult.Failed:

@@ -19,11 +19,12 @@ namespace System.Messaging
 
 		public void Reset() => _current = _last = null;
 
-		// Null when the cursor is on no message; when another reader took it, waits up to timeout for the next.
+		// When the cursor is at the end of the queue, or another reader took its message, waits up to timeout for the
+		// next and throws IOTimeout when none comes.
 		public Message RemoveCurrent(TimeSpan timeout, MessageQueueTransaction transaction)
 		{
-			if (_current == null) return null;
-			var msg = _queue.Take(_current, transaction) ?? _queue.Receive(timeout, transaction);
+			var msg = (_current == null ? null : _queue.Take(_current, transaction)) ?? _queue.Receive(timeout, transaction)
+				?? throw new MessageQueueException(MessageQueueErrorCode.IOTimeout);
 			_current = null;
 			return msg;
 		}

@@ -7,4 +7,12 @@ namespace System.Messaging
 	public enum Acknowledgment { None = 0 }
 	public enum MessageType { Normal = 2 }
 	public enum MessagePriority { Normal = 3 }
+	public enum MessageQueueErrorCode { IOTimeout = -1072824293 }
+
+	// What a queue call throws when it fails, as a receive that times out.
+	public class MessageQueueException : Exception
+	{
+		public MessageQueueException(MessageQueueErrorCode code) : base(code.ToString()) { MessageQueueErrorCode = code; }
+		public MessageQueueErrorCode MessageQueueErrorCode { get; }
+	}
 }

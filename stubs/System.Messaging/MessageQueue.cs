@@ -76,7 +76,8 @@ namespace System.Messaging
 			};
 		}
 
-		// Claims the file by renaming it; the transaction deletes it on Commit or puts it back on Abort.
+		// Claims the file by renaming it; the transaction deletes it on Commit or puts it back on Abort (a queue deleted
+		// meanwhile has nothing to put back).
 		internal Message Take(string sFile, MessageQueueTransaction transaction)
 		{
 			var sTaken = Path.ChangeExtension(sFile, ".rcv");
@@ -84,7 +85,7 @@ namespace System.Messaging
 			catch (IOException) { return null; }
 			var msg = Read(sTaken);
 			if (transaction == null) File.Delete(sTaken);
-			else transaction.Add(() => File.Delete(sTaken), () => File.Move(sTaken, sFile));
+			else transaction.Add(() => File.Delete(sTaken), () => { if (File.Exists(sTaken)) File.Move(sTaken, sFile); });
 			return msg;
 		}
 

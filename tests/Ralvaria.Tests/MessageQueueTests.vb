@@ -11,8 +11,9 @@ Public Class MessageQueueTests
         Public ReadOnly lstSeen As New List(Of String)
         Public bRetryFirst As Boolean
 
-        Public Sub New(sName As String)
-            MyBase.New(sName, False, Nothing, Sub(sMsg, iType, iSource) Console.WriteLine(sMsg), {GetType(String)})
+        ' With a database the queue takes its messages in batches.
+        Public Sub New(sName As String, db As Ralvaria.Utilities.cDb)
+            MyBase.New(sName, db IsNot Nothing, db, Sub(sMsg, iType, iSource) Console.WriteLine(sMsg), {GetType(String)})
         End Sub
 
         Public Sub SendMessage(sMsg As String)
@@ -26,15 +27,17 @@ Public Class MessageQueueTests
         End Function
 
         Protected Overrides Function ProcessMessageToList(message As Object, appSpecific As Integer, ByRef lst As List(Of Object), conn As DbConnection, trans As DbTransaction) As MessageProcessingResult
+            lstSeen.Add(message & "/" & appSpecific)
             lst.Add(message)
             Return MessageProcessingResult.Success
         End Function
     End Class
 
-    Private Function RunQueue(bRetryFirst As Boolean, iDoneCount As Integer, lstDone As List(Of Object)) As List(Of String)
+    Private Function RunQueue(bRetryFirst As Boolean, iDoneCount As Integer, lstDone As List(Of Object), Optional bBatch As Boolean = False) As List(Of String)
         Dim sQueue = ".\Private$\XPETest" & Guid.NewGuid().ToString("N")
         Dim evDone As New CountdownEvent(iDoneCount)
-        Using q As New cTestQueue(sQueue) With {.bRetryFirst = bRetryFirst}
+        Dim db As Ralvaria.Utilities.cDb = If(bBatch, New Ralvaria.Utilities.cDb("Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "XPETest" & Guid.NewGuid().ToString("N") & ".db3"), "System.Data.SQLite"), Nothing)
+        Using q As New cTestQueue(sQueue, db) With {.bRetryFirst = bRetryFirst}
             AddHandler q.MessageProcessingDone, Sub(s, e)
                                                    lstDone.AddRange(e.lstData)
                                                    evDone.Signal()
@@ -47,10 +50,13 @@ Public Class MessageQueueTests
         System.Messaging.MessageQueue.Delete(sQueue)
     End Function
 
-    <Fact>
-    Public Sub SentMessageIsReceivedAndProcessed()
+    ' Alone, or in a batch that ends when no further message comes within its wait.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub SentMessageIsReceivedAndProcessed(bBatch As Boolean)
         Dim lstDone As New List(Of Object)
-        Assert.Equal({"<event id=""7"" />/0"}, RunQueue(False, 1, lstDone))
+        Assert.Equal({"<event id=""7"" />/0"}, RunQueue(False, 1, lstDone, bBatch))
         Assert.Equal(New Object() {"<event id=""7"" />"}, lstDone)
     End Sub
 
