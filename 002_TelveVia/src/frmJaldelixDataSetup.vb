@@ -40,6 +40,10 @@ Public Class frmJaldelixDataSetup
     Private Sub btnTestXMP_Click(sender As Object, e As EventArgs) Handles btnTestXMP.Click
         Dim sErr As String = ""
 
+        If Not ValidateCredentials() Then
+            Return
+        End If
+
         CreateOrLoadTestConnect()
 
         If m_DM.GetStatus(sErr) Then
@@ -104,10 +108,12 @@ Public Class frmJaldelixDataSetup
 
     Private Sub BuildOptionsHashTable()
         ' A fresh table is built each time, so only the keys written below survive. Anything else
-        ' the caller passed in, such as cmm_ip or CustomFields, is not carried back.
+        ' the caller passed in is not carried back.
         m_htOptions = New Hashtable
 
         m_htOptions("server_ip") = txtServerIP.Text
+        m_htOptions("cmm_ip") = txtBoardIP.Text
+        m_htOptions("CustomFields") = m_htCustomFields
         m_htOptions("client_id") = txtUsername.Text
         m_htOptions("client_secret") = txtPassword.Text
         m_htOptions("page_size") = nudPageSize.Value
@@ -355,6 +361,9 @@ Public Class frmJaldelixDataSetup
     ''' Changing the selection drops unsaved edits and shows the newly selected panel.
     ''' </summary>
     Private Sub lsvPanels_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lsvPanels.SelectedIndexChanged
+        If lsvPanels.SelectedIndices.Count > 0 Then
+            m_bAddingNew = False
+        End If
         HandleRecordClean()
     End Sub
 
@@ -533,7 +542,7 @@ Public Class frmJaldelixDataSetup
                 Dim bMasterFound As Boolean = False
                 For Each panelKey In m_dictCMMs.Keys
                     Dim panelToTest As JaldelixDataManager.CMMPanel = m_dictCMMs(panelKey)
-                    If panelToTest IsNot Nothing AndAlso panelToTest.Master Then
+                    If panelToTest IsNot Nothing AndAlso panelToTest.Master AndAlso panelToTest.ID <> panel.ID Then
                         bMasterFound = True
                         Exit For
                     End If

@@ -49,9 +49,9 @@ Public Class TelveViaTests
     Public Sub SetupFormOpensAndSavesItsSettings()
         Dim guid As Guid
         Dim dm = StartDataManager(DATAMANAGER_TYPE.JALDELIX, Settings(PORT), guid).GetInternalDM(guid)
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtUsername", "XYZ"}, {"txtLangCode", "B"}}, "btnOK"))
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtUsername", "XYZ"}, {"txtLangCode", "B"}, {"txtBoardIP", "cmm.example"}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"127.0.0.1", "XYZ", "B"}, {ht("server_ip"), ht("client_id"), ht("lang_code")})
+        Assert.Equal({"127.0.0.1", "XYZ", "B", "cmm.example"}, {ht("server_ip"), ht("client_id"), ht("lang_code"), ht("cmm_ip")})
         Assert.Equal(CDec(PORT), ht("server_port"))
         Assert.False(CBool(ht("use_https")))
         Dim p = CType(Ralvaria.Utilities.modGeneral.DeSerializeDataFromB64(CType(ht("cmm_list"), Hashtable)(0)), JaldelixDataManager.CMMPanel)
