@@ -134,14 +134,17 @@ Public Class frmAvigilonACMDataManager
     Private Sub ReportStatus(sStatus As String)
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim DefBackColor As Color = lblStatus.BackColor
+        Dim DefFont As Font = lblStatus.Font
+        Dim BoldFont As New Font(DefFont.FontFamily, DefFont.Size, FontStyle.Bold)
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
+        lblStatus.Font = BoldFont
         ' Sleep blocks the UI thread for 200 ms. Update forces the cyan bold flash to paint before
         ' the style reverts, while the status text stays.
-        Threading.Thread.Sleep(200)
         Me.Update()
+        Threading.Thread.Sleep(200)
         lblStatus.BackColor = DefBackColor
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        lblStatus.Font = DefFont
+        BoldFont.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
@@ -207,10 +210,17 @@ Public Class frmAvigilonACMDataManager
         m_htOptions = htOptions
         m_dbConn = db
         Dim rtn As DialogResult = ShowDialog()
-        ' The caller's table is replaced whatever the result. Load and Test Connect both rebuild
-        ' m_htOptions from the controls, so a cancelled dialog still returns a new table, with any
-        ' edits made before a test.
-        htOptions = m_htOptions
+        ' The caller's table is only updated when the dialog is accepted. Values from the controls
+        ' are merged into it, so keys not shown on the form are kept.
+        If rtn = DialogResult.OK Then
+            If htOptions Is Nothing Then
+                htOptions = m_htOptions
+            Else
+                For Each key As Object In m_htOptions.Keys
+                    htOptions(key) = m_htOptions(key)
+                Next
+            End If
+        End If
         Return rtn
     End Function
 

@@ -35,6 +35,8 @@ Public Class AvigilonACMDataManagerTests
             Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerPort", "21722"}, {"txtPostGREDatabase", "acm"}}, "btnOK"))
             Dim ht = dm.GetSettings()
             Assert.Equal({"localhost", "21722", "acm"}, {CStr(ht("server_ip")), CStr(ht("server_port")), CStr(ht("postgre_database"))})
+            ' A key without a control on the form comes back as it was.
+            Assert.Equal(guid, ht("dm_guid"))
         Finally
             host.Stop()
         End Try
