@@ -499,10 +499,10 @@ Public Class BoschDataManager
             AddHandler m_SyncClass.RaiseTimezonesRemovedEvent, AddressOf RaiseTimezonesRemoved
             AddHandler m_SyncClass.RaiseHolidaysUpdatedEvent, AddressOf RaiseHolidaysUpdated
             AddHandler m_SyncClass.RaiseHolidaysRemovedEvent, AddressOf RaiseHolidaysRemoved
-            ' Lambdas adapt the worker's one-argument events to base methods that take a second
+            ' Helper methods adapt the worker's one-argument events to base methods that take a second
             ' argument.
-            AddHandler m_SyncClass.RaiseUsersLastZoneUpdatedEvent, Sub(ByVal lst As List(Of BaseData)) RaiseUsersLastZoneUpdated(lst, False)
-            AddHandler m_SyncClass.RaiseUsersUpdatedEvent, Sub(ByVal lst As List(Of BaseData)) RaiseUsersUpdated(lst, Nothing)
+            AddHandler m_SyncClass.RaiseUsersLastZoneUpdatedEvent, AddressOf OnSyncUsersLastZoneUpdated
+            AddHandler m_SyncClass.RaiseUsersUpdatedEvent, AddressOf OnSyncUsersUpdated
             AddHandler m_SyncClass.RaiseUsersRemovedEvent, AddressOf RaiseUsersRemoved
             AddHandler m_SyncClass.RaiseZonesUpdatedEvent, AddressOf RaiseZonesUpdated
             AddHandler m_SyncClass.RaiseZonesRemovedEvent, AddressOf RaiseZonesRemoved
@@ -537,6 +537,7 @@ Public Class BoschDataManager
             RemoveHandler m_SyncClass.RaiseReadersUpdatedEvent, AddressOf RaiseReadersUpdated
             RemoveHandler m_SyncClass.RaiseReadersRemovedEvent, AddressOf RaiseReadersRemoved
             RemoveHandler m_SyncClass.RaiseSendActivitiesdEvent, AddressOf SendXPressEntryActivitiesToDM
+            RemoveHandler m_SyncClass.RaiseTableStateChangedFromDataManagerEvent, AddressOf RaiseTableStateChangedFromDataManager
 
             RemoveHandler m_SyncClass.RaiseTimezoneIntervalsUpdatedEvent, AddressOf RaiseTimezoneIntervalsUpdated
             RemoveHandler m_SyncClass.RaiseTimezoneIntervalsRemovedEvent, AddressOf RaiseTimezoneIntervalsRemoved
@@ -544,16 +545,26 @@ Public Class BoschDataManager
             RemoveHandler m_SyncClass.RaiseTimezonesRemovedEvent, AddressOf RaiseTimezonesRemoved
             RemoveHandler m_SyncClass.RaiseHolidaysUpdatedEvent, AddressOf RaiseHolidaysUpdated
             RemoveHandler m_SyncClass.RaiseHolidaysRemovedEvent, AddressOf RaiseHolidaysRemoved
-            RemoveHandler m_SyncClass.RaiseUsersLastZoneUpdatedEvent, Sub(ByVal lst As List(Of BaseData)) RaiseUsersLastZoneUpdated(lst, False)
-            RemoveHandler m_SyncClass.RaiseUsersUpdatedEvent, Sub(ByVal lst As List(Of BaseData)) RaiseUsersUpdated(lst, Nothing)
+            RemoveHandler m_SyncClass.RaiseUsersLastZoneUpdatedEvent, AddressOf OnSyncUsersLastZoneUpdated
+            RemoveHandler m_SyncClass.RaiseUsersUpdatedEvent, AddressOf OnSyncUsersUpdated
             RemoveHandler m_SyncClass.RaiseUsersRemovedEvent, AddressOf RaiseUsersRemoved
             RemoveHandler m_SyncClass.RaiseZonesUpdatedEvent, AddressOf RaiseZonesUpdated
             RemoveHandler m_SyncClass.RaiseZonesRemovedEvent, AddressOf RaiseZonesRemoved
+            RemoveHandler m_SyncClass.RaiseUDFsUpdatedEvent, AddressOf RaiseUDFsUpdated
+            RemoveHandler m_SyncClass.RaiseUDFsRemovedEvent, AddressOf RaiseUDFsRemoved
             ' Clearing m_SyncClass makes a second StopWatchingTables call skip this block.
             m_SyncClass = Nothing
         End If
         ' The base stop runs after the worker is gone, mirroring the start order in reverse.
         MyBase.StopWatchingTables()
+    End Sub
+
+    Private Sub OnSyncUsersLastZoneUpdated(ByVal lst As List(Of BaseData))
+        RaiseUsersLastZoneUpdated(lst, False)
+    End Sub
+
+    Private Sub OnSyncUsersUpdated(ByVal lst As List(Of BaseData))
+        RaiseUsersUpdated(lst, Nothing)
     End Sub
 
 End Class
