@@ -8,7 +8,7 @@ Partial Public Class BoschSyncClass
     Private Async Function GetPicture(ByVal sURL As String) As Task(Of Byte())
         Dim bytes(0) As Byte
 
-        Dim client = New HttpClient()
+        Using client = New HttpClient()
 
         Using response As HttpResponseMessage = Await client.GetAsync(sURL)
             If (response.IsSuccessStatusCode) Then
@@ -26,6 +26,7 @@ Partial Public Class BoschSyncClass
             Else
                 bytes = Nothing
             End If
+        End Using
         End Using
         Return bytes
 
