@@ -157,9 +157,13 @@ Public Class frmBoschDataManager
         m_htOptions("use_card_code") = chkUseCardCode.Checked
         m_htOptions("timestamp_format") = txtTimestampFormat.Text
         m_htOptions("picture_url") = txtPictureURL.Text
-        ' CInt throws on empty or non-numeric port text, and every load, test and close goes
+        ' Empty or non-numeric port text keeps the stored port, and every load, test and close goes
         ' through here.
-        m_htOptions("event_port") = CInt(txtEventPort.Text)
+        Try
+            m_htOptions("event_port") = CInt(txtEventPort.Text)
+        Catch ex As InvalidCastException
+        Catch ex As OverflowException
+        End Try
 
         ' last_event is written only after the update button is pressed. Otherwise the stored
         ' value is left as it is, so building the table on load, on a test or on close never
