@@ -89,14 +89,17 @@ Public Class frmKabaExosDataManager
     Private Sub ReportStatus(ByVal sStatus As String)
         lblStatus.Text = Now.ToLongTimeString() & " : " & sStatus
         Dim c As Color = lblStatus.BackColor
+        Dim f As Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
+        lblStatus.Font = New Font(f, FontStyle.Bold)
         ' This blocks the UI thread for 200 ms. Update paints the highlight now, and the restore
         ' below paints after the handler returns.
-        Threading.Thread.Sleep(200)
         Update()
+        Threading.Thread.Sleep(200)
         lblStatus.BackColor = c
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim b As Font = lblStatus.Font
+        lblStatus.Font = f
+        b.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
@@ -121,7 +124,7 @@ Public Class frmKabaExosDataManager
         ' Server Username
         m_htOptions("username") = txtUsername.Text.Trim
         ' Server Password
-        m_htOptions("password") = txtPassword.Text.Trim
+        m_htOptions("password") = txtPassword.Text
         ' Get Pictures
         m_htOptions("get_pictures") = chkGetPictures.Checked
         ' Verbose api data
@@ -170,9 +173,10 @@ Public Class frmKabaExosDataManager
         Me.m_dbConn = db
         Dim result As DialogResult = Me.ShowDialog()
         ' BuildOptionsHashTable swaps in a new table, so the caller only sees the edits through
-        ' this ByRef assignment. Load already rebuilt the table, so a new table comes back even
-        ' when the result is not OK.
-        htOptions = m_htOptions
+        ' this ByRef assignment, which is made only when the result is OK.
+        If result = DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
         Return result
     End Function
 

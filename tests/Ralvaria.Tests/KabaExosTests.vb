@@ -37,9 +37,9 @@ Public Class KabaExosTests
     Public Sub SetupFormOpensAndSavesItsSettings()
         Dim guid As Guid
         Dim dm = StartDataManager(DATAMANAGER_TYPE.KABA_EXOS, Settings(PORT), guid).GetInternalDM(guid)
-        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1:" & PORT}, {"txtUsername", "ops"}}, "btnOK"))
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1:" & PORT}, {"txtUsername", "ops"}, {"txtPassword", " pw "}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"127.0.0.1:" & PORT, "ops", "pw"}, {ht("server_ip"), ht("username"), ht("password")})
+        Assert.Equal({"127.0.0.1:" & PORT, "ops", " pw "}, {ht("server_ip"), ht("username"), ht("password")})
         Assert.Equal(200D, ht("detail_processing_size"))
     End Sub
 
