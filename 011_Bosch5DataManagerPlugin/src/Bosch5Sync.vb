@@ -107,7 +107,7 @@ Public Class Bosch5ThreadedTCPClient
 
         If Not Me.Connected Then Exit Sub
 
-        Dim disp As New StreamWriter(Me.TcpClient.GetStream)
+        Dim disp As New StreamWriter(Me.TcpClient.GetStream, New System.Text.UTF8Encoding(False), 1024, True)
         disp.Write(Data)
         disp.Flush()
         disp.Close()
