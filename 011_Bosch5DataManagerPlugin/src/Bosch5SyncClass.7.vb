@@ -232,7 +232,7 @@ Partial Public Class Bosch5SyncClass
             RaiseloggedEvent("Begin Update Pictures", Logging.LOG_TYPE.DEBUG)
             If (bPartial) Then
                 Dim sLastUpdatedTime = GetTableLastUpdated("pictures", "external_data")
-                strWhere = "p.DATEUPDATED > '" & sLastUpdatedTime & "' OR p.DATECREATED > '" & sLastUpdatedTime & "'"
+                strWhere = "(p.DATEUPDATED > '" & sLastUpdatedTime & "' OR p.DATECREATED > '" & sLastUpdatedTime & "')"
             End If
             Dim nDate As DateTime = Now
 
@@ -366,8 +366,8 @@ Partial Public Class Bosch5SyncClass
 
         ' The window never reaches back more than one day, however long ago the last successful
         ' sync was. After a long outage, older activity is not replayed.
-        If (Me.m_dtLastOccupancySync < DateTime.UtcNow.AddDays(-1)) Then
-            Me.m_dtLastOccupancySync = DateTime.UtcNow.AddDays(-1)
+        If (Me.m_dtLastOccupancySync < DateTime.Now.AddDays(-1)) Then
+            Me.m_dtLastOccupancySync = DateTime.Now.AddDays(-1)
         End If
 
         ' Holds the time frame bounderies
@@ -377,7 +377,7 @@ Partial Public Class Bosch5SyncClass
         ' 10 minutes ago and a minimum of 1, rows from the last hour are re-read. Zero or less
         ' leaves the window at the last sync time.
         If (Me.m_iMinOccupancyHours > 0) Then
-            Dim dtTemp As Date = DateTime.UtcNow.AddHours(-Me.m_iMinOccupancyHours)
+            Dim dtTemp As Date = DateTime.Now.AddHours(-Me.m_iMinOccupancyHours)
             If (dtSince >= dtTemp) Then
                 dtSince = dtTemp
             End If
