@@ -9,6 +9,8 @@ Partial Public Class Bosch5SyncClass
 
     Private n As String
 
+    Private Shared ReadOnly s_pictureClient As New HttpClient()
+
     Public Delegate Function GetChildDeletedRecordsCallbackDelegate(sTable As String, lstParentRecords As List(Of BaseData), lstData As List(Of BaseData), sParentFieldMapping As String, bParentFieldQuotes As Boolean) As List(Of BaseData)
     Public Delegate Function GetDeletedRecordsCallbackDelegate(sTable As String, lBData As List(Of BaseData)) As List(Of BaseData)
     Public Delegate Function GetTableMappingsIntoHashTableDelegate(sTable As String) As Hashtable
@@ -490,6 +492,9 @@ Partial Public Class Bosch5SyncClass
 
     Private Function ParseCrappyDateFormat(m_date As String) As DateTime
         Dim parsed As DateTime = Nothing
+        If m_date Is Nothing Then
+            Return parsed
+        End If
         ' Values with "/" are left to DateTime.TryParse under the current culture. Other values
         ' are read as "dd.MM.yyyy time", so "24.12.2019 13:45:00" is rebuilt as "2019-12-24
         ' 13:45:00" before parsing.
@@ -531,7 +536,7 @@ Partial Public Class Bosch5SyncClass
         ' A one-element array is the result for a successful response with an empty body. Nothing
         ' is the result for a non-success status, so callers can tell the two apart.
         Dim bytes As Byte() = New Byte(0) {}
-        Dim client As New HttpClient()
+        Dim client As HttpClient = s_pictureClient
         Using response As HttpResponseMessage = Await client.GetAsync(sURL)
             If response.IsSuccessStatusCode Then
                 Using content As HttpContent = response.Content
