@@ -11,6 +11,7 @@ Public Class frmZenbebexDataManager
     Private m_dbConnInternal As cDb = Nothing
     Private m_ZenbebexDM As ZenbebexDataManager
     Private m_bLoading As Boolean = False
+    Private m_bZonesLoaded As Boolean = False
 
     ''' <summary>
     ''' htOptions must not be Nothing, because Load reads it. Only Okay writes into this same table,
@@ -27,7 +28,7 @@ Public Class frmZenbebexDataManager
     End Function
 
     Private Sub frmZenbebexDataSetup_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        DialogResult = Windows.Forms.DialogResult.OK
+        If DialogResult = Windows.Forms.DialogResult.None Then DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
     Private Sub frmZenbebexDataSetup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -61,6 +62,7 @@ Public Class frmZenbebexDataManager
         Dim dt As DataTable
         strSQL = "SELECT id, name FROM zones WHERE deleted_at IS NULL"
         dt = m_dbConnInternal.GetDataTableBySQL(strSQL, Nothing, Nothing, strSQLError)
+        m_bZonesLoaded = dt IsNot Nothing
         If dt IsNot Nothing Then
             cboDefaultZone.Items.Clear()
 
@@ -125,15 +127,14 @@ Public Class frmZenbebexDataManager
         m_htOptions.Item("password") = txtPassword.Text
         m_htOptions.Item("data_directory") = txtDataDirectory.Text
 
-        ' -1 survives only if the lookup throws. TryParse writes 0 when it fails, so an ID that
-        ' does not parse is saved as 0.
+        ' -1 is saved if the lookup throws or the ID does not parse.
         Dim iTmp As Integer = -1
         Try
-            Integer.TryParse(CStr(ItemWithID.GetComboIDValue(cboDefaultZone, Nothing)), iTmp)
+            If Not Integer.TryParse(CStr(ItemWithID.GetComboIDValue(cboDefaultZone, Nothing)), iTmp) Then iTmp = -1
         Catch ex As Exception
-
+            iTmp = -1
         End Try
-        m_htOptions.Item("default_zone") = iTmp
+        If m_bZonesLoaded Then m_htOptions.Item("default_zone") = iTmp
 
         m_htOptions.Item("download_pictures") = chkDownloadPictures.Checked
         m_htOptions.Item("partial_database_pull") = chkDBPull.Checked

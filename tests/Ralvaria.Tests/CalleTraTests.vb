@@ -28,7 +28,10 @@ Public Class CalleTraTests
         Dim dm = StartDataManager(DATAMANAGER_TYPE.ZENBEBEX, Settings("/tmp/sms"), guid).GetInternalDM(guid)
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtDBName", "SMS2"}, {"txtDataDirectory", "/tmp/sms2"}}, "btnOkay"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"localhost", "SMS2", "/tmp/sms2"}, {CStr(ht("sp_hostname")), CStr(ht("db_name")), CStr(ht("data_directory"))})
+        Assert.Equal({"localhost", "SMS2", "/tmp/sms2", "-1"}, {CStr(ht("sp_hostname")), CStr(ht("db_name")), CStr(ht("data_directory")), CStr(ht("default_zone"))})
+        ' Cancel leaves the stored settings and reports the cancel.
+        Assert.Equal(DialogResult.Cancel, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtDBName", "SMS3"}}, "btnCancel"))
+        Assert.Equal("SMS2", CStr(dm.GetSettings()("db_name")))
     End Sub
 
     ' With an id prefix, as a second data manager has: the links and a pulled card read find the stored rows by the
