@@ -26,7 +26,7 @@ Partial Public Class MaxxessDataManager
                         RaiseLoggedEvent("No EmpPersonUDF Records!", Ralvaria.Utilities.Logging.LOG_TYPE.Debug)
                     End If
                 Catch ex As Exception
-
+                    RaiseLoggedEvent("Error getting EmpPersonUDF Data for custom mappings." & vbCrLf & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Debug)
                 End Try
 
 
