@@ -73,7 +73,7 @@ Partial Public Class MaxxessDataManager
                             jArrayFullData.Add(obj)
                         Next
                         If bPaginateTheData Then 'badgestatus is set to not paginate since there aren't as many of them.
-                            If jArrayFullData.Count >= jObjFullResults("data").Item("itemTotal").ToObject(Of Object)() Then
+                            If jArrayFullData.Count >= jObjFullResults("data").Item("itemTotal").ToObject(Of Object)() OrElse Not jObjFullResults("data").Item("modelData").HasValues Then
                                 bDoWhileData = False
                             Else
                                 bDoWhileData = True
@@ -227,6 +227,9 @@ Partial Public Class MaxxessDataManager
                         bRetVal = False
                         sErr = "Login Failed"
                     End If
+                Else
+                    bRetVal = False
+                    sErr = "Login Failed"
                 End If
 
             End If
@@ -235,6 +238,7 @@ Partial Public Class MaxxessDataManager
 
         Catch ex As Exception
             bRetVal = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bRetVal
