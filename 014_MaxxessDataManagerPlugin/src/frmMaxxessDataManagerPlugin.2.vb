@@ -19,7 +19,8 @@ Public Class frmMaxxessDataManagerPlugin
             End Using
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            System.Windows.Forms.MessageBox.Show(ex.Message, "Maxxess Data Setup", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         End Try
         Return ResultOK
 
