@@ -170,13 +170,16 @@ Public Class frmMaxxessDataManagerPlugin
         lblStatus.Text = DateAndTime.Now.ToLongTimeString & " : " & sStatus
         Dim origColor As Color = lblStatus.BackColor
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        ' The UI thread is blocked for 200 ms. Update then paints the cyan bold state before the
+        Dim origFont As Font = lblStatus.Font
+        Dim boldFont As New Font(origFont, FontStyle.Bold)
+        lblStatus.Font = boldFont
+        ' Update paints the cyan bold state, then the UI thread is blocked for 200 ms before the
         ' colour and font are restored.
-        System.Threading.Thread.Sleep(200)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = origColor
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        lblStatus.Font = origFont
+        boldFont.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect(dm As IExternalDataManager)
@@ -330,14 +333,18 @@ Public Class frmMaxxessDataManagerPlugin
             ctlCustomUserFields.LoadDictionaryOfCustomFields(ctlCustomUserFields.GetDictionaryOfCustomFields(), _testConnect.GetTableDataFields(modDataManagerEnums.LISTS.USERS),
                                                   Nothing, lstUDFDatas)
 
-            ' Clearing drops the current check marks. Each template is re-checked only if it is in
-            ' m_lstTemplates.
+            ' The current check marks are kept in m_lstTemplates before clearing. Each template is
+            ' re-checked only if its ID is in m_lstTemplates.
+            m_lstTemplates.Clear()
+            For Each objItem In chkListTemplates.CheckedItems
+                m_lstTemplates.Add(CType(objItem, ItemWithID))
+            Next
             chkListTemplates.Items.Clear()
 
             Dim lstTemps As List(Of Ralvaria.Forms.ItemWithID) = _testConnect.GetListTemplates(sStatus)
             If lstTemps.Count > 0 Then
                 For Each objTemplate In lstTemps
-                    chkListTemplates.Items.Add(objTemplate, m_lstTemplates.Contains(objTemplate))
+                    chkListTemplates.Items.Add(objTemplate, m_lstTemplates.Exists(Function(t) t.ID = objTemplate.ID))
                 Next
             End If
         Else
@@ -367,9 +374,9 @@ Public Class frmMaxxessDataManagerPlugin
         m_dbConn = db
         m_DMGuid = DMGuid
         Dim retVal = Me.ShowDialog()
-        ' htOptions is ByRef, so the caller's reference is replaced whatever the result. On Cancel
-        ' the caller gets the table rebuilt by Load or Test Connect, not the one it passed in.
-        htOptions = m_htOptions
+        ' htOptions is ByRef, so on OK the caller's reference is replaced by the rebuilt table. On
+        ' Cancel the caller keeps the table it passed in.
+        If retVal = DialogResult.OK Then htOptions = m_htOptions
         Return retVal
     End Function
 
