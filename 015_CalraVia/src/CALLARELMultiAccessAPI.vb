@@ -57,6 +57,8 @@ Public Class CALLARELMultiAccessAPI
         Me.ServerIP = serverIP
         If serverIP = "https://mock-server.example" Then
             m_bMockServer = True
+        Else
+            m_bMockServer = False
         End If
         If m_Client IsNot Nothing Then
             m_Client.Dispose()
@@ -93,7 +95,7 @@ Public Class CALLARELMultiAccessAPI
 
             If String.IsNullOrEmpty(ServerIP) Then
                 sErr = "Please enter a non-empty Server IP Address."
-            ElseIf Not Uri.TryCreate(ServerIP, UriKind.RelativeOrAbsolute, validURI) Then
+            ElseIf Not Uri.TryCreate(ServerIP, UriKind.Absolute, validURI) Then
                 sErr = "Please enter a valid Server IP Address."
             ElseIf String.IsNullOrEmpty(ClientId) Then
                 sErr = "Please enter a non-empty Client ID."
@@ -335,9 +337,7 @@ Public Class CALLARELMultiAccessAPI
             End If
         Catch ex As Exception
             hrmRet = Nothing
-            If IsNothing(m_dm) = False AndAlso Me.m_bVerboseAPIData Then
-                sErr = "Exception in Send Request: " & sRoute & vbCrLf & modGeneral.GetExceptionText(ex, 25)
-            End If
+            sErr = "Exception in Send Request: " & sRoute & vbCrLf & modGeneral.GetExceptionText(ex, 25)
         End Try
         Return hrmRet
     End Function
