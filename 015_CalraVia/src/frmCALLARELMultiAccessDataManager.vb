@@ -20,9 +20,13 @@ Public Class frmCALLARELMultiAccessDataManager
 
         ShowCALLARELMultiAccessDataSetup = Me.ShowDialog()
 
-        ' Returns whatever table the dialog last built, even after a cancel that follows Test
-        ' Connect; otherwise the caller's own table comes back.
-        htOptions = m_htOptions
+        ' Returns the table built on OK; otherwise the caller's own table comes back and the
+        ' manager is given those options again.
+        If ShowCALLARELMultiAccessDataSetup = DialogResult.OK Then
+            htOptions = m_htOptions
+        ElseIf thisDM IsNot Nothing AndAlso htOptions IsNot Nothing AndAlso m_htOptions IsNot htOptions Then
+            thisDM.SetSettings(htOptions, cdb)
+        End If
 
     End Function
 
@@ -84,6 +88,7 @@ Public Class frmCALLARELMultiAccessDataManager
 
         Dim sStatus As String = ""
         CreateOrLoadTestConnect()
+        If m_DM Is Nothing Then Exit Sub
 
         If m_DM.GetStatus(sStatus) = True Then
             Me.lblStatus.Text = "Connection Successful!"
