@@ -187,7 +187,6 @@ Public Class AEOSNedapThreadedTCPClient
                             ' the data, while baRecvBytes is reused for the next read.
                             Dim baReadBytes(iReadLen - 1) As Byte
                             Array.Copy(baRecvBytes, baReadBytes, iReadLen)
-                            ns.Write(baRecvBytes, 0, iReadLen)
                             Dim sRead As String
                             sRead = ByteArrayToString(baRecvBytes, 0, iReadLen)
                             If Not String.IsNullOrWhiteSpace(sRead) Then
@@ -213,6 +212,7 @@ Public Class AEOSNedapThreadedTCPClient
                             'And we missed our Heartbeat we should reconnect to the server here.
                             'Note I moved the heartbeat timeout value here to client side setting.
                             RaiseEvent ClientError(Me, "Heartbeat missed. Server has Dropped our Connection. Reconnecting.")
+                            CloseClienHttpConn()
                             TcpClient = New TcpClient
                             ' Leaving the inner loop falls through to Finally, and the outer
                             ' loop connects again because the new TcpClient is not connected.
@@ -371,8 +371,8 @@ Public Class AEOSNedapThreadedTCPClient
         Dim NetStream As NetworkStream = TcpClient.GetStream()
         Dim lEndTime As Date = Now
         ' Spins without sleeping until data arrives or the Seconds part of the elapsed time
-        ' passes the timeout, so 5 waits about 6 s. The Read below blocks if nothing has
-        ' arrived by then.
+        ' passes the timeout, so 5 waits about 6 s. If nothing has arrived by then, no Read
+        ' is made and "" is returned.
         While NetStream.DataAvailable = False
             If (Now - lEndTime).Seconds > iTimeoutInSeconds Then
                 Exit While
@@ -382,7 +382,9 @@ Public Class AEOSNedapThreadedTCPClient
         Dim baRecvBytes(TcpClient.ReceiveBufferSize) As Byte
         Dim iReadLen As Integer = 0
 
-        iReadLen = NetStream.Read(baRecvBytes, 0, TcpClient.ReceiveBufferSize)
+        If NetStream.DataAvailable Then
+            iReadLen = NetStream.Read(baRecvBytes, 0, TcpClient.ReceiveBufferSize)
+        End If
 
         If iReadLen > 0 Then
             sRet = ByteArrayToString(baRecvBytes, 0, iReadLen)
