@@ -128,10 +128,12 @@ Partial Public Class AeosDataManager
                             lstDoors.Add(odDoor)
                         End If
                     Next
+                Else
+                    ' A null response leaves the list incomplete, so no door is removed or updated.
+                    Return False
                 End If
                 '// End each response
             Next
-            ' A null response for one type is skipped, and the run still counts as complete.
             bReturn = True
         Catch ex As Exception
             RaiseLoggedEvent("Error updating doors: " & vbCrLf & ex.Message, LOG_TYPE.ERROR)
@@ -197,8 +199,8 @@ Partial Public Class AeosDataManager
                 Next
             End If
 
-            ' A null response leaves lstBadgeTypes empty and still counts as complete.
-            bReturn = True
+            ' A null response leaves lstBadgeTypes empty, so the step fails and removes nothing.
+            bReturn = (Not sSoapResponse Is Nothing)
         Catch ex As Exception
             RaiseLoggedEvent("Error updating badge types " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
 
@@ -232,6 +234,7 @@ Partial Public Class AeosDataManager
         Dim lstGroups As New List(Of BaseData)
         Dim lstGroupReaders As New List(Of BaseData)
         Dim lstLogMessages As New List(Of String)
+        Dim bComplete = True
         Try
 
             '// Step2 - Loop through the Templates records and populate the groups
@@ -278,7 +281,7 @@ Partial Public Class AeosDataManager
                             ' Each entrance in the group becomes one link with id
                             ' "<group>_<entrance>".
                             Dim xmlEntranceIds = xmlEntranceGroup.SelectNodes("aeosws:EntranceIdList/aeosws:EntranceId", xmlManager)
-                            If Not xmlEntranceIds Is Nothing Then
+                            If Not odGroup Is Nothing AndAlso Not xmlEntranceIds Is Nothing Then
                                 For Each xmlEntrance As XmlNode In xmlEntranceIds
                                     ' Non-numeric text throws here, and the catch below abandons
                                     ' the whole group sync.
@@ -299,6 +302,7 @@ Partial Public Class AeosDataManager
                         iTotalRecords = iTotalRecords + iRecords
                     Else
                         iRecords = 0
+                        bComplete = False
                     End If
                     '// end the iRecord loop
                 End While
@@ -338,7 +342,7 @@ Partial Public Class AeosDataManager
                             ' schedule. EntranceGroup items copy the group's door links with this
                             ' schedule.
                             Dim xmlTemplateItems = xmlUserTemplate.SelectNodes("aeosws:TemplateItem", xmlManager)
-                            If Not xmlTemplateItems Is Nothing Then
+                            If Not OdGroup Is Nothing AndAlso Not xmlTemplateItems Is Nothing Then
                                 For Each xmlTemplateItem As XmlNode In xmlTemplateItems
 
                                     Dim xmlSubjectId = xmlTemplateItem.SelectSingleNode("aeosws:SubjectId", xmlManager)
@@ -397,6 +401,7 @@ Partial Public Class AeosDataManager
                         iTotalRecords = iTotalRecords + iRecords
                     Else
                         iRecords = 0
+                        bComplete = False
                     End If
 
                     '// end the iRecord loop
@@ -405,7 +410,8 @@ Partial Public Class AeosDataManager
                 '// end each UnitOfAuthType
             Next
             '// end the Authtypes
-            bReturn = True
+            ' A null response on any page ends that paging early, so removals are skipped.
+            bReturn = bComplete
         Catch ex As Exception
 
             RaiseLoggedEvent("Error updating groups: " & vbCrLf & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
@@ -480,9 +486,11 @@ Partial Public Class AeosDataManager
             lstGroupReaders.AddRange(newLstGroupReaders.ToArray)
             RaiseGroupsReadersUpdated(lstGroupReaders)
 
-            Dim lstDeletedGroupReadderRecords = GetDeletedRecords("groups_readers", lstGroupReaders, True, Nothing)
-            If (lstDeletedGroupReadderRecords.Count > 0) Then
-                RaiseGroupsReadersRemoved(lstDeletedGroupReadderRecords)
+            If bReturn Then
+                Dim lstDeletedGroupReadderRecords = GetDeletedRecords("groups_readers", lstGroupReaders, True, Nothing)
+                If (lstDeletedGroupReadderRecords.Count > 0) Then
+                    RaiseGroupsReadersRemoved(lstDeletedGroupReadderRecords)
+                End If
             End If
         End If
         Return bReturn
