@@ -46,7 +46,7 @@ Partial Public Class AeosDataManager
                 Dim sXML = callSoapRequest(sSoapCommand, "")
                 If sXML IsNot Nothing Then
                     ' A response on any page marks the run as successful. A later Nothing response
-                    ' ends the loop with the flag still set.
+                    ' ends the loop and clears the flag.
                     bRet = True
                     Dim xdocXml As New XmlDocument
                     xdocXml.LoadXml(sXML)
@@ -161,6 +161,7 @@ Partial Public Class AeosDataManager
                     ' pass is enough.
                     If m_bEnableUserPaging = False Then Exit While
                 Else
+                    bRet = False
                     Exit While
                 End If
             End While
@@ -261,6 +262,9 @@ Partial Public Class AeosDataManager
                         Next
                     End If
                 Next
+                If (lstUpdatedBadges.Count > 0) Then
+                    RaiseBadgesUpdated(lstUpdatedBadges)
+                End If
             Else
                 'For Full a GetTokenList Service Call is allowed.
                 'Get the list of tokens we are interested in based on Identifier (Badge Type)
@@ -319,8 +323,9 @@ Partial Public Class AeosDataManager
                             End If
                             liRecordNoOfTotal += liCountOfTokens
                         Else
-                            'Exit loop.
-                            Exit While
+                            ' A missing page leaves the list incomplete, so no badge is removed.
+                            bRet = False
+                            Exit For
                         End If
                     End While
 
