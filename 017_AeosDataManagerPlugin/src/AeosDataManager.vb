@@ -133,6 +133,7 @@ Partial Public Class AeosDataManager
         End If
 
         ' IP Badge settings
+        m_htIPBadgeSettings.Clear()
         If m_htSettings.Contains("ip_badge_settings") Then
             Dim sIPBadgeSettings = CStr(m_htSettings("ip_badge_settings"))
 
@@ -168,6 +169,7 @@ Partial Public Class AeosDataManager
         End If
 
         ' Socket Interface settings
+        m_htSocketInterfaceSettings.Clear()
         If m_htSettings.Contains("socket_interface_settings") Then
             Dim sSocketInterfaceSettings = CStr(m_htSettings("socket_interface_settings"))
 
@@ -204,6 +206,7 @@ Partial Public Class AeosDataManager
         If m_htSettings.Contains("ip_badge_fallback_to_socket_interface") Then m_bFallbackToSocketInterface = CBool(m_htSettings("ip_badge_fallback_to_socket_interface"))
 
         'Identifier_types_selected
+        m_lstIdentifiesTypesSelected.Clear()
         If m_htSettings.Contains("identifier_types_selected") Then
             Dim sTypes = CStr(m_htSettings("identifier_types_selected"))
             ' Uses the same code 8 separator as the badge and socket settings; blank entries are
@@ -523,7 +526,7 @@ Partial Public Class AeosDataManager
             End If
 
             RaiseLoggedEvent(lstAreas.Count & " Area Added " & vbCrLf & sErr, Logging.LOG_TYPE.VERBOSE)
-            bSuccess = True
+            bSuccess = (Not result Is Nothing)
 
         Catch ex As Exception
             RaiseLoggedEvent("Error in NedapUpdateZones " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
@@ -584,7 +587,7 @@ Partial Public Class AeosDataManager
             End If
 
             RaiseLoggedEvent(lstReaders.Count & " AccessPoint Added " & vbCrLf & sErr, Logging.LOG_TYPE.VERBOSE)
-            bSuccess = True
+            bSuccess = (Not result Is Nothing)
 
         Catch ex As Exception
             RaiseLoggedEvent("Error updating readers " & vbCrLf & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)

@@ -77,6 +77,10 @@ Public Class AeosDataManagerTests
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
             Assert.Equal("AE_801 Lovelace 1001 Front in Front 1", Assert.Single(Rows("SELECT a.external_id || ' ' || u.last_name || ' ' || b.badge_no || ' ' || r.name || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a " &
                                                          "JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id").Rows.Cast(Of DataRow)())(0))
+            ' A zone search that gets no answer fails the sync and leaves the stored zones in place.
+            host.Store.Elements().First(Function(a) a.@request = "EntranceZoneSearchInfo").Remove()
+            Assert.False(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.Equal(2, Rows("SELECT id FROM zones WHERE external_id IS NOT NULL AND deleted_at IS NULL").Rows.Count)
         Finally
             host.Stop()
         End Try
