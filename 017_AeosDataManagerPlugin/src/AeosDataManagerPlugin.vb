@@ -415,7 +415,7 @@ Partial Public Class AeosDataManager
                                 bSuccess = True
 
 
-                                If Not CheckIfUserSearchByCarrierId(sEventParams(14)) AndAlso m_bDeleteUserInBadgeDeleteEvents Then
+                                If (sEventParams.Length <= 14 OrElse Not CheckIfUserSearchByCarrierId(sEventParams(14))) AndAlso m_bDeleteUserInBadgeDeleteEvents Then
 
                                     Dim userID As Integer = -1
 
@@ -511,7 +511,7 @@ Partial Public Class AeosDataManager
 
                             ' The carrier-id path is handled in full by
                             ' UpdateBadgeAndUserWithCarrierId, and its result is returned.
-                            If CheckIfUserSearchByCarrierId(sEventParams(14)) Then
+                            If sEventParams.Length > 14 AndAlso CheckIfUserSearchByCarrierId(sEventParams(14)) Then
                                 bSuccess = UpdateBadgeAndUserWithCarrierId(sEventParams, badgeTypeName, lst, conn, trans, whereClause)
                                 Return bSuccess
                             End If
