@@ -37,7 +37,7 @@ Public Class ctlIPBadgeSelection
                 Exit For
             End If
         Next k
-        If (cboIPBadgeType.SelectedIndex < 0) Then
+        If (cboIPBadgeType.SelectedIndex < 0 OrElse CStr(cboIPBadgeType.SelectedItem) <> ipBadgeInterfaceModel.IPBadgeType) Then
             Dispose()
             Return
         End If
