@@ -26,7 +26,7 @@ Public Class frmAeosDataManager
     Const DEFAULT_PASSWORD As String = "aeosrules"
     Private m_lstReaders As List(Of ReaderData)
     Private m_lstDoors As List(Of DoorData)
-    Private m_lstBadgeTypes As List(Of BadgeTypeData)
+    Private m_lstBadgeTypes As New List(Of BadgeTypeData)
 
     Private testNedapDM As AeosDataManager = Nothing
     Const DEFAULT_AEOS_NAME As String = "Aeos Data Manager"
@@ -595,8 +595,8 @@ Public Class frmAeosDataManager
         chkVerboseTCPInterface.Checked = False
         chkIPBadgeFallback.Checked = True
         ckbIdentifierTypes.Items.Clear()
-        ' Requires m_lstBadgeTypes, which is only assigned in Load when a database connection is
-        ' set. Every identifier type comes back checked.
+        ' Uses m_lstBadgeTypes, which is only filled in Load when a database connection is
+        ' set; without it the list stays empty. Every identifier type comes back checked.
         For Each identifierType As BadgeTypeData In m_lstBadgeTypes
             ckbIdentifierTypes.Items.Add(New ItemWithID(identifierType.name, identifierType.external_id), True)
         Next
