@@ -75,13 +75,16 @@ Public Class frmVerkadaDataManager
 
         'Flash status bar to ensure user sees screen has updated
         Dim origColor As Color = Me.lblStatus.BackColor
+        Dim origFont As Font = Me.lblStatus.Font
+        Dim boldFont As New Font(origFont.FontFamily, origFont.Size, FontStyle.Bold)
         Me.lblStatus.BackColor = Color.Cyan
-        Me.lblStatus.Font = New Font(Me.lblStatus.Font.FontFamily, Me.lblStatus.Font.Size, FontStyle.Bold)
+        Me.lblStatus.Font = boldFont
+        Me.Update()
         ' Sleep blocks the UI thread for 200 ms on every status report.
         Thread.Sleep(200)
-        Me.Update()
         Me.lblStatus.BackColor = origColor
-        Me.lblStatus.Font = New Font(Me.lblStatus.Font.FontFamily, Me.lblStatus.Font.Size, FontStyle.Regular)
+        Me.lblStatus.Font = origFont
+        boldFont.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
@@ -179,9 +182,10 @@ Public Class frmVerkadaDataManager
 
         Dim Result As DialogResult = Me.ShowDialog()
 
-        ' Cancel or closing the window also returns the table rebuilt at load or at the last test,
-        ' not the caller's original table.
-        htOptions = Me.m_htOptions
+        ' Cancel or closing the window leaves the caller's original table in place.
+        If (Result = DialogResult.OK) Then
+            htOptions = Me.m_htOptions
+        End If
 
         Return Result
     End Function
