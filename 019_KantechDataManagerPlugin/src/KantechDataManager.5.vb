@@ -484,15 +484,15 @@ Partial Public Class KantechDataManager
 
         Dim sSuffix As String = "/SmartService/GetFind?sdKey={0}&componentId=5&contains=0&ListStartValue={1}&numberToRead={2}&listIndex=USERNAME"
 
-        ' Each key is expected to end in "(id)" as built by GetDataFields. Only the single
-        ' character after the last "(" is appended to "CardInfo", so "Department (3)" adds
+        ' Each key is expected to end in "(id)" as built by GetDataFields. The id between the
+        ' last "(" and the closing ")" is appended to "CardInfo", so "Department (3)" adds
         ' "CardInfo3". Keys without "(" are skipped, and the trailing comma is trimmed.
         If m_htCustomFields IsNot Nothing AndAlso m_htCustomFields.Count > 0 Then
             sSuffix &= "&extraFields="
             For Each sKey As String In m_htCustomFields.Keys
                 Dim iLastOpen As Integer = sKey.LastIndexOf("(")
                 If iLastOpen > -1 Then
-                    sSuffix &= "CardInfo" & sKey.Substring(iLastOpen + 1, 1) & ","
+                    sSuffix &= "CardInfo" & sKey.Substring(iLastOpen + 1).TrimEnd(")"c) & ","
                 End If
             Next
             sSuffix = sSuffix.TrimEnd(","c)
@@ -643,6 +643,7 @@ Partial Public Class KantechDataManager
         If Not StatusIsValid(iStatusID) Then
             RaiseLoggedEvent("Failed to pull card field info.  Smartlink error message- " & GetSmartLinkErrorMessage(iStatusID), Logging.LOG_TYPE.ERROR)
             ' An error status returns the empty list rather than Nothing.
+            SendLogOut(sErr, sActiveSession)
             Return lDataFields
         End If
 
@@ -668,6 +669,7 @@ Partial Public Class KantechDataManager
         Catch ex As Exception
 
             sErr = "Failed to Parse XML Card Document: " & ex.Message
+            SendLogOut(sErr, sActiveSession)
             Return Nothing
 
         End Try

@@ -233,11 +233,11 @@ Partial Public Class KantechDataManager
                     Dim sValue As String = ""
                     Dim sAMAGColumn As String = "CardInfo"
 
-                    ' The first character after the last "(" in the field key picks the source
-                    ' column, e.g. "Department (3)" reads CardInfo3. A key without "(" reads
+                    ' The id between the last "(" and the closing ")" in the field key picks the
+                    ' source column, e.g. "Department (3)" reads CardInfo3. A key without "(" reads
                     ' CardInfo.
                     Dim idx As Integer = key.LastIndexOf("(")
-                    If idx > -1 Then sAMAGColumn = sAMAGColumn & key.Substring(idx + 1, 1)
+                    If idx > -1 Then sAMAGColumn = sAMAGColumn & key.Substring(idx + 1).TrimEnd(")"c)
 
                     ' When both are passed, the hashtable row wins over the XML element.
                     If ht IsNot Nothing Then
