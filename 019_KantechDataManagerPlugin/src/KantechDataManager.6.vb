@@ -126,10 +126,14 @@ Partial Public Class KantechDataManager
                 ' The next page starts at the number before the first underscore in the last
                 ' mapped badge's external_id. For example, "1234_5" gives ListStartValue 1234, and
                 ' an unparseable prefix gives -1.
-                Dim sxmlExternalID As String = lRetList(lRetList.Count - 1).external_id
-                Dim sxmlExternalIDSub As String = sxmlExternalID.Substring(0, sxmlExternalID.IndexOf("_"))
+                If lRetList.Count > 0 Then
+                    Dim sxmlExternalID As String = lRetList(lRetList.Count - 1).external_id
+                    Dim sxmlExternalIDSub As String = sxmlExternalID.Substring(0, sxmlExternalID.IndexOf("_"))
 
-                If lRetList.Count > 0 Then sArgs(1) = NullToInteger(sxmlExternalIDSub, -1)
+                    sArgs(1) = NullToInteger(sxmlExternalIDSub, -1)
+                Else
+                    bComplete = True
+                End If
             End While
 
 
