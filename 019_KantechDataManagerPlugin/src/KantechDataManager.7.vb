@@ -37,8 +37,11 @@ Partial Public Class KantechDataManager
             rtn.name = xEl...<PrimaryName>.Value
             ' The text inside the last pair of brackets in the reader name becomes external_data,
             ' e.g. "Front Door (12)" gives "12".
-            Dim sExtData As String = rtn.name.Substring(rtn.name.LastIndexOf("(") + 1)
-            sExtData = sExtData.Substring(0, sExtData.IndexOf(")"))
+            Dim sExtData As String = ""
+            If rtn.name.LastIndexOf("(") > -1 AndAlso rtn.name.IndexOf(")", rtn.name.LastIndexOf("(")) > -1 Then
+                sExtData = rtn.name.Substring(rtn.name.LastIndexOf("(") + 1)
+                sExtData = sExtData.Substring(0, sExtData.IndexOf(")"))
+            End If
             rtn.external_data = sExtData
             ' Stored as "type:gateway:site:controller", e.g. type "Card", gateway 1, site 2 and
             ' controller 3 give "Card:1:2:3".
@@ -164,7 +167,7 @@ Partial Public Class KantechDataManager
 
         ElseIf m_bPullOccupancy Then
             Dim ul As New UserLastZoneData
-            ul.external_id = dr("FkData2")
+            ul.external_id = GetExternalIDPrefix() & iUserExternal
             ul.current_zone_id = iZoneID
             ul.current_zone_timestamp = dtTime.ToUniversalTime
             ul.last_seen_timestamp = dtTime.ToUniversalTime
@@ -333,7 +336,7 @@ Partial Public Class KantechDataManager
         While sBadgeNo.StartsWith("0")
             sBadgeNo = sBadgeNo.TrimStart("0")
         End While
-        Dim sFacilityCode As String = sCardNumber.Substring(0, sCardNumber.IndexOf(":"))
+        Dim sFacilityCode As String = If(sCardNumber.Contains(":"), sCardNumber.Substring(0, sCardNumber.IndexOf(":")), "")
         While sFacilityCode.StartsWith("0")
             sFacilityCode = sFacilityCode.TrimStart("0")
         End While
