@@ -373,12 +373,12 @@ Partial Public Class KantechDataManager
         ' sMethodType must not be Nothing, since ToUpper is called on it. "post" and "Post" both
         ' match. A POST with a Nothing payload drops to the GET branch and sends no body.
         If sMethodType.ToUpper = "POST" AndAlso xmlPostdata IsNot Nothing Then
-            ' Encoding.ASCII turns every non-ASCII character into "?". Names with accents reach
-            ' the server altered. XDocument.ToString also leaves out any XML declaration.
-            Dim byteArr As Byte() = Encoding.ASCII.GetBytes(xmlPostdata.ToString)
+            ' Encoding.UTF8 keeps every character, including accented names. XDocument.ToString
+            ' also leaves out any XML declaration.
+            Dim byteArr As Byte() = Encoding.UTF8.GetBytes(xmlPostdata.ToString)
             Dim newPost As New ByteArrayContent(byteArr)
             ' The media type goes on the content headers, not the request headers. It has no
-            ' charset, matching the ASCII bytes above.
+            ' charset, so the XML body is read with its default encoding, UTF-8.
             newPost.Headers.Add("Content-Type", "text/xml")
             Dim res = Await m_client.PostAsync(sUri, newPost)
             ' The response body of a POST is never read. Callers only learn success or failure.
