@@ -104,6 +104,13 @@ Partial Public Class KantechDataManager
                     bNeedNewSession = True
                 End If
             End If
+            ' The held session is logged out while the old URL is still set; the key is dropped
+            ' even when that fails, so the next request logs in with the new settings.
+            If bNeedNewSession AndAlso m_sSessionKey <> "" Then
+                Dim sEndErr As String = ""
+                EndSession(sEndErr)
+                m_sSessionKey = ""
+            End If
             Try
                 If ht.Contains("username") And ht.Contains("password") Then
 
