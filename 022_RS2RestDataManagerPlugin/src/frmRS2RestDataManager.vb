@@ -157,8 +157,9 @@ Public Class frmRS2RestDataManager
                 End If
             End If
         Catch ex As Exception
-            ' Errors are only logged, so the dialog can open partly filled.
+            ' Errors are logged and OK is disabled, because the dialog can open partly filled.
             Logging.DatabaseLogger.AddToDatabaseLog("Error in loading form : " & ex.Message, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DATA_MANAGER)
+            btnOK.Enabled = False
         End Try
     End Sub
 
@@ -186,8 +187,8 @@ Public Class frmRS2RestDataManager
         Dim col = lblStatus.BackColor
         lblStatus.BackColor = Color.Cyan
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        System.Threading.Thread.Sleep(200)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = col
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
     End Sub
@@ -200,7 +201,17 @@ Public Class frmRS2RestDataManager
         If _testRS2RestDM Is Nothing Then _testRS2RestDM = New RS2RestDataManager
         BuildOptionsHashTable()
         _testRS2RestDM.SetSettings(m_htOptions, m_dbConn)
+        Dim sSelectedID As String = Nothing
+        If cboSites.SelectedItem IsNot Nothing Then sSelectedID = CType(cboSites.SelectedItem, ItemWithID).ID
         LoadSites()
+        If sSelectedID IsNot Nothing Then
+            For Each siteItem As ItemWithID In cboSites.Items
+                If siteItem.ID = sSelectedID Then
+                    cboSites.SelectedItem = siteItem
+                    Exit For
+                End If
+            Next
+        End If
     End Sub
 
     Private Sub BuildOptionsHashTable()
