@@ -122,6 +122,7 @@ Public Class GalaxyDataManager
                 ' The activity id is passed as the sequence number.
                 bReturn = cGalaxy.SendActivity(sEmployeeNo, sCardNumber, sReaderNumber, dtTime, iTransactionCode, obj.id, sErr)
             Catch ex As Exception
+                sErr = "Error Sending Galaxy Activity:" & ex.Message
                 Return 0 - 1 'future development to score activity rejection return codes. 
             End Try
 
@@ -152,7 +153,7 @@ Public Class GalaxyDataManager
             cGalaxy.GetDBConnString()
             bReturn = True
         Catch e As Exception
-            sErr = "Error Connecting to Galaxy Service: " & sErr
+            sErr = "Error Connecting to Galaxy Service: " & e.Message
         End Try
 
         Return bReturn
@@ -796,6 +797,7 @@ Public Class GalaxyDataManager
                 Dim dtGData As DataTable = cGalaxy.GetCardholderImages(sLastUpdate, iPicturesPerQuery, iStartingRow, sErr)
                 If dtGData Is Nothing Then
                     RaiseLoggedEvent("Error Getting Pictures: " & sErr, Logging.LOG_TYPE.ERROR)
+                    bSuccess = False
                     Exit While
                 Else
                     iCurrentPictureCount = dtGData.Rows.Count
@@ -1028,14 +1030,14 @@ Public Class GalaxyDataManager
         Else
             sSQL = "SELECT users.id, users.external_id, users.first_name, users.last_name, " &
              "users.mi, p.picture, users.updated_at, users." & _UserCommonIdField & " as common_id FROM users LEFT JOIN badges b ON b.user_id = users.id " &
-             "LEFT JOIN pictures p ON p.id = users.picture_id AND " &
+             "LEFT JOIN pictures p ON p.id = users.picture_id WHERE " &
              "users.deleted_at IS NULL ORDER BY users.updated_at asc "
         End If
 
         RaiseLoggedEvent(sSQL, Logging.LOG_TYPE.VERBOSE)
 
         Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQL, Nothing, Nothing, sError)
-        Dim downloadLimit As Integer = dt.Rows.Count
+        Dim downloadLimit As Integer = If(dt IsNot Nothing, dt.Rows.Count, 0)
         Dim downloadCount As Integer = 0
 
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -1226,7 +1228,7 @@ Public Class GalaxyDataManager
 
         RaiseLoggedEvent(sSQL, Logging.LOG_TYPE.WARNING)
         Dim dt As DataTable = g_dbConn.GetDataTableBySQL(sSQL, Nothing, Nothing, sError)
-        Dim downloadLimit As Integer = dt.Rows.Count
+        Dim downloadLimit As Integer = If(dt IsNot Nothing, dt.Rows.Count, 0)
         Dim downloadCount As Integer = 0
 
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -1442,7 +1444,9 @@ Public Class GalaxyDataManager
             Dim pictureId As Integer = -1
             Dim image() As Byte = Nothing
 
-            image = ImageToByteArray(New Bitmap("c:\Users\ralvaria\Downloads\babyfacesmall.jpg"))
+            Using bmp As New Bitmap("c:\Users\ralvaria\Downloads\babyfacesmall.jpg")
+                image = ImageToByteArray(bmp)
+            End Using
 
             inactive = False
             Dim CardHolderParameters As New List(Of GalaxyAPIDBParameter)
@@ -1675,7 +1679,9 @@ Public Class GalaxyDataManager
 
         Dim relatedUserList As New List(Of Data.Common.DbParameter)
         relatedUserList.Add(g_dbConn.NewDbParameter("external_id", Data.DbType.String, GetExternalIDPrefix() & GetRowData(dtGalaxyBadge, "EMPLOYEE_ID")))
-        Dim relatedUser As DataTable = g_dbConn.GetDataTableBySQL("SELECT id, external_id, external_data_2 from users where external_id=@external_id LIMIT 1", relatedUserList, conn, Nothing, "")
+        Dim sRelatedUserSQL As String = "SELECT id, external_id, external_data_2 from users where external_id=@external_id LIMIT 1"
+        If g_dbConn.ConnectionType() <> "System.Data.SQLite" Then sRelatedUserSQL = "SELECT TOP 1 id, external_id, external_data_2 from users where external_id=@external_id"
+        Dim relatedUser As DataTable = g_dbConn.GetDataTableBySQL(sRelatedUserSQL, relatedUserList, conn, Nothing, "")
         If relatedUser Is Nothing OrElse
             relatedUser.Rows Is Nothing OrElse
             relatedUser.Rows.Count = 0 Then
