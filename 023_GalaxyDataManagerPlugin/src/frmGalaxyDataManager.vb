@@ -219,8 +219,8 @@ Public Class frmGalaxyDataManager
     lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, System.Drawing.FontStyle.Bold)
     ' The sleep blocks the UI thread. Update paints the highlighted label at once, and the
     ' restored look is painted on a later pass, so it shows as a short flash.
-    System.Threading.Thread.Sleep(200)
     Me.Update()
+    System.Threading.Thread.Sleep(200)
     lblStatus.BackColor = currentColor
     lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, System.Drawing.FontStyle.Regular)
   End Sub
@@ -335,6 +335,7 @@ Public Class frmGalaxyDataManager
       ' These IDs come from the settings last passed to SetSettings, not from the text box as it
       ' stands. Empty entries, as from a trailing comma, are skipped.
       Dim sReaderTypes() As String = _testGalaxyAPIDM.ReaderTypeIDs.Split(","c)
+      clbReaderTypes.Items.Clear()
       For Each dr As DataRow In dtReaderTypes.Rows
         Dim bFound As Boolean = False
         For Each sRT As String In sReaderTypes
