@@ -83,6 +83,8 @@ Public Class frmGallagherDataManager
         End If
         CtlCustomFields1.LoadDictionaryOfCustomFields(hTCustomFields, udfNames, Nothing, udfList)
 
+        CreateOrLoadTestConnect()
+
     End Sub
 
     ''' <summary>
