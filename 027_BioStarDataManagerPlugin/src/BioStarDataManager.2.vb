@@ -415,10 +415,11 @@ Partial Public Class BioStarDataManager
     Dim bS As Boolean = False
 
     Try
-      ' Any exception during login is reported as False, and sErr is left unchanged.
+      ' Any exception during login is reported as False, and sErr receives the exception text.
       bS = GetBioStarAPILogin("/login", True)
     Catch ex As Exception
       bS = False
+      sErr = "Failed to log in to BioStar: " & vbCrLf & GetExceptionText(ex, 25)
     End Try
 
     Return bS
