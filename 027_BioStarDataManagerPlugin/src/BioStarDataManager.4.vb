@@ -134,7 +134,6 @@ Partial Public Class BioStarDataManager
                 Dim lstDoors As New List(Of BaseData)
 
                 If Not udDoors Is Nothing Then
-                    success = True
 
                     Dim persoStagingCollection = udDoors("DoorCollection")
 
@@ -188,6 +187,8 @@ Partial Public Class BioStarDataManager
             End While
 
         Catch ex As Exception
+            RaiseLoggedEvent("Error in fetching Doors : " & ex.Message, LOG_TYPE.ERROR)
+            success = False
 
         Finally
             If Not dbConn Is Nothing Then
@@ -201,7 +202,7 @@ Partial Public Class BioStarDataManager
 
         If success Then
             ' This runs after the loop, so lstMainDoors holds the rows from every page. Note that
-            ' success reflects only the last page request, because each page sets it again.
+            ' success is False when any page request failed.
             Dim lstRemovedDoors As List(Of BaseData) = GetDeletedRecords("doors", lstMainDoors, True, Nothing)
             If Not lstRemovedDoors Is Nothing Then
                 If lstRemovedDoors.Count > 0 Then
@@ -374,6 +375,7 @@ Partial Public Class BioStarDataManager
 
         Catch ex As Exception
             RaiseLoggedEvent("Error in fetching hashtables for GroupsReaders : " & ex.Message, LOG_TYPE.ERROR)
+            Return False
         Finally
             If Not dbconn Is Nothing Then
                 If dbconn.State = ConnectionState.Open Then
@@ -391,7 +393,6 @@ Partial Public Class BioStarDataManager
                 Dim udPerso As JObject = GetBioStarAPIData("/access_levels?limit=" & curentCount & "&offset=" & offSet)
 
                 If Not udPerso Is Nothing Then
-                    success = True
                     Dim persoStagingCollection = udPerso("AccessLevelCollection")
 
                     Dim persoRowLines = New List(Of JToken)(CType(persoStagingCollection, JContainer).Children())
@@ -474,10 +475,11 @@ Partial Public Class BioStarDataManager
 
         Catch ex As Exception
             RaiseLoggedEvent("Error in fetching GroupsReaders : " & ex.Message, LOG_TYPE.ERROR)
+            success = False
         End Try
 
         ' Deletion is checked only after all pages have been read, against everything collected.
-        ' It is skipped when the last page request returned no data.
+        ' It is skipped when any page request returned no data.
         If success Then
             Dim lstRemoved As List(Of BaseData) = GetDeletedRecords("groups_readers", lstGroupReaders, True, Nothing)
             If Not lstRemoved Is Nothing Then
@@ -556,6 +558,10 @@ Partial Public Class BioStarDataManager
                 ' The list is ByRef, so the caller's list is empty after this returns whenever any
                 ' timezones were raised.
                 lstTimeZones.Clear()
+            End If
+
+            If lstTimeZoneIntervals.Count > 0 Then
+                RaiseTimezoneIntervalsUpdated(lstTimeZoneIntervals)
             End If
         Else
             success = False

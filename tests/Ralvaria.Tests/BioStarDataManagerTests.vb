@@ -57,6 +57,7 @@ Public Class BioStarDataManagerTests
             Assert.Equal("Front BS_541531001 BS_541531002;Store BS_541531003 ", Joined("SELECT d.name || ' ' || r1.external_id || ' ' || IFNULL(r2.external_id, '') FROM doors d JOIN readers r1 ON r1.id = d.external_entry_reader_id LEFT JOIN readers r2 ON r2.id = d.external_exit_reader_id WHERE d.external_id IS NOT NULL ORDER BY 1"))
             Assert.Equal("Staff BS_541531001;Staff BS_541531002;Staff BS_541531003;Stores BS_541531003", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
             Assert.Equal("Always", Joined("SELECT name FROM timezones WHERE external_id = 'BS_1'"))
+            Assert.Equal("BS_1_0_1 Always", Joined("SELECT i.external_id || ' ' || t.name FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id"))
 
             ' Ada badges in at the front door, whose far side the program maps to zone 7: its entry reader logs it.
             Dim dr = Rows("SELECT d.id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'BS_1' AND u.external_id = 'BS_1'").Rows(0)
