@@ -84,7 +84,7 @@ Partial Public Class BioStarDataManager
 
                 If deleteList.Count > 0 Then
 
-                    RaiseTimezonesRemoved(deleteList)
+                    RaiseHolidaysRemoved(deleteList)
 
                 End If
 
@@ -269,7 +269,7 @@ Partial Public Class BioStarDataManager
 
             ud.telephone = NullToString(userJsonObject("phone_number"), "")
 
-            ud.start_date = CType(NullToString(userJsonObject("start_datetime"), ""), Date)
+            ud.start_date = NullToDate(userJsonObject("start_datetime"))
             ud.end_date = NullToDate(userJsonObject("expiry_datetime"))
 
             ' active is only assigned when the key is present; otherwise it keeps the UserData
@@ -526,7 +526,7 @@ Partial Public Class BioStarDataManager
                     bd.badge_no = displayData
                 End If
 
-                Dim badge_type As String = NullToString(jsonObject("card_type")("name"), "")
+                Dim badge_type As String = NullToString(If(TypeOf jsonObject("card_type") Is Newtonsoft.Json.Linq.JObject, jsonObject("card_type")("name"), Nothing), "")
                 bd.external_data_2 = badge_type
                 ' The assigned user is looked up by the nested user_id.user_id. An unmatched key
                 ' leaves ud as Nothing, and the catch below then logs the error and returns
