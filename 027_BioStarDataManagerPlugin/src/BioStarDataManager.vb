@@ -304,20 +304,24 @@ Partial Public Class BioStarDataManager
             If dbConn IsNot Nothing Then
                 If dbConn.State <> ConnectionState.Closed Then
                     dbConn.Close()
-                    dbConn.Dispose()
                 End If
+                dbConn.Dispose()
                 dbConn = Nothing
             End If
         End Try
+
+        If GetActivitiesFromDM = False Then
+            Exit Function
+        End If
 
         Try
 
             ' The window is always the 24 hours before now and is not narrowed by sLastUpdate. The
             ' earlier time is added to the conditions first, so although dtTo holds the older time
             ' it is the lower bound.
-            Dim dtFrom As String = Now.ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
+            Dim dtFrom As String = Now.ToUniversalTime.ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
 
-            Dim dtTo As String = DateAdd(DateInterval.Hour, -24, Now).ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
+            Dim dtTo As String = DateAdd(DateInterval.Hour, -24, Now).ToUniversalTime.ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
             Dim conditions As New List(Of Object)
             conditions.Add(dtTo)
             conditions.Add(dtFrom)
