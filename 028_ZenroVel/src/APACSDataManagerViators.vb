@@ -234,7 +234,7 @@ Partial Public Class EvmeriaAPACSDataManager
         ' Only live memberships that came from the external system are candidates, so locally
         ' created or already deleted rows are never marked again.
         Dim sSQL = "SELECT * FROM groups_users WHERE user_id=" & iUserID & " AND deleted_at IS NULL AND external_id IS NOT NULL"
-        lGroupsUsers = g_dbConn.GetDataRowsBySQL(sSQL, conn, Nothing, sErr)
+        lGroupsUsers = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans, sErr)
 
         If lGroupsUsers IsNot Nothing Then
             lgroupUserRemoved = New List(Of GroupUserData)
