@@ -177,9 +177,8 @@ Namespace Evmeria.APACS.API
         Public Property Charset As String
         Public Property Base64 As String
         Public Overrides Function ToString() As String
-            ' Shows only the first 32 characters; Base64 must be set and at least that long, or
-            ' Substring throws.
-            Return $"Base64={Base64.Substring(0, 32)}..."
+            ' Shows at most the first 32 characters; an unset Base64 shows as empty.
+            Return $"Base64={If(Base64 Is Nothing, "", Base64.Substring(0, Math.Min(32, Base64.Length)))}..."
         End Function
         Public Function ToWebFriendly() As String
             ' For example, Type "image/png" and Charset "utf-8" give
@@ -207,7 +206,7 @@ Namespace Evmeria.APACS.API
         Public Sub New()
             MyBase.New()
             TYPEID = "CardIssue"
-            TYPEID = TYPEID
+            MyBase.TypeId = TYPEID
 
 
             ' New issues start as permanent; the ISSUE_ constants list the issue types.
