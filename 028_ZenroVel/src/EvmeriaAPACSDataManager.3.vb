@@ -61,9 +61,9 @@ Partial Public Class EvmeriaAPACSDataManager
                 ' not empty the accumulated set.
                 lstMappedCompanies.Clear()
             Else
-                ' A failed fetch leaves iRecordsDownloaded unchanged, so the same page is
-                ' requested again. bResult reflects only the latest reply.
+                ' A failed fetch ends paging, and bResult False then skips removal detection.
                 bResult = False
+                Exit While
             End If
         End While
         If bResult Then
@@ -138,6 +138,7 @@ Partial Public Class EvmeriaAPACSDataManager
                     lstUsers.Clear()
                 Else
                     bResult = False
+                    Exit While
                 End If
             End While
             If bResult Then
@@ -174,6 +175,7 @@ Partial Public Class EvmeriaAPACSDataManager
                     ' then absent from lstPicturesIDs and count as missing in the removal check.
                     If user.external_id IsNot Nothing AndAlso user.external_data IsNot Nothing Then 'note external_data contains picture blobid
                         Dim jData As JObject = GetEvmeriaAPIData("/cardholderimage/" & user.external_id & "?BlobId=" & user.external_data & "&type=1")
+                        If jData Is Nothing Then bResult = False
                         Dim objPicture As PictureData = MapPictureData(jData, user)
                         If objPicture IsNot Nothing Then
                             lstPictures.Add(objPicture)
@@ -292,6 +294,7 @@ Partial Public Class EvmeriaAPACSDataManager
                     lstBadges.Clear()
                 Else
                     bResult = False
+                    Exit While
                 End If
             End While
             If bResult Then
@@ -405,6 +408,7 @@ Partial Public Class EvmeriaAPACSDataManager
                     lstGroupUsers.Clear()
                 Else
                     bResult = False
+                    Exit While
                 End If
             End While
             If bResult Then

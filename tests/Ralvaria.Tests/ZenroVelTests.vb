@@ -55,6 +55,12 @@ Public Class ZenroVelTests
             Assert.Equal(2, Rows("SELECT id FROM readers WHERE external_id IN ('401','402')").Rows.Count)
             Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' AND u.external_id = '1001'").Rows.Count)
             Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE r.external_id = '401' AND t.name = 'Always'").Rows.Count)
+
+            ' A cardholder page that keeps failing ends the sync as failed instead of asking for it again forever.
+            host.Store.Remove("cardholder")
+            Dim tSync = Threading.Tasks.Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(tSync.Wait(60000))
+            Assert.False(tSync.Result)
         Finally
             host.Stop()
         End Try
