@@ -31,9 +31,9 @@ Public Class frmRS2DataManager
         m_dbConn = db
         m_htOptions = htOptions
         Dim result = ShowDialog()   'Show modally!
-        ' The table is handed back whatever the dialog result. Load and Test Connect have already
-        ' replaced it with one built from the controls.
-        htOptions = m_htOptions
+        ' The table is handed back only when OK was pressed. Load and Test Connect replace
+        ' m_htOptions with one built from the controls, so any other result keeps the caller's table.
+        If result = DialogResult.OK Then htOptions = m_htOptions
         Return result
     End Function
 
@@ -135,9 +135,11 @@ Public Class frmRS2DataManager
 
         'Below fills the 3 Import Combo box (set to the connection string of the SELECTED import.
         'I'm choosing not to allow selection of a connection string by clicking in textbox
-        FillComboBoxFromDB(cboFullImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True)
-        FillComboBoxFromDB(cboPartialImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True)
-        FillComboBoxFromDB(cboActivityImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True)
+        Dim sFillErr As String = ""
+        FillComboBoxFromDB(cboFullImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True, sErr:=sFillErr)
+        FillComboBoxFromDB(cboPartialImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True, sErr:=sFillErr)
+        FillComboBoxFromDB(cboActivityImport, "SELECT name, id from startup_import_databases", m_dbConn, "id", "name", "NONE", "DO_NOT_INCLUDE", "NONE", True, sErr:=sFillErr)
+        If sFillErr <> "" Then ReportStatus(sFillErr)
 
         If m_htOptions IsNot Nothing Then
             If m_htOptions.ContainsKey("full_import_name") Then
@@ -200,7 +202,7 @@ Public Class frmRS2DataManager
         ' True, so the ItemCheck handlers don't start timers that would rewrite the text boxes.
         FillSitesCombo()
         FillCompaniesCombo()
-        If m_htOptions.ContainsKey("sites") Then
+        If m_htOptions IsNot Nothing AndAlso m_htOptions.ContainsKey("sites") Then
             Dim strSitesVals As String = CStr(m_htOptions("sites"))
             txtSites.Text = strSitesVals
             If Not String.IsNullOrEmpty(strSitesVals) Then
@@ -219,7 +221,7 @@ Public Class frmRS2DataManager
                 Next
             End If
         End If
-        If m_htOptions.ContainsKey("companies") Then
+        If m_htOptions IsNot Nothing AndAlso m_htOptions.ContainsKey("companies") Then
             Dim strCompanyVals As String = CStr(m_htOptions("companies"))
             txtCompanies.Text = strCompanyVals
             If Not String.IsNullOrEmpty(strCompanyVals) Then
@@ -329,7 +331,16 @@ Public Class frmRS2DataManager
         chkInsertEventsViaEvents_Insert.Checked = False
         chkUpdateCardUsage.Checked = True
         txtServer.Text = "(local)"
+        chkSendReader.Checked = True
         clbSites.ClearSelected()
+        For i As Integer = 0 To clbSites.Items.Count - 1
+            clbSites.SetItemChecked(i, False)
+        Next
+        For i As Integer = 0 To clbCompanies.Items.Count - 1
+            clbCompanies.SetItemChecked(i, False)
+        Next
+        txtSites.Text = ""
+        txtCompanies.Text = ""
         m_bLoadingForm = False
     End Sub
 
@@ -396,10 +407,12 @@ Public Class frmRS2DataManager
             End If
             sMessage = sMessage.Trim
             ' Trim first drops the trailing space so TrimEnd can reach the comma: "Full, Partial,
-            ' " becomes "Full, Partial". If no update touched a row, the message starts with a
-            ' blank prefix.
+            ' " becomes "Full, Partial". If no update touched a row, the message starts with
+            ' "No", and any error texts follow on a new line.
             sMessage = sMessage.TrimEnd(CChar(","))
-            ReportStatus(sMessage & " Connection Strings Set")
+            If sMessage = "" Then sMessage = "No"
+            Dim sErrAll As String = (sErr_full & " " & sErr_partial & " " & sErr_activity).Trim
+            ReportStatus(sMessage & " Connection Strings Set" & If(sErrAll <> "", vbNewLine & sErrAll, ""))
         End If
 
     End Sub
