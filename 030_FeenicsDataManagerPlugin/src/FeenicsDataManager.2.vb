@@ -121,7 +121,7 @@ Partial Public Class FeenicsDataManager
 
                 Dim apiUsers As IEnumerable(Of PersonInfo) = Nito.AsyncEx.AsyncContext.Run(Function() GetFeenicsDataAsync(DataManagerBase.modDataManagerEnums.LISTS.USERS, iPageIndex))
 
-                If apiUsers.Count() > 0 Then
+                If apiUsers IsNot Nothing AndAlso apiUsers.Count() > 0 Then
                     iPageIndex = iPageIndex + 1
                 Else
                     bMorePages = False
@@ -247,6 +247,9 @@ Partial Public Class FeenicsDataManager
                         RaiseLoggedEvent("Failed to Update Users : ", Logging.LOG_TYPE.CRITICAL)
                     End If
 
+                Else
+                    bSuccess = False
+                    RaiseLoggedEvent("Failed to Update Users : ", Logging.LOG_TYPE.ERROR)
                 End If
             End While
 
