@@ -389,13 +389,9 @@ Partial Public Class FeenicsDataManager
 
         bRet = ParseSingleEventRow(obj, lBaseData, Nothing, Nothing, sErr)
 
-        ' The result of RaiseMessageQueueDataChanged becomes the return value whenever parsing
-        ' produced records.
-        If bRet AndAlso lBaseData.Count > 0 Then
-            Return RaiseMessageQueueDataChanged(lBaseData)
-        Else
-            Return bRet
-        End If
+        ' Records produced by parsing are already raised inside ParseSingleEventRow, so the
+        ' parse result is returned as is.
+        Return bRet
 
     End Function
 
