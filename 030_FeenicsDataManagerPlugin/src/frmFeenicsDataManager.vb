@@ -162,9 +162,11 @@ Public Class frmFeenicsDataManager
         m_htOptions = htOptions
         m_dbConn = db
         Dim dReturn As DialogResult = Me.ShowDialog()
-        ' htOptions is reassigned whatever the dialog result, so the caller sees the table last
-        ' built from the controls.
-        htOptions = m_htOptions
+        ' htOptions is reassigned only when the dialog returns OK, so the caller then sees the
+        ' table last built from the controls.
+        If dReturn = Windows.Forms.DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
         Return dReturn
     End Function
 End Class
