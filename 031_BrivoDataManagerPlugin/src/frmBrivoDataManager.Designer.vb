@@ -77,7 +77,7 @@ Partial Class frmBrivoDataManager
         Me.GroupBox1.Controls.Add(Me.Label4)
         Me.GroupBox1.Location = New System.Drawing.Point(10, 10)
         Me.GroupBox1.Name = "GroupBox1"
-        Me.GroupBox1.Size = New System.Drawing.Size(312, 533)
+        Me.GroupBox1.Size = New System.Drawing.Size(312, 664)
         Me.GroupBox1.TabIndex = 1
         Me.GroupBox1.TabStop = False
         Me.GroupBox1.Text = "Brivo Set up"
@@ -86,7 +86,7 @@ Partial Class frmBrivoDataManager
         '
         Me.chkVerboseData.Checked = True
         Me.chkVerboseData.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.chkVerboseData.Location = New System.Drawing.Point(16, 156)
+        Me.chkVerboseData.Location = New System.Drawing.Point(16, 328)
         Me.chkVerboseData.Name = "chkVerboseData"
         Me.chkVerboseData.Size = New System.Drawing.Size(272, 24)
         Me.chkVerboseData.TabIndex = 11
@@ -288,21 +288,21 @@ Partial Class frmBrivoDataManager
         '
         'txtClient_Secret
         '
-        Me.txtClient_Secret.Location = New System.Drawing.Point(168, 608)
+        Me.txtClient_Secret.Location = New System.Drawing.Point(168, 700)
         Me.txtClient_Secret.Name = "txtClient_Secret"
         Me.txtClient_Secret.Size = New System.Drawing.Size(160, 20)
         Me.txtClient_Secret.TabIndex = 9
         '
         'txtClient_ID
         '
-        Me.txtClient_ID.Location = New System.Drawing.Point(8, 608)
+        Me.txtClient_ID.Location = New System.Drawing.Point(8, 700)
         Me.txtClient_ID.Name = "txtClient_ID"
         Me.txtClient_ID.Size = New System.Drawing.Size(160, 20)
         Me.txtClient_ID.TabIndex = 8
         '
         'Label12
         '
-        Me.Label12.Location = New System.Drawing.Point(168, 584)
+        Me.Label12.Location = New System.Drawing.Point(168, 680)
         Me.Label12.Name = "Label12"
         Me.Label12.Size = New System.Drawing.Size(160, 16)
         Me.Label12.TabIndex = 11
@@ -310,7 +310,7 @@ Partial Class frmBrivoDataManager
         '
         'Label13
         '
-        Me.Label13.Location = New System.Drawing.Point(8, 567)
+        Me.Label13.Location = New System.Drawing.Point(8, 680)
         Me.Label13.Name = "Label13"
         Me.Label13.Size = New System.Drawing.Size(160, 17)
         Me.Label13.TabIndex = 10
@@ -318,21 +318,21 @@ Partial Class frmBrivoDataManager
         '
         'cmdCancel
         '
-        Me.cmdCancel.Location = New System.Drawing.Point(248, 56)
+        Me.cmdCancel.Location = New System.Drawing.Point(240, 250)
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.TabIndex = 16
         Me.cmdCancel.Text = "Cancel"
         '
         'cmdOK
         '
-        Me.cmdOK.Location = New System.Drawing.Point(248, 32)
+        Me.cmdOK.Location = New System.Drawing.Point(240, 210)
         Me.cmdOK.Name = "cmdOK"
         Me.cmdOK.TabIndex = 15
         Me.cmdOK.Text = "OK"
         '
         'frmBrivoDataManager
         '
-        Me.ClientSize = New System.Drawing.Size(330, 542)
+        Me.ClientSize = New System.Drawing.Size(330, 728)
         Me.Controls.Add(Me.txtClient_Secret)
         Me.Controls.Add(Me.txtClient_ID)
         Me.Controls.Add(Me.Label12)
@@ -341,7 +341,7 @@ Partial Class frmBrivoDataManager
         Me.Controls.Add(Me.cmdOK)
         Me.Controls.Add(Me.GroupBox1)
         Me.MaximizeBox = False
-        Me.MaximumSize = New System.Drawing.Size(336, 708)
+        Me.MaximumSize = New System.Drawing.Size(336, 800)
         Me.MinimizeBox = False
         Me.MinimumSize = New System.Drawing.Size(336, 308)
         Me.Name = "frmBrivoDataManager"
