@@ -127,7 +127,7 @@ Partial Class frmWINPAKDataManager
         Me.txtDirectory.Name = "txtDirectory"
         Me.txtDirectory.Size = New System.Drawing.Size(351, 20)
         Me.txtDirectory.TabIndex = 56
-        Me.txtDirectory.UseSystemPasswordChar = True
+        Me.txtDirectory.UseSystemPasswordChar = False
         '
         'lblDirectory
         '
