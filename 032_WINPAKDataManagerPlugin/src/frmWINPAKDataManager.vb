@@ -55,7 +55,7 @@ Public Class frmWINPAKDataManager
             FillAccounts()
 
             ItemWithID.SetComboEntry(cmbAccount, m_htOptions("accountID"), False)
-            If cmbAccount.SelectedIndex <> -1 Then
+            If cmbAccount.SelectedIndex <> -1 AndAlso cmbSubAccount.Items.Count = 0 Then
                 FillSubAccounts()
             End If
         End If
@@ -88,8 +88,8 @@ Public Class frmWINPAKDataManager
         lblStatus.BackColor = Drawing.Color.Cyan
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, Drawing.FontStyle.Bold)
         ' Blocks the UI thread for 200 ms on every status update.
-        System.Threading.Thread.Sleep(200)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = orig_color
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, Drawing.FontStyle.Regular)
     End Sub
@@ -108,11 +108,11 @@ Public Class frmWINPAKDataManager
     Private Sub BuildOptionsHashTable()
         If m_htOptions Is Nothing Then m_htOptions = New Hashtable
 
-        ' Empty fields keep the stored value, so clearing a field (including Defaults) does not
-        ' clear the saved setting.
-        If Not String.IsNullOrEmpty(txtLogin.Text) Then m_htOptions("username") = txtLogin.Text
-        If Not String.IsNullOrEmpty(txtPassword.Text) Then m_htOptions("password") = txtPassword.Text
-        If Not String.IsNullOrEmpty(txtDirectory.Text) Then m_htOptions("directory") = txtDirectory.Text
+        ' Fields are always written, so clearing a field (including Defaults) clears the saved
+        ' setting.
+        m_htOptions("username") = txtLogin.Text
+        m_htOptions("password") = txtPassword.Text
+        m_htOptions("directory") = txtDirectory.Text
 
         If cmbAccount.SelectedItem IsNot Nothing Then
             Dim m_accounts As ItemWithID = cmbAccount.SelectedItem
@@ -124,7 +124,7 @@ Public Class frmWINPAKDataManager
             m_htOptions("subaccountID") = m_subaccounts.ID
             m_htOptions("subaccountName") = m_subaccounts.Name
 
-            ' The list is only written when a sub-account is selected. Emptying the list leaves
+            ' The list is only written when a sub-account is selected. Emptying the list removes
             ' the previously stored names and IDs.
             If lstSubAccounts.Items.Count > 0 Then
                 Dim sSubAccountNames As String = ""
@@ -139,6 +139,9 @@ Public Class frmWINPAKDataManager
 
                 m_htOptions("sSubAccountNames") = sSubAccountNames
                 m_htOptions("sSubAccountIDs") = sSubAccountIDs
+            Else
+                m_htOptions.Remove("sSubAccountNames")
+                m_htOptions.Remove("sSubAccountIDs")
             End If
         End If
 
@@ -190,8 +193,8 @@ Public Class frmWINPAKDataManager
     End Function
 
     Private Sub cmbAccount_DropDown(sender As Object, e As EventArgs) Handles cmbAccount.DropDown
-        ' Reloads on every drop-down, which clears the current items and selection first.
-        FillAccounts()
+        ' Loads only when the list is still empty, so the current items and selection stay.
+        If cmbAccount.Items.Count = 0 Then FillAccounts()
     End Sub
 
     Private Sub FillAccounts()

@@ -32,6 +32,16 @@ Public Class WINPAKDataManagerTests
         Assert.Equal({"ops2", "Main", "South", "North,South", "11,12"}, {ht("username"), ht("accountName"), ht("subaccountName"), ht("sSubAccountNames"), ht("sSubAccountIDs")})
     End Sub
 
+    ' Defaults clears the login, and the only synced sub-account is removed: both are saved so.
+    <Fact>
+    Public Sub SetupFormSavesClearedFieldsAndAnEmptiedSubAccountList()
+        Dim guid As Guid
+        Dim dm = StartDataManager(DATAMANAGER_TYPE.WINPAK, Settings(NewServer()), guid).GetInternalDM(guid)
+        Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"lstSubAccounts", "North"}}, "btnRemoveSubAccount,btnDefaults,btnOK"))
+        Dim ht = dm.GetSettings()
+        Assert.Equal({"", "", False}, {ht("username"), ht("password"), ht.ContainsKey("sSubAccountIDs")})
+    End Sub
+
     <Fact>
     Public Sub FullSyncBringsTheCardHoldersAndCardsOfTheSyncedSubAccounts()
         Dim guid As Guid
