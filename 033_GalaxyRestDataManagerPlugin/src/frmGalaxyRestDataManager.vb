@@ -16,6 +16,7 @@ Public Class frmGalaxyRestDataManager
     Private m_htOptions As Hashtable
     Private m_dbConn As cDb = Nothing
     Private m_bLoadingForm As Boolean = True
+    Private m_fntResult As Font = Nothing
 
     Private _galaxyRestDM As GalaxyRestDataManager = Nothing
 
@@ -112,16 +113,15 @@ Public Class frmGalaxyRestDataManager
                 End If
 
                 If (m_htOptions.ContainsKey("api_query_size")) Then
-                    ' A stored value outside 0..999999999 throws here (0..1000 for the delay
-                    ' below), and the outer Catch then skips the rest of the load, including the
-                    ' field mappings.
-                    nudApiQuerySize.Value = CDec(m_htOptions("api_query_size"))
+                    ' A stored value outside 0..999999999 (0..1000 for the delay below) is
+                    ' brought into the control's range, so the rest of the load still runs.
+                    nudApiQuerySize.Value = Math.Min(Math.Max(CDec(m_htOptions("api_query_size")), nudApiQuerySize.Minimum), nudApiQuerySize.Maximum)
                 Else
                     nudApiQuerySize.Value = 500
                 End If
 
                 If (m_htOptions.ContainsKey("api_delay")) Then
-                    nudApiDelay.Value = CDec(m_htOptions("api_delay"))
+                    nudApiDelay.Value = Math.Min(Math.Max(CDec(m_htOptions("api_delay")), nudApiDelay.Minimum), nudApiDelay.Maximum)
                 Else
                     nudApiDelay.Value = 10
                 End If
@@ -186,12 +186,19 @@ Public Class frmGalaxyRestDataManager
         If (bStstus) Then
             txtResult.BackColor = Color.Cyan
             txtResult.ForeColor = Color.Black
-            txtResult.Font = New Font(txtResult.Font.FontFamily, txtResult.Font.Size, FontStyle.Bold)
+            SetResultFontStyle(FontStyle.Bold)
         Else
             txtResult.BackColor = Color.Empty
             txtResult.ForeColor = Color.Red
-            txtResult.Font = New Font(txtResult.Font.FontFamily, txtResult.Font.Size, FontStyle.Regular)
+            SetResultFontStyle(FontStyle.Regular)
         End If
+    End Sub
+
+    Private Sub SetResultFontStyle(ByVal style As FontStyle)
+        Dim fntOld As Font = m_fntResult
+        m_fntResult = New Font(txtResult.Font.FontFamily, txtResult.Font.Size, style)
+        txtResult.Font = m_fntResult
+        If (fntOld IsNot Nothing) Then fntOld.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
@@ -282,8 +289,8 @@ Public Class frmGalaxyRestDataManager
         m_htOptions = htOptions
         m_dbConn = db
         Dim dlgResult As DialogResult = Me.ShowDialog()
-        ' htOptions is assigned whatever the dialog result.
-        htOptions = m_htOptions
+        ' htOptions is assigned only when the dialog is accepted.
+        If (dlgResult = Windows.Forms.DialogResult.OK) Then htOptions = m_htOptions
         Return dlgResult
     End Function
 
