@@ -358,6 +358,7 @@ Public Class TeltavioDataManager
                 bSuccess = False
             End If
         Catch ex As Exception
+            RaiseLoggedEvent("Failed to update " + sXPETableName + ": " + ex.Message, LOG_TYPE.ERROR)
             bSuccess = False
         Finally
             If dbconn IsNot Nothing Then
@@ -369,7 +370,7 @@ Public Class TeltavioDataManager
             End If
         End Try
         ' Badge activities are never checked for removal.
-        If sXPETableName <> "badge_activities" Then
+        If bSuccess AndAlso sXPETableName <> "badge_activities" Then
             lDeletedData = GetDeletedRecords(sXPETableName, lUdata, True, Nothing)
             If lDeletedData.Count > 0 Then
                 deletedFunction(lDeletedData)
@@ -437,7 +438,7 @@ Public Class TeltavioDataManager
     ''' </summary>
     Private Function UpdateTeltavioUsersBadgesPicturesAndGroupsUsers(ByVal bPartial As Boolean) As Boolean
         Dim lUsersData As New List(Of BaseData), lUsersUpdateData As New List(Of BaseData), lBadgeUdata As New List(Of BaseData), lPictureUdata As New List(Of BaseData), lGroupUserUdata As New List(Of BaseData)
-        Dim dbTeltavio As DbConnection = Nothing, dbConnection As DbConnection = Nothing, bSuccess As Boolean = True, sErr As String = ""
+        Dim dbTeltavio As DbConnection = Nothing, dbConnection As DbConnection = Nothing, bSuccess As Boolean = True, sErr As String = "", bAllUsersMapped As Boolean = True
 
         Dim sSQL As String = ""
 
@@ -565,6 +566,7 @@ Public Class TeltavioDataManager
                                 ' loop and fails the step, but the users read so far are still
                                 ' raised below.
                                 iErrorCount += 1
+                                bAllUsersMapped = False
                                 If userRdr Is Nothing Then
                                     RaiseLoggedEvent("DataReader Is nothing: " + ex.Message + vbNewLine + ". Exiting Function", LOG_TYPE.ERROR)
                                     bSuccess = False
@@ -612,9 +614,11 @@ Public Class TeltavioDataManager
                 End If
             End If
             ' Compares against every user mapped in this run, not just the last batch.
-            Dim lDeletedUsers As List(Of BaseData) = GetDeletedRecords("users", lUsersData, True, Nothing)
-            If lDeletedUsers.Count > 0 Then
-                RaiseUsersRemoved(lDeletedUsers)
+            If bAllUsersMapped Then
+                Dim lDeletedUsers As List(Of BaseData) = GetDeletedRecords("users", lUsersData, True, Nothing)
+                If lDeletedUsers.Count > 0 Then
+                    RaiseUsersRemoved(lDeletedUsers)
+                End If
             End If
 
             If dbConnection Is Nothing Then
@@ -660,7 +664,7 @@ Public Class TeltavioDataManager
             End If
 
             Dim lDeletedBadges As List(Of BaseData) = GetDeletedRecords("badges", lBadgeUdata, True, Nothing)
-            If lDeletedBadges.Count > 0 Then
+            If bAllUsersMapped AndAlso lDeletedBadges.Count > 0 Then
                 RaiseBadgesRemoved(lDeletedBadges)
             End If
 
@@ -669,7 +673,7 @@ Public Class TeltavioDataManager
             End If
 
             Dim lDeletedGroupsUsers As List(Of BaseData) = GetDeletedRecords("groups_users", lGroupUserUdata, True, Nothing)
-            If lDeletedGroupsUsers.Count > 0 Then
+            If bAllUsersMapped AndAlso lDeletedGroupsUsers.Count > 0 Then
                 RaiseGroupsUsersRemoved(lDeletedGroupsUsers)
             End If
         Catch excError As Exception
@@ -819,7 +823,7 @@ Public Class TeltavioDataManager
     ''' </summary>
     Private Function GetPartialPictures(ByVal lUdata As List(Of BaseData)) As List(Of BaseData)
         Dim lPictureUdata As New List(Of BaseData), sErr As String = ""
-        If m_bPullPicturesOnPartial Then
+        If m_bPullPicturesOnPartial AndAlso lUdata IsNot Nothing AndAlso lUdata.Count > 0 Then
             Dim sExternalIds As String = ""
             For Each bd As BaseData In lUdata
                 Dim iExternalId As Integer = -1
@@ -1275,7 +1279,7 @@ Public Class TeltavioDataManager
                     ' folded back below. Example: start Friday 18:00 (8280 minutes) and end Monday
                     ' 06:00 (1800) cover days 5 to 8. They are written as Friday 18:00–23:59:59,
                     ' Saturday and Sunday all day, and Monday 00:00–06:00.
-                    If CType(stStart.dow, Integer) > CType(stEnd.dow, Integer) Then
+                    If CType(stStart.dow, Integer) > CType(stEnd.dow, Integer) OrElse (stStart.dow = stEnd.dow AndAlso stEnd.iMinutesSinceBeginningOfWeek < stStart.iMinutesSinceBeginningOfWeek) Then
                         iLast += 7
                     End If
                     For i = CType(stStart.dow, Integer) To iLast
@@ -1288,6 +1292,9 @@ Public Class TeltavioDataManager
                         ' The id is schedule, start minute and day, for example "7_8280_0" for the
                         ' Sunday part of that example.
                         tin.external_id = iScheduleNumber.ToString() + "_" + stStart.iMinutesSinceBeginningOfWeek.ToString() + "_" + iDay.ToString
+                        If i = CType(stStart.dow, Integer) + 7 Then
+                            tin.external_id += "_" + i.ToString
+                        End If
                         Select Case iDay
                             Case 0
                                 tin.sunday = True
@@ -1304,12 +1311,12 @@ Public Class TeltavioDataManager
                             Case 6
                                 tin.saturday = True
                         End Select
-                        If iDay = CType(stStart.dow, Integer) Then
+                        If i = CType(stStart.dow, Integer) Then
                             tin.start_time = stStart.dtTime
                         Else
                             tin.start_time = New DateTime(1970, 1, 1, 0, 0, 0)
                         End If
-                        If iDay = CType(stEnd.dow, Integer) Then
+                        If i = iLast Then
                             tin.end_time = stEnd.dtTime
                         Else
                             tin.end_time = New DateTime(1970, 1, 1, 23, 59, 59)
