@@ -60,6 +60,7 @@ Public Class frmBluvisionDataManager
             If Not String.IsNullOrEmpty(sTmp) Then
                 ' The saved region is added as the first list item.
                 cmbRegion.Items.Insert(0, sTmp)
+                cmbRegion.SelectedIndex = 0
             End If
         End If
 
@@ -125,6 +126,10 @@ Public Class frmBluvisionDataManager
         plg.SetSettings(ht, Nothing)
         Dim lst As List(Of BaseData)
         lst = CType(plg.GetPolicies(sErr), List(Of BaseData))
+        If Not String.IsNullOrEmpty(sErr) Then
+            MessageBox.Show(sErr)
+            Exit Sub
+        End If
 
         Dim LevelForm = New frmSelectZones()
 
@@ -139,5 +144,6 @@ Public Class frmBluvisionDataManager
                 txtMusterPolicyIDs.Text = newString
             End If
         End If
+        LevelForm.Dispose()
     End Sub
 End Class
