@@ -47,7 +47,9 @@ Public Class frmDBInfo
         ' defaults.
         If String.IsNullOrEmpty(m_sConnString) Then Return
         If m_iConnType = DB_TYPES.ODBC Then
-            txtDriver.Text = ParseConnectionString(m_sConnString, "Driver=").Replace("{", "").Replace("}", "")
+            If txtDriver IsNot Nothing Then
+                txtDriver.Text = ParseConnectionString(m_sConnString, "Driver=").Replace("{", "").Replace("}", "")
+            End If
         ElseIf m_iConnType = DB_TYPES.SQLITE Then
             txtSQLiteLocation.Text = ParseConnectionString(m_sConnString, "Data Source=")
         End If
@@ -151,6 +153,7 @@ Public Class frmDBInfo
                         sDBName = CStr(lstDBNames.Items.Item(lstDBNames.SelectedIndex))
                         txtDatabaseName.Text = sDBName
                     End If
+                    SetSQLServerConnString()
 
                 Else
                     If String.IsNullOrEmpty(txtDatabaseName.Text) Then txtDatabaseName.Text = "XPressEntry"
@@ -318,9 +321,9 @@ Public Class frmDBInfo
     End Sub
 
     Private Sub btnDefaultSQLiteDB_Click(sender As Object, e As EventArgs) Handles btnDefaultSQLiteDB.Click
-        ' Collapses the doubled separator when g_sPathData already ends in '\'. For example,
+        ' Joins the file name without doubling the separator when g_sPathData already ends in '\'. For example,
         ' "C:\Data\" becomes "C:\Data\xpress_entry.db3".
-        txtSQLiteLocation.Text = (g_sPathData & "\xpress_entry.db3").Replace("\\", "\")
+        txtSQLiteLocation.Text = System.IO.Path.Combine(g_sPathData, "xpress_entry.db3")
         TryDBConnectionAndReport(txtDbConnectionString.Tag, DB_TYPES.SQLITE)
     End Sub
 
