@@ -482,10 +482,11 @@ Partial Public Class frmMainDatabaseTool
                         Static iCount As Integer = 0
                         iCount = 0
                         Dim sStart As DateTime = Now
-                        ' m_XPEServiceState changes only where the status timer assigns it; the
+                        ' m_XPEServiceState is read again on each pass as well as by the status timer; the
                         ' loop gives up after 15 seconds and carries on whether or not the service
                         ' has stopped.
                         Do While m_XPEServiceState <> Ralvaria.Utilities.ServiceState.Stopped
+                            m_XPEServiceState = ServiceInstaller.GetServiceStatus(XPE_SERVICE_NAME)
                             lblDatabaseVersionIsUpToDate.Text = "Stopping Service"
                             For x = 0 To iCount - 1
                                 lblDatabaseVersionIsUpToDate.Text &= "."
@@ -528,7 +529,7 @@ Partial Public Class frmMainDatabaseTool
                     ' Auto-start is tried only when the service is Stopped or its state is
                     ' Unknown.
                     If m_XPEServiceState = Ralvaria.Utilities.ServiceState.Stopped Or m_XPEServiceState = Ralvaria.Utilities.ServiceState.Unknown Then
-                        If Not ServiceStart(XPE_SERVICE_NAME, sErr) Then
+                        If ServiceStart(XPE_SERVICE_NAME, sErr) Then
 
                             lblServiceStatus.Text = "Starting Service"
                             lblServiceStatus.Refresh()
@@ -536,6 +537,7 @@ Partial Public Class frmMainDatabaseTool
                             iCount = 0
                             Dim sStart As DateTime = Now
                             Do While m_XPEServiceState <> Ralvaria.Utilities.ServiceState.Running
+                                m_XPEServiceState = ServiceInstaller.GetServiceStatus(XPE_SERVICE_NAME)
                                 lblServiceStatus.Text = "Starting Service"
                                 lblServiceStatus.Refresh()
                                 For x = 0 To iCount - 1
