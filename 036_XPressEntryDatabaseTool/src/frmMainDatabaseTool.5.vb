@@ -418,7 +418,7 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwCheckDbUserIsOwner.D
                 ' when m_bRunningAsAdmin
                 '   then start the XPE service
                 If m_bRunningAsAdmin AndAlso (m_XPEServiceState = ServiceState.Stopped Or m_XPEServiceState = ServiceState.Unknown) Then
-                    If Not ServiceStart(XPE_SERVICE_NAME, sErr) Then
+                    If ServiceStart(XPE_SERVICE_NAME, sErr) Then
                         lblServiceStatus.Text = "Starting Service"
                         lblServiceStatus.Refresh()
                         Static dots As Integer = 1
@@ -442,7 +442,11 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwCheckDbUserIsOwner.D
                             If Now() - dtOrig > New TimeSpan(0, 0, 15) Then
                                 Exit While
                             End If
+                            m_XPEServiceState = ServiceInstaller.GetServiceStatus(XPE_SERVICE_NAME)
                         End While
+                    Else
+                        lblServiceStatus.Text = "Error Starting Service: " & sErr
+                        lblServiceStatus.Refresh()
                     End If
                 End If
 
@@ -560,14 +564,14 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwCheckDbUserIsOwner.D
 
         lsvEventLog.Items.Clear()
         If iCount > 0 Then
-            ' Both ends of the walk are inclusive. With 1000 entries, indices 999 down to 799 are
-            ' added, which is 201 items, newest first because FullList is sorted oldest first.
+            ' Both ends of the walk are inclusive. With 1000 entries, indices 999 down to 800 are
+            ' added, which is 200 items, newest first because FullList is sorted oldest first.
             Dim iIdx = iCount - 1
-            Dim iEnd = iIdx - ShowNumberOfEntries
+            Dim iEnd = iIdx - ShowNumberOfEntries + 1
             If iEnd < 0 Then
                 iEnd = 0
             End If
-            ' BeginUpdate suppresses repainting while up to 201 rows are added.
+            ' BeginUpdate suppresses repainting while up to 200 rows are added.
             lsvEventLog.BeginUpdate()
             While iIdx >= iEnd
                 Dim en = FullList(iIdx)
