@@ -169,6 +169,7 @@ Partial Public Class frmMainDatabaseTool
                 g_Settings.XPressEntryWebPath = txtXPEWebPath.Text
                 LoadEnv()
                 LoadNginxConfig() 'reads txtXPEWebPath and loads 
+                TestPathAndOpen = True
             End If
         Catch ex As Exception
             sErr = GetExceptionText(ex, 25)
@@ -386,9 +387,10 @@ Partial Public Class frmMainDatabaseTool
                 Using oProcess As New Process()
                     oProcess.StartInfo = psi
                     oProcess.Start()
-                    oProcess.WaitForExit() ' Wait for the script to complete
+                    Dim errorsTask = oProcess.StandardError.ReadToEndAsync()
                     Dim results As String = oProcess.StandardOutput.ReadToEnd()
-                    Dim errors = oProcess.StandardError.ReadToEnd()
+                    oProcess.WaitForExit() ' Wait for the script to complete
+                    Dim errors = errorsTask.Result
                     ' Failure is decided only by text on standard error. On failure the
                     ' certificate path boxes are left unchanged.
                     If Not String.IsNullOrEmpty(errors) Then
@@ -443,6 +445,7 @@ Partial Public Class frmMainDatabaseTool
         Dim bOK = True
         Dim sErr As String = ""
         Dim lsKVPairs As List(Of KeyValuePair(Of String, String)) = m_cENV.GetENVKVPairs(sErr)
+        If lsKVPairs Is Nothing Then Return False
         For Each kvp In lsKVPairs
             If Array.Exists(m_asENVKeysRequired, Function(x) x = kvp.Key) Then
                 If String.IsNullOrEmpty(kvp.Value) Then
