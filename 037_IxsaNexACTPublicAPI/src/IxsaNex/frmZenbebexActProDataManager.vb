@@ -170,7 +170,7 @@ Public Class frmZenbebexActProDataManager
         Catch e As Exception
             Logging.DatabaseLogger.AddToDatabaseLog("Exception in fetching zones data : " + e.Message, Logging.LOG_TYPE.ERROR)
         Finally
-            If dbConn IsNot Nothing AndAlso dbConn.State <> ConnectionState.Closed Then
+            If dbConn IsNot Nothing Then
                 dbConn.Close()
                 dbConn.Dispose()
             End If
@@ -185,10 +185,10 @@ Public Class frmZenbebexActProDataManager
         Dim bgCol As Color = lblStatus.BackColor
         lblStatus.BackColor = Color.Cyan
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        ' This blocks the UI thread for 200 ms. Update then paints the cyan, bold state before the
+        ' Update paints the cyan, bold state, then the UI thread is blocked for 200 ms before the
         ' original look is restored.
-        System.Threading.Thread.Sleep(200)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = bgCol
         lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
     End Sub
