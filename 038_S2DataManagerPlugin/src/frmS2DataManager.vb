@@ -12,6 +12,8 @@ Public Class frmS2DataManager
     Private m_TestS2DM As S2DataManager
     Public Delegate Sub DelayEvaluateCheckedItemsDelegate()
     Private m_bLoading As Boolean = True
+    Private m_tmrUserPartitions As System.Threading.Timer = Nothing
+    Private m_tmrSystemPartitions As System.Threading.Timer = Nothing
 
     ''' <summary>
     ''' This shows the dialog and returns the edited options through htOptions.
@@ -36,6 +38,9 @@ Public Class frmS2DataManager
         ' edited.
         txtCardFormats.Visible = False
         m_bLoading = True
+        If m_htOptions Is Nothing Then
+            m_htOptions = New Hashtable()
+        End If
 
         '   Fill the dialog options from the Hashtable:
         If m_htOptions.Contains("server_url") Then
@@ -92,6 +97,7 @@ Public Class frmS2DataManager
         ' This writes the loaded control values back into the options and hands them to the
         ' manager, so later calls use one consistent set.
         SaveSettings()
+        m_htOptions("CustomFields") = htCustomFields
 
         Dim tableDataType As List(Of Ralvaria.Models.UDFData) = New List(Of Ralvaria.Models.UDFData)
         ' Only user-defined fields that are not soft-deleted are offered for mapping.
@@ -181,7 +187,8 @@ Public Class frmS2DataManager
         If m_bLoading = False Then
             ' ItemCheck fires before CheckedItems changes, so the text is rebuilt about 20 ms
             ' later. The timer fires once because its period is Infinite.
-            Dim timer As System.Threading.Timer = New System.Threading.Timer(Sub() DelayEvaluateUserCheckedItems(), Nothing, 20, Threading.Timeout.Infinite)
+            If m_tmrUserPartitions IsNot Nothing Then m_tmrUserPartitions.Dispose()
+            m_tmrUserPartitions = New System.Threading.Timer(Sub() DelayEvaluateUserCheckedItems(), Nothing, 20, Threading.Timeout.Infinite)
         End If
     End Sub
 
@@ -208,7 +215,8 @@ Public Class frmS2DataManager
 
     Private Sub clbPartitionsSystem_ItemCheck(sender As Object, e As System.Windows.Forms.ItemCheckEventArgs) Handles clbPartitionsSystem.ItemCheck
         If m_bLoading = False Then
-            Dim timer As System.Threading.Timer = New System.Threading.Timer(Sub() DelayEvaluateSystemCheckedItems(), Nothing, 20, Threading.Timeout.Infinite)
+            If m_tmrSystemPartitions IsNot Nothing Then m_tmrSystemPartitions.Dispose()
+            m_tmrSystemPartitions = New System.Threading.Timer(Sub() DelayEvaluateSystemCheckedItems(), Nothing, 20, Threading.Timeout.Infinite)
         End If
     End Sub
 
@@ -387,15 +395,15 @@ Public Class frmS2DataManager
         Dim htRet As New Hashtable()
 
 
-        Try
-            For Each Row As DataGridViewRow In dgvCardFormats.Rows
-                ' Any row whose bit count cannot convert, or whose format name repeats, ends the
-                ' loop. Only the rows before it are kept.
+        For Each Row As DataGridViewRow In dgvCardFormats.Rows
+            Try
+                ' Any row whose bit count cannot convert, or whose format name repeats, is
+                ' skipped. The other rows are still kept.
                 htRet.Add(Row.Cells("colCardFormat").Value, New KeyValuePair(Of String, Integer)(CType(Row.Cells("colFC").Value, String), CType(Row.Cells("colBitCount").Value, Integer)))
-            Next
-        Catch ex As Exception
+            Catch ex As Exception
 
-        End Try
+            End Try
+        Next
 
         Return htRet
     End Function
