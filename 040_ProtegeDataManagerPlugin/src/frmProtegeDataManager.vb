@@ -7,6 +7,7 @@ Public Class frmProtegeDataManager
     Private m_dbConn As cDb = Nothing
     Private _testConnect As protegeDataManager
     Private m_bLoading As Boolean = False
+    Private m_bSaved As Boolean = False
     ''' <summary>
     ''' Shows the dialog and hands back the options table. htOptions must not be Nothing, because
     ''' Load calls ContainsKey on it before anything creates a table. The same table is edited in
@@ -25,7 +26,7 @@ Public Class frmProtegeDataManager
     ''' Runs on every close, whichever way the form was closed.
     ''' </summary>
     Private Sub frmProtegeDataManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        DialogResult = DialogResult.OK
+        DialogResult = If(m_bSaved, DialogResult.OK, DialogResult.Cancel)
     End Sub
 
     Private Sub frmProtegeDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -320,6 +321,7 @@ Public Class frmProtegeDataManager
     ''' </summary>
     Private Sub btnSaveAndApply_Click(sender As Object, e As EventArgs) Handles btnSaveAndClose.Click
         CreateOrLoadTestConnect()
+        m_bSaved = True
         Close()
     End Sub
 
