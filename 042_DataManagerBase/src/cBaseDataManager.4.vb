@@ -276,11 +276,12 @@ Partial Public MustInherit Class cBaseDataManager : Implements IDataManager
 
         If ht.ContainsKey("custom_sync_settings") Then
             Try
-                ' A value that fails to deserialize is ignored. m_lstCustomSyncTables then keeps
-                ' whatever it held before, which is Nothing on the first call.
+                ' A value that fails to deserialize (DeSerializeDataFromB64 gives Nothing for unreadable
+                ' text) or is not a table list stops the method with an exception; an empty value means none.
                 m_lstCustomSyncTables = CType(DeSerializeDataFromB64(CStr(ht("custom_sync_settings"))), List(Of CustomSyncTable))
+                If m_lstCustomSyncTables Is Nothing AndAlso CStr(ht("custom_sync_settings")) <> "" Then Throw New FormatException("The value is not a custom sync table list.")
             Catch ex As Exception
-
+                Throw New Exception("Failed to load custom sync settings.  Error- " & ex.Message, ex)
             End Try
         End If
 
