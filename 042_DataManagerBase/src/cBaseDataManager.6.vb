@@ -449,6 +449,7 @@ Partial Public MustInherit Class cBaseDataManager
                 For Each dr As DataRow In dtRawList.Rows
 
                     Dim mgtObj As Object = Nothing
+                    sErr = ""
                     ' A deserialize failure leaves mgtObj as Nothing and keeps the exception
                     ' message in sErr, which the Else branch below puts after its own text.
                     Try
@@ -475,7 +476,7 @@ Partial Public MustInherit Class cBaseDataManager
                             lstProcessedEvents(NullToInteger(dr("id"), -1)) = lstBaseData
                         Else
                             'Update the database to increment retry count and last error 
-                            Dim iRetryCount As Integer = NullToInteger(dr("retry_count"), -1)
+                            Dim iRetryCount As Integer = NullToInteger(dr("retry_count"), 0)
                             Dim kv As New KeyValuePair(Of Integer, String)(iRetryCount + 1, sErr)
                             lstErroredEvents(NullToInteger(dr("id"), -1)) = kv
                         End If
