@@ -38,7 +38,7 @@ Partial Public MustInherit Class cBaseDataManager
         Dim oldPattern As String = sOldPrefix & "\_%"
         Dim basSQL As String = " WHERE external_id IS NOT NULL "
         If Not String.IsNullOrEmpty(sOldPrefix) Then basSQL &= " AND external_id LIKE @oldPattern ESCAPE '\'"
-        ' This runs after the pattern is built, so the pattern stays "AB\_%" while REPLACE
+        ' This runs after the pattern is built, so the pattern stays "AB\_%" while the update
         ' removes "AB_" whole: "AB_12" becomes "12", not "_12".
         If sNewPrefix = "" Then sOldPrefix &= "_"
 
@@ -96,7 +96,8 @@ Partial Public MustInherit Class cBaseDataManager
                             ' New prefix "HR" turns "123" into "HR_123".
                             sql = "UPDATE " & sTable & " SET external_id=CONCAT(@newPrefixSep, external_id) " & whereSQL
                         Else
-                            sql = "UPDATE " & sTable & " SET external_id=REPLACE(external_id, @oldPrefix, @newPrefix) " & basSQL
+                            ' Only the leading old prefix is swapped ("AB_12" gives "HR_12"); 255 is the column's width.
+                            sql = "UPDATE " & sTable & " SET external_id=CONCAT(@newPrefix, SUBSTRING(external_id, " & (sOldPrefix.Length + 1) & ", 255)) " & basSQL
                         End If
                         If bShowProgress AndAlso msgCtl IsNot Nothing Then msgCtl.Text = "Updating " & sTable & "..."
                         cmd.CommandText = sql
@@ -177,8 +178,10 @@ Partial Public MustInherit Class cBaseDataManager
 
             Dim query = "DELETE FROM badge_activities WHERE external_id Is Not NULL AND external_id <> '' " &
                         "AND timestamp < '" & Format(changeDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'"
+            If Not String.IsNullOrEmpty(sPrefix) Then query &= " AND external_id LIKE @prefixPattern ESCAPE '\'"
 
             Dim cmd As DbCommand = db.NewDbCommand(query, conn)
+            If Not String.IsNullOrEmpty(sPrefix) Then AddTextParameter(cmd, "@prefixPattern", sPrefix & "\_%")
             ' Allows up to 300 seconds for large deletes.
             cmd.CommandTimeout = 300
             id = cmd.ExecuteNonQuery()

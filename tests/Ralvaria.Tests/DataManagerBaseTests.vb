@@ -127,4 +127,22 @@ Public Class DataManagerBaseTests
         Assert.Equal(3, dm.iCalls)
     End Sub
 
+    ' Renaming a data manager's prefix N to M (as Settings > Data Managers does, on the program's SQLite database) swaps
+    ' only the leading prefix of its stored ids, and the weekly cleanup of M's old external activities keeps another's.
+    <Fact>
+    Public Sub PrefixRenameAndActivityCleanupKeepToTheirDataManager()
+        ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.SAMPLE, 0)
+        For Each sSQL In {"INSERT INTO users (first_name, last_name, external_id) VALUES ('Ada', 'Lovelace', 'N_7N')", "INSERT INTO users (first_name, last_name, external_id) VALUES ('Alan', 'Turing', 'HR_9')",
+                          "INSERT INTO badge_activities (external_id, timestamp) VALUES ('N_1', '2000-01-01 00:00:00')", "INSERT INTO badge_activities (external_id, timestamp) VALUES ('HR_2', '2000-01-01 00:00:00')"}
+            Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sSQL))
+        Next
+        Dim db = Ralvaria.DatabaseSync.modDatabase.GlobalDb()
+        Dim res = Tasks.Task.Run(Function() cBaseDataManager.UpdateDataManagerPrefix("N", "M", db)).Result
+        Assert.True(res.bRet, res.sErr)
+        Dim sErr As String = ""
+        Assert.Equal(1, cBaseDataManager.ClearExternalBadgeActivities(Guid.Empty, DM_DeleteActivityInterval.Weekly, db, "M", sErr))
+        Assert.Equal({"HR_2", "HR_9", "M_7N"}, Ralvaria.DatabaseSync.modDatabase.GetDataTableBySQL("SELECT external_id FROM users WHERE external_id IS NOT NULL UNION ALL " &
+                     "SELECT external_id FROM badge_activities ORDER BY 1").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
 End Class
