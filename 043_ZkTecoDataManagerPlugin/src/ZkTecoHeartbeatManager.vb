@@ -11,9 +11,9 @@ Public Class ZkTecoHeartbeatManager
     Private Shared ReadOnly period As Integer = 15000
 
     Public Shared Sub InitializeTimer(ByVal dm As ZkTecoDataManager)
-        m_dm = dm
-
         SyncLock m_lock
+            m_dm = dm
+
             ' The first call has no timer yet to dispose.
             If (isInitialized) Then
                 'dispose of the old timer
