@@ -179,9 +179,8 @@ Public Class frmZkTecoDataManager
             LoadSites()
 
             ' Runs after LoadSites because LoadSites clears the area list. An area ID that matches
-            ' no item in the list leaves nothing selected. This line is outside the earlier null
-            ' check on m_htOptions, so a Nothing table ends up in the Catch.
-            If m_htOptions.ContainsKey("selected_area") Then
+            ' no item in the list leaves nothing selected. A Nothing table skips this step.
+            If m_htOptions IsNot Nothing AndAlso m_htOptions.ContainsKey("selected_area") Then
                 For Each Item As ItemWithID In cboArea.Items
                     If Item.ID.Equals(m_htOptions("selected_area")) Then
                         cboArea.SelectedItem = Item
@@ -204,13 +203,16 @@ Public Class frmZkTecoDataManager
         ' The time prefix tells apart repeated results that carry the same text.
         Me.lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim oldColor = Me.lblStatus.BackColor
+        Dim oldFont = Me.lblStatus.Font
         Me.lblStatus.BackColor = Color.Cyan
-        Me.lblStatus.Font = New Font(Me.lblStatus.Font.FontFamily, Me.lblStatus.Font.Size, FontStyle.Bold)
+        Dim boldFont As New Font(oldFont.FontFamily, oldFont.Size, FontStyle.Bold)
+        Me.lblStatus.Font = boldFont
+        Me.Update()
         ' Runs on the UI thread, so the form is unresponsive for these 200 ms.
         System.Threading.Thread.Sleep(200) 'allow time for user to see update
-        Me.Update()
         Me.lblStatus.BackColor = oldColor
-        Me.lblStatus.Font = New Font(Me.lblStatus.Font.FontFamily, Me.lblStatus.Font.Size, FontStyle.Regular)
+        Me.lblStatus.Font = oldFont
+        boldFont.Dispose()
 
     End Sub
 
@@ -314,8 +316,9 @@ Public Class frmZkTecoDataManager
             _zkTecoDM = New ZkTecoDataManager()
         End If
         ' Uses m_htOptions as it stands. During Load these are the stored options, not the edited
-        ' fields, and the area list is fetched from the server each time the form loads.
-        _zkTecoDM.SetSettings(m_htOptions, m_dbConn)
+        ' fields, and the area list is fetched from the server each time the form loads. A Nothing
+        ' table (no stored options) sets nothing.
+        If m_htOptions IsNot Nothing Then _zkTecoDM.SetSettings(m_htOptions, m_dbConn)
         Me.cboArea.Items.Clear()
         lstAreas = _zkTecoDM.GetAllSites()
 
@@ -338,9 +341,11 @@ Public Class frmZkTecoDataManager
         Me.m_dbConn = db
 
         ShowDataSetup = Me.ShowDialog()
-        ' Hands back whatever m_htOptions holds, whatever the dialog result. Load has already
+        ' Hands back m_htOptions only when the dialog result is OK. Load has already
         ' rebuilt it from the form, so callers should check the returned DialogResult.
-        htOptions = m_htOptions
+        If ShowDataSetup = DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
     End Function
 
     Private Sub btnDbConnect_Click(sender As Object, e As EventArgs) Handles btnDbConnect.Click
