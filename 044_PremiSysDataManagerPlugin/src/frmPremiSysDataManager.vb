@@ -220,15 +220,17 @@ Public Class frmPremiSysDataManager
 
     ''' <summary>
     ''' Swaps in the form's own table through ByRef rather than editing the caller's table in place.
-    ''' Form load already rebuilds that table, so a cancelled dialog still hands back current field
-    ''' values, not the table passed in.
+    ''' Form load already rebuilds that table; it is handed back only when the dialog returns OK,
+    ''' so a cancelled dialog leaves the caller's table as passed in.
     ''' </summary>
     Public Function ShowDataSetup(ByRef htOptions As Hashtable, ByVal db As Ralvaria.Utilities.cDb) As DialogResult
         Dim drResult As DialogResult
         m_htOptions = htOptions
         m_dbConn = db
         drResult = Me.ShowDialog()
-        htOptions = m_htOptions
+        If drResult = DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
         Return drResult
     End Function
 
