@@ -18,19 +18,29 @@ Public Class frmDSXDataManager
 
 
     ''' <summary>
-    ''' The caller's table is the same object this form overwrites on load, on Test Connect and
-    ''' on save, so edits can reach it even when the dialog is cancelled. Passing it back also
+    ''' This form overwrites a copy of the caller's table on load, on Test Connect and on save,
+    ''' and copies it into the caller's table only when the dialog is saved. Passing it back also
     ''' returns the table created here when the caller passed Nothing.
     ''' </summary>
     Public Function ShowDSXDataSetup(ByRef htOptions As Hashtable, ByVal db As cDb) As DialogResult
         'Set internal variables
-        m_htOptions = htOptions
+        If htOptions Is Nothing Then
+            m_htOptions = Nothing
+        Else
+            m_htOptions = CType(htOptions.Clone(), Hashtable)
+        End If
         m_dbConn = db
 
         Dim rtn As DialogResult = ShowDialog()
 
         'Set return values
-        htOptions = m_htOptions
+        If htOptions Is Nothing Then
+            htOptions = m_htOptions
+        ElseIf rtn = Windows.Forms.DialogResult.OK AndAlso m_htOptions IsNot Nothing Then
+            For Each key As Object In m_htOptions.Keys
+                htOptions(key) = m_htOptions(key)
+            Next
+        End If
 
         Return rtn
     End Function
