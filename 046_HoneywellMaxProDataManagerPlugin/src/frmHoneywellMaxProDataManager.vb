@@ -10,8 +10,8 @@ Imports Ralvaria.Utilities.Logging
 Public Class frmHoneywellMaxProDataManager
 
     ''' <summary>
-    ''' Holds the caller's table while loading, but BuildOptionsHashTable swaps in a new table, so
-    ''' keys it doesn't write are dropped.
+    ''' Holds the caller's table while loading. BuildOptionsHashTable rebuilds a copy of it, so
+    ''' keys it doesn't write are kept.
     ''' </summary>
     Dim m_htOptions As Hashtable
 
@@ -164,12 +164,15 @@ Public Class frmHoneywellMaxProDataManager
     Private Sub ReportStatus(ByVal sStatus As String)
         lblStatus.Text = Now.ToLongTimeString + " : " & sStatus
         Dim clr As Color = lblStatus.BackColor
+        Dim fnt As Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        System.Threading.Thread.Sleep(200)
+        lblStatus.Font = New Font(fnt, FontStyle.Bold)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = clr
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold As Font = lblStatus.Font
+        lblStatus.Font = fnt
+        fntBold.Dispose()
     End Sub
 
     ''' <summary>
@@ -191,7 +194,7 @@ Public Class frmHoneywellMaxProDataManager
     ''' </summary>
     Private Sub BuildOptionsHashTable()
 
-        m_htOptions = New Hashtable
+        m_htOptions = If(m_htOptions Is Nothing, New Hashtable, CType(m_htOptions.Clone(), Hashtable))
         m_htOptions("server_url") = CStr((txtHostURL.Text))
 
         m_htOptions("userid") = CStr((txtUserName.Text))
@@ -215,10 +218,10 @@ Public Class frmHoneywellMaxProDataManager
             m_htOptions("pictures_per_update") = PICTURES_PER_UPDATE
         End If
 
-        If nudPageSize.Value > 0 Then
+        If nudStartIndex.Value > 0 Then
             m_htOptions("start_index") = nudStartIndex.Value
         Else
-            m_htOptions("start_index") = RECORDSCOUNT
+            m_htOptions("start_index") = STARTINDEX
         End If
 
         If nudRecordsCount.Value > 0 Then
@@ -276,15 +279,17 @@ Public Class frmHoneywellMaxProDataManager
 
 
     ''' <summary>
-    ''' htOptions is handed back whatever the dialog result. After Test Connect or OK it is the
-    ''' rebuilt table, not the one passed in.
+    ''' htOptions is handed back only when the dialog result is OK. It is then the rebuilt table,
+    ''' not the one passed in.
     ''' </summary>
     Public Function ShowMaxproDataSetup(ByRef htOptions As Hashtable, db As cDb) As DialogResult
 
         m_htOptions = htOptions
         m_dbConn = db
         Dim diagReturn As DialogResult = Me.ShowDialog()
-        htOptions = m_htOptions
+        If diagReturn = System.Windows.Forms.DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
         Return diagReturn
     End Function
 
