@@ -73,10 +73,12 @@ Public Class DMPVirtualKeypadClient
                 sCommType = "logos"
             End If
 
+            If _InnerClient IsNot Nothing Then _InnerClient.Dispose()
             _InnerClient = New System.Net.Http.HttpClient()
             _InnerClient.BaseAddress = New Uri("https://" & sCommType & "." & m_sHostname)
             _InnerClient.DefaultRequestHeaders.Accept.Clear()
-            _InnerClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json, image/jpeg"))
+            _InnerClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
+            _InnerClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("image/jpeg"))
             _InnerClient.DefaultRequestHeaders.Add("User-Agent", "XPressEntry")
         Catch ex As Exception
 
