@@ -99,7 +99,7 @@ Partial Class frmDMPVirtualKeypadDataManager
         'lblPanelAccNo
         '
         Me.lblPanelAccNo.AutoSize = True
-        Me.lblPanelAccNo.Location = New System.Drawing.Point(-111, 15)
+        Me.lblPanelAccNo.Location = New System.Drawing.Point(12, 15)
         Me.lblPanelAccNo.Name = "lblPanelAccNo"
         Me.lblPanelAccNo.Size = New System.Drawing.Size(117, 13)
         Me.lblPanelAccNo.TabIndex = 12
