@@ -100,6 +100,11 @@ Public Class frmDMPVirtualKeypadDataManager
         m_bLoadingForm = True
         ' With an empty table, Load finds no stored keys.
         m_htOptions = New Hashtable
+        txtDealerEmail.Text = ""
+        txtDealerPassword.Text = ""
+        txtVirtualKeypadEmail.Text = ""
+        txtVirtualKeypadPassword.Text = ""
+        lstBoxPanels.Items.Clear()
 
         Call frmDMPVirtualKeypadDataManager_Load(sender, e)
 
@@ -118,7 +123,6 @@ Public Class frmDMPVirtualKeypadDataManager
         Else
             ReportStatus(False, "Connection Failure! " & vbCrLf & sStatus)
         End If
-        resetLabelStatus()
     End Sub
 
     Public Function ShowVirtualKeypadDataSetup(ByRef htOptions As Hashtable, db As cDb) As System.Windows.Forms.DialogResult
@@ -127,9 +131,9 @@ Public Class frmDMPVirtualKeypadDataManager
 
         Dim ret As DialogResult = Me.ShowDialog()
 
-        ' Passed back whatever the dialog result, so the caller gets the table last built from the
-        ' controls.
-        htOptions = m_htOptions
+        ' Passed back only when the dialog result is OK, so a cancelled dialog leaves the caller's
+        ' table as passed in.
+        If ret = System.Windows.Forms.DialogResult.OK Then htOptions = m_htOptions
 
         Return ret
     End Function
