@@ -583,9 +583,9 @@ Partial Public Class PaxtonDataManager
     Private Function GetAccessEventsFromQuery(c As OemClient) As List(Of cPaxtonSerializableActivity)
         Dim lAccess As List(Of cPaxtonSerializableActivity) = Nothing
         ' Only events from the last day with an ID above last_activity. The date is turned into
-        ' text with the current culture's format. Returns Nothing, not an empty list, when the
+        ' text in a fixed ISO 8601 format. Returns Nothing, not an empty list, when the
         ' query fails.
-        Dim sQuery As String = "SELECT * FROM [Net2].[sdk].[EventsEx] WHERE EventTypeID IN(15,20,22,26,27,30,110) AND EventTime > '" & Date.Now.AddDays(-1) & "' AND EventID > " & m_iLastActivityID
+        Dim sQuery As String = "SELECT * FROM [Net2].[sdk].[EventsEx] WHERE EventTypeID IN(15,20,22,26,27,30,110) AND EventTime > '" & Date.Now.AddDays(-1).ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND EventID > " & m_iLastActivityID
         RaiseLoggedEvent("Events Query: " & sQuery, LOG_TYPE.DEBUG)
         Dim ds As DataSet = c.QueryDb(sQuery)
         ' Exactly one table counts as success.
@@ -627,11 +627,12 @@ Partial Public Class PaxtonDataManager
 
         If ppp IsNot Nothing Then
 
-            Dim pic2 = New Bitmap(ppp)
-            pic = New PictureData
-            pic.external_id = iUser
-            pic.employee_no = iUser
-            pic.picture = ImageToByteArray(pic2)
+            Using pic2 = New Bitmap(ppp)
+                pic = New PictureData
+                pic.external_id = iUser
+                pic.employee_no = iUser
+                pic.picture = ImageToByteArray(pic2)
+            End Using
             RaiseLoggedEvent("This is the picture: " & ppp.Size.ToString, LOG_TYPE.DEBUG)
         End If
 
@@ -641,6 +642,7 @@ Partial Public Class PaxtonDataManager
         Dim badge As BadgeData = Nothing
 
         badge = New BadgeData()
+        If Not htUsers.ContainsKey(dr("UserID")) Then Return Nothing
         Dim kvp As KeyValuePair(Of Integer, DateTime) = htUsers(dr("UserID"))
         badge.user_id = kvp.Key
         ' Combines user and card, so user 42 with card 1001 gives "42_1001". The same card number
@@ -857,9 +859,9 @@ Partial Public Class PaxtonDataManager
         dt = g_dbConn.GetDataTableBySQL(sSQL, conn, trans, sErr)
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
             act.badge_no = ev.iCardNumber
-            act.badge_id = NullToInteger(dt(0)("badge_id"), -1)
-            act.user_id = NullToInteger(dt(0)("user_id"), -1)
-            act.user_name = NullToString(dt(0)("last_name"), "") & ", " & NullToString(dt(0)("first_name"), "")
+            act.badge_id = NullToInteger(dt.Rows(0)("badge_id"), -1)
+            act.user_id = NullToInteger(dt.Rows(0)("user_id"), -1)
+            act.user_name = NullToString(dt.Rows(0)("last_name"), "") & ", " & NullToString(dt.Rows(0)("first_name"), "")
         Else
             RaiseLoggedEvent("Failed to map Event User: " & ev.sUserName & " (" & ev.iUserID & ") Error: " & sErr, LOG_TYPE.ERROR)
             Return Nothing
@@ -1101,7 +1103,7 @@ Partial Public Class PaxtonDataManager
             Dim iUsername As Integer = -1
             Dim iGroupID = -1
             Dim iTimezoneID = -1
-            If Not client.AddEventRecord(eventType, eventSubType, iDoorAddress, CShort(sBadgeExternalID), sUserExternalID, iCardNumber, sAdditionalDetails, iUsername, -1, iGroupID, iTimezoneID) Then
+            If Not client.AddEventRecord(eventType, eventSubType, iDoorAddress, If(sBadgeExternalID = "", CShort(0), CShort(sBadgeExternalID)), sUserExternalID, iCardNumber, sAdditionalDetails, iUsername, -1, iGroupID, iTimezoneID) Then
                 sErr = "Event Add failed: " & client.LastErrorMessage
                 Return modXPEModelDataTypes.ACTIVITY_RESULT.FAILED_ENTIRE_TRANS
             End If
@@ -1170,11 +1172,14 @@ Partial Public Class PaxtonDataManager
         Dim bSuccess As Boolean = True
         Try
             Dim c = CreateClient()
-            bSuccess = AuthenticateUser(c, sErr)
-            If c IsNot Nothing Then
-                c.Dispose()
-                c = Nothing
-            End If
+            Try
+                bSuccess = AuthenticateUser(c, sErr)
+            Finally
+                If c IsNot Nothing Then
+                    c.Dispose()
+                    c = Nothing
+                End If
+            End Try
         Catch ex As Exception
             bSuccess = False
             sErr = ex.Message
