@@ -4,6 +4,7 @@ Public Class frmPaxtonSetup
     Private m_dbConnInternal As Ralvaria.Utilities.cDb = Nothing
     Private m_bLoadingForm As Boolean = False
     Private m_testPaxton As PaxtonDataManager
+    Private m_tmrNotification As System.Threading.Timer
 
     Private Sub frmPaxtonSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' While this flag is set, ItemCheck schedules no rebuild, so checking saved doors here
@@ -68,8 +69,8 @@ Public Class frmPaxtonSetup
             End If
         End If
 
-        ' This writes the form values into the Hashtable the caller passed in, so that table holds
-        ' them even if Cancel closes the dialog.
+        ' This writes the form values into the form's copy of the caller's Hashtable; the caller's
+        ' table receives them only when OK closes the dialog.
         CreateOrLoadTestConnect()
 
         m_bLoadingForm = False
@@ -81,12 +82,20 @@ Public Class frmPaxtonSetup
     ''' </summary>
     Public Function ShowFrm(ByRef htOptions As Hashtable, ByVal db As Ralvaria.Utilities.cDb) As DialogResult
 
-        m_htOptions = htOptions
+        m_htOptions = If(htOptions Is Nothing, Nothing, CType(htOptions.Clone(), Hashtable))
         m_dbConnInternal = db
 
         Dim dr As DialogResult = Me.ShowDialog()
 
-        htOptions = m_htOptions
+        If dr = System.Windows.Forms.DialogResult.OK Then
+            If htOptions Is Nothing Then
+                htOptions = m_htOptions
+            Else
+                For Each oKey As Object In m_htOptions.Keys
+                    htOptions.Item(oKey) = m_htOptions.Item(oKey)
+                Next
+            End If
+        End If
 
         Return dr
     End Function
@@ -96,7 +105,7 @@ Public Class frmPaxtonSetup
             ' ItemCheck fires before the new check state is applied, so CheckedItems would still
             ' show the old set here. A one-shot timer with a 20 ms delay reads it after the
             ' change.
-            Dim sNotification As New System.Threading.Timer(New System.Threading.TimerCallback(AddressOf DelayEvaluateCheckedItemsMonitor), Nothing, 20, System.Threading.Timeout.Infinite)
+            m_tmrNotification = New System.Threading.Timer(New System.Threading.TimerCallback(AddressOf DelayEvaluateCheckedItemsMonitor), Nothing, 20, System.Threading.Timeout.Infinite)
         End If
     End Sub
 
