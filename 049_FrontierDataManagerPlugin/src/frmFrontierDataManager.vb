@@ -155,10 +155,11 @@ Public Class frmFrontierDataManager
         m_htOptions = htOptions
         m_dbConn = db
         Dim result As DialogResult = Me.ShowDialog()
-        ' The caller's table is replaced even when the dialog is cancelled, because Load has
-        ' already rebuilt m_htOptions from the fields. Callers should check the result before
-        ' using htOptions.
-        htOptions = m_htOptions
+        ' The caller's table is replaced only when the dialog is accepted with OK. Callers should
+        ' check the result before using htOptions.
+        If result = System.Windows.Forms.DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
         Return result
     End Function
 
