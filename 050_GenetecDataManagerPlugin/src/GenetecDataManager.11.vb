@@ -61,6 +61,7 @@ Partial Public Class GenetecDataManager
         Dim _conn As DbConnection = Nothing
         Dim _trans As DbTransaction = Nothing
         Dim iLoopCount As Integer = 0
+        Dim bChildReadFailed As Boolean = False
         Try
             RaiseLoggedEvent("Start Update " & sXPETableName & ":  " & Now.ToLongTimeString, Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             ' Cardholders always need the custom field service for GenetecMapUser, even when no
@@ -128,7 +129,7 @@ Partial Public Class GenetecDataManager
                             basedata = GenetecMapUser(ch, customFieldService)
                             If ch IsNot Nothing Then
                                 ' Any failure while reading the picture or access rules is
-                                ' swallowed, so the cardholder record is still passed on, possibly
+                                ' logged and not rethrown, so the cardholder record is still passed on, possibly
                                 ' without its picture or memberships.
                                 Try
                                     If ch.Picture IsNot Nothing Then
@@ -167,6 +168,8 @@ Partial Public Class GenetecDataManager
                                     End If
 
                                 Catch ex As Exception
+                                    bChildReadFailed = True
+                                    RaiseLoggedEvent("Error reading picture or access rules for cardholder " & ch.Guid.ToString & ": " & GetExceptionText(ex), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
                                 End Try
                             End If
                         ElseIf mapDataFunctionWithCustomField IsNot Nothing Then
@@ -228,8 +231,6 @@ Partial Public Class GenetecDataManager
                             End If
                         End If
 
-                        iLoopCount += 1
-
                     Next
                     ' Batches are passed on page by page, before the transaction is committed.
                     If lstGenericRecords.Count > 0 Then
@@ -247,6 +248,8 @@ Partial Public Class GenetecDataManager
                         lstGroupsUsers.Clear()
                     End If
 
+                Else
+                    Throw New Exception("Genetec " & tEntityType.ToString & " query failed on page " & qryEntityConfig.Page)
                 End If
             Loop
 
@@ -260,7 +263,7 @@ Partial Public Class GenetecDataManager
                 lstValidFrom.Clear()
             End If
 
-            If lstValidUntil.Count > 0 Then
+            If lstValidUntil.Count > 0 AndAlso Not bChildReadFailed Then
                 'Images don't have soft deletes, I just need to remove the ones that are no longer needed.
                 Dim lstDeleted As List(Of BaseData) = GetDeletedRecords("pictures", lstValidUntil, True)
                 If lstDeleted.Count > 0 Then RaisePicturesRemoved(lstDeleted)
@@ -268,7 +271,7 @@ Partial Public Class GenetecDataManager
             End If
 
 
-            If lstGroupsUsersKeys.Count > 0 Then
+            If lstGroupsUsersKeys.Count > 0 AndAlso Not bChildReadFailed Then
                 Dim lstDeleted As List(Of BaseData) = GetDeletedRecords("groups_users", lstGroupsUsersKeys, True)
                 If lstDeleted.Count > 0 Then RaiseGroupsUsersRemoved(lstDeleted)
                 lstGroupsUsersKeys.Clear()
@@ -352,6 +355,8 @@ End Sub)
             End While
         Catch ex As Exception
             success = False
+        Finally
+            If bmpFace IsNot Nothing Then bmpFace.Dispose()
         End Try
 
         Return success
