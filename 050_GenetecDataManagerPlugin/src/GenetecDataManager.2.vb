@@ -54,7 +54,7 @@ Partial Public Class GenetecDataManager
 
             ' A schedule that threw is missing from lstTimezones, so checking deletions after
             ' a failure would remove a timezone that still exists at the source.
-            If bAllWorked Then 'check for deletions before raising update
+            If bAllWorked AndAlso result.Success Then 'check for deletions before raising update
                 Dim lstDeletedTimezones As List(Of BaseData) = GetDeletedRecords("timezones", lstTimezones, True, Nothing)
                 If lstDeletedTimezones.Count > 0 Then
                     RaiseTimezonesRemoved(lstDeletedTimezones)
@@ -283,8 +283,8 @@ Partial Public Class GenetecDataManager
                         If conn IsNot Nothing Then
                             If conn.State <> ConnectionState.Closed Then
                                 conn.Close()
-                                conn.Dispose()
                             End If
+                            conn.Dispose()
                             conn = Nothing
                         End If
                     End Try
