@@ -109,21 +109,30 @@ Partial Public Class GenetecDataManager
                         pGUser.external_id = p.external_id
                         lstPics.Add(pGUser)
                     Catch ex As Exception
+                        RaiseLoggedEvent("Error reading picture for cardholder " & ch.Guid.ToString & ": " & GetExceptionText(ex, 25), Logging.LOG_TYPE.Error)
+                        Dim pKeep As New BaseData
+                        pKeep.external_id = GetExternalIDPrefix() + ch.Guid.ToString
+                        lstPics.Add(pKeep)
                     End Try
                 End If
 
+                If u Is Nothing Then Continue For
                 Dim currentZone As String = ""
+                Dim iGUStart As Integer = lstGUsers.Count
+                Dim iRGStart As Integer = lstRGUsers.Count
+                Dim bUserResult As Boolean = True
+                Dim bLocalTrans As Boolean = False
                 Try
                     ' Outside software events, each cardholder's group lookup gets its own
                     ' transaction when none is open. The Finally below disposes it and sets it to
                     ' Nothing, so the next cardholder begins a fresh one.
-                    If bIsSoftwareEvent = False AndAlso trans Is Nothing Then trans = conn.BeginTransaction()
+                    If bIsSoftwareEvent = False AndAlso trans Is Nothing Then trans = conn.BeginTransaction() : bLocalTrans = True
 
                     Dim sExternalID As String = GetExternalIDPrefix() + u.external_id.ToString
                     Dim sSQLLookup As String = "SELECT external_id FROM groups_users WHERE external_data = '" & sExternalID.Replace("'", "''") & "' AND deleted_at IS NULL"
                     Dim rows As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQLLookup, conn, trans, sResult)
                     If rows Is Nothing Then
-                        bResult = False
+                        bUserResult = False
                         RaiseLoggedEvent("DB Lookup Failed for existing groups_users for user with external_id " & sExternalID, Logging.LOG_TYPE.Error)
                     ElseIf rows.Count = 0 Then
                         RaiseLoggedEvent("No existing groups_users found for user with external_id " & sExternalID, Logging.LOG_TYPE.Debug)
@@ -139,38 +148,40 @@ Partial Public Class GenetecDataManager
                         Next
                     End If
 
-                    ' bResult is never reset inside the loop, so one failed lookup skips the
-                    ' access-rule step for every later cardholder too, and the method returns
-                    ' False.
-                    If bResult = True Then bResult = GetCardholdersAccessRules(lstGUsers, lstRGUsers, ch, lstUserExts, sResult, conn, trans)
+                    ' A failed lookup skips the access-rule step for this cardholder only, and the
+                    ' method returns False.
+                    If bUserResult = True Then bUserResult = GetCardholdersAccessRules(lstGUsers, lstRGUsers, ch, lstUserExts, sResult, conn, trans)
+                    If bUserResult = False Then bResult = False
 
                     If bIsSoftwareEvent = True Then
-                        If bResult = True Then
-                            If lstGUsers IsNot Nothing AndAlso lstGUsers.Count > 0 Then
-                                For Each gu As GroupUserData In lstGUsers
+                        If bUserResult = True Then
+                            If lstGUsers IsNot Nothing AndAlso lstGUsers.Count > iGUStart Then
+                                For Each gu As GroupUserData In lstGUsers.GetRange(iGUStart, lstGUsers.Count - iGUStart)
                                     u.lstDependencies.Add(New BaseDataDependency("user_id", gu, ""))
                                 Next
-                                lstGroupsUsers.AddRange(lstGUsers)
+                                lstGroupsUsers.AddRange(lstGUsers.GetRange(iGUStart, lstGUsers.Count - iGUStart))
                             End If
-                            If lstRGUsers IsNot Nothing AndAlso lstRGUsers.Count > 0 Then
-                                For Each rgu As GroupUserData In lstRGUsers
+                            If lstRGUsers IsNot Nothing AndAlso lstRGUsers.Count > iRGStart Then
+                                For Each rgu As GroupUserData In lstRGUsers.GetRange(iRGStart, lstRGUsers.Count - iRGStart)
                                     ' Memberships to remove go out in the same list as new ones,
                                     ' marked by a UTC deleted_at.
                                     rgu.deleted_at = DateTime.UtcNow
                                 Next
-                                lstGroupsUsers.AddRange(lstRGUsers)
+                                lstGroupsUsers.AddRange(lstRGUsers.GetRange(iRGStart, lstRGUsers.Count - iRGStart))
                             End If
                         End If
                     End If
-                    If bIsSoftwareEvent = False AndAlso trans IsNot Nothing Then trans.Commit()
+                    If bLocalTrans Then trans.Commit()
                 Catch ex As Exception
-                    If bIsSoftwareEvent = False AndAlso trans IsNot Nothing Then trans.Rollback()
+                    bResult = False
+                    RaiseLoggedEvent("Error reading groups_users for cardholder " & ch.Guid.ToString & ": " & GetExceptionText(ex, 25), Logging.LOG_TYPE.Error)
+                    If bLocalTrans AndAlso trans IsNot Nothing Then trans.Rollback()
                 Finally
-                    If bIsSoftwareEvent = False AndAlso trans IsNot Nothing Then trans.Dispose() : trans = Nothing
+                    If bLocalTrans AndAlso trans IsNot Nothing Then trans.Dispose() : trans = Nothing
                 End Try
 
-                If lstGUsers.Count > 0 Then
-                    For Each gu As GroupUserData In lstGUsers
+                If bIsSoftwareEvent = False AndAlso lstGUsers.Count > iGUStart Then
+                    For Each gu As GroupUserData In lstGUsers.GetRange(iGUStart, lstGUsers.Count - iGUStart)
                         u.lstDependencies.Add(New BaseDataDependency("user_id", gu, ""))
                     Next
                 End If
@@ -384,7 +395,7 @@ Partial Public Class GenetecDataManager
             qry.EntityTypeFilter.Add(tEntityType)
             qry.DownloadAllRelatedData = m_bDownloadRelatedData
             Dim result As QueryCompletedEventArgs = qry.Query()
-            ' If the query fails or returns Nothing, no records change and True is still returned.
+            ' If the query fails or returns Nothing, no records change and False is returned.
             If (result IsNot Nothing AndAlso result.Success) Then
                 Dim sResult As String = ""
                 ' The connection is passed down so the inner method does not open its own, and is
@@ -395,6 +406,9 @@ Partial Public Class GenetecDataManager
                     lstGuids.Add(cardrow(0))
                 Next
                 bResult = UpdateGenericGenetecTableFromListOfEntityGuids(tEntityType, lstGuids, sXPETableName, mapDataFunction, mapRelatedDataFunction, mapDualDataFunction, mapJoinTableFromSingleRecord, mapWithHTLookup, mapWithLoop, htLookup, updatedFunction, deletedFunction, True, False, Nothing, conn, oTrans)
+            Else
+                bResult = False
+                RaiseLoggedEvent("Entity configuration query failed for " & sXPETableName, Logging.LOG_TYPE.Error)
             End If
             ' Inner errors are logged there and come back as False, so this commit still runs for
             ' rows written before the error.
