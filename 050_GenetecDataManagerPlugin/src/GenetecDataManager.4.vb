@@ -256,7 +256,7 @@ Partial Public Class GenetecDataManager
                 End If
 
                 If bMapped = False Then
-                    dn.user_id = g_dbConn.GetIDFromField(dn.external_data, "users", "external_id", 1, False, conn, trans, False)
+                    dn.user_id = g_dbConn.GetIDFromField(dn.external_data, "users", "external_id", -1, False, conn, trans, False)
                 End If
 
                 If geneCredential.Status IsNot Nothing AndAlso geneCredential.Status.State = CredentialState.Active AndAlso geneCredential.Cardholder IsNot Nothing AndAlso geneCredential.Cardholder.Status.State = CardholderState.Active Then
@@ -274,7 +274,7 @@ Partial Public Class GenetecDataManager
                 If geneCredential.Status IsNot Nothing Then
                     dn.activation_date = geneCredential.Status.ActivationDate
                     dn.expiration_date = geneCredential.Status.ExpirationDate
-                    If dn.invalid = "" Then
+                    If dn.invalid = "" AndAlso geneCredential.Status.ExpirationDate <> Date.MinValue Then
                         If geneCredential.Status.ExpirationDate < Now Then
                             dn.invalid = "expired"
                         Else

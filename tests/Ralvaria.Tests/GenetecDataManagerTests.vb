@@ -10,7 +10,8 @@ Imports Xunit
 Public Class GenetecDataManagerTests
 
     ' The Security Center Directory (stubs/Genetec) as a JSON file: Ada (photo, Wiegand 26 card 12/1001) and Alan (CSN
-    ' card 1234ABCD) on access rule "Staff" (schedule "Office hours", both sides of door "Front"), custom event "XPE Granted".
+    ' card 1234ABCD) on access rule "Staff" (schedule "Office hours", both sides of door "Front"), custom event "XPE Granted";
+    ' a spare card 12/1002 belongs to no one.
     Private Shared Function NewDirectory() As String
         Dim sFile = Path.Combine(Path.GetTempPath(), "gsc_" & Guid.NewGuid().ToString("N") & ".json")
         File.WriteAllText(sFile, "{""users"":[{""name"":""admin"",""password"":""pw""}], ""custom_events"":[{""id"":101,""name"":""XPE Granted""}], ""entities"":[
@@ -18,6 +19,7 @@ Public Class GenetecDataManagerTests
           {""guid"":""00000000-0000-0000-0000-0000000000a2"",""type"":""Cardholder"",""name"":""Alan"",""first_name"":""Alan"",""last_name"":""Turing"",""access_rules"":[""00000000-0000-0000-0000-0000000000e1""]},
           {""guid"":""00000000-0000-0000-0000-0000000000c1"",""type"":""Credential"",""name"":""Ada card"",""cardholder"":""00000000-0000-0000-0000-0000000000a1"",""format"":{""kind"":""standard"",""facility"":12,""card"":1001}},
           {""guid"":""00000000-0000-0000-0000-0000000000c2"",""type"":""Credential"",""name"":""Alan card"",""cardholder"":""00000000-0000-0000-0000-0000000000a2"",""format"":{""kind"":""csn32"",""card"":305441741}},
+          {""guid"":""00000000-0000-0000-0000-0000000000c3"",""type"":""Credential"",""name"":""Spare card"",""format"":{""kind"":""standard"",""facility"":12,""card"":1002}},
           {""guid"":""00000000-0000-0000-0000-0000000000e1"",""type"":""AccessRule"",""name"":""Staff"",""members"":[""00000000-0000-0000-0000-0000000000a1"",""00000000-0000-0000-0000-0000000000a2""],
            ""access_points"":[""00000000-0000-0000-0000-0000000000b1"",""00000000-0000-0000-0000-0000000000b2""],""schedule"":""00000000-0000-0000-0000-0000000000f1""},
           {""guid"":""00000000-0000-0000-0000-0000000000f1"",""type"":""Schedule"",""name"":""Office hours"",""coverage"":{""start"":""08:00"",""end"":""17:00"",""days"":[1,2,3,4,5]}},
