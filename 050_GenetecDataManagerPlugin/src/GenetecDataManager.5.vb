@@ -460,11 +460,11 @@ Partial Public Class GenetecDataManager
                         If geneDoorSide.AccessPointSide = AccessPointSide.Alpha Or geneDoorSide.AccessPointSide = AccessPointSide.In Then
                             door.external_data = geneDoorSide.Guid.ToString
                             door.external_entry_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iDoorSide.ToString, "readers", "external_id",
-                                                                                    1, False, conn, trans, False)
+                                                                                    -1, False, conn, trans, False)
                         ElseIf geneDoorSide.AccessPointSide = AccessPointSide.Omega Or geneDoorSide.AccessPointSide = AccessPointSide.Out Then
                             door.paired_external_data = geneDoorSide.Device.ToString
                             door.external_exit_reader_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & iDoorSide.ToString, "readers", "external_id",
-                                                                                1, False, conn, trans, False)
+                                                                                -1, False, conn, trans, False)
                         End If
                     Next
                     'THIS IS ONLY FOR KISI!!!!!!!!!!
