@@ -100,6 +100,7 @@ Partial Public Class GenetecDataManager
 
             For Each row As DataRow In dt.Rows
                 Dim obj As Object = Nothing
+                sErr = ""
                 Try
                     Dim iType As Integer = NullToInteger(row("type"), -1)
                     Dim sSerializedData As String = NullToString(row("serialized_data"), "")
@@ -123,9 +124,9 @@ Partial Public Class GenetecDataManager
                     If bProcessed Then
                         htRecordsToMarkAsProcessed(NullToInteger(row("id"), -1)) = _list
                     Else
-                        ' With a NULL retry_count, a failed process stores -1 + 1 = 0, while a
-                        ' failed deserialization below stores 0 + 1 = 1.
-                        Dim iRetryCount As Integer = NullToInteger(row("retry_count"), -1)
+                        ' With a NULL retry_count, a failed process stores 0 + 1 = 1, as does a
+                        ' failed deserialization below.
+                        Dim iRetryCount As Integer = NullToInteger(row("retry_count"), 0)
                         Dim kv = New KeyValuePair(Of Integer, String)(iRetryCount + 1, sErr)
                         htErrorsToUpdate(NullToInteger(row("id"), -1)) = kv
                     End If
