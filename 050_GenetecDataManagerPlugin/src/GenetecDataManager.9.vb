@@ -38,6 +38,8 @@ Partial Public Class GenetecDataManager
                         bDone = True
                         bSuccess = True
                     End If
+                Else
+                    bDone = True
                 End If
 
             Loop
@@ -48,6 +50,7 @@ Partial Public Class GenetecDataManager
             bSuccess = False
             m_bLoadingEntities = False
             sError = "Exception in caching entities: " & GetExceptionText(ex, 25)
+            AddHandler _sdk.EntitiesAdded, AddressOf EntitiesAddedEventHandler
         End Try
 
         If bSuccess Then
