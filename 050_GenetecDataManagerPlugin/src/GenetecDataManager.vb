@@ -239,7 +239,7 @@ Partial Public Class GenetecDataManager
                         ' whole bytes. For example, 32 bits gives 8 characters. The padding
                         ' and trimming below force carrier_len_hex to exactly this many
                         ' characters.
-                        carr_len = carrier_len / 4
+                        carr_len = carrier_len \ 4
                         If carrier_len Mod 4 > 0 Then
                             carr_len += 1
                         End If
@@ -436,7 +436,7 @@ Partial Public Class GenetecDataManager
                     End If
                 End If
 
-                If m_iCardholderEventID <> -1 OrElse m_iCardholderEventDeniedID <> -1 Then
+                If (obj.entry_granted AndAlso m_iCardholderEventID <> -1) OrElse (Not obj.entry_granted AndAlso m_iCardholderEventDeniedID <> -1) Then
                     ' A cardholder with no external id gets no cardholder event. The
                     ' credential event below still runs.
                     Dim sCardholderGUID As String = RemoveDMPrefix(g_dbConn.GetFieldFromID(obj.user_id, "users", "external_id",,,,, , True))
@@ -463,7 +463,7 @@ Partial Public Class GenetecDataManager
                 End If
 
 
-                If m_iCredentialEventID <> -1 OrElse m_iCredentialEventDeniedID <> -1 Then
+                If (obj.entry_granted AndAlso m_iCredentialEventID <> -1) OrElse (Not obj.entry_granted AndAlso m_iCredentialEventDeniedID <> -1) Then
                     Dim sCredentialGUID As String = RemoveDMPrefix(g_dbConn.GetFieldFromID(obj.badge_id, "badges", "external_id",,,,, , True))
                     If Not String.IsNullOrEmpty(sCredentialGUID) Then
                         badge = New Guid(sCredentialGUID)
