@@ -21,11 +21,11 @@ Public Class SerializableSWEvent
 		' private disposedValue is left out.
 		For Each fieldinfo As System.Reflection.FieldInfo In Me.GetType().GetFields()
 			Dim o As Object = fieldinfo.GetValue(Me)
-			If (TypeOf o Is List(Of String)) Then
+			If (TypeOf o Is List(Of String)) OrElse (TypeOf o Is List(Of Guid)) Then
 
 				sOut += "&" + fieldinfo.Name & "="
-				For Each item As String In o
-					sOut += item + "," & vbCrLf
+				For Each item As Object In CType(o, System.Collections.IEnumerable)
+					sOut += item.ToString() + "," & vbCrLf
 				Next
 
 			Else
