@@ -161,12 +161,12 @@ Namespace EventSubscriber
 
         ''' <summary>
         ''' Needs a connection already created by GetWebEventBridgeProxy. If there is none, the
-        ''' failure is caught and False is returned. Start is not awaited before StartReceiving
+        ''' failure is caught and False is returned. Start is awaited before StartReceiving
         ''' runs.
         ''' </summary>
         Public Function ConnectionStart() As Boolean
             Try
-                connection.Start()
+                connection.Start().Wait()
                 Return StartReceiving()
             Catch ex As Exception
                 Return False
