@@ -287,6 +287,16 @@ Partial Public Class OnGuardDataManager
 
                     Loop While (iNoDataCount <= m_LargeDataFailureCount)
 
+                    If moTestCollection IsNot Nothing Then
+                        moTestCollection.Dispose()
+                        moTestCollection = Nothing
+                    End If
+
+                    If mosSearcher IsNot Nothing Then
+                        mosSearcher.Dispose()
+                        mosSearcher = Nothing
+                    End If
+
                 Else
                     Dim mosScope As System.Management.ManagementScope = TestScopeConnect(sError)
 
@@ -380,12 +390,16 @@ Partial Public Class OnGuardDataManager
                         bOK = False
                     End Try
 
+                    moTestCollection.Dispose()
+                    moTestCollection = Nothing
+
                     RaiseLoggedEvent("Lnl_Person " & iCount, LOG_TYPE.INFORMATION)
 
                     ' Returning here publishes nothing and reaches no removal step, so an
                     ' empty source never removes users.
                     If iCount = 0 Then
                         RaiseLoggedEvent("No Results Found in Lenel. Doing Nothing. ", LOG_TYPE.CRITICAL)
+                        mosSearcher.Dispose()
                         Return False
                     End If
 
