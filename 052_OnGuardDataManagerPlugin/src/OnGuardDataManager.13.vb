@@ -35,6 +35,7 @@ Partial Public Class OnGuardDataManager
         Dim lst_str As New List(Of String)
         Dim lst_obj As New List(Of Object)
         Dim i As Integer = 0
+        Dim bOpenedConn As Boolean = False
 
         Try
             If conn Is Nothing Then
@@ -42,6 +43,7 @@ Partial Public Class OnGuardDataManager
                 conn = g_dbConn.CreateDbConnection("")
 
                 conn.Open()
+                bOpenedConn = True
             End If
 
             ' The version and create statement are registered before CreateTableIfNecessary reads
@@ -75,8 +77,9 @@ Partial Public Class OnGuardDataManager
                 RaiseLoggedEvent("Management Query:  " & sWMIQuery, LOG_TYPE.DEBUG)
 
                 Dim oquery As New ObjectQuery(sWMIQuery)
-                Dim searcher1 As New ManagementObjectSearcher(wmiScope, oquery)
-                aaData = searcher1.Get()
+                Using searcher1 As New ManagementObjectSearcher(wmiScope, oquery)
+                    aaData = searcher1.Get()
+                End Using
 
 
 
@@ -131,6 +134,13 @@ Partial Public Class OnGuardDataManager
             ' Errors are returned through sErr and are not logged here.
             sErr = GetExceptionText(ex, 25)
             Return False
+        Finally
+            If TypeOf aaData Is ManagementObjectCollection Then
+                DirectCast(aaData, ManagementObjectCollection).Dispose()
+            End If
+            If bOpenedConn AndAlso conn IsNot Nothing Then
+                conn.Dispose()
+            End If
         End Try
 
         Return True
@@ -511,7 +521,7 @@ Partial Public Class OnGuardDataManager
                     Return True
                 Else
                     If (m_bUseOpenAccess) Then
-                        bRet = AddListOfOnGuardUsersToHTBySQL(htOnGuardUsers, sSQLIter, True, sErr)
+                        bRet = AddListOfOnGuardUsersToHTBySQL(htOnGuardUsers, sSQL2, True, sErr)
                     Else
                         sSQLIter = sSQL
                         bRet = AddListOfOnGuardUsersToHTBySQL(htOnGuardUsers, sSQLIter, False, sErr)
