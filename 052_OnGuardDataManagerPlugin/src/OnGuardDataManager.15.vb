@@ -148,15 +148,15 @@ Partial Public Class OnGuardDataManager
         Dim currentpage As Integer = 0
         Dim tempthreadCount As Integer = 0
 
+        If m_iThreadCount < 1 Then
+            m_iThreadCount = 1
+        End If
+
         ' The method never starts more workers than there are pages.
         If iTotalPagecount >= m_iThreadCount Then
             tempthreadCount = m_iThreadCount
         Else
             tempthreadCount = iTotalPagecount
-        End If
-
-        If m_iThreadCount < 1 Then
-            m_iThreadCount = 1
         End If
 
         For i As Integer = 1 To tempthreadCount
@@ -218,6 +218,7 @@ Partial Public Class OnGuardDataManager
             ' only after its completion callback runs on the synchronization context captured
             ' by RunWorkerAsync. So this method must not run on a Windows Forms UI thread, or
             ' the loop never ends.
+            bSyncComplete = True
             For Each backgroundWorker1 As BackgroundWorker In listBackgroundWorkers
                 ' Cancellation reaches only the workers checked before the first busy one in
                 ' each pass. The rest get CancelAsync on later passes.
@@ -366,13 +367,13 @@ Partial Public Class OnGuardDataManager
 
         Dim currentpage As Integer = 0
         Dim tempthreadCount As Integer = 0
+        If m_iThreadCount < 1 Then
+            m_iThreadCount = 1
+        End If
         If iPageCount >= m_iThreadCount Then
             tempthreadCount = m_iThreadCount
         Else
             tempthreadCount = iPageCount
-        End If
-        If m_iThreadCount < 1 Then
-            m_iThreadCount = 1
         End If
         If m_bEnableOccupancyDebug Then
             RaiseLoggedEvent("Starting Multithreading Sync", LOG_TYPE.DEBUG)
@@ -474,6 +475,7 @@ Partial Public Class OnGuardDataManager
             ' This is the same blocking poll as in GetOpenAccessDataMultiThreaded, so it must
             ' not run on a UI thread. bSyncComplete becomes True only when every worker is
             ' idle.
+            bSyncComplete = True
             For Each backgroundWorker1 As BackgroundWorker In listBackgroundWorkers
                 If m_bCancelSync Then
                     If m_bEnableOccupancyDebug Then

@@ -61,10 +61,12 @@ Public Class OnGuardDataManagerTests
             Dim guid As Guid
             Dim ht = Settings(PORT + 1)
             ht("id_prefix") = "OG" : ht("get_activities") = True : ht("sync_dm_activities") = True
+            ht("thread_count") = 0 ' a stored 0 downloads on one thread
             Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
             ' The server's status poll makes the data manager's OpenAccess client before any sync.
             Assert.True(edm.GetConnectedStatus(guid, ""))
-            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync) AndAlso edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Dim tSync = Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(tSync.Wait(60000) AndAlso tSync.Result AndAlso edm.RunSyncNow(guid, SyncType.DMActivitySync))
             Assert.Equal("Ada Front Lobby", String.Join(" ", Rows("SELECT u.first_name, r.name, z.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN readers r ON r.id = a.reader_id JOIN zones z ON z.id = a.zone_end_id").Rows.Cast(Of DataRow).Single().ItemArray))
             Assert.Equal({"Ada Lovelace", "Alan Turing"}, Rows("SELECT first_name || ' ' || last_name AS n FROM users WHERE external_id IS NOT NULL ORDER BY external_id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("n"))))
             Assert.Equal("1001 E1 ;1002 E2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.employee_no, b.invalid FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow).Select(Function(r) r("badge_no") & " " & r("employee_no") & " " & r("invalid"))))
