@@ -85,7 +85,7 @@ Partial Public Class OnGuardDataManager
                             ' The local UTC offset is appended to the timestamp below.
                             Dim expiredDays As Date = Now.AddDays(-1 * m_iFilterExpiredCardholdersDays)
 
-                            sbBadgeTypeFilter.Append($" DEACTIVATE > ""{expiredDays.ToString(ISO_8601_FORMAT)}{DateTimeOffset.Now.Offset.ToString}""")
+                            sbBadgeTypeFilter.Append($" DEACTIVATE > ""{expiredDays.ToString(ISO_8601_FORMAT)}{expiredDays.ToString("zzz")}""")
                         End If
                     End If
 
@@ -425,7 +425,9 @@ Partial Public Class OnGuardDataManager
             Next
 
             ' Deleted zones are worked out from the full mapped list before any event is raised.
-            lstDeletedZones = GetDeletedRecords("zones", lstZones, True, connTempTables)
+            If lstZones.Count > 0 Then
+                lstDeletedZones = GetDeletedRecords("zones", lstZones, True, connTempTables)
+            End If
 
             If lstDeletedZones.Count > 0 Then
                 ' Removals are raised before updates. An exception before this point raises
