@@ -311,16 +311,18 @@ Partial Public Class OnGuardDataManager
 
         'Create a "Camp Access" assignment if group is found
         Dim adgroup As GroupData = lstGroups.FirstOrDefault(Function(gd) gd.name = "Camp Access")
-        Dim aurow As New Ralvaria.Models.GroupUserData With {.group_id = adgroup.id}
+        If adgroup IsNot Nothing Then
+            Dim aurow As New Ralvaria.Models.GroupUserData With {.group_id = adgroup.id}
 
-        aurow.external_data = sBadgeExternalID
-        aurow.user_id = iUserID
+            aurow.external_data = sBadgeExternalID
+            aurow.user_id = iUserID
 
-        ' Example: group external id "17" and badge "B42" give "17:B42".
-        aurow.external_id = adgroup.external_id & ":" & sBadgeExternalID
+            ' Example: group external id "17" and badge "B42" give "17:B42".
+            aurow.external_id = adgroup.external_id & ":" & sBadgeExternalID
 
-        'This has to always be added no matter what for the group to work later
-        lstAssignments.Add(aurow)
+            'This has to always be added no matter what for the group to work later
+            lstAssignments.Add(aurow)
+        End If
 
         ' UDF ids stay -1 for names not found in lstUDFs.
         For Each oUDFData In lstUDFs
@@ -356,6 +358,7 @@ Partial Public Class OnGuardDataManager
 
             'Create an "All Access" assignment if group is found
             Dim ctgroup As GroupData = lstGroups.FirstOrDefault(Function(gd) gd.name = "All Access")
+            If ctgroup Is Nothing Then Return lstAssignments
             Dim cturow As New Ralvaria.Models.GroupUserData With {.group_id = ctgroup.id, .user_id = iUserID}
 
             cturow.external_data = sBadgeExternalID
@@ -403,6 +406,11 @@ Partial Public Class OnGuardDataManager
 
         sSQL = "SELECT * FROM udfs where udfs.name IN ('M1','M2','MEDICAL')"
         Dim dataUDFs As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, Nothing, sErr)
+
+        If dataUDFs Is Nothing Then
+            RaiseLoggedEvent("UDFs Table Lookup Failed:" & sErr, LOG_TYPE.WARNING)
+            Return lstUDFs
+        End If
 
         For Each dr As DataRow In dataUDFs
             lstUDFs.Add(New UDFData(dr))
