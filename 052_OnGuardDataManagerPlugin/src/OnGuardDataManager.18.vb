@@ -330,7 +330,7 @@ Partial Public Class OnGuardDataManager
           blnRet = False
         End If
 
-        If (blnRet = False) Then
+        If (scope Is Nothing) Then
           Return blnRet
         End If
 
