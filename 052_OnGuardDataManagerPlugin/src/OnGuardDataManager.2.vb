@@ -113,6 +113,7 @@ Partial Public Class OnGuardDataManager
                     End Try
                     If (lnlvisitorInstance Is Nothing) Then
                         lnlvisitorInstance = lnlvisitorClass.CreateInstance()
+                        bIsNewVisitor = True
                     End If
                 End If
                 Dim allBadges As List(Of BaseData) = New List(Of BaseData)
