@@ -277,6 +277,8 @@ Partial Public Class OnGuardDataManager
                         RaiseLoggedEvent($"Open Access: {sError}", LOG_TYPE.INFORMATION)
                     Catch ex As Exception
                         m_sWMIError = ex.Message
+                        ' The subscription thread below signs in again while there is no session.
+                        RaiseLoggedEvent($"Open Access sign in failed: {m_sWMIError}", LOG_TYPE.ERROR)
                     End Try
                 End If
 
