@@ -335,10 +335,11 @@ Partial Public Class OnGuardDataManager
                 Else
                     If Not (queryobj("ACTIVATE") = "") Then
                         Try
-                            DateTime.TryParse(queryobj("ACTIVATE"), dtActivate)
-                            dtActivate = DateTime.SpecifyKind(dtActivate.ToUniversalTime, DateTimeKind.Unspecified)
+                            If DateTime.TryParse(queryobj("ACTIVATE"), dtActivate) Then
+                                dtActivate = DateTime.SpecifyKind(dtActivate.ToUniversalTime, DateTimeKind.Unspecified)
 
-                            bHasActivate = True
+                                bHasActivate = True
+                            End If
                         Catch ex As Exception
                             bHasActivate = False
                         End Try
@@ -348,9 +349,10 @@ Partial Public Class OnGuardDataManager
 
 
                         Try
-                            DateTime.TryParse(queryobj("DEACTIVATE"), dtDeactivate)
-                            dtDeactivate = DateTime.SpecifyKind(dtDeactivate.ToUniversalTime, DateTimeKind.Unspecified)
-                            bHasDeactivate = True
+                            If DateTime.TryParse(queryobj("DEACTIVATE"), dtDeactivate) Then
+                                dtDeactivate = DateTime.SpecifyKind(dtDeactivate.ToUniversalTime, DateTimeKind.Unspecified)
+                                bHasDeactivate = True
+                            End If
                         Catch ex As Exception
                             bHasDeactivate = False
                         End Try
