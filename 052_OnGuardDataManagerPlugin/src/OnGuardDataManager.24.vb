@@ -50,8 +50,6 @@ Partial Public Class OnGuardDataManager
             finger.user_id = htUser(finger.external_data_2)
         End If
 
-        finger.external_data = queryOBJ("PERSONID")
-
         Return finger
     End Function
 
@@ -340,6 +338,13 @@ Partial Public Class OnGuardDataManager
             End If
 
             If (htUserCustomFields.Count > 0) Then
+                If user.htCustomFields IsNot Nothing Then
+                    For Each oKey In user.htCustomFields.Keys
+                        If Not htUserCustomFields.ContainsKey(oKey) Then
+                            htUserCustomFields(oKey) = user.htCustomFields(oKey)
+                        End If
+                    Next
+                End If
                 user.htCustomFields = htUserCustomFields
             End If
 
