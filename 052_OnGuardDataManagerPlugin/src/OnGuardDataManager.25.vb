@@ -171,7 +171,6 @@ Partial Public Class OnGuardDataManager
                         UVT.vehicle_type_id = htAllVehicleTypes(sSubExternalID)
                     Else
                         v.lstDependencies.Add(New BaseDataDependency("vehicle_type_id", UVT, ""))
-                        u.lstDependencies.Add(New BaseDataDependency("user_id", UVT, ""))
                     End If
                     lstData.Add(UVT)
                 Next
@@ -425,11 +424,11 @@ Partial Public Class OnGuardDataManager
                 Else
                     Dim dt As Date
                     If Not Date.TryParse(sFieldValue, dt) Then
-                        dt = New DateTime(1970, 1, 1, 0, 0, 0, 0)
+                        dt = New DateTime(1970, 1, 1, 0, 0, 0, 0, DateTimeKind.Utc)
                         dt = dt.AddMilliseconds(CDbl(sFieldValue))
                     End If
-                    ' ToUniversalTime treats an Unspecified date as local time. Both parsed
-                    ' values and epoch values are therefore shifted by the local offset.
+                    ' ToUniversalTime treats an Unspecified date as local time. Parsed
+                    ' values are therefore shifted by the local offset; epoch values are already UTC.
                     dt = dt.ToUniversalTime
                     userFieldInfo.SetValue(u, CDate(dt))
                 End If
