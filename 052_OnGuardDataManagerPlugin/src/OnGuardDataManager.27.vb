@@ -66,6 +66,11 @@ Partial Public Class OnGuardDataManager
                 ' The 5-second timeout makes WaitForNextEvent return regularly, so the stop flag
                 ' gets checked.
                 options.Timeout = New TimeSpan(0, 0, 5)
+                Try
+                    If (watcher IsNot Nothing) Then watcher.Dispose()
+                Catch ex As Exception
+
+                End Try
                 ' Access events are queried as their own class. Other types are watched through
                 ' the event class in m_sWatchEvent, narrowed by TargetInstance ISA.
                 If (m_sWatchType = "Lnl_AccessEvent") Then
