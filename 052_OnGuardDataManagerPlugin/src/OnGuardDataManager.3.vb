@@ -228,66 +228,69 @@ Partial Public Class OnGuardDataManager
         ' changing name to imp
         Dim oSensor As ManagementObject = Nothing
         Dim oParams As ManagementBaseObject = Nothing
-        ' The current identity is impersonated for the WMI call, and the Undo at the end reverts
-        ' it on the path that completes the send.
+        ' The current identity is impersonated for the WMI call, and the Undo in the Finally block
+        ' reverts it on every path.
         Dim oContext As WindowsImpersonationContext = WindowsIdentity.GetCurrent.Impersonate()
-
         Try
-            Dim scope As ManagementScope = TestScopeConnect(sErr)
-            If scope Is Nothing Then
-                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
-                Return False
-            End If
 
-            Dim options As ObjectGetOptions = New ObjectGetOptions()
-
-            oSensor = New ManagementObject(scope, scope.Path, options)
-            ' Pointing the path at the class name makes GetMethodParameters and InvokeMethod
-            ' target the SendIncomingEvent method of Lnl_IncomingEvent, not an instance.
-            oSensor.Path.Path = "Lnl_IncomingEvent"
-
-            oParams = oSensor.GetMethodParameters("SendIncomingEvent")
-
-        Catch ex As Exception
-            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
-            sErr = ex.Message
-            Return False
-        End Try
-
-        oParams("Source") = sPanelName
-
-        If sReaderName <> "" Then
-            oParams("Device") = sReaderName
-        Else
-            ' An empty reader name sends a null Device, so the event is attributed to the panel
-            ' alone.
-            oParams("Device") = Nothing
-        End If
-
-        oParams("Description") = sDesc
-        If accessMessage = True Then
-            ' With this flag set, neither grant nor deny is flagged, but BadgeID is still sent for
-            ' access messages.
-            If m_bDontSendAccessGrantOrDeny = False Then
-                If granted Then
-                    oParams("IsAccessGrant") = True
-                Else
-                    oParams("IsAccessDeny") = True
+            Try
+                Dim scope As ManagementScope = TestScopeConnect(sErr)
+                If scope Is Nothing Then
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
+                    Return False
                 End If
+
+                Dim options As ObjectGetOptions = New ObjectGetOptions()
+
+                oSensor = New ManagementObject(scope, scope.Path, options)
+                ' Pointing the path at the class name makes GetMethodParameters and InvokeMethod
+                ' target the SendIncomingEvent method of Lnl_IncomingEvent, not an instance.
+                oSensor.Path.Path = "Lnl_IncomingEvent"
+
+                oParams = oSensor.GetMethodParameters("SendIncomingEvent")
+
+            Catch ex As Exception
+                RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+                sErr = ex.Message
+                Return False
+            End Try
+
+            oParams("Source") = sPanelName
+
+            If sReaderName <> "" Then
+                oParams("Device") = sReaderName
+            Else
+                ' An empty reader name sends a null Device, so the event is attributed to the panel
+                ' alone.
+                oParams("Device") = Nothing
             End If
-            oParams("BadgeID") = sBadgeNo
-        End If
 
-        dt = ts.ToLocalTime()
-        ' A DMTF string carries the UTC offset in minutes, so a local time at UTC+2 ends in +120.
-        Dim sDateString As String = ManagementDateTimeConverter.ToDmtfDateTime(dt)
-        oParams("Time") = sDateString
+            oParams("Description") = sDesc
+            If accessMessage = True Then
+                ' With this flag set, neither grant nor deny is flagged, but BadgeID is still sent for
+                ' access messages.
+                If m_bDontSendAccessGrantOrDeny = False Then
+                    If granted Then
+                        oParams("IsAccessGrant") = True
+                    Else
+                        oParams("IsAccessDeny") = True
+                    End If
+                End If
+                oParams("BadgeID") = sBadgeNo
+            End If
 
-        RaiseLoggedEvent("SendIncomingEvent Data Going to send: " & PrintManagementObject(oParams), LOG_TYPE.DEBUG)
-        oSensor.InvokeMethod("SendIncomingEvent", oParams, Nothing)
+            dt = ts.ToLocalTime()
+            ' A DMTF string carries the UTC offset in minutes, so a local time at UTC+2 ends in +120.
+            Dim sDateString As String = ManagementDateTimeConverter.ToDmtfDateTime(dt)
+            oParams("Time") = sDateString
 
-        oContext.Undo()
-        Return True
+            RaiseLoggedEvent("SendIncomingEvent Data Going to send: " & PrintManagementObject(oParams), LOG_TYPE.DEBUG)
+            oSensor.InvokeMethod("SendIncomingEvent", oParams, Nothing)
+
+            Return True
+        Finally
+            oContext.Undo()
+        End Try
 
     End Function
 
@@ -318,56 +321,59 @@ Partial Public Class OnGuardDataManager
         Dim oSensor As ManagementObject = Nothing
         Dim oParams As ManagementBaseObject = Nothing
         Dim oContext As WindowsImpersonationContext = WindowsIdentity.GetCurrent.Impersonate()
-
         Try
-            Dim scope As ManagementScope = TestScopeConnect(sErr)
-            If scope Is Nothing Then
-                RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
-                Return ACTIVITY_RESULT.ACT_NOT_CONNECTED
-            End If
 
-            Dim options As ObjectGetOptions = New ObjectGetOptions()
-
-            oSensor = New ManagementObject(scope, scope.Path, options)
-            oSensor.Path.Path = "Lnl_IncomingEvent"
-
-            oParams = oSensor.GetMethodParameters("SendIncomingEvent")
-
-        Catch ex As Exception
-            RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
-            sErr = ex.Message
-            Return ACTIVITY_RESULT.ACT_ERR
-        End Try
-
-        oParams("Source") = sPanelName
-
-        If sReaderName <> "" Then
-            oParams("Device") = sReaderName
-        Else
-            oParams("Device") = Nothing
-        End If
-
-        oParams("Description") = sDesc
-        If accessMessage = True Then
-            If m_bDontSendAccessGrantOrDeny = False Then
-                If granted Then
-                    oParams("IsAccessGrant") = True
-                Else
-                    oParams("IsAccessDeny") = True
+            Try
+                Dim scope As ManagementScope = TestScopeConnect(sErr)
+                If scope Is Nothing Then
+                    RaiseLoggedEvent("Failed to create WMI Connection Scope: " & sErr, LOG_TYPE.ERROR)
+                    Return ACTIVITY_RESULT.ACT_NOT_CONNECTED
                 End If
+
+                Dim options As ObjectGetOptions = New ObjectGetOptions()
+
+                oSensor = New ManagementObject(scope, scope.Path, options)
+                oSensor.Path.Path = "Lnl_IncomingEvent"
+
+                oParams = oSensor.GetMethodParameters("SendIncomingEvent")
+
+            Catch ex As Exception
+                RaiseLoggedEvent("Onguard SendIncomingEvent Exception: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+                sErr = ex.Message
+                Return ACTIVITY_RESULT.ACT_ERR
+            End Try
+
+            oParams("Source") = sPanelName
+
+            If sReaderName <> "" Then
+                oParams("Device") = sReaderName
+            Else
+                oParams("Device") = Nothing
             End If
-            oParams("BadgeID") = sBadgeNo
-        End If
 
-        dt = ts.ToLocalTime()
-        Dim sDateString As String = ManagementDateTimeConverter.ToDmtfDateTime(dt)
-        oParams("Time") = sDateString
+            oParams("Description") = sDesc
+            If accessMessage = True Then
+                If m_bDontSendAccessGrantOrDeny = False Then
+                    If granted Then
+                        oParams("IsAccessGrant") = True
+                    Else
+                        oParams("IsAccessDeny") = True
+                    End If
+                End If
+                oParams("BadgeID") = sBadgeNo
+            End If
 
-        RaiseLoggedEvent("SendIncomingEvent Data Going to send: " & PrintManagementObject(oParams), LOG_TYPE.DEBUG)
-        oSensor.InvokeMethod("SendIncomingEvent", oParams, Nothing)
+            dt = ts.ToLocalTime()
+            Dim sDateString As String = ManagementDateTimeConverter.ToDmtfDateTime(dt)
+            oParams("Time") = sDateString
 
-        oContext.Undo()
-        Return ACTIVITY_RESULT.ACT_SENT
+            RaiseLoggedEvent("SendIncomingEvent Data Going to send: " & PrintManagementObject(oParams), LOG_TYPE.DEBUG)
+            oSensor.InvokeMethod("SendIncomingEvent", oParams, Nothing)
+
+            Return ACTIVITY_RESULT.ACT_SENT
+        Finally
+            oContext.Undo()
+        End Try
     End Function
 
     Public Overrides Function ShowSettingsForm() As System.Windows.Forms.DialogResult
