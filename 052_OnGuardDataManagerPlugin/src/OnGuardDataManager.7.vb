@@ -71,7 +71,7 @@ Partial Public Class OnGuardDataManager
                     End If
 
                     ' Create a ManagementObjectSearcher object
-                    searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                    searchers = GetWmiRows(scope, sSQLQuery)
 
 
                 End If
@@ -105,7 +105,7 @@ Partial Public Class OnGuardDataManager
                     End If
 
                     ' Create a ManagementObjectSearcher object
-                    searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                    searchers = GetWmiRows(scope, sSQLQuery)
                 End If
 
                 t = 0
@@ -131,7 +131,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -155,7 +155,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -179,7 +179,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
 
             End If
             t = 0
@@ -213,7 +213,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -273,7 +273,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -300,7 +300,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -328,7 +328,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -364,7 +364,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
             t = 0
             For Each searcher In searchers
@@ -393,7 +393,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
 
             t = 0
@@ -419,7 +419,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
 
             t = 0
@@ -444,7 +444,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 ' Create a ManagementObjectSearcher object
-                searchers = New Management.ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery)).Get()
+                searchers = GetWmiRows(scope, sSQLQuery)
             End If
 
             t = 0
@@ -640,7 +640,10 @@ Partial Public Class OnGuardDataManager
             lstIDs.Clear()
             ' The reader upsert fills lstIDs with PANELREADERKEY values, not IDs, because that is
             ' the column the delete below matches on.
-            bStatus = TempTableReaderUpsert(qListReader, lstIDs, conn, nTran, sErr)
+            If TempTableReaderUpsert(qListReader, lstIDs, conn, nTran, sErr) = False Then
+                bStatus = False
+                Return False
+            End If
             If lstIDs.Count > 0 Then 'Delete anything that has not been updated.
                 Dim rCnt As Integer
                 rCnt = TempTableRemoveHelper("Lnl_Reader", "PANELREADERKEY", lstIDs, 0, conn, nTran, sErr, False, True)
@@ -729,7 +732,10 @@ Partial Public Class OnGuardDataManager
             'Get a list of our approved area numbers (unless we dont limit areas)
             t = 0
             lstIDs.Clear()
-            bStatus = TempTableAccessLevelUpsert(qListAccessLevel, lstIDs, conn, nTran, sErr)
+            If TempTableAccessLevelUpsert(qListAccessLevel, lstIDs, conn, nTran, sErr) = False Then
+                bStatus = False
+                Return False
+            End If
             If lstIDs.Count > 0 Then
                 'Delete anything that has not been updated.
                 Dim rCnt As Integer = TempTableRemoveHelper("Lnl_AccessLevel", "ID", lstIDs, 0, conn, nTran, sErr, False, False)
@@ -740,7 +746,10 @@ Partial Public Class OnGuardDataManager
             lstIDs.Clear()
             ' The assignment upsert fills lstIDs with TEMPKEY values, which the delete below
             ' matches on.
-            bStatus = TempTableAccessLevelReaderAssignmentUpsert(qListAccessLevelReaderAssignment, lstIDs, conn, nTran, sErr)
+            If TempTableAccessLevelReaderAssignmentUpsert(qListAccessLevelReaderAssignment, lstIDs, conn, nTran, sErr) = False Then
+                bStatus = False
+                Return False
+            End If
             If lstIDs.Count > 0 Then
                 'Delete anything that has not been updated.
                 Dim rCnt As Integer = TempTableRemoveHelper("Lnl_AccessLevelReaderAssignment", "TEMPKEY", lstIDs, 0, conn, nTran, sErr, False, True)
@@ -750,7 +759,10 @@ Partial Public Class OnGuardDataManager
             t = 0
             lstIDs.Clear()
 
-            bStatus = TempTableTimezonesUpsert(qListTimezones, lstIDs, conn, nTran, sErr)
+            If TempTableTimezonesUpsert(qListTimezones, lstIDs, conn, nTran, sErr) = False Then
+                bStatus = False
+                Return False
+            End If
             If lstIDs.Count > 0 Then
                 'Delete anything that has not been updated.
                 Dim rCnt As Integer = TempTableRemoveHelper("Lnl_Timezone", "ID", lstIDs, 0, conn, nTran, sErr, False, False)
@@ -760,7 +772,10 @@ Partial Public Class OnGuardDataManager
 
             t = 0
             lstIDs.Clear()
-            bStatus = TempTableTimezoneIntervalUpsert(qListTimezoneInterval, lstIDs, conn, nTran, sErr)
+            If TempTableTimezoneIntervalUpsert(qListTimezoneInterval, lstIDs, conn, nTran, sErr) = False Then
+                bStatus = False
+                Return False
+            End If
             If lstIDs.Count > 0 Then
                 'Delete anything that has not been updated.
                 Dim rCnt As Integer = TempTableRemoveHelper("Lnl_TimezoneInterval", "ID", lstIDs, 0, conn, nTran, sErr, False, True)
@@ -793,6 +808,18 @@ Partial Public Class OnGuardDataManager
 
         ' True only when no step set bStatus to False and no exception was caught.
         Return bStatus
+    End Function
+
+    Private Function GetWmiRows(ByVal scope As ManagementScope, ByVal sSQLQuery As String) As List(Of Object)
+        Dim lstRows As New List(Of Object)
+        Using oSearcher As New ManagementObjectSearcher(scope, New ObjectQuery(sSQLQuery))
+            Using oRows As ManagementObjectCollection = oSearcher.Get()
+                For Each oRow As ManagementBaseObject In oRows
+                    lstRows.Add(oRow)
+                Next
+            End Using
+        End Using
+        Return lstRows
     End Function
 
 #End Region
