@@ -112,6 +112,7 @@ Partial Public Class OnGuardDataManager
             Next
 
         Catch ex As Exception
+            RaiseLoggedEvent("GetCurrentVersions Error: " & ex.Message, Logging.LOG_TYPE.ERROR)
         Finally
             ' The connection is closed and disposed whether or not reading succeeded.
             If conn IsNot Nothing Then
@@ -229,6 +230,7 @@ Partial Public Class OnGuardDataManager
             methodParams.Item("AssignedBadgeID") = sBadgeID
             ' SignVisitIn is invoked only after the visit has been stored by the Put above.
             lVisitInst.InvokeMethod("SignVisitIn", methodParams, Nothing)
+            bRet = True
         Catch ex As Exception
             RaiseLoggedEvent("UpdateOnGuardvisitor Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             sErr = ex.Message
