@@ -59,6 +59,10 @@ Partial Public Class frmOnGuardDataSetup
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         'convert a full set of settings to a hashtable
         BuildOptionsHashTable()
+        If Not m_htOptions.ContainsKey("subscription_description") Then
+            Me.DialogResult = DialogResult.None
+            Return
+        End If
 
         'everything's proper, so our dialog result is 'ok'
         Me.DialogResult = DialogResult.OK
@@ -272,6 +276,10 @@ Partial Public Class frmOnGuardDataSetup
         Me.Cursor = Cursors.WaitCursor
 
         BuildOptionsHashTable()
+        If Not m_htOptions.ContainsKey("subscription_description") Then
+            Me.Cursor = Cursors.Default
+            Exit Sub
+        End If
         CreateOrLoadTestConnect()
         Dim bConnected As Boolean = _testConnect.GetStatus(sError)
         Dim strType As String = ""
@@ -303,9 +311,9 @@ Partial Public Class frmOnGuardDataSetup
         ' ms before the colors revert.
         lblStatus.BackColor = Color.Cyan
         lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        System.Threading.Thread.Sleep(200)
         ' Update paints the highlighted state before the previous color and font are restored.
         Me.Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = clrPrevious
         lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
     End Sub
@@ -447,7 +455,9 @@ Partial Public Class frmOnGuardDataSetup
 
     Private Sub FillComboWithLocalColumns(ByRef cbo As ComboBox, ByVal sTableName As String)
         Dim dt As DataTable = Nothing
-        dt = GetLocalTableStructure(sTableName)
+        Dim conn As System.Data.Common.DbConnection = Nothing
+        dt = GetLocalTableStructure(sTableName, conn)
+        If conn IsNot Nothing Then conn.Dispose()
         ' GetLocalTableStructure never returns Nothing, so the combo is always cleared, and stays
         ' empty when the lookup failed.
         If dt Is Nothing = False Then
@@ -511,6 +521,8 @@ Partial Public Class frmOnGuardDataSetup
             GetLocalTableStructure.Load(dr)
 
         Catch ex As Exception
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
 
     End Function
