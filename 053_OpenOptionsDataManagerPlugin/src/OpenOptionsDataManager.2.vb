@@ -391,6 +391,7 @@ Partial Public Class OpenOptionsDataManager
         Dim blnReturn = True
         Dim blnPartialFetch As Boolean = False
         Dim flexClient As IFlexV1 = Nothing
+        Dim blnAllGoodGroupData As Boolean = True
 
         Dim lsGUData As New List(Of BaseData)
         Dim lsGURemovedData As New List(Of BaseData)
@@ -511,6 +512,8 @@ Partial Public Class OpenOptionsDataManager
                     bGoodGroupData = False
                 End If
 
+                If Not bGoodGroupData Then blnAllGoodGroupData = False
+
                 ' Get deleted removed data
                 If blnPartialFetch And bGoodGroupData Then
 
@@ -553,6 +556,14 @@ Partial Public Class OpenOptionsDataManager
         Catch ex As Exception
             sErr = ex.Message
             blnReturn = False
+        Finally
+            If conn IsNot Nothing Then
+                If conn.State = ConnectionState.Open Then
+                    conn.Close()
+                End If
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
 
         'Anything left unchecked? 
@@ -573,7 +584,7 @@ Partial Public Class OpenOptionsDataManager
         ' Get deleted removed data
         'skip deleted check if we are partial fetching (doing incremental update)
         If blnReturn Then
-            If Not blnPartialFetch Then
+            If Not blnPartialFetch AndAlso blnAllGoodGroupData Then
 
                 'Get deleted GroupsUsers records
                 Dim lsAllRemovedData = GetDeletedRecords("groups_users", lsGUPartial, True, Nothing)
