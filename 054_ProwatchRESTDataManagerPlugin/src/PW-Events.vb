@@ -32,6 +32,7 @@ Public Class ProwatchDataChangeSubscription
             hubConnBuilder.ConfigureLogging(Sub(logging) logging.SetMinimumLevel(Microsoft.Extensions.Logging.LogLevel.Trace).AddConsole().AddEventLog())
         End If
         signalRDataChangeHubConn = hubConnBuilder.Build()
+        AddHandler signalRDataChangeHubConn.Reconnected, AddressOf ResubscribeOnReconnected
     End Sub
     Public Function Subscribe() As Boolean
         ' Returns False on any failure. The error is logged through the callback and never thrown
@@ -69,6 +70,9 @@ Public Class ProwatchDataChangeSubscription
     Private Sub AuditLogDataChangedHandler(al As List(Of AuditLog))
         RaiseEvent OnAuditLogDataChange(al)
     End Sub
+    Private Function ResubscribeOnReconnected(connectionId As String) As Task
+        Return signalRDataChangeHubConn.InvokeAsync("Subscribe", New DataServiceSubscriptionFilter(m_sSignalRDataChangeUserName, New String() {"AuditLog"}))
+    End Function
 
     Private Sub RetrySignalRDataConnection()
         RaiseLoggedEvent("Retrying SignalR Data Changes Connection", Logging.LOG_TYPE.INFORMATION)
@@ -87,6 +91,8 @@ Public Class ProwatchEventSubscription
     Private EventSrvProxy As Microsoft.AspNet.SignalR.Client.IHubProxy = Nothing
     Dim m_sSignalREventsUser As String
     Dim m_sSignalREventsWorkstation As String
+    Private m_sEventsURL As String
+    Private m_bEventsTrace As Boolean
     Public Event OnProwatchEvent(p As PwEvent)
     Private RaiseLoggedEvent As RaiseLoggedEventDelegate = Nothing
     Private m_tReconnectSignalREvents As Thread = Nothing
@@ -95,6 +101,8 @@ Public Class ProwatchEventSubscription
         RaiseLoggedEvent = loggedEventHandler
         m_sSignalREventsUser = sSignalREventsUser
         m_sSignalREventsWorkstation = sSignalREventsWorkstation
+        m_sEventsURL = sURL
+        m_bEventsTrace = bTrace
         signalREventHubConn = New Microsoft.AspNet.SignalR.Client.HubConnection(sURL)
         If (bTrace = True) Then
             signalREventHubConn.TraceLevel = Microsoft.AspNet.SignalR.Client.TraceLevels.All
@@ -110,6 +118,13 @@ Public Class ProwatchEventSubscription
 
     Private Sub StartSignalREventSubscription()
         Try
+            If IsNothing(signalREventHubConn) Then
+                signalREventHubConn = New Microsoft.AspNet.SignalR.Client.HubConnection(m_sEventsURL)
+                If (m_bEventsTrace = True) Then
+                    signalREventHubConn.TraceLevel = Microsoft.AspNet.SignalR.Client.TraceLevels.All
+                    signalREventHubConn.TraceWriter = System.Console.Out
+                End If
+            End If
             ' Every start attaches the error handler, and every stop detaches it. Keep these
             ' paired, or one connection error would run the retry several times.
             AddHandler signalREventHubConn.Error, AddressOf SignalREventsConnectionErrorHandler
@@ -171,7 +186,7 @@ Public Class ProwatchEventSubscription
         If Not (task.IsFaulted) Then
             If Not IsNothing(EventSrvProxy) Then
                 ' Subscribes only after the start task finishes without a fault.
-                EventSrvProxy.Invoke("subscribe")
+                EventSrvProxy.Invoke("subscribe").Wait()
                 RaiseLoggedEvent("SignalR Event Subscription Started", Logging.LOG_TYPE.INFORMATION)
             End If
         Else
