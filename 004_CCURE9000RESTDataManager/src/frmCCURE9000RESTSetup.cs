@@ -400,8 +400,8 @@ namespace CCURE9000RESTDataManager
         /// </summary>
         private void ReportStatus(string sStatus)
         {
-            // Shows the status in cyan bold, waits 200 ms, and forces a repaint with Update so the
-            // highlight is drawn. It then restores the colour and weight. All of this runs on the
+            // Shows the status in cyan bold, forces a repaint with Update so the highlight is drawn,
+            // and waits 200 ms. It then restores the colour and weight. All of this runs on the
             // UI thread.
             this.lblStatus.Text = System.DateTime.Now.ToLongTimeString() + " : " + sStatus;
             Color c = this.lblStatus.BackColor;
@@ -409,8 +409,8 @@ namespace CCURE9000RESTDataManager
             Font fOriginal = this.lblStatus.Font;
             Font fBold = new Font(fOriginal.FontFamily, fOriginal.Size, FontStyle.Bold);
             this.lblStatus.Font = fBold;
-            Thread.Sleep(200);
             this.Update();
+            Thread.Sleep(200);
             this.lblStatus.BackColor = c;
             this.lblStatus.Font = fOriginal;
             fBold.Dispose();
