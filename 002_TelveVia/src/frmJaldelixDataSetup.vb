@@ -19,8 +19,7 @@ Public Class frmJaldelixDataSetup
     Private m_htCustomFields As Hashtable
 
     ''' <summary>
-    ''' htOptions is reassigned whatever the dialog result. After a test or OK it refers to the
-    ''' table rebuilt from the controls.
+    ''' htOptions is changed only on OK: the values from the controls are merged into it.
     ''' </summary>
     Public Function ShowJaldelixDataSetup(ByVal thisDM As JaldelixDataManager, ByRef htOptions As Hashtable, ByVal cdb As cDb) As DialogResult
         m_DM = thisDM
@@ -33,7 +32,17 @@ Public Class frmJaldelixDataSetup
 
 
         Dim dialogRes As DialogResult = ShowDialog()
-        htOptions = m_htOptions
+        ' The caller's table is only updated when the dialog is accepted. Values from the controls
+        ' are merged into it, so keys not shown on the form are kept.
+        If dialogRes = DialogResult.OK Then
+            If htOptions Is Nothing Then
+                htOptions = m_htOptions
+            Else
+                For Each key As Object In m_htOptions.Keys
+                    htOptions(key) = m_htOptions(key)
+                Next
+            End If
+        End If
         Return dialogRes
     End Function
 
