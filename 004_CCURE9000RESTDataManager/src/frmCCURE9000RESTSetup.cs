@@ -508,9 +508,16 @@ namespace CCURE9000RESTDataManager
 
             DialogResult dr = this.ShowDialog();
 
-            // The caller gets m_htOptions back whatever the dialog result. A test button rebuilds
-            // it from the form, so check dr before using htOptions.
-            htOptions = this.m_htOptions;
+            // The caller's table is only updated when the dialog is accepted. Values from the form
+            // are merged into it, so keys not shown on the form are kept.
+            if (dr == DialogResult.OK)
+            {
+                if (htOptions == null)
+                    htOptions = this.m_htOptions;
+                else
+                    foreach (DictionaryEntry de in this.m_htOptions)
+                        htOptions[de.Key] = de.Value;
+            }
 
             return dr;
         }
