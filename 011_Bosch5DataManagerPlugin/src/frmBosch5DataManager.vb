@@ -170,9 +170,12 @@ Public Class frmBosch5DataManager
         m_htOptions("password") = txtPassword.Text
         m_htOptions("trim_card") = chkTrimCard.Checked
         m_htOptions("use_card_code") = chkUseCardCode.Checked
-        ' The port text must parse as an integer, or CInt throws. The keys written above this line
-        ' are already updated by then, and the ones below are not.
-        m_htOptions("event_port") = CInt(txtEventPort.Text)
+        ' Empty or non-numeric port text keeps the stored port.
+        Try
+            m_htOptions("event_port") = CInt(txtEventPort.Text)
+        Catch ex As InvalidCastException
+        Catch ex As OverflowException
+        End Try
 
         'if we are actively changing the last id, then update the hash table
         If m_bIdChanged Then
