@@ -28,6 +28,10 @@ Public Class frmBoschDataManager
     Private Sub frmBoschDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
         m_bLoading = True
 
+        If m_htOptions Is Nothing Then
+            m_htOptions = New Hashtable
+        End If
+
         If m_htOptions.Contains("server") Then
             txtServer.Text = m_htOptions("server")
         End If
