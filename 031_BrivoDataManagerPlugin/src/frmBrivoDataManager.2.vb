@@ -156,14 +156,14 @@ Public Class frmBrivoDataManager
     Private Sub ReportStatus(ByVal sStatus As String)
 
         ' Replaces the status text rather than appending to it. The box is shown cyan and bold,
-        ' and the UI thread sleeps 200 ms before Update forces a repaint, so each call blocks the
-        ' form for at least that long.
+        ' Update paints it, and the UI thread then sleeps 200 ms before the look is restored, so
+        ' each call blocks the form for at least that long.
         txtStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim oldColor = txtStatus.BackColor
         txtStatus.BackColor = Color.Cyan
         txtStatus.Font = New Font(txtStatus.Font.FontFamily, txtStatus.Font.Size, FontStyle.Bold)
-        Thread.Sleep(200)
         Me.Update()
+        Thread.Sleep(200)
         txtStatus.BackColor = oldColor
         txtStatus.Font = New Font(txtStatus.Font.FontFamily, txtStatus.Font.Size, FontStyle.Regular)
 
