@@ -157,7 +157,7 @@ Partial Public Class GenetecDataManager
                                             ' "_" + cardholder Guid, giving one row per rule per
                                             ' cardholder.
                                             Dim gu As New GroupUserData With {.external_id = GetExternalIDPrefix() & gr.ToString & "_" & ch.Guid.ToString}
-                                            gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & gr.ToString, "groups", "external_id", 1, False, _conn, _trans)
+                                            gu.group_id = g_dbConn.GetIDFromField(GetExternalIDPrefix() & gr.ToString, "groups", "external_id", -1, False, _conn, _trans)
                                             basedata.lstDependencies.Add(New BaseDataDependency("user_id", gu))
                                             lstGroupsUsers.Add(gu)
                                             ' A separate key copy is kept because lstGroupsUsers
