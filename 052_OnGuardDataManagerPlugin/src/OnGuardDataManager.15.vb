@@ -313,9 +313,9 @@ Partial Public Class OnGuardDataManager
 
                     ' This keeps records whose DEACTIVATE is later than N days ago, N being
                     ' m_iFilterExpiredCardholdersDays. With 30, anyone deactivated within the
-                    ' last 30 days or due to be deactivated later is kept. The offset is
-                    ' appended the same way as in UpdatePartialPictures.
-                    sStringBuilder.Append(String.Format(" DEACTIVATE > ""{0}{1}""", dtLimit.ToString(ISO_8601_FORMAT), DateTimeOffset.Now.Offset.ToString()))
+                    ' last 30 days or due to be deactivated later is kept. The local UTC
+                    ' offset is appended as +hh:mm or -hh:mm.
+                    sStringBuilder.Append(String.Format(" DEACTIVATE > ""{0}{1}""", dtLimit.ToString(ISO_8601_FORMAT), dtLimit.ToString("zzz")))
 
                 End If
             End If
