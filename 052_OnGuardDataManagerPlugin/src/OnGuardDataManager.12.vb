@@ -86,9 +86,9 @@ Partial Public Class OnGuardDataManager
 						' Keeps badges whose deactivation is later than N days ago, so
 						' recently expired badges are still imported. With
 						' m_iFilterExpiredCardholdersDays = 30, a badge deactivated 10 days
-						' ago passes. The local time is followed by the current UTC offset
-						' text.
-						sbAccessParameters.Append(String.Format(" DEACTIVATE > ""{0}{1}""", dateMinimumDisplayDate.ToString(ISO_8601_FORMAT), DateTimeOffset.Now.Offset.ToString()))
+						' ago passes. The local time is followed by the UTC offset as
+						' +hh:mm or -hh:mm.
+						sbAccessParameters.Append(String.Format(" DEACTIVATE > ""{0}{1}""", dateMinimumDisplayDate.ToString(ISO_8601_FORMAT), dateMinimumDisplayDate.ToString("zzz")))
 					End If
 
 					If (m_lstBadgeTypeFilter.Count > 0) Then
