@@ -29,9 +29,8 @@ Partial Public Class OnGuardDataManager
                 ' Convert.ToDateTime throws on an empty string. Unlike the WMI branch, an
                 ' empty sLastUpdate therefore ends in the outer catch and returns False.
                 Dim dtPartialSync As DateTime = Convert.ToDateTime(sLastUpdate)
-                ' The local UTC offset is appended as TimeSpan text, with no sign when it is
-                ' positive. A two-hour offset appends 02:00:00.
-                Dim sFormattedTimestamp As String = dtPartialSync.ToString(ISO_8601_FORMAT) & DateTimeOffset.Now.Offset.ToString()
+                ' The local UTC offset is appended as +hh:mm or -hh:mm.
+                Dim sFormattedTimestamp As String = dtPartialSync.ToString(ISO_8601_FORMAT) & dtPartialSync.ToString("zzz")
 
                 Dim sOpenAccesFilter As String = "DATATYPE=0 AND OBJECTTYPE=1 AND LASTCHANGED > """ & sFormattedTimestamp & """"
                 RaiseLoggedEvent("Management Query:  " & sOpenAccesFilter, LOG_TYPE.DEBUG)

@@ -358,9 +358,8 @@ Partial Public Class OnGuardDataManager
         If sLastUpdate = "" Or m_bIngoreDMLastHours Then
             If m_bUseOpenAccess Then
                 Dim sLastUpdateISO = (Now.AddHours(-1 * m_iDownloadAcitivtyTimer))
-                ' The offset is appended as TimeSpan text. A -8 hour offset renders as
-                ' "-08:00:00".
-                strWQL_Activites &= String.Format(" AND TIME > ""{0}{1}""", sLastUpdateISO.ToString(ISO_8601_FORMAT), DateTimeOffset.Now.Offset.ToString())
+                ' The local UTC offset is appended as +hh:mm or -hh:mm.
+                strWQL_Activites &= String.Format(" AND TIME > ""{0}{1}""", sLastUpdateISO.ToString(ISO_8601_FORMAT), sLastUpdateISO.ToString("zzz"))
             Else
                 ' WMI compares TIME against a DMTF string, unlike the OpenAccess ISO form.
                 strWQL_Activites &= " AND TIME > '" & Management.ManagementDateTimeConverter.ToDmtfDateTime(Now.AddHours(-1 * m_iDownloadAcitivtyTimer)) & "'"
