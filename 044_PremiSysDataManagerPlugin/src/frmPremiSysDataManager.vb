@@ -142,15 +142,18 @@ Public Class frmPremiSysDataManager
         ' e.g. "3:45:12 PM : Connection Success!"; the time format follows the current culture.
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim cBack As Color = lblStatus.BackColor
+        Dim fnt As Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
 
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        ' Blocks the UI thread for 200 ms. Update then paints the cyan bold state, and the restore
-        ' below appears on the next repaint.
-        Threading.Thread.Sleep(200)
+        lblStatus.Font = New Font(fnt, FontStyle.Bold)
+        ' Update paints the cyan bold state, which then shows for 200 ms while the UI thread is
+        ' blocked; the restore below appears on the next repaint.
         Me.Update()
+        Threading.Thread.Sleep(200)
         lblStatus.BackColor = cBack
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold As Font = lblStatus.Font
+        lblStatus.Font = fnt
+        fntBold.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
