@@ -85,14 +85,17 @@ Public Class frmFrontierDataManager
     Private Sub ReportStatus(sStatus As String)
         lblStatus.Text = Now.ToLongTimeString() & " : " & sStatus
         Dim originalColor = lblStatus.BackColor
-        ' Update paints the cyan, bold state after the 200 ms pause, before the normal look is
-        ' restored. The pause blocks the UI thread.
+        Dim originalFont = lblStatus.Font
+        ' Update paints the cyan, bold state, which shows for the 200 ms pause before the normal
+        ' look is restored. The pause blocks the UI thread.
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        Thread.Sleep(200)
+        lblStatus.Font = New Font(originalFont, FontStyle.Bold)
         Me.Update()
+        Thread.Sleep(200)
         lblStatus.BackColor = originalColor
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim boldFont = lblStatus.Font
+        lblStatus.Font = originalFont
+        boldFont.Dispose()
     End Sub
 
 
