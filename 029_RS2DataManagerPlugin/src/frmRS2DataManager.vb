@@ -250,14 +250,17 @@ Public Class frmRS2DataManager
     Private Sub ReportStatus(sStatus As String)
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim temp As Color = lblStatus.BackColor
+        Dim fntOld As Font = lblStatus.Font
+        Dim fntBold As New Font(fntOld.FontFamily, fntOld.Size, FontStyle.Bold)
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        ' Sleep blocks the UI thread for 200 ms. Update then paints the highlighted state, and the
-        ' restored colour and font only show at the next repaint.
-        Thread.Sleep(200)
+        lblStatus.Font = fntBold
+        ' Update paints the highlighted state, which stays for 200 ms while the UI thread sleeps;
+        ' the restored colour and font show at the next repaint.
         Update()
+        Thread.Sleep(200)
         lblStatus.BackColor = temp
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        lblStatus.Font = fntOld
+        fntBold.Dispose()
     End Sub
 
     Private Sub CreateOrLoadTestConnect()
