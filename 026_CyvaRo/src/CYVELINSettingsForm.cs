@@ -253,9 +253,8 @@ namespace CyvaRo
       }
 
       /// <summary>
-      /// The caller's table is shown as-is and handed back through htOptions. Connect, Defaults and
-      /// OK each replace it with a new table, so after any of them the caller gets that table even
-      /// if the dialog was cancelled.
+      /// The caller's table is shown as-is. Connect, Defaults and OK each replace it with a new
+      /// table, which is handed back through htOptions only when the dialog closes with OK.
       /// </summary>
       public DialogResult ShowCYVELINSetup(
          ref Hashtable htOptions,
@@ -268,7 +267,8 @@ namespace CyvaRo
 
          ret = ShowDialog();
 
-         htOptions = m_htOptions;
+         if (ret == DialogResult.OK)
+            htOptions = m_htOptions;
          return ret;
       }
 
