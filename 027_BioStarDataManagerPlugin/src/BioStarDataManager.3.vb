@@ -285,8 +285,8 @@ Partial Public Class BioStarDataManager
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
                     conn.Close()
-                    conn.Dispose()
                 End If
+                conn.Dispose()
                 conn = Nothing
             End If
         End Try
@@ -425,8 +425,8 @@ and ("
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
                     conn.Close()
-                    conn.Dispose()
                 End If
+                conn.Dispose()
                 conn = Nothing
             End If
         End Try
@@ -502,12 +502,13 @@ and ("
 
         Catch ex As Exception
             RaiseLoggedEvent("Failed to populate hashtables for badge mapping " & ex.Message, LOG_TYPE.Error)
+            Return False
         Finally
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
                     conn.Close()
-                    conn.Dispose()
                 End If
+                conn.Dispose()
                 conn = Nothing
             End If
         End Try
