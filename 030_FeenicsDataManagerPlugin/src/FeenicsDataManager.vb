@@ -247,8 +247,8 @@ Partial Public Class FeenicsDataManager
             If Not db Is Nothing Then
                 If db.State <> ConnectionState.Closed Then
                     db.Close()
-                    db.Dispose()
                 End If
+                db.Dispose()
 
                 db = Nothing
             End If
@@ -430,8 +430,8 @@ Partial Public Class FeenicsDataManager
             If Not db Is Nothing Then
                 If db.State <> ConnectionState.Closed Then
                     db.Close()
-                    db.Dispose()
                 End If
+                db.Dispose()
 
                 db = Nothing
             End If
@@ -508,8 +508,8 @@ Partial Public Class FeenicsDataManager
             If Not db Is Nothing Then
                 If db.State <> ConnectionState.Closed Then
                     db.Close()
-                    db.Dispose()
                 End If
+                db.Dispose()
 
                 db = Nothing
             End If
