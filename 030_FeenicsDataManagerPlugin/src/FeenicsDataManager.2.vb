@@ -260,8 +260,8 @@ Partial Public Class FeenicsDataManager
             If bConnmyCon IsNot Nothing Then
                 If bConnmyCon.State <> ConnectionState.Closed Then
                     bConnmyCon.Close()
-                    bConnmyCon.Dispose()
                 End If
+                bConnmyCon.Dispose()
                 bConnmyCon = Nothing
             End If
         End Try
@@ -436,8 +436,8 @@ Partial Public Class FeenicsDataManager
             If bConnmyCon IsNot Nothing Then
                 If bConnmyCon.State <> ConnectionState.Closed Then
                     bConnmyCon.Close()
-                    bConnmyCon.Dispose()
                 End If
+                bConnmyCon.Dispose()
                 bConnmyCon = Nothing
             End If
         End Try
