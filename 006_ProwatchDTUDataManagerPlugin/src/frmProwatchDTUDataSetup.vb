@@ -380,13 +380,16 @@ Public Class frmProwatchDTUDataSetup
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
 
         Dim prevColor As Color = lblStatus.BackColor
+        Dim prevFont As Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        System.Threading.Thread.Sleep(200)
+        lblStatus.Font = New Font(prevFont, FontStyle.Bold)
         Me.Update()
+        System.Threading.Thread.Sleep(200)
 
         lblStatus.BackColor = prevColor
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim boldFont As Font = lblStatus.Font
+        lblStatus.Font = prevFont
+        boldFont.Dispose()
     End Sub
 
     ''' <summary>
