@@ -185,12 +185,15 @@ Public Class frmRS2RestDataManager
     Private Sub ReportStatus(ByVal sStatus As String)
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim col = lblStatus.BackColor
+        Dim fnt = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
+        lblStatus.Font = New Drawing.Font(fnt, FontStyle.Bold)
         Me.Update()
         System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = col
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold = lblStatus.Font
+        lblStatus.Font = fnt
+        fntBold.Dispose()
     End Sub
 
     ''' <summary>
