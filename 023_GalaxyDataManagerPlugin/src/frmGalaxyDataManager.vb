@@ -215,14 +215,17 @@ Public Class frmGalaxyDataManager
   Private Sub ReportStatus(sStatus As String)
     lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
     Dim currentColor As System.Drawing.Color = lblStatus.BackColor
+    Dim currentFont As System.Drawing.Font = lblStatus.Font
     lblStatus.BackColor = Color.Cyan
-    lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, System.Drawing.FontStyle.Bold)
+    lblStatus.Font = New System.Drawing.Font(currentFont, System.Drawing.FontStyle.Bold)
     ' The sleep blocks the UI thread. Update paints the highlighted label at once, and the
     ' restored look is painted on a later pass, so it shows as a short flash.
     Me.Update()
     System.Threading.Thread.Sleep(200)
     lblStatus.BackColor = currentColor
-    lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, System.Drawing.FontStyle.Regular)
+    Dim boldFont As System.Drawing.Font = lblStatus.Font
+    lblStatus.Font = currentFont
+    boldFont.Dispose()
   End Sub
 
   Private Sub dgvData_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvData.CellDoubleClick
