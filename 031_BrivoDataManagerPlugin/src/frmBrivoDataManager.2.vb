@@ -160,12 +160,15 @@ Public Class frmBrivoDataManager
         ' each call blocks the form for at least that long.
         txtStatus.Text = Now.ToLongTimeString & " : " & sStatus
         Dim oldColor = txtStatus.BackColor
+        Dim oldFont = txtStatus.Font
         txtStatus.BackColor = Color.Cyan
-        txtStatus.Font = New Font(txtStatus.Font.FontFamily, txtStatus.Font.Size, FontStyle.Bold)
+        txtStatus.Font = New Font(oldFont, FontStyle.Bold)
         Me.Update()
         Thread.Sleep(200)
         txtStatus.BackColor = oldColor
-        txtStatus.Font = New Font(txtStatus.Font.FontFamily, txtStatus.Font.Size, FontStyle.Regular)
+        Dim boldFont = txtStatus.Font
+        txtStatus.Font = oldFont
+        boldFont.Dispose()
 
     End Sub
     ''' <summary>
