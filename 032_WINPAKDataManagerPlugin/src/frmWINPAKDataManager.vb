@@ -85,13 +85,16 @@ Public Class frmWINPAKDataManager
 
         'Flash the status label so the user can see new information
         Dim orig_color As Drawing.Color = lblStatus.BackColor
+        Dim orig_font As Drawing.Font = lblStatus.Font
         lblStatus.BackColor = Drawing.Color.Cyan
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, Drawing.FontStyle.Bold)
+        lblStatus.Font = New Drawing.Font(orig_font, Drawing.FontStyle.Bold)
         ' Blocks the UI thread for 200 ms on every status update.
         Me.Update()
         System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = orig_color
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, Drawing.FontStyle.Regular)
+        Dim bold_font As Drawing.Font = lblStatus.Font
+        lblStatus.Font = orig_font
+        bold_font.Dispose()
     End Sub
 
     Private Sub WinPakDataManagerInstantiate()
