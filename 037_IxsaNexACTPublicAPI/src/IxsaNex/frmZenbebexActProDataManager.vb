@@ -183,14 +183,17 @@ Public Class frmZenbebexActProDataManager
         Me.lblStatus.Text = DateAndTime.Now.ToLongTimeString() & " : " & sStatus
         ' flash the box so they know it's new.
         Dim bgCol As Color = lblStatus.BackColor
+        Dim fnt As Drawing.Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
+        lblStatus.Font = New Drawing.Font(fnt, FontStyle.Bold)
         ' Update paints the cyan, bold state, then the UI thread is blocked for 200 ms before the
         ' original look is restored.
         Me.Update()
         System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = bgCol
-        lblStatus.Font = New Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold As Drawing.Font = lblStatus.Font
+        lblStatus.Font = fnt
+        fntBold.Dispose()
     End Sub
 
     Public Sub CreateOrLoadTestConnect()
