@@ -307,15 +307,18 @@ Partial Public Class frmOnGuardDataSetup
 
         'The status label will 'blink' when there is new status
         Dim clrPrevious As Color = lblStatus.BackColor
+        Dim fntPrevious As Font = lblStatus.Font
         ' The label is forced to repaint in cyan bold, and the sleep holds the UI thread for 200
         ' ms before the colors revert.
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
+        lblStatus.Font = New Font(fntPrevious, FontStyle.Bold)
         ' Update paints the highlighted state before the previous color and font are restored.
         Me.Update()
         System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = clrPrevious
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold As Font = lblStatus.Font
+        lblStatus.Font = fntPrevious
+        fntBold.Dispose()
     End Sub
 
 
