@@ -144,14 +144,17 @@ Public Class frmSiPassIntegratedDataManager
         lblStatus.Text = Now.ToLongTimeString() + " : " + sStatus
 
         Dim sngOriginalColor = lblStatus.BackColor
+        Dim fntOriginal = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        System.Threading.Thread.Sleep(200)
+        lblStatus.Font = New System.Drawing.Font(fntOriginal, FontStyle.Bold)
         ' Update paints the cyan, bold state immediately. Without it, that state and its reset
         ' would merge into a single later paint and never show.
         Update()
+        System.Threading.Thread.Sleep(200)
         lblStatus.BackColor = sngOriginalColor
-        lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold = lblStatus.Font
+        lblStatus.Font = fntOriginal
+        fntBold.Dispose()
 
     End Sub
 
