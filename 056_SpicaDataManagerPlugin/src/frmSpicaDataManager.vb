@@ -98,14 +98,17 @@ Public Class frmSpicaDataManager
     Private Sub ReportStatus(ByVal sStatus As String)
         lblStatus.Text = Now().ToLongTimeString & " : " & sStatus
         Dim acDefault As Color = lblStatus.BackColor
+        Dim fntDefault As Font = lblStatus.Font
         lblStatus.BackColor = Color.Cyan
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Bold)
-        Threading.Thread.Sleep(200)
+        lblStatus.Font = New Font(fntDefault, FontStyle.Bold)
         ' Forces a repaint so the cyan bold state is drawn before it is reset. The sleep blocks
         ' the UI thread for 200 ms per call.
         Me.Update()
+        Threading.Thread.Sleep(200)
         lblStatus.BackColor = acDefault
-        lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        Dim fntBold As Font = lblStatus.Font
+        lblStatus.Font = fntDefault
+        fntBold.Dispose()
 
     End Sub
 
