@@ -7,6 +7,7 @@ Public Class frmGallagherDataManager
     Private m_htOptions As Hashtable
     Private m_dbConn As cDb = Nothing
     Private m_bLoadingForm As Boolean = True
+    Private m_fntStatus As System.Drawing.Font = Nothing
     Private _testGallagherDM As GallagherDataManager = Nothing
 
     Private Const DEFAULT_HOSTNAME As String = "localhost"
@@ -93,6 +94,7 @@ Public Class frmGallagherDataManager
     Private Sub ReportStatus(bStatus As Boolean, sStatus As String)
 
         lblStatus.Text = Now.ToLongTimeString & " : " & sStatus
+        Dim fntOld As System.Drawing.Font = lblStatus.Font
         If bStatus Then
             lblStatus.BackColor = System.Drawing.Color.Cyan
             lblStatus.ForeColor = System.Drawing.Color.Black
@@ -102,6 +104,9 @@ Public Class frmGallagherDataManager
             lblStatus.ForeColor = System.Drawing.Color.Red
             lblStatus.Font = New System.Drawing.Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, System.Drawing.FontStyle.Regular)
         End If
+        ' Only a font made here is disposed; the label's first font may be the form's own.
+        If fntOld Is m_fntStatus Then fntOld.Dispose()
+        m_fntStatus = lblStatus.Font
 
     End Sub
 
