@@ -2,6 +2,7 @@ Public Class frmFeenicsDataManager
     Private m_htOptions As Hashtable 'current settings hash table
     Private m_dbConn As Ralvaria.Utilities.cDb = Nothing
     Private m_bLoadingForm As Boolean = True
+    Private m_fntStatus As Font = Nothing
     Private _testFeenicsDM As FeenicsDataManager = Nothing
     'Const strings
     Private Const DEFAULT_FEENICS_BASE_ADDRESS As String = "https://keepapi.feenicshosting.com"
@@ -73,6 +74,7 @@ Public Class frmFeenicsDataManager
     End Sub
     Private Sub ReportStatus(ByVal bStatus As Boolean, ByVal sStatus As String)
         lblStatus.Text = Now.ToLongTimeString + " : " + sStatus
+        Dim fntOld As Font = lblStatus.Font
         If bStatus = True Then
             lblStatus.BackColor = Color.Cyan
             lblStatus.ForeColor = Color.Black
@@ -82,6 +84,9 @@ Public Class frmFeenicsDataManager
             lblStatus.ForeColor = Color.Red
             lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
         End If
+        ' Only a font made here is disposed; the label's first font may be the form's own.
+        If fntOld Is m_fntStatus Then fntOld.Dispose()
+        m_fntStatus = lblStatus.Font
     End Sub
     Private Sub CreateOrLoadTestConnect()
         If (_testFeenicsDM Is Nothing) Then
