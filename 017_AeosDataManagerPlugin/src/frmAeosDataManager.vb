@@ -20,6 +20,7 @@ Public Class frmAeosDataManager
     ''' True until Load has finished, and again while btnDefaults_Click is resetting the controls.
     ''' </summary>
     Private m_bLoadingForm As Boolean = True
+    Private m_fntStatus As Font = Nothing
     Const DEFAULT_SERVER As String = "localhost"
     Const DEFAULT_PORT As Integer = 8443
     Const DEFAULT_USERNAME As String = "administrator"
@@ -431,6 +432,7 @@ Public Class frmAeosDataManager
 
 
         lblStatus.Text = Now.ToLongTimeString + " : " + sStatus
+        Dim fntOld As Font = lblStatus.Font
 
         If bStatus Then
             lblStatus.BackColor = Color.Cyan
@@ -441,6 +443,9 @@ Public Class frmAeosDataManager
             lblStatus.ForeColor = Color.Red
             lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
         End If
+        ' Only a font made here is disposed; the label's first font may be the form's own.
+        If fntOld Is m_fntStatus Then fntOld.Dispose()
+        m_fntStatus = lblStatus.Font
 
 
     End Sub
