@@ -8,6 +8,7 @@ Public Class frmDMPVirtualKeypadDataManager
     Private m_htOptions As Hashtable
     Private m_dbConn As cDb = Nothing
     Private m_bLoadingForm As Boolean = True
+    Private m_fntStatus As Font = Nothing
     Private _testDMPVirtualKeypadDataManager As DMPVirtualKeypadDataManager = Nothing
 
     Private Const DEFAULT_DMP_ENTRE_USER_NAME As String = "admin"
@@ -140,6 +141,7 @@ Public Class frmDMPVirtualKeypadDataManager
 
     Private Sub ReportStatus(bStatus As Boolean, sStatus As String)
         lblStatus.Text = DateAndTime.Now.ToLongTimeString & " : " & sStatus
+        Dim fntOld As Font = lblStatus.Font
         If bStatus Then
             lblStatus.BackColor = Color.LightGreen
             lblStatus.ForeColor = Color.Black
@@ -149,6 +151,10 @@ Public Class frmDMPVirtualKeypadDataManager
             lblStatus.ForeColor = Color.Red
             lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
         End If
+        ' Only a font made here or in resetLabelStatus is disposed; the label's first font may be
+        ' the form's own.
+        If fntOld Is m_fntStatus Then fntOld.Dispose()
+        m_fntStatus = lblStatus.Font
     End Sub
 
     Private Sub btnAddPanelToList_Click(sender As Object, e As EventArgs) Handles btnAddPanelToList.Click
@@ -174,6 +180,9 @@ Public Class frmDMPVirtualKeypadDataManager
 
     Private Sub resetLabelStatus()
         lblStatus.BackColor = Color.White
+        Dim fntOld As Font = lblStatus.Font
         lblStatus.Font = New Font(lblStatus.Font.FontFamily, lblStatus.Font.Size, FontStyle.Regular)
+        If fntOld Is m_fntStatus Then fntOld.Dispose()
+        m_fntStatus = lblStatus.Font
     End Sub
 End Class
