@@ -377,7 +377,7 @@ Partial Public Class OnGuardDataManager
                 If dtStartTime > dtLastUpdate Then
                     If m_bUseOpenAccess Then
                         sLastUpdate = Now.AddHours(-1 * m_iDownloadAcitivtyTimer).ToString
-                        sLastUpdate = dtLastUpdate.ToString(ISO_8601_FORMAT & DateTimeOffset.Now.Offset.ToString)
+                        sLastUpdate = dtLastUpdate.ToString(ISO_8601_FORMAT & "zzz")
                         strWQL_Activites &= String.Format(" AND TIME > ""{0}""", sLastUpdate)
 
 
@@ -389,7 +389,7 @@ Partial Public Class OnGuardDataManager
 
                 Else
                     If m_bUseOpenAccess Then
-                        sLastUpdate = dtLastUpdate.ToString(ISO_8601_FORMAT & DateTimeOffset.Now.Offset.ToString)
+                        sLastUpdate = dtLastUpdate.ToString(ISO_8601_FORMAT & "zzz")
 
 
                         strWQL_Activites &= String.Format(" AND TIME > ""{0}""", sLastUpdate)
