@@ -157,21 +157,22 @@ Partial Public Class ProwatchRESTDataManager
 
         ' A connection is opened only to read the company mapping and is closed again. On failure
         ' htCompanies stays Nothing and bRet becomes False, which blocks the removal step.
+        Dim connCompanies As DbConnection = Nothing
         Try
-            conn = g_dbConn.CreateDbConnection()
-            conn.Open()
-            htCompanies = GetTableMappingsIntoHashTable("companies", "external_id", False, conn)
+            connCompanies = g_dbConn.CreateDbConnection()
+            connCompanies.Open()
+            htCompanies = GetTableMappingsIntoHashTable("companies", "external_id", False, connCompanies)
         Catch ex As Exception
             bRet = False
             RaiseLoggedEvent("Failed to Get Company Mapping " & ex.Message, LOG_TYPE.ERROR)
         Finally
-            If conn IsNot Nothing Then
+            If connCompanies IsNot Nothing Then
                 ' The connection is closed and disposed only when it is not already closed.
-                If conn.State <> ConnectionState.Closed Then
-                    conn.Close()
-                    conn.Dispose()
+                If connCompanies.State <> ConnectionState.Closed Then
+                    connCompanies.Close()
+                    connCompanies.Dispose()
                 End If
-                conn = Nothing
+                connCompanies = Nothing
             End If
         End Try
 
@@ -440,7 +441,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     If event1.Card IsNot Nothing Then
                         sBadgeNo = event1.Card.CardNumber
                         'see if we can find a badge for more complete data
-                        lBadgeID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & event1.Card.CardNumber, "badges", "badge_no", -1, False, conn, trans)
+                        lBadgeID = g_dbConn.GetIDFromField(event1.Card.CardNumber, "badges", "badge_no", -1, False, conn, trans)
                     End If
                     If String.IsNullOrEmpty(sBadgeNo) = False Then
                         Dim lstParams As New List(Of DbParameter)
@@ -448,9 +449,9 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         ' An activity with no external_id, the same badge number and the same
                         ' timestamp counts as already loaded, so the event returns True without
                         ' adding a second row. The timestamp is compared as text built from
-                        ' current_zone_timestamp, and the FFFFFFF pattern drops trailing zero
+                        ' the event time, and the FFFFFFF pattern drops trailing zero
                         ' fractions to match the stored value.
-                        Dim lID As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(ulz.current_zone_timestamp, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'", lstParams, "", conn, trans)
+                        Dim lID As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(currDublinDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'", lstParams, "", conn, trans)
                         If lID > 0 Then
                             'We already have an Activity for the user based on previous backloading method
                             Return True
@@ -468,7 +469,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     ba.reader_id = lReaderID
                     ba.timestamp = currDublinDate
                     ba.user_id = lUserID
-                    ba.user_name = event1.Badge.LastName & ", " & event1.Badge.FirstName
+                    If event1.Badge IsNot Nothing Then ba.user_name = event1.Badge.LastName & ", " & event1.Badge.FirstName
                     ba.zone_end_id = ulz.current_zone_id
                     lst.Add(ba)
                     ' The result is set through the function name. If neither branch adds a
@@ -488,7 +489,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             End If
 
             Dim sLogText As String = "Software Event Processed." & vbCrLf
-            sLogText &= "User: " & NullToString(event1.Badge.FirstName, "") & " " & NullToString(event1.Badge.LastName, "") & vbCrLf
+            sLogText &= "User: " & NullToString(event1.Badge?.FirstName, "") & " " & NullToString(event1.Badge?.LastName, "") & vbCrLf
             sLogText &= "Incoming Timestamp: " & Format(event1.EventDate, "yyyy-MM-dd HH:mm:ss") & " - " & sTimeZone & vbCrLf
             sLogText &= "Reader: " & readername & vbCrLf
             If String.IsNullOrEmpty(doorname) = False Then

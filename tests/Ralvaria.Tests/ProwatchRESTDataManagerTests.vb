@@ -162,6 +162,23 @@ Public Class ProwatchRESTDataManagerTests
         Next
     End Sub
 
+    ' An event that carries only its card (no badge) becomes the activity of the card's holder, with that badge.
+    <Fact>
+    Public Sub AnEventWithOnlyACardBecomesTheCardholdersBadgeActivity()
+        Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 10)
+        ht("signalr_events_port") = CStr(PORT + 10) : ht("event_types") = "1" : ht("sync_dm_activities") = True : ht("enable_msmq") = False : ht("signalr_data_changes_enabled") = False
+        Dim host As New cProwatchRESTHost(Seed())
+        host.Start(PORT + 10)
+        Try
+            Dim dm = WatchWhile(ht, Sub() host.LiveEvents.PushEvent(JObject.Parse("{'EventID':'E9','EventCode':1,'EventDate':'2026-02-01T08:00:00','HardwareID':'H1','Card':{'CardNumber':'1001'}}")), "SELECT id FROM software_event_queue")
+            dm.ProcessSoftwareEvents()
+            Assert.Equal("1001 Lovelace Gate reader L1", Q(ACTIVITY))
+            Assert.Equal("1001", Q("SELECT b.badge_no FROM badge_activities a JOIN badges b ON b.id = a.badge_id"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' A badge changed in the server's store is pushed by its data-change service (/PWDataService on signalr_data_change_port),
     ' queued in the program database and synced: its cardholder and badge land.
     <Fact>
