@@ -94,6 +94,9 @@ Partial Public Class ProwatchRESTDataManager
                 lstXPEReaders = New List(Of BaseData)
                 RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", LOG_TYPE.INFORMATION)
                 Dim lstReaderRows As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", conn, Nothing, strErr)
+                If lstReaderRows Is Nothing AndAlso Not String.IsNullOrEmpty(strErr) Then
+                    Throw New Exception(strErr)
+                End If
                 If lstReaderRows IsNot Nothing AndAlso lstReaderRows.Count > 0 Then
                     For Each r As DataRow In lstReaderRows
                         lstXPEReaders.Add(New ReaderData(r))
@@ -503,6 +506,10 @@ Partial Public Class ProwatchRESTDataManager
             ' Rows are keyed by integer id, with -1 for a null id. A later row with the same key
             ' replaces an earlier one.
             Dim drcReaders As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT * from readers where " & NonNullExternalIDForThisPrefix() & " and deleted_at IS NULL", conn, Nothing, strErr)
+            If drcReaders Is Nothing AndAlso Not String.IsNullOrEmpty(strErr) Then
+                blnResult = False
+                RaiseLoggedEvent("Failed to Get Timezone/Reader hashtables " & strErr, LOG_TYPE.ERROR)
+            End If
             If drcReaders IsNot Nothing Then
                 Dim lstReaderRows As New List(Of DataRow)
                 For Each r As DataRow In drcReaders
