@@ -22,6 +22,7 @@ Partial Public Class ProwatchRESTDataManager
         Dim iPageSize = m_iPageSize
         Dim iCtr As Integer = 0
         Dim bDriverSpecified As Boolean = False
+        Dim bFailed As Boolean = False
         Dim sDriversIDS() As String
         If Not String.IsNullOrEmpty(m_sReaderHardwareClasses) Then
             bDriverSpecified = True
@@ -62,7 +63,7 @@ Partial Public Class ProwatchRESTDataManager
                 If m_bDebugLogDevInfo Then RaiseLoggedEvent("Getting Readers for Class: " & sHardwareClass, LOG_TYPE.DEBUG)
                 jaDataRoot = GetAPIDataAsArray(sAPIPath, 0, 0)
                 If jaDataRoot IsNot Nothing Then
-                    bRet = True
+                    bRet = Not bFailed
                     If jaDataRoot.Count > 0 Then
                         iTotalReaders = jaDataRoot.Count
                         iCtr = iCtr + 1
@@ -86,11 +87,13 @@ Partial Public Class ProwatchRESTDataManager
                 Else
                     RaiseLoggedEvent("Failed to Download Readers - API returned nothing", LOG_TYPE.ERROR)
                     bRet = False
+                    bFailed = True
                 End If
 
             Catch exAPI As Exception
                 RaiseLoggedEvent("Error in Downloading Readers. Message- " & exAPI.Message, LOG_TYPE.ERROR)
                 bRet = False
+                bFailed = True
             End Try
         Next
         ' Removals are only worked out when the fetch succeeded, so a failed download never
@@ -208,8 +211,8 @@ Partial Public Class ProwatchRESTDataManager
             If conn IsNot Nothing Then
                 If conn.State <> ConnectionState.Closed Then
                     conn.Close()
-                    conn.Dispose()
                 End If
+                conn.Dispose()
                 conn = Nothing
             End If
         End Try
@@ -530,9 +533,9 @@ Partial Public Class ProwatchRESTDataManager
             ' Only new zones get these flags. A zone already in htZones keeps its stored
             ' values.
             If m_bAssumeZonesOutside Then
-                oZoneData.is_hazard_area = True
+                oZoneData.is_hazard_area = False
                 oZoneData.is_muster_point = False
-                oZoneData.zone_outside = False
+                oZoneData.zone_outside = True
             End If
         End If
         oZoneData.external_id = GetExternalIDPrefix() & sExternalID
