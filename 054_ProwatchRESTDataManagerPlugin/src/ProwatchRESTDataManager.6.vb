@@ -226,7 +226,7 @@ Partial Public Class ProwatchRESTDataManager
         Dim authenticator As IAuthenticator
         authenticator = New HttpBasicAuthenticator(m_slogin, m_sPassword)
         authenticator.Authenticate(apiClient, apiRequest)
-        apiRequest.AddJsonBody(sJsonBody)
+        apiRequest.AddParameter("application/json", sJsonBody, ParameterType.RequestBody)
 
 
         If m_bOverlyVerboseAPIData Then RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
