@@ -359,6 +359,7 @@ Partial Public Class ProwatchRESTDataManager
         If ht.ContainsKey("event_types") Then
             ' Event types are split on ",", and blank or whitespace entries are dropped.
             Dim sEventTypes As String() = ht("event_types").ToString().Split(",")
+            m_lstEventTypes.Clear()
 
             For Each s As String In sEventTypes
                 If (Not String.IsNullOrWhiteSpace(s)) Then
