@@ -503,10 +503,6 @@ Partial Public Class ProwatchRESTDataManager
                 End If
             Next
 
-            bResult = True
-
-
-
             ' The zone mapping is read while the connection is still open, because the connection
             ' is closed right after.
             Dim dicZones As Hashtable = GetTableMappingsIntoHashTable("zones", "external_id", False, conn, Nothing)
@@ -562,6 +558,14 @@ Partial Public Class ProwatchRESTDataManager
         Catch ex As Exception
             sErr = ex.Message
             bResult = False
+        Finally
+            If conn IsNot Nothing Then
+                If conn.State = ConnectionState.Open Then
+                    conn.Close()
+                End If
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
 
         Return bResult
