@@ -60,9 +60,9 @@ Public Class frmAuditTrail
                 sTr = NullToString(row("trigger_name"), "")
             End If
             ' A trigger counts for a table when its name starts with "audit_" plus the table name
-            ' and ends with the operation. For example, "audit_customers_INSERT" marks INSERT for
-            ' "customers".
-            If sTr.StartsWith("audit_" & sTable) AndAlso sTr.EndsWith(sOp) Then
+            ' and ends with the operation, with at most one character between them. For example,
+            ' "audit_customers_INSERT" marks INSERT for "customers".
+            If sTr.StartsWith("audit_" & sTable) AndAlso sTr.EndsWith(sOp) AndAlso sTr.Length - ("audit_" & sTable).Length - sOp.Length <= 1 Then
                 Return True
             End If
         Next
