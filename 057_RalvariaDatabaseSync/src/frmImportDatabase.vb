@@ -83,6 +83,7 @@ Public Class frmImportDatabase
         Dim bTablesLoaded As Boolean = False
         InsertImportInformation("Adding SQLite Tables to Grid")
         Dim sSQL As String = "SELECT name FROM sqlite_master WHERE type = 'table' ORDER BY name ASC"
+        Try
         Using sqliteConn As DbConnection = NewDBConnection(txtSQLiteLocation.Text, DB_TYPES.SQLITE)
             sqliteConn.Open()
             Dim dt As DataTable = GetDataTableBySQL(sSQL, sqliteConn, Nothing, sTmp)
@@ -100,6 +101,9 @@ Public Class frmImportDatabase
             End If
             sqliteConn.Close()
         End Using
+        Catch ex As Exception
+            InsertImportInformation("Error Reading SQLite Tables: " & ex.Message)
+        End Try
         ' With no SQLite tables, SQL Server is not queried and no import is built.
         If dgvImportTables.Rows.Count = 0 Then
             InsertImportInformation("COULD NOT READ SQLITE TABLES. MAKE SURE THIS USER HAS PERMISSIONS FOR SQLITE DB")
@@ -206,9 +210,9 @@ Public Class frmImportDatabase
         Dim iSync As Integer = 0
         Dim iNewImportID As Integer = -1
         Try
-            Dim cmd As DbCommand = NewDbCommand("INSERT INTO startup_import_databases " &
+            Dim cmd As DbCommand = NewDbCommand(SQL_NOW("INSERT INTO startup_import_databases " &
                                                     "(name,sync_order,run_interval,connection_type,connection_string,test_query,enabled,run_at_startup,run_as_activity,updated_at,created_at) " &
-                                                    "VALUES (@name, @sync_order, @run_interval, @connection_type, @connection_string, @test_query, @enabled, @run_at_startup, @run_as_activity,NOW(),NOW() )", conn)
+                                                    "VALUES (@name, @sync_order, @run_interval, @connection_type, @connection_string, @test_query, @enabled, @run_at_startup, @run_as_activity,NOW(),NOW() )", conn), conn)
             cmd.Parameters.Add(NewDbParameter("name", Data.DbType.String, Nothing, -1))
             cmd.Parameters.Add(NewDbParameter("sync_order", Data.DbType.Int32, Nothing, -1))
             cmd.Parameters.Add(NewDbParameter("run_interval", Data.DbType.String, Nothing, -1))
@@ -237,6 +241,7 @@ Public Class frmImportDatabase
 
 
         Catch ex As Exception
+            InsertImportInformation("Error Creating Import Record: " & ex.Message)
         End Try
         Return iNewImportID
     End Function
@@ -368,6 +373,9 @@ Public Class frmImportDatabase
                         ExecuteNonQuery("DELETE FROM startup_import_databases where id=" & iDBID, "", msConn, Nothing, 0)
                     End If
                     m_iDBImportID = CreateImportDatabaseRecord(iImport, msConn)
+                    If m_iDBImportID <= 0 Then
+                        Throw New InvalidOperationException("Import definition was not created")
+                    End If
 
                     Dim iOrder As Integer = 1
                     For Each dgv As DataGridViewRow In dgvImportTables.Rows
