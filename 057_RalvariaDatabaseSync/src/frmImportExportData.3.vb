@@ -240,8 +240,9 @@ L0:
     Private Sub btnSetODBC_Click(sender As Object, e As EventArgs) Handles btnSetODBC.Click
         Dim frmODBC As New frmODBCInfo
 
-        txtStartupImportConnectionString.Tag = frmODBC.ShowODBCForm()
-        txtStartupImportConnectionString.Text = cStartupImportData.HideDBPassword(txtStartupImportConnectionString.Tag)
+        Dim oConnString As Object = frmODBC.ShowODBCForm()
+        txtStartupImportConnectionString.Text = cStartupImportData.HideDBPassword(oConnString)
+        txtStartupImportConnectionString.Tag = oConnString
     End Sub
 
     Private Sub cboStartupDataType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboStartupDataType.SelectedIndexChanged
@@ -375,7 +376,12 @@ L0:
             'get the fields for the source table
             If bImportingPics Then
                 sourceFieldsBox = cboSourceFields
-                dt_Source_Schema = GetLocalTableStructure(sTable)
+                Dim connLocal As DbConnection = Nothing
+                dt_Source_Schema = GetLocalTableStructure(sTable, connLocal)
+                If connLocal IsNot Nothing Then
+                    connLocal.Close()
+                    connLocal.Dispose()
+                End If
             Else
                 dt_Source_Schema = GetRemoteTableStructure(sTable)
             End If
