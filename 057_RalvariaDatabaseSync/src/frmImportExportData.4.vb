@@ -191,6 +191,7 @@ Partial Public Class frmImportExportData
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             CloseCmdAndConn(dbCmd, db)
         End Try
@@ -228,6 +229,7 @@ Partial Public Class frmImportExportData
 
             Next
         Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             CloseCmdAndConn(dbCmd, db)
         End Try
