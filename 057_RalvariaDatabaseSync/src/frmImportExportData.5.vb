@@ -111,10 +111,13 @@ Partial Public Class frmImportExportData
             Dim selIt As ItemWithID = lstSyncTableName.Items(lstSyncTableName.SelectedIndices(0))
             If selIt IsNot Nothing Then
                 Dim id As String = selIt.ID
-                lstSyncTableName.Items.RemoveAt(index)
                 Dim sSQL As String = "DELETE FROM startup_import_tables WHERE id=" & id
                 Dim sError As String = ""
-                modDatabase.ExecuteNonQuery(sSQL, sError, Nothing, Nothing, 0)
+                If modDatabase.ExecuteNonQuery(sSQL, sError, Nothing, Nothing, 0) >= 0 Then
+                    lstSyncTableName.Items.RemoveAt(index)
+                Else
+                    MsgBox("Error Deleting Table Import: " & sError)
+                End If
 
             End If
         End If
@@ -159,13 +162,15 @@ Partial Public Class frmImportExportData
                            " FROM startup_import_tables where deleted_at IS NULL AND startup_import_id=" & existingID
 
                     Dim sTableError As String = ""
-                    results = modDatabase.ExecuteNonQuery(sSQL, sTableError, conn, trans, 0)
-                    If results < 0 Then
+                    Dim iTableResults As Integer = modDatabase.ExecuteNonQuery(sSQL, sTableError, conn, trans, 0)
+                    If iTableResults < 0 Then
                         MsgBox("Error copying startup_import_tables: " & sTableError)
+                        results = iTableResults
                     End If
                 End If
             Catch ex As Exception
-
+                results = -1
+                MsgBox("Error copying startup_import_tables: " & ex.Message)
             Finally
                 If conn IsNot Nothing Then
                     If conn.State = ConnectionState.Open Then
@@ -202,7 +207,7 @@ Partial Public Class frmImportExportData
                 If bMove Then
                     ' A move only changes the parent id, so the row keeps its own id.
                     Dim sSQL As String = "UPDATE startup_import_tables SET startup_import_id=" & destID & ", updated_at=NOW() WHERE id=" & selIt.ID
-                    affected = modDatabase.ExecuteNonQuery(sSQL, sError, Nothing, Nothing, 0)
+                    affected = modDatabase.ExecuteNonQuery(modDatabase.SQL_NOW(sSQL, Nothing), sError, Nothing, Nothing, 0)
                 Else
                     'copy to new import
                     Dim cols As New List(Of String)
