@@ -31,7 +31,7 @@ Partial Public Class frmImportExportData
             MsgBox("Somehow don't have a default import")
             Exit Sub
         End If
-        Dim conn As DbConnection = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
+        Dim conn As DbConnection = Nothing
         ' For an export table, the query runs against the saved import's own connection type and
         ' string. Otherwise it runs on g_sConn.
         If chkTableIsExport.Checked Then
