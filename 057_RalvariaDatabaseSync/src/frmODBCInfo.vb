@@ -108,7 +108,7 @@ Public Class frmODBCInfo
 
         SQLAllocEnv(EnvHandle)
         If EnvHandle <> 0 Then
-            If SQLSetEnvAttr(EnvHandle, SQL_ATTR_ODBC_VERSION, SQL_OV_ODBC3, SQL_IS_INTEGER) <> SQL_SUCCESS Then
+            If SQLSetEnvAttr(EnvHandle, SQL_ATTR_ODBC_VERSION, SQL_OV_ODBC3, SQL_IS_INTEGER) = SQL_SUCCESS Then
                 ' These strings are passed as writable buffers, so their padded length must match
                 ' the buffer lengths given in the call.
                 ServerName = Space(SQL_MAX_DSN_LENGTH)
@@ -202,11 +202,12 @@ Public Class frmODBCInfo
     Public Function TestODBCConnection(ByVal sConnString As String, Optional ByRef sErr As String = "") As Boolean
 
         Try
-            Dim odbcConnection As New OdbcConnection(sConnString)
-            odbcConnection.Open()
-            odbcConnection.Close()
-            odbcConnection.Dispose()
-            Return (True)
+            Using odbcConnection As New OdbcConnection(sConnString)
+                odbcConnection.Open()
+                odbcConnection.Close()
+                odbcConnection.Dispose()
+                Return (True)
+            End Using
         Catch ex As Exception
             sErr = ex.Message
         End Try
