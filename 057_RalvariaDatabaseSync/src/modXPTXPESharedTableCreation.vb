@@ -70,7 +70,7 @@ Public Module modXPTXPESharedTableCreation
     ''' <summary>
     ''' Sets every NULL in a column declared BOOLEAN to 0 ("no") across all registered tables.
     ''' Running it again changes nothing once no NULLs remain. Returns False when the settings table
-    ''' has no schema or a column listing cannot be read.
+    ''' has no schema, a column listing cannot be read, an update fails or an error is raised.
     ''' </summary>
     Public Function RunMigrationConvertBooleanToNotNull() As Boolean
         Dim sError = ""
@@ -103,12 +103,17 @@ Public Module modXPTXPESharedTableCreation
                         ' users.active, companies.can_issue_to, doors.access_direction,
                         ' server_logs.acknowledged and readers.freedom_enqueue_requests.
                         Dim sqlFixNull = "UPDATE " & tablename & " SET " & colName & "=0 WHERE " & colName & " IS NULL "
+                        sError = ""
                         modDatabase.ExecuteNonQuery(sqlFixNull, sError, connMigrate, Nothing, 0)
+                        If sError <> "" Then
+                            Return False
+                        End If
                     End If
                 Next
             Next
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         Finally
             ' Closes only a connection that was created and opened, so a failure in
             ' NewDBConnection or Open does not raise a second error here.
