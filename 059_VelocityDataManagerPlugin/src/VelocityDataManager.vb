@@ -151,7 +151,7 @@ Public Class VelocityDataManager
     ''' This comes from the CustomFields setting and maps a server UDF caption to a local field
     ''' name.
     ''' </summary>
-    Dim m_htCustomFields As Hashtable = Nothing
+    Dim m_htCustomFields As Hashtable = New Hashtable
     Dim m_bCreateDoorForEachReader As Boolean = False
     ''' <summary>
     ''' These zones are given to doors created from readers. -1 means no zone was set.
@@ -465,6 +465,10 @@ Public Class VelocityDataManager
         Dim bRet As Boolean = False
 
         bRet = CreateSyncTimerSessionIfNeeded(m_vsCustom, sErr, "custom")
+        If Not bRet Then
+            RaiseLoggedEvent("Failed to start Sync Session: " & sErr & vbCrLf & "Exiting Custom Sync", LOG_TYPE.ERROR)
+            Return False
+        End If
         Dim lstChangedUsers As List(Of BaseData) = Nothing
 
         Select Case listName
@@ -558,6 +562,7 @@ Public Class VelocityDataManager
         If m_bPullOccupancy Or m_bActivitiesFromDM Then
 
             'Start a new thread to watch the activity
+            m_bAbortThread = False
             m_Thread = New System.Threading.Thread(AddressOf WatcherThread)
             m_Thread.Name = "Velocity Activity Thread"
             m_Thread.IsBackground = True
@@ -591,6 +596,11 @@ Public Class VelocityDataManager
             iCount += 1
             Thread.Sleep(200)
         End While
+
+        If m_vsWatchTables IsNot Nothing Then
+            RemoveHandler m_vsWatchTables.SystemTransaction, AddressOf SystemTransactionHandler
+            EndSyncSessionIfNecessary(m_vsWatchTables, sErr, "Watcher")
+        End If
 
         MyBase.StopWatchingTables()
     End Sub
@@ -751,6 +761,7 @@ Public Class VelocityDataManager
         Dim lst As New List(Of BaseData)()
         Dim lstDeleted As New List(Of BaseData)
         Dim conn As DbConnection = Nothing
+        Dim bListPulled As Boolean = False
 
         Try
             Dim enum1 As IEnumerator(Of Object) = Nothing
@@ -795,6 +806,7 @@ Public Class VelocityDataManager
                         lst.Add(oResult)
                     End If
                 End While
+                bListPulled = True
 
             Else
                 RaiseLoggedEvent("Failed to return " & sXPETableName & " data", LOG_TYPE.DATABASE)
@@ -813,7 +825,7 @@ Public Class VelocityDataManager
         End Try
 
         ' Activity rows are never checked for deletion against the server list.
-        If Not sXPETableName = "badge_activities" Then
+        If bListPulled AndAlso Not sXPETableName = "badge_activities" Then
             lstDeleted = GetDeletedRecords(sXPETableName, lst, True, Nothing)
             If (lstDeleted.Count > 0) Then
                 deletedFunction(lstDeleted)
@@ -971,7 +983,7 @@ Public Class VelocityDataManager
             RaiseLoggedEvent("End of Employees: " & sw.ElapsedMilliseconds, LOG_TYPE.DATABASE)
             ' Deleted users and pictures are checked only on a full sync. The partial list
             ' holds only changed people, not the full set.
-            If Not bPartial Then
+            If Not bPartial AndAlso vcs IsNot Nothing Then
                 lstDeletedUsers = GetDeletedRecords("users", lstUsers, True, Nothing)
                 lstDeletedPictures = GetDeletedRecords("pictures", lstPictures, True, Nothing)
 
@@ -1283,7 +1295,7 @@ Public Class VelocityDataManager
             ' Badges and memberships are removed only on a full sync. A partial list holds
             ' only changed cardholders, so comparing it with the whole table would flag every
             ' unchanged row.
-            If Not bPartial Then
+            If Not bPartial AndAlso enumCredentials IsNot Nothing Then
                 Dim lstNoLongerExistingBadges As List(Of BaseData) = GetDeletedRecords("badges", lstBadgesUpdated, True, dbConn)
                 Dim lstNoLongerExistingUsersGroups As List(Of BaseData) = GetDeletedRecords("groups_users", lstGroupsUsers, True, dbConn)
                 If lstNoLongerExistingBadges.Count > 0 Then
@@ -1322,7 +1334,7 @@ Public Class VelocityDataManager
     Public Function getVelocityUDFs(ByRef sErr As String) As List(Of Ralvaria.Forms.ItemWithID)
         Dim lTables As New List(Of Ralvaria.Forms.ItemWithID)()
         Dim lst As List(Of IUserDefinedFieldInfo) = Nothing
-        Dim vs As VelocityServer
+        Dim vs As VelocityServer = Nothing
         Try
 
             vs = BeginSyncSession(sErr)
@@ -1339,6 +1351,7 @@ Public Class VelocityDataManager
             EndSyncSession(vs, sErr)
 
         Catch ex As Exception
+            EndSyncSession(vs, sErr)
             sErr = ex.Message
         End Try
 
@@ -1954,17 +1967,26 @@ Public Class VelocityDataManager
                 Dim sSQL As String = "SELECT u.*, b.*, p.* FROM users u LEFT JOIN badges b ON b.user_id = u.id LEFT JOIN pictures p ON p.id = u.picture_id WHERE b.deleted_at Is NULL And u.deleted_at Is NULL "
                 Dim dtPeople As DataTable = g_dbConn.GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
                 If dtPeople IsNot Nothing Then
+                    Randomize()
+                    Dim htPushedPeople As New Hashtable
                     For Each dr As DataRow In dtPeople.Rows
-                        allPeople = vs.GetNewPerson()
-                        allPeople.FirstName = NullToString(dr("first_name"), "")
-                        allPeople.LastName = NullToString(dr("last_name"), "")
-                        allPeople.Add()
+                        Dim sUserKey As String = NullToString(dr("id"), "")
+                        Dim bNewPerson As Boolean = Not htPushedPeople.ContainsKey(sUserKey)
+                        If bNewPerson Then
+                            allPeople = vs.GetNewPerson()
+                            allPeople.FirstName = NullToString(dr("first_name"), "")
+                            allPeople.LastName = NullToString(dr("last_name"), "")
+                            allPeople.Add()
+                            htPushedPeople(sUserKey) = allPeople
+                        Else
+                            allPeople = CType(htPushedPeople(sUserKey), VelocityAdapter.People.IPerson)
+                        End If
                         ' Photo and credential are added only after the server gave the new
                         ' person a positive PersonID.
                         If allPeople.PersonID > 0 Then
 
 
-                            If Not IsDBNull(dr("picture")) Then
+                            If bNewPerson AndAlso Not IsDBNull(dr("picture")) Then
                                 Dim picture As Byte() = CType(dr("picture"), Byte())
                                 If picture IsNot Nothing AndAlso picture.Length > 0 Then
                                     allPeople.SetPhoto(picture)
@@ -1978,7 +2000,7 @@ Public Class VelocityDataManager
                                 ' MATCH is a random value from 10000000 to 99999999. Floor of
                                 ' 90000000 × Rnd() gives 0 to 89999999, which is then offset
                                 ' by 10000000.
-                                u1d1Cred.MATCH = CInt(Math.Floor((99999999 - 10000000 + 1) * Rnd())) + 10000000
+                                u1d1Cred.MATCH = CInt(Math.Floor((99999999 - 10000000 + 1) * CDbl(Rnd()))) + 10000000
                                 u1d1Cred.IDF = CredentialIDF.Not_Checked
                                 u1d1Cred.HostDescription = "XPressEntry Card"
                                 u1d1Cred.Add()

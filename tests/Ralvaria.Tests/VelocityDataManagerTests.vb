@@ -74,6 +74,17 @@ Public Class VelocityDataManagerTests
         Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE u.external_id = 'VE_1' AND gu.deleted_at IS NULL").Rows.Count)
     End Sub
 
+    ' Settings saved with no custom fields entry still sync.
+    <Fact>
+    Public Sub FullSyncRunsWithNoCustomFieldsSetting()
+        Dim guid As Guid
+        Dim ht = Settings(NewServer())
+        ht.Remove("CustomFields")
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.VELOCITY, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.Equal(2, Rows("SELECT id FROM users WHERE external_id IS NOT NULL").Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheServerAsAnIntegratedEvent()
         Dim sServer = NewServer()
