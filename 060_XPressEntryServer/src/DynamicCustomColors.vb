@@ -55,6 +55,7 @@ Public Class DynamicCustomColors
         If cd.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' Picking Transparent stores White instead.
             o.BackColor = CType(IIf(cd.Color = Color.Transparent, Color.White, cd.Color), Color)
+            SetDirty()
         End If
     End Sub
 
