@@ -74,8 +74,9 @@ Public Class DynamicQuestionaireFormField
         IsRequired = modGeneral.NullToBoolean(dr("is_required"))
         SupportsBluetoothDevice = modGeneral.NullToBoolean(dr("support_bt_device"))
         ' This must run before the values below are filled in, because changing the selection
-        ' clears the lower box. Setting InputFieldType above can clear it too.
+        ' clears the lower box. The type handler is then rerun so the boxes match the field type.
         ValidationType = modGeneral.NullToInteger(dr("validation_type"), -1)
+        cboDataType_SelectedIndexChanged(Nothing, Nothing)
         Select Case ValidationType
             Case FORM_FIELD_VALIDATION_METHOD.RANGE
                 ' A range is stored as "upper lower" joined by one space, so "100 10" gives upper
@@ -121,8 +122,10 @@ Public Class DynamicQuestionaireFormField
         txtValue.Visible = bIsNumericType
         If bIsNumericType Then
             ' The lines above show every value box. Rerunning the validation handler hides the
-            ' boxes the current method does not use.
+            ' boxes the current method does not use. The lower value is kept across the rerun.
+            Dim sLower As String = txtLower.Text
             cboFormFieldValidationTypes_SelectedIndexChanged(Nothing, Nothing)
+            txtLower.Text = sLower
         End If
     End Sub
 
