@@ -29,7 +29,14 @@ Public Class MakeControlSizable
         Public Const SC_DRAGSIZE_SE As Integer = &HF008
 
         Public Declare Function SendMessage Lib "USER32.DLL" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As Integer, ByRef lParam As IntPtr) As IntPtr
-        Public Declare Function ReleaseCapture Lib "USER32.DLL" Alias "ReleaseCapture" (ByVal hwnd As IntPtr) As Integer
+        Private Declare Function ReleaseCaptureNative Lib "USER32.DLL" Alias "ReleaseCapture" () As Integer
+
+        ''' <summary>
+        ''' The native call takes no window; hwnd is accepted only to keep this signature.
+        ''' </summary>
+        Public Shared Function ReleaseCapture(ByVal hwnd As IntPtr) As Integer
+            Return ReleaseCaptureNative()
+        End Function
 
     End Class
 
