@@ -387,7 +387,7 @@ Partial Module modDatabaseXPE
             Dim sUpdated As String = Strings.Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
             ' server_reader is stored as 1 so the lookup above, which requires server_reader <> 0,
             ' finds this row next time.
-            sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,NOW(),NOW());"
+            sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,'" & sUpdated & "','" & sUpdated & "');"
             Dim rowsi As DataRowCollection
             ' A result of 0 is taken as a failed insert. Any other value goes on to the re-select.
             If ExecuteNonQuery(sSql, "", conn, trans) = 0 Then
@@ -434,7 +434,7 @@ Partial Module modDatabaseXPE
         If iRet = -1 Then
             'Create Reader
             Dim sUpdated As String = Strings.Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss")
-            sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,NOW(),NOW());"
+            sSql = "INSERT INTO readers (name,guid,server_reader,created_at,updated_at) VALUES('" & Replace(sReaderName, "'", "''") & "','" & sGuidSql & "',1,'" & sUpdated & "','" & sUpdated & "');"
             Dim rowsi As DataRowCollection
             If ExecuteNonQuery(sSql, "", conn, trans) = 0 Then
                 sErr = "Error inserting into database."
