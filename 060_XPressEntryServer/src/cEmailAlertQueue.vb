@@ -31,6 +31,8 @@ Public Class cEmailAlertQueue
 
         Private tFirstSend As System.Threading.Timer = Nothing
         Private t As System.Threading.Timer = Nothing
+        Private oTimers As New Object
+        Private bTimersDisposed As Boolean = False
         Public Sub New(ByVal data As Ralvaria.Models.AlertData, ByVal i As Integer, ByVal s As String, ByVal iMax As Integer, ByVal iSend As Integer)
             SyncLock olad
                 lad = New List(Of Ralvaria.Models.AlertData)
@@ -79,13 +81,17 @@ Public Class cEmailAlertQueue
 
             ' The old timer is disposed before a new one replaces it, so only one repeating
             ' timer exists per user.
-            If t IsNot Nothing Then
-                t.Dispose()
-                t = Nothing
+            SyncLock oTimers
+                If t IsNot Nothing Then
+                    t.Dispose()
+                    t = Nothing
 
-            End If
+                End If
 
-            t = New System.Threading.Timer(AddressOf SendAllAlertsInEmail, Nothing, iSendEmailIfNotSeenInSeconds * 1000, iSendEmailIfNotSeenInSeconds * 1000)
+                If Not bTimersDisposed Then
+                    t = New System.Threading.Timer(AddressOf SendAllAlertsInEmail, Nothing, iSendEmailIfNotSeenInSeconds * 1000, iSendEmailIfNotSeenInSeconds * 1000)
+                End If
+            End SyncLock
         End Sub
 
         Public Function HasAlertList() As Boolean
@@ -105,7 +111,8 @@ Public Class cEmailAlertQueue
         ''' </summary>
         Public Sub disposeInternalTimers()
 
-
+            SyncLock oTimers
+            bTimersDisposed = True
             Try
                 If t IsNot Nothing Then
                     'BULLETPROOF!
@@ -127,6 +134,7 @@ Public Class cEmailAlertQueue
             Catch ex As Exception
 
             End Try
+            End SyncLock
 
         End Sub
 
@@ -146,9 +154,19 @@ Public Class cEmailAlertQueue
 
             Dim bCanRemove As Boolean = True
 
-            Dim sToSend As String = ConcatAllAlertData()
+            Dim lSent As List(Of Ralvaria.Models.AlertData)
+            Dim sToSend As String
+            SyncLock olad
+                lSent = New List(Of Ralvaria.Models.AlertData)(lad)
+                sToSend = ConcatAllAlertData()
+            End SyncLock
             If sToSend <> "" Then
                 bCanRemove = SendEmail(sToSend)
+                If Not bCanRemove Then
+                    SyncLock olad
+                        lad.InsertRange(0, lSent)
+                    End SyncLock
+                End If
             End If
 
             If bCanRemove Then
@@ -296,6 +314,12 @@ Public Class cEmailAlertQueue
     ''' </summary>
     Public Sub Close()
         'Clear the list
+        For Each iKey As Integer In emailQueue.Keys
+            Dim ed As EmailData = Nothing
+            If emailQueue.TryRemove(iKey, ed) AndAlso ed IsNot Nothing Then
+                ed.disposeInternalTimers()
+            End If
+        Next
         emailQueue.Clear()
     End Sub
 
