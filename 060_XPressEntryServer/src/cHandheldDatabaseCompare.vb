@@ -94,8 +94,9 @@ Public Class cHandheldDatabaseCompare
             If sTable = "versions" Then Continue For
             lTables.Add(sTable)
         Next
-        ' A table named in both statement sets is added twice and goes through every pass twice.
+        ' A table named in both statement sets is added once.
         For Each sTable As String In hStatements.Keys
+            If lTables.Contains(sTable) Then Continue For
             If sTable = "activity_log" Then Continue For
             If sTable = "activity_queue" Then Continue For
             If sTable = "catalog_items" Then Continue For
@@ -131,14 +132,18 @@ Public Class cHandheldDatabaseCompare
                         End If
 
                         Dim sSQL_Count As String = "SELECT COUNT(id) from " & sTable
+                        Dim sSQL_Count_Srv As String = sSQL_Count
+                        Dim sSQL_Where_Srv As String = sSQL_NoDelete
 
-                        ' This replaces the query for both sides, so both counts read
-                        ' user_occupancy.
+                        ' Only the server count reads user_occupancy; the handheld count
+                        ' reads users_last_zone.
                         If sTable = "users_last_zone" Then
-                            sSQL_Count = "SELECT COUNT(id) from user_occupancy "
+                            sSQL_Count_Srv = "SELECT COUNT(id) from user_occupancy "
+                        ElseIf sTable = "users" AndAlso g_Settings.SyncUsersWithoutBadges = False Then
+                            sSQL_Where_Srv &= " AND ((SELECT badges.id from badges where badges.user_id = users.id LIMIT 1) IS NOT NULL)"
                         End If
 
-                        Dim i1 As Integer = ExecuteScalarQuery(sSQL_Count & sSQL_NoDelete, sSQL_Count_Handheld, oConn_Server)
+                        Dim i1 As Integer = ExecuteScalarQuery(sSQL_Count_Srv & sSQL_Where_Srv, sSQL_Count_Handheld, oConn_Server)
                         Dim i As Integer = ExecuteScalarQuery(sSQL_Count, sSQL_Count_Server, oConn_HH)
                         ' A negative count is reported as an SQL error, and that table is skipped
                         ' for this pass only.
@@ -180,7 +185,7 @@ Public Class cHandheldDatabaseCompare
                             ElseIf sTable = "users" Then
                                 If g_Settings.SyncUsersWithoutBadges = False Then
                                     ' Server users with no badge are left out of the version and
-                                    ' row passes. The count pass has no such filter.
+                                    ' row passes. The count pass uses the same filter.
                                     sWhere &= " AND ((SELECT badges.id from badges where badges.user_id = users.id LIMIT 1) IS NOT NULL)"
                                 End If
                             End If
