@@ -46,7 +46,12 @@ Public Class cOneBppBmp
         Try
             ' Image.FromFile keeps the file locked until the image is disposed, so the source is
             ' disposed once it has been copied.
-            bmpOriginal = DirectCast(Image.FromFile(sFileName), Bitmap)
+            Dim imgSource = Image.FromFile(sFileName)
+            bmpOriginal = TryCast(imgSource, Bitmap)
+            If bmpOriginal Is Nothing Then
+                bmpOriginal = New Bitmap(imgSource)
+                imgSource.Dispose()
+            End If
             If bmpOriginal.PixelFormat <> PixelFormat.Format32bppPArgb Then
                 ' The copy is redrawn as 32bppPArgb so that ConvertTo1Bpp can read four bytes per
                 ' pixel.
@@ -61,7 +66,10 @@ Public Class cOneBppBmp
 
                 Return True
             Else
-                Return False
+                Dim bmpCopy = New Bitmap(bmpOriginal)
+                bmpOriginal.Dispose()
+                bmpOriginal = bmpCopy
+                Return True
             End If
         Catch ex As Exception
             Return False
@@ -69,10 +77,11 @@ Public Class cOneBppBmp
     End Function
 
     Private Function ConvertTo1Bpp(ByVal dThreshold As Double) As Bitmap
-        ' This reads four bytes per pixel in B, G, R order, so bmpOriginal must be a
-        ' 32-bit-per-pixel format.
+        ' This reads four bytes per pixel in B, G, R order, so a bmpOriginal that is not a
+        ' 32-bit-per-pixel format is locked as 32bppPArgb.
         Dim bmd As BitmapData = bmpOriginal.LockBits(New Rectangle(0, 0, bmpOriginal.Width,
-   bmpOriginal.Height), ImageLockMode.ReadOnly, bmpOriginal.PixelFormat)
+   bmpOriginal.Height), ImageLockMode.ReadOnly,
+   If(Image.GetPixelFormatSize(bmpOriginal.PixelFormat) = 32, bmpOriginal.PixelFormat, PixelFormat.Format32bppPArgb))
 
         bmp1BPP = New Bitmap(bmpOriginal.Width, bmpOriginal.Height, PixelFormat.Format1bppIndexed)
         Dim bmd2 = bmp1BPP.LockBits(New Rectangle(0, 0, bmp1BPP.Width, bmp1BPP.Height),
