@@ -29,6 +29,7 @@ Partial Public Class cProgramSettings
             ' flag keeps whatever value it had.
             If dtSettings Is Nothing Then
                 sErr = "Could not Load Settings " & sErr
+                oConn.Dispose()
                 Return False
             End If
             oConn.Close()
