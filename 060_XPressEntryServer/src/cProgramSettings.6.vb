@@ -65,6 +65,7 @@ Partial Public Class cProgramSettings
             ' Exit Sub still runs the Finally block. Because success is still False there, every
             ' naming write already made is rolled back.
             If Not SaveNamingConventions(err, conn, trans) Then Exit Sub
+            If Not SaveLogging(err, conn, trans) Then Exit Sub
 
             ' Set only after every write succeeded, and it alone decides commit or rollback below.
             success = True
