@@ -127,7 +127,7 @@ Partial Public Class cProgramSettings
                 ' the same for both commands.
                 cmdIn.Parameters(0).Value = UtcNowForDBInsert()
 
-                cmdIn.Parameters.Item(1).DbType = DbType.AnsiStringFixedLength
+                cmdIn.Parameters.Item(1).DbType = DbType.String
                 cmdIn.Parameters.Item(1).Value = sValue
 
                 cmdIn.Parameters.Item(2).DbType = DbType.AnsiStringFixedLength
@@ -136,6 +136,8 @@ Partial Public Class cProgramSettings
                 cmdIn.Connection = conn
                 If trans IsNot Nothing Then
                     cmdIn.Transaction = trans
+                Else
+                    cmdIn.Transaction = Nothing
                 End If
                 nRes = cmdIn.ExecuteNonQuery()
                 ' Success means at least one row was inserted or changed.
