@@ -29,16 +29,17 @@ Public Class cThreadUsage
       ' allow for iSeconds seconds between samples if you want a better estimate of performance
       Thread.Sleep(1000 * iSeconds)
       Dim dTotalPercent As Long = pc.NextValue()
+      pc.Dispose()
       For idx As Integer = 0 To threadCollection.Count - 1
          Try
             Dim pthread As ProcessThread = threadCollection(idx)
             For iList As Integer = 0 To lThreadInfos.Count - 1
                Dim ti As ThreadInfo = lThreadInfos(iList)
                If ti.OSThreadID = pthread.Id Then
-                  ' Uses the thread's total CPU time since it started, not just the interval: 1500
-                  ' ms over a total of 50 gives 30.00. A total of 0 makes Convert.ToDecimal throw,
+                  ' Uses the thread's CPU time during the sampled interval: 1500 ms over a 3000 ms
+                  ' interval gives 50.00. An interval of 0 makes Convert.ToDecimal throw,
                   ' so the catch leaves that thread's percentage at 0.
-                  ti.CpuPercentage = Decimal.Round(Convert.ToDecimal(pthread.TotalProcessorTime.TotalMilliseconds / dTotalPercent), 2)
+                  ti.CpuPercentage = Decimal.Round(Convert.ToDecimal((pthread.TotalProcessorTime.TotalMilliseconds - ti.OldCpuUsage) * 100 / (1000.0 * iSeconds)), 2)
                   ti.CpuUsage = pthread.TotalProcessorTime.TotalMilliseconds
                   lThreadInfos(iList) = ti
 
