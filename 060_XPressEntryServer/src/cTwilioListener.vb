@@ -62,11 +62,18 @@ Public Class cTwilioListener
     ''' </summary>
     Private m_Lastdt As DateTime = DateTime.MinValue
     Private m_CurrentlyDownloading As Boolean = False
+    Private ReadOnly m_DownloadLock As New Object
     Private Sub ProcessTwilioResponse()
 
         ' Skips a tick while a previous download is still running.
-        If Not m_CurrentlyDownloading Then
-            m_CurrentlyDownloading = True
+        Dim bStart As Boolean = False
+        SyncLock m_DownloadLock
+            If Not m_CurrentlyDownloading Then
+                m_CurrentlyDownloading = True
+                bStart = True
+            End If
+        End SyncLock
+        If bStart Then
 
             Dim sErr As String = ""
             Dim lst As List(Of SMSMessage) = Nothing
