@@ -65,7 +65,7 @@ Public Class cXPEValidations
         'First make sure this zone still exists
         Dim sSQLas As String = "select * from zones where id=" & iZoneID
         Dim de As DataRowCollection = GetDataRowsBySQL(sSQLas)
-        If de Is Nothing OrElse de.Count = 0 Then
+        If iZoneID <> -1 AndAlso (de Is Nothing OrElse de.Count = 0) Then
             Return False
         End If
 

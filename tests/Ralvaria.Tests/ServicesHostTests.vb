@@ -224,6 +224,14 @@ Public Class ServicesHostTests
         Assert.Equal(6, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
     End Sub
 
+    ' A reader that checks zones lets Ada through a door with no zone beyond it, as she may enter a zone.
+    <Fact>
+    Public Sub ZoneCheckAtADoorWithoutAZoneLetsInAUserWithAZone()
+        CreateDatabase("INSERT INTO doors (id, name, zone_1_id) VALUES (4, 'Side door', 6)", "INSERT INTO users_zones (user_id, zone_id) VALUES (5, 7)")
+        Dim sReason As String = ""
+        Assert.True(cXPEValidations.VerifyUserPermission(2, sReason, "zones", FindUserRowFromBadgeNumber("1001"), -1, Nothing, 4, EntryMode.MODE_ENTRY), sReason)
+    End Sub
+
     ' A muster line starts from the user's zone (user_occupancy), and finish_muster on the reader of the muster
     ' site watching that zone files the muster.
     <Fact>
