@@ -208,7 +208,7 @@ Public NotInheritable Class frmAboutBox
 
 
         Dim Reg As RegistryKey = Nothing
-        Dim RegKey As RegistryKey
+        Dim RegKey As RegistryKey = Nothing
         Dim RetVal As String = ""
 
         Select Case Hive
@@ -231,6 +231,7 @@ Public NotInheritable Class frmAboutBox
         Catch ex As Exception
             ErrInfo = ex.Message
         Finally
+            If RegKey IsNot Nothing Then RegKey.Close()
             ' A missing value comes back as Nothing, which VB's = treats as equal to "", so the
             ' not-found message is still set.
             If ErrInfo = "" And RetVal = "" Then ErrInfo = getLocalizedResource("frmAboutBox_205_No_value_found_for_requested_registry_key")
@@ -331,6 +332,8 @@ Public NotInheritable Class frmAboutBox
     Function HttpGet(ByVal sURL As String, Optional ByVal iTimeout As Integer = -1) As String
 
         Dim sAns As String
+        Dim objResponseStream As System.IO.Stream = Nothing
+        Dim objWebResponse As HttpWebResponse = Nothing
         Try
             Dim objWebRequest As HttpWebRequest
             objWebRequest = CType(WebRequest.Create(sURL), HttpWebRequest)
@@ -338,8 +341,6 @@ Public NotInheritable Class frmAboutBox
             If iTimeout <> -1 Then
                 objWebRequest.Timeout = iTimeout
             End If
-            Dim objResponseStream As System.IO.Stream
-            Dim objWebResponse As HttpWebResponse
             objWebResponse = CType(objWebRequest.GetResponse(), HttpWebResponse)
             objResponseStream = objWebResponse.GetResponseStream()
             Dim bytes(4096) As Byte
@@ -357,6 +358,9 @@ Public NotInheritable Class frmAboutBox
             objWebResponse.Close()
         Catch ex As Exception
             sAns = "HttpGet Error" & vbCrLf & sURL & vbCrLf & ex.Message
+        Finally
+            If objResponseStream IsNot Nothing Then objResponseStream.Close()
+            If objWebResponse IsNot Nothing Then objWebResponse.Close()
         End Try
 
         Return sAns
