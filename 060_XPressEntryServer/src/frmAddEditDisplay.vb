@@ -143,6 +143,7 @@ Public Class frmAddEditDisplay
 
     Private Sub SettingsChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkShowBadgeTypesCRUD.CheckedChanged, txtPaginationSize.TextChanged, chkWatchLists.CheckedChanged, chkShowMerge.CheckedChanged _
                         , chkShowReaderTimezones.CheckedChanged, chkShowDeletedRecords.CheckedChanged _
+                        , chkShowDoorExternalData2.CheckedChanged, chkShowGPSColumnsInActivityHistory.CheckedChanged _
                         , chkShowFacilityCode.CheckedChanged, chkShowBadgeExternalID.CheckedChanged _
                         , chkShowExternalFlag.CheckedChanged, chkShowExternalID.CheckedChanged _
                         , chkShowBadgePINInGrid.CheckedChanged, chkAllowEditingExternalData.CheckedChanged, chkAllowGUIDSwitching.CheckedChanged, chkBoxShowBDF1.CheckedChanged, chkBoxShowBDF2.CheckedChanged, chkBoxShowBDF3.CheckedChanged, chkShowIDScan.CheckedChanged, chkShowMaps.CheckedChanged, chkShowFreedomSettings.CheckedChanged, chkShowDoorGPSCoordinates.CheckedChanged, chkShowVehicles.CheckedChanged, chkEmployeeNoUniqueness.CheckedChanged, chkShowMusterSites.CheckedChanged, chkShowBadgeLayouts.CheckedChanged, chkShowVisitorPreregistration.CheckedChanged, chkShowHolidays.CheckedChanged, chkShowRFID.CheckedChanged, chkShowTimezones.CheckedChanged, chkEnableGenderField.CheckedChanged, chkOnlyShowUsersToNonAdmin.CheckedChanged, chkEventHideCompanies.CheckedChanged, chkEventHideGroups.CheckedChanged, chkEventHideUsers.CheckedChanged
@@ -166,8 +167,11 @@ Public Class frmAddEditDisplay
     Private Sub txtPaginationSize_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPaginationSize.LostFocus
         ' Val reads the leading number and ignores the rest: "25 rows" gives 25 and "abc" gives 0.
         ' Assigning its Double result to an Integer rounds it, so "3.7" gives 4 and "2.5" gives 2.
-        ' A value beyond the Integer range throws OverflowException here.
-        Dim iValue As Integer = Val(txtPaginationSize.Text)
+        ' A value beyond the Integer range is limited to that range before the conversion.
+        Dim dValue As Double = Val(txtPaginationSize.Text)
+        If dValue > Integer.MaxValue Then dValue = Integer.MaxValue
+        If dValue < Integer.MinValue Then dValue = Integer.MinValue
+        Dim iValue As Integer = dValue
         ' Negative sizes become 0, which the label describes as showing all records.
         If iValue <= 0 Then
             iValue = 0
