@@ -248,12 +248,18 @@ Public Class frmBadge
         End If
 
         If pageSettgins Is Nothing Then
+            If bmp IsNot Nothing Then
+                bmp.Dispose()
+            End If
             MsgBox("Error Deserializing Printer Settings. Print Failed.")
             Exit Sub
         End If
 
 
         'if we got this far it must be ok
+        If bmpToPrint IsNot Nothing Then
+            bmpToPrint.Dispose()
+        End If
         bmpToPrint = bmp
 
         ' A new PrintDocument is made for each print. Both the printer and the page settings come
@@ -264,6 +270,7 @@ Public Class frmBadge
         printDoc.PrinterSettings = pageSettgins.PrinterSettings
         printDoc.DefaultPageSettings = pageSettgins
         printDoc.Print()
+        printDoc.Dispose()
 
 
     End Sub
