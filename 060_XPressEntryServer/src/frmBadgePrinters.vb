@@ -89,8 +89,8 @@ Public Class frmBadgePrinters
             End If
 
             'Undo Changes (Ctrl + C)
-            If e.KeyValue = 17 Then
-                If e.KeyValue = 67 Then
+            If e.Modifiers = Keys.Control Then
+                If e.KeyCode = Keys.C Then
                     btnCancel_Click(sender, e)
                 End If
             End If
@@ -188,7 +188,9 @@ Public Class frmBadgePrinters
 
     Private Sub btnSaveAndClose_Click(sender As Object, e As EventArgs) Handles btnSaveAndClose.Click
         SaveBadgePrinter()
-        Me.Close()
+        If m_Mode = ActionMode.VIEWING_RECORD Then
+            Me.Close()
+        End If
     End Sub
 
     ''' <summary>
@@ -426,6 +428,7 @@ Public Class frmBadgePrinters
                 btnSelectRecord.Enabled = True
             Else
                 MsgBox("Error!:" & sError)
+                m_bChangingRecord = False
                 Exit Sub
             End If
 
