@@ -87,7 +87,8 @@ Public Class frmBiometricSettings
         txtBioStartingPage.TextChanged, txtBioApplicationID.TextChanged, txtBioNoOfPages.TextChanged, txtBioNoOfBytes.TextChanged,
         cboBioMatcherType.SelectedIndexChanged, cboBioMatchTo.SelectedIndexChanged, cboBioEngine.SelectedIndexChanged, cboBioSensor.SelectedIndexChanged,
         cboBioCredential.SelectedIndexChanged, cboBioTemplateType.SelectedIndexChanged, nudMatchQuality.ValueChanged, nudFPMaxRetries.ValueChanged,
-            chkRequireBiometricOnExit.CheckedChanged, cboBioExtractorType.SelectedIndexChanged, cboBioAlgorithm.SelectedIndexChanged, nudFingerprintTimeout.ValueChanged, nudZKTeco1NThreshold.ValueChanged, nudZKTecoMinQuality.ValueChanged
+            chkRequireBiometricOnExit.CheckedChanged, cboBioExtractorType.SelectedIndexChanged, cboBioAlgorithm.SelectedIndexChanged, nudFingerprintTimeout.ValueChanged, nudZKTeco1NThreshold.ValueChanged, nudZKTecoMinQuality.ValueChanged,
+            chkZKTecoDebug.CheckedChanged, nudZKTecoLiveness.ValueChanged
 
         If Not m_bFillingFields Then
             RaiseEvent SetRecordDirty(True)
