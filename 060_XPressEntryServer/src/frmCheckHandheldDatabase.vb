@@ -44,13 +44,14 @@ Public Class frmCheckHandheldDatabase
             cHandheldDatabaseCompare.RunCheckDatabase(txtDBLocation.Text)
         Catch ex As Exception
             AddComparisonEvent("Error", "", "", ex.Message, cHandheldDatabaseCompare.COMPARE_RESULT.BAD)
+            btnCheckDatabase.Text = TXT_COMPARE
         End Try
 
     End Sub
 
     Private Sub btnCheckDatabase_Click(sender As Object, e As EventArgs) Handles btnCheckDatabase.Click
         'Clear the box to show our results
-        lstResults.Items.Clear()
+        If btnCheckDatabase.Text <> TXT_CANCEL Then lstResults.Items.Clear()
 
         'Ensure we have a file
         If String.IsNullOrEmpty(txtDBLocation.Text) Then
@@ -143,6 +144,12 @@ Public Class frmCheckHandheldDatabase
         btnCheckDatabase.Text = TXT_COMPARE
     End Sub
 
+    Private Sub frmCheckHandheldDatabase_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler cHandheldDatabaseCompare.CompareEvent, AddressOf AddComparisonEvent
+        RemoveHandler cHandheldDatabaseCompare.ComparisonCancelled, AddressOf ComparisonCancelled
+        RemoveHandler cHandheldDatabaseCompare.ComparisonFinished, AddressOf ComparisonFinished
+    End Sub
+
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         'Save the results to a file
 
@@ -164,7 +171,7 @@ Public Class frmCheckHandheldDatabase
                 End Using
 
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message)
             End Try
 
         End If
