@@ -102,7 +102,9 @@ Public Class frmClientSettings
             m_selectedClientSetting = this_profile.ToString
             LoadClientSettings(CType(this_profile, ItemWithIDAndDataRow))
         Catch ex As Exception
-
+            m_bFillingFields = False
+            Logging.DatabaseLogger.AddToDatabaseLog("Error loading client settings profile: " & GetExceptionText(ex))
+            MsgBox(GetExceptionText(ex))
         End Try
     End Sub
 
@@ -129,8 +131,8 @@ Public Class frmClientSettings
 
         txtProfileName.Text = NullToString(this_profile.DRData("name"), "")
 
-        ' bAllowDishonored is True in this method, so every page listed below starts checked
-        ' whatever enabled_pages holds.
+        ' Each page listed below starts checked only if it is in the list built from
+        ' enabled_pages.
         Dim enabledPagesList As Generic.List(Of GUARD_PAGES) = XPressEntry.modGuardSharedEnums.GetEnabledListFromSettings(bAllowDishonored, sEnabledPages)
 
         'get columns
@@ -232,7 +234,7 @@ Public Class frmClientSettings
 
         For Each page As GUARD_PAGES In [Enum].GetValues(GetType(GUARD_PAGES))
             If page <> -1 AndAlso page <> GUARD_PAGES.GUARD_PAGE_SETTINGS AndAlso page <> GUARD_PAGES.GUARD_PAGE_HELP AndAlso page <> GUARD_PAGES.GUARD_PAGE_MYSELF Then
-                clbEnabledPages.Items.Add(New ItemWithID(XPressEntry.modGuardSharedEnums.GetClientFormName(page), page), bAllowDishonored Or enabledPagesList.Contains(page))
+                clbEnabledPages.Items.Add(New ItemWithID(XPressEntry.modGuardSharedEnums.GetClientFormName(page), page), enabledPagesList.Contains(page))
             End If
         Next
 
@@ -347,7 +349,7 @@ Public Class frmClientSettings
 
 
     Function LookupUDFColumn(ByRef colName As String) As String
-        If g_Settings Is Nothing Then
+        If g_Settings IsNot Nothing Then
             Select Case colName
                 Case "user_name"
                     Return g_Settings.NCUser & " Name"
@@ -360,7 +362,7 @@ Public Class frmClientSettings
                 Case "company_name"
                     Return g_Settings.NCCompany & "(1)"
                 Case Else
-                    Return g_dicClientActivityColumnMappings(colName)
+                    If g_dicClientActivityColumnMappings.ContainsKey(colName) Then Return g_dicClientActivityColumnMappings(colName)
             End Select
         End If
 
@@ -628,6 +630,10 @@ Public Class frmClientSettings
         Dim nonquery As String = "INSERT INTO client_settings (name, created_at, updated_at) VALUES ('New Profile', NOW(), NOW())"
         Dim errors As String = ""
         ExecuteNonQuery(nonquery, errors)
+        If Not String.IsNullOrEmpty(errors) Then
+            MsgBox(errors)
+            Exit Sub
+        End If
         ' Selects the new row by its exact name.
         ReloadClientSettings("New Profile")
 
@@ -646,6 +652,7 @@ Public Class frmClientSettings
         Dim nResult As Integer = ExecuteNonQuery(nonquery, New List(Of Data.Common.DbParameter) From {NewDbParameter("@id", Data.DbType.Int32, selectedItem.DRData.Item("id"))}, errors)
         If nResult < 0 Then
             MsgBox(GetLocalizedResource("frmSettings_1683_Error_deleting_profile"))
+            Exit Sub
         End If
         'Update any role or users using the deleted settings profile, to use -1.
         nonquery = "UPDATE ROLES set client_settings_id= -1, updated_at=NOW() WHERE client_settings_id =@id"
@@ -831,7 +838,7 @@ SELECT TOP 1 @new_name,activity_columns,enabled_pages,startup_page,layout_locked
             For Each page As GUARD_PAGES In defaultPages
                 defPages &= ";" & page
             Next
-            defPages.TrimStart(";")
+            defPages = defPages.TrimStart(";")
 
             Dim nonquery As String = "INSERT INTO client_settings (name, startup_page,enabled_pages, created_at, updated_at) VALUES ('Default'," & GUARD_PAGES.GUARD_PAGE_CONFIGURATION & ", '" & defPages & "', NOW(), NOW())"
             Dim errors As String = ""
