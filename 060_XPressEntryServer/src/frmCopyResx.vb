@@ -30,6 +30,9 @@ Public Class frmCopyResx
         Return Me
     End Function
     Private Sub btnCopyRsx_Click(sender As Object, e As EventArgs) Handles btnCopyRsx.Click
+        Dim originalCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Dim originalUICulture As CultureInfo = Thread.CurrentThread.CurrentUICulture
+        Dim myform As Form = Nothing
         Try
             ' The resources are read from m_assembly, so LoadData must run before this click.
             Dim resxName As String = "XPressEntryServer." & txtResxToCopy.Text.Trim
@@ -38,12 +41,12 @@ Public Class frmCopyResx
             Dim nameSpaceWithForm As String = txtFrmName.Text.Trim
             ' The form type is looked up as "<assembly name>.<form name>", for example
             ' "XPressEntryServer.frmLogging".
-            Dim myform As Form = Assembly.GetExecutingAssembly().CreateInstance(assemblyName & "." & nameSpaceWithForm)
+            myform = Assembly.GetExecutingAssembly().CreateInstance(assemblyName & "." & nameSpaceWithForm)
 
             For Each cultureKV In m_cultureList
                 Dim culture As String = cultureKV.Key
                 m_culture = CultureInfo.CreateSpecificCulture(culture)
-                ' The thread culture stays set to the last culture in the list after the loop
+                ' The thread culture is set to each culture in turn and restored when the copy
                 ' ends.
                 Thread.CurrentThread.CurrentCulture = m_culture
                 Thread.CurrentThread.CurrentUICulture = m_culture
@@ -64,7 +67,16 @@ Public Class frmCopyResx
                 MsgBox("Resx file copied for " & culture)
             Next
         Catch ex As Exception
-
+            MsgBox(ex.Message)
+        Finally
+            Thread.CurrentThread.CurrentCulture = originalCulture
+            Thread.CurrentThread.CurrentUICulture = originalUICulture
+            Try
+                ' A writer whose file could not be opened throws again on Close; that error was shown above.
+                If m_resourceWriter IsNot Nothing Then m_resourceWriter.Close()
+            Catch ex As Exception
+            End Try
+            If myform IsNot Nothing Then myform.Dispose()
         End Try
 
     End Sub
@@ -75,8 +87,8 @@ Public Class frmCopyResx
             Exit Sub
         Else
             For Each entry As DictionaryEntry In Me.m_entrySet
-                ' Matching is by substring, so any key that contains the item name is copied.
-                If entry.Key.ToString.Contains(formtocheck) Then
+                ' Matching needs the item name followed by ".", so only this item's own keys are copied.
+                If entry.Key.ToString.Contains(formtocheck & ".") Then
                     Dim rd As ResXDataNode = New ResXDataNode(entry.Key.ToString, entry.Value)
                     m_resourceWriter.AddResource(rd)
                 End If
@@ -97,8 +109,10 @@ Public Class frmCopyResx
         ' Menu items are not child controls, so a MenuStrip is walked through its Items instead.
         If ctrl.GetType() Is GetType(MenuStrip) Then
             Dim ms As MenuStrip = DirectCast(ctrl, MenuStrip)
-            For Each i As ToolStripMenuItem In ms.Items
-                CopyResxForMenu(i)
+            For Each i As ToolStripItem In ms.Items
+                If TypeOf i Is ToolStripMenuItem Then
+                    CopyResxForMenu(DirectCast(i, ToolStripMenuItem))
+                End If
             Next
         Else
             If ctrl IsNot Nothing Then
