@@ -31,6 +31,7 @@ Handles lstElements.DragDrop
 
         Dim objControl As Object
         objControl = e.Data.GetData(GetType(System.String))
+        If objControl Is Nothing Then Exit Sub
 
         ' The item is removed before it is inserted, so new_index counts positions in the
         ' shortened list. RefreshForm then saves in list order and reloads, so the control order
@@ -274,10 +275,12 @@ Handles lstElements.MouseMove
 
         If sPropertyName = "Image" Then
             Dim img As Image = CType(e.ChangedItem.Value, Image)
-            Dim ms As MemoryStream = New MemoryStream()
-            ' Images are kept as Base64 JPEG text.
-            img.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
-            sValue = Convert.ToBase64String(ms.ToArray())
+            If img IsNot Nothing Then
+                Dim ms As MemoryStream = New MemoryStream()
+                ' Images are kept as Base64 JPEG text; a cleared image is kept as empty text.
+                img.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                sValue = Convert.ToBase64String(ms.ToArray())
+            End If
 
             oCtrl.Properties(sPropertyName) = sValue
 
