@@ -59,7 +59,7 @@ Public Class frmDMAddRemove
                 _dmName = "Existing - " & _DatMngType.ToString()
             End If
 
-            lstInstalledDataManagers.Items.Add(New DMListItem(_DatMngType, _dmGUID, _dmName, _idPrefix))
+            lstInstalledDataManagers.Items.Add(New DMListItem(_DatMngType, _dmGUID, _dmName, _idPrefix) With {.SettingsIndex = lstInstalledDataManagers.Items.Count})
         Next
 
         ' Prefixes are only editable once there are two or more managers.
@@ -103,6 +103,9 @@ Public Class frmDMAddRemove
         Public guid As Guid
         Public Name As String = ""
         Public Prefix As String = ""
+        ' Position of the settings entry this item was loaded from, -1 for items added since the
+        ' last save.
+        Public SettingsIndex As Integer = -1
 
         Public Sub New(inputType As Integer, inputguid As Guid, inputName As String, inputPrefix As String)
             iType = inputType
@@ -156,10 +159,17 @@ Public Class frmDMAddRemove
         'Find the hashtables of data managers that have been removed
         Dim _DataMngrSettingsList As List(Of Hashtable) = New List(Of Hashtable)
         Dim _lSettingsList As List(Of Hashtable) = g_Settings.DataManagerSettingsList
+        ' Kept entries saved without dm_guid get one now, matched to their items by load position.
+        For Each item As DMListItem In lstInstalledDataManagers.Items
+            If item.guid = Guid.Empty AndAlso item.SettingsIndex >= 0 Then
+                item.guid = Guid.NewGuid()
+                _lSettingsList(item.SettingsIndex)("dm_guid") = item.guid
+            End If
+        Next
         For Each _hash As Hashtable In _lSettingsList
             Dim _dmHasBeenRemoved As Boolean = True
             For Each item As DMListItem In lstInstalledDataManagers.Items
-                If item.guid = CType(_hash("dm_guid"), Guid) Then
+                If item.guid <> Guid.Empty AndAlso item.guid = CType(_hash("dm_guid"), Guid) Then
                     _dmHasBeenRemoved = False
                     Exit For
                 End If
@@ -413,6 +423,9 @@ Public Class frmDMAddRemove
         If m_bFillingFields Then Exit Sub
         m_bFillingFields = True
         If sender.SelectedItem IsNot Nothing Then
+            ' Choosing a type starts a new manager, so the name and prefix boxes no longer edit the
+            ' selected one.
+            lstInstalledDataManagers.SelectedIndex = -1
             txtDMName.Text = sender.SelectedItem.Name
             txtIDPrefix.Text = ""
         End If
