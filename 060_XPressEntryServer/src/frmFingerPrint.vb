@@ -51,6 +51,8 @@ Public Class frmFingerPrint
     ''' </summary>
     Private bEnrollMode As Boolean = True ' else we are verifying
     Private m_bSkipAbortPrompt As Boolean = False
+    ' Set when a live print has matched a stored template in verify mode.
+    Private m_bVerifySuccess As Boolean = False
 
     ' storage of the FPs from the DB for VerifyOnly operations
     Private m_lstFPsForVerify As List(Of FingerprintData)
@@ -174,6 +176,7 @@ Public Class frmFingerPrint
 
             Else
                 Me.Text = GetLocalizedResource("frmFingerPrint_133_Fingerprint_Verification")
+                m_bVerifySuccess = False
 
                 ' Only the first three stored prints are loaded; any further entries are ignored.
                 If m_lstFPsForVerify.Count > 0 Then
@@ -219,15 +222,16 @@ Public Class frmFingerPrint
     End Sub
 
     ''' <summary>
-    ''' Accepts when any slot holds a non-empty template. In verify mode the slots are filled from
-    ''' the stored list, so this succeeds without a live match.
+    ''' In enroll mode accepts when any slot holds a non-empty template. In verify mode it accepts
+    ''' only after a live print has matched a stored template.
     ''' </summary>
     Private Sub btnCreateAndSaveTemplate_Click(sender As Object, e As EventArgs) Handles btnDone.Click
         ' We have successfully created a new FP template or verified OK.
 
-        If (m_baCompare1 IsNot Nothing AndAlso m_baCompare1.Length > 0) _
+        If (bEnrollMode AndAlso ((m_baCompare1 IsNot Nothing AndAlso m_baCompare1.Length > 0) _
         OrElse (m_baCompare2 IsNot Nothing AndAlso m_baCompare2.Length > 0) _
-        OrElse (m_baCompare3 IsNot Nothing AndAlso m_baCompare3.Length > 0) Then
+        OrElse (m_baCompare3 IsNot Nothing AndAlso m_baCompare3.Length > 0))) _
+        OrElse (Not bEnrollMode AndAlso m_bVerifySuccess) Then
             'Success
             DialogResult = Windows.Forms.DialogResult.OK
         Else
@@ -517,6 +521,7 @@ Public Class frmFingerPrint
         ' replaced here.
         If iResult = RET_VALUE.RET_SUCCESS Then
             sVerifyResult = "Verify Success"
+            m_bVerifySuccess = True
         Else
             '  Scan Image is not a match
             sVerifyResult = "Verification Failed!"
@@ -620,6 +625,8 @@ Public Class frmFingerPrint
             ' An exception stops the auto-enroll loop.
             RunLock = False
             tmrRunCapture.Enabled = False
+            DisableFormWhileScanning(False)
+            UpdateDisplay(Color.Red, "Error: " + modGeneral.GetExceptionText(ex, 25))
 
         Finally
             RunLock = False
