@@ -28,6 +28,7 @@ Public Class frmHandheldSetupWizard
                 cboDefaultReaderProfile.Items.Add(New Ralvaria.Forms.ItemWithID(prof.name, prof.id))
             Next
         Catch ex As Exception
+            MessageBox.Show("Unable to load the reader profiles: " & If(String.IsNullOrEmpty(sErr), ex.Message, sErr))
         End Try
 
         cboSetupMethod.Items.Add("Manual Device Registration (least secure)")
@@ -343,8 +344,6 @@ Public Class frmHandheldSetupWizard
 
     End Sub
     Private Sub SetQRData(ByVal sData As String)
-        Dim qrGenerator As New QRCoder.QRCodeGenerator()
-
         ' picQR's image is disposed on every call, which is why callers that hand it elsewhere
         ' pass a Clone.
         If picQR.Image IsNot Nothing Then
@@ -356,11 +355,15 @@ Public Class frmHandheldSetupWizard
             picQR.Hide()
             Return
         End If
+        Dim qrGenerator As New QRCoder.QRCodeGenerator()
         ' ECC level Q lets a scanner recover about a quarter of damaged codewords.
         Dim qrCodeData = qrGenerator.CreateQrCode(sData, QRCoder.QRCodeGenerator.ECCLevel.Q)
         Dim qrCode = New QRCoder.QRCode(qrCodeData)
         ' 5 pixels per module. The picture box then stretches the bitmap to 124x124.
         Dim qrCodeImage = qrCode.GetGraphic(5)
+        qrCode.Dispose()
+        qrCodeData.Dispose()
+        qrGenerator.Dispose()
 
         If picQR.Image IsNot Nothing Then
             picQR.Image.Dispose()
