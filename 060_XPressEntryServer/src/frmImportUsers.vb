@@ -51,7 +51,7 @@ Public Class frmImportUsers
 
     Private Sub btnBrowse_Click(sender As Object, e As EventArgs) Handles btnBrowse.Click
         OpenFileDialog1.Filter = "CSV file|*.csv"
-        OpenFileDialog1.InitialDirectory = CStr(39)
+        OpenFileDialog1.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyPictures)
         OpenFileDialog1.FileName = m_sUserFile
         OpenFileDialog1.ShowDialog()
     End Sub
@@ -144,7 +144,7 @@ Public Class frmImportUsers
         Dim nUpdates As Integer = 0
         Dim sName As String = ""
         Dim nCount As Integer = dt.Rows.Count
-        Dim bSuccess As Boolean = False
+        Dim bSuccess As Boolean = True
         Dim conn As Common.DbConnection = Nothing
         Dim trans As Common.DbTransaction = Nothing
         Dim sPrimaryFields As New List(Of String)
@@ -199,10 +199,16 @@ Public Class frmImportUsers
                     If sField.Contains("(P)") Then sDBField = sField.Replace("(P)", "")
                     Dim bProcessedBadge As Boolean = False
                     ' Any listed field containing "badge_" goes to the badges table and not to
-                    ' users. It is read from the CSV by its listed name as it stands, not through
+                    ' users. It is read from the CSV column whose name matches through
                     ' TransFormColumnName.
                     If sField.ToLower.Contains("badge_") Then
-                        sBadgeFields.Add(NullToString(dr(sField), ""))
+                        For Each col As DataColumn In dt.Columns
+                            If TransFormColumnName(col.ColumnName) = sDBField Then
+                                sColId = col.ColumnName
+                                Exit For
+                            End If
+                        Next
+                        sBadgeFields.Add(NullToString(dr(sColId), ""))
                         bProcessedBadge = True
                     End If
                     If bProcessedBadge Then
@@ -479,6 +485,10 @@ Done:
             dt.Load(dr)
         Catch ex As Exception
 
+        Finally
+            If dr IsNot Nothing Then dr.Close()
+            If cmd1 IsNot Nothing Then cmd1.Dispose()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
         Return dt
     End Function
@@ -503,8 +513,8 @@ Done:
         My.Settings.Save()
     End Sub
     Private Sub LoadFieldList()
-        ' An empty setting splits into one empty string, which becomes a blank list entry.
-        Dim aFields() As String = My.Settings.UserImportFieldList.Split(","c)
+        ' Empty entries, such as the one an empty setting would give, are skipped.
+        Dim aFields() As String = My.Settings.UserImportFieldList.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
         lstFields.Items.Clear()
         For Each sitem In aFields
             lstFields.Items.Add(sitem)
