@@ -83,6 +83,7 @@ Public Class frmLogging
 
         Dim strError As String = ""
         g_Settings.SaveLogging(strError, Nothing, Nothing)
+        If strError <> "" Then MessageBox.Show(strError, "Logging", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 
     Public Function GetForm() As Form Implements ISubSettingsForm.GetForm
@@ -91,7 +92,8 @@ Public Class frmLogging
 
     Private Sub LoggingSettingsChanged(sender As Object, e As EventArgs) Handles cboLogLevelDataManager.SelectedIndexChanged, _
      cboLogLevelHandheld.SelectedIndexChanged, cboLogLevelDesktop.SelectedIndexChanged, cboLogLevelRFID.SelectedIndexChanged, _
-     cboLogLevelService.SelectedIndexChanged, nudMaxLogAge.ValueChanged, nudMaxLogSize.ValueChanged, nudPurgeTiming.ValueChanged
+     cboLogLevelService.SelectedIndexChanged, nudMaxLogAge.ValueChanged, nudMaxLogSize.ValueChanged, nudPurgeTiming.ValueChanged, _
+     chkIncludeGUIDInLog.CheckedChanged
         ' LoadData fills the controls in code, which fires these events, so changes count as dirty
         ' only after the fill flag is cleared.
         If m_bfillingFields = False Then RaiseEvent SetRecordDirty(True)
