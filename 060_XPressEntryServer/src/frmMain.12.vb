@@ -41,6 +41,8 @@ Partial Public Class frmMain
         Try
             If tcMainTabs.SelectedTab Is tabMain Then
                 Dim dbConn As DbConnection = Nothing
+                Dim dRefreshStart As DateTime = UtcNowForDBInsert()
+                Dim bRefreshed As Boolean = False
                 Try
                     dbConn = NewDBConnection(g_sConn & modXpressEntry.ReadOnlyString(), -1)
                     Await dbConn.OpenAsync()
@@ -88,6 +90,7 @@ SkipNodeCheck:
                         If tnNodeCount = True Then UpdateUsersTimeInside()
                     End If
                     sLastNodeName = tnSelectedNode.Text
+                    bRefreshed = True
                 Catch ex As Exception
                     AddToAppSpecificDatabaseLog("UpdateDisplay:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
                 Finally
@@ -98,9 +101,9 @@ SkipNodeCheck:
                         dbConn.Dispose()
                     End If
                 End Try
-                ' This is set after the connection is closed, and also after a caught error. The
+                ' This is set to the time taken before the reads, and only when no error was caught. The
                 ' next change check compares updated_at against it.
-                dLastUpdateTime = UtcNowForDBInsert()
+                If bRefreshed Then dLastUpdateTime = dRefreshStart
             Else
                 If tcMainTabs.SelectedTab Is tabMuster Then
                     ' Moved out of the UI thread so as to prevent the UI from locking up on frequent updates
