@@ -85,14 +85,17 @@ Partial Public Class frmMain
         If Not String.IsNullOrEmpty(sWhere) Then sWhereClause = $" WHERE {sWhere} "
 
         Dim sLimit As String = ""
-        If Not String.IsNullOrEmpty(iLimit) Then sLimit = $" LIMIT {iLimit} "
+        Dim sTopRows As String = ""
+        If Not String.IsNullOrEmpty(iLimit) Then
+            If tb = DB_TYPES.SQLSERVER Then sTopRows = $" TOP {iLimit} " Else sLimit = $" LIMIT {iLimit} "
+        End If
 
         Dim s_sql As String = ""
         ' The badge shown is the one from the user's most recent non-deleted badge activity. Only
         ' users with a user_occupancy row appear. Zone and company use LEFT JOIN, so a user
         ' without them is still listed with those columns null. Newest entries come first, so the
         ' limit keeps the most recent arrivals.
-        s_sql = "SELECT users.id, users.id as user_id," &
+        s_sql = "SELECT" & sTopRows & " users.id, users.id as user_id," &
                 If(tb = DB_TYPES.SQLSERVER, " (select TOP 1 badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC) as badge_no,", " (select badge_no from badge_activities where user_id=users.id and deleted_at IS NULL order by timestamp DESC LIMIT 1) as badge_no,") &
                     GetSQLForFullName() & " as name, current_zone_timestamp, last_seen_timestamp, zones.name as current_zone, " &
                     " companies.name as company_name  " &
