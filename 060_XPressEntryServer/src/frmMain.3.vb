@@ -180,8 +180,8 @@ Partial Public Class frmMain
         Dim bAskedToSetDBPath As Boolean 'Only ask once, then quit - move on!
         ' The loop leaves only once the INI yields a database location. Otherwise the form closes
         ' when the database tool returns False.
+        bAskedToSetDBPath = False
         While True
-            bAskedToSetDBPath = False
             MakeSplashVisible(True)
             SplashAndLogStatus(GetLocalizedResource("frmMain_650_Loading_INI_Settings"))
 
@@ -235,7 +235,7 @@ Partial Public Class frmMain
 
         If My.Settings.FirstTimeAppRun Then
             MakeSplashVisible(False)
-            If Not (bDBFileExists) Then
+            If bAskedToSetDBPath Then
                 Dim MYFirstResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_751_Will_you_being_viewing_Entry_and_Exit_activities_with_XPressEntry"), vbYesNo Or vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
                 Dim MYSecondResult As MsgBoxResult = MsgBox(GetLocalizedResource("frmMain_752_Will_you_being_viewing_Muster_activities_with_XPressEntry"), vbYesNo Or vbQuestion, GetLocalizedResource("frmMain_742_1_Setup_XPressEntry"))
                 If MYFirstResult = MsgBoxResult.Yes AndAlso MYSecondResult = MsgBoxResult.Yes Then
@@ -313,7 +313,9 @@ Partial Public Class frmMain
                     End If
                     MakeSplashVisible(False)
                     If Not LaunchDatabaseTool(True, True, True) Then
-                        Exit While
+                        m_bOverrideExitMsgBox = True
+                        Me.Close()
+                        Exit Sub
                     End If
                 Else 'Either equal or newer
                     Exit While
