@@ -175,6 +175,10 @@ Partial Public Class frmMain
         If selCMT = XPE_CONTROL_MESSAGES.INSTALL_HH_SOFTWARE Then
             ' Needs a file selected in cboMessageFileName. Its ID is the download_files id loaded
             ' in FillMessagesFileCombo.
+            If cboMessageFileName.SelectedItem Is Nothing Then
+                MsgBox("A file must be selected.", MsgBoxStyle.Exclamation, GetLocalizedResource("frmMain_10126_1_Warning"))
+                Exit Sub
+            End If
             sMsg = "ROUTE=/files/file_id=" & cboMessageFileName.SelectedItem.ID & ControlChars.CrLf & "ARGS=" & txtAdditionArguments.Text
         ElseIf selCMT = XPE_CONTROL_MESSAGES.RESEND_BADGE_ACTIVITIES Then
             ' Value.Date is midnight of the picked day, so any day up to and including today
@@ -402,17 +406,30 @@ Partial Public Class frmMain
     ''' </summary>
     Public Function GetMsiInfo(ByVal msiPath As String, ByVal info As String) As String
         Dim Product As String = String.Empty
+        Dim oDb As WindowsInstaller.Database = Nothing
+        Dim oView As WindowsInstaller.View = Nothing
         Try
             Dim oInstaller As WindowsInstaller.Installer = Activator.CreateInstance(Type.GetTypeFromProgID("WindowsInstaller.Installer"))
-            Dim oDb As WindowsInstaller.Database = oInstaller.OpenDatabase(msiPath, 0)
+            oDb = oInstaller.OpenDatabase(msiPath, 0)
             ' msiOpenDatabaseModeReadOnly 
-            Dim oView As WindowsInstaller.View = oDb.OpenView(String.Format("SELECT Value FROM Property WHERE Property='{0}'", info))
+            oView = oDb.OpenView(String.Format("SELECT Value FROM Property WHERE Property='{0}'", info))
             oView.Execute(Nothing)
             Dim oRecord As WindowsInstaller.Record = oView.Fetch()
             If oRecord IsNot Nothing Then
                 Product = oRecord(1)
             End If
         Catch ex As Exception
+        Finally
+            If oView IsNot Nothing Then
+                Try
+                    oView.Close()
+                Catch
+                End Try
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oView)
+            End If
+            If oDb IsNot Nothing Then
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oDb)
+            End If
         End Try
         Return Product
     End Function
