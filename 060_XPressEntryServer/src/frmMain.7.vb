@@ -101,6 +101,8 @@ Partial Public Class frmMain
             Try
                 SearchActivityHistory()
             Catch ex As Exception
+                AddToAppSpecificDatabaseLog("btnHistorySearch_Click: " & GetExceptionText(ex), LOG_TYPE.ERROR)
+                MsgBox(ex.Message)
             Finally
                 bSearching = False
             End Try
@@ -392,6 +394,8 @@ Partial Public Class frmMain
 
                 SearchActivityHistory()
             Catch ex As Exception
+                AddToAppSpecificDatabaseLog("contextMenuItemDelete_Click: " & GetExceptionText(ex), LOG_TYPE.ERROR)
+                MsgBox(ex.Message)
             End Try
         End If
     End Sub
@@ -449,6 +453,8 @@ Partial Public Class frmMain
 
                 SearchActivityHistory()
             Catch ex As Exception
+                AddToAppSpecificDatabaseLog("contextMenuItemRestore_Click: " & GetExceptionText(ex), LOG_TYPE.ERROR)
+                MsgBox(ex.Message)
             End Try
         End If
     End Sub
