@@ -74,11 +74,13 @@ Partial Public Class frmMain
                         sErr = ""
                         Dim tmpdata2 As DataRowCollection
                         tmpdata2 = GetDataRowsBySQL(sSql, Nothing, Nothing, sErr, -1)
-                        startZoneId = NullToInteger(tmpdata2(0)("zone_end_id"), -1)
-                        userId = NullToInteger(tmpdata2(0)("user_id"), -1)
-                        entryGranted = NullToBoolean(tmpdata2(0)("entry_granted"))
-                        sErr = ""
-                        ProcessBadgeActivityPairing(iPairedActivityId, userId, startZoneId, entryGranted, Nothing, Nothing, sErr)
+                        If tmpdata2 IsNot Nothing AndAlso tmpdata2.Count > 0 Then
+                            startZoneId = NullToInteger(tmpdata2(0)("zone_end_id"), -1)
+                            userId = NullToInteger(tmpdata2(0)("user_id"), -1)
+                            entryGranted = NullToBoolean(tmpdata2(0)("entry_granted"))
+                            sErr = ""
+                            ProcessBadgeActivityPairing(iPairedActivityId, userId, startZoneId, entryGranted, Nothing, Nothing, sErr)
+                        End If
 
                     End If
 
@@ -105,6 +107,7 @@ Partial Public Class frmMain
                 End If
 
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
         End If
