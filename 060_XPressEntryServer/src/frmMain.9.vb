@@ -50,6 +50,8 @@ Partial Public Class frmMain
                         DbCommandAttach.ExecuteNonQuery()
                     End Using
                 Catch ex As Exception
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly)
+                    Return
                 Finally
                     If Not DBBackup Is Nothing Then
                         ' Closing the connection releases the attached .db3, so it can be zipped
@@ -565,8 +567,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Function GetSelectedRow(ByVal dgv As DataGridView) As DataGridViewRow
-        If dgv.Rows.Count = 1 Then
-            ' With exactly one row, this assumes that row is in SelectedRows. Otherwise it takes
+        If dgv.Rows.Count = 1 AndAlso dgv.SelectedRows.Count > 0 Then
+            ' With exactly one row that is in SelectedRows, it returns that row. Otherwise it takes
             ' the row of the first selected cell, and returns Nothing when no cell is selected.
             Return dgv.SelectedRows.Item(0)
         ElseIf dgv.SelectedCells.Count > 0 Then
@@ -634,6 +636,7 @@ Partial Public Class frmMain
         ' update the text and never open the panel.
         If logType = Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL AndAlso Not String.IsNullOrEmpty(sMsg) AndAlso sMsg.Contains("PANIC ALERT") Then
             lblErrorHeader.Text = GetLocalizedResource("frmMain_Alarm_Received")
+            If tmrErrorClosing.Enabled Then tmrErrorClosing.Enabled = False
             rtbErrorMessage.Text = sMsg.Replace("PANIC ALERT", "").Trim
             tsbtnShowError.Visible = True
             pnlErrorMessage.BringToFront()
