@@ -174,7 +174,7 @@ Public Class frmManualEnterExit
     Private Sub txtManualSearch_TextChanged(sender As Object, e As EventArgs) Handles txtManualSearch.TextChanged
         tmrUserSearch.Stop()
 
-        tmrUserSearch.Start()
+        If m_bProgrammaticallyChangingUser = False Then tmrUserSearch.Start()
 
     End Sub
     Private Sub lblTime_Click(sender As Object, e As EventArgs) Handles lblTime.Click
@@ -432,7 +432,7 @@ Public Class frmManualEnterExit
                                 dtDate = CType(dtpManualDate.Text & " " & cboManualHour.Text & ":" & cboManualMinute.Text & ":00 " & cboManualAMPM.Text, Date)
                                 dtDate = dtDate.ToUniversalTime()
 
-                                DateTime.SpecifyKind(dtDate, DateTimeKind.Unspecified)
+                                dtDate = DateTime.SpecifyKind(dtDate, DateTimeKind.Unspecified)
                             End If
 
                             '---- Get the Reader
@@ -690,9 +690,13 @@ Public Class frmManualEnterExit
         If sBadgeNo = "" Then
             DisplayInstructionsOrResults(GetBackColor(), GetInstructions(), Color.Black, 50, True)
         Else
-            ' This is a substring match, so "12" matches both "1234" and "5120". The first row by
-            ' last name is taken, and quotes are doubled before the text goes into SQL.
-            Dim drUsers As DataRowCollection = GetUsersWhereLimit("badges.badge_no LIKE '%" + sBadgeNo.Replace("'", "''") + "%' AND badges.deleted_at IS NULL AND users.deleted_at IS NULL", 1, Nothing)
+            ' An exact badge match is tried first. Otherwise this is a substring match, so "12"
+            ' matches both "1234" and "5120". The first row by last name is taken, and for the
+            ' substring match quotes are doubled before the text goes into SQL.
+            Dim drUsers As DataRowCollection = GetUsersWhereLimit("badges.badge_no = @badge_no AND badges.deleted_at IS NULL AND users.deleted_at IS NULL", 1, Nothing, New List(Of DbParameter) From {modDatabase.NewDbParameter("@badge_no", DbType.String, sBadgeNo)})
+            If drUsers.Count = 0 Then
+                drUsers = GetUsersWhereLimit("badges.badge_no LIKE '%" + sBadgeNo.Replace("'", "''") + "%' AND badges.deleted_at IS NULL AND users.deleted_at IS NULL", 1, Nothing)
+            End If
 
             If drUsers.Count > 0 Then
                 Dim dr As DataRow = drUsers(0)
@@ -774,7 +778,7 @@ Public Class frmManualEnterExit
     ''' A user with several badges yields one row per badge. LIMIT applies after sorting by last
     ''' name. sWhere is inserted as-is, so callers must double any quotes themselves.
     ''' </summary>
-    Private Function GetUsersWhereLimit(sWhere As String, iLimit As Integer, conn As DbConnection) As DataRowCollection
+    Private Function GetUsersWhereLimit(sWhere As String, iLimit As Integer, conn As DbConnection, Optional lstParams As List(Of DbParameter) = Nothing) As DataRowCollection
         ' The aliased columns come before *, so dr("name") reads the built full name even though
         ' joined tables also have a name column. ADO.NET renames the later duplicates. dr("id") is
         ' users.id because the users columns come first in *.
@@ -788,7 +792,7 @@ Public Class frmManualEnterExit
                  " WHERE " + sWhere + " ORDER BY last_name ASC " +
                  " LIMIT " & iLimit
 
-        Return GetDataRowsBySQL(sql, conn, Nothing, "", -1)
+        Return GetDataRowsBySQL(sql, lstParams, conn, Nothing)
     End Function
 
     ''' <summary>

@@ -165,6 +165,25 @@ Public Class ServerThroughServiceTests
         End Try
     End Sub
 
+    ' A badge number typed in full finds its owner, though another person's longer badge holds it and sorts first.
+    <Fact>
+    Public Sub ManualSearchFindsTheWholeBadgeFirst()
+        Dim host = StartServiceAndWindow()
+        Try
+            Assert.True(LogIn("admin", "<DEFAULT_ADMIN_PASSWORD>"))
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO users (id, first_name, last_name) VALUES (22, 'Ada', 'Adams')", ""))
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO badges (id, user_id, badge_no) VALUES (22, 22, '12021')", ""))
+            Using frm As New frmManualEnterExit()
+                Run(frm, "frmManualEnterExit_Load")
+                frm.txtManualSearch.Text = "2021"
+                Run(frm, "picEnter_Click")
+                Assert.Equal("21", frm.lblUserID.Text)
+            End Using
+        Finally
+            StopServiceAndWindow(host)
+        End Try
+    End Sub
+
     ' Settings > Data Managers: a manager added there reaches the running service's list; its page saved enabled makes
     ' and starts it in the service, saved disabled tells the service so.
     <Fact>
