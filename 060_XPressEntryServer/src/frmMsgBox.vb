@@ -114,12 +114,12 @@ Public Class frmMsgBox
 
         ' The result is picked from the button's text, not from which button was clicked.
         Select Case sender.Text
-            Case "Ok" : m_bRet = MsgBoxResult.Ok
-            Case "Cancel"
+            Case GetLocalizedResource("frmMsgBox_55_Ok") : m_bRet = MsgBoxResult.Ok
+            Case GetLocalizedResource("frmMsgBox_54_Cancel")
                 If (m_CancelTokenSource IsNot Nothing) Then m_CancelTokenSource.Cancel()
                 m_bRet = MsgBoxResult.Cancel
-            Case "Yes" : m_bRet = MsgBoxResult.Yes
-            Case "No" : m_bRet = MsgBoxResult.No
+            Case GetLocalizedResource("frmMain_9635_Yes") : m_bRet = MsgBoxResult.Yes
+            Case GetLocalizedResource("frmMain_9632_No") : m_bRet = MsgBoxResult.No
             Case Else
         End Select
 
