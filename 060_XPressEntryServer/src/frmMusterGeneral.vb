@@ -74,6 +74,9 @@ Public Class frmMusterGeneral : Implements ISubSettingsForm
             Dim sSql As String = "UPDATE user_occupancy SET current_zone_id=NULL,current_zone_timestamp=NULL,last_seen_timestamp=NULL, updated_at=NOW() WHERE deleted_at IS NULL"
             Dim sErrorMessage As String = ""
             ExecuteNonQuery(sSql, sErrorMessage, Nothing, Nothing, 0)
+            If sErrorMessage <> "" Then
+                MsgBox("User locations were not cleared: " & sErrorMessage, MsgBoxStyle.Exclamation, "Clear All User Locations")
+            End If
         End If
     End Sub
 
