@@ -219,6 +219,7 @@ Public Class frmNamingConventions
     Private Function SaveUDFGrid(ByRef bUDFChanged As Boolean) As Boolean
         Dim bSuccess As Boolean = False
         Dim sErrorMsg As String = ""
+        Dim bFailed As Boolean = False
         Dim dbConn As Data.Common.DbConnection = Nothing
         Dim tranSQL As Data.Common.DbTransaction = Nothing
 
@@ -296,6 +297,7 @@ Public Class frmNamingConventions
             For Each udf In udfDelete
                 Dim records As Integer = 0
                 bSuccess = UpdateRecord(sColList, oValueList, "udfs", g_sConn, " WHERE id=" & udf.id, records, dbConn, tranSQL, sErrorMsg, False)
+                If Not bSuccess OrElse records < 0 Then Throw New Exception(sErrorMsg)
                 If records > 0 Then
                     bUDFChanged = True
                 End If
@@ -322,6 +324,7 @@ Public Class frmNamingConventions
 
                 Dim records As Integer = 0
                 bSuccess = UpdateRecord(sColList, oValueList, "udfs", g_sConn, " WHERE id = " & udf.id, records, dbConn, tranSQL, sErrorMsg, False)
+                If Not bSuccess OrElse records < 0 Then Throw New Exception(sErrorMsg)
                 If records > 0 Then
                     bUDFChanged = True
                 End If
@@ -346,6 +349,7 @@ Public Class frmNamingConventions
                 ' FixGridAfterAdd.
                 bSuccess = InsertRecord(sColList, oValueList, "udfs", g_sConn, -1, dbConn, tranSQL, sErrorMsg, False, udfid)
                 udf.id = udfid
+                If Not bSuccess Then Throw New Exception(sErrorMsg)
                 If bSuccess Then
                     bUDFChanged = True
                 End If
@@ -353,6 +357,7 @@ Public Class frmNamingConventions
 
         Catch ex As Exception
             bSuccess = False
+            bFailed = True
             sErrorMsg = ex.Message
         Finally
             ' An exception sets bSuccess to False, which forces the rollback.
@@ -375,8 +380,11 @@ Public Class frmNamingConventions
             End If
         End Try
 
-        ' Runs whenever rows were queued for insert, whatever bSuccess is.
-        If udfAdd.Count > 0 Then
+        If bFailed Then
+            MsgBox(sErrorMsg, vbExclamation)
+        End If
+        ' Runs only when rows were queued for insert and the transaction was committed.
+        If bSuccess AndAlso udfAdd.Count > 0 Then
             FixGridAfterAdd()
         End If
         ' The full live list is read after the commit, so newly inserted ids are included in what
@@ -433,7 +441,7 @@ Public Class frmNamingConventions
         Dim udfColUserProfiles As New DataGridViewButtonColumn()
 
         udfColIndex.Name = "colIndex"
-        udfColID.Name = "colGuid"
+        udfColID.Name = "colID"
         udfColName.Name = "colName"
         udfColType.Name = "colType"
         udfColGlobal.Name = "colGlobal"
