@@ -94,8 +94,6 @@ Public Class frmOverrideIntervals
 
 
     Private Sub btnAccept_Click(sender As Object, e As EventArgs) Handles btnAccept.Click
-        m_sIntervals = ""
-
         Dim lDir As New List(Of modXPEXPTSharedRFID.ExpectedDirectionIntervals)
 
 
@@ -152,6 +150,7 @@ Public Class frmOverrideIntervals
             Exit Sub
         End If
 
+        m_sIntervals = ""
         Dim sIntervals As String = ""
         For Each dirInterval In lDir
             Dim s As String = BuildExpectedIntervalString(dirInterval)
@@ -184,12 +183,12 @@ Public Class frmOverrideIntervals
         For i = 0 To lExpected.Count - 1
             Dim l1 = lExpected(i)
             ' Every ordered pair is visited, so testing only whether l2 starts inside l1 catches
-            ' overlap in either direction. Strict comparisons let one window start exactly when
-            ' another ends.
+            ' overlap in either direction. The strict end comparison lets one window start exactly
+            ' when another ends.
             For j = 0 To lExpected.Count - 1
                 Dim l2 = lExpected(j)
                 If l2 Is l1 Then Continue For
-                If l1.dtStart < l2.dtStart And l2.dtStart < l1.dtStart + l1.tsLength Then Return True
+                If l1.dtStart <= l2.dtStart And l2.dtStart < l1.dtStart + l1.tsLength Then Return True
             Next j
         Next i
 
