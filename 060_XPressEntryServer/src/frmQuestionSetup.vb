@@ -14,6 +14,9 @@ Public Class frmQuestionSetup
     Public Sub LoadData() Implements ISubSettingsForm.LoadData
         ' Cleared first so that reloading does not stack a second copy of every question on top of
         ' the existing ones.
+        While flpCustomActivityField.Controls.Count > 0
+            flpCustomActivityField.Controls(0).Dispose()
+        End While
         flpCustomActivityField.Controls.Clear()
         executeDbSubroutine(AddressOf loadDataFromDb, True)
 
@@ -148,6 +151,8 @@ Public Class frmQuestionSetup
 
     Private Sub btnAddCustomActivityField_Click(sender As Object, e As EventArgs) Handles btnAddCustomActivityField.Click
         Dim caf As New DynamicQuestionaireFormField
+        AddHandler caf.QuestionaireFormRemoved, AddressOf QuestionaireFormRemoved
+        AddHandler caf.RecordDirty, AddressOf RecordIsDirty
         flpCustomActivityField.Controls.Add(caf)
         RecordIsDirty(True)
     End Sub
