@@ -269,7 +269,8 @@ Public Class frmRdBadgeSettings
             chkDisplayEmployeeNoInsteadofBadgeNo.CheckedChanged, txtReaderFascNFormat.TextChanged, txtBarcodeLookupField.TextChanged, _
             txtDefaultFacilityCode.TextChanged, cboBarcodeRegexFilter.SelectedIndexChanged, cboOcrRegexFilter.SelectedIndexChanged, _
             chkAllowSearchOfInvalidBadges.CheckedChanged, chkRequireScanForBadge.CheckedChanged, chkUHFEPCParse.CheckedChanged, _
-            chkUHFValidation.CheckedChanged, txtUHFKey.TextChanged, txtBarcodeRegex.TextChanged, txtOcrPostfix.TextChanged
+            chkUHFValidation.CheckedChanged, txtUHFKey.TextChanged, txtBarcodeRegex.TextChanged, txtOcrPostfix.TextChanged, _
+            txtDefaultWiegandFormat.TextChanged, chkMultiUserSubmitFromExternal.CheckedChanged
 
         ' Every edit marks the record dirty, except the programmatic changes made while loading.
         If Not m_bFillingFields Then
