@@ -148,9 +148,12 @@ Public Class frmRdCustomDisplay
             Try
                 Dim logo() As Byte = profileObj.logo_file
 
+                If Me.picReaderLogo.Image IsNot Nothing Then Me.picReaderLogo.Image.Dispose()
                 If logo IsNot Nothing AndAlso logo.Length > 0 Then
                     Dim ms As New System.IO.MemoryStream(logo)
                     Me.picReaderLogo.Image = New Bitmap(ms)
+                Else
+                    Me.picReaderLogo.Image = Nothing
                 End If
             Catch ex As Exception
                 Me.picReaderLogo.Image = Nothing
@@ -243,7 +246,11 @@ Public Class frmRdCustomDisplay
         OpenFileDialog2.Title = "Select Logo"
         OpenFileDialog2.Filter = "Images (*.BMP;*.JPG;*.GIF)|*.BMP;*.JPG;*.GIF| All files (*.*)|*.*"
         If (OpenFileDialog2.ShowDialog(Me) = DialogResult.OK) Then
-            Me.picReaderLogo.Image = New Bitmap(OpenFileDialog2.FileName.ToString)
+            Dim oldLogo As Image = Me.picReaderLogo.Image
+            Using fileLogo As New Bitmap(OpenFileDialog2.FileName.ToString)
+                Me.picReaderLogo.Image = New Bitmap(fileLogo)
+            End Using
+            If oldLogo IsNot Nothing Then oldLogo.Dispose()
             Me.txtReaderLogoHeight.Text = CStr(Me.picReaderLogo.Image.Height)
             ' The height box is capped at 400, but the image itself is kept at full size.
             If (Me.picReaderLogo.Image.Height > 400) Then
@@ -339,7 +346,7 @@ Public Class frmRdCustomDisplay
                     sSql = "SELECT id FROM users WHERE ((first_name LIKE 'XXX%') || (last_name LIKE 'XXX%')) AND (deleted_at IS NULL) LIMIT 1"
                     sSql = sSql.Replace("XXX", sFirstName)
                 Else
-                    sSql = "SELECT TOP 1 id FROM users WHERE ((first_name LIKE 'XXX%') || (last_name LIKE 'XXX%')) AND (deleted_at IS NULL)"
+                    sSql = "SELECT TOP 1 id FROM users WHERE ((first_name LIKE 'XXX%') OR (last_name LIKE 'XXX%')) AND (deleted_at IS NULL)"
                     sSql = sSql.Replace("XXX", sFirstName)
                 End If
             End Try
@@ -442,11 +449,13 @@ Public Class frmRdCustomDisplay
 
     Private Sub setControlDock()
         ' Above 130 dpi the table keeps its own size instead of filling the form.
-        If Me.CreateGraphics.DpiY > 130 Then
-            Me.TableLayoutPanel1.Dock = DockStyle.None
-        Else
-            Me.TableLayoutPanel1.Dock = DockStyle.Fill
-        End If
+        Using g As Graphics = Me.CreateGraphics
+            If g.DpiY > 130 Then
+                Me.TableLayoutPanel1.Dock = DockStyle.None
+            Else
+                Me.TableLayoutPanel1.Dock = DockStyle.Fill
+            End If
+        End Using
     End Sub
 
     Private Sub frmRdCustomDisplay_Load(sender As Object, e As EventArgs) Handles Me.Load

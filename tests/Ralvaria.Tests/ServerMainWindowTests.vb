@@ -346,6 +346,25 @@ Public Class ServerMainWindowTests
         End Try
     End Sub
 
+    ' The Custom Display page loads one profile with a logo, then one without: the second shows, and saves, no logo.
+    <Fact>
+    Public Sub CustomDisplayPageShowsNoLogoForAProfileWithout()
+        NewMainWindow()
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
+        Dim prof As New Ralvaria.Models.ReaderProfileData(dr) With {.use_logo_file = True, .logo_height = 2}
+        Dim ms As New MemoryStream()
+        Using bmp As New Bitmap(2, 2)
+            bmp.Save(ms, Imaging.ImageFormat.Bmp)
+        End Using
+        prof.logo_file = ms.ToArray
+        Dim cd As New frmRdCustomDisplay()
+        cd.LoadReaderProfile(dr, prof)
+        prof.logo_file = New Byte() {}
+        cd.LoadReaderProfile(dr, prof)
+        cd.SaveReaderProfile(Nothing, prof)
+        Assert.Empty(prof.logo_file)
+    End Sub
+
     ' With Show Images on, each row's picture (the user's, or the blank face) is an image the grid can paint.
     <Fact>
     Public Sub ActivityGridsShowThePictures()
