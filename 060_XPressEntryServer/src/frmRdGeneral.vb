@@ -449,8 +449,9 @@ Public Class frmRdGeneral
     Private Sub loadCustomSound(ByRef ba As Byte())
         If ofdLoadFile.ShowDialog = Windows.Forms.DialogResult.OK AndAlso File.Exists(ofdLoadFile.FileName) Then
             Try
-                ba = File.ReadAllBytes(ofdLoadFile.FileName)
-                playSound(ba)
+                Dim baNew As Byte() = File.ReadAllBytes(ofdLoadFile.FileName)
+                My.Computer.Audio.Play(baNew, AudioPlayMode.WaitToComplete)
+                ba = baNew
             Catch ex As Exception
                 MsgBox("Error Playing Sound: " + GetExceptionText(ex, 25))
             End Try
@@ -535,8 +536,8 @@ Public Class frmRdGeneral
     Private Sub chkUseCustomConnectionStatusColor_CheckedChanged(sender As Object, e As EventArgs) Handles chkUseCustomConnectionStatusColor.CheckedChanged
         If Not m_bFillingFields Then
             RaiseEvent SetRecordDirty(True)
+            enableDisableConnectionStatusWidgtes(True)
         End If
-        enableDisableConnectionStatusWidgtes(True)
         Return
     End Sub
 

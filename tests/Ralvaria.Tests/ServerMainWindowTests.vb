@@ -377,6 +377,22 @@ Public Class ServerMainWindowTests
         Assert.All(frm.dgvRecentAct.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.IsAssignableFrom(Of Image)(r.Cells(1).FormattedValue))
     End Sub
 
+    ' The General page loads a profile with custom connection colours on, then one with them off: the second keeps
+    ' its stored colours when saved.
+    <Fact>
+    Public Sub GeneralPageKeepsTheColoursOfAProfileWithCustomColoursOff()
+        NewMainWindow()
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
+        Dim prof As New Ralvaria.Models.ReaderProfileData(dr) With {.use_custom_colors_for_server_connection_Status = True}
+        Dim rd As New frmRdGeneral()
+        rd.LoadReaderProfile(dr, prof)
+        prof.use_custom_colors_for_server_connection_Status = False
+        prof.server_connection_status_colors = BuildConnectionStatusColorsB64(Color.Red, Color.Blue, Color.Green)
+        rd.LoadReaderProfile(dr, prof)
+        rd.SaveReaderProfile(Nothing, prof)
+        Assert.Equal(BuildConnectionStatusColorsB64(Color.Red, Color.Blue, Color.Green), prof.server_connection_status_colors)
+    End Sub
+
     ' The Alerts page's Save hands the alert types to the running service, which starts its alert queue with panic alerts
     ' alone on; a fresh settings object reads each type, and the gender flag beside the vehicles flag, under its own key,
     ' also after a load that finds a setting missing has saved them all at once.
