@@ -37,7 +37,7 @@ Public Class frmRdKioskSettings
         Decimal.TryParse(txtRPRFIDSameSideEntryCheckUnder.Text, decVal)
         profileObj.rfid_same_side_entry_check_under = decVal
         Dim iVal As Integer = 2
-        Integer.TryParse(txtRPRFIDOutsideScansToAverageForSameSide.Text, iVal)
+        If Not Integer.TryParse(txtRPRFIDOutsideScansToAverageForSameSide.Text, iVal) Then iVal = 2
         profileObj.rfid_outside_scans_to_average_for_same_side = iVal
         profileObj.image_row_height = Convert.ToInt32(nudRPImageRowHeight.Value)
         profileObj.grid_row_height = Convert.ToInt32(nudRPGridRowHeight.Value)
