@@ -63,9 +63,7 @@ Public Class frmRdLiveValidations
         ' load from marking the record dirty.
         m_bFillingFields = True
 
-        If profileObj IsNot Nothing Then
-            m_rp = profileObj
-        End If
+        m_rp = profileObj
 
         cboType.Items.Clear()
         HidePanels()
@@ -94,13 +92,16 @@ Public Class frmRdLiveValidations
     Private Sub HandleTypeChanged(sender As Object, e As EventArgs) Handles cboType.SelectedIndexChanged
         If cboType.SelectedItem = Nothing Then
             HidePanels()
+            Return
         End If
 
         Dim lvType As LiveValidationType
         If [Enum].TryParse(cboType.SelectedItem.ToString, lvType) Then
             If lvType = LiveValidationType.JALDELIX Then
                 pnlJaldelixSettings.Visible = True
-                LoadJaldelixSettings(m_rp)
+                If m_rp IsNot Nothing Then
+                    LoadJaldelixSettings(m_rp)
+                End If
             End If
         End If
 
