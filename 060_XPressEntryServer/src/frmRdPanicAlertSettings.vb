@@ -142,9 +142,10 @@ Public Class frmRdPanicAlertSettings
     Private Sub chkPanicAlertsSettings_CheckedChanged(sender As Object, e As EventArgs) Handles chkF6.CheckedChanged, chkF5.CheckedChanged, chkF4.CheckedChanged, chkF3.CheckedChanged, chkF2.CheckedChanged, chkF1.CheckedChanged
         Dim allBtnsChked As Boolean = (Me.chkF1.Checked AndAlso Me.chkF2.Checked AndAlso Me.chkF3.Checked AndAlso Me.chkF4.Checked AndAlso Me.chkF5.Checked AndAlso Me.chkF6.Checked)
 
-        ' Assigning this raises chkAll_checkedchanged. During load that handler returns at once,
-        ' so chkAll only mirrors the buttons.
+        ' The chkAll handler is detached while this is assigned, so chkAll only mirrors the buttons.
+        RemoveHandler Me.chkAll.CheckedChanged, AddressOf Me.chkAll_checkedchanged
         Me.chkAll.Checked = allBtnsChked
+        AddHandler Me.chkAll.CheckedChanged, AddressOf Me.chkAll_checkedchanged
         setRecordDirtyIfNotFillingFields()
     End Sub
 
@@ -157,7 +158,7 @@ Public Class frmRdPanicAlertSettings
     End Sub
 
     Private Sub chk_CheckedChanged(sender As Object, e As EventArgs) Handles chkOnScreenButton.CheckedChanged, chkVibrate.CheckedChanged, chkConfirmPanicBeforeSending.CheckedChanged, chkConfirmPanicAfterSending.CheckedChanged
-        RaiseEvent SetRecordDirty(True)
+        SetRecordDirtyLocal()
     End Sub
 
     Private Sub chkAll_checkedchanged(sender As Object, e As EventArgs) Handles chkAll.CheckedChanged
@@ -189,7 +190,7 @@ Public Class frmRdPanicAlertSettings
 
     Private Sub chkEnablePanicAlert_CheckedChanged(sender As Object, e As EventArgs) Handles chkEnablePanicAlert.CheckedChanged
         EnableDisablePanicAlertControls(Me.chkEnablePanicAlert.Checked)
-        RaiseEvent SetRecordDirty(True)
+        SetRecordDirtyLocal()
     End Sub
 
     Private Sub nudPanicAlertTiggerInterval_ValueChanged(sender As Object, e As EventArgs) Handles nudPanicAlertTiggerInterval.ValueChanged
@@ -206,12 +207,12 @@ Public Class frmRdPanicAlertSettings
     ''' </summary>
     Private Sub UpdatePanicIntervalLabel()
         Me.lblPanicTriggerCount.Text = "You can send a maximun of " & Me.nudMaxPanicAlerts.Value.ToString() & " panic alerts in " & Me.nudPanicAlertTiggerInterval.Value.ToString() & " minute"
-        RaiseEvent SetRecordDirty(True)
+        SetRecordDirtyLocal()
     End Sub
 
     Private Sub chkSetLimitForPanicAlerts_CheckedChanged(sender As Object, e As EventArgs) Handles chkSetLimitForPanicAlerts.CheckedChanged
         EnableLimitForSendingPanicAlerts(Me.chkSetLimitForPanicAlerts.Checked)
-        RaiseEvent SetRecordDirty(True)
+        SetRecordDirtyLocal()
     End Sub
 
     ''' <summary>

@@ -433,6 +433,20 @@ Public Class ServerMainWindowTests
         Next
     End Sub
 
+    ' On the Panic Alert page, unchecking one of the six panic buttons leaves the other five checked.
+    <Fact>
+    Public Sub PanicAlertPageUnchecksOnlyTheButtonUnchecked()
+        NewMainWindow()
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
+        Dim prof As New Ralvaria.Models.ReaderProfileData(dr) With {.enable_panic_alert = True,
+            .panic_alert_settings = "{""f1"":true,""f2"":true,""f3"":true,""f4"":true,""f5"":true,""f6"":true}"}
+        Dim pa As New frmRdPanicAlertSettings()
+        pa.LoadReaderProfile(dr, prof)
+        pa.chkF3.Checked = False
+        pa.SaveReaderProfile(Nothing, prof)
+        Assert.StartsWith("{""f1"":true,""f2"":true,""f3"":false,""f4"":true,""f5"":true,""f6"":true,", prof.panic_alert_settings)
+    End Sub
+
     ' A data manager added on the Data Managers page gets its own page under that node when the page is saved.
     <Fact>
     Public Sub AddedDataManagerGetsItsPageOnSave()
