@@ -22,10 +22,12 @@ Public Class frmRdReaderQuestions
         Dim iDisableFormFieldHours As Integer = profileObj.disable_form_field_prompt_hours
         chkSubmitActivityWithoutForm.Visible = False
 
-        ' An empty stored title keeps the title already in the box, which starts as
+        ' An empty stored title shows the default title, which is
         ' "Questionnaire".
         If Not String.IsNullOrEmpty(sFormFieldTitle) Then
             txtFormFieldTitle.Text = sFormFieldTitle
+        Else
+            txtFormFieldTitle.Text = "Questionnaire"
         End If
 
         chkFormFieldOnceDaily.Checked = profileObj.prompt_form_field_once_daily
