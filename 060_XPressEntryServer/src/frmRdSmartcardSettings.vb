@@ -219,7 +219,7 @@ Public Class frmRdSmartcardSettings
                 Else
                     nSector = 0
                 End If
-                If blockHex <> "" And IsValidHex(sectorHex) = True Then
+                If blockHex <> "" And IsValidHex(blockHex) = True Then
                     nBlock = Convert.ToInt32(blockHex, 16)
                 Else
                     nBlock = 0
