@@ -43,7 +43,7 @@ Public Class frmRdValidationColors
         m_bFillingFields = True
 
         dgvCompanyValidationColors.Rows.Clear()
-        m_companyList.Clear()
+        m_companyList = New List(Of CompanyColors)
 
         customColorsCopy = NullToString(profileObj.custom_colors)
         If Not IsNothing(profileObj.company_validation_colors) Then
@@ -467,6 +467,7 @@ Public Class frmRdValidationColors
         If cd.ShowDialog() = DialogResult.OK Then
             iColorPicked = IIf(cd.Color = Color.Transparent, Color.White, cd.Color)
             SetColorForCell(button, iColorPicked)
+            SetRecordDirtyLocal()
         End If
     End Sub
 
