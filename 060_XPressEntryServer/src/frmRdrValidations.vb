@@ -100,10 +100,10 @@ Public Class frmRdrValidations
         nudEventHours.Value = profileObj.event_duration_hours
         txtEventErrorMessage.Text = profileObj.event_error_message
 
-        ' FindString does a case-insensitive prefix match and returns -1 when nothing matches,
-        ' which clears the selection. The stored value is the full item text built in
+        ' FindStringExact does a case-insensitive whole-text match and returns -1 when nothing
+        ' matches, which clears the selection. The stored value is the full item text built in
         ' LoadUserFields.
-        cboNextCheckField.SelectedIndex = cboNextCheckField.FindString(profileObj.check_date_field)
+        cboNextCheckField.SelectedIndex = cboNextCheckField.FindStringExact(profileObj.check_date_field)
         txtNextCheckWarningMessage.Text = profileObj.check_date_message
         chkEnableAntiPassback.Checked = profileObj.anti_passback_enabled
         chkIgnoreAntiPassbackExit.Checked = profileObj.anti_passback_ignore_exit
@@ -632,6 +632,7 @@ Public Class frmRdrValidations
     ''' The combo must already be filled or SelectedIndex = 0 throws.
     ''' </summary>
     Private Sub SetDefaultUserAccessCountSettings()
+        chkEnableUserAccessCount.Checked = False
         SetUserAccessCountControls(False)
         SetUserAccessCountResetTime(0)
         chkAllowHandheldResetUserAccessCount.Checked = False

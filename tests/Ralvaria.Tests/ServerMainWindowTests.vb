@@ -463,6 +463,21 @@ Public Class ServerMainWindowTests
         End Using
     End Sub
 
+    ' The Validations page loads a profile that counts user accesses, then one with no count settings: the second
+    ' saves counting off.
+    <Fact>
+    Public Sub ValidationsPageSavesCountingOffForAProfileWithoutCountSettings()
+        NewMainWindow()
+        Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
+        Dim prof As New Ralvaria.Models.ReaderProfileData(dr) With {.user_access_count_validation_settings = "{""enabled"":true}"}
+        Dim rv As New frmRdrValidations()
+        rv.LoadReaderProfile(dr, prof)
+        prof.user_access_count_validation_settings = ""
+        rv.LoadReaderProfile(dr, prof)
+        rv.SaveReaderProfile(Nothing, prof)
+        Assert.Contains("""enabled"":false", prof.user_access_count_validation_settings)
+    End Sub
+
     <Fact>
     Public Sub CheckinStampsTheLatestServerStart()
         Dim frm = NewMainWindow()
