@@ -20,11 +20,11 @@ Public Class frmReaderProfiles
 
 
     Public Sub LoadData() Implements ISubSettingsForm.LoadData
-        ReloadProfiles(m_selectedReaderProfile)
-        m_bFillingFields = True
         If frmSettings1.DirtyCheck() Then
             Return
         End If
+        ReloadProfiles(m_selectedReaderProfile)
+        m_bFillingFields = True
         Try
             ' With no selection SelectedIndex is -1, so this throws and the empty Catch skips the
             ' load.
@@ -40,7 +40,7 @@ Public Class frmReaderProfiles
     Public Sub SaveData() Implements ISubSettingsForm.SaveData
         ' Read before saving because ReloadProfiles rebuilds the list. A renamed profile is then
         ' found again by its new name.
-        Dim nowSelectedProfileName = txtProfileName.Text
+        Dim nowSelectedProfileName = txtProfileName.Text.Trim()
         If lstReaderProfiles.SelectedItem Is Nothing Then
             'save nothing
         Else
@@ -152,7 +152,8 @@ Public Class frmReaderProfiles
 
         ' Only a save targeting the name "Default" is checked. It must be the Default row itself,
         ' so no second profile can be renamed or cloned to "Default".
-        If Not sNewProfileName = "Default" Then
+        Dim sTargetName As String = If(btn IsNot Nothing AndAlso btn.Name.ToLower() = "btncloneprofile", sNewProfileName, txtProfileName.Text.Trim())
+        If Not sTargetName = "Default" Then
 
         Else
             Dim defaultId As Integer = ExecuteScalarQuery("SELECT id from reader_profiles where deleted_at is null and name='Default'", "", Nothing, Nothing, "")
@@ -200,8 +201,10 @@ Public Class frmReaderProfiles
             success = False
         End Try
 
-        ' Runs whether or not the save succeeded.
-        frmSettings1.RecordIsNotDirty()
+        ' Runs only when the save succeeded.
+        If success Then
+            frmSettings1.RecordIsNotDirty()
+        End If
         Return success
 
     End Function
@@ -217,10 +220,10 @@ Public Class frmReaderProfiles
         Dim existingId = nameExists("New Profile")
         If existingId <> -1 Then
             lblRdrProfileError.Text = "Profile 'New Profile' already exists. Please change its name to create a new profile."
-            lblRdrProfileError.Visible = True
             ' Selecting the existing entry loads it through SelectedIndexChanged. The user can
             ' then rename it before creating another.
             lstReaderProfiles.SelectedItem = lstReaderProfiles.Items(existingId)
+            lblRdrProfileError.Visible = True
             Exit Sub
         End If
 
