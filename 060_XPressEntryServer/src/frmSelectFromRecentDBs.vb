@@ -170,7 +170,7 @@ Public Class frmSelectFromRecentDBs
         If ShowDialog() = DialogResult.OK Then
 
             ' send back the string version of the selected item for standard connection
-            Dim drSource As DataRow = dtSources.Rows(dgvRecentDBs.SelectedRows.Item(0).Index)
+            Dim drSource As DataRow = CType(dgvRecentDBs.SelectedRows.Item(0).DataBoundItem, DataRowView).Row
 
             ' Uses the same "<type>:<connection string>" format that PopulateRecentDBs parses. The
             ' placeholder row yields the SQL Server type with an empty connection string.
@@ -186,7 +186,7 @@ Public Class frmSelectFromRecentDBs
                 ' KeyPreview is set, so the form sees these keys before the grid does.
                 btnCancel_Click(Nothing, Nothing)
             Case Keys.Enter, Keys.Return
-                btnConnect_Click(Nothing, Nothing)
+                If btnConnect.Enabled Then btnConnect_Click(Nothing, Nothing)
             Case Keys.Down, Keys.Up
                 Dim index As Integer = -1
                 If (dgvRecentDBs.SelectedRows.Count > 0) Then
