@@ -535,7 +535,7 @@ done2:
                     MsgBox("Select table to debug")
                     Exit Sub
                 End If
-                g_cXPEAPIServiceClient.SetDebugHTTPCacheForTable(sTableName, 1, chkEnableServerVersionCache.Enabled)
+                g_cXPEAPIServiceClient.SetDebugHTTPCacheForTable(sTableName, 1, chkEnableServerVersionCache.Checked)
             Catch ex As Exception
                 Ralvaria.Utilities.Logging.DatabaseLogger.AddToDatabaseLog("Clearing HTTP Service Cache Error:" & modGeneral.GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.Error, Ralvaria.Utilities.Logging.LOG_SOURCE.DESKTOP)
             End Try
@@ -557,21 +557,26 @@ done2:
         ' For users, only rows joined to a login whose role_id is not 1 or is NULL are picked.
         Dim innersql As String = " INNER JOIN logins l on l.user_id = u.id AND (l.role_id <> 1 OR l.role_id IS NULL) "
         Dim msg As String = ""
+        Dim iCount As Integer = 0
         If Not sTableName.ToLower.Equals("users") Then
             temp = ""
             innersql = ""
         Else
-            ' The alias u is needed because the statements below refer to u.id.
-            sTableName = "users u"
+            ' The subqueries below give the table the alias u, because they refer to u.id.
+            sTableName = "users"
         End If
         If sender Is btnDEBUGDeleteXUsers Then
             ' The top N rows are picked in NEWID() order, so a different random set is marked
             ' deleted on each click.
-            Dim sSQL As String = "UPDATE " & sTableName & " set updated_at=NOW(),deleted_at=NOW() " & temp & " WHERE u.id in (select top " & CStr(nudDebugNumRecords.Value) & " u.id from " & sTableName & " WHERE deleted_at IS NULL   " & innersql & "   order by NEWID() )"
-            ExecuteNonQuery(sSQL, msg, Nothing, Nothing, 0)
+            Dim sSQL As String = "UPDATE " & sTableName & " set updated_at=NOW(),deleted_at=NOW() " & temp & " WHERE id in (select top " & CStr(nudDebugNumRecords.Value) & " u.id from " & sTableName & " u " & innersql & " WHERE u.deleted_at IS NULL order by NEWID() )"
+            iCount = ExecuteNonQuery(sSQL, msg, Nothing, Nothing, 0)
         Else
-            Dim sSQL As String = "UPDATE " & sTableName & " set updated_at=NOW(),deleted_at=NULL " & temp & " WHERE u.id in (select top " & CStr(nudDebugNumRecords.Value) & " u.id from " & sTableName & " WHERE deleted_at IS NOT NULL " & innersql & " order by NEWID())"
-            ExecuteNonQuery(sSQL, msg, Nothing, Nothing, 0)
+            Dim sSQL As String = "UPDATE " & sTableName & " set updated_at=NOW(),deleted_at=NULL " & temp & " WHERE id in (select top " & CStr(nudDebugNumRecords.Value) & " u.id from " & sTableName & " u " & innersql & " WHERE u.deleted_at IS NOT NULL order by NEWID())"
+            iCount = ExecuteNonQuery(sSQL, msg, Nothing, Nothing, 0)
+        End If
+        If iCount < 0 Then
+            MsgBox("ERROR SETTING TABLE: " & sTableName & vbCrLf & msg)
+            Exit Sub
         End If
         ' The cached versions response is refreshed so handhelds see the changed rows.
         modXPEFormHelpers.XPE_UpdateCachedVersionsResponse()
