@@ -15,6 +15,10 @@ Public Class frmShowAttachments
         sSQL = "SELECT id, image as Image from activity_attachments where activity_id=" & iActivityID & " AND deleted_at IS NULL"
         sErr = ""
         dt = Ralvaria.DatabaseSync.modDatabase.GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
+        If sErr <> "" Then
+            MsgBox(sErr)
+            Exit Sub
+        End If
 
 
         Me.dgvImages.RowHeadersVisible = True
