@@ -77,6 +77,8 @@ Public Class frmSingleDataMgr
         Next
         If m_DataManagerSettings IsNot Nothing Then
             chkEnableDataManager.Checked = m_DataManagerSettings("enable_data_manager")
+        Else
+            m_DataManagerSettings = New Hashtable
         End If
         If m_DataManagerSettings.ContainsKey("trace_log_file_name") Then
             txtTraceFileName.Text = m_DataManagerSettings("trace_log_file_name")
@@ -84,7 +86,7 @@ Public Class frmSingleDataMgr
             txtTraceFileName.Text = ""
         End If
         ' The stored type overrides the value captured in the constructor.
-        m_iDMType = CInt(m_DataManagerSettings("data_manager_type"))
+        If m_DataManagerSettings.ContainsKey("data_manager_type") Then m_iDMType = CInt(m_DataManagerSettings("data_manager_type"))
         lblDataManagerType.Text = "Type: " & m_iDMType.ToString
         'get the row for this datamanager
         'Populate the controls
@@ -287,9 +289,9 @@ Public Class frmSingleDataMgr
             chkPullDataManagerOccupancy.Checked = CBool(m_DataManagerSettings("pull_data_manager_occupancy"))
         Else
             'check for old setting
-            If g_Settings(DATAMANAGER_TYPE.MEDITECH_ADT) Then
+            If m_iDMType = DATAMANAGER_TYPE.MEDITECH_ADT Then
                 chkPullDataManagerOccupancy.Checked = CBool(m_DataManagerSettings("pull_data_manager_occupancy"))
-            ElseIf g_Settings(DATAMANAGER_TYPE.CSV_TEXT_FILE_IMPORT) Then
+            ElseIf m_iDMType = DATAMANAGER_TYPE.CSV_TEXT_FILE_IMPORT Then
                 chkPullDataManagerOccupancy.Checked = CBool(m_DataManagerSettings("update_cardholder_occupancy"))
             Else
                 chkPullDataManagerOccupancy.Checked = False
@@ -301,13 +303,14 @@ Public Class frmSingleDataMgr
             chkEnableDeleteDMActivities.Checked = False
         End If
 
-        Dim bRet As Boolean = False
-        ' For this type the prompt is shown on every load. Yes writes the key straight into the
-        ' settings table.
+        Dim bRet As Boolean = chkNoSynchronousSyncs.Checked
+        ' For this type the prompt is shown on load while the option is unchecked. Yes checks the
+        ' option and writes the key into the settings table.
         If m_iDMType = DATAMANAGER_TYPE.KEYSCAN_V_CLOUD Then
             If bRet = False Then
                 If MsgBox("Setting for No Synchronous Syncs is not checked in the general tab.  This Is important for the Keyscan integration as multiple syncs should not run at the same time.  Select YES to check this option.  Select NO at your own risk.", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     m_DataManagerSettings("dm_no_synchronous_syncs") = True
+                    chkNoSynchronousSyncs.Checked = True
                 End If
             End If
         Else
@@ -419,7 +422,8 @@ Public Class frmSingleDataMgr
         If bIsUnique And m_sDMPrefix <> txtDMPrefix.Text Then
             ' Task.Run moves the async prefix update off the UI thread before blocking on its
             ' result. Only its bRet decides whether the new prefix is adopted.
-            bIsUnique = Task.Run(Function() cBaseDataManager.UpdateDataManagerPrefix(m_DataManagerSettings("id_prefix"), txtDMPrefix.Text, m_db, Nothing, Nothing, g_Settings.DataManagerSettingsList).GetAwaiter.GetResult).Result.bRet
+            Dim sNewPrefix As String = txtDMPrefix.Text
+            bIsUnique = Task.Run(Function() cBaseDataManager.UpdateDataManagerPrefix(m_DataManagerSettings("id_prefix"), sNewPrefix, m_db, Nothing, Nothing, g_Settings.DataManagerSettingsList).GetAwaiter.GetResult).Result.bRet
         End If
         If bIsUnique = True Then
             m_DataManagerSettings("id_prefix") = txtDMPrefix.Text
@@ -946,13 +950,14 @@ Public Class frmSingleDataMgr
     Private Sub btnClearExternalBadgeActivity_Click(sender As Object, e As EventArgs) Handles btnClearExternalBadgeActivity.Click
         If MsgBox("This will clear all external badge activities from the interval specified from XPressEntry.  Are you sure?!", MsgBoxStyle.YesNo, "Confirm") = MsgBoxResult.Yes Then
             Try
-                ' The purge runs only when the API client exists. Any exception is discarded, so
-                ' the panel stays usable.
+                ' The purge runs only when the API client exists. Any exception is logged and
+                ' shown, so the panel stays usable.
                 If g_cXPEAPIServiceClient IsNot Nothing Then
                     g_cXPEAPIServiceClient.RunActivityAndLogPurge(-1, -1)
                 End If
             Catch ex As Exception
-
+                addLogToDictionary(GUID, New DataManagerLogQueueEvent(GUID, $"Failed to clear external badge activities. {ex.Message}", LOG_TYPE.Error))
+                MsgBox("Failed to clear external badge activities: " & ex.Message)
             End Try
         End If
     End Sub
