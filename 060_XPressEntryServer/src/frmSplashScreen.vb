@@ -27,7 +27,10 @@ Public NotInheritable Class frmSplashScreen
 
             ' The label only ever grows to fit the text and is never shrunk back for shorter
             ' statuses.
-            Dim szText As System.Drawing.Size = Ralvaria.Forms.cMeasureString.MeasureString(lblProgress.CreateGraphics(), lblProgress.Text, lblProgress.Bounds, False)
+            Dim szText As System.Drawing.Size
+            Using gLabel As System.Drawing.Graphics = lblProgress.CreateGraphics()
+                szText = Ralvaria.Forms.cMeasureString.MeasureString(gLabel, lblProgress.Text, lblProgress.Bounds, False)
+            End Using
             Dim iHeight = Me.Height
             Dim iWidth = Me.Width
             Dim bNeedsSizeUpdate As Boolean = False
