@@ -146,16 +146,19 @@ Public Class frmSvrGeneral
             Dim sOutput As String = ""
             Dim webhelper As New cWebEnvHelpers(g_Settings.XPressEntryWebPath)
             Dim bRestartMessage As Boolean = False
-            ' This runs with the ports and SSL flag just written above, but with the previously
-            ' stored host name. The combo box value is only written to g_Settings after this
+            ' This runs with the ports and SSL flag just written above, and with the host name
+            ' from the combo box. The combo box value is only written to g_Settings after this
             ' block.
-            If webhelper.SetServiceHostName(g_Settings.ServerHostName, g_Settings.ServerPort, g_Settings.ServerSSLPort, g_Settings.SSLEnabled, sOutput, bRestartMessage) Then
+            If webhelper.SetServiceHostName(cboServiceHostname.Text, g_Settings.ServerPort, g_Settings.ServerSSLPort, g_Settings.SSLEnabled, sOutput, bRestartMessage) Then
                 If bRestartMessage Then
                     MsgBox("You need to restart XPressEntry Web Console Services to apply this change")
                 End If
+            Else
+                MsgBox("The service host name could not be updated: " + sOutput)
             End If
         Catch ex As Exception
-
+            ' Without a web console folder there is no host binding to update.
+            If IO.Directory.Exists(g_Settings.XPressEntryWebPath) Then MsgBox("The service host name could not be updated: " + ex.Message)
         End Try
 
         'key changes
@@ -529,11 +532,11 @@ Public Class frmSvrGeneral
             ' for the whole refresh.
             m_bFillingFields = True
 
-            If settings.GetChangedSettings.ContainsKey("ServerPort") Then
+            If settings.GetChangedSettings.ContainsKey("XPressEntryServerPort") Then
                 txtPort.Text = settings.XPressEntryServerPort
             End If
 
-            If settings.GetChangedSettings.ContainsKey("ServerSSLPort") Then
+            If settings.GetChangedSettings.ContainsKey("XPressEntryServerSSLPort") Then
                 txtSSLPort.Text = settings.XPressEntryServerSSLPort
             End If
 

@@ -310,6 +310,22 @@ Public Class ServerMainWindowTests
         Assert.Equal("1;2;3;1", prof.reader_validation_sounds)
     End Sub
 
+    ' Ports changed elsewhere, as the settings-changed notification brings them, show on the open Server page.
+    <Fact>
+    Public Sub ServerPageShowsPortsChangedElsewhere()
+        NewMainWindow()
+        Dim sv As New frmSvrGeneral()
+        sv.LoadData()
+        Dim settings As New XPressEntry.cSettingsVariables
+        Dim sErr As String = ""
+        settings.m_bloading = False
+        settings.XPressEntryServerPort = "30190"
+        settings.XPressEntryServerSSLPort = 30191
+        Assert.True(settings.SerializeHash(sErr) AndAlso settings.DeserializeHash(sErr), sErr)
+        sv.SettingsChangedHandler(settings)
+        Assert.Equal({"30190", "30191"}, {sv.txtPort.Text, sv.txtSSLPort.Text})
+    End Sub
+
     ' A reader profile page opened straight from the tree shows the Default profile, and its Save reaches the service
     ' (licence flag set past its check): a long image folder takes the profile past the binding's 8,192-character
     ' default quota, and Key B on the Smartcards page reads back as Key B.
