@@ -106,15 +106,17 @@ Module modCertificate
                 proc.StartInfo = start_info
                 proc.Start()
 
-                ' Wait until the process terminates.
-                proc.WaitForExit()
+                Dim errTask As System.Threading.Tasks.Task(Of String) = proc.StandardError.ReadToEndAsync()
 
                 ' Capture any output from the Process.
                 Dim output As String = proc.StandardOutput.ReadToEnd()
 
+                ' Wait until the process terminates.
+                proc.WaitForExit()
+
                 ' If there was no output in the StandardError, this will likely be
                 ' the empty string "" .
-                Dim errval As String = proc.StandardError.ReadToEnd()
+                Dim errval As String = errTask.Result
                 ' Any text on standard error counts as failure. The exit code is not checked, and
                 ' sErr is left untouched on success.
                 If Not String.IsNullOrEmpty(errval) Then
