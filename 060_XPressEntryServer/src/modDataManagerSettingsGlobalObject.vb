@@ -29,10 +29,7 @@ Public Module modDataManagerSettingsGlobalObject
     End Sub
     Private Sub AddQueueMessage(guid As Guid, evt As DataManagerLogQueueEvent)
         ' The queue for a manager is created on its first message.
-        If Not g_dicDMLogQueue.ContainsKey(guid) Then
-            g_dicDMLogQueue(guid) = New ConcurrentQueue(Of DataManagerLogQueueEvent)
-        End If
-        g_dicDMLogQueue(guid).Enqueue(evt)
+        g_dicDMLogQueue.GetOrAdd(guid, Function(k) New ConcurrentQueue(Of DataManagerLogQueueEvent)).Enqueue(evt)
     End Sub
 
     Public Class DataManagerLogQueueEvent
