@@ -67,6 +67,8 @@ Partial Module modDatabaseXPE
             End If
 
         Catch ex As Exception
+            bRes = False
+            sErr = GetExceptionText(ex)
         End Try
 
 
@@ -283,6 +285,8 @@ Partial Module modDatabaseXPE
         Try
             ' This migration opens its own connection and transaction in place of the ones passed
             ' in, so its work commits or rolls back separately from the caller's transaction.
+            conn = Nothing
+            trans = Nothing
             conn = NewDBConnection(g_sConn)
             conn.Open()
             trans = conn.BeginTransaction
@@ -299,7 +303,7 @@ Partial Module modDatabaseXPE
             bSuccess = ExecuteNonQuery(sClearClientSettings, sErr, conn, trans) >= 0
             If bSuccess Then
                 Dim sSQL = "INSERT INTO client_settings (name,startup_page,activity_columns,enabled_pages,layout_locked,enabled_reports,created_at,updated_at) SELECT name,startup_page,activity_columns,enabled_pages,layout_locked,enabled_reports,NOW(),NOW() FROM roles where deleted_at IS NULL"
-                ExecuteNonQuery(sSQL, sErr, conn, trans)
+                bSuccess = ExecuteNonQuery(sSQL, sErr, conn, trans) >= 0
             End If
 
             If bSuccess Then
@@ -323,12 +327,13 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             bSuccess = False
+            sErr = GetExceptionText(ex)
         Finally
             ' Whether to commit is decided here from bSuccess alone, so any step that sets it to
             ' False rolls back every change made in this migration.
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
