@@ -22,6 +22,7 @@ Partial Module modDatabaseXPE
 
             ' The conn and trans passed in are replaced by a new connection and transaction on
             ' g_sConn. The Finally block commits or rolls back this step alone and disposes both.
+            trans = Nothing
             conn = NewDBConnection(g_sConn)
             conn.Open()
             trans = conn.BeginTransaction()
@@ -207,9 +208,9 @@ Partial Module modDatabaseXPE
             bSuccess = False
             sErr = ex.Message
         Finally
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -307,7 +308,7 @@ Partial Module modDatabaseXPE
                         ' wrote into the zone link tables therefore still point at the right rows,
                         ' which means 278 has to run before this step.
                         lSqlParams.Add(NewDbParameter("id", DbType.Int32, dr("id")))
-                        Dim sSQL As String = $"UPDATE reader_profiles SET updated_at=NOW(), enable_form_field_on_entry = @enable_form_field_on_entry WHERE id = @id"
+                        Dim sSQL As String = SQL_NOW($"UPDATE reader_profiles SET updated_at=NOW(), enable_form_field_on_entry = @enable_form_field_on_entry WHERE id = @id", conn)
                         Dim iRet As Integer = ExecuteNonQuery(sSQL, lSqlParams, sErr, conn, trans)
                         ' A failed update marks the step as failed but the loop keeps going. Every
                         ' update is then rolled back together.
@@ -379,7 +380,7 @@ Partial Module modDatabaseXPE
             Next
 
             'Save the table names that have no timestamp
-            Dim non_tables() As String = New String() {"last_event", "journal_database_number", "journal_database_port_1", "journal_database_port_2", "last_event_id", "server", "domain", "redundant_server", "redundant_domain", "active_session_keys_array", "last_external", "dm_last_activity", "last_event", "last_activity", "last_activity", "last_log_id"}
+            Dim non_tables() As String = New String() {"last_event", "journal_database_number", "journal_database_port_1", "journal_database_port_2", "last_event_id", "server", "domain", "redundant_server", "redundant_domain", "active_session_keys_array", "last_external", "dm_last_activity", "last_log_id"}
             For Each table As String In non_tables
                 If oldPurposes.ContainsKey(table) Then
                     ' Keys without a timestamp are saved exactly as they were read.
@@ -416,7 +417,7 @@ Partial Module modDatabaseXPE
 
                 For Each dr As DataRow In dt.Rows
                     'Parse zone_list 
-                    Dim zone_ids() As String = NullToString(dr.Item("zone_list"), "").Trim("("c).Trim(")"c).Split(CChar(","))
+                    Dim zone_ids() As String = NullToString(dr.Item("zone_list"), "").Trim("("c).Trim(")"c).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                     For Each zone_id As String In zone_ids
                         Dim lColumns As New List(Of String)
                         Dim lSqlParams As New List(Of Object)
@@ -428,9 +429,10 @@ Partial Module modDatabaseXPE
                         lSqlParams.Add(UtcNowForDBInsert)
                         lColumns.Add("updated_at")
                         lSqlParams.Add(UtcNowForDBInsert)
-                        ' The InsertRecord result is not checked here. Only a failure to create a
-                        ' table throws and rolls the step back.
-                        InsertRecord(lColumns, lSqlParams, "muster_sites_monitored_zones", g_sConn, 0, conn, trans, sErr, False, -1)
+                        ' A failed insert throws and rolls the step back.
+                        If Not InsertRecord(lColumns, lSqlParams, "muster_sites_monitored_zones", g_sConn, 0, conn, trans, sErr, False, -1) Then
+                            Throw New Exception("Failed to insert muster_sites_monitored_zones: " & sErr)
+                        End If
                     Next
                 Next
 
@@ -505,6 +507,7 @@ Partial Module modDatabaseXPE
             If bSuccess Then
                 Dim sSQL As String = "SET IDENTITY_INSERT muster_sites ON"
                 ExecuteNonQuery(sSQL, sErr, conn, trans)
+                bSuccess = False
                 sSQL = "INSERT INTO muster_sites(id, external_id, external_data, name, admin_emails, updated_at, deleted_at, created_at) 
                               SELECT id, external_id, external_data, name, admin_emails, updated_at, deleted_at, created_at FROM mustering_groups"
                 ' mustering_groups is dropped only after the copy returns something other than -1.
