@@ -14,6 +14,7 @@ Partial Module modDatabaseXPE
         Dim bRet As Boolean = False
 
         Try
+            trans = Nothing
             conn = NewDBConnection(g_sConn)
 
             conn.Open()
@@ -143,9 +144,9 @@ Partial Module modDatabaseXPE
             bRet = False
             sErr = ex.Message
         Finally
-            If bRet Then
+            If bRet AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -234,6 +235,7 @@ Partial Module modDatabaseXPE
         Dim bRet As Boolean = True
 
         Try
+            trans = Nothing
             conn = NewDBConnection(g_sConn)
 
             conn.Open()
@@ -291,9 +293,9 @@ Partial Module modDatabaseXPE
             bRet = False
             sErr = ex.Message
         Finally
-            If bRet Then
+            If bRet AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -475,8 +477,10 @@ Partial Module modDatabaseXPE
             Dim sGuidSQL As String = $"UPDATE datamanager_table_states set dm_guid='{newGuid.ToString}'"
             Dim sErrDummy As String = ""
             Dim iRows As Integer = ExecuteNonQuery(sGuidSQL, sErrDummy, conn, trans)
-            ' The result depends only on this UPDATE. Its error text goes to sErrDummy, not sErr.
+            ' The result depends only on this UPDATE. Its error text goes to sErrDummy and is
+            ' copied to sErr on failure.
             If iRows < 0 Then
+                sErr = sErrDummy
                 bRet = False
             Else
                 bRet = True
@@ -493,6 +497,7 @@ Partial Module modDatabaseXPE
         Dim bRet As Boolean = False
 
         Try
+            trans = Nothing
             conn = NewDBConnection(g_sConn)
 
             conn.Open()
