@@ -23,6 +23,7 @@ Partial Module modDatabaseXPE
     End If
 
     For Each dr As DataRow In dt.Rows
+      result = True
       Dim readerProfile As New ReaderProfileData(dr)
       ' The settings are rebuilt from the row's columns, and comparing them with the stored value
       ' means a rerun writes nothing for profiles already migrated.
@@ -79,6 +80,7 @@ Partial Module modDatabaseXPE
       Dim dtTables As DataTable = GetDataTableBySQL(If(g_iConnType = DB_TYPES.SQLITE, "SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table'", "SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES"), conn, trans, sErr)
       If dtTables IsNot Nothing AndAlso dtTables.Rows.Count > 0 Then
         For Each drTbl As DataRow In dtTables.Rows
+          result = True
           Dim sTable As String = NullToString(drTbl("TABLE_NAME"), "")
           ' Brackets, with any "]" doubled, keep an unusual table name a single identifier; for
           ' example, a]b becomes [a]]b].
@@ -204,7 +206,7 @@ Partial Module modDatabaseXPE
           Dim dt As DataTable = GetDataTableBySQL("SELECT TOP 0 * FROM " & sQuotedTable, conn, trans, sErr)
           If dt IsNot Nothing Then
             'Delete the application_id column.
-            If dt.Columns.Contains("application_id") Then
+            If Success AndAlso dt.Columns.Contains("application_id") Then
               ' A column still bound to a default or other constraint cannot be dropped, so its
               ' constraints are removed first. They are looked up by the table name without
               ' brackets.
