@@ -535,7 +535,7 @@ Partial Module modDatabaseXPE
                     ' On SQL Server the bytes go into the statement text as hex literals. The
                     ' prepared cmd is used only for the SQLite types.
                     If modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
-                        Dim sSqlUpdate As String = "UPDATE pictures SET thumbnail=0x" & modByteFunctions.BytesToHexString(thumbnail).ToString & ", tiny=0x" & modByteFunctions.BytesToHexString(tiny).ToString & ", picture_size=" & picture.Length & " WHERE pictures.id=" & dr.Item("picture_id")
+                        Dim sSqlUpdate As String = "UPDATE pictures SET thumbnail=0x" & modByteFunctions.BytesToHexString(thumbnail).ToString & ", tiny=0x" & modByteFunctions.BytesToHexString(tiny).ToString & ", picture_size=" & picture.Length & ", thumbnails_created=1 WHERE pictures.id=" & dr.Item("picture_id")
                         bUpdated = modDatabase.ExecuteNonQuery(sSqlUpdate, sMsg, conn, trans) <> 0
                     ElseIf modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Or modDatabase.g_iConnType = modDatabase.DB_TYPES.SQLITE Then
                         ' These indexes follow the Add order above: 0 is size, 1 thumbnail, 2
@@ -549,11 +549,12 @@ Partial Module modDatabaseXPE
                         modDatabase.ExecuteNonQuery(sSqlUpdate, "", conn, trans)
                     End If
                 Catch ex As Exception
-
+                    modXpressEntry.AddToAppSpecificDatabaseLog(modGeneral.GetExceptionText(ex, 25), LOG_TYPE.Warning)
+                    Continue For
                 End Try
-                ' Rows whose conversion or update threw still add to iCount, because the inner
-                ' Catch discards the error. The count is of rows not deleted, not of successful
-                ' updates.
+                ' Rows whose conversion or update threw are logged and skipped, so they do not
+                ' add to iCount. The count is of rows neither deleted nor failed, not of
+                ' successful updates.
                 iCount += 1
 
             Next
