@@ -269,8 +269,8 @@ Partial Module modDatabaseXPE
         If g_iConnType = DB_TYPES.SqlServer Then
             ' SQL Server has no DROP TRIGGER IF EXISTS in this form, so the trigger's existence is
             ' checked through OBJECT_ID first.
-            sBackEndSQL = "IF OBJECT_ID ('pictures.update_users_on_pictures_update', 'TR') IS NOT NULL " &
-               " DROP TRIGGER pictures.update_users_on_pictures_update;"
+            sBackEndSQL = "IF OBJECT_ID ('dbo.update_users_on_pictures_update', 'TR') IS NOT NULL " &
+               " DROP TRIGGER dbo.update_users_on_pictures_update;"
             ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
 
         Else
@@ -290,11 +290,16 @@ Partial Module modDatabaseXPE
                "  AFTER INSERT,UPDATE " & vbCrLf &
                "AS" & vbCrLf &
                "BEGIN" & vbCrLf &
+               "  IF NOT UPDATE(picture) RETURN;" & vbCrLf &
                "  UPDATE pictures SET updated_at=GETUTCDATE(), thumbnails_created=0 " &
-               "     FROM pictures INNER JOIN inserted NEW on new " &
-               "    WHERE picture IS NOT NULL AND id=NEW.id;" &
-               "  UPDATE users SET updated_at=GETUTCDATE() WHERE users.picture_id=NEW.id AND NEW.updated_at > users.updated_at;" &
+               "     FROM pictures INNER JOIN inserted NEW on pictures.id=NEW.id " &
+               "    WHERE pictures.picture IS NOT NULL;" &
+               "  UPDATE users SET updated_at=GETUTCDATE() FROM users INNER JOIN inserted NEW on users.picture_id=NEW.id WHERE NEW.updated_at > users.updated_at;" &
                "END   "
+            res = ExecuteNonQuery(sBackEndSQL, sErr, conn, trans)
+            If res < 0 Then
+                AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR)
+            End If
         Else
             ' The inner UPDATE changes only updated_at and thumbnails_created, not picture, so it
             ' does not re-fire this AFTER UPDATE OF picture trigger.
