@@ -426,8 +426,9 @@ Partial Module modDatabaseXPE
             End If
 
         Catch ex As Exception
-            ' sErr is not set here, so the caller sees False with whatever sErr held before.
+            ' sErr is set from the exception here, so the caller sees False with its text.
             bSuccess = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bSuccess
@@ -478,6 +479,7 @@ Partial Module modDatabaseXPE
             End If
         Catch ex As Exception
             bSuccess = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bSuccess
@@ -642,6 +644,7 @@ Partial Module modDatabaseXPE
             End If
 
         Catch ex As Exception
+            bSuccess = False
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             End If
