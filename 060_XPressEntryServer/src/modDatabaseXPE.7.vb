@@ -99,14 +99,14 @@ Partial Module modDatabaseXPE
 
             Return True
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing AndAlso trans.Connection Is conn Then trans.Rollback()
             MsgBox(ex.Message)
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
-        ' Reached only after an exception, which has already been shown. The step still returns
-        ' True, so only a missing reader_profiles table yields False.
-        Return True
+        ' Reached only after an exception, which has already been shown, so the step returns
+        ' False.
+        Return False
 
     End Function
 
@@ -180,7 +180,6 @@ Partial Module modDatabaseXPE
             ' NULL.
             Dim sSQL As String = "UPDATE badge_activities SET paired_activity_id =                           (select activity_inner.id  from badge_activities activity_inner where                      (activity_inner.user_id = badge_activities.user_id)                       AND (activity_inner.timestamp > badge_activities.timestamp)                       and activity_inner.deleted_at IS NULL                       AND activity_inner.entry_granted                        AND activity_inner.timestamp >= badge_activities.timestamp                       order by activity_inner.timestamp limit 1) "
             Dim rowCount As Integer = ExecuteNonQuery(sSQL, sErr, conn, Nothing, 0)
-            If rowCount < 0 Then MsgBox(sErr)
             If rowCount < 0 Then MsgBox(sErr)
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -329,7 +328,10 @@ Partial Module modDatabaseXPE
             ' Every reader takes its profile's freedom settings. A reader whose profile_id matches
             ' no profile gets NULL in those columns, while freedom_name is still set.
             Dim sSQL As String = "UPDATE readers set freedom_ip=(select freedom_ip from reader_profiles where reader_profiles.id = readers.profile_id),freedom_name='Freedom Board',freedom_port=(select freedom_port from reader_profiles where reader_profiles.id = readers.profile_id),freedom_success=(select freedom_success from reader_profiles where reader_profiles.id = readers.profile_id),freedom_debug=(select freedom_debug from reader_profiles where reader_profiles.id = readers.profile_id),freedom_enqueue_requests=(select freedom_enqueue_requests from reader_profiles where reader_profiles.id = readers.profile_id)"
-            ExecuteNonQuery(sSQL, sErr, conn, trans, 0)
+            If ExecuteNonQuery(sSQL, sErr, conn, trans, 0) < 0 Then
+                trans.Rollback()
+                Return False
+            End If
             trans.Commit()
             trans.Dispose()
             trans = Nothing
@@ -353,7 +355,10 @@ Partial Module modDatabaseXPE
             ' A NULL or empty external_id counts as local (0); any other value marks the reader as
             ' external.
             Dim sSQL As String = "UPDATE readers set external_reader= CASE WHEN external_id IS NULL OR external_id='' THEN 0 ELSE 1 END "
-            ExecuteNonQuery(sSQL, sErr, conn, trans, 0)
+            If ExecuteNonQuery(sSQL, sErr, conn, trans, 0) < 0 Then
+                trans.Rollback()
+                Return False
+            End If
             trans.Commit()
             trans.Dispose()
             trans = Nothing
