@@ -37,6 +37,8 @@ Partial Module modDatabaseXPE
                 conn.Dispose()
                 conn = Nothing
             End If
+            sErr = ex.Message
+            Return False
         Finally
             If trans IsNot Nothing Then
                 trans.Commit()
@@ -50,8 +52,7 @@ Partial Module modDatabaseXPE
             End If
         End Try
 
-        ' Returns True even when an exception was caught, so the result does not show whether the
-        ' table was created.
+        ' Reached only when no exception was caught.
         Return True
     End Function
 
@@ -113,6 +114,8 @@ Partial Module modDatabaseXPE
                 trans.Dispose()
                 trans = Nothing
             End If
+            sErr = ex.Message
+            Return False
         Finally
             If trans IsNot Nothing Then
                 trans.Commit()
@@ -128,7 +131,7 @@ Partial Module modDatabaseXPE
             End If
         End Try
 
-        ' Returns True even after a rollback.
+        ' Reached only when no rollback was made.
         Return True
     End Function
 
@@ -147,6 +150,8 @@ Partial Module modDatabaseXPE
                 trans.Dispose()
                 trans = Nothing
             End If
+            sErr = ex.Message
+            Return False
         Finally
             If trans IsNot Nothing Then
                 trans.Commit()
@@ -335,9 +340,6 @@ Partial Module modDatabaseXPE
             If rows < 0 Then
                 MsgBox(sErr)
             End If
-            If rows < 0 Then
-                MsgBox(sErr)
-            End If
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -425,9 +427,6 @@ Partial Module modDatabaseXPE
             If rows < 0 Then
                 MsgBox(sErr)
             End If
-            If rows < 0 Then
-                MsgBox(sErr)
-            End If
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -471,6 +470,7 @@ Partial Module modDatabaseXPE
             rows = ExecuteNonQuery(stmt, sErr, conn, Nothing, 0)
             If rows < 0 Then
                 MsgBox("Error during creation of activity_attachments: " & vbCrLf & sErr)
+                Return False
             End If
 
             stmt = "DROP TABLE attachments"
@@ -516,6 +516,7 @@ Partial Module modDatabaseXPE
             rows = ExecuteNonQuery(stmt, sErr, conn, Nothing, 0)
             If rows < 0 Then
                 MsgBox("Error during creation of readers_antenna_port_backup: " & vbCrLf & sErr)
+                Return False
             End If
 
             CreateTableIfNecessary("readers", sErr, conn, Nothing, Nothing, Nothing)
