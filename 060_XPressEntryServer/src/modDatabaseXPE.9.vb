@@ -33,7 +33,9 @@ Partial Module modDatabaseXPE
             End If
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
+            sErr = ex.Message
+            Return False
         Finally
             If trans IsNot Nothing Then
                 trans.Dispose()
@@ -107,8 +109,10 @@ Partial Module modDatabaseXPE
             End If
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
             If trans IsNot Nothing Then
                 trans.Dispose()
@@ -139,7 +143,7 @@ Partial Module modDatabaseXPE
         ExecuteNonQuery("UPDATE reader_profiles set show_search_users =1,  update_lists_on_double_click=1, updated_at=NOW()", "")
         ExecuteNonQuery("UPDATE users set updated_at=NOW() WHERE is_visitor IS NOT NULL and is_visitor <> 0", "")
 
-        Return False
+        Return True
     End Function
     Private Function RunMigration115(conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         Dim bRes As Boolean = True
