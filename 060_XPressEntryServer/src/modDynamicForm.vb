@@ -76,7 +76,7 @@ Module modDynamicForm
             sKey = ht("Parent").ToString
             ' An override places every control under one parent, whatever each definition names.
             If sOverrideParentControl <> "" Then sKey = sOverrideParentControl
-            ctlParent = GetControlByName(frmParent, sKey) 'assign the parent
+            ctlParent = TryCast(GetControlByName(frmParent, sKey), Control) 'assign the parent
             ' Only the first parent found is cleared, so controls added earlier in this same load
             ' are not wiped by later lines.
             If Not ctlParent Is Nothing And Not bRemoved Then 'remove any existing child linked controls
@@ -186,7 +186,7 @@ Module modDynamicForm
 
         aSplit = sControlNames.Split(","c) ' ascertain the passed in control names
         While Idx <= aSplit.Length - 1
-            If aSplit(Idx) <> "" Then
+            If aSplit(Idx) <> "" AndAlso FindDynamicControl(aSplit(Idx)) IsNot Nothing Then
                 Dim ctrl = FindDynamicControl(aSplit(Idx)) 'find the dynamic control instance
                 sFileData = sFileData + "{"
                 For Each sKey As String In ctrl.Properties.Keys 'loop through all the properties and store them in the data string
@@ -289,7 +289,9 @@ Module modDynamicForm
                 If sImageBase64 IsNot Nothing AndAlso sImageBase64.Length > 0 Then
                     Dim bytes As Byte() = Convert.FromBase64String(sImageBase64)
                     ms = New IO.MemoryStream(bytes)
-                    imgTemp = New Bitmap(ms)
+                    Using bmpStream As New Bitmap(ms)
+                        imgTemp = New Bitmap(bmpStream)
+                    End Using
                 End If
             Catch ex As Exception
 
