@@ -297,9 +297,11 @@ Public Module modFingerprints
         Dim bmp As New Bitmap(mi.Width, mi.Height, Imaging.PixelFormat.Format8bppIndexed)
         bmp.Palette = GetGrayScalePalette()
         Dim ImageData As BitmapData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.WriteOnly, bmp.PixelFormat)
-        ' A single block copy lines up with the rows only when the bitmap stride equals Width. An
-        ' 8bpp stride is Width rounded up to a multiple of 4, so 250 gives 252.
-        Marshal.Copy(mi.Image, 0, ImageData.Scan0, mi.Image.Length)
+        ' Each row is copied on its own, since a single block copy lines up with the rows only
+        ' when the bitmap stride equals Width. An 8bpp stride is Width rounded up to a multiple of 4, so 250 gives 252.
+        For iRow As Integer = 0 To mi.Height - 1
+            Marshal.Copy(mi.Image, iRow * mi.Width, IntPtr.Add(ImageData.Scan0, iRow * ImageData.Stride), mi.Width)
+        Next
         bmp.UnlockBits(ImageData)
 
         Return bmp
