@@ -14,7 +14,7 @@ Module modGetIPs
                 Dim subnets As String() = wmi("IPSubnet")
 
                 Dim i As Integer = 0
-                For Each ip As String In ips
+                For Each ip As String In If(ips, New String() {})
                     lstIPs.Add(ip)
                     i += 1
                     ' Stop after the first entry so only each adapter's first listed address is
@@ -23,6 +23,8 @@ Module modGetIPs
                 Next
             End If
         Next
+        queryCollection.Dispose()
+        query.Dispose()
         Return lstIPs
     End Function
 
