@@ -189,6 +189,10 @@ Module modJSON
             Select Case DT.Columns(i).DataType.ToString()
 
                 Case "System.DateTime"
+                    If dr(i) Is DBNull.Value Then
+                        strReturn = strReturn.Replace(DT.Columns(i).ColumnName + i.ToString() + "¾", "")
+                        Continue For
+                    End If
                     Dim date1 As DateTime = DirectCast(dr.Item(i), DateTime)
 
                     ' The month is written zero-based. For example, 2024-03-05 14:07:09.250
@@ -209,8 +213,8 @@ Module modJSON
                     strReturn = strReturn.Replace(DT.Columns(i).ColumnName + i.ToString() + "¾", imgBase64)
                 Case Else
                     Dim value = dr(i).ToString()
-                    value = value.Replace(ControlChars.Lf, "\\n")
                     value = value.Replace("\", "\\\\")
+                    value = value.Replace(ControlChars.Lf, "\\n")
                     value = value.Replace(ControlChars.Quote, "ppp")
                     ' will mainly be single quote strings, so convert those
                     value = value.Replace("'", "\'")
