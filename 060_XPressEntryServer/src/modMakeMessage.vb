@@ -26,6 +26,7 @@ Public Module modMakeMessage
             Dim conn As Object = NewDBConnection("Data Source=:memory:", DB_TYPES.SQLITE)
             conn.open()
             Dim bSuccess As Boolean = CreateSQLiteTables(conn, sErr)
+            conn.Dispose()
             If Not bSuccess Then
                 Return ""
             End If
@@ -70,10 +71,11 @@ Public Module modMakeMessage
         Dim bSuccess = False
         Dim tables As Hashtable = GetSQLiteTableSchema()
         If Not tables Is Nothing Then
-            Dim queryFormat As String = "CREATE TABLE {0} VALUES {1} "
+            Dim queryFormat As String = "CREATE TABLE {0} {1} "
             For Each table As DictionaryEntry In tables
                 Dim sSQL As String = String.Format(queryFormat, table.Key, table.Value)
-                bSuccess = ExecuteNonQuery(sSQL, sErr, conn) <> 0
+                ExecuteNonQuery(sSQL, sErr, conn)
+                bSuccess = (sErr = "")
                 If Not bSuccess Then
                     Exit For
                 End If
