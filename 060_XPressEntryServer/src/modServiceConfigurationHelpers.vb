@@ -78,7 +78,14 @@ Module modServiceConfigurationHelpers
                         Exit While
                     End If
                 End While
-                oState = APIServicesState.RunningInService
+                If oAt = ServiceState.Running Then
+                    oState = APIServicesState.RunningInService
+                Else
+                    If String.IsNullOrEmpty(sErr) Then
+                        sErr = "Service is not running."
+                    End If
+                    oState = APIServicesState.SomeError
+                End If
             Catch ex As Exception
                 sErr = ex.Message
                 oState = APIServicesState.SomeError
@@ -179,6 +186,7 @@ Module modServiceConfigurationHelpers
                         Dim oFrmResetPass As New frmResetPassword(g_cXPEAPIServiceClient, oLoggedInRole.LoginID())
                         oFrmResetPass.StartPosition = FormStartPosition.CenterParent
                         bRet = (oFrmResetPass.ShowDialog() = DialogResult.OK)
+                        oFrmResetPass.Dispose()
                         If bRet Then
                             ' The role is read again after the reset. Expired is cleared locally
                             ' so the stored login is not treated as expired once more.
