@@ -53,7 +53,7 @@ Public Module modSuprema
         Return modFingerprints.RET_VALUE.RET_SUCCESS
     End Function
 
-    Public Function Suprema_FP_CompareTemplates(ByVal cSupremaMatcher As UFMatcher, ByVal baTemplate1() As Byte, ByVal baTemplate2() As Byte, Optional ByVal sErr As String = "") As modFingerprints.RET_VALUE
+    Public Function Suprema_FP_CompareTemplates(ByVal cSupremaMatcher As UFMatcher, ByVal baTemplate1() As Byte, ByVal baTemplate2() As Byte, Optional ByRef sErr As String = "") As modFingerprints.RET_VALUE
         Dim status As UFM_STATUS
         Dim matchResult As Boolean = False
 
