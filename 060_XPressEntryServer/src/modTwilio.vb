@@ -196,7 +196,7 @@ Public Module modTwilio
             sPhone = sPhone.Replace("-", "").Replace("/", "").Replace("\", "").Replace(" ", "").Replace(")", "").Replace("(", "").Replace("_", "")
             Dim fIntPhoneNumb As Boolean = False
             ' With no leading "+", a "+" is added at the end.
-            If CStr(sPhone(0)) <> "+" Then
+            If sPhone.Length = 0 OrElse CStr(sPhone(0)) <> "+" Then
                 fIntPhoneNumb = True
             End If
             ' Target digit count is 11 before the "+" is added, or 12 when the "+" is already
@@ -233,8 +233,8 @@ Public Module modTwilio
             If fReturn Then
                 ' The country code "1" is prepended only when the number is shorter than the
                 ' target, e.g. 10 digits become 11.
-                If iEndLength > sPhone.Length Then    'If the characters we want are not present then add the lady bird to first
-                    sPhone = "1" & sPhone
+                If iEndLength > sPhone.Length Then    'If the characters we want are not present then add the lady bird to first, after any plus
+                    sPhone = If(fIntPhoneNumb, "1" & sPhone, sPhone.Insert(1, "1"))
                 End If
 
                 If fIntPhoneNumb Then

@@ -533,4 +533,24 @@ Public Class ServerMainWindowTests
         Assert.Equal("Babbage, Bob", frm.txtMsgName.Text)
     End Sub
 
+    ' The muster text goes on past a user whose cell phone holds only a dash: the next user is still texted.
+    <Fact>
+    Public Sub MusterTextGoesOnPastAPhoneOfSeparatorsOnly()
+        NewMainWindow()
+        Dim sms As New TwilioServiceStandIn.cTwilioServiceStandIn(Newtonsoft.Json.Linq.JObject.Parse("{accounts: [{sid: 'AC9', auth_token: 't9'}]}"))
+        sms.Start(29996)
+        Try
+            g_Settings.TwilioAccountID = "AC9" : g_Settings.TwilioAuthentication = "t9" : g_Settings.TwilioPhoneNumber = "+15550109999" : g_Settings.TwilioUrl = "http://localhost:29996"
+            Dim dt As New DataTable
+            dt.Columns.Add("user_id", GetType(Integer))
+            dt.Columns.Add("telephone_cell")
+            dt.Rows.Add(5, "-")
+            dt.Rows.Add(8, "555-010-1008")
+            modTwilio.SendMusterTextMessageFromBackgroundWorker(dt.Rows.Cast(Of Object).ToList(), Nothing)
+            Assert.Contains("+15550101008", sms.Store("messages").Select(Function(m) CStr(m("to"))))
+        Finally
+            sms.Stop()
+        End Try
+    End Sub
+
 End Class
