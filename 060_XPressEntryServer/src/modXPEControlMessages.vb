@@ -54,7 +54,7 @@ Public Module modXPEControlMessages
                 ' This replaces "hh" anywhere inside a word, not only the whole word. For example,
                 ' INSTALL_HH_SOFTWARE_ACK becomes "Install Handheld Software Ack".
                 s = s.Replace("hh", "handheld")
-                s = s.Replace("database", "database")
+                s = s.Replace("db", "database")
                 s = s.Chars(0).ToString.ToUpper & s.Substring(1)
 
                 sText &= s & " "
