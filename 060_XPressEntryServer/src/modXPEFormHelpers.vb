@@ -200,7 +200,9 @@ Module modXPEFormHelpers
 
     End Sub
     Public Sub ZoneOccupanciesChangedHandler()
-        g_frmMainReference.RefreshZoneOccupancies()
+        If g_frmMainReference IsNot Nothing Then
+            g_frmMainReference.RefreshZoneOccupancies()
+        End If
     End Sub
     Public Sub UserZoneChangedHandler(lst As List(Of Ralvaria.Models.UserLastZoneData))
         If g_frmMainReference IsNot Nothing Then
@@ -696,6 +698,8 @@ Module modXPEFormHelpers
                 XPE_SendHandheldControlMessage = g_cXPEAPIServiceClient.SendHandheldControlMessage(lstReaderIDs, iControlMessage, iUserID, sMsg)
             End If
         Catch ex As Exception
+            modXpressEntry.AddToAppSpecificDatabaseLog(ex.Message, LOG_TYPE.ERROR)
+            DisplayGlobalServiceState(3, GetLocalizedResource("modXPEFormHelpers_397_Error_With_Service_") & ex.Message)
             Return False
         End Try
     End Function
