@@ -58,7 +58,9 @@ Public Module modXPEOccupancyTriggers
   INNER JOIN users ON i.user_id = users.id
   WHERE (i.timestamp > users.current_zone_timestamp OR users.current_zone_timestamp IS NULL)
     AND 
-    i.entry_granted <> 0 AND i.ignore_occupancy_update = 0;  
+    i.entry_granted <> 0 AND i.ignore_occupancy_update = 0
+    AND NOT EXISTS (SELECT 1 FROM inserted i2 WHERE i2.user_id = i.user_id
+      AND i2.entry_granted <> 0 AND i2.ignore_occupancy_update = 0 AND i2.timestamp > i.timestamp);  
   UPDATE users 
     SET 
     zone_updated_at=i.created_at, 
@@ -99,8 +101,8 @@ END   "
   "		updated_at=(SELECT top 1 zone_updated_at FROM inserted), " +
   "		zone_occupancy = (SELECT COUNT(id) from users u2 where u2.current_zone_id = zones.id AND u2.deleted_at IS NULL) " +
   "		FROM zones " +
-  "		LEFT JOIN inserted i on i.current_zone_id = zones.id " +
-  "		LEFT JOIN deleted d on d.current_zone_id = zones.id " +
+  "		CROSS JOIN inserted i " +
+  "		LEFT JOIN deleted d on d.id = i.id " +
   "		WHERE zones.id IN (i.current_zone_id,d.current_zone_id) AND  " +
   "					((i.current_zone_id IS NULL AND d.current_zone_id IS NOT NULL) " +
   "                       OR (i.current_zone_id IS NOT NULL AND d.current_zone_id IS NULL)  " +
