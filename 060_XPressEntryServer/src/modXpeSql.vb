@@ -32,11 +32,11 @@ Public Module modXpeSql
 
     Public Function SQL_USER_NAME(ByVal id As Integer) As String
         ' IFNULL keeps text non-NULL. A user with no names yields a single space.
-        Return "SELECT IFNULL(first_name,'') || ' ' || IFNULL(last_name,'') as text   FROM users "
+        Return "SELECT IFNULL(first_name,'') || ' ' || IFNULL(last_name,'') as text   FROM users WHERE id=" & id
     End Function
 
     Public Function SQL_USER_NAME_AND_BADGE(ByVal id As Integer) As String
-        Return "SELECT IFNULL(first_name,'') || ' ' || IFNULL(last_name,'') || ' (SCANNED_BADGE_NO)' as text   FROM users "
+        Return "SELECT IFNULL(first_name,'') || ' ' || IFNULL(last_name,'') || ' (SCANNED_BADGE_NO)' as text   FROM users WHERE id=" & id
     End Function
 
     Public Function SQL_RFID_READERS(ByVal id As Integer) As String
