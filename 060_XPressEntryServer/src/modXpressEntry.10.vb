@@ -295,7 +295,8 @@ Partial Public Module modXpressEntry
 
                 Catch ex As Exception
                     sError = ex.Message
-                    oTrans.Rollback()
+                    AddToAppSpecificDatabaseLog("Error acknowledging alerts: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR, LOG_SOURCE.UNKNOWN)
+                    If oTrans IsNot Nothing Then oTrans.Rollback()
                 Finally
                     If oTrans IsNot Nothing Then
                         oTrans.Dispose()
@@ -532,6 +533,7 @@ Partial Public Module modXpressEntry
                             oBadgePrinter.Close()
                             oBadgePrinter = Nothing
                             oBadgePrinter = New XPEBadgePrinter(g_sConn, cDb.GetDbConnNameType(g_iConnType), AddressOf AddToAppSpecificDatabaseLog, sBadgeLayout, printerSettings)
+                            lstBadgePrinters(lstBadgePrinters.IndexOf(od)) = oBadgePrinter
                         End If
 
                         AddToAppSpecificDatabaseLog("Exiting XPEBadgePrinter Found for " & printerSettings.PrinterSettings.PrinterName, Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
