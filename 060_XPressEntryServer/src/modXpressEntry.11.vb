@@ -94,8 +94,11 @@ Partial Public Module modXpressEntry
                 If lstPrintJobs.Count > 0 Then
                     ' The job is removed before any attempt, so a job that fails all three
                     ' attempts is dropped, not queued again.
-                    Dim sBadgeQuery As String = lstPrintJobs(0)
-                    lstPrintJobs.RemoveAt(0)
+                    Dim sBadgeQuery As String
+                    SyncLock lstPrintJobs
+                        sBadgeQuery = lstPrintJobs(0)
+                        lstPrintJobs.RemoveAt(0)
+                    End SyncLock
                     ' There are up to three attempts, but only an exception causes a retry. An
                     ' empty query, a failed query or no rows ends the job after one attempt.
                     For iCnt As Integer = 0 To 2
@@ -110,15 +113,17 @@ Partial Public Module modXpressEntry
                                         Dim dtsBadgeData As New DataTableSelect(dtBadgeData)
                                         Dim drBadgeDataRow As DataRowSelect = dtsBadgeData.DefaultView(0).Row
                                         ' Only the first row the query returns is printed.
+                                        If m_bmpToPrint IsNot Nothing Then m_bmpToPrint.Dispose()
                                         m_bmpToPrint = m_dvBadgePrinting.ToBitmap(drBadgeDataRow, True, g_Settings.BadgePrintResolution)
-                                        Dim printDoc As New System.Drawing.Printing.PrintDocument
-                                        AddHandler printDoc.PrintPage, AddressOf PrintThisPage
-                                        printDoc.PrinterSettings = sPrintSettings.PrinterSettings
-                                        printDoc.DefaultPageSettings = sPrintSettings
-                                        ' The flag is cleared before Print so the wait below only
-                                        ' sees this job's page.
-                                        m_bHasPrinted = False
-                                        printDoc.Print()
+                                        Using printDoc As New System.Drawing.Printing.PrintDocument
+                                            AddHandler printDoc.PrintPage, AddressOf PrintThisPage
+                                            printDoc.PrinterSettings = sPrintSettings.PrinterSettings
+                                            printDoc.DefaultPageSettings = sPrintSettings
+                                            ' The flag is cleared before Print so the wait below only
+                                            ' sees this job's page.
+                                            m_bHasPrinted = False
+                                            printDoc.Print()
+                                        End Using
 
                                         Dim intX As Integer = 0
                                         bSuccess = True
@@ -184,6 +189,10 @@ Partial Public Module modXpressEntry
         End Sub
 
         Public Sub Close()
+            bExit = True
+            If m_tThreadedPrint IsNot Nothing AndAlso m_tThreadedPrint IsNot Threading.Thread.CurrentThread Then
+                m_tThreadedPrint.Join()
+            End If
             Me.Finalize()
             If Not m_dvBadgePrinting Is Nothing Then
                 m_dvBadgePrinting = Nothing
@@ -201,7 +210,9 @@ Partial Public Module modXpressEntry
         ''' This only queues the query; printing happens later on the print thread.
         ''' </summary>
         Public Sub RunPrint(sBadgeQuery As String)
-            lstPrintJobs.Add(sBadgeQuery)
+            SyncLock lstPrintJobs
+                lstPrintJobs.Add(sBadgeQuery)
+            End SyncLock
             AddToAppSpecificDatabaseLog("Running Print on DataRow", Logging.LOG_TYPE.DEBUG, Logging.LOG_SOURCE.DESKTOP)
         End Sub
 
@@ -272,7 +283,11 @@ Partial Public Module modXpressEntry
         Finally
             ' This closes only a connection opened here; a caller's connection and transaction
             ' stay open.
-            If Not bConnClosed Then CloseCmdAndConn(cmd, conn)
+            If Not bConnClosed Then
+                CloseCmdAndConn(cmd, conn)
+            ElseIf cmd IsNot Nothing Then
+                cmd.Dispose()
+            End If
             If adptr IsNot Nothing Then adptr.Dispose()
         End Try
         Return bStored
@@ -431,14 +446,14 @@ Partial Public Module modXpressEntry
             'Convert to hex
             sDLHex = modBaseConversions.Conversions.BinToHex(sDLBin)
             'Round up to nearest byte
-            Dim iHexCharsNeeded As Integer = 8 - (sDLBin.Length Mod 8)
+            Dim iHexCharsNeeded As Integer = (8 - (sDLBin.Length Mod 8)) Mod 8
             'Number of bytes
             Dim iByteCnt As Integer = (sDLBin.Length + iHexCharsNeeded) / 8
             Dim iHexCharCnt As Integer = sDLHex.Length
             If iHexCharCnt < (iByteCnt * 2) Then 'Should end up with something like TS + Emp No (2 words) + facility code (1 word) + end ts 
                 'Need to pad to the left
-                For intX As Integer = 0 To (((iByteCnt * 2) - iHexCharCnt) / 2) - 1
-                    sDLHex = "00" & sDLHex
+                For intX As Integer = 0 To ((iByteCnt * 2) - iHexCharCnt) - 1
+                    sDLHex = "0" & sDLHex
                 Next
             End If
             Return sDLHex
