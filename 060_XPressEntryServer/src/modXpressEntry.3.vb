@@ -148,10 +148,8 @@ Partial Public Module modXpressEntry
             End If
 
             ' Setup a new process to run the batch file
-            Dim newProcess As New Process()
-
             ' Execute the batch file
-            newProcess = Process.Start(batchFileName, arguments)
+            Using newProcess As Process = Process.Start(batchFileName, arguments)
 
             ' Blocks the caller until the batch file exits, polling every 500 ms. Any exception
             ' returns False.
@@ -161,9 +159,11 @@ Partial Public Module modXpressEntry
             If newProcess.HasExited Then
                 Debug.Print("Finished Syncing...")
             End If
+            End Using
 
             Return True
         Catch ex As Exception
+            sErr = ex.Message
             Return False
         End Try
     End Function
