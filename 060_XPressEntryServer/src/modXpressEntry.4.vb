@@ -30,6 +30,7 @@ Partial Public Module modXpressEntry
 
         ' all numeric badge numbers within the auto-generate range
         Dim dtBadges As DataTable = GetDataTableBySQL("SELECT * FROM (SELECT CAST(badge_no AS INTEGER) as badge_no FROM badges WHERE badge_no Is NOT NULL And deleted_at Is NULL) a WHERE badge_no BETWEEN " & g_Settings.AutoGenerateMin & " AND " & g_Settings.AutoGenerateMax, conn, trans, sErrMsg)
+        If sErrMsg <> "" Then Return sReturnVal
         If dtBadges IsNot Nothing AndAlso dtBadges.Rows.Count > 0 Then
             For Each oRow As DataRow In dtBadges.Rows
                 Dim iCurrentNo As Integer = -1
@@ -38,6 +39,8 @@ Partial Public Module modXpressEntry
             Next
         End If
 
+        Dim iTop As Integer = Math.Max(g_Settings.AutoGenerateMax, g_Settings.AutoGenerateMin + 1)
+        If lstInts.Distinct().Count(Function(x) x < iTop) >= iTop - g_Settings.AutoGenerateMin Then Return sReturnVal
         Dim iNum As Integer = -1
         Dim rand As New Random()
         While iNum < 0
@@ -239,18 +242,18 @@ Partial Public Module modXpressEntry
             ' Must use formal ROW_NUMBER syntax for MSSQL locate desired ranged of results
             ' Example:
             'WITH results AS(SELECT ROW_NUMBER() OVER ( ORDER BY ID ASC) rowNo, *  
-            'FROM audit_logs) SELECT * from results WHERE rowNo BETWEEN 0 AND 100
+            'FROM audit_logs) SELECT * from results WHERE rowNo BETWEEN 1 AND 100
 
             ' for MSSQL: make sure that sOrderbyClause has at least one thing passed in
             If String.IsNullOrEmpty(sOrderBy) Then sOrderBy = "ORDER BY name ASC"
 
             ' A T-SQL CTE must start a statement, hence the leading semicolon. ROW_NUMBER counts
             ' from 1 and BETWEEN includes both ends. Offset 100 with limit 50 filters rowNo
-            ' BETWEEN 100 AND 150.
+            ' BETWEEN 101 AND 150.
             sSQL = ";WITH results AS(" &
                 "SELECT rowNo=ROW_NUMBER() OVER (" & sOrderBy & "),*" &
                 " FROM " & sTable & " " & sWhere & ") " &
-                "SELECT " & sFields & " from results WHERE rowNo BETWEEN " & iOffset & " AND " & iOffset + iLimit
+                "SELECT " & sFields & " from results WHERE rowNo BETWEEN " & iOffset + 1 & " AND " & iOffset + iLimit
 
         Else
             ' non MSSQL databases use the LIMIT / OFFSET syntax
@@ -359,7 +362,11 @@ Partial Public Module modXpressEntry
                         g3.FillRectangle(Brushes.White, New Rectangle(0, 0, ils.ImageSize.Width, ils.ImageSize.Height))
                         g3.DrawImage(bm2, p)
                         ils.Images.Add(iEmpID.ToString, bm3)
+                        g3.Dispose()
+                        bm2.Dispose()
                     End If
+                    bm.Dispose()
+                    stream.Dispose()
                 End While
             Else
                 ' No picture for this user at all so add a blank face pic to the image list and return the INDEX of the item with name "Blank Face"
@@ -372,9 +379,12 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
 
         Finally
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
             ' A connection passed in by the caller is left open. Only one opened here is closed.
             If Not bSharingConnection Then
                 CloseCmdAndConn(cmdThumb, conn)
+            ElseIf cmdThumb IsNot Nothing Then
+                cmdThumb.Dispose()
             End If
         End Try
 
@@ -569,7 +579,7 @@ Partial Public Module modXpressEntry
         If g_iConnType = DB_TYPES.MYSQL Then
             Return "((CONCAT(first_name, if(mi='' or mi IS NULL,' ', CONCAT(' ', mi, ' ')),last_name)) LIKE '%" & sFilterText & "%' OR (CONCAT(first_name,' ',last_name)) LIKE '%" & sFilterText & "%' OR last_name Like '%" & sFilterText & "%' OR c.name Like '%" & sFilterText & "%' OR  door.name Like '%" & sFilterText & "%' OR reader.name Like '%" & sFilterText & "%' OR z1.name Like '%" & sFilterText & "%' OR end_zone.name Like '%" & sFilterText & "%') "
         Else
-            Return "((first_name  || ' ' || CASE WHEN (IFNULL(mi,'')='') THEN ' ' ELSE (' ' || mi) END || last_name) LIKE '%" & sFilterText & "%' OR ((first_name || ' ' || last_name)) LIKE '%" & sFilterText & "%' OR last_name Like '%" & sFilterText & "%' OR c.name Like '%" & sFilterText & "%' OR  door.name Like '%" & sFilterText & "%' OR reader.name Like '%" & sFilterText & "%' OR z1.name Like '%" & sFilterText & "%' OR end_zone.name Like '%" & sFilterText & "%') "
+            Return "((first_name || CASE WHEN (IFNULL(mi,'')='') THEN ' ' ELSE (' ' || mi || ' ') END || last_name) LIKE '%" & sFilterText & "%' OR ((first_name || ' ' || last_name)) LIKE '%" & sFilterText & "%' OR last_name Like '%" & sFilterText & "%' OR c.name Like '%" & sFilterText & "%' OR  door.name Like '%" & sFilterText & "%' OR reader.name Like '%" & sFilterText & "%' OR z1.name Like '%" & sFilterText & "%' OR end_zone.name Like '%" & sFilterText & "%') "
         End If
 
     End Function
