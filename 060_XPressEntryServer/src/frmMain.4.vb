@@ -460,8 +460,8 @@ Partial Public Class frmMain
 
             StoreDataGridScrollPosition(dgv)
 
-            ' The SQLite query already ends in its own ORDER BY and LIMIT.
-            Dim strSQL As String = GetActivitySQLForMainView(CreateWhereSQLForFilteredAct(tnSelectedNode, sFilterText), dMoreRecentThan, iRecordLimit) & If(g_iConnType = DB_TYPES.SQLITE, "", " ORDER BY ba.timestamp DESC ")
+            ' The query already ends in its own ORDER BY.
+            Dim strSQL As String = GetActivitySQLForMainView(CreateWhereSQLForFilteredAct(tnSelectedNode, sFilterText), dMoreRecentThan, iRecordLimit)
             Command = NewDbCommand(strSQL, conn)
             DataReader = Command.ExecuteReader
 

@@ -65,7 +65,7 @@ Partial Public Module modXpressEntry
         " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS user_name, " &
         " door.name as door_name, reader.name as reader_name, 'Login' as zone_start_name, " &
         " '' as zone_end_name, c.name as company_name, " &
-        " datetime(ba.logged_in_at, 'localtime') as timestamp, '' as badge_no,u.picture_id " &
+        " ba.logged_in_at as timestamp, '' as badge_no,u.picture_id " &
         "FROM reader_activities ba " &
         " LEFT JOIN users u ON ba.user_id=u.id " &
         " LEFT JOIN pictures ON u.picture_id=pictures.id " &
@@ -114,7 +114,8 @@ Partial Public Module modXpressEntry
                    " LEFT JOIN companies c ON u.company_id=c.id " &
                    sWhere & IIf(Len(sWhere) = 0, "WHERE", "AND") &
                    " ba.deleted_at IS NULL AND" &
-                   " ba.timestamp >= CAST('" & dMoreRecentThan.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)"
+                   " ba.timestamp >= CAST('" & dMoreRecentThan.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)" &
+                   " ORDER BY ba.timestamp DESC"
 
         End If
         ' The cutoff is converted to UTC before formatting, so stored timestamps are compared as
@@ -277,6 +278,8 @@ Partial Public Module modXpressEntry
                         conn.Open()
                     End If
 
+                    Try
+
                     If modDatabase.ExecuteNonQuery(sSQL, DbParameters, sErr, conn, trans) > 0 Then
                         sErr = sErr & vbCrLf & "Record Inserted : " & sSQL
                         bReturn = True
@@ -289,12 +292,14 @@ Partial Public Module modXpressEntry
                         bReturn = False
                     End If
 
+                    Finally
                     ' A connection supplied by the caller is left open for the caller to close.
                     If bDisposeConn Then
                         conn.Close()
                         conn.Dispose()
                         conn = Nothing
                     End If
+                    End Try
 
                 End If
 
