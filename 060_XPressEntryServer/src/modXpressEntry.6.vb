@@ -88,6 +88,7 @@ Partial Public Module modXpressEntry
                         "set updated_at=NOW()" &
                         ",paired_activity_id=" & iBadgeActivityID & " WHERE id = " & TargetActivityID
             Dim iRet As Integer = ExecuteNonQuery(strSQL, sErr, conn, trans, 0)
+            bRetVal = True
             If iRet < 0 Then
                 bRetVal = False 'some serious error occurred saving the paired badge activity!!!
             End If
@@ -140,6 +141,7 @@ Partial Public Module modXpressEntry
             "set paired_activity_id=" & iPairedActivityID &
             " WHERE id = " & iBadgeActivityID
             iRet = ExecuteNonQuery(strSQL, sErr, conn, trans, 0)
+            bRetVal = True
             If iRet < 0 Then
                 bRetVal = False 'some serious error occurred saving the paired badge activity!!!
             End If
@@ -170,6 +172,7 @@ Partial Public Module modXpressEntry
                                                  conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
         Dim strSQL As String = ""
         Dim strSQL2 As String = ""
+        Dim closeconn As Boolean = False
         Try
             Dim dtNow As DateTime = UtcNowForDBInsert()
             Dim listParams As New List(Of DbParameter)
@@ -188,7 +191,7 @@ Partial Public Module modXpressEntry
 
             ' With no connection passed in, one is opened here and closed at the end. A caller's
             ' connection is left open.
-            Dim closeconn As Boolean = False
+            closeconn = False
             If conn Is Nothing Then
                 closeconn = True
                 conn = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
@@ -207,9 +210,8 @@ Partial Public Module modXpressEntry
             listParams2.Add(NewDbParameter("@updated_at", DbType.DateTime, dtNow, -1))
 
             strSQL2 = "UPDATE USERS set last_form_field_response = @last_form_field_response, updated_at = @updated_at where id = @user_id"
-            ' The result reflects this second statement. A failed insert followed by a successful
-            ' user update still returns True.
-            If ExecuteNonQuery(strSQL2, listParams2, sErr, conn, trans) > 0 Then
+            ' The result is True only when both the insert and this user update succeed.
+            If ExecuteNonQuery(strSQL2, listParams2, sErr, conn, trans) > 0 AndAlso SaveActivityFormFieldResponse Then
                 sErr &= vbCrLf & "Record Inserted : " & strSQL
                 SaveActivityFormFieldResponse = True
             Else
@@ -224,6 +226,11 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
             SaveActivityFormFieldResponse = False
             sErr &= vbCrLf & "SaveActivityFormFieldResponse Activity : " & ex.Message & " : " & strSQL
+            If closeconn AndAlso conn IsNot Nothing Then
+                conn.Close()
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
     End Function
     ''' <summary>
@@ -441,7 +448,7 @@ Partial Public Module modXpressEntry
                 End If
             Next
         Catch ex As Exception
-
+            AddToAppSpecificDatabaseLog("Error computing zone occupancy: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
     ''' <summary>
