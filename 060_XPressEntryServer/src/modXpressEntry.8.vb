@@ -118,7 +118,7 @@ Partial Public Module modXpressEntry
 
         ' Every space-separated word is title-cased. For example, "door access" becomes "Door
         ' Access".
-        For Each sWord As String In sName.Split(" "c)
+        For Each sWord As String In sName.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             sTemp &= sWord.Substring(0, 1).ToUpper & sWord.Substring(1, sWord.Length - 1).ToLower & " "
         Next
 
@@ -167,7 +167,7 @@ Partial Public Module modXpressEntry
                                 Case 0
                                     OSVer = OS_VERSION.WINDOWS_VISTA
                                 Case 1
-                                    OSVer = OS_VERSION.WINDOWS_2008
+                                    OSVer = OS_VERSION.WINDOWS_7
                                 Case 2
                                     OSVer = OS_VERSION.WINDOWS_7
                             End Select
@@ -217,6 +217,8 @@ Partial Public Module modXpressEntry
         }
 
         ' The balloon is shown with a 5000 ms timeout before the alert is stored.
+        AddHandler dt.BalloonTipClosed, Sub(s, e) dt.Dispose()
+        AddHandler dt.BalloonTipClicked, Sub(s, e) dt.Dispose()
         dt.ShowBalloonTip(5000, "Panic Alert", sAlertMsg, ToolTipIcon.Info)
         Return modAlerts.AddNewAlert("Panic Alert from reader " & sReader, CStr(sMessage), "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT, False, -1)
     End Function
@@ -362,7 +364,7 @@ Partial Public Module modXpressEntry
                 sSQL = "INSERT INTO item_activities (item_id,zone_id,user_id,timestamp," &
                              "quantity,weight,notes,operator_id,item_activity_type_id,created_at,updated_at) VALUES (" &
                              iItemID & "," & iZoneID & "," & iUserID & ",'" & sUnixTimeStamp & "'," &
-                             iQuantity & "," & dblWeight & ",'" & Replace(sNotes, "'", "''") & "'," & iOperatorID & "," & iItemActivityTypeID & "," & sTime & "," & sTime & ");"
+                             iQuantity & "," & dblWeight.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Replace(sNotes, "'", "''") & "'," & iOperatorID & "," & iItemActivityTypeID & "," & sTime & "," & sTime & ");"
 
                 If ExecuteNonQuery(sSQL, sErr, conn, trans, 0) > 0 Then
                     bCheck = True
@@ -461,10 +463,10 @@ Partial Public Module modXpressEntry
             If bCheck Then
 
 
-                ' Duplicates are matched on created_at and user. The insert below writes success=0
+                ' Duplicates are matched on logged_in_at and user among failed logins. The insert below writes success=0
                 ' to flag the row as a failed login.
-                If DoRecordsExist("SELECT id FROM reader_activities WHERE (created_at = '" & sUnixTimeStamp &
-                              "') AND (user_id=" & iUserID & ") LIMIT 1", Nothing, conn, trans) Then
+                If DoRecordsExist("SELECT id FROM reader_activities WHERE (logged_in_at = '" & sUnixTimeStamp &
+                              "') AND (user_id=" & iUserID & ") AND (success=0) LIMIT 1", Nothing, conn, trans) Then
                     sErr = "Duplicate entry....drop it, but return success"
                     Exit Try
                 End If
