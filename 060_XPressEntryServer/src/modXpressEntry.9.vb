@@ -333,9 +333,9 @@ Partial Module modXpressEntry
                         " ORDER BY timestamp DESC" &
                         " LIMIT 0," & iRecordLimit
         ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
-            sSQL = "SELECT TOP " & iRecordLimit & " ma.id as ba_id, ma.badge_no, pictures.tiny as tiny, u.id, last_name  || ', ' || first_name || CASE " &
+            sSQL = "SELECT TOP " & iRecordLimit & " ma.id as ba_id, ma.badge_no, pictures.tiny as tiny, u.id, last_name  + ', ' + first_name + CASE " &
                         "WHEN (mi='' or mi IS NULL) THEN '' " &
-                        "WHEN mi != '' THEN ' ' || mi " &
+                        "WHEN mi != '' THEN ' ' + mi " &
                         "END AS '" & g_Settings.NCUser & "', readers.name as Reader, zs.name as 'Start " & g_Settings.NCZone & "', ze.name as 'End " & g_Settings.NCZone & "', c.name as 'Company', ma.timestamp as timestamp  " &
                         "FROM muster_activities ma " &
                         "LEFT JOIN users u ON ma.user_id=u.id " &
