@@ -57,7 +57,7 @@ Partial Public Module modXpressEntry
 
     Public Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Long
     Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef lpDest As IntPtr, ByRef lpSource As String, ByVal lBytes As Long)
-    Public Declare Function SHGetSpecialFolderLocation Lib "Shell32.dll" (ByVal hwndOwner As Long, ByVal nFolder As Long, ByVal pidl As ITEMIDLIST) As Long
+    Public Declare Function SHGetSpecialFolderLocation Lib "Shell32.dll" (ByVal hwndOwner As Long, ByVal nFolder As Long, ByRef pidl As ITEMIDLIST) As Long
     Public Declare Function SHGetPathFromIDList Lib "Shell32.dll" Alias "SHGetPathFromIDListA" (ByVal pidl As Long, ByVal pszPath As String) As Long
 
     Public g_Settings As cProgramSettings = Nothing
@@ -230,8 +230,8 @@ Partial Public Module modXpressEntry
                 "WHERE badge_in.deleted_at IS NULL AND " &
                 "badge_out.deleted_at IS NULL AND " &
                 "(badge_out.door_id = " & iDoor & " OR badge_in.door_id = " & iDoor & ") " &
-                "AND ((DATE(badge_out.timestamp) >= str_to_date('" & dt.ToString & "','%m/%d/%Y %h:%i:%s %p')) " &
-                "OR (DATE(badge_in.timestamp) >= str_to_date('" & dt.ToString & "','%m/%d/%Y %h:%i:%s %p'))) " &
+                "AND ((DATE(badge_out.timestamp) >= str_to_date('" & dt.ToString("MM/dd/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','%m/%d/%Y %h:%i:%s %p')) " &
+                "OR (DATE(badge_in.timestamp) >= str_to_date('" & dt.ToString("MM/dd/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','%m/%d/%Y %h:%i:%s %p'))) " &
                 "ORDER BY if(badge_out.timestamp IS NULL,badge_in.timestamp,badge_out.timestamp) DESC"
         ElseIf g_iConnType = DB_TYPES.SQLITE Then
             ' SQLite needs the cutoff as yyyy-MM-dd HH:mm:ss for DATETIME() to parse it. The
@@ -239,7 +239,7 @@ Partial Public Module modXpressEntry
             t = "SELECT substr(first_name, 1, 1) || '.' || last_name AS 'Name'," &
                 "strftime('%H:%M', badge_in.timestamp,'localtime') AS 'In'," &
                 "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', " &
-                "strftime('%H:%m', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
+                "strftime('%H:%M', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
                 "FROM badge_activities badge_in " &
                 "LEFT JOIN badge_activities badge_out ON        (badge_in.user_id = badge_out.user_id AND         badge_in.timestamp < badge_out.timestamp AND         badge_out.id =         (SELECT id FROM badge_activities badge_inner WHERE badge_inner.timestamp > badge_in.timestamp AND                      badge_inner.user_id = badge_in.user_id ORDER BY badge_inner.timestamp LIMIT 1) AND         badge_in.zone_end_id = badge_out.zone_start_id) " &
                 "LEFT JOIN users ON (users.id = badge_in.user_id) " &
@@ -318,6 +318,9 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
 
         Finally
+            If rdr IsNot Nothing AndAlso Not rdr.IsClosed Then
+                rdr.Close()
+            End If
             If Not bConnectionAlreadyOpen Then
                 CloseCmdAndConn(cmd, conn)
             End If
