@@ -103,7 +103,8 @@ Public Class PicturesTableCache
         Dim aKeys As New List(Of String)
 
         For Each iKey As Integer In picturesCache.Keys
-            Dim cpr As CachedPictureRecord = picturesCache(iKey)
+            Dim cpr As CachedPictureRecord = Nothing
+            picturesCache.TryGetValue(iKey, cpr)
 
             If cpr IsNot Nothing Then
                 If cpr.created_at.AddMinutes(iNumMinutes) < Now Then
