@@ -310,7 +310,7 @@ Public Class SharedTableHTTPCache
             End If
             ' The table's inner dictionary is created on its first stored response.
             If concurrentCache.ContainsKey(sTable) = False Then
-                concurrentCache(sTable) = New Collections.Concurrent.ConcurrentDictionary(Of String, SharedCacheTableRecord)
+                concurrentCache.TryAdd(sTable, New Collections.Concurrent.ConcurrentDictionary(Of String, SharedCacheTableRecord))
             End If
             Dim oTableCache = concurrentCache.Item(sTable)
             Dim Cache As New SharedCacheTableRecord(sbRetInputFromTable, iNumRecords, sServerCurrentUpdatedAt)
@@ -428,7 +428,6 @@ Public Class UsersTableHTTPCache
             SharedTableHTTPCache.MergeCacheData(cache2.sbCSVData, cache2.iNumRecords, cache1.sbCSVData, cache1.iNumRecords)
             cache2.sUpdatedAtResponse = cache1.sUpdatedAtResponse
             cache2.sUsersOffset = cache1.sUsersOffset
-            Stop
             Return cache2
         End If
     End Function
@@ -454,9 +453,9 @@ Public Class UsersTableHTTPCache
             Dim sVersionColonOffset = sHandheldRequestedVersion & ":" & requestedUsersOffset
             concurrentCache.AddOrUpdate(sVersionColonOffset, Cache,
                Function(oldversionColonOffset, oldCacheValue)
-                   ' The update delegate receives the same key that was passed in, so this test is
-                   ' always true and a new response always replaces the stored one.
-                   If sVersionColonOffset >= oldversionColonOffset Then
+                   ' The stored response is replaced only when the new one reached the same or a
+                   ' later version.
+                   If Cache.sUpdatedAtResponse >= oldCacheValue.sUpdatedAtResponse Then
                        Return Cache
                    Else
                        Return oldCacheValue
@@ -464,7 +463,7 @@ Public Class UsersTableHTTPCache
                End Function)
 
         Catch ex As Exception
-            Stop
+            WriteLogService("Error Adding User Cache Version:" & GetExceptionText(ex, 25), Ralvaria.Utilities.Logging.LOG_TYPE.CRITICAL, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
         End Try
     End Sub
     ''' <summary>
