@@ -111,6 +111,9 @@ INSERT INTO reader_status (id,last_synced_at,last_sync_version,last_ip_address,i
         Catch ex As Exception
             ' On exception, the transaction is automatically rolled back when it is disposed
             Dim err As String = String.Concat("Error Saving Reader Statuses:", Ralvaria.Utilities.modGeneral.GetExceptionText(ex, 25))
+            AddToAppSpecificDatabaseLog(err, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.SERVICE)
+            ' Nothing was committed, so no reader is reported as saved
+            lstRet.Clear()
         End Try
 
 
