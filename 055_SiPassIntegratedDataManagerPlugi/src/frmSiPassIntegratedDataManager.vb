@@ -262,8 +262,8 @@ Public Class frmSiPassIntegratedDataManager
 #Region "Accessor Methods"
     Public Function ShowSampleDataSetup(ByRef htOptions As Hashtable, ByVal db As Ralvaria.Utilities.cDb, ByRef token As String) As System.Windows.Forms.DialogResult
 
-        ' This table is replaced on Load, and on Test Connect and OK, so the caller gets back a
-        ' different table.
+        ' This table is replaced on Load, and on Test Connect and OK, so on OK the caller gets
+        ' back a different table.
         m_htOptions = htOptions
 
         m_dbConn = db
@@ -275,7 +275,9 @@ Public Class frmSiPassIntegratedDataManager
         token = lblToken.Text
 
 
-        htOptions = m_htOptions
+        If result = Windows.Forms.DialogResult.OK Then
+            htOptions = m_htOptions
+        End If
 
         Return result
 
