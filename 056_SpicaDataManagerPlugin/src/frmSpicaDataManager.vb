@@ -14,8 +14,8 @@ Public Class frmSpicaDataManager
 
     Private Sub frmSampleDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' With no table, the time zone list stays empty and the designer defaults apply (sync
-        ' hours 24, SSL checked). Missing keys in a table fall back differently (sync hours 4, SSL
-        ' unchecked).
+        ' hours 24, SSL checked). Missing keys in a table fall back to sync hours 4 and SSL
+        ' checked.
         If m_htOptions IsNot Nothing Then
             cboTimezoneInfo.Items.Clear()
             For Each item In TimeZoneInfo.GetSystemTimeZones
@@ -60,7 +60,7 @@ Public Class frmSpicaDataManager
             If m_htOptions.ContainsKey("validate_ssl") = True Then
                 chkUseSSL.Checked = m_htOptions("validate_ssl")
             Else
-                chkUseSSL.Checked = False
+                chkUseSSL.Checked = True
             End If
             If m_htOptions.ContainsKey("enableActivitySyncHour") = True Then
                 chkEnableTxnHr.Checked = m_htOptions("enableActivitySyncHour")

@@ -31,7 +31,8 @@ Public Class SpicaDataManagerTests
         dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"serverip", "old.example"}, {"sessionTimeout", 20}}, modDatabase.GlobalDb())
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServerIP", "127.0.0.1"}, {"txtSpaceAPI", CStr(PORT)}, {"txtUserName", "xpe"}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"127.0.0.1", CStr(PORT), "xpe", "20"}, {ht("serverip"), ht("spaceApiPort"), ht("username"), CStr(ht("sessionTimeout"))})
+        ' A table saved before the certificate setting existed keeps certificates checked, as the manager does.
+        Assert.Equal({"127.0.0.1", CStr(PORT), "xpe", "20", "True"}, {ht("serverip"), ht("spaceApiPort"), ht("username"), CStr(ht("sessionTimeout")), CStr(ht("validate_ssl"))})
     End Sub
 
     ' With an id prefix the stored ids carry it, and the links are found through them.
