@@ -673,7 +673,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     If evtObject.Card IsNot Nothing Then
                         sCardnumber = evtObject.Card.CardNumber
                         'grab the local badge id from the table
-                        iBadgeID = g_dbConn.GetIDFromField(GetExternalIDPrefix() & evtObject.Card.CardNumber, "badges", "badge_no", -1, False, conn, trans, False)
+                        iBadgeID = g_dbConn.GetIDFromField(evtObject.Card.CardNumber, "badges", "badge_no", -1, False, conn, trans, False)
                     End If
 
                     If Not String.IsNullOrEmpty(sCardnumber) Then
