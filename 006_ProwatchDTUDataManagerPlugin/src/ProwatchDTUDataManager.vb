@@ -684,7 +684,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         ' and returning True drops the event instead of adding a second row. The
                         ' fraction uses FFFFFFF, so trailing zeros are dropped: half a second past
                         ' formats as ".5", not ".5000000". The stored value must match that text.
-                        Dim iIDFromDB As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(currentLastZoneObject.current_zone_timestamp, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'",
+                        Dim iIDFromDB As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(dtActivityTime, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'",
                                 lstParams, "", conn, trans, "")
                         If iIDFromDB > 0 Then
                             'Already created a software event - skip it
