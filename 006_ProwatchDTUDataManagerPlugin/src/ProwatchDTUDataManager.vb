@@ -705,7 +705,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     activityData.timestamp = dtActivityTime
                     activityData.user_id = iUserID
 
-                    activityData.user_name = evtObject.Badge.LastName & ", " & evtObject.Badge.FirstName
+                    If evtObject.Badge IsNot Nothing Then activityData.user_name = evtObject.Badge.LastName & ", " & evtObject.Badge.FirstName
                     activityData.zone_end_id = currentLastZoneObject.current_zone_id
                     lst.Add(activityData)
                     bRet = True
@@ -721,7 +721,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 End If
             End If
             Dim sMsg As String = "Software Event Processed." & vbNewLine &
-                    "User: " & NullToString(evtObject.Badge.FirstName, "") & " " & NullToString(evtObject.Badge.LastName, "") & vbNewLine &
+                    "User: " & NullToString(evtObject.Badge?.FirstName, "") & " " & NullToString(evtObject.Badge?.LastName, "") & vbNewLine &
                     "Incoming Timestamp: " & Format(evtObject.EventDate, "yyyy-MM-dd HH:mm:ss") & " - " & sTimeZoneID & vbNewLine
             sMsg &= "Reader: " & sReaderName & vbNewLine
             If Not String.IsNullOrEmpty(sDoorName) Then
