@@ -2488,9 +2488,9 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             zone = New ZoneData()
             ' assume_zones_outside applies only to zones not yet stored locally.
             If m_bAssumeZonesOutside Then
-                zone.is_hazard_area = True
+                zone.is_hazard_area = False
                 zone.is_muster_point = False
-                zone.zone_outside = False
+                zone.zone_outside = True
             End If
         End If
 
