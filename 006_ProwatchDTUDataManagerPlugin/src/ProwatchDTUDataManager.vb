@@ -203,8 +203,9 @@ Public Class ProwatchDTUDataManager
 
         If ht.ContainsKey("event_types") Then
             ' Entries are kept untrimmed and compared as text with EventCode.ToString, so list
-            ' them without spaces. The list is appended to on every call.
+            ' them without spaces. The list is replaced on every call.
             Dim split() As String = ht("event_types").ToString.Split(",")
+            m_lstEventTypes.Clear()
             For Each sType In split
                 If Not String.IsNullOrWhiteSpace(sType) Then
                     m_lstEventTypes.Add(sType)
