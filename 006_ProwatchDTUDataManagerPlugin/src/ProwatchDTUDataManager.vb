@@ -1530,8 +1530,6 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                             Exit For
                         End If
                     Next
-
-                    bRet = True
                 End If
             Else
                 bRet = False
