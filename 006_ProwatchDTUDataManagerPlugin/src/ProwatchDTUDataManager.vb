@@ -1417,8 +1417,8 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Dim htDoorsLocal As New Hashtable
         Dim lstBadgesToPull As New List(Of String)
         'First Get the External readers
+        Dim conn As Data.Common.DbConnection = Nothing
         Try
-            Dim conn As Data.Common.DbConnection = Nothing
             conn = g_dbConn.CreateDbConnection("")
             conn.Open()
 
@@ -1593,6 +1593,14 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Catch ex As Exception
             sErr = ex.Message
             bRet = False
+        Finally
+            If conn IsNot Nothing Then
+                If conn.State = ConnectionState.Open Then
+                    conn.Close()
+                End If
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
         Return bRet
     End Function
