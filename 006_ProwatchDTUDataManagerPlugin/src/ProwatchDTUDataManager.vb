@@ -2276,7 +2276,10 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             RaiseLoggedEvent("Getting Local XPE Readers for Mapping Doors", Ralvaria.Utilities.Logging.LOG_TYPE.DEBUG)
             ' The door mapper needs local reader ids, so readers are read from the database rather
             ' than from the server.
-            Dim dtReaders = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", Nothing, Nothing, "")
+            Dim dtReaders = g_dbConn.GetDataRowsBySQL("SELECT * from readers where external_id IS NOT NULL and deleted_at IS NULL", Nothing, Nothing, sErr)
+            If dtReaders Is Nothing Then
+                Throw New Exception(sErr)
+            End If
             If dtReaders IsNot Nothing AndAlso dtReaders.Count > 0 Then
                 For Each dr As DataRow In dtReaders
                     lstReaders.Add(New ReaderData(dr))
