@@ -1918,6 +1918,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
 
             bReturn = True
         Catch ex As Exception
+            bReturn = False
             RaiseLoggedEvent("Error mapping PwClearCodeLD " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)
         Finally
             If conn IsNot Nothing Then
@@ -1974,7 +1975,11 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         ' Matches every local reader whose external_id starts with prefix + LogDevID, which covers
         ' all hardware of that device.
         lstParams.Add(g_dbConn.NewDbParameter("external_id_pattern", DbType.String, GetExternalIDPrefix() & pw.LogDev.LogDevID & "%"))
-        Dim dt As DataTable = g_dbConn.GetDataTableBySQL("SELECT * from readers where deleted_at IS NULL AND external_id LIKE @external_id_pattern", lstParams, conn, Nothing, "")
+        Dim sErr As String = ""
+        Dim dt As DataTable = g_dbConn.GetDataTableBySQL("SELECT * from readers where deleted_at IS NULL AND external_id LIKE @external_id_pattern", lstParams, conn, Nothing, sErr)
+        If dt Is Nothing Then
+            Throw New Exception(sErr)
+        End If
         If dt IsNot Nothing Then
             For Each drReader As DataRow In dt.Rows
                 Dim gr As New GroupReaderData()
