@@ -70,7 +70,7 @@ Partial Public Class frmMain
                         liParams.Add(modDatabase.NewDbParameter("updated_at", DbType.DateTime2, dLastUpdateTime, -1))
                         ' Any user_occupancy row updated at or after the last refresh time counts
                         ' as a change. A count of zero lets the occupancy reload be skipped.
-                        Dim comm As DbCommand = modDatabase.NewDbCommand("SELECT COUNT(id) FROM user_occupancy WHERE updated_at >= @updated_at LIMIT 1", dbConn)
+                        Dim comm As DbCommand = modDatabase.NewDbCommand("SELECT COUNT(id) FROM user_occupancy WHERE updated_at >= @updated_at", dbConn)
                         comm.Parameters.AddRange(liParams.ToArray)
                         Dim oExists As Object = Await comm.ExecuteScalarAsync
                         If oExists = 0 Then bSkipOccupancyUpdate = True
