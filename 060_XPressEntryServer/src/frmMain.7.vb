@@ -380,10 +380,12 @@ Partial Public Class frmMain
                     sErr = ""
                     Dim dPairedReader As DataRowCollection = GetDataRowsBySQL(sPairedBadgeActSQL, Nothing, Nothing, sErr)
 
-                    iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
-                    iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
-                    bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
-                    ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                    If dPairedReader IsNot Nothing AndAlso dPairedReader.Count > 0 Then
+                        iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
+                        iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
+                        bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
+                        ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                    End If
                 End If
 
                 lblAHRecordCount.Text = GetLocalizedResource("frmMain_8831_Record_Count_") & dgvActHistory.Rows.Count
@@ -441,10 +443,12 @@ Partial Public Class frmMain
                     sErr = ""
                     Dim dPairedReader As DataRowCollection = GetDataRowsBySQL(sPairedBadgeActSQL, Nothing, Nothing, sErr)
 
-                    iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
-                    iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
-                    bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
-                    ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                    If dPairedReader IsNot Nothing AndAlso dPairedReader.Count > 0 Then
+                        iZoneEndID = NullToInteger(dPairedReader(0).Item("zone_end_id"), -1)
+                        iUserID = NullToInteger(dPairedReader(0).Item("user_id"), -1)
+                        bEntryGranted = NullToBoolean(dPairedReader(0).Item("entry_granted"))
+                        ProcessBadgeActivityPairing(iPairedActivityID, iUserID, iZoneEndID, bEntryGranted, Nothing, Nothing, "")
+                    End If
                 End If
 
                 lblAHRecordCount.Text = GetLocalizedResource("frmMain_8831_Record_Count_") & dgvActHistory.Rows.Count
