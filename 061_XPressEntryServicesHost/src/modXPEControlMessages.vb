@@ -44,7 +44,7 @@ Public Module modXPEControlMessages
             If String.IsNullOrEmpty(s) = False Then
                 s = s.ToLower
                 s = s.Replace("hh", "handheld")
-                s = s.Replace("database", "database")
+                s = s.Replace("db", "database")
                 s = s(0).ToString.ToUpper & s.Substring(1)
                 sMsg &= s & " "
             End If
