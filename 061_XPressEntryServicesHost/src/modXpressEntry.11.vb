@@ -233,7 +233,8 @@ Partial Public Module modXpressEntry
 
                 Catch ex As Exception
                     sErr = ex.Message
-                    trans.Rollback()
+                    AddToAppSpecificDatabaseLog("Error acknowledging alerts: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR, -1)
+                    If trans IsNot Nothing Then trans.Rollback()
                 Finally
                     If trans IsNot Nothing Then
                         trans.Dispose()
@@ -480,6 +481,7 @@ Partial Public Module modXpressEntry
                             xBadgePrinter = Nothing
 
                             xBadgePrinter = New XPEBadgePrinter(modDatabase.g_sConn, cDb.GetDbConnNameType(modDatabase.g_iConnType), AddressOf AddToAppSpecificDatabaseLog, sLayout, ps)
+                            lstBadgePrinters(lstBadgePrinters.IndexOf(xPrinter)) = xBadgePrinter
                         End If
                         AddToAppSpecificDatabaseLog("Exiting XPEBadgePrinter Found for " & ps.PrinterSettings.PrinterName, LOG_TYPE.DEBUG, LOG_SOURCE.SERVICE)
                         Exit For
