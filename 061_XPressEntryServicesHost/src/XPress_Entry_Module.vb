@@ -101,7 +101,11 @@ Partial Public Module modXpressEntry
             sErr = "Error saving image to database: " & ex.Message
             AddToAppSpecificDatabaseLog(GetExceptionText(ex))
         Finally
-            If bNewConn = False Then CloseCmdAndConn(dbCmd, conn)
+            If bNewConn = False Then
+                CloseCmdAndConn(dbCmd, conn)
+            ElseIf dbCmd IsNot Nothing Then
+                dbCmd.Dispose()
+            End If
             If da IsNot Nothing Then da.Dispose()
         End Try
     End Function
@@ -287,7 +291,9 @@ Partial Public Module modXpressEntry
 
         Public Sub RunPrint(ByVal sBadgeQuery As String)
             ' Only queues the query. The background loop runs it and prints.
-            lstPrintJobs.Add(sBadgeQuery)
+            SyncLock lstPrintJobs
+                lstPrintJobs.Add(sBadgeQuery)
+            End SyncLock
             Dim sBadge As String = "Running Print on DataRow"
             AddToAppSpecificDatabaseLog(sBadge, LOG_TYPE.DEBUG, LOG_SOURCE.DESKTOP)
         End Sub
@@ -330,8 +336,11 @@ Partial Public Module modXpressEntry
                 ' Jobs are taken first in, first out, one per pass, with a 300 ms pause
                 ' between passes.
                 If lstPrintJobs.Count > 0 Then
-                    Dim sQuery As String = lstPrintJobs.Item(0)
-                    lstPrintJobs.RemoveAt(0)
+                    Dim sQuery As String
+                    SyncLock lstPrintJobs
+                        sQuery = lstPrintJobs.Item(0)
+                        lstPrintJobs.RemoveAt(0)
+                    End SyncLock
 
                     ' Up to three attempts, but only an exception triggers a retry. An empty
                     ' result or a failed query is logged once and the job is dropped.
@@ -350,14 +359,16 @@ Partial Public Module modXpressEntry
 
                                         ' Kept in a field because PrintThisPage draws this
                                         ' bitmap.
+                                        If m_bmpToPrint IsNot Nothing Then m_bmpToPrint.Dispose()
                                         m_bmpToPrint = m_dvBadgePrinting.ToBitmap(dr, True, g_Settings.BadgePrintResolution)
 
-                                        Dim pd As New System.Drawing.Printing.PrintDocument()
-                                        AddHandler pd.PrintPage, AddressOf PrintThisPage
+                                        Using pd As New System.Drawing.Printing.PrintDocument()
+                                            AddHandler pd.PrintPage, AddressOf PrintThisPage
 
-                                        pd.PrinterSettings = sPrintSettings.PrinterSettings
-                                        pd.DefaultPageSettings = sPrintSettings
-                                        pd.Print()
+                                            pd.PrinterSettings = sPrintSettings.PrinterSettings
+                                            pd.DefaultPageSettings = sPrintSettings
+                                            pd.Print()
+                                        End Using
 
                                         Dim iPrTimeOut As Integer = 0
                                         bSuccess = True
@@ -424,6 +435,10 @@ Partial Public Module modXpressEntry
 
 
         Public Sub Close()
+            bExit = True
+            If m_tThreadedPrint IsNot Nothing AndAlso m_tThreadedPrint IsNot Thread.CurrentThread Then
+                m_tThreadedPrint.Join()
+            End If
             Finalize()
 
             If m_dvBadgePrinting IsNot Nothing Then
