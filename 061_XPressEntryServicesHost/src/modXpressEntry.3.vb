@@ -156,17 +156,18 @@ Partial Public Module modXpressEntry
                 Next
             End If
             ' Launch our "Command"
-            Dim proc As New Process()
-            proc = Process.Start(batchFileName, sParameters)
+            Using proc As Process = Process.Start(batchFileName, sParameters)
             ' Blocks until the batch file exits, checking every 500 ms, with no overall timeout.
             Do Until proc.HasExited = True
                 proc.WaitForExit(500)
             Loop
             Dim bHasExited As Boolean = proc.HasExited
+            End Using
 
             ' True means only that the process started and exited; its exit code is not examined.
             bRet = True
         Catch ex As Exception
+            sErr = ex.Message
             bRet = False
         End Try
         Return bRet
