@@ -17,6 +17,7 @@ Partial Module modXpressEntry
         Dim sErr As String = ""
 
         Dim dt As DataTable = GetDataTableBySQL("SELECT * FROM (SELECT CAST(badge_no AS INTEGER) as badge_no FROM badges WHERE badge_no Is NOT NULL And deleted_at Is NULL) a WHERE badge_no BETWEEN " & g_Settings.AutoGenerateMin & " AND " & g_Settings.AutoGenerateMax, conn, trans, sErr)
+        If sErr <> "" Then Return sNewBadgeNo
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
             For Each row As DataRow In dt.Rows
                 Dim iBadgeNo As Integer = -1
@@ -28,12 +29,14 @@ Partial Module modXpressEntry
             Next
         End If
 
+        Dim iTop As Integer = Math.Max(g_Settings.AutoGenerateMax, g_Settings.AutoGenerateMin + 1)
+        If alCurrentBadgeNos.Distinct().Count(Function(x) x < iTop) >= iTop - g_Settings.AutoGenerateMin Then Return sNewBadgeNo
         Dim iNewBadgeNo As Integer = -1
         Dim generator As New Random()
         While iNewBadgeNo < 0
-            ' Random.Next excludes its upper bound, so AutoGenerateMax itself is never drawn. The
-            ' range must hold at least one unused number, because the loop only exits once it
-            ' draws one.
+            ' Random.Next excludes its upper bound, so AutoGenerateMax itself is never drawn. A
+            ' range with no unused number was turned away above, since the loop only exits once
+            ' it draws one.
             iNewBadgeNo = generator.Next(g_Settings.AutoGenerateMin, g_Settings.AutoGenerateMax)
             ' Only numbers already in use inside the configured range were loaded, so this check
             ' covers every possible collision.
@@ -195,9 +198,9 @@ Partial Module modXpressEntry
                 sOrderBy = "ORDER BY name ASC"
             End If
             ' ROW_NUMBER starts at 1 and BETWEEN includes both ends. Offset 20 with limit 10
-            ' selects rowNo 20 through 30.
+            ' selects rowNo 21 through 30.
             sSQL = ";WITH results AS(SELECT rowNo=ROW_NUMBER() OVER(" & sOrderBy & ")," & sFields & " FROM " & sTable & " " & sWhere &
-                    ") SELECT * from results WHERE rowNo BETWEEN " & iOffset & " AND " & iOffset + iLimit
+                    ") SELECT * from results WHERE rowNo BETWEEN " & iOffset + 1 & " AND " & iOffset + iLimit
         Else
             sSQL = "SELECT " & sFields & " FROM  " & sTable & " " & sWhere & " " & sOrderBy & " " & sLimit & " " & sOffset
         End If
@@ -284,7 +287,11 @@ Partial Module modXpressEntry
                         g.DrawImage(resized, resizedImgPosition)
 
                         ils.Images.Add(iEmpID.ToString, thumb2)
+                        g.Dispose()
+                        resized.Dispose()
                     End If
+                    thumb.Dispose()
+                    ms.Dispose()
                 End While
             Else
                 If Not (ils.Images.ContainsKey("Blank Face")) Then
@@ -297,8 +304,11 @@ Partial Module modXpressEntry
         Finally
             ' The connection is closed only when it was opened here, so a caller's connection and
             ' transaction stay usable.
+            If r IsNot Nothing AndAlso Not r.IsClosed Then r.Close()
             If Not bConn Then
                 CloseCmdAndConn(cmd, conn)
+            ElseIf cmd IsNot Nothing Then
+                cmd.Dispose()
             End If
         End Try
 
@@ -492,7 +502,7 @@ Partial Module modXpressEntry
             Return "((CONCAT(first_name, if(mi='' or mi IS NULL,' ', CONCAT(' ', mi, ' ')),last_name)) LIKE '%" & sSafeFilter & "%' OR (CONCAT(first_name,' ',last_name)) LIKE '%" & sSafeFilter & "%' OR last_name Like '%" & sSafeFilter & "%' OR c.name Like '%" & sSafeFilter & "%' OR  door.name Like '%" & sSafeFilter & "%' OR reader.name Like '%" & sSafeFilter & "%' OR z1.name Like '%" & sSafeFilter & "%' OR end_zone.name Like '%" & sSafeFilter & "%') "
         Else
             sSafeFilter = sSafeFilter.Replace("'", "''")
-            Return "((first_name  || ' ' || CASE WHEN (IFNULL(mi,'')='') THEN ' ' ELSE (' ' || mi) END || last_name) LIKE '%" & sSafeFilter & "%' OR ((first_name || ' ' || last_name)) LIKE '%" & sSafeFilter & "%' OR last_name Like '%" & sSafeFilter & "%' OR c.name Like '%" & sSafeFilter & "%' OR  door.name Like '%" & sSafeFilter & "%' OR reader.name Like '%" & sSafeFilter & "%' OR z1.name Like '%" & sSafeFilter & "%' OR end_zone.name Like '%" & sSafeFilter & "%') "
+            Return "((first_name || CASE WHEN (IFNULL(mi,'')='') THEN ' ' ELSE (' ' || mi || ' ') END || last_name) LIKE '%" & sSafeFilter & "%' OR ((first_name || ' ' || last_name)) LIKE '%" & sSafeFilter & "%' OR last_name Like '%" & sSafeFilter & "%' OR c.name Like '%" & sSafeFilter & "%' OR  door.name Like '%" & sSafeFilter & "%' OR reader.name Like '%" & sSafeFilter & "%' OR z1.name Like '%" & sSafeFilter & "%' OR end_zone.name Like '%" & sSafeFilter & "%') "
         End If
     End Function
 End Module
