@@ -66,7 +66,7 @@ Partial Public Module modXpressEntry
                 & " last_name  || ', ' || first_name || CASE WHEN (mi='' or mi IS NULL) THEN '' WHEN mi != '' THEN ' ' || mi END AS '" & g_Settings.NCUser & "', " _
                 & " door.name as '" & g_Settings.NCDoor & "', reader.name as Reader, 'Login' as 'Start " & g_Settings.NCZone & "', " _
                 & " '' as 'End " & g_Settings.NCZone & "', c.name as 'Company', " _
-                & " datetime(ba.logged_in_at, 'localtime') as timestamp, '' as badge_no,u.picture_id" _
+                & " ba.logged_in_at as timestamp, '' as badge_no,u.picture_id" _
                 & " FROM reader_activities ba " _
                 & " LEFT JOIN users u ON ba.user_id=u.id " _
                 & " LEFT JOIN pictures ON u.picture_id=pictures.id " _
@@ -98,7 +98,7 @@ Partial Public Module modXpressEntry
         ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
 
             ' The MSSQL branch covers badge activities only and uses fixed column aliases instead
-            ' of the configured names. TOP is applied without an ORDER BY, and ba.* adds every raw
+            ' of the configured names. TOP takes the newest rows by timestamp, and ba.* adds every raw
             ' column after the named ones.
             sSQL =
                 "SELECT TOP " & iRecordLimit & " ba.id as ba_id, pictures.tiny  as tiny, CASE WHEN ba.notes LIKE 'WARN=%' THEN " _
@@ -118,7 +118,8 @@ Partial Public Module modXpressEntry
                 & " LEFT JOIN companies c ON u.company_id=c.id " _
                 & IIf(Len(sWhere) = 0, "WHERE", sWhere & "AND") & " ba.deleted_at IS NULL" _
                 & " AND" _
-                & " ba.timestamp >= CAST('" & dMoreRecentThan.ToUniversalTime().ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)"
+                & " ba.timestamp >= CAST('" & dMoreRecentThan.ToUniversalTime().ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)" _
+                & " ORDER BY ba.timestamp DESC"
 
         End If
 
@@ -308,6 +309,7 @@ Partial Public Module modXpressEntry
                     conn.Open()
                 End If
 
+                Try
                 If ExecuteNonQuery(sSQL, lSQLParams, sErr, conn, trans) > 0 Then
                     sErr &= vbCrLf & "Record Inserted : " & sSQL
                     bRet = True
@@ -320,11 +322,13 @@ Partial Public Module modXpressEntry
                     bRet = False
                 End If
 
+                Finally
                 If bCloseConn Then
                     conn.Close()
                     conn.Dispose()
                     conn = Nothing
                 End If
+                End Try
             End If
 
         Catch ex As Exception
