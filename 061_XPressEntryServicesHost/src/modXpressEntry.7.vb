@@ -36,7 +36,7 @@ Partial Public Module modXpressEntry
 
 
         Dim sSQL As String = ""
-        Dim bFailed As Boolean = False
+        Dim bRetVal As Boolean = False
 
         If g_Settings.ProcessBadgeActivityPairing = False Then
             'means disabled inside server settings
@@ -105,8 +105,9 @@ Partial Public Module modXpressEntry
                 ' Here the earlier scan is repointed to this one, and updated_at is bumped so the
                 ' change is visible.
                 sSQL = "UPDATE badge_activities set updated_at=NOW(),paired_activity_id=" & iBadgeActivityID & " WHERE id = " & iPrevActivityID
+                bRetVal = True
                 If ExecuteNonQuery(sSQL, sErr, conn, trans, 0) < 0 Then
-                    bFailed = False
+                    bRetVal = False
                 End If
             End If
 
@@ -159,8 +160,9 @@ Partial Public Module modXpressEntry
                 sSQL = "UPDATE badge_activities set paired_activity_id=" & iNextActivityID & " WHERE id = " & iBadgeActivityID
 
                 iActivityID = ExecuteNonQuery(sSQL, sErr, conn, trans, 0)
+                bRetVal = True
                 If iActivityID < 0 Then
-                    bFailed = False
+                    bRetVal = False
                 End If
 
                 'search backwards and identify any other activities which matches this person's activities and match with current activity time
@@ -179,7 +181,7 @@ Partial Public Module modXpressEntry
             End If
         End If
 
-        Return bFailed
+        Return bRetVal
     End Function
 
 
@@ -199,6 +201,7 @@ Partial Public Module modXpressEntry
 
         Dim sSQL As String = ""
         Dim sSQL2 As String = ""
+        Dim bNewConnCreated = False
         Try
             ' One UTC value is shared by the response's created_at and updated_at and by the
             ' user's updated_at, so all three match.
@@ -217,7 +220,6 @@ Partial Public Module modXpressEntry
 
             ' A connection is opened here only when the caller passed none, and only that one is
             ' closed below. A caller's connection stays open.
-            Dim bNewConnCreated = False
             If conn Is Nothing Then
                 bNewConnCreated = True
                 conn = NewDBConnection(g_sConn)
@@ -225,8 +227,8 @@ Partial Public Module modXpressEntry
             End If
 
 
-            ' The return value is set again after the users update, so the function reports that
-            ' update's outcome.
+            ' The return value is set again after the users update, so the function reports
+            ' success only when both statements succeed.
             If ExecuteNonQuery(sSQL, o_sql_params, sErr, conn, trans) > 0 Then
                 ' Messages are appended to sErr, so the caller's earlier text is kept.
                 sErr &= vbNewLine & "Record Inserted : " & sSQL
@@ -246,7 +248,7 @@ Partial Public Module modXpressEntry
 
             sSQL2 = "UPDATE USERS set last_form_field_response = @last_form_field_response, updated_at = @updated_at where id = @user_id"
 
-            If ExecuteNonQuery(sSQL2, o_sql_params2_param, sErr, conn, trans) > 0 Then
+            If ExecuteNonQuery(sSQL2, o_sql_params2_param, sErr, conn, trans) > 0 AndAlso SaveActivityFormFieldResponse Then
                 sErr &= vbNewLine & "Record Inserted : " & sSQL
                 SaveActivityFormFieldResponse = True 'Success
             Else
@@ -262,6 +264,11 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
             SaveActivityFormFieldResponse = False 'Failure
             sErr &= vbNewLine & "SaveActivityFormFieldResponse Activity : " & ex.Message & " : " & sSQL
+            If bNewConnCreated AndAlso conn IsNot Nothing Then
+                conn.Close()
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
 
     End Function
@@ -537,7 +544,7 @@ Partial Public Module modXpressEntry
 
 
         Catch ex As Exception
-
+            AddToAppSpecificDatabaseLog("Error computing zone occupancy: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
         End Try
     End Sub
 
