@@ -106,7 +106,7 @@ Partial Public Module modXpressEntry
         sName = sName.Replace("REPLACE_ZONE", g_Settings.NCZone)
 
         Dim sNewName As String = ""
-        For Each sPart As String In sName.Split(" "c)
+        For Each sPart As String In sName.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             ' Each word is title-cased, with the first letter upper and the rest lower. For
             ' example, "ACCESS LOG" becomes "Access Log".
             sNewName &= sPart.Substring(0, 1).ToUpper & sPart.Substring(1, sPart.Length - 1).ToLower & " "
@@ -166,7 +166,7 @@ Partial Public Module modXpressEntry
                             Case 0
                                 osvReturn = OS_VERSION.WINDOWS_VISTA
                             Case 1
-                                osvReturn = OS_VERSION.WINDOWS_2008
+                                osvReturn = OS_VERSION.WINDOWS_7
                             Case 2
                                 osvReturn = OS_VERSION.WINDOWS_7
                         End Select
@@ -203,6 +203,8 @@ Partial Public Module modXpressEntry
         balloon.Icon = SystemIcons.Information
         balloon.Visible = True
         ' The balloon timeout is 5000 ms.
+        AddHandler balloon.BalloonTipClosed, Sub(s, e) balloon.Dispose()
+        AddHandler balloon.BalloonTipClicked, Sub(s, e) balloon.Dispose()
         balloon.ShowBalloonTip(5000, "Panic Alert", balloonText, ToolTipIcon.Info)
 
         Return AddNewAlert("Panic Alert from reader " & sReader, alertBody, "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT, conn:=conn, trans:=trans)
@@ -333,7 +335,7 @@ Partial Public Module modXpressEntry
 
                     'End check
                     Dim sDBNow As String = "'" & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & "'"
-                    sSQL = "INSERT INTO item_activities (item_id,zone_id,user_id,timestamp,quantity,weight,notes,operator_id,item_activity_type_id,created_at,updated_at) VALUES (" & iItemID & "," & iZoneID & "," & iUserID & ",'" & sUnixTimeStamp.Replace("'", "''") & "'," & iQuantity & "," & dblWeight & ",'" & Replace(sNotes, "'", "''") & "'," & iOperatorID & "," & iItemActivityTypeID & "," & sDBNow & "," & sDBNow & ");"
+                    sSQL = "INSERT INTO item_activities (item_id,zone_id,user_id,timestamp,quantity,weight,notes,operator_id,item_activity_type_id,created_at,updated_at) VALUES (" & iItemID & "," & iZoneID & "," & iUserID & ",'" & sUnixTimeStamp.Replace("'", "''") & "'," & iQuantity & "," & dblWeight.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Replace(sNotes, "'", "''") & "'," & iOperatorID & "," & iItemActivityTypeID & "," & sDBNow & "," & sDBNow & ");"
 
                     ' sErr is passed in here, and on failure its contents are kept in front of the
                     ' SQL text.
@@ -433,7 +435,7 @@ Partial Public Module modXpressEntry
 
                 If bSave Then
                     'Check if duplicate record
-                    Dim sScript As String = "SELECT id FROM reader_activities WHERE (created_at = '" & sUnixTimeStamp.Replace("'", "''") & "') AND (user_id=" & iUserID & ") LIMIT 1"
+                    Dim sScript As String = "SELECT id FROM reader_activities WHERE (logged_in_at = '" & sUnixTimeStamp.Replace("'", "''") & "') AND (user_id=" & iUserID & ") AND (success=0) LIMIT 1"
 
                     If modDatabase.DoRecordsExist(sScript, Nothing, conn, trans) Then
                         sErr = "Duplicate entry....drop it, but return success"
