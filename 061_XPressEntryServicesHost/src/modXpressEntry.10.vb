@@ -336,9 +336,9 @@ Partial Public Module modXpressEntry
             ' SQL Server caps rows with TOP instead of LIMIT and compares to the millisecond.
             sSQL = "SELECT TOP " & iRecordLimit & " ma.id as ba_id, ma.badge_no, " &
                      "pictures.tiny as tiny, u.id, " &
-                     "last_name  || ', ' || first_name || CASE " &
+                     "last_name  + ', ' + first_name + CASE " &
                              "WHEN (mi='' or mi IS NULL) THEN '' " &
-                             "WHEN mi != '' THEN ' ' || mi " &
+                             "WHEN mi != '' THEN ' ' + mi " &
                      "END AS '" & g_Settings.NCUser & "', " &
                      "readers.name as Reader, " &
                       "zs.name as '" & "Start " & g_Settings.NCZone & "', " &
