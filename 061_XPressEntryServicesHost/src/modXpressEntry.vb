@@ -30,7 +30,7 @@ Partial Public Module modXpressEntry
     End Structure
 
     Public sRoot As String, sStart As String
-    Public Declare Function SHGetSpecialFolderLocation Lib "Shell32.dll" (ByVal hwndOwner As Long, ByVal nFolder As Long, ByVal pidl As ITEMIDLIST) As Long
+    Public Declare Function SHGetSpecialFolderLocation Lib "Shell32.dll" (ByVal hwndOwner As Long, ByVal nFolder As Long, ByRef pidl As ITEMIDLIST) As Long
     Public Declare Function SHGetPathFromIDList Lib "Shell32.dll" Alias "SHGetPathFromIDListA" (ByVal pidl As Long, ByVal pszPath As String) As Long
 
     Public g_sFileDefaultSQLiteDB As String
@@ -289,8 +289,8 @@ Partial Public Module modXpressEntry
                     "WHERE badge_in.deleted_at IS NULL AND " &
                     "badge_out.deleted_at IS NULL AND " &
                     "(badge_out.door_id = " & iDoor & " OR badge_in.door_id = " & iDoor & ") AND " &
-                    "((DATE(badge_out.timestamp) >= str_to_date('" & dtDateTime.ToString & "','%m/%d/%Y %h:%i:%s %p')) OR " &
-                    "(DATE(badge_in.timestamp) >= str_to_date('" & dtDateTime.ToString & "','%m/%d/%Y %h:%i:%s %p'))) " &
+                    "((DATE(badge_out.timestamp) >= str_to_date('" & dtDateTime.ToString("MM/dd/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','%m/%d/%Y %h:%i:%s %p')) OR " &
+                    "(DATE(badge_in.timestamp) >= str_to_date('" & dtDateTime.ToString("MM/dd/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','%m/%d/%Y %h:%i:%s %p'))) " &
                     "ORDER BY if(badge_out.timestamp IS NULL,badge_in.timestamp,badge_out.timestamp) DESC"
 
             Case modDatabase.DB_TYPES.SQLite
@@ -299,7 +299,7 @@ Partial Public Module modXpressEntry
                 ' the cutoff is written as yyyy-MM-dd HH:mm:ss so DATETIME compares it as text in
                 ' the same layout.
                 sSQL_ManwayReport = "SELECT substr(first_name, 1, 1) || '.' || last_name AS 'Name',strftime('%H:%M', badge_in.timestamp,'localtime') AS 'In'," &
-                    "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', strftime('%H:%m', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
+                    "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', strftime('%H:%M', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
                     "FROM badge_activities badge_in " &
                     "LEFT JOIN badge_activities badge_out ON" &
                     "        (badge_in.user_id = badge_out.user_id AND" &
@@ -409,6 +409,9 @@ Partial Public Module modXpressEntry
         Catch ex As Exception
 
         Finally
+            If m_DataReader IsNot Nothing AndAlso Not m_DataReader.IsClosed Then
+                m_DataReader.Close()
+            End If
             ' Only a connection this function opened is closed here.
             If Not bPassedConn Then
                 CloseCmdAndConn(m_Cmd, conn)
