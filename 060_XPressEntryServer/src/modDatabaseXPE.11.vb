@@ -255,9 +255,9 @@ Partial Module modDatabaseXPE
             bSuccess = False
             sErr = ex.Message
         Finally
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -324,9 +324,9 @@ Partial Module modDatabaseXPE
             bCreatedTable = False
             sErr = ex.Message
         Finally
-            If bCreatedTable Then
+            If bCreatedTable AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -462,7 +462,9 @@ Partial Module modDatabaseXPE
                     lSqlParams.Add(UtcNowForDBInsert)
                     lColumns.Add("updated_at")
                     lSqlParams.Add(UtcNowForDBInsert)
-                    InsertRecord(lColumns, lSqlParams, "muster_sites_muster_to_zones", g_sConn, 0, conn, trans, sErr, False, -1)
+                    If Not InsertRecord(lColumns, lSqlParams, "muster_sites_muster_to_zones", g_sConn, 0, conn, trans, sErr, False, -1) Then
+                        Throw New Exception("Failed to insert muster_sites_muster_to_zones: " & sErr)
+                    End If
                 Next
             End If
 
@@ -471,9 +473,9 @@ Partial Module modDatabaseXPE
             bSuccess = False
             sErr = ex.Message
         Finally
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -528,9 +530,9 @@ Partial Module modDatabaseXPE
             bSuccess = False
             sErr = ex.Message
         Finally
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
@@ -697,9 +699,9 @@ END "
             bSuccess = False
             sErr = ex.Message
         Finally
-            If bSuccess Then
+            If bSuccess AndAlso trans IsNot Nothing Then
                 trans.Commit()
-            Else
+            ElseIf trans IsNot Nothing Then
                 trans.Rollback()
             End If
 
