@@ -517,11 +517,13 @@ Partial Module modDatabaseXPE
             End If
         Catch ex As Exception
             ' The rollback only runs when a transaction was passed in; the exception is shown and
-            ' the step still returns True.
+            ' the step returns False.
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             End If
             MsgBox(ex.Message)
+            sErr = GetExceptionText(ex, 25)
+            Return False
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -530,8 +532,8 @@ Partial Module modDatabaseXPE
             End If
         End Try
 
-        ' Exceptions and insert errors do not fail this step; only a missing users or groups table
-        ' returns False.
+        ' Insert errors do not fail this step; only an exception or a missing users or groups
+        ' table returns False.
         Return True
     End Function
 
@@ -567,6 +569,7 @@ Partial Module modDatabaseXPE
             End If
         Catch ex As Exception
             bSuccess = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bSuccess
@@ -608,6 +611,7 @@ Partial Module modDatabaseXPE
             End If
         Catch ex As Exception
             bSuccess = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bSuccess
@@ -645,6 +649,7 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             bSuccess = False
+            sErr = GetExceptionText(ex, 25)
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             End If
