@@ -131,12 +131,12 @@ Partial Module modDatabaseXPE
 
             Return True
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
-        Return True
+        Return False
 
     End Function
 
@@ -158,8 +158,9 @@ Partial Module modDatabaseXPE
                 MsgBox(sErr)
             End If
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -183,6 +184,7 @@ Partial Module modDatabaseXPE
             If rowCount < 0 Then MsgBox(sErr)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -209,6 +211,7 @@ Partial Module modDatabaseXPE
             If ExecuteNonQuery(sSQL, sErr, conn, Nothing, 0) < 0 Then MsgBox(sErr)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -229,9 +232,9 @@ Partial Module modDatabaseXPE
             Dim sSQL As String = "UPDATE badge_activities SET paired_activity_id =                           (select activity_inner.id  from badge_activities activity_inner where                      (activity_inner.user_id = badge_activities.user_id)                       AND (activity_inner.timestamp > badge_activities.timestamp)                       and activity_inner.deleted_at IS NULL                       AND activity_inner.zone_end_id <> badge_activities.zone_end_id                       AND activity_inner.entry_granted                        AND activity_inner.timestamp >= badge_activities.timestamp                       order by activity_inner.timestamp limit 1) "
             Dim rowCount As Integer = ExecuteNonQuery(sSQL, sErr, conn, Nothing, 0)
             If rowCount < 0 Then MsgBox(sErr)
-            If rowCount < 0 Then MsgBox(sErr)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -252,9 +255,9 @@ Partial Module modDatabaseXPE
             Dim sSQL As String = "UPDATE readers set server_reader=1 WHERE id IN(SELECT id from readers where deleted_at IS NULL and name='Server Reader' ORDER BY external_id ASC LIMIT 1)"
             Dim rowCount As Integer = ExecuteNonQuery(sSQL, sErr, conn, Nothing, 0)
             If rowCount < 0 Then MsgBox(sErr)
-            If rowCount < 0 Then MsgBox(sErr)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -284,8 +287,9 @@ Partial Module modDatabaseXPE
             trans.Dispose()
             trans = Nothing
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -309,8 +313,9 @@ Partial Module modDatabaseXPE
             trans.Dispose()
             trans = Nothing
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -336,8 +341,9 @@ Partial Module modDatabaseXPE
             trans.Dispose()
             trans = Nothing
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
@@ -363,8 +369,9 @@ Partial Module modDatabaseXPE
             trans.Dispose()
             trans = Nothing
         Catch ex As Exception
-            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then trans.Rollback()
+            If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open AndAlso trans IsNot Nothing Then trans.Rollback()
             MsgBox(ex.Message)
+            Return False
         Finally
             If Not (conn Is Nothing) AndAlso conn.State = ConnectionState.Open Then conn.Close()
         End Try
