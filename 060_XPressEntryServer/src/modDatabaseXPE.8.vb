@@ -205,9 +205,10 @@ Partial Module modDatabaseXPE
             Next
 
         Catch ex As Exception
+            sErr = ex.Message
+            Return False
         End Try
 
-        ' The empty Catch means any failure still returns True.
         Return True
     End Function
 
@@ -343,6 +344,8 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -388,6 +391,8 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -430,6 +435,8 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
             If conn IsNot Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -481,6 +488,8 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
 
             If conn IsNot Nothing Then
@@ -536,6 +545,8 @@ Partial Module modDatabaseXPE
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            sErr = ex.Message
+            Return False
         Finally
 
             If conn IsNot Nothing Then
