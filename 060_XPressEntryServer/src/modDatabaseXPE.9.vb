@@ -156,6 +156,7 @@ Partial Module modDatabaseXPE
             ExecuteNonQuery("UPDATE FINGERPRINTS set  finger=(SELECT  substr(external_id, pos+1)       FROM  (SELECT *,         instr(external_id,'_') AS pos   FROM fingerprints as fp2 where fp2.id=fingerprints.id LIMIT 1) )", "")
         Catch ex As Exception
             bRes = False
+            sErr = GetExceptionText(ex, 25)
         End Try
 
         Return bRes
