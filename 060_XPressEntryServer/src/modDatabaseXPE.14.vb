@@ -227,9 +227,10 @@ Partial Module modDatabaseXPE
                     ' such as "BOOLEAN DEFAULT 0", because the comparison is case-sensitive.
                     If sType.StartsWith("BOOLEAN") Then
                         Dim sSQL As String = "UPDATE " & sTable & " SET " & sColumn & "=0 WHERE " & sColumn & " IS NULL "
-                        ' The result is not checked, so a failing column neither stops the loop
-                        ' nor makes the migration return False.
-                        modDatabase.ExecuteNonQuery(sSQL, sErr, conn)
+                        ' A failing column ends the migration with False and its error in sErr.
+                        If modDatabase.ExecuteNonQuery(sSQL, sErr, conn) < 0 Then
+                            Return False
+                        End If
                     End If
                 Next
             Next
