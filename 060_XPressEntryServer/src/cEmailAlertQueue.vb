@@ -72,10 +72,7 @@ Public Class cEmailAlertQueue
 
             If bShouldSendEmailThroughAddProcess Then
                 'Sends all alert data to email
-                Dim sToSend As String = ConcatAllAlertData()
-                If sToSend IsNot Nothing Then
-                    SendEmail(sToSend)
-                End If
+                SendPendingAlerts()
             End If
 
 
@@ -140,10 +137,7 @@ Public Class cEmailAlertQueue
 
         Private Sub SendFirstEmail(ByVal o As Object)
 
-            Dim sToSend As String = ConcatAllAlertData()
-            If sToSend <> "" Then
-                SendEmail(sToSend)
-            End If
+            SendPendingAlerts()
         End Sub
 
         ''' <summary>
@@ -152,27 +146,31 @@ Public Class cEmailAlertQueue
         ''' </summary>
         Private Sub SendAllAlertsInEmail(ByVal o As Object)
 
-            Dim bCanRemove As Boolean = True
+            Dim bCanRemove As Boolean = SendPendingAlerts()
 
+            If bCanRemove Then
+                RaiseEvent RemoveEmail(iUser)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Sends the pending alerts in one email. When the send fails they are put back ahead of
+        ''' any that arrived meanwhile, so the next try sends them. Nothing pending counts as sent.
+        ''' </summary>
+        Private Function SendPendingAlerts() As Boolean
             Dim lSent As List(Of Ralvaria.Models.AlertData)
             Dim sToSend As String
             SyncLock olad
                 lSent = New List(Of Ralvaria.Models.AlertData)(lad)
                 sToSend = ConcatAllAlertData()
             End SyncLock
-            If sToSend <> "" Then
-                bCanRemove = SendEmail(sToSend)
-                If Not bCanRemove Then
-                    SyncLock olad
-                        lad.InsertRange(0, lSent)
-                    End SyncLock
-                End If
-            End If
-
-            If bCanRemove Then
-                RaiseEvent RemoveEmail(iUser)
-            End If
-        End Sub
+            If sToSend = "" Then Return True
+            If SendEmail(sToSend) Then Return True
+            SyncLock olad
+                lad.InsertRange(0, lSent)
+            End SyncLock
+            Return False
+        End Function
 
         ''' <summary>
         ''' Returns True only when the sender reports success. dtLastEmailSent is updated after
