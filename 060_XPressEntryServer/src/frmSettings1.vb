@@ -156,12 +156,12 @@ Public Class frmSettings1
         ElseIf TypeOf m_frmShown Is ISubSettingsForm Then
             CType(m_frmShown, ISubSettingsForm).SaveData()
             XPE_XPESettingsUpdated()
+            m_bRecordDirty = False
         End If
         If bTouchAllReaderProfiles Then
             modDatabase.ExecuteNonQuery("UPDATE reader_profiles SET updated_at=NOW() WHERE deleted_at IS NULL")
             bTouchAllReaderProfiles = False
         End If
-        m_bRecordDirty = False
     End Sub
 
     Private Sub ShowPage(nd As TreeNode)
