@@ -64,7 +64,7 @@ Public Class frmSelectFromRecentDBs
         iCount = INITIAL_NUM_SECONDS
         btnConnect.Enabled = (dgvRecentDBs.SelectedRows.Count = 1)
         If btnConnect.Enabled Then
-            Dim index As Integer = dgvRecentDBs.SelectedRows.Item(0).Index
+            Dim index As Integer = dtSources.Rows.IndexOf(CType(dgvRecentDBs.SelectedRows.Item(0).DataBoundItem, DataRowView).Row)
             Dim sDBType As String = CStr(dtSources.Rows(index).Item("db_type"))
             Dim sConnString As String = CStr(dtSources.Rows(index).Item("connection_string"))
             txtSelectedDB.Text = sDBType & ": " & vbNewLine & sConnString
