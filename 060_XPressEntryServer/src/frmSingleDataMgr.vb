@@ -734,10 +734,7 @@ Public Class frmSingleDataMgr
     End Sub
     Private Sub addLogToDictionary(dmGuid As Guid, evt As DataManagerLogQueueEvent)
         ' The queue for a guid is created on first use, so logging works before any tick has run.
-        If Not g_dicDMLogQueue.ContainsKey(dmGuid) Then
-            g_dicDMLogQueue(dmGuid) = New Concurrent.ConcurrentQueue(Of DataManagerLogQueueEvent)()
-        End If
-        g_dicDMLogQueue(dmGuid).Enqueue(evt)
+        g_dicDMLogQueue.GetOrAdd(dmGuid, Function(k) New Concurrent.ConcurrentQueue(Of DataManagerLogQueueEvent)()).Enqueue(evt)
 
     End Sub
 
@@ -750,10 +747,7 @@ Public Class frmSingleDataMgr
 
         Dim count As Integer = 0
         Dim cBackgroundDictionary As Concurrent.ConcurrentQueue(Of DataManagerLogQueueEvent) = Nothing
-        If Not g_dicDMLogQueue.ContainsKey(m_DMGuid) Then
-            g_dicDMLogQueue(m_DMGuid) = New Concurrent.ConcurrentQueue(Of DataManagerLogQueueEvent)()
-        End If
-        cBackgroundDictionary = g_dicDMLogQueue(m_DMGuid)
+        cBackgroundDictionary = g_dicDMLogQueue.GetOrAdd(m_DMGuid, Function(k) New Concurrent.ConcurrentQueue(Of DataManagerLogQueueEvent)())
         count = cBackgroundDictionary.Count
 
         If count > 0 Then
