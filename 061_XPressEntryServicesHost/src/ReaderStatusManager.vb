@@ -133,6 +133,9 @@ Public Class ReaderStatusManager
                 If kvp.Value.update_needed Then
                     ' The write and the event use these snapshots, so later changes by callers to
                     ' the live entries do not alter the batch.
+                    ' Cleared before copying, so the next scan skips this entry unless a caller flags
+                    ' it again.
+                    kvp.Value.update_needed = False
                     updates.Add(New ReaderStatusData() With {
                     .id = kvp.Value.id,
                     .is_online = kvp.Value.is_online,
@@ -140,9 +143,6 @@ Public Class ReaderStatusManager
                     .last_synced_at = kvp.Value.last_synced_at,
                     .last_ip_address = kvp.Value.last_ip_address
                     })
-                    ' Cleared once copied, so the next scan skips this entry unless a caller flags
-                    ' it again.
-                    kvp.Value.update_needed = False
                 End If
             Next
 
@@ -162,7 +162,7 @@ Public Class ReaderStatusManager
             Me._batchProcessingSemaphore.Release()
 
             ' If new updates came in while we were processing, schedule another batch
-            If Me._pendingUpdates.Values.Any(Function(r) r.update_needed) OrElse Interlocked.CompareExchange(_batchProcessingScheduled, 1, 0) <> 0 Then
+            If Me._pendingUpdates.Values.Any(Function(r) r.update_needed) OrElse Interlocked.CompareExchange(_batchProcessingScheduled, 0, 0) <> 0 Then
                 ' Started after the semaphore is released, so the new call can acquire it instead
                 ' of returning at once.
                 Task.Run(Function() ProcessBatchAsync())
