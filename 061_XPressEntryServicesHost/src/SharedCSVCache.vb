@@ -11,7 +11,8 @@ Public Class SharedCSVCache
         Dim aKeys As New List(Of String)
 
         For Each sKey As String In csvCache.Keys
-            Dim stc As SharedCacheTableRecord = csvCache(sKey)
+            Dim stc As SharedCacheTableRecord = Nothing
+            csvCache.TryGetValue(sKey, stc)
 
             If stc IsNot Nothing Then
                 If stc.created_at.AddMinutes(iNumMinutes) < Now Then
