@@ -81,7 +81,7 @@ Public Class cActivityQueueProcessing
 
     ''' <summary>
     ''' All lines share one connection and transaction, committed once at the end. An exception
-    ''' outside InsertLineIntoActivityQueue rolls back every line inserted so far.
+    ''' or a line that could not be inserted rolls back every line inserted so far.
     ''' </summary>
     Public Function AddHandheldActivityRecordsToQueue(sLines() As String, sClientEndpoint As String, ByRef sErr As String) As Boolean
 
@@ -109,7 +109,9 @@ Public Class cActivityQueueProcessing
                     End If
                 End If
 
-                InsertLineIntoActivityQueue(sl.Trim, sClientEndpoint, conn, trans)
+                If InsertLineIntoActivityQueue(sl.Trim, sClientEndpoint, conn, trans) = False Then
+                    Throw New Exception("Could not add a line to the activity queue.")
+                End If
 
             Next
 
@@ -124,7 +126,12 @@ Public Class cActivityQueueProcessing
 
                 If trans IsNot Nothing Then
                     If bSuccess = True Then
-                        trans.Commit()
+                        Try
+                            trans.Commit()
+                        Catch ex As Exception
+                            sErr = ex.Message
+                            bSuccess = False
+                        End Try
                         trans.Dispose()
                         trans = Nothing
                     Else
@@ -141,7 +148,7 @@ Public Class cActivityQueueProcessing
             'Set Timer Se we process the data ASAP but use the Thread (Timer) Lock
             SyncLock tmr_activityQueueLock
 
-                If m_currentInterval <> SMALL_TIME_TO_PROCESS Then
+                If tmr_activityQueue IsNot Nothing AndAlso m_currentInterval <> SMALL_TIME_TO_PROCESS Then
                     ' This fires after 1 ms, then every 5 ms, so new lines are picked up almost at
                     ' once instead of waiting up to 10 s.
                     tmr_activityQueue.Change(1, SMALL_TIME_TO_PROCESS)
@@ -189,13 +196,13 @@ Public Class cActivityQueueProcessing
             bHasDataManagers = False
             For Each dmSet In modXpressEntry.g_Settings.DataManagerSettingsList
                 If dmSet.ContainsKey("enable_data_manager") = True AndAlso CBool(dmSet("enable_data_manager")) = True Then
-                    bHasDataManagers += 1
+                    bHasDataManagers = True
                 End If
             Next
 
             ' While an enabled data manager is configured but g_ExternalDataManager is not yet
             ' set, the queue is left untouched and polled every 10 s.
-            If bHasDataManagers > 0 Then
+            If bHasDataManagers = True Then
                 If modServiceOnly.g_ExternalDataManager Is Nothing Then
                     SyncLock tmr_activityQueueLock
                         If m_currentInterval <> LARGE_TIME_TO_PROCESS Then
@@ -349,6 +356,7 @@ ORDER BY id ASC
 
             Next
 
+            sWhereClause = sWhereClause.TrimEnd(","c)
             Dim sDelete As String = "DELETE from activity_queue where id in (" & sWhereClause & ")"
             modDatabase.ExecuteNonQuery(sDelete, deleteparams, sSQL, conn, trans)
 
@@ -362,7 +370,16 @@ ORDER BY id ASC
                 ' Commit happens only when at least one id was collected. When no line was
                 ' handled, the handler's writes in this transaction are never committed.
                 If sWhereClause <> "" AndAlso trans IsNot Nothing Then
-                    trans.Commit()
+                    Try
+                        trans.Commit()
+                    Catch ex As Exception
+                        lstCreatedUsers.Clear()
+                        lstActivities.Clear()
+                        lstServerLogs.Clear()
+                        lstReaderLocations.Clear()
+                        iMusterHTTPPostIDFinished = -1
+                        AddToAppSpecificDatabaseLog("CRITICAL IN ProcessNextActivityQueueIfPossible: " & ex.Message, LOG_TYPE.ERROR, LOG_SOURCE.DESKTOP)
+                    End Try
                     trans.Dispose()
                     trans = Nothing
                 End If
