@@ -145,8 +145,8 @@ Public Class cWebOccupancy
             If String.IsNullOrEmpty(sLogin) = False Then
 
                 Dim sSQL2 As String = "SELECT zones.id from zones " &
-    " INNER JOIN groups_zones ON groups_zones.zone_id = zones.id AND groups_zones.deleted_at IS NULL INNER JOIN groups ON groups_users.group_id = groups.id  AND groups.deleted_at IS NULL " &
-    "INNER JOIN groups_users ON groups_users.group_id = groups_zones.group_id AND groups_users.deleted_at IS NULL " &
+    " INNER JOIN groups_zones ON groups_zones.zone_id = zones.id AND groups_zones.deleted_at IS NULL " &
+    "INNER JOIN groups_users ON groups_users.group_id = groups_zones.group_id AND groups_users.deleted_at IS NULL INNER JOIN groups ON groups_users.group_id = groups.id  AND groups.deleted_at IS NULL " &
     " INNER JOIN users ON groups_users.user_id = users.id  WHERE users.deleted_at IS NULL AND zones.deleted_at IS NULL and users.login=@login " &
     "UNION " &
     " SELECT zones.id from zones " &
@@ -168,7 +168,8 @@ Public Class cWebOccupancy
                 End If
             End If
         Catch ex As Exception
-
+            ' Each request runs on an instance of its own, which no LoggedEvent handler reaches.
+            AddToAppSpecificDatabaseLog("Occupancy zone permission lookup failed for login '" & sLogin & "': " & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.WARNING, Ralvaria.Utilities.Logging.LOG_SOURCE.SYSTEM)
         End Try
 
 
@@ -237,7 +238,7 @@ Public Class cWebOccupancy
 
         Dim csvBytes As Byte() = Ralvaria.Utilities.modByteFunctions.ConvertStringToByteArray(csv)
 
-        WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "attachment; filename=" & zn & ".csv")
+        WebOperationContext.Current.OutgoingResponse.Headers.Add("Content-Disposition", "attachment; filename=""" & zn.Replace("""", "") & ".csv""")
 
         WebOperationContext.Current.OutgoingResponse.ContentType = "application/csv"
         WebOperationContext.Current.OutgoingResponse.ContentLength = csvBytes.Length

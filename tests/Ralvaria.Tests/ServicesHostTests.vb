@@ -380,7 +380,7 @@ Public Class ServicesHostTests
                 Assert.Equal("First,Last,Time in Zone,Company,Badge #", lines(0))
                 Assert.StartsWith("""Ada"",""Lovelace"",", lines(1))
                 Assert.EndsWith(",""1001""", lines(1))
-                Assert.Contains("attachment; filename=Plant_", wc.ResponseHeaders("Content-Disposition"))
+                Assert.Contains("attachment; filename=""Plant_", wc.ResponseHeaders("Content-Disposition"))
             End Using
         Finally
             web.StopHost()
