@@ -638,10 +638,10 @@ Public Class cXPERFID
         ' we don't want the same door twice in a row
         If g_Settings.RFIDMinSecondsBetweenActivities > 0 Then
             ' The window runs back from the scan time. For a scan at 10:00:30 with a setting of
-            ' 20, it looks from 10:00:10. This runs before the UTC conversion below, so it uses
-            ' ra.TimeStamp as received. Only an exact match of start zone, end zone and door
-            ' rejects the scan.
-            Dim dtCheckRecentActivity As DataTable = modDatabase.GetDataTableBySQL("SELECT zone_start_id, zone_end_id, door_id FROM badge_activities WHERE user_id = " & iBadgeUserId & " AND timestamp > DATETIME('" & ra.TimeStamp.ToString("yyyy-MM-dd HH:mm:ss") & "', '-" & g_Settings.RFIDMinSecondsBetweenActivities & " Seconds') ORDER BY id desc LIMIT 1 ", Nothing, Nothing, sErr)
+            ' 20, it looks from 10:00:10. This runs before the UTC conversion below, so it converts
+            ' ra.TimeStamp to UTC to match the stored times. Only an exact match of start zone,
+            ' end zone and door rejects the scan.
+            Dim dtCheckRecentActivity As DataTable = modDatabase.GetDataTableBySQL("SELECT zone_start_id, zone_end_id, door_id FROM badge_activities WHERE user_id = " & iBadgeUserId & " AND timestamp > DATETIME('" & ra.TimeStamp.ToUniversalTime.ToString("yyyy-MM-dd HH:mm:ss") & "', '-" & g_Settings.RFIDMinSecondsBetweenActivities & " Seconds') ORDER BY id desc LIMIT 1 ", Nothing, Nothing, sErr)
             If Not dtCheckRecentActivity Is Nothing AndAlso dtCheckRecentActivity.Rows.Count > 0 Then
                 If NullToInteger(dtCheckRecentActivity.Rows(0)("zone_start_id"), -1) = iZone1Id And NullToInteger(dtCheckRecentActivity.Rows(0)("zone_end_id"), -1) = iZone2Id And NullToInteger(dtCheckRecentActivity.Rows(0)("door_id"), -1) = iDoorId Then
                     sErr = "Tag: " & sSaveBadgeNo & " Direction Determined but returned nothing because the latest recent activity was the same the same direction."
@@ -672,7 +672,7 @@ Public Class cXPERFID
             ' Permission is checked here against the destination zone iZone2Id.
             If ra.ReaderType <> RFID_READER_TYPES.FreedomIOR2000 AndAlso ra.ReaderType <> RFID_READER_TYPES.NFC Then
                 bAllowed = cXPEValidations.VerifyUserPermission(iReaderId, sMsg, sverificationMethods, drUser, iZone2Id, Nothing, iDoorId, CType(iRFIDReaderId, EntryMode))
-                sMsg = ra.sMessage
+                If bAllowed Then sMsg = ra.sMessage
             Else
                 'it's already been processed
                 bAllowed = ra.Success
@@ -924,7 +924,9 @@ Public Class cXPERFID
             If Not Tran Is Nothing Then
                 Tran.Rollback()
             End If
+            bResult = False
             sErr &= vbCrLf & "Handled Exception: " & ex.Message
+            AddToAppSpecificDatabaseLog(sErr, LOG_TYPE.ERROR, LOG_SOURCE.RFID)
         Finally
             If Not Tran Is Nothing Then
                 Tran.Dispose()
@@ -939,8 +941,8 @@ Public Class cXPERFID
             End If
         End Try
 
-        ' bResult is overwritten for each processed row. It reports the last row saved, or True
-        ' when no row passed the cutoff.
+        ' bResult is overwritten for each processed row. It reports the last row saved, True
+        ' when no row passed the cutoff, or False after an exception.
         Return bResult
     End Function
 
