@@ -291,7 +291,7 @@ Partial Public Class cXPEServiceHost
                 sWHERE = sWHERE & " And archived = 0"
             End If
             If bOnlyUpcomingEvents Then
-                sWHERE = sWHERE & " And (NOW() >= DateTime(start_time, '+24 hours') AND NOW() < end_time) "
+                sWHERE = sWHERE & " And (NOW() < DateTime(start_time, '+24 hours') AND NOW() < end_time) "
             End If
 
             oConn = modDatabase.NewDBConnection(g_sConn)

@@ -458,6 +458,22 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' Events listed with only the upcoming ones: an event still to come is there, one long over is not.
+    <Fact>
+    Public Sub OnlyUpcomingEventsListsTheEventStillToCome()
+        CreateDatabase("INSERT INTO events (id, name, start_time, end_time) VALUES (1, 'Open day', '2090-05-01 08:00:00', '2090-05-01 17:00:00')",
+                       "INSERT INTO events (id, name, start_time, end_time) VALUES (2, 'Audit', '2020-05-01 08:00:00', '2020-05-01 17:00:00')")
+        Dim host = NewHost()
+        Try
+            Dim sErr As String = ""
+            Dim lst = host.ListEvents("", False, True, sErr)
+            Assert.True(lst IsNot Nothing, sErr)
+            Assert.Equal({"Open day"}, lst.Select(Function(e) e.name))
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
     ' The service's start path: handheld activity posted as text and as a form to its web host, the web
     ' occupancy pages from the views beside the program, a reader stream's status saved to reader_status,
     ' the data managers' activity send run on its timer.
