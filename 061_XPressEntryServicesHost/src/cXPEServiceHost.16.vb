@@ -42,12 +42,13 @@ Partial Public Class cXPEServiceHost
             End If
             ' A Nothing external_id is treated as an empty string.
             Dim sWhere As String = "external_id='" & If(sExternalID, "").Replace("'", "''") & "'"
+            Dim bdBeforeDelete As BaseData = If(tName.Equals(ApplicationDataTypes.print_station), GetDataObjectByExternalID(tName, sExternalID, sErr), Nothing)
             bRet = DeleteDataObjectHelper(tName, sWhere, sErr)
             If bRet Then
                 UpdateCachedVersionsResponse()
-                ' The object is read after the delete has been written, and listeners are notified
-                ' only when a row changed.
-                DataObjectsDeletedCallBack(New List(Of BaseData) From {GetDataObjectByExternalID(tName, sExternalID, sErr)})
+                ' The object is read after the delete has been written (a print_station is read
+                ' before, as its row is removed), and listeners are notified only when a row changed.
+                DataObjectsDeletedCallBack(New List(Of BaseData) From {If(bdBeforeDelete, GetDataObjectByExternalID(tName, sExternalID, sErr))})
             End If
         Else
             sErr = "Service Not Licensed"
@@ -65,10 +66,11 @@ Partial Public Class cXPEServiceHost
                 Return bRet
             End If
             Dim sWhere As String = "id=" & iXPressEntryID
+            Dim bdBeforeDelete As BaseData = If(tName.Equals(ApplicationDataTypes.print_station), GetDataObject(tName, iXPressEntryID, sErr), Nothing)
             bRet = DeleteDataObjectHelper(tName, sWhere, sErr)
             If bRet Then
                 UpdateCachedVersionsResponse()
-                DataObjectsDeletedCallBack(New List(Of BaseData) From {GetDataObject(tName, iXPressEntryID, sErr)})
+                DataObjectsDeletedCallBack(New List(Of BaseData) From {If(bdBeforeDelete, GetDataObject(tName, iXPressEntryID, sErr))})
             End If
         Else
             sErr = "Service Not Licensed"
@@ -233,7 +235,7 @@ Partial Public Class cXPEServiceHost
 
                 End Using
             Catch ex As Exception
-
+                WriteLog("Failed to send deletions to data manager: " & GetExceptionText(ex), LOG_TYPE.ERROR, Ralvaria.Utilities.Logging.LOG_SOURCE.API)
             End Try
         End If
     End Sub
@@ -310,6 +312,7 @@ Partial Public Class cXPEServiceHost
 
         Catch ex As Exception
             sErr = "Error in fetching user dependencies : " & ex.Message
+            Return False
         Finally
             If c IsNot Nothing Then
                 If c.State = ConnectionState.Open Then c.Close()
