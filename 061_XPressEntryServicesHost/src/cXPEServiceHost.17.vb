@@ -125,7 +125,7 @@ Partial Public Class cXPEServiceHost
                             Dim found_attribute_sdk As Boolean = False
                             For i As Integer = 0 To attr.NamedArguments.Count - 1
                                 'Check if Include in SDK
-                                If attr.NamedArguments(i).MemberName = "useInSDK" And attr.NamedArguments(0).TypedValue.Value = True Then
+                                If attr.NamedArguments(i).MemberName = "useInSDK" And attr.NamedArguments(i).TypedValue.Value = True Then
                                     add_field = False
                                     found_attribute_sdk = True
                                     Exit For
@@ -173,7 +173,7 @@ Partial Public Class cXPEServiceHost
                             Dim found_attribute_sdk As Boolean = False
                             For i As Integer = 0 To attr.NamedArguments.Count - 1
                                 'Check if Include in SDK
-                                If attr.NamedArguments(i).MemberName = "useInSDK" And attr.NamedArguments(0).TypedValue.Value = True Then
+                                If attr.NamedArguments(i).MemberName = "useInSDK" And attr.NamedArguments(i).TypedValue.Value = True Then
                                     add_field = False
                                     found_attribute_sdk = True
                                     Exit For
@@ -313,7 +313,7 @@ Partial Public Class cXPEServiceHost
             Else
                 For Each attr As CustomAttributeData In f.CustomAttributes
                     If attr.AttributeType Is GetType(FieldNotSynchronized) Then
-                        Dim oNotSynchronized As FieldNotSynchronized = Attribute.GetCustomAttribute(GetType(T), GetType(FieldNotSynchronized))
+                        Dim oNotSynchronized As FieldNotSynchronized = Attribute.GetCustomAttribute(f, GetType(FieldNotSynchronized))
                         If oNotSynchronized IsNot Nothing AndAlso oNotSynchronized.useInSDK = False Then
                             add_field = True
                             Exit For
@@ -327,7 +327,7 @@ Partial Public Class cXPEServiceHost
                 lstFieldNames.Add(f.Name)
                 lstFieldValues.Add(f.Name)
 
-                dt.Columns.Add(f.Name, f.FieldType)
+                dt.Columns.Add(f.Name, If(Nullable.GetUnderlyingType(f.FieldType), f.FieldType))
 
             End If
 
@@ -344,7 +344,7 @@ Partial Public Class cXPEServiceHost
             Else
                 For Each attr As CustomAttributeData In f.CustomAttributes
                     If attr.AttributeType Is GetType(FieldNotSynchronized) Then
-                        Dim oNotSynchronized As FieldNotSynchronized = Attribute.GetCustomAttribute(GetType(T), GetType(FieldNotSynchronized))
+                        Dim oNotSynchronized As FieldNotSynchronized = Attribute.GetCustomAttribute(f, GetType(FieldNotSynchronized))
                         If oNotSynchronized IsNot Nothing AndAlso oNotSynchronized.useInSDK = False Then
                             add_field = True
                             Exit For
