@@ -50,7 +50,12 @@ Partial Public Class cXPEServiceHost
 
         End If
 
-        Dim sFields As String = $"readers.*, (SELECT user_id FROM reader_activities WHERE reader_id=readers.id AND logged_out_at IS NULL LIMIT 1) as current_user_id, (SELECT ra.updated_at FROM reader_activities ra WHERE ra.reader_id=readers.id AND logged_out_at IS NULL ORDER BY logged_out_at Desc LIMIT 1) AS last_checked_in_at, reader_profiles.*, {sSelect}"
+        Dim sFields As String = ""
+        If g_iConnType = DB_TYPES.SQLSERVER Then
+            sFields = $"readers.*, (SELECT TOP 1 user_id FROM reader_activities WHERE reader_id=readers.id AND logged_out_at IS NULL) as current_user_id, (SELECT TOP 1 ra.updated_at FROM reader_activities ra WHERE ra.reader_id=readers.id AND logged_out_at IS NULL ORDER BY logged_out_at Desc) AS last_checked_in_at, reader_profiles.*, {sSelect}"
+        Else
+            sFields = $"readers.*, (SELECT user_id FROM reader_activities WHERE reader_id=readers.id AND logged_out_at IS NULL LIMIT 1) as current_user_id, (SELECT ra.updated_at FROM reader_activities ra WHERE ra.reader_id=readers.id AND logged_out_at IS NULL ORDER BY logged_out_at Desc LIMIT 1) AS last_checked_in_at, reader_profiles.*, {sSelect}"
+        End If
 
         Dim dt As DataTable = GetDataTableBySQL($"SELECT {sFields} 
  FROM readers 
@@ -133,6 +138,7 @@ Partial Public Class cXPEServiceHost
             dt.TableName = "readers"
         End If
         Dim lRet As New List(Of ReaderData)
+        If dt Is Nothing Then Return lRet
         For Each row As DataRow In dt.Rows
             lRet.Add(New ReaderData(row))
         Next row
@@ -281,8 +287,13 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
         WriteLog($"GetZoneOccupantsAsUserLastZoneData Called")
 
         Dim sLimit As String = ""
-        If Not String.IsNullOrEmpty(iLimit) Then
-            sLimit = $" LIMIT {iLimit} "
+        Dim sTopRows As String = ""
+        If iLimit > 0 Then
+            If g_iConnType = DB_TYPES.SQLSERVER Then
+                sTopRows = $"TOP {iLimit} "
+            Else
+                sLimit = $" LIMIT {iLimit} "
+            End If
         End If
         Dim sZoneWhereStatement As String = GetFilteredActWhereStatement(lstZoneIDs, sFilter)
         Dim sSQL As String = ""
@@ -290,7 +301,7 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
         If Not String.IsNullOrEmpty(sZoneWhereStatement) Then
             sWhereStatement = $" WHERE {sZoneWhereStatement} "
         End If
-        Dim dt = GetDataTableBySQL($"select users.id,users.id as user_id,users.external_id,users.external_data,user_occupancy.current_zone_id,
+        Dim dt = GetDataTableBySQL($"select {sTopRows}users.id,users.id as user_id,users.external_id,users.external_data,user_occupancy.current_zone_id,
         user_occupancy.updated_at,user_occupancy.current_zone_timestamp,user_occupancy.last_seen_timestamp 
  FROM users left join user_occupancy on users.id=user_occupancy.id 
  LEFT JOIN zones on user_occupancy.current_zone_id= zones.id 
@@ -428,7 +439,7 @@ WHERE badges.deleted_at Is NULL {sUserFilter} {sLimit}{sOffset}",, Nothing, sErr
         End If
 
         iTotalAvailable = lUsers.Count
-        If iTotalAvailable < iLImit Then
+        If iLImit < 0 OrElse iTotalAvailable < iLImit Then
             iLImit = iTotalAvailable
         End If
 

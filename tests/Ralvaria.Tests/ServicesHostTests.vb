@@ -474,6 +474,21 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' A negative limit asks GetUsersWithIncrement for every user, Ada among them.
+    <Fact>
+    Public Sub UsersWithIncrementGivesEveryUserForANegativeLimit()
+        CreateDatabase()
+        Dim host = NewHost()
+        Try
+            Dim iPage As Integer = 0, iTotal As Integer = 0, sErr As String = ""
+            Dim lst = host.GetUsersWithIncrement(-1, -1, iPage, "", iTotal, sErr)
+            Assert.Equal(modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM users"), lst.Count)
+            Assert.Contains(lst, Function(u) u.id = 5)
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
     ' The service's start path: handheld activity posted as text and as a form to its web host, the web
     ' occupancy pages from the views beside the program, a reader stream's status saved to reader_status,
     ' the data managers' activity send run on its timer.
