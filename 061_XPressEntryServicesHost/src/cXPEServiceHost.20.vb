@@ -89,7 +89,7 @@ Partial Public Class cXPEServiceHost
                 exOrder = order
                 AddLELog("Existing Order Found", LOG_TYPE.INFORMATION)
             Next
-            Dim domain1 As String = ""
+            Dim domain1 As String = g_Settings.LetsEncryptDomains.Split(","c)(0)
             Dim tlsOrder As IOrderContext = Nothing
             If exOrder Is Nothing Then
                 AddLELog("Creating a New Order for " & g_Settings.LetsEncryptDomains, LOG_TYPE.INFORMATION)
@@ -184,9 +184,12 @@ Partial Public Class cXPEServiceHost
             'add the cert without a password
             Try
                 Dim store As New X509Store(StoreName.My, StoreLocation.LocalMachine)
-                store.Open(OpenFlags.ReadWrite)
-                store.Add(pfxCert1)
-                store.Close()
+                Try
+                    store.Open(OpenFlags.ReadWrite)
+                    store.Add(pfxCert1)
+                Finally
+                    store.Close()
+                End Try
             Catch ex As Exception
                 AddLELog("Error adding certificate : " & ex.Message & vbCrLf & GetExceptionText(ex), LOG_TYPE.Critical)
                 Return False
