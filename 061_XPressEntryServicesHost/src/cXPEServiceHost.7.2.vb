@@ -98,10 +98,6 @@ Partial Public Class cXPEServiceHost
                 iInsertedActivityID = ExecuteScalarQuery(SQL_LAST_INSERTED_IDENTITY(conn), g_sConn, conn, trans)
 
                 If alarmAct Is Nothing Then
-                    'Send to the task queue
-                    If bSuccess AndAlso g_ExternalDataManager IsNot Nothing Then
-                        g_ExternalDataManager.InsertActivityForDataManagers(iInsertedActivityID, 3, alarmAct, conn, trans)
-                    End If
                     Dim sSelectSql As String = "SELECT * from alarm_activities where id=@activity_id"
                     Dim select_params As List(Of DbParameter) = New List(Of DbParameter)()
                     select_params.Add(NewDbParameter("activity_id", DbType.Int32, iInsertedActivityID))
@@ -109,6 +105,10 @@ Partial Public Class cXPEServiceHost
                     If (dr_list IsNot Nothing) AndAlso (dr_list.Count > 0) Then
                         alarmAct = New AlarmActivityData(dr_list(0))
                     End If
+                End If
+                'Send to the task queue
+                If bSuccess AndAlso g_ExternalDataManager IsNot Nothing Then
+                    g_ExternalDataManager.InsertActivityForDataManagers(iInsertedActivityID, ActivityType.ALARM_ACTIVITY, alarmAct, conn, trans)
                 End If
             Else
                 sErr = "SQL did not insert entry : " + sErr
@@ -211,7 +211,7 @@ Partial Public Class cXPEServiceHost
             End If
 
         Catch ex As Exception
-            MsgBox(GetLocalizedResource("frmMain_3928_Failed_to_retrieve_activity_history_from_database_") + ex.Message)
+            WriteLog(GetLocalizedResource("frmMain_3928_Failed_to_retrieve_activity_history_from_database_") + ex.Message, LOG_TYPE.ERROR)
         Finally
             CloseCmdAndConn(cmd, conn)
         End Try

@@ -556,4 +556,22 @@ Public Class ServicesHostTests
         Assert.Equal({"Sample reached"}, lst)
     End Sub
 
+    ' A panic alarm saved while a data manager runs is queued for it as an alarm activity.
+    <Fact>
+    Public Sub SavedAlarmIsQueuedForTheDataManager()
+        CreateDatabase()
+        Dim host = NewHost()
+        modServiceOnly.g_ExternalDataManager = New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {New Hashtable From {{"dm_guid", Guid.NewGuid()}, {"data_manager_type", CInt(DATAMANAGER_TYPE.SAMPLE)}, {"enable_data_manager", True}}}, Nothing, 0, 0)
+        Try
+            Dim sErr As String = "", iID As Integer = -1
+            Assert.True(host.SaveAlarmActivity(Ralvaria.Models.modXPEModelDataTypes.AlarmType.TYPE_PANIC, Ralvaria.Models.modXPEModelDataTypes.AlarmSourceType.USER_PANEL_COMMAND, "Gate handheld", 2, 0, 5, 1,
+                                               "2026-01-05 08:00:00", "Panic Alert From Reader - Gate handheld", "", "", Nothing, Nothing, Nothing, sErr, iID), sErr)
+            Assert.Equal(CInt(Ralvaria.Models.modXPEModelDataTypes.ActivityType.ALARM_ACTIVITY), modDatabase.ExecuteScalarQuery("SELECT activity_type FROM activities_for_data_managers WHERE activity_id = " & iID))
+        Finally
+            modServiceOnly.g_ExternalDataManager.Dispose()
+            modServiceOnly.g_ExternalDataManager = Nothing
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
 End Class
