@@ -222,7 +222,9 @@ Partial Public Class cXPEServiceHost
         FoundThrottleBehavior.MaxConcurrentInstances = 2000
         FoundThrottleBehavior.MaxConcurrentSessions = 2000
 
-        XPressEntryServiceHost.Description.Behaviors.Add(FoundThrottleBehavior)
+        If Not XPressEntryServiceHost.Description.Behaviors.Contains(FoundThrottleBehavior) Then
+            XPressEntryServiceHost.Description.Behaviors.Add(FoundThrottleBehavior)
+        End If
 
         ' This must run after the new host exists and before Open, because behaviors in the
         ' description are applied when the host opens.
