@@ -58,9 +58,11 @@ Public Class cXPEWebService
             sBaseURL = ""
         End If
 
-        ' Only an opened host is closed before the field is replaced.
+        ' An opened host is closed, and any other earlier host is aborted, before the field is replaced.
         If XPEWebServiceHost IsNot Nothing AndAlso XPEWebServiceHost.State = CommunicationState.Opened Then
             XPEWebServiceHost.Close()
+        ElseIf XPEWebServiceHost IsNot Nothing Then
+            XPEWebServiceHost.Abort()
         End If
 
         XPEWebServiceHost = New ServiceHost(GetType(TInterface))
@@ -91,11 +93,11 @@ Public Class cXPEWebService
         Dim tb As ServiceThrottlingBehavior = XPEWebServiceHost.Description.Behaviors.Find(Of ServiceThrottlingBehavior)()
         If tb Is Nothing Then
             tb = New ServiceThrottlingBehavior()
+            XPEWebServiceHost.Description.Behaviors.Add(tb)
         End If
         tb.MaxConcurrentCalls = 1000
         tb.MaxConcurrentInstances = 1000
         tb.MaxConcurrentSessions = 1000
-        XPEWebServiceHost.Description.Behaviors.Add(tb)
 
         ' The default of -1 adds no HTTPS endpoint.
         If iSSLPort > 0 Then
@@ -140,6 +142,7 @@ Public Class cXPEWebService
             If Environment.UserInteractive Then
                 Console.WriteLine("Error in SimpleWebServiceHost : " & modGeneral.GetExceptionText(ex, 25))
             End If
+            XPEWebServiceHost.Abort()
             XPEWebServiceHost = Nothing
         End Try
 
@@ -157,7 +160,11 @@ Public Class cXPEWebService
 
     Public Overridable Sub StopHost()
         If XPEWebServiceHost IsNot Nothing Then
-            XPEWebServiceHost.Close()
+            If XPEWebServiceHost.State = CommunicationState.Faulted Then
+                XPEWebServiceHost.Abort()
+            Else
+                XPEWebServiceHost.Close()
+            End If
             XPEWebServiceHost = Nothing
         End If
     End Sub
