@@ -68,6 +68,7 @@ Public Class cXPEWebSocketServer
     Private Class ReaderWebSocketConnection
         Public rData As ReaderData
         Public webSocket As System.Net.WebSockets.WebSocket
+        Public sendLock As New SemaphoreSlim(1, 1)
         Public Sub New(r As ReaderData, sock As System.Net.WebSockets.WebSocket)
             rData = r
             webSocket = sock
@@ -106,7 +107,10 @@ Public Class cXPEWebSocketServer
                                     Dim ob As Byte() = System.Text.UTF8Encoding.UTF8.GetBytes(sVer)
                                     ' The send is not awaited. The loop does not wait for one
                                     ' reader before sending to the next.
-                                    c.webSocket.SendAsync(New ArraySegment(Of Byte)(ob), System.Net.WebSockets.WebSocketMessageType.Text, True, System.Threading.CancellationToken.None)
+                                    c.sendLock.WaitAsync().ContinueWith(Function(w) c.webSocket.SendAsync(New ArraySegment(Of Byte)(ob), System.Net.WebSockets.WebSocketMessageType.Text, True, System.Threading.CancellationToken.None)).Unwrap().ContinueWith(Sub(t)
+                                        c.sendLock.Release()
+                                        If t.IsFaulted Then WriteLog("Error in SendVersionToClients: " & modGeneral.GetExceptionText(t.Exception, 25), LOG_TYPE.DEBUG)
+                                    End Sub)
                                 End If
                             End If
 
@@ -183,11 +187,16 @@ Public Class cXPEWebSocketServer
                                           End Function)
                              Else
                                  ' Plain HTTP requests on these prefixes are refused with 400.
-                                 context.Response.StatusCode = 400
-                                 context.Response.Close()
+                                 Try
+                                     context.Response.StatusCode = 400
+                                     context.Response.Close()
+                                 Catch ex As Exception
+                                     WriteLog("Error refusing request: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+                                 End Try
                              End If
                          Loop
                      Catch ex As Exception
+                         If m_iRunning > 0 Then WriteLog("WebSocket accept loop ended: " & modGeneral.GetExceptionText(ex, 25), LOG_TYPE.ERROR)
                      End Try
                  End Sub)
     End Sub
@@ -236,8 +245,8 @@ Public Class cXPEWebSocketServer
             Dim receiveBuffer As Byte() = New Byte(1023) {}
 
             If String.IsNullOrEmpty(sErr) Then
-                Dim bCanConnect As Boolean = CanReaderBeConnected(sGUID, rData, sErr)
                 sErr = "Reader is already connected or needs a reader setup"
+                Dim bCanConnect As Boolean = CanReaderBeConnected(sGUID, rData, sErr)
                 If bCanConnect Then
                     rdc = New ReaderWebSocketConnection(rData, webSocket)
                     ' A second entry for the same guid replaces the first one in the dictionary.
@@ -265,13 +274,18 @@ Public Class cXPEWebSocketServer
             While webSocket.State = System.Net.WebSockets.WebSocketState.Open
                 Dim receiveResult As System.Net.WebSockets.WebSocketReceiveResult = Await webSocket.ReceiveAsync(New ArraySegment(Of [Byte])(receiveBuffer, 0, receiveBuffer.Length), System.Threading.CancellationToken.None)
 
-                If receiveResult.MessageType = System.Net.WebSockets.WebSocketMessageType.Close Then
-                    Await webSocket.CloseAsync(System.Net.WebSockets.WebSocketCloseStatus.NormalClosure, "", System.Threading.CancellationToken.None)
-                ElseIf receiveResult.MessageType = System.Net.WebSockets.WebSocketMessageType.Text Then
-                    Await webSocket.SendAsync(New ArraySegment(Of [Byte])(receiveBuffer, 0, receiveResult.Count), System.Net.WebSockets.WebSocketMessageType.Text, receiveResult.EndOfMessage, System.Threading.CancellationToken.None)
-                Else
-                    Await webSocket.SendAsync(New ArraySegment(Of [Byte])(receiveBuffer, 0, receiveResult.Count), System.Net.WebSockets.WebSocketMessageType.Binary, receiveResult.EndOfMessage, System.Threading.CancellationToken.None)
-                End If
+                Await rdc.sendLock.WaitAsync()
+                Try
+                    If receiveResult.MessageType = System.Net.WebSockets.WebSocketMessageType.Close Then
+                        Await webSocket.CloseAsync(System.Net.WebSockets.WebSocketCloseStatus.NormalClosure, "", System.Threading.CancellationToken.None)
+                    ElseIf receiveResult.MessageType = System.Net.WebSockets.WebSocketMessageType.Text Then
+                        Await webSocket.SendAsync(New ArraySegment(Of [Byte])(receiveBuffer, 0, receiveResult.Count), System.Net.WebSockets.WebSocketMessageType.Text, receiveResult.EndOfMessage, System.Threading.CancellationToken.None)
+                    Else
+                        Await webSocket.SendAsync(New ArraySegment(Of [Byte])(receiveBuffer, 0, receiveResult.Count), System.Net.WebSockets.WebSocketMessageType.Binary, receiveResult.EndOfMessage, System.Threading.CancellationToken.None)
+                    End If
+                Finally
+                    rdc.sendLock.Release()
+                End Try
                 ' With this pause, one connection handles at most about ten receives per second.
                 Thread.Sleep(100)
             End While
@@ -287,9 +301,10 @@ Public Class cXPEWebSocketServer
         ' ReaderStreamDisconnected.
         If Not rdc Is Nothing Then
             Dim rcd As ReaderWebSocketConnection = Nothing
-            ' Retries until the entry is removed. It stops early if the entry is already gone.
-            Do Until lstClients.TryRemove(sGUID, rcd) = True
-                If Not lstClients.ContainsKey(sGUID) Then
+            ' Retries until the entry is removed. It stops early if the entry is already gone or
+            ' belongs to another connection.
+            Do Until DirectCast(lstClients, ICollection(Of KeyValuePair(Of String, ReaderWebSocketConnection))).Remove(New KeyValuePair(Of String, ReaderWebSocketConnection)(sGUID, rdc))
+                If Not (lstClients.TryGetValue(sGUID, rcd) AndAlso rcd Is rdc) Then
                     Exit Do
                 End If
                 Thread.Sleep(1)
