@@ -56,7 +56,7 @@ Partial Public Class cXPEServiceHost
 
         Dim lstDbParams As New List(Of Common.DbParameter)
         If searchFilter IsNot Nothing AndAlso String.IsNullOrEmpty(searchFilter.sFilterText) = False Then
-            lstDbParams.Add(NewDbParameter("description", DbType.String, searchFilter.sFilterText))
+            lstDbParams.Add(NewDbParameter("description", DbType.String, "%" & searchFilter.sFilterText & "%"))
         End If
 
         Dim dt = GetDataTableBySQL(sSQL, lstDbParams, , , sErr)
@@ -90,7 +90,7 @@ Partial Public Class cXPEServiceHost
 
         Dim lstDbParams As New List(Of Common.DbParameter)
         If searchFilter IsNot Nothing AndAlso String.IsNullOrEmpty(searchFilter.sFilterText) = False Then
-            lstDbParams.Add(NewDbParameter("description", DbType.String, searchFilter.sFilterText))
+            lstDbParams.Add(NewDbParameter("description", DbType.String, "%" & searchFilter.sFilterText & "%"))
         End If
 
         Return ExecuteScalarQuery("SELECT COUNT(id) FROM alarm_activities WHERE deleted_at IS NULL " & sExtraWhere, lstDbParams)

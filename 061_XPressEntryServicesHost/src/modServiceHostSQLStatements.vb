@@ -84,7 +84,7 @@ Public Module modServiceHostSQLStatements
         If searchFilter Is Nothing Then Return ""
 
         If String.IsNullOrEmpty(searchFilter.sFilterText) = False Then
-            sWhere &= " (description LIKE '%@description%') "
+            sWhere &= " (description LIKE @description) "
         End If
 
         If searchFilter.dtStart.HasValue AndAlso searchFilter.dtStart.HasValue Then
@@ -111,6 +111,7 @@ Public Module modServiceHostSQLStatements
         End If
 
 
+        sWhere = BuildAlarmsActivitySQLWhere(searchFilter)
         If String.IsNullOrEmpty(sWhere) = False Then sWhere = " AND " & sWhere
 
         If g_iConnType = modDatabase.DB_TYPES.SQLITE Then
@@ -127,7 +128,7 @@ Public Module modServiceHostSQLStatements
         ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
             If iOffset < 0 Then iOffset = 0
             If iLimit < 1 Then iLimit = 100000000
-            sQuery = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, alarm_activities.* FROM alarm_activities WHERE deleted_at IS NULL " & sWhere & ") as mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
+            sQuery = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, alarm_activities.* FROM alarm_activities WHERE deleted_at IS NULL " & sWhere & ") as mytable WHERE RowNum BETWEEN " & (iOffset + 1) & " AND " & (iOffset + iLimit)
 
         End If
 

@@ -436,6 +436,21 @@ Public Class ServicesHostTests
         Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM user_occupancy WHERE current_zone_id = 6 AND id IN (5, 9)"))
     End Sub
 
+    ' Alarms asked for with a search text: only those whose description holds the text come back, and are counted.
+    <Fact>
+    Public Sub AlarmsSearchedByTextAreFiltered()
+        CreateDatabase("INSERT INTO alarm_activities (id, description, timestamp) VALUES (1, 'Gate held open', NOW())",
+                       "INSERT INTO alarm_activities (id, description, timestamp) VALUES (2, 'Panic at the dock', NOW())")
+        Dim host = NewHost()
+        Try
+            Dim filter As New Ralvaria.Models.SearchFilterData With {.sFilterText = "dock", .iPageSize = 10}
+            Assert.Equal({"Panic at the dock"}, host.GetAlarms(filter).Select(Function(a) a.description))
+            Assert.Equal(1, host.GetAlarmsCount(True, filter))
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
     ' A decimal badge number is drawn from the settings' range (its top left out) and skips those in use: Ada holds 1001,
     ' so 1001 to 1003 gives 1002, and 1001 to 1002, all in use, gives none.
     <Fact>
