@@ -82,7 +82,11 @@ Partial Public Module modXpressEntry
 
         Dim extraWhere = ""
         If g_Settings.SyncUsersWithoutBadges = False Then
-            extraWhere = " WHERE ((SELECT badges.id from badges where badges.user_id = users.id LIMIT 1) IS NOT NULL)"
+            If g_iConnType = DB_TYPES.SQLSERVER Then
+                extraWhere = " WHERE ((SELECT TOP 1 badges.id from badges where badges.user_id = users.id) IS NOT NULL)"
+            Else
+                extraWhere = " WHERE ((SELECT badges.id from badges where badges.user_id = users.id LIMIT 1) IS NOT NULL)"
+            End If
         End If
         ' "WHERE (1=1)" lets the version condition always start with AND.
         If String.IsNullOrEmpty(extraWhere) Then extraWhere = " WHERE (1=1) "
@@ -233,7 +237,7 @@ Partial Public Module modXpressEntry
         ' in one call, and a row sharing the last timestamp exactly is not sent again.
         If sVersion <> "" Then
             '//FORMAT is '10/23/2018 4:43:17 PM' for MySQL (it doesn't like leading zeroes for hours or months. It breaks the query.)
-            If g_iConnType = 1 Then '//MySQL
+            If g_iConnType = DB_TYPES.MYSQL Then '//MySQL
                 sSQL += "WHERE updated_at > STR_TO_DATE(@version,'%m/%e/%Y %r') ORDER BY updated_at ASC"
             Else
                 sSQL += "WHERE updated_at > @version ORDER BY updated_at ASC"
@@ -329,14 +333,14 @@ Partial Public Module modXpressEntry
                 Else
                     sSQL = "SELECT CASE WHEN badges.deleted_at IS NOT NULL THEN badges.deleted_at WHEN (select TOP 1 id from users where users.id = badges.user_id and users.deleted_at IS NULL) IS NOT NULL THEN NULL " &
                      " WHEN (select TOP 1 id from doors where doors.badge_id = badges.id and doors.deleted_at IS NULL) IS NOT NULL THEN NULL " &
-                     " ELSE NOW() END as deleted_at, badges.id, badges.user_id, badges.badge_no, badges.badge_type_id,badges.pin,badges.pin_exempt, CONVERT(varchar, badges.activation_date, 120) as activation_date, CONVERT(varchar, badges.expiration_date, 120) as expiration_date, badges.invalid, badges.facility_code, badges.badge_field_data_1 FROM "
+                     " ELSE GETUTCDATE() END as deleted_at, badges.id, badges.user_id, badges.badge_no, badges.badge_type_id,badges.pin,badges.pin_exempt, CONVERT(varchar, badges.activation_date, 120) as activation_date, CONVERT(varchar, badges.expiration_date, 120) as expiration_date, badges.invalid, badges.facility_code, badges.badge_field_data_1 FROM "
                 End If
 
                 sSQLWhere = sSQLWhere.Replace("updated_at", "badges.updated_at")
             ElseIf sTable = "groups_users" Or sTable = "timezones_users" Or sTable = "users_zones" Then
                 ' Removal needs the leading comma, so deleted_at must not be the first value, or
                 ' it appears twice. The computed deleted_at is appended as the last column.
-                sSQL = "SELECT " & sHeaderlist.Replace(",deleted_at", "") & ", CASE WHEN deleted_at IS NOT NULL THEN deleted_at WHEN (select id from users where users.id = " & sTable & ".user_id and users.deleted_at IS NULL) IS NOT NULL THEN NULL ELSE NULL END as deleted_at FROM "
+                sSQL = "SELECT " & sHeaderlist.Replace(",deleted_at", "") & ", CASE WHEN deleted_at IS NOT NULL THEN deleted_at WHEN (select id from users where users.id = " & sTable & ".user_id and users.deleted_at IS NULL) IS NOT NULL THEN NULL ELSE CURRENT_TIMESTAMP END as deleted_at FROM "
 
             ElseIf sTable = "logins" Then
                 ' client_settings_id is taken from the login's role, not from the logins row.
@@ -394,6 +398,9 @@ Partial Public Module modXpressEntry
 
 
         Catch ex As Exception
+            ' When the query itself failed, sErr already holds its reason and the missing table throws here.
+            If sErr = "" Then sErr = GetExceptionText(ex, 25)
+            AddToAppSpecificDatabaseLog(sErr, Logging.LOG_TYPE.ERROR, Logging.LOG_SOURCE.DESKTOP)
             sb = Nothing
         End Try
 
