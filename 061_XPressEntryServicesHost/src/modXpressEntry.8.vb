@@ -60,9 +60,9 @@ Partial Public Module modXpressEntry
             comm.Parameters("@created_at").Value = UtcNowForDBInsert()
             comm.ExecuteNonQuery()
         Catch ex As Exception
-            ' Errors are shown in a message box and not rethrown, so callers cannot tell that the
-            ' insert failed.
-            MsgBox("Error saving fingerprint to database: " & ex.Message)
+            ' Errors are logged and rethrown, so callers can tell that the insert failed.
+            AddToAppSpecificDatabaseLog("Error saving fingerprint to database: " & ex.Message, LOG_TYPE.ERROR)
+            Throw
         Finally
             If bCloseConn Then
                 CloseCmdAndConn(comm, conn)
@@ -388,11 +388,8 @@ Partial Public Module modXpressEntry
             End If
             lsFields.Add("updated_at")
             loData.Add(UtcNowForDBInsert())
-            lsFields.Add("created_at")
-            loData.Add(UtcNowForDBInsert())
             lsFields.Add("deleted_at")
-            ' On update, created_at is also rewritten and deleted_at is cleared, which restores a
-            ' soft-deleted reader.
+            ' On update, deleted_at is cleared, which restores a soft-deleted reader.
             loData.Add(DBNull.Value)
 
 
@@ -416,6 +413,8 @@ Partial Public Module modXpressEntry
                 End If
                 lsFields.Add("profile_id")
                 loData.Add(iProfileID)
+                lsFields.Add("created_at")
+                loData.Add(UtcNowForDBInsert())
 
                 If InsertRecord(lsFields, loData, "readers", g_sConn, 0, conn, trans, sErr, False, iReaderID) Then
                     bSuccess = True
@@ -431,7 +430,12 @@ Partial Public Module modXpressEntry
                     If (g_Settings.HandheldSetupAutoCreateDoors) Then
                         ' FindOrCreateDoor uses its own connections, not conn.
                         Dim iDoorId As Integer = FindOrCreateDoor(sName & " Door")
-                        ExecuteNonQuery("UPDATE readers set updated_at=NOW(), door_id=" & iDoorId & " WHERE id=" & iReaderID, sErr, conn, trans, 0)
+                        If iDoorId = -1 Then
+                            bSuccess = False
+                            sErr = "Save Reader Credential : door could not be created: " & sName & " Door"
+                        Else
+                            ExecuteNonQuery("UPDATE readers set updated_at=NOW(), door_id=" & iDoorId & " WHERE id=" & iReaderID, sErr, conn, trans, 0)
+                        End If
                     End If
                 End If
             End If
@@ -505,7 +509,9 @@ Partial Public Module modXpressEntry
         loData.Add(UtcNowForDBInsert())
 
         ' iDoorID starts at -1 and is passed as the last-inserted-ID argument.
-        InsertRecord(lsFields, loData, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID)
+        If Not InsertRecord(lsFields, loData, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID) Then
+            iDoorID = -1
+        End If
         Return iDoorID
     End Function
 
@@ -552,8 +558,9 @@ Partial Public Module modXpressEntry
 
                 sSQL = sSQL & "("
                 For Each sField As String In sFields
-                    ' Single quotes in the term are doubled for the SQL literal.
-                    sSQL = sSQL & sField & " LIKE '%" & sTerm.Replace("'", "''") & "%' OR "
+                    ' Single quotes in the term are doubled for the SQL literal, and backslashes are
+                    ' matched with the single-character wildcard '_'.
+                    sSQL = sSQL & sField & " LIKE '%" & sTerm.Replace("\", "_").Replace("'", "''") & "%' OR "
                 Next
                 sSQL = sSQL.Substring(0, sSQL.Length - " OR ".Length)
                 sSQL = sSQL & ") AND "
