@@ -367,6 +367,9 @@ Partial Public Module modXpressEntry
 
                                             pd.PrinterSettings = sPrintSettings.PrinterSettings
                                             pd.DefaultPageSettings = sPrintSettings
+                                            ' The flag is cleared before Print so the wait below only
+                                            ' sees this job's page.
+                                            m_bHasPrinted = False
                                             pd.Print()
                                         End Using
 
