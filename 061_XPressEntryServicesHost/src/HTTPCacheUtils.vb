@@ -63,11 +63,13 @@ Public Class SharedTableHTTPCache
     End Function
     Public Shared Sub ClearOldCache(iNumMinutes As Integer)
         For Each sCurTable In concurrentCache.Keys
-            Dim oTableCache = concurrentCache.Item(sCurTable)
+            Dim oTableCache As Collections.Concurrent.ConcurrentDictionary(Of String, SharedCacheTableRecord) = Nothing
+            If concurrentCache.TryGetValue(sCurTable, oTableCache) = False Then Continue For
             Dim cacheKeysToRemove As New List(Of String)
             ' Expired keys are collected first and removed in a second pass.
             For Each sRecVersion In oTableCache.Keys
-                Dim sCacheRecord As SharedCacheTableRecord = oTableCache.Item(sRecVersion)
+                Dim sCacheRecord As SharedCacheTableRecord = Nothing
+                oTableCache.TryGetValue(sRecVersion, sCacheRecord)
                 If sCacheRecord Is Nothing = False Then
                     ' An entry expires iNumMinutes after its created_at.
                     If sCacheRecord.created_at.AddMinutes(iNumMinutes) < Now Then
@@ -358,7 +360,8 @@ Public Class UsersTableHTTPCache
     Public Shared Sub ClearOldCache(iNumMinutes As Integer)
         Dim cacheKeysToRemove As New List(Of String)
         For Each sCurTable In concurrentCache.Keys
-            Dim sCacheRecord As CachedUserTableRecord = concurrentCache.Item(sCurTable)
+            Dim sCacheRecord As CachedUserTableRecord = Nothing
+            concurrentCache.TryGetValue(sCurTable, sCacheRecord)
             ' Same expiry rule as the shared cache, applied per version:offset key.
             If sCacheRecord Is Nothing = False Then
                 If sCacheRecord.created_at.AddMinutes(iNumMinutes) < Now Then
