@@ -83,7 +83,12 @@ Public Class cWebOccupancy
         RaiseLoggedEvent("Certificate for Occupancy set to " & Ralvaria.Encryption.modX509Cert.PrintCertInfo(cert), Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
 
-        OccupancyServiceHost.Open()
+        Try
+            OccupancyServiceHost.Open()
+        Catch
+            OccupancyServiceHost.Abort()
+            Throw
+        End Try
 
         Dim sEndpoints As String = ""
         For Each endpoint In OccupancyServiceHost.Description.Endpoints
@@ -96,7 +101,11 @@ Public Class cWebOccupancy
 
     Public Overridable Sub StopHost()
 
-        OccupancyServiceHost.Close()
+        If OccupancyServiceHost.State = CommunicationState.Faulted Then
+            OccupancyServiceHost.Abort()
+        Else
+            OccupancyServiceHost.Close()
+        End If
 
         OccupancyServiceHost = Nothing
 
