@@ -87,7 +87,7 @@ Partial Public Module modXpressEntry
         ' i is 1-based because Mid counts from 1.
         Dim i As Integer = 1
         Dim Char_Renamed As String
-        While Not (i - 1 = Len(StringToDecode))
+        While i <= Len(StringToDecode)
             Char_Renamed = Mid(StringToDecode, i, 1)
             Select Case Char_Renamed
                 Case "+"
@@ -440,7 +440,7 @@ Partial Public Module modXpressEntry
             End Select
         End If
 
-        Dim sSQL = "SELECT email, id FROM logins WHERE email is not null AND (TRIM(email) <> '') AND (deleted_at IS NULL) AND " & sActivityFilter
+        Dim sSQL = "SELECT email, id FROM logins WHERE email is not null AND (TRIM(email) <> '') AND (deleted_at IS NULL)" & If(sActivityFilter = "", "", " AND " & sActivityFilter)
         Dim sErr = ""
         Dim dt = GetDataTableBySQL(sSQL, sErr:=sErr)
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
