@@ -424,7 +424,7 @@ Partial Module modXpressEntry
                 sAlertColumn = "(alerts_on_panic <> 0)"
             End If
         End If
-        Dim sSQL As String = "SELECT email, id FROM logins WHERE email is not null AND (TRIM(email) <> '') AND (deleted_at IS NULL) AND " & sAlertColumn
+        Dim sSQL As String = "SELECT email, id FROM logins WHERE email is not null AND (TRIM(email) <> '') AND (deleted_at IS NULL)" & If(sAlertColumn = "", "", " AND " & sAlertColumn)
         Dim sErr As String = ""
         Dim dtEmails As DataTable = GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
         If dtEmails Is Nothing = False AndAlso dtEmails.Rows.Count > 0 Then
