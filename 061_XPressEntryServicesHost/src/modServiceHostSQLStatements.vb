@@ -52,7 +52,7 @@ Public Module modServiceHostSQLStatements
 " WHERE " & sExternalReaderIDsSQL & "(badge_in.deleted_at IS NULL) " &
 " AND readers.deleted_at IS NULL " &
 " AND users.deleted_at IS NULL) " &
-"AS mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
+"AS mytable WHERE RowNum BETWEEN " & (iOffset + 1) & " AND " & (iOffset + iLimit)
         End If
         Return sQuery
     End Function
@@ -73,7 +73,7 @@ Public Module modServiceHostSQLStatements
             End If
 
         ElseIf g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
-            sQuery = "SELECT id, name, description, alert_source, acknowledged_flags,timestamp_local FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, id, name, description, alert_source, acknowledged_flags, " & modDatabase.SQL_LOCALTIME("timestamp") & " as timestamp_local FROM alerts WHERE deleted_at IS NULL) as mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
+            sQuery = "SELECT id, name, description, alert_source, acknowledged_flags,timestamp_local FROM (SELECT ROW_NUMBER() OVER (ORDER BY id DESC) as RowNum, id, name, description, alert_source, acknowledged_flags, " & modDatabase.SQL_LOCALTIME("timestamp") & " as timestamp_local FROM alerts WHERE deleted_at IS NULL) as mytable WHERE RowNum BETWEEN " & (iOffset + 1) & " AND " & (iOffset + iLimit)
         End If
 
         Return sQuery
@@ -176,7 +176,7 @@ Public Module modServiceHostSQLStatements
 "From users u " &
 "LEFT JOIN user_profiles up ON up.id = u.user_profile_id " &
 "Where  u.deleted_at Is NULL " & sUserID &
-" ) AS mytable WHERE RowNum BETWEEN " & iOffset & " AND " & (iOffset + iLimit)
+" ) AS mytable WHERE RowNum BETWEEN " & (iOffset + 1) & " AND " & (iOffset + iLimit)
         End If
 
         Return sQuery
@@ -215,7 +215,7 @@ Public Module modServiceHostSQLStatements
         Dim sQuery As String = ""
 
         If g_iConnType = modDatabase.DB_TYPES.SQLSERVER Then
-            sQuery = "SELECT RowNum FROM (" & SQL_GetUsers(-1, -1, 1, sFilter) & ") as row WHERE user_id = " & iUserID
+            sQuery = "SELECT RowNum FROM (" & SQL_GetUsers(-1, -1, -1, sFilter) & ") as row WHERE user_id = " & iUserID
         ElseIf g_iConnType = modDatabase.DB_TYPES.SQLITE Then
             sQuery = "SELECT rowid FROM (" & SQL_GetUsers(-1, -1, -1, sFilter) & ") as row WHERE user_id = " & iUserID
         End If
