@@ -334,8 +334,6 @@ Partial Public Module modXpressEntry
 
 			fields.Add("updated_at")
 			values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
-			fields.Add("created_at")
-			values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 			fields.Add("deleted_at")
 			' Clearing deleted_at restores a soft-deleted reader.
 			values.Add(DBNull.Value)
@@ -358,6 +356,8 @@ Partial Public Module modXpressEntry
 				End If
 				fields.Add("profile_id")
 				values.Add(iProfileID)
+				fields.Add("created_at")
+				values.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 				If InsertRecord(fields, values, "readers", g_sConn, 0, conn, trans, sErr, False, iReaderID) Then
 					bSuccess = True
 				Else
@@ -371,8 +371,13 @@ Partial Public Module modXpressEntry
 				If bSuccess AndAlso g_Settings.HandheldSetupAutoCreateDoors Then
 					' create door if not exists
 					Dim iDoorID As Integer = FindOrCreateDoor(sName & " Door")
-					Dim sSQLUpdate As String = "UPDATE readers set updated_at=NOW(), door_id=" & iDoorID & " WHERE id=" & iReaderID
-					ExecuteNonQuery(sSQLUpdate, sErr, conn, trans)
+					If iDoorID = -1 Then
+						bSuccess = False
+						sErr = "Save Reader Credential : door could not be created: " & sName & " Door"
+					Else
+						Dim sSQLUpdate As String = "UPDATE readers set updated_at=NOW(), door_id=" & iDoorID & " WHERE id=" & iReaderID
+						ExecuteNonQuery(sSQLUpdate, sErr, conn, trans)
+					End If
 
 				End If
 
@@ -434,7 +439,9 @@ Partial Public Module modXpressEntry
 			doorvalues.Add(Ralvaria.DatabaseSync.modDatabase.UtcNowForDBInsert())
 
 			' iDoorID is passed so it receives the id of the inserted door.
-			InsertRecord(doorfields, doorvalues, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID)
+			If Not InsertRecord(doorfields, doorvalues, "doors", g_sConn, 0, Nothing, Nothing, "", True, iDoorID) Then
+				iDoorID = -1
+			End If
 		End If
 		Return iDoorID
 	End Function
@@ -479,8 +486,9 @@ Partial Public Module modXpressEntry
 				sqlWHERE &= "("
 				term = searchTerm(i)
 				For Each sField As String In sFields
-					' Single quotes are doubled so a term cannot close the literal.
-					sqlWHERE &= sField & " LIKE '%" & term.Replace("'", "''") & "%' OR "
+					' Single quotes are doubled so a term cannot close the literal, and backslashes
+					' are matched with the single-character wildcard '_'.
+					sqlWHERE &= sField & " LIKE '%" & term.Replace("\", "_").Replace("'", "''") & "%' OR "
 				Next
 				' strip last Set of "OR "  replace with close paren
 				sqlWHERE = sqlWHERE.Substring(0, sqlWHERE.Length - " OR ".Length) & ") AND "
