@@ -296,9 +296,14 @@ Partial Public Class cXPEServiceHost
 		If bCreateDoor Then
 			'create the reader and door
 			Dim iDoorID As Integer = modXpressEntry.FindOrCreateDoor(rdr.name & " Door")
-			sqlCreateID = "UPDATE readers set updated_at=NOW(), door_id=" & iDoorID & " WHERE id=" & iReaderID
-			Dim sDoorErr As String = ""
-			ExecuteNonQuery(sqlCreateID, sDoorErr)
+			If iDoorID = -1 Then
+				bRet = False
+				sErr = "Create Reader : door could not be created: " & rdr.name & " Door"
+			Else
+				sqlCreateID = "UPDATE readers set updated_at=NOW(), door_id=" & iDoorID & " WHERE id=" & iReaderID
+				Dim sDoorErr As String = ""
+				ExecuteNonQuery(sqlCreateID, sDoorErr)
+			End If
 		End If
 
 		Return bRet
