@@ -87,8 +87,8 @@ Partial Module modXpressEntry
             Dim iLen As Integer = m.Groups(1).Length
             Dim sNewNumber As String = CStr(iNumber + 1)
             'add back any lost leading zeros
-            If iNumber.ToString.Length < iLen Then
-                For i = 0 To iLen - iNumber.ToString.Length - 1
+            If sNewNumber.Length < iLen Then
+                For i = 0 To iLen - sNewNumber.Length - 1
                     sNewNumber = "0" & sNewNumber
                 Next
             End If
