@@ -577,6 +577,9 @@ Partial Public Module modXpressEntry
         ' MySQL needs CONCAT. The other branch uses || concatenation. Both branches also match
         ' "first_name last_name" without the middle initial.
         If g_iConnType = DB_TYPES.MYSQL Then
+            ' MySQL also treats backslash as an escape character inside string literals, so it is
+            ' doubled too.
+            If sFilterText IsNot Nothing Then sFilterText = sFilterText.Replace("\", "\\")
             Return "((CONCAT(first_name, if(mi='' or mi IS NULL,' ', CONCAT(' ', mi, ' ')),last_name)) LIKE '%" & sFilterText & "%' OR (CONCAT(first_name,' ',last_name)) LIKE '%" & sFilterText & "%' OR last_name Like '%" & sFilterText & "%' OR c.name Like '%" & sFilterText & "%' OR  door.name Like '%" & sFilterText & "%' OR reader.name Like '%" & sFilterText & "%' OR z1.name Like '%" & sFilterText & "%' OR end_zone.name Like '%" & sFilterText & "%') "
         Else
             Return "((first_name || CASE WHEN (IFNULL(mi,'')='') THEN ' ' ELSE (' ' || mi || ' ') END || last_name) LIKE '%" & sFilterText & "%' OR ((first_name || ' ' || last_name)) LIKE '%" & sFilterText & "%' OR last_name Like '%" & sFilterText & "%' OR c.name Like '%" & sFilterText & "%' OR  door.name Like '%" & sFilterText & "%' OR reader.name Like '%" & sFilterText & "%' OR z1.name Like '%" & sFilterText & "%' OR end_zone.name Like '%" & sFilterText & "%') "
