@@ -258,14 +258,14 @@ Partial Public Module modXpressEntry
 
                 ' Check for duplicate
                 Dim sDupCheck As String =
-                        "SELECT id FROM event_activities WHERE (event_id=" & iEventID & ")" &
+                        "SELECT " & IIf(g_iConnType = DB_TYPES.SQLSERVER, "TOP 1 ", "") & "id FROM event_activities WHERE (event_id=" & iEventID & ")" &
                         " AND (badge_id=" & iBadgeID & ")" &
                         " AND (reader_id=" & iReaderID & ")" &
                         " AND (valid=" & iValid & ")" &
                         " AND (zone_id=" & iZoneID & ")" &
                         " AND (timestamp = @timestamp)" &
                         " AND (user_id=" & iUserID & ")" &
-                        " LIMIT 1"
+                        IIf(g_iConnType = DB_TYPES.SQLSERVER, "", " LIMIT 1")
 
                 Dim lDupParams As New List(Of DbParameter)
                 lDupParams.Add(NewDbParameter("timestamp", DbType.String, sUnixTimeStamp, -1))
