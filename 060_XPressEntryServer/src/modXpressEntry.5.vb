@@ -239,7 +239,7 @@ Partial Public Module modXpressEntry
                 ' A duplicate must match every listed field exactly, including the timestamp
                 ' string. User name, badge number and message are not compared, so a resend that
                 ' differs only in those fields is still dropped.
-                sCheckSQL = "SELECT id FROM event_activities WHERE (event_id=" & iEventID & ") AND (badge_id=" & iBadgeID & ") AND (reader_id=" & iReaderID & ") AND (valid=" & iValid & ") AND (zone_id=" & iZoneID & ") AND (timestamp = @timestamp) AND (user_id=" & iUserID & ") LIMIT 1"
+                sCheckSQL = "SELECT " & IIf(g_iConnType = DB_TYPES.SQLSERVER, "TOP 1 ", "") & "id FROM event_activities WHERE (event_id=" & iEventID & ") AND (badge_id=" & iBadgeID & ") AND (reader_id=" & iReaderID & ") AND (valid=" & iValid & ") AND (zone_id=" & iZoneID & ") AND (timestamp = @timestamp) AND (user_id=" & iUserID & ")" & IIf(g_iConnType = DB_TYPES.SQLSERVER, "", " LIMIT 1")
                 Dim CheckParameters As New List(Of DbParameter)
                 CheckParameters.Add(NewDbParameter("timestamp", DbType.String, sUnixTimeStamp))
 
