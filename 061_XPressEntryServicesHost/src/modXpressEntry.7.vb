@@ -92,7 +92,7 @@ Partial Public Module modXpressEntry
             ' pair. One that is unpaired, or paired to something later, is taken over by this
             ' scan.
             If NullToInteger(sql_dr(0)("paired_activity_id"), -1) <> -1 Then
-                If NullToString(sql_dr(0)("paired_timestamp"), "") < sCurrentActivityTS Then
+                If IsDBNull(sql_dr(0)("paired_timestamp")) OrElse Format(CDate(sql_dr(0)("paired_timestamp")), "yyyy-MM-dd HH:mm:ss.FFFFFFF") < sCurrentActivityTS Then
                     iPrevActivityID = -1
                 Else
                     iPrevActivityID = CInt((sql_dr(0)("id")))
