@@ -75,7 +75,7 @@ Partial Public Module modXpressEntry
             Dim iPairedActivityID As Integer = NullToInteger(dr(0)("paired_activity_id"), -1)
             If iPairedActivityID <> -1 Then
                 'check for bug where already paired activity(usually dependent timed out door open which was opened by different user) were being re-paired
-                If NullToString(dr(0)("paired_timestamp"), "") < sTimeStamp Then
+                If IsDBNull(dr(0)("paired_timestamp")) OrElse Format(CDate(dr(0)("paired_timestamp")), "yyyy-MM-dd HH:mm:ss.FFFFFFF") < sTimeStamp Then
                     TargetActivityID = -1
                 Else
                     TargetActivityID = dr(0)("id")
