@@ -299,7 +299,7 @@ Partial Public Module modXpressEntry
                 ' the cutoff is written as yyyy-MM-dd HH:mm:ss so DATETIME compares it as text in
                 ' the same layout.
                 sSQL_ManwayReport = "SELECT substr(first_name, 1, 1) || '.' || last_name AS 'Name',strftime('%H:%M', badge_in.timestamp,'localtime') AS 'In'," &
-                    "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', strftime('%H:%M', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
+                    "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', strftime('%H:%M', (strftime('%s', badge_out.timestamp) - strftime('%s', badge_in.timestamp)), 'unixepoch') AS 'Span' " &
                     "FROM badge_activities badge_in " &
                     "LEFT JOIN badge_activities badge_out ON" &
                     "        (badge_in.user_id = badge_out.user_id AND" &
