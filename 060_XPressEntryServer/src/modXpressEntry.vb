@@ -239,7 +239,7 @@ Partial Public Module modXpressEntry
             t = "SELECT substr(first_name, 1, 1) || '.' || last_name AS 'Name'," &
                 "strftime('%H:%M', badge_in.timestamp,'localtime') AS 'In'," &
                 "strftime('%H:%M', badge_out.timestamp,'localtime') AS 'Out', " &
-                "strftime('%H:%M', (badge_out.timestamp - badge_in.timestamp)) AS 'Span' " &
+                "strftime('%H:%M', (strftime('%s', badge_out.timestamp) - strftime('%s', badge_in.timestamp)), 'unixepoch') AS 'Span' " &
                 "FROM badge_activities badge_in " &
                 "LEFT JOIN badge_activities badge_out ON        (badge_in.user_id = badge_out.user_id AND         badge_in.timestamp < badge_out.timestamp AND         badge_out.id =         (SELECT id FROM badge_activities badge_inner WHERE badge_inner.timestamp > badge_in.timestamp AND                      badge_inner.user_id = badge_in.user_id ORDER BY badge_inner.timestamp LIMIT 1) AND         badge_in.zone_end_id = badge_out.zone_start_id) " &
                 "LEFT JOIN users ON (users.id = badge_in.user_id) " &
