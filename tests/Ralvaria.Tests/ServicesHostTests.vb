@@ -328,33 +328,7 @@ Public Class ServicesHostTests
         Dim st = modXpressEntry.g_Settings
         st.SmtpServer = "127.0.0.1" : st.SmtpPort = CType(listener.LocalEndpoint, IPEndPoint).Port : st.SmtpFrom = "xpe@example.com" : st.SmtpSslStartupMode = MailBee.Security.SslStartupMode.Manual
         Dim lstLines As New List(Of String)
-        Dim server = Threading.Tasks.Task.Run(
-            Sub()
-                For i = 1 To 2
-                    Using client = listener.AcceptTcpClient(), stream = client.GetStream(), rdr As New StreamReader(stream), wr As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
-                        If i = 1 Then
-                            wr.WriteLine("554 not now")
-                        Else
-                            wr.WriteLine("220 test")
-                            Dim bData As Boolean = False
-                            Do
-                                Dim sLine As String = rdr.ReadLine()
-                                If sLine Is Nothing Then Exit Do
-                                lstLines.Add(sLine)
-                                If bData Then
-                                    If sLine = "." Then bData = False : wr.WriteLine("250 queued")
-                                ElseIf sLine.StartsWith("DATA") Then
-                                    bData = True : wr.WriteLine("354 go on")
-                                ElseIf sLine.StartsWith("QUIT") Then
-                                    wr.WriteLine("221 bye") : Exit Do
-                                Else
-                                    wr.WriteLine("250 ok")
-                                End If
-                            Loop
-                        End If
-                    End Using
-                Next
-            End Sub)
+        Dim server = UtilitiesTests.ServeSmtp(listener, lstLines, 1)
         cEmailAlertQueue.UpdateAlertsSettings(300, 1)
         Try
             cEmailAlertQueue.AddtoEmailQueue(New List(Of KeyValuePair(Of Integer, String)) From {New KeyValuePair(Of Integer, String)(11, "pat@example.com")},

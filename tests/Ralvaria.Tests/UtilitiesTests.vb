@@ -51,32 +51,44 @@ Public Class UtilitiesTests
         Assert.Equal("freedom", xtea.decrypt(xtea.encrypt("freedom", "0F1E2D3C4B5A69788796A5B4C3D2E1F0", 8, True), "0F1E2D3C4B5A69788796A5B4C3D2E1F0", True))
     End Sub
 
+    ' A mail server on the listener for the mail tests: it refuses the first iRefused connections with 554, then
+    ' takes one message on the next and keeps every line it is sent in lstLines.
+    Friend Shared Function ServeSmtp(listener As TcpListener, lstLines As List(Of String), Optional iRefused As Integer = 0) As Threading.Tasks.Task
+        Return Threading.Tasks.Task.Run(
+            Sub()
+                For i = 0 To iRefused
+                    Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream(), rdr As New StreamReader(stream), wr As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                        If i < iRefused Then
+                            wr.WriteLine("554 not now")
+                            Continue For
+                        End If
+                        wr.WriteLine("220 test")
+                        Dim bData As Boolean = False
+                        Do
+                            Dim sLine As String = rdr.ReadLine()
+                            If sLine Is Nothing Then Exit Do
+                            lstLines.Add(sLine)
+                            If bData Then
+                                If sLine = "." Then bData = False : wr.WriteLine("250 queued")
+                            ElseIf sLine.StartsWith("DATA") Then
+                                bData = True : wr.WriteLine("354 go on")
+                            ElseIf sLine.StartsWith("QUIT") Then
+                                wr.WriteLine("221 bye") : Exit Do
+                            Else
+                                wr.WriteLine("250 ok")
+                            End If
+                        Loop
+                    End Using
+                Next
+            End Sub)
+    End Function
+
     <Fact>
     Public Sub EmailIsSentToTheConfiguredSmtpServer()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim lstLines As New List(Of String)
-        Dim server As Threading.Tasks.Task = Threading.Tasks.Task.Run(
-            Sub()
-                Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream(), rdr As New StreamReader(stream), wr As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
-                    wr.WriteLine("220 test")
-                    Dim bData As Boolean = False
-                    Do
-                        Dim sLine As String = rdr.ReadLine()
-                        If sLine Is Nothing Then Exit Do
-                        lstLines.Add(sLine)
-                        If bData Then
-                            If sLine = "." Then bData = False : wr.WriteLine("250 queued")
-                        ElseIf sLine.StartsWith("DATA") Then
-                            bData = True : wr.WriteLine("354 go on")
-                        ElseIf sLine.StartsWith("QUIT") Then
-                            wr.WriteLine("221 bye") : Exit Do
-                        Else
-                            wr.WriteLine("250 ok")
-                        End If
-                    Loop
-                End Using
-            End Sub)
+        Dim server As Threading.Tasks.Task = ServeSmtp(listener, lstLines)
         Dim smtp As MailBee.SmtpMail.SmtpServer = Nothing
         Email.SmtpDefaultInfo.SmtpBuildDefaultServer(smtp, "127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port, "", "", MailBee.AuthenticationMethods.None, MailBee.AuthenticationOptions.None, MailBee.Security.SslStartupMode.Manual, MailBee.Security.SecurityProtocol.Auto, "", 10000)
         Dim mail As New Email.cSendMailThreaded(smtp, "xpe@example.com", "guard@example.com;admin@example.com", "Alerts", "Panic at door 4", -1, Nothing, False, "")
