@@ -458,7 +458,7 @@ Partial Public Class AeosDataManager
             activity.timestamp = NullToDate(TimeStamp)
 
             ' Activities for Visits/Scans
-            If EventTypeId = CInt([Enum].Parse(GetType(EventType), CStr(5))) Then
+            If EventTypeId = EventType.BadgeAccessEvent Then
                 activity.entry_granted = True
             End If
 
