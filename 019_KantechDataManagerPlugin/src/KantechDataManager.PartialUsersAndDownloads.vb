@@ -239,8 +239,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnTest As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnTest
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
@@ -351,8 +350,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnDoorsFeatures As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnDoorsFeatures
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
@@ -376,8 +374,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnSchedules As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnSchedules
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
@@ -401,8 +398,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnSchedules As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnSchedules
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
@@ -426,8 +422,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnAccessLevels As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnAccessLevels
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
@@ -450,8 +445,7 @@ Partial Public Class KantechDataManager
 
         RaiseLoggedEvent("Full Path: " & sFullPath, Logging.LOG_TYPE.DEBUG)
 
-        Dim xnAccessLevels As XElement = GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
-        Return xnAccessLevels
+        Return GetResponseFromRequestSimple(sFullPath, sErr, iStatusID, "GET", Nothing)
 
     End Function
 
