@@ -296,8 +296,7 @@ Partial Public Class EvmeriaAPACSDataManager
                 End If
             End If
 
-            Dim joResponse As JObject = JObject.Parse(oResponse.Content)
-            Return joResponse
+            Return JObject.Parse(oResponse.Content)
         Else
             If m_bOverlyVerboseAPIData Then
                 Dim sDetails As String = "Error Getting API Data: " + oResponse.StatusDescription
