@@ -198,8 +198,8 @@ Partial Public Class KantechDataManager
         Try
             If Not lGroups Is Nothing AndAlso lGroups.Count > 0 Then
                 With g_dbConn
-                    Dim sgo As String = ""
-                    dbConn = .CreateDbConnection(sgo)
+                    Dim sConnError As String = ""
+                    dbConn = .CreateDbConnection(sConnError)
                     dbConn.Open()
                 End With
 
@@ -337,8 +337,8 @@ Partial Public Class KantechDataManager
 
                 RaiseLoggedEvent("Begin Update Groups Users", LOG_TYPE.DEBUG)
                 With g_dbConn
-                    Dim sgo As String = ""
-                    dbConn = .CreateDbConnection(sgo)
+                    Dim sConnError As String = ""
+                    dbConn = .CreateDbConnection(sConnError)
                     dbConn.Open()
                 End With
 

@@ -160,12 +160,12 @@ Partial Public Class KantechDataManager
                 If Not String.IsNullOrEmpty(ht.Item("event_ids_to_process")) Then
                     Dim values As String() = ht.Item("event_ids_to_process").ToString.Split(",")
                     For Each val As String In values
-                        Dim foo As Integer = -1
+                        Dim iEventID As Integer = -1
                         ' TryParse leaves 0 on failure, so text, zero and negatives are all
                         ' dropped. For example, "12,abc,-3,7" gives 12 and 7.
-                        Integer.TryParse(val, foo)
-                        If foo > 0 Then
-                            m_lEventIdsToProcess.Add(foo)
+                        Integer.TryParse(val, iEventID)
+                        If iEventID > 0 Then
+                            m_lEventIdsToProcess.Add(iEventID)
                         End If
                     Next
                 End If
