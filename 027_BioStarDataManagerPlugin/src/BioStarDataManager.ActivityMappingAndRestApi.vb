@@ -205,11 +205,11 @@ Partial Public Class BioStarDataManager
             bOK = True
             Dim headers As IList(Of Parameter) = resp1.Headers
             If resp1.Cookies.Count > 0 Then
-                m_sApacsSession = resp1.Cookies(0).Value
+                m_sSessionCookie = resp1.Cookies(0).Value
             ElseIf resp1.Headers.Count > 0 Then
                 Dim sess = resp1.Headers.FirstOrDefault(Function(h) h.Name = "bs-session-id")
                 If sess IsNot Nothing Then
-                    m_sApacsSSLSession = sess.Value.ToString
+                    m_sBsSessionID = sess.Value.ToString
                 End If
 
                 Dim sessalive = resp1.Headers.FirstOrDefault(Function(h) h.Name = "Keep-Alive")
@@ -257,7 +257,7 @@ Partial Public Class BioStarDataManager
         Dim client1 As RestClient = CType(GetRestClientWithCookiesForEvent(), RestClient)
         Dim request1 As New RestRequest(sAPIRoute, Method.POST)
         request1.AddHeader(HDR_USER_AGENT, m_sUserAgent)
-        request1.AddHeader("bs-session-id", m_sApacsSSLSession)
+        request1.AddHeader("bs-session-id", m_sBsSessionID)
 
         request1.AddJsonBody(eventSearchData)
 
@@ -270,9 +270,9 @@ Partial Public Class BioStarDataManager
         If resp1.IsSuccessful Then
             Dim headers As IList(Of Parameter) = resp1.Headers
             If resp1.Cookies.Count > 0 Then
-                m_sApacsSession = resp1.Cookies(0).Value
+                m_sSessionCookie = resp1.Cookies(0).Value
             ElseIf resp1.Headers.Any(Function(h) h.Name = "bs-session-id") Then
-                m_sApacsSSLSession = CStr(resp1.Headers.First(Function(h) h.Name = "bs-session-id").Value)
+                m_sBsSessionID = CStr(resp1.Headers.First(Function(h) h.Name = "bs-session-id").Value)
             End If
             JSONObject = JObject.Parse(resp1.Content)
             If m_bOverlyVerboseAPIData Then
@@ -299,7 +299,7 @@ Partial Public Class BioStarDataManager
         Dim request1 As New RestRequest(sAPIRoute, Method.POST)
 
         request1.AddHeader(HDR_USER_AGENT, m_sUserAgent)
-        request1.AddHeader("bs-session-id", m_sApacsSSLSession)
+        request1.AddHeader("bs-session-id", m_sBsSessionID)
 
         request1.AddJsonBody(addDeviceData)
 
@@ -312,9 +312,9 @@ Partial Public Class BioStarDataManager
             bOK = True
             Dim headers As IList(Of Parameter) = resp1.Headers
             If resp1.Cookies.Count > 0 Then
-                m_sApacsSession = resp1.Cookies(0).Value
+                m_sSessionCookie = resp1.Cookies(0).Value
             ElseIf resp1.Headers.Count > 0 Then
-                m_sApacsSSLSession = CStr(resp1.Headers(1).Value)
+                m_sBsSessionID = CStr(resp1.Headers(1).Value)
             End If
             If m_bOverlyVerboseAPIData Then
                 RaiseLoggedEvent("Logged in (" & sw.ElapsedMilliseconds & "ms):" & vbCrLf & resp1.Content, LOG_TYPE.DEBUG)
@@ -400,7 +400,7 @@ Partial Public Class BioStarDataManager
         Dim client1 As RestClient = CType(GetRestClientWithCookiesForEvent(), RestClient)
         Dim request1 As New RestRequest(sAPIRoute, Method.GET)
         request1.AddHeader(HDR_USER_AGENT, m_sUserAgent)
-        request1.AddHeader("bs-session-id", m_sApacsSSLSession)
+        request1.AddHeader("bs-session-id", m_sBsSessionID)
 
         If m_bOverlyVerboseAPIData Then
             RaiseLoggedEvent("API Query for " & sAPIRoute, LOG_TYPE.DEBUG)
@@ -441,7 +441,7 @@ Partial Public Class BioStarDataManager
         Dim request1 As New RestRequest(sAPIRoute, CType(radio, Method))
         request1.AddHeader(HDR_USER_AGENT, m_sUserAgent)
         If bEvents Then
-            request1.AddHeader("bs-session-id", m_sApacsSSLSession)
+            request1.AddHeader("bs-session-id", m_sBsSessionID)
 
         End If
         If m_bOverlyVerboseAPIData Then

@@ -73,7 +73,7 @@ Partial Public Class BioStarDataManager
     End Sub
 
     Private Sub WebsocketConnectionOpened(sender As Object, e As EventArgs)
-        wsWatcher.Send("bs-session-id=" & m_sApacsSSLSession)
+        wsWatcher.Send("bs-session-id=" & m_sBsSessionID)
         Dim sData = GetBioStarAPIStringData("/events/start", True)
         Me.RaiseLoggedEvent("RESPONSE :" & sData, LOG_TYPE.DEBUG)
     End Sub

@@ -35,8 +35,8 @@ Partial Public Class BioStarDataManager
     Private Const PAGINATION_COUNT As Integer = 500
 
     Private m_sUserAgent As String = "XPressEntry/1.0"
-    Private m_sApacsSession As String = ""
-    Private m_sApacsSSLSession As String = ""
+    Private m_sSessionCookie As String = ""
+    Private m_sBsSessionID As String = ""
     Private m_sServer As String = ""
     Private m_sServerPort As String = ""
     Private m_sSubDomain As String = ""
