@@ -234,19 +234,19 @@ Partial Public Class KantechDataManager
                         Continue For
                     End If
                     Dim sValue As String = ""
-                    Dim sAMAGColumn As String = "CardInfo"
+                    Dim sCardInfoColumn As String = "CardInfo"
 
                     ' The id between the last "(" and the closing ")" in the field key picks the
                     ' source column, e.g. "Department (3)" reads CardInfo3. A key without "(" reads
                     ' CardInfo.
                     Dim idx As Integer = key.LastIndexOf("(")
-                    If idx > -1 Then sAMAGColumn = sAMAGColumn & key.Substring(idx + 1).TrimEnd(")"c)
+                    If idx > -1 Then sCardInfoColumn = sCardInfoColumn & key.Substring(idx + 1).TrimEnd(")"c)
 
                     ' When both are passed, the hashtable row wins over the XML element.
                     If ht IsNot Nothing Then
-                        If ht(sAMAGColumn) IsNot Nothing Then sValue = ht(sAMAGColumn).ToString
+                        If ht(sCardInfoColumn) IsNot Nothing Then sValue = ht(sCardInfoColumn).ToString
                     ElseIf xEl IsNot Nothing Then
-                        sValue = xEl.Descendants(sAMAGColumn).Value
+                        sValue = xEl.Descendants(sCardInfoColumn).Value
                     End If
 
                     ' UDF targets are collected by numeric index. Any other target is written
