@@ -93,7 +93,7 @@ Partial Public Class KantechDataManager
             ' iErrorCode.
             If ex3.InnerException IsNot Nothing AndAlso ex3.InnerException.Message = "Unable to connect to the remote server" Then
                 sErr = "Failed to communicate with Smartlink Service"
-                iErrorCode = 13
+                iErrorCode = StatusCodes.SMARTLINK_NO_SERVER_CONNECTION
             Else
                 sErr = "Faild to " & sMethodType & ": " & ex3.Message
             End If
