@@ -336,13 +336,13 @@ Partial Public Class FeenicsDataManager
                             End If
                         End If
                         If aInfo.GetType Is GetType(MailingAddressInfo) Then
-                            Dim maIFo As MailingAddressInfo
-                            maIFo = aInfo
-                            If maIFo IsNot Nothing Then
-                                uData.address_line_1 = maIFo.Street
-                                uData.address_city = maIFo.City
-                                uData.state = maIFo.Province
-                                uData.address_zip = maIFo.PostalCode
+                            Dim maInfo As MailingAddressInfo
+                            maInfo = aInfo
+                            If maInfo IsNot Nothing Then
+                                uData.address_line_1 = maInfo.Street
+                                uData.address_city = maInfo.City
+                                uData.state = maInfo.Province
+                                uData.address_zip = maInfo.PostalCode
                             End If
                         End If
 
