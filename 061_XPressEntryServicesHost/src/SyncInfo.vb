@@ -173,7 +173,7 @@ Public Class SyncInfo
         ' An empty frequency or "0" adds no jobs and never starts the timer.
         If Not String.IsNullOrEmpty(SyncFrequency) AndAlso SyncFrequency <> "0" Then
             lsTimes = BuildIntervalFromString(SyncFrequency)
-            Dim bRunNpWCauseMissed As Boolean = False
+            Dim bRunNowForMissedRun As Boolean = False
             If lsTimes IsNot Nothing Then
                 For Each st As ScheduledTime In lsTimes
                     SyncTimer.AddJob(st, New SyncSubDelegate(AddressOf RunSyncNow))
@@ -182,13 +182,13 @@ Public Class SyncInfo
                     ' A next run time already in the past, counted from the last successful run,
                     ' means a scheduled run was missed. One catch-up run covers all jobs.
                     If st.NextRunTime(SyncLastRun.ToLocalTime, True) < Now Then
-                        bRunNpWCauseMissed = True
+                        bRunNowForMissedRun = True
                     End If
                 Next
             End If
             SyncTimer.Start()
 
-            If bRunNpWCauseMissed Then
+            If bRunNowForMissedRun Then
                 RaiseLoggedEvent("Running " & m_sSyncName & " at Startup", Logging.LOG_TYPE.DEBUG)
                 ' The catch-up run is queued on the parent rather than started here, so it follows
                 ' the same deferral rules as a deferred sync.

@@ -656,8 +656,8 @@ Public Class cXPERFID
         Dim dtReaderProfile As DataTable = modDatabase.GetDataTableBySQL("SELECT verification_methods,event_duration_hours,event_error_message FROM reader_profiles WHERE id = (SELECT profile_id from readers where id=" & iReaderId & " LIMIT 1)  AND deleted_at IS NULL", Nothing, Nothing, sErr)
         If Not dtReaderProfile Is Nothing AndAlso dtReaderProfile.Rows.Count > 0 Then
             sverificationMethods = NullToString(dtReaderProfile.Rows(0)("verification_methods"), "")
-            Dim sHoursFromerReaderProfile As Integer = NullToInteger(dtReaderProfile.Rows(0)("event_duration_hours"), -1)
-            Dim sMessauuseFromerReaderProfile As String = NullToString(dtReaderProfile.Rows(0)("event_error_message"), "")
+            Dim iEventDurationHours As Integer = NullToInteger(dtReaderProfile.Rows(0)("event_duration_hours"), -1)
+            Dim sEventErrorMessage As String = NullToString(dtReaderProfile.Rows(0)("event_error_message"), "")
         End If
         ' A badge with no user is still saved, as denied with "User Not Found".
         Dim drUser As DataRow = FindUserRowFromBadgeNumber(sSaveBadgeNo, Nothing, Nothing)
@@ -779,7 +779,7 @@ Public Class cXPERFID
 
             ' This cutoff is used only when the query below returns Nothing. bLastRecordSeenSet
             ' then stays False, and only entries after this date are kept.
-            Dim sDefaultMostRecentActivityTime As Date = #5/1/1999 8:30:52 AM#
+            Dim dtDefaultMostRecentActivityTime As Date = #5/1/1999 8:30:52 AM#
             'Retrieve the most recent activity that's been recorded
             Dim db As DataTable = GetDataTableBySQL("SELECT MAX(ba.timestamp), r.id FROM badge_activities ba LEFT JOIN readers r ON ba.reader_id = r.id LEFT JOIN rfid_readers rf ON r.rfid_reader_id = rf.id WHERE rf.id = " & iID & " LIMIT 1", Conn, Tran, sErr)
             Dim bLastRecordSeenSet As Boolean = False
@@ -795,7 +795,7 @@ Public Class cXPERFID
                         ' Date.Parse gives a value of unspecified kind, which ToLocalTime treats
                         ' as UTC. The stored time is therefore read as UTC and moved to local time
                         ' before it is compared with the log timestamps below.
-                        sDefaultMostRecentActivityTime = dtTimestamp.ToLocalTime
+                        dtDefaultMostRecentActivityTime = dtTimestamp.ToLocalTime
                     Else
                         bLastRecordSeenSet = True
                     End If
@@ -829,11 +829,11 @@ Public Class cXPERFID
                 iIndex += 1
 
 
-                Dim tmsgaserverdate As DateTime = CType(NullToDate(drLog("timestamp")), DateTime)
+                Dim dtLogTimestamp As DateTime = NullToDate(drLog("timestamp"))
 
                 ' The compare is strict, so a log entry at exactly the latest stored timestamp is
                 ' skipped. When no activity is stored for this reader yet, every row is processed.
-                If (tmsgaserverdate > sDefaultMostRecentActivityTime) Or bLastRecordSeenSet Then
+                If (dtLogTimestamp > dtDefaultMostRecentActivityTime) Or bLastRecordSeenSet Then
 
                     Dim sBadgeHex As String = modByteFunctions.ShaveNullOffFrontOfHexString(NullToString(drLog("ownertag"), ""))
 
@@ -883,7 +883,7 @@ Public Class cXPERFID
 
                     End If
 
-                    Dim dtNew As DateTime = CType(tmsgaserverdate, DateTime)
+                    Dim dtNew As DateTime = dtLogTimestamp
                     ' Log timestamps are treated as local time here and stored as UTC, which
                     ' matches the conversion applied to the cutoff above.
                     Dim sTime As String = Format(dtNew.ToUniversalTime, "yyyy-MM-dd HH:mm:ss.FFFFFFF")
