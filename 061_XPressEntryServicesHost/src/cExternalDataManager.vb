@@ -1873,7 +1873,7 @@ WHERE pictures.external_id IS NOT NULL AND pictures.picture_size IS NOT NULL and
                                         ' prefixed.
                                         drRow(fld.Name) = GetExternalIDWithPrefix(sender, fld.GetValue(a))
                                     ElseIf sDBMaxLen IsNot Nothing Then
-                                        drRow(fld.Name) = CType(sDBMaxLen, String)
+                                        drRow(fld.Name) = sDBMaxLen
                                     Else
                                         drRow(fld.Name) = fld.GetValue(a)
                                     End If

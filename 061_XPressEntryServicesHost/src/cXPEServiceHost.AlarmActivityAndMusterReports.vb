@@ -371,8 +371,7 @@ Partial Public Class cXPEServiceHost
             sSQL = sSQL & sMusterSiteSQL
         End If
 
-        Dim iUnscannedCount As Integer = ExecuteScalarQuery(sSQL)
-        Return iUnscannedCount
+        Return ExecuteScalarQuery(sSQL)
     End Function
 
 #End Region

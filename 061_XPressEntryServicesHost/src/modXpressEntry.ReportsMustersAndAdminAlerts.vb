@@ -78,8 +78,7 @@ Partial Public Module modXpressEntry
         ' Fragments are joined with no separator, so commas at the very end of the select list
         ' are stripped. Only commas are trimmed; a trailing space after one would keep it.
         sSQL = sSQL.TrimEnd(","c)
-        Dim dt = GetDataTableBySQL(sSQL, conn, trans, sErr)
-        Return dt
+        Return GetDataTableBySQL(sSQL, conn, trans, sErr)
     End Function
 
     Public Function URLDecode(ByVal StringToDecode As String) As String
