@@ -47,14 +47,14 @@ Partial Public Module modXpressEntry
         '//4=MS SQL server
         '//5=SQL server 2012+
         Dim picSQL = ""
-        If g_iConnType = 0 Then
+        If g_iConnType = DB_TYPES.SQLITE Then
             picSQL = "CAST(pictures.thumbnail as BLOB) as picture,"
         Else
             picSQL = "thumbnail as picture,"
         End If
 
         Dim sRowNum As String = ""
-        If g_iConnType = 4 And bIsDefaultDataRequest = False Then
+        If g_iConnType = DB_TYPES.SQLSERVER And bIsDefaultDataRequest = False Then
             sRowNum = ", ROW_NUMBER() OVER (ORDER BY USERS.UPDATED_AT ASC, USERS.ID ASC) AS RowNum"
         End If
 
@@ -104,7 +104,7 @@ Partial Public Module modXpressEntry
         ' between pages.
         sSQL = sSQL & " ORDER BY users.updated_at ASC, users.id ASC"
 
-        If g_iConnType = 4 Then 'MS SQL Server
+        If g_iConnType = DB_TYPES.SQLSERVER Then 'MS SQL Server
             If bIsDefaultDataRequest = False Then
                 ' Only the first "SELECT " is rewritten, so the badge subquery keeps its own
                 ' SELECT. SQL Server accepts ORDER BY in a derived table only with TOP. The outer
@@ -316,14 +316,14 @@ Partial Public Module modXpressEntry
             Dim sWhere As String = ""
             '//NO temp tables
             '//First pick up records needing an update
-            If g_iConnType = 0 Or g_iConnType = 4 Then sWhere = If(sUpdatedAt <> "", " WHERE updated_at > '" & sUpdatedAt.Replace("'", "''") & "'", "")
-            If g_iConnType = 1 Then If sUpdatedAt <> "" Then sWhere = " WHERE updated_at > DATETIME('" & sUpdatedAt.Replace("'", "''") & "')"
+            If g_iConnType = DB_TYPES.SQLITE Or g_iConnType = DB_TYPES.SQLSERVER Then sWhere = If(sUpdatedAt <> "", " WHERE updated_at > '" & sUpdatedAt.Replace("'", "''") & "'", "")
+            If g_iConnType = DB_TYPES.ODBC Then If sUpdatedAt <> "" Then sWhere = " WHERE updated_at > DATETIME('" & sUpdatedAt.Replace("'", "''") & "')"
 
             Dim sSQLWhere As String = ""
             If sUpdatedAt <> "" Then sSQLWhere = sWhere
             Dim sSQL As String = "SELECT " & sHeaderlist & " FROM "
             If sTable = "badges" Then
-                If g_iConnType = 0 Then
+                If g_iConnType = DB_TYPES.SQLITE Then
                     ' A badge counts as deleted when it has its own deleted_at, or when no live
                     ' user or live door references it; then the current time is reported. This
                     ' SELECT replaces saFieldValues, whatever they contain.
