@@ -20,7 +20,7 @@ Public Class XPressEntryService
             If svc.Execute(args) Then
                 ' Timeout.Infinite keeps the console process alive, because the service host and
                 ' server run on other threads.
-                Thread.Sleep(-1) 'Sleep Indefinately
+                Thread.Sleep(Timeout.Infinite) 'Sleep Indefinately
             Else
                 ConsoleWindow.SetForegroundColor(64)
                 Console.WriteLine("----------------------------------------")
