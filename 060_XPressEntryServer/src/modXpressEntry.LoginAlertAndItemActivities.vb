@@ -211,15 +211,15 @@ Partial Public Module modXpressEntry
             sAlertMsg &= vbNewLine & " - GPS Location: " & readerGPS
         End If
 
-        Dim dt = New NotifyIcon() With {
+        Dim balloon = New NotifyIcon() With {
             .Icon = System.Drawing.SystemIcons.Information,
             .Visible = True
         }
 
         ' The balloon is shown with a 5000 ms timeout before the alert is stored.
-        AddHandler dt.BalloonTipClosed, Sub(s, e) dt.Dispose()
-        AddHandler dt.BalloonTipClicked, Sub(s, e) dt.Dispose()
-        dt.ShowBalloonTip(5000, "Panic Alert", sAlertMsg, ToolTipIcon.Info)
+        AddHandler balloon.BalloonTipClosed, Sub(s, e) balloon.Dispose()
+        AddHandler balloon.BalloonTipClicked, Sub(s, e) balloon.Dispose()
+        balloon.ShowBalloonTip(5000, "Panic Alert", sAlertMsg, ToolTipIcon.Info)
         Return modAlerts.AddNewAlert("Panic Alert from reader " & sReader, CStr(sMessage), "Panic Alert", ALERT_SOURCE_TYPES.PANIC_ALERT, False, -1)
     End Function
 
