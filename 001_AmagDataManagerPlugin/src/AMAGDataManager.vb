@@ -847,7 +847,7 @@ Public Class AMAGDataManager
 
                 Dim sCustomerCodeField As String = "CustomerCode"
                 ' On HSE (edition 3), the card's customer code is held in CredentialNumber.
-                If m_iSoftwareEdition = 3 Then
+                If m_iSoftwareEdition = SOFTWARE_EDITION.HSE Then
                     sCustomerCodeField = "CredentialNumber"
                 End If
 
@@ -859,7 +859,7 @@ Public Class AMAGDataManager
                     ' SystemCode appended to the card number. CardNumber "12345" with
                     ' SystemCode "987654" gives "12345987". A system code shorter than three
                     ' characters leaves the number unchanged.
-                    If m_iSoftwareEdition = 3 AndAlso NullToInteger(dr("CardFormat"), -1) = HSE_PIV AndAlso NullToString(dr("SystemCode"), "").Length >= 3 Then
+                    If m_iSoftwareEdition = SOFTWARE_EDITION.HSE AndAlso NullToInteger(dr("CardFormat"), -1) = HSE_PIV AndAlso NullToString(dr("SystemCode"), "").Length >= 3 Then
                         sCardNumber = sCardNumber & NullToString(dr("SystemCode"), "").Substring(0, 3)
                     End If
 
@@ -1645,9 +1645,9 @@ Public Class AMAGDataManager
             Dim alParms As New List(Of DbParameter)
 
             If obj.user_id > 0 Then
-                ' m_iSoftwareEdition is compared with SOFTWARE_EDITION.HSE here and with the
-                ' literal 3 when the parameters are added. Both mean the same edition and must
-                ' stay in step, or the SQL and its parameters disagree.
+                ' m_iSoftwareEdition is compared with SOFTWARE_EDITION.HSE here and again when
+                ' the parameters are added. The two checks must stay in step, or the SQL and its
+                ' parameters disagree.
                 If m_iSoftwareEdition = SOFTWARE_EDITION.HSE Then
                     sSQL = "INSERT INTO multiMaxImport.dbo.TxnImportTable(" &
                            "TxnDateTime, " &
@@ -1732,7 +1732,7 @@ Public Class AMAGDataManager
                 alParms.Add(m_dbAMAG.NewDbParameter("DeviceType", DbType.Int32, AMAGIONetDeviceTypes.READER))
                 alParms.Add(m_dbAMAG.NewDbParameter("ResponseMnemonic", DbType.Int32, iEResponseMnemonic))
                 alParms.Add(m_dbAMAG.NewDbParameter("CardNumber", DbType.Int32, lCardNumber))
-                If m_iSoftwareEdition = 3 Then
+                If m_iSoftwareEdition = SOFTWARE_EDITION.HSE Then
                     alParms.Add(m_dbAMAG.NewDbParameter("CredentialNumber", DbType.Int32, lCredentialNumber))
                     alParms.Add(m_dbAMAG.NewDbParameter("CredentialIssueLevel", DbType.Int32, iCredentialIssueLevel))
                 Else
