@@ -452,14 +452,14 @@ Public Class JaldelixDataManager
     Private m_HttpCMMClient As HttpClient = Nothing
     Private m_APIKey As String = Nothing
     Private m_XMPServerIP As String = "localhost"
-    Private m_XMPPort As Integer = 33000
+    Private m_XMPPort As Integer = DEFAULT_SERVER_PORT
     Private m_bXMPUseHTTPS As Boolean = True
     Private m_sUsername As String = "ABC"
     Private m_sPassword As String = "1234"
     ''' <summary>
     ''' Records per REST page. Fingerprints ignore it and use 15.
     ''' </summary>
-    Private m_pageSize As Integer = 500
+    Private m_pageSize As Integer = DEFAULT_PAGE_SIZE
     Private m_accessToken As String = ""
     Private m_refreshToken As String = ""
     Private m_expiration As Date? = Nothing
@@ -467,7 +467,7 @@ Public Class JaldelixDataManager
     ''' <summary>
     ''' Milliseconds. This is used for both live and completed activity posts to panels.
     ''' </summary>
-    Private m_iPanelRequestTimeout As Integer = 2000
+    Private m_iPanelRequestTimeout As Integer = DEFAULT_PANEL_TIMEOUT
     Private m_dictCMMs As New Hashtable
     Private m_MasterCMM As CMMPanel
     Private m_sLangCode As String
@@ -771,9 +771,9 @@ Public Class JaldelixDataManager
                     Exit While
                 End If
 
-                ' 100 matches the page size in JaldelixRESTGetLogbookEntries. A short page is the
-                ' last one.
-                If logs.Count < 100 Then bHasMore = False
+                ' OCCUPANCY_PAGE_SIZE is the page size of JaldelixRESTGetLogbookEntries. A short page
+                ' is the last one.
+                If logs.Count < OCCUPANCY_PAGE_SIZE Then bHasMore = False
                 bSuccess = True
                 Try
                     Try
@@ -1300,9 +1300,9 @@ Public Class JaldelixDataManager
         Dim sRoute As String = "/Logbook/Access/List"
 
         If record > -1 AndAlso offset > -1 Then
-            ' Both parameters must be 0 or greater to page. 100 is the page length that
-            ' UpdateOccupancy tests for.
-            sRoute &= $"/record/{record}/offset/{offset}/number/{100}"
+            ' Both parameters must be 0 or greater to page. OCCUPANCY_PAGE_SIZE is the page length
+            ' that UpdateOccupancy tests for.
+            sRoute &= $"/record/{record}/offset/{offset}/number/{OCCUPANCY_PAGE_SIZE}"
         End If
         Return CType(SendRequest(HttpMethod.Get, sRoute, sErr), JArray)
     End Function
