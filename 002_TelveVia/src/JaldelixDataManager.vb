@@ -916,7 +916,7 @@ Public Class JaldelixDataManager
         Dim ar As ACTIVITY_RESULT = ACTIVITY_RESULT.GENERAL_ERROR
         Dim iDoorID As Integer = obj.door_id
         Dim oPanel As CMMPanel = Nothing
-        Dim zero2no2 = obj.zone_end_id
+        Dim iZoneEndId = obj.zone_end_id
         Dim bZone2IsFrom As Boolean = False
         ' Unlike SendLiveActivity, this loop does not stop at the first match, so the last
         ' panel that owns the door is used.
@@ -938,7 +938,7 @@ Public Class JaldelixDataManager
             Return ACTIVITY_RESULT.INVALID_DATA
         End If
         ' The activity is treated as an entry ("A0") when it ends in the door's zone 2.
-        bZone2IsFrom = arrDoors(0)("zone_2_id") = zero2no2
+        bZone2IsFrom = arrDoors(0)("zone_2_id") = iZoneEndId
 
         If oPanel Is Nothing Then
             sErr = "No CMM Panel found for door ID " & iDoorID
@@ -1489,17 +1489,17 @@ Public Class JaldelixDataManager
                                 sqlTrans = sqlConn.BeginTransaction
                             End If
                             For Each jo As JObject In oJson
-                                Dim iRow As BaseData = Nothing
+                                Dim rowData As BaseData = Nothing
                                 ' check if we have a map that uses a list
                                 If tableName = "users" Then
                                     ' The Boolean result is ignored. A user that fails to map
                                     ' comes back as Nothing and is skipped below.
-                                    MapUserData(jo, htReasons, iRow, sErr)
+                                    MapUserData(jo, htReasons, rowData, sErr)
                                 Else
                                     If mapFuncDB IsNot Nothing Then
-                                        iRow = mapFuncDB(jo, sqlConn, sqlTrans)
+                                        rowData = mapFuncDB(jo, sqlConn, sqlTrans)
                                     ElseIf mapFunction IsNot Nothing Then
-                                        iRow = mapFunction(jo)
+                                        rowData = mapFunction(jo)
                                     ElseIf mapFuncList IsNot Nothing Then
                                         Dim lstChildren = mapFuncList(jo, sqlConn, sqlTrans)
                                         If lstChildren IsNot Nothing AndAlso lstChildren.Count > 0 Then
@@ -1512,9 +1512,9 @@ Public Class JaldelixDataManager
                                         End If
                                     End If
                                 End If
-                                If iRow IsNot Nothing Then
-                                    lstData.Add(iRow)
-                                    lstAllExternalIDs.Add(New BaseData With {.external_id = iRow.external_id})
+                                If rowData IsNot Nothing Then
+                                    lstData.Add(rowData)
+                                    lstAllExternalIDs.Add(New BaseData With {.external_id = rowData.external_id})
                                 End If
                                 iCount += 1
 
@@ -2210,8 +2210,8 @@ Public Class JaldelixDataManager
 
         If objBadge("Profiles") IsNot Nothing AndAlso objBadge("Profiles").Count > 0 Then
             For Each prof As JObject In objBadge("Profiles")
-                Dim bdg As New GroupUserData()
-                bdg.group_id = g_dbConn.GetIDFromField(NullToString(prof("Name"), ""), "groups", "name", 1, False, conn, trans, False)
+                Dim groupUser As New GroupUserData()
+                groupUser.group_id = g_dbConn.GetIDFromField(NullToString(prof("Name"), ""), "groups", "name", 1, False, conn, trans, False)
                 ' The panel pads badge numbers with trailing spaces, so they are trimmed
                 ' before matching badge_no. Quotes are doubled for the SQL literal.
                 Dim sSQL As String = "SELECT users.external_id, users.id from users inner join badges " &
@@ -2219,14 +2219,14 @@ Public Class JaldelixDataManager
                                         NullToString(objBadge("Badge"), "").TrimEnd().Replace("'", "''") & "'"
                 Dim usersArr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans)
                 If usersArr IsNot Nothing AndAlso usersArr.Count > 0 Then
-                    bdg.user_id = CInt(usersArr(0)("id"))
+                    groupUser.user_id = CInt(usersArr(0)("id"))
                     ' Permanent links are keyed "<profile name>_<user external id>". Without a
                     ' matching user the link has no key and is dropped.
-                    bdg.external_id = NullToString(prof("Name"), "") & "_" & NullToString(usersArr(0)("external_id"), "")
+                    groupUser.external_id = NullToString(prof("Name"), "") & "_" & NullToString(usersArr(0)("external_id"), "")
                 End If
 
-                If Not String.IsNullOrEmpty(bdg.external_id) Then
-                    lstBd.Add(bdg)
+                If Not String.IsNullOrEmpty(groupUser.external_id) Then
+                    lstBd.Add(groupUser)
                 End If
             Next
         End If
@@ -2235,26 +2235,26 @@ Public Class JaldelixDataManager
             For Each prof As JObject In objBadge("TempProfiles")
                 ' Temporary links are added even when no user matches, and they get no
                 ' external id. Dates are copied only when Temporary is set.
-                Dim bdg As New GroupUserData()
-                bdg.group_id = g_dbConn.GetIDFromField(NullToString(prof("Name"), ""), "groups", "name", 1, False, conn, trans, False)
+                Dim groupUser As New GroupUserData()
+                groupUser.group_id = g_dbConn.GetIDFromField(NullToString(prof("Name"), ""), "groups", "name", 1, False, conn, trans, False)
                 Dim sSQL As String = "SELECT id from users inner join badges on badges.user_id = users.id where badge_no = '" &
                                         NullToString(objBadge("Badge"), "").TrimEnd().Replace("'", "''") & "'"
                 Dim usersArr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sSQL, conn, trans)
                 If usersArr IsNot Nothing AndAlso usersArr.Count > 0 Then
-                    bdg.user_id = CInt(usersArr(0)("id"))
+                    groupUser.user_id = CInt(usersArr(0)("id"))
                 End If
 
                 If NullToBoolean(prof("Temporary"), False) Then
                     If prof("ValidFrom") IsNot Nothing AndAlso prof("ValidFrom").Type <> JTokenType.Null Then
-                        bdg.activation_date = NullableToDate(prof("ValidFrom"))?.ToUniversalTime()
+                        groupUser.activation_date = NullableToDate(prof("ValidFrom"))?.ToUniversalTime()
                     End If
 
                     If prof("ValidUntil") IsNot Nothing AndAlso prof("ValidUntil").Type <> JTokenType.Null Then
-                        bdg.expiration_date = NullableToDate(prof("ValidUntil"))?.ToUniversalTime()
+                        groupUser.expiration_date = NullableToDate(prof("ValidUntil"))?.ToUniversalTime()
                     End If
                 End If
 
-                lstBd.Add(bdg)
+                lstBd.Add(groupUser)
             Next
         End If
 
