@@ -1329,8 +1329,7 @@ ORDER BY trxdateutc DESC
         'Use this to get the XML data
         Dim sXML As String = DeserializeSoftwareEventObject(obj)
 
-        Dim bRet As Boolean = ProcessXMLMessage(sXML, lst)
-        Return bRet
+        Return ProcessXMLMessage(sXML, lst)
     End Function
 
     Private Function MapXMLActivityData(ByVal xd As XDocument) As ActivityData
@@ -1413,8 +1412,7 @@ ORDER BY trxdateutc DESC
         Dim dt As DateTime = DateTime.ParseExact(sValue, sFmt, System.Globalization.CultureInfo.InvariantCulture)
 
         'Convert to local time
-        Dim result As DateTime = dt.ToLocalTime
-        Return result
+        Return dt.ToLocalTime
     End Function
     Private Function ProcessXMLMessage(sMsg As String, ByRef Lst As List(Of BaseData)) As Boolean
         Dim bRet As Boolean = True
