@@ -1978,10 +1978,10 @@ where pictures.external_id='" & sSafeUserExternalID & "' ")
                             End If
                         Next
                         If Not bDelete Then
-                            Dim bd As New PictureData
-                            bd.external_id = NullToString(r("external_id"), "")
-                            bd.deleted_at = Now.ToUniversalTime
-                            lst.Add(bd)
+                            Dim pic As New PictureData
+                            pic.external_id = NullToString(r("external_id"), "")
+                            pic.deleted_at = Now.ToUniversalTime
+                            lst.Add(pic)
                         End If
                     Next
                 End If
@@ -2001,10 +2001,10 @@ where groups_users.deleted_at IS NULL AND users.external_id='" & sSafeUserExtern
                             End If
                         Next
                         If Not bDelete Then
-                            Dim bd As New GroupUserData
-                            bd.external_id = NullToString(r("external_id"), "")
-                            bd.deleted_at = Now.ToUniversalTime
-                            lst.Add(bd)
+                            Dim groupUser As New GroupUserData
+                            groupUser.external_id = NullToString(r("external_id"), "")
+                            groupUser.deleted_at = Now.ToUniversalTime
+                            lst.Add(groupUser)
                         End If
                     Next
                 End If
@@ -2564,9 +2564,9 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
         ElseIf TypeOf (obj) Is PictureData Then
             sIDEN = ParseForNamespaceField(obj.external_id, "cn")
             If String.IsNullOrEmpty(sIDEN) Then
-                Dim td As PictureData = CType(obj, PictureData)
+                Dim pic As PictureData = CType(obj, PictureData)
                 Dim lstParams As New List(Of DbParameter)
-                lstParams.Add(g_dbConn.NewDbParameter("id", DbType.Int32, td.user_id))
+                lstParams.Add(g_dbConn.NewDbParameter("id", DbType.Int32, pic.user_id))
                 Dim sTempExternalID As String = g_dbConn.GetFieldFromDB("SELECT external_id FROM users WHERE id=@id", lstParams, "", "external_id", "")
                 sIDEN = ParseForNamespaceField(sTempExternalID, "cn")
             End If
@@ -2598,9 +2598,9 @@ where badges.deleted_at IS NULL AND users.external_id='" & sSafeUserExternalID &
         ElseIf TypeOf (obj) Is BadgeData Then
             sIDEN = obj.external_data
             If String.IsNullOrEmpty(sIDEN) Then
-                Dim td As BadgeData = CType(obj, BadgeData)
+                Dim badge As BadgeData = CType(obj, BadgeData)
                 Dim lstParams As New List(Of DbParameter)
-                lstParams.Add(g_dbConn.NewDbParameter("id", DbType.Int32, td.user_id))
+                lstParams.Add(g_dbConn.NewDbParameter("id", DbType.Int32, badge.user_id))
                 Dim sTempExternalID As String = g_dbConn.GetFieldFromDB("SELECT external_id FROM users WHERE id=@id", lstParams, "", "external_id", "")
                 sIDEN = ParseForNamespaceField(sTempExternalID, "cn")
             End If
