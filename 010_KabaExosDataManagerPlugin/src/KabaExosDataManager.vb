@@ -138,7 +138,7 @@ Public Class KabaExosDataManager
         RaiseLoggedEvent("Partial Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
         Dim bSuccess As Boolean = True
         Dim sErr As String = ""
-        bSuccess = RunPartialupdate(True, sErr)
+        bSuccess = UpdateReadersAndGroups(True, sErr)
 
         If bSuccess Then bSuccess = UpdateUsersAndBadges(True, sErr)
 
@@ -147,7 +147,7 @@ Public Class KabaExosDataManager
     End Function
 
 
-    Private Function RunPartialupdate(bPartial As Boolean, ByRef sErr As String) As Boolean
+    Private Function UpdateReadersAndGroups(bPartial As Boolean, ByRef sErr As String) As Boolean
         Dim bSuccess As Boolean = True
         bSuccess = UpdateReaders(bPartial, sErr)
         If bSuccess Then bSuccess = UpdateGroupsAndZones(0, sErr)
@@ -212,7 +212,7 @@ Public Class KabaExosDataManager
 
         RaiseLoggedEvent("Full Table Update Begin:  " & Now.ToLongTimeString, Logging.LOG_TYPE.INFORMATION)
 
-        bSuccess = RunPartialupdate(False, sErr)
+        bSuccess = UpdateReadersAndGroups(False, sErr)
 
         If bSuccess Then bSuccess = UpdateUsersAndBadges(False, sErr)
 
@@ -509,7 +509,7 @@ Public Class KabaExosDataManager
     End Function
 
     Private Function MapGroupUserData(ByVal jObj As JObject, htGroups As Hashtable) As GroupUserData
-        Dim groupReader As New GroupUserData
+        Dim groupUser As New GroupUserData
 
 
         Dim slinked_groupid As String = ""
@@ -528,12 +528,12 @@ Public Class KabaExosDataManager
         ElseIf Not htGroups.ContainsKey(slinked_groupid) Then
             Return Nothing
         Else
-            groupReader.group_id = htGroups(slinked_groupid)
-            groupReader.external_id = jObj("credentialID").ToString & "_" & slinked_groupid
+            groupUser.group_id = htGroups(slinked_groupid)
+            groupUser.external_id = jObj("credentialID").ToString & "_" & slinked_groupid
         End If
 
 
-        Return groupReader
+        Return groupUser
 
     End Function
 
