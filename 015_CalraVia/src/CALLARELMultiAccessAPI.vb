@@ -228,8 +228,7 @@ Public Class CALLARELMultiAccessAPI
     'Format in ISO 8601
     Private Function formatactivitytimestamp(timestamp As Date)
         'Timestamp format from live data is as follows "2023-08-24T17:40:13.889011Z"
-        Dim initalString = timestamp.ToLocalTime().ToString("yyyy-MM-ddTHH:mm:ss.fffffffzzz")
-        Return initalString
+        Return timestamp.ToLocalTime().ToString("yyyy-MM-ddTHH:mm:ss.fffffffzzz")
     End Function
 
     Public Function AddActivity(ad As Ralvaria.Models.ActivityData, ByRef sErr As String) As ACTIVITY_RESULT
