@@ -604,8 +604,8 @@ Public Class PacomGMSDataManager
                 Next
 
                 For Each pass As Passport In lstTimeZones
-                    Dim tFullit As Timezone = CardAccess.TimeZones.GetTimezoneById(pass.ID)
-                    Dim lstUnwindedIntervals As List(Of BaseData) = MapTimezoneIntervalData(tFullit, htTimezones, bRet)
+                    Dim passTimezone As Timezone = CardAccess.TimeZones.GetTimezoneById(pass.ID)
+                    Dim lstUnwindedIntervals As List(Of BaseData) = MapTimezoneIntervalData(passTimezone, htTimezones, bRet)
                     If bRet Then
                         lstAllTimeZoneIntervals.AddRange(lstUnwindedIntervals)
                     End If
@@ -718,10 +718,10 @@ Public Class PacomGMSDataManager
             End If
 
             For Each drgrp As DataRow In dstb.Tables(0).Rows
-                Dim groups As GroupReaderData = CType(MapGroupReaders(drgrp, htGroups, htReaders, htTimezones, bRet), GroupReaderData)
-                If Not groups Is Nothing Then
+                Dim groupReader As GroupReaderData = CType(MapGroupReaders(drgrp, htGroups, htReaders, htTimezones, bRet), GroupReaderData)
+                If Not groupReader Is Nothing Then
                     If bRet Then
-                        lstGroupsReaders.Add(groups)
+                        lstGroupsReaders.Add(groupReader)
                     End If
                 End If
             Next
@@ -798,9 +798,9 @@ Public Class PacomGMSDataManager
 
             If dstb IsNot Nothing AndAlso dstb.Tables(0).Rows.Count > 0 Then
                 For Each drRow As DataRow In dstb.Tables(0).Rows
-                    Dim badges As BaseData = MapBadgeTypeData(drRow)
-                    If Not badges Is Nothing Then
-                        lstBadgeTypes.Add(badges)
+                    Dim badgeType As BaseData = MapBadgeTypeData(drRow)
+                    If Not badgeType Is Nothing Then
+                        lstBadgeTypes.Add(badgeType)
                     End If
                 Next
             Else
@@ -820,9 +820,9 @@ Public Class PacomGMSDataManager
             End If
 
             For Each drRow As DataRow In dstb.Tables(0).Rows
-                Dim badges As BaseData = MapBadgeData(drRow, htUsers, htBadgeTypes)
-                If Not badges Is Nothing Then
-                    lstBadges.Add(badges)
+                Dim badge As BaseData = MapBadgeData(drRow, htUsers, htBadgeTypes)
+                If Not badge Is Nothing Then
+                    lstBadges.Add(badge)
                 End If
             Next
 
@@ -924,7 +924,7 @@ Public Class PacomGMSDataManager
     End Function
 
     Private Function MapPicture(dr As DataRow) As PictureData
-        Dim sReturnText As PictureData = Nothing
+        Dim pic As PictureData = Nothing
         Dim bytes As Byte() = Nothing
         Dim cardInfo As Pacom.GMS_API.AccessControl.AccessCard.CardInfo = m_clientContext.AccessCards.GetCardInfo(New Pacom.GMS_API.AccessControl.CardUniqueID(dr.Item("formattedCardNumber").ToString))
         If cardInfo IsNot Nothing Then
@@ -932,14 +932,14 @@ Public Class PacomGMSDataManager
                   New Pacom.GMS_API.AccessControl.Cardholder.CardholderID(cardInfo.CardID))
             Dim dtModified As DateTime
             If imageFile.RetrieveFileBytes(DateTime.MinValue, dtModified, bytes) = 0 Then
-                sReturnText = New PictureData()
-                sReturnText.external_id = NullToString(dr("formattedCardNumber"), "")
-                sReturnText.external_data = NullToString(dr("CardNumber"), "")
-                sReturnText.picture = bytes
-                sReturnText.employee_no = NullToString(dr("PersonalID"), "")
+                pic = New PictureData()
+                pic.external_id = NullToString(dr("formattedCardNumber"), "")
+                pic.external_data = NullToString(dr("CardNumber"), "")
+                pic.picture = bytes
+                pic.employee_no = NullToString(dr("PersonalID"), "")
             End If
         End If
-        Return sReturnText
+        Return pic
     End Function
 
     Private Function MapGroupData(dr As DataRow) As BaseData
@@ -993,21 +993,21 @@ Public Class PacomGMSDataManager
                     Next
 
                     For Each itm As KeyValuePair(Of String, String) In timelist
-                        Dim objTimeZone As New TimezoneIntervalData
-                        objTimeZone.external_id = t.Name & "_" & itm.Key
-                        objTimeZone.external_data = t.Name
-                        objTimeZone.timezone_id = iExternaltimeZoneId
+                        Dim objTimezoneInterval As New TimezoneIntervalData
+                        objTimezoneInterval.external_id = t.Name & "_" & itm.Key
+                        objTimezoneInterval.external_data = t.Name
+                        objTimezoneInterval.timezone_id = iExternaltimeZoneId
                         Dim arrTimes() As String = itm.Key.Split("-"c)
-                        objTimeZone.start_time = DateTime.Parse("1970-01-01 " & arrTimes(0))
-                        objTimeZone.end_time = DateTime.Parse("1970-01-01 " & arrTimes(1))
-                        objTimeZone.monday = itm.Value.Contains("Monday")
-                        objTimeZone.tuesday = itm.Value.Contains("Tuesday")
-                        objTimeZone.wednesday = itm.Value.Contains("Wednesday")
-                        objTimeZone.thursday = itm.Value.Contains("Thursday")
-                        objTimeZone.friday = itm.Value.Contains("Friday")
-                        objTimeZone.saturday = itm.Value.Contains("Saturday")
-                        objTimeZone.sunday = itm.Value.Contains("Sunday")
-                        objTimezones.Add(objTimeZone)
+                        objTimezoneInterval.start_time = DateTime.Parse("1970-01-01 " & arrTimes(0))
+                        objTimezoneInterval.end_time = DateTime.Parse("1970-01-01 " & arrTimes(1))
+                        objTimezoneInterval.monday = itm.Value.Contains("Monday")
+                        objTimezoneInterval.tuesday = itm.Value.Contains("Tuesday")
+                        objTimezoneInterval.wednesday = itm.Value.Contains("Wednesday")
+                        objTimezoneInterval.thursday = itm.Value.Contains("Thursday")
+                        objTimezoneInterval.friday = itm.Value.Contains("Friday")
+                        objTimezoneInterval.saturday = itm.Value.Contains("Saturday")
+                        objTimezoneInterval.sunday = itm.Value.Contains("Sunday")
+                        objTimezones.Add(objTimezoneInterval)
                     Next
                 Next
             End If
