@@ -100,8 +100,7 @@ Public Class VerkadaDataManager
 
     Public Overrides Function ShowSettingsForm() As DialogResult
         Dim frm As New frmVerkadaDataManager
-        Dim res As DialogResult = frm.ShowVerkadaDataSetup(m_htSettings, g_dbConn)
-        Return res
+        Return frm.ShowVerkadaDataSetup(m_htSettings, g_dbConn)
     End Function
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
