@@ -409,9 +409,9 @@ Public Class VerkadaDataManager
                         iNumDoors += 1
                         For Each curJSONDoor As JObject In jResp
                             If curJSONDoor IsNot Nothing Then
-                                Dim doour As DoorData = MapDoors(curJSONDoor)
-                                If doour IsNot Nothing Then
-                                    lstDoors.Add(doour)
+                                Dim door As DoorData = MapDoors(curJSONDoor)
+                                If door IsNot Nothing Then
+                                    lstDoors.Add(door)
                                 End If
 
                                 Dim reader As ReaderData = MapReaderFromDoor(curJSONDoor)
@@ -419,7 +419,7 @@ Public Class VerkadaDataManager
                                     lstReaders.Add(reader)
                                 End If
                                 reader.lstDependencies.Add(New BaseDataDependency("external_entry_reader_id",
-                                                                                doour,
+                                                                                door,
                                                                                 ""))
                             End If
                         Next
@@ -538,9 +538,9 @@ Public Class VerkadaDataManager
 
             'get groupid ,external_data from database
             Dim sSQLgroupid As String = "Select external_id, id, external_data FROM groups WHERE external_id Is Not NULL "
-            Dim dtgroddt As DataTable = g_dbConn.GetDataTableBySQL(sSQLgroupid, dbConn, Nothing)
-            If dtgroddt IsNot Nothing AndAlso dtgroddt.Rows.Count > 0 Then
-                For Each dr As DataRow In dtgroddt.Rows
+            Dim dtGroups As DataTable = g_dbConn.GetDataTableBySQL(sSQLgroupid, dbConn, Nothing)
+            If dtGroups IsNot Nothing AndAlso dtGroups.Rows.Count > 0 Then
+                For Each dr As DataRow In dtGroups.Rows
                     Dim grp As New GroupData
                     grp.id = NullToInteger(dr("id"))
                     grp.external_data = NullToString(dr("external_data"))
