@@ -5,9 +5,9 @@ Public Class SQLImportDataManager
     Inherits DataManagerBase.cBaseDataManager
 
     ' below are settings needed for data manager
-    Protected m_sFullImportID As Integer = -1
-    Protected m_sPartialImportID As Integer = -1
-    Protected m_sActivityImportID As Integer = -1
+    Protected m_iFullImportID As Integer = -1
+    Protected m_iPartialImportID As Integer = -1
+    Protected m_iActivityImportID As Integer = -1
 
     Public Sub New()
     End Sub
@@ -20,9 +20,9 @@ Public Class SQLImportDataManager
         Try
             ' Only the full import's connection is tested, and its ID is re-read from the settings
             ' first.
-            m_sFullImportID = m_htSettings("full_import_name")
+            m_iFullImportID = m_htSettings("full_import_name")
 
-            Return RunTestConnect(m_sFullImportID)
+            Return RunTestConnect(m_iFullImportID)
 
         Catch ex As Exception
             sErr = "Error Connecting to Import: " & sErr
@@ -33,9 +33,9 @@ Public Class SQLImportDataManager
         ' The three IDs below are read from m_htSettings after the base call, not from ht. Each
         ' value is stored in an Integer field, so it must convert to an integer.
         MyBase.SetSettings(ht, dbConn)
-        m_sFullImportID = m_htSettings("full_import_name")
-        m_sPartialImportID = m_htSettings("partial_import_name")
-        m_sActivityImportID = m_htSettings("activity_import_name")
+        m_iFullImportID = m_htSettings("full_import_name")
+        m_iPartialImportID = m_htSettings("partial_import_name")
+        m_iActivityImportID = m_htSettings("activity_import_name")
     End Sub
 
     Public Overrides Function ShowSettingsForm() As System.Windows.Forms.DialogResult
@@ -45,29 +45,29 @@ Public Class SQLImportDataManager
     End Function
 
     Public Overrides Function UpdateActivities(ByVal sender As Object) As Boolean
-        If String.IsNullOrEmpty(m_sActivityImportID) Then Return False
+        If String.IsNullOrEmpty(m_iActivityImportID) Then Return False
         ' Begin and Finish are logged whatever the outcome. Success or failure is logged inside
         ' RunImportByID.
-        RaiseLoggedEvent("Activity Update Begin: " & m_sActivityImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
-        Dim bSuccess = RunImportByID(m_sActivityImportID)
-        RaiseLoggedEvent("Activity Update Finish: " & m_sActivityImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        RaiseLoggedEvent("Activity Update Begin: " & m_iActivityImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        Dim bSuccess = RunImportByID(m_iActivityImportID)
+        RaiseLoggedEvent("Activity Update Finish: " & m_iActivityImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
         Return bSuccess
     End Function
 
     Public Overrides Function UpdatePartialTables(ByVal sender As Object) As Boolean
-        If String.IsNullOrEmpty(m_sPartialImportID) Then Return False
-        RaiseLoggedEvent("Partial Table Update Begin: " & m_sPartialImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
-        Dim bSuccess = RunImportByID(m_sPartialImportID)
-        RaiseLoggedEvent("Partial Table Update Finish: " & m_sPartialImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        If String.IsNullOrEmpty(m_iPartialImportID) Then Return False
+        RaiseLoggedEvent("Partial Table Update Begin: " & m_iPartialImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        Dim bSuccess = RunImportByID(m_iPartialImportID)
+        RaiseLoggedEvent("Partial Table Update Finish: " & m_iPartialImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
         Return bSuccess
     End Function
 
     Public Overrides Function UpdateTables(ByVal sender As Object) As Boolean
         ' full table import if settings say
-        If String.IsNullOrEmpty(m_sFullImportID) Then Return False
-        RaiseLoggedEvent("Full Table Update Begin: " & m_sFullImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
-        Dim bSuccess = RunImportByID(m_sFullImportID)
-        RaiseLoggedEvent("Full Table Update Finish: " & m_sFullImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        If String.IsNullOrEmpty(m_iFullImportID) Then Return False
+        RaiseLoggedEvent("Full Table Update Begin: " & m_iFullImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
+        Dim bSuccess = RunImportByID(m_iFullImportID)
+        RaiseLoggedEvent("Full Table Update Finish: " & m_iFullImportID & " " & Now().ToLongTimeString, Logging.LOG_TYPE.WARNING)
         Return bSuccess
     End Function
 

@@ -24,13 +24,13 @@ Public Class RS2DataManager
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
 
-        If String.IsNullOrEmpty(m_sActivityImportID) Then Return False
+        If String.IsNullOrEmpty(m_iActivityImportID) Then Return False
 
-        RaiseLoggedEvent(String.Concat("Activity Update Begin: ", CStr(m_sActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Activity Update Begin: ", CStr(m_iActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
-        If Not String.IsNullOrEmpty(m_sActivityImportID) Then RunImportByID(m_sActivityImportID)
+        If Not String.IsNullOrEmpty(m_iActivityImportID) Then RunImportByID(m_iActivityImportID)
 
-        RaiseLoggedEvent(String.Concat("Activity Update Finish: ", CStr(m_sActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        RaiseLoggedEvent(String.Concat("Activity Update Finish: ", CStr(m_iActivityImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
         Return True
 
@@ -40,12 +40,12 @@ Public Class RS2DataManager
 
         Dim ret As Boolean = False
 
-        RaiseLoggedEvent(String.Concat("Full Table Update Begin: ", CStr(m_sFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
-        If Not String.IsNullOrEmpty(m_sFullImportID) Then ret = RunImportByID(m_sFullImportID)
+        RaiseLoggedEvent(String.Concat("Full Table Update Begin: ", CStr(m_iFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        If Not String.IsNullOrEmpty(m_iFullImportID) Then ret = RunImportByID(m_iFullImportID)
         ' The partial import runs only after a successful full import. Because ret starts False, a
         ' missing full import also skips it.
-        If ret AndAlso Not String.IsNullOrEmpty(m_sPartialImportID) AndAlso m_sPartialImportID <> -1 Then ret = RunImportByID(m_sPartialImportID)
-        RaiseLoggedEvent(String.Concat("Full Table Update Finish: ", CStr(m_sFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
+        If ret AndAlso Not String.IsNullOrEmpty(m_iPartialImportID) AndAlso m_iPartialImportID <> -1 Then ret = RunImportByID(m_iPartialImportID)
+        RaiseLoggedEvent(String.Concat("Full Table Update Finish: ", CStr(m_iFullImportID), " ", Now.ToLongTimeString), Logging.LOG_TYPE.INFORMATION)
 
         Return ret
 
@@ -194,9 +194,9 @@ Public Class RS2DataManager
 
         ' These three are read without a key check. The settings below keep their defaults when
         ' their key is absent.
-        m_sFullImportID = m_htSettings("full_import_name")
-        m_sPartialImportID = m_htSettings("partial_import_name")
-        m_sActivityImportID = m_htSettings("activity_import_name")
+        m_iFullImportID = m_htSettings("full_import_name")
+        m_iPartialImportID = m_htSettings("partial_import_name")
+        m_iActivityImportID = m_htSettings("activity_import_name")
 
         If m_htSettings.ContainsKey("server") Then m_sServerName = m_htSettings("server")
         If m_htSettings.ContainsKey("sites") Then m_sSitesList = m_htSettings("sites")
@@ -212,7 +212,7 @@ Public Class RS2DataManager
     Public Overrides Function ShowSettingsForm() As System.Windows.Forms.DialogResult
 
         Dim frm As New frmRS2DataManager
-        Return frm.ShowSQLImportDataSetup(m_htSettings, g_dbConn, Nothing)
+        Return frm.ShowRS2DataSetup(m_htSettings, g_dbConn, Nothing)
 
     End Function
 
