@@ -25,7 +25,7 @@ Public Class frmRS2DataManager
     ''' <summary>
     ''' Shows the form modally and returns the caller's table replaced by the one the form built.
     ''' </summary>
-    Public Function ShowSQLImportDataSetup(ByRef htOptions As Hashtable, db As cDb, Optional headerText As String = Nothing) As DialogResult
+    Public Function ShowRS2DataSetup(ByRef htOptions As Hashtable, db As cDb, Optional headerText As String = Nothing) As DialogResult
 
         m_headerText = headerText
         m_dbConn = db
