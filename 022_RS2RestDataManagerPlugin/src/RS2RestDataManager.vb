@@ -1227,11 +1227,11 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
                                 Dim r As ReaderData = MapReaderData(item)
                                 If r IsNot Nothing Then
                                     lstReaders.Add(r)
-                                    Dim m As DoorData = MapDoorFromReader(item)
-                                    If m IsNot Nothing Then
-                                        lstDoors.Add(m)
+                                    Dim door As DoorData = MapDoorFromReader(item)
+                                    If door IsNot Nothing Then
+                                        lstDoors.Add(door)
                                     End If
-                                    r.lstDependencies.Add(New BaseDataDependency("external_entry_reader_id", m, ""))
+                                    r.lstDependencies.Add(New BaseDataDependency("external_entry_reader_id", door, ""))
                                 End If
                             End If
                         Next
