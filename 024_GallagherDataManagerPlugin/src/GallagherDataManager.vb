@@ -1516,7 +1516,7 @@ Public Class GallagherDataManager
                             Dim sBadgeURL As String = (jo("href"))
                             ' 6 is the length of "cards/", so only the text after it is kept. For
                             ' example, ".../cards/abc" gives "abc".
-                            Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sBadgeURL.ToString.Substring(sBadgeURL.IndexOf("cards/") + 6)
+                            Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sBadgeURL.Substring(sBadgeURL.IndexOf("cards/") + 6)
                             If sType = "add" Then
                                 badge.external_id = sBadgeExtenalID
                                 badge.user_id = htUsers(sExternalUserID)
@@ -1587,7 +1587,7 @@ Public Class GallagherDataManager
                             For Each jo As JObject In oldValues("cards")
                                 Dim badge2 As Ralvaria.Models.BadgeData = New Ralvaria.Models.BadgeData
                                 Dim sBadgeURL As String = (jo("href"))
-                                Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sBadgeURL.ToString.Substring(sBadgeURL.IndexOf("cards/") + 6)
+                                Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sBadgeURL.Substring(sBadgeURL.IndexOf("cards/") + 6)
                                 Dim sBadgeNumber As String = jo("number")
                                 badge2.external_id = sBadgeExtenalID
                                 ' An old card is removed only when it is absent from the new card
@@ -2007,7 +2007,7 @@ Public Class GallagherDataManager
                         sUserID = GetExternalIDPrefix() & jObj("id").ToString
                         badgeEntity.badge_no = jItem("number")
                         Dim sHref As String = (jItem("href"))
-                        Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sHref.ToString.Substring(sHref.IndexOf("cards/") + 6)
+                        Dim sBadgeExtenalID As String = GetExternalIDPrefix() & sHref.Substring(sHref.IndexOf("cards/") + 6)
                         badgeEntity.external_id = sBadgeExtenalID
                         badgeEntity.user_id = htUsers(sUserID)
                         Dim badgeTypeSegments As String() = CStr(DirectCast(jItem("type"), JObject)("href")).Split("/"c)
