@@ -87,8 +87,8 @@ Public Class GallagherDataManager
     End Sub
 
     Public Overrides Function ShowSettingsForm() As DialogResult
-        Dim frmXPE As New frmGallagherDataManager
-        Return frmXPE.ShowSampleDataSetup(m_htSettings, g_dbConn)
+        Dim frm As New frmGallagherDataManager
+        Return frm.ShowGallagherDataSetup(m_htSettings, g_dbConn)
     End Function
 
     Public Overrides Function UpdateOccupancy(sender As Object) As Boolean

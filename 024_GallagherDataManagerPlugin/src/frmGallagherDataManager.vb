@@ -13,7 +13,7 @@ Public Class frmGallagherDataManager
     Private Const DEFAULT_HOSTNAME As String = "localhost"
     Private Const DEFAULT_PORT As String = "8904"
 
-    Private Sub frmSampleDataManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmGallagherDataManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim hTCustomFields As New Hashtable
 
@@ -74,7 +74,7 @@ Public Class frmGallagherDataManager
 
         Dim udfList As New List(Of UDFData)
         Dim udfSQL = "SELECT * FROM udfs WHERE deleted_at IS NULL"
-        ' m_dbConn is set only by ShowSampleDataSetup. Showing the form any other way leaves it
+        ' m_dbConn is set only by ShowGallagherDataSetup. Showing the form any other way leaves it
         ' Nothing here.
         Dim udfTable = m_dbConn.GetDataTableBySQL(udfSQL, Nothing, Nothing, "")
         If udfTable IsNot Nothing Then
@@ -186,12 +186,12 @@ Public Class frmGallagherDataManager
     ''' m_htOptions, closing without OK returns the control values as they were at load or at the
     ''' last test.
     ''' </summary>
-    Public Function ShowSampleDataSetup(ByRef htOptions As Hashtable, db As cDb) As Windows.Forms.DialogResult
+    Public Function ShowGallagherDataSetup(ByRef htOptions As Hashtable, db As cDb) As Windows.Forms.DialogResult
 
         m_htOptions = htOptions
         m_dbConn = db
 
-        ShowSampleDataSetup = Me.ShowDialog
+        ShowGallagherDataSetup = Me.ShowDialog
         htOptions = m_htOptions
 
     End Function
