@@ -221,7 +221,7 @@ Public Class frmSetupSSLCertificate
         sl = ItemWithID.GetComboIDValue(cboStoreLocation, StoreLocation.CurrentUser)
         sn = ItemWithID.GetComboIDValue(cboStoreName, StoreName.My)
 
-        Dim SelectedCaaS As X509Certificate2 = Nothing
+        Dim selectedCert As X509Certificate2 = Nothing
         Dim storeMy As X509Store = New X509Store(sn, sl)
         storeMy.Open(OpenFlags.ReadOnly)
         ' SingleSelection allows at most one certificate; the collection is empty if the user
@@ -231,16 +231,16 @@ Public Class frmSetupSSLCertificate
                                                                                                  "Please",
                                                                                                  X509SelectionFlag.SingleSelection)
         If fcollection.Count > 0 Then
-            SelectedCaaS = fcollection(0)
+            selectedCert = fcollection(0)
         End If
         ' Closed only after the picker returns, because the picker reads from this store's
         ' collection.
         storeMy.Close()
-        If SelectedCaaS IsNot Nothing Then
+        If selectedCert IsNot Nothing Then
             ' A thumbprint search finds exactly the picked certificate; the location and store
             ' combos already point at the store it came from.
             _SearchType = X509FindType.FindByThumbprint
-            _SearchValue = SelectedCaaS.Thumbprint
+            _SearchValue = selectedCert.Thumbprint
             ItemWithID.SetComboEntry(cboSearchType, _SearchType, False)
             txtSearchValue.Text = _SearchValue
             LookupCurrentSSLCert()
