@@ -93,14 +93,14 @@ Public Class GalaxyDataManager
             ' Badge external ids are built as CARD_ID & "_" & EMPLOYEE_ID, so the first part is
             ' the card. "1234_56" gives 1234. A part that is not numeric throws here and is
             ' reported as an error by the outer Catch.
-            Dim sCardNumber As Integer = RemoveDMPrefix(sExternalId).Split("_")(0)
-            Dim sReaderNumber As Integer = -1
+            Dim iCardNumber As Integer = RemoveDMPrefix(sExternalId).Split("_")(0)
+            Dim iReaderNumber As Integer = -1
             ' The entry reader is used when the activity ends in the door's second zone; otherwise
             ' the exit reader is used. -1 stands for a missing reader.
             If (NullToInteger(dr(0)("door_zone_2_id"), -1) = NullToInteger(dr(0)("ba_zone_end_id"), -1)) Then
-                sReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("entry_reader_external_id"), "")), -1)
+                iReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("entry_reader_external_id"), "")), -1)
             Else
-                sReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("exit_reader_external_id"), "")), -1)
+                iReaderNumber = NullToInteger(RemoveDMPrefix(NullToString(dr(0)("exit_reader_external_id"), "")), -1)
             End If
             Dim bRecordGranted As Boolean = Ralvaria.Utilities.modGeneral.NullToBoolean(dr(0)("entry_granted"))
             Dim dtTime As DateTime = NullToDate(dr(0)("timestamp"))
@@ -116,11 +116,11 @@ Public Class GalaxyDataManager
                 iTransactionCode = Models.modXPEModelDataTypes.ACTIVITY_RESULT.RESULT_ACCESS_DENIED_BY_CARD
             End If
 
-            RaiseLoggedEvent($"Sending Galaxy Activity. {vbCrLf}EMPLOYEE_ID: {sEmployeeNo}{vbCrLf}CARD_ID: {sCardNumber}{vbCrLf}READER_ID: {sReaderNumber}{vbCrLf}TRANSACTION_CODE: {iTransactionCode}{vbCrLf}SEQUENCE_NUMBER: {obj.id}{vbCrLf}TIME: {sEventTime}", Logging.LOG_TYPE.VERBOSE)
+            RaiseLoggedEvent($"Sending Galaxy Activity. {vbCrLf}EMPLOYEE_ID: {sEmployeeNo}{vbCrLf}CARD_ID: {iCardNumber}{vbCrLf}READER_ID: {iReaderNumber}{vbCrLf}TRANSACTION_CODE: {iTransactionCode}{vbCrLf}SEQUENCE_NUMBER: {obj.id}{vbCrLf}TIME: {sEventTime}", Logging.LOG_TYPE.VERBOSE)
 
             Try
                 ' The activity id is passed as the sequence number.
-                bReturn = cGalaxy.SendActivity(sEmployeeNo, sCardNumber, sReaderNumber, dtTime, iTransactionCode, obj.id, sErr)
+                bReturn = cGalaxy.SendActivity(sEmployeeNo, iCardNumber, iReaderNumber, dtTime, iTransactionCode, obj.id, sErr)
             Catch ex As Exception
                 sErr = "Error Sending Galaxy Activity:" & ex.Message
                 Return 0 - 1 'future development to score activity rejection return codes. 
@@ -456,9 +456,9 @@ Public Class GalaxyDataManager
                 conn.Open()
                 'Process Timezones
                 For Each r As DataRow In dtGData.Rows
-                    Dim zone As Models.TimezoneData = GalaxyMapTimeZone(r)
-                    If zone IsNot Nothing Then
-                        newTimezones.Add(zone)
+                    Dim timezone As Models.TimezoneData = GalaxyMapTimeZone(r)
+                    If timezone IsNot Nothing Then
+                        newTimezones.Add(timezone)
                     End If
                 Next
 
@@ -633,9 +633,9 @@ Public Class GalaxyDataManager
 
                 For Each drTable1 As DataRow In dtGDataCardHolderGroups.Rows
                     ' A link whose group or user has no local row is dropped.
-                    Dim user As Models.GroupUserData = GalaxyMapGroupUser(drTable1, conn, trans)
-                    If user IsNot Nothing Then
-                        newList.Add(user)
+                    Dim groupUser As Models.GroupUserData = GalaxyMapGroupUser(drTable1, conn, trans)
+                    If groupUser IsNot Nothing Then
+                        newList.Add(groupUser)
                     End If
                 Next
                 bSuccess = True
@@ -1240,10 +1240,10 @@ Public Class GalaxyDataManager
                 Dim first_name As String = NullToString(r("first_name"), "")
 
                 Dim sCardNumberStr As String = NullToString(r("badge_no"), "")
-                Dim sCardNumber As Integer = -1
+                Dim iCardNumber As Integer = -1
                 ' The procedure takes the card number as an Int32, so a number that does not parse
                 ' is skipped rather than sent.
-                If (int32.TryParse(sCardNumberStr, sCardNumber) = False) Then
+                If (int32.TryParse(sCardNumberStr, iCardNumber) = False) Then
                     RaiseLoggedEvent("Badge #" & sCardNumberStr & " Name: " & first_name & " " & last_name & " has a non numeric badge number.  Badge skipped.", Logging.LOG_TYPE.WARNING)
                     _dtLastPushedBadge = NullToDate(r("updated_at"))
                     Continue For
@@ -1273,7 +1273,7 @@ Public Class GalaxyDataManager
 
                 Dim CardParameters As New List(Of GalaxyAPIDBParameter)
                 CardParameters.Add(New GalaxyAPIDBParameter("@COMMON_ID", SqlDbType.NVarChar, common_id, 1, -1))
-                CardParameters.Add(New GalaxyAPIDBParameter("@ID_CODE", SqlDbType.Int, sCardNumber, 1, -1))
+                CardParameters.Add(New GalaxyAPIDBParameter("@ID_CODE", SqlDbType.Int, iCardNumber, 1, -1))
                 CardParameters.Add(New GalaxyAPIDBParameter("@FACILITY_CODE", SqlDbType.Int, iFacilityCode, 1, -1))
                 CardParameters.Add(New GalaxyAPIDBParameter("@CARD_TECHNOLOGY", SqlDbType.SmallInt, CardTechnology, 1, -1))
                 CardParameters.Add(New GalaxyAPIDBParameter("@ACTIVE_DATE", SqlDbType.DateTime2, ActivateDate, 1, -1))
@@ -1292,7 +1292,7 @@ Public Class GalaxyDataManager
                 End If
 
                 If Not (bSuccess) Then
-                    sError = sError & vbCrLf & "Badge Number- " & sCardNumber
+                    sError = sError & vbCrLf & "Badge Number- " & iCardNumber
                     RaiseLoggedEvent("Failed to add badge to Galaxy: " & sError, Logging.LOG_TYPE.ERROR)
                     Exit For ' when an SP fails don't keep running to the end. 
                 Else
@@ -1363,8 +1363,8 @@ Public Class GalaxyDataManager
                 Dim common_id As String = NullToString(r("common_id"), "")
                 Dim sCardNumStr As String = NullToString(r("badge_no"), "")
                 Dim iFC As Integer = NullToInteger(r("facility_code"), 0)
-                Dim sCardNumber As Integer = -1
-                If (int32.TryParse(sCardNumStr, sCardNumber) = False) Then
+                Dim iCardNumber As Integer = -1
+                If (int32.TryParse(sCardNumStr, iCardNumber) = False) Then
                     RaiseLoggedEvent("Badge #" & sCardNumStr & " has a non numeric badge number.  Badge marked for delete skipped.", Logging.LOG_TYPE.WARNING)
                     _dtLastDeletedBadge = NullToDate(r("deleted_at"))
                     Continue For
@@ -1378,7 +1378,7 @@ Public Class GalaxyDataManager
 
                 Dim listParameters As New List(Of GalaxyAPIDBParameter)
                 listParameters.Add(New GalaxyAPIDBParameter("@COMMON_ID", SqlDbType.NVarChar, common_id, 1, -1))
-                listParameters.Add(New GalaxyAPIDBParameter("@CARD_ID", SqlDbType.Int, sCardNumber, 1, -1))
+                listParameters.Add(New GalaxyAPIDBParameter("@CARD_ID", SqlDbType.Int, iCardNumber, 1, -1))
                 listParameters.Add(New GalaxyAPIDBParameter("@FACILITY_CODE", SqlDbType.Int, iFC, 1, -1))
 
                 Dim iExecuteResult As Integer = cGalaxy.ExecuteStoredProcedure(_SP_DELETE_Card, listParameters, sError)
