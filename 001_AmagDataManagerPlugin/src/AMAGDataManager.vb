@@ -1922,7 +1922,7 @@ Public Class AMAGDataManager
         Dim sErr As String = ""
         Dim loc As New UserLastZoneData
 
-        Dim sTxnID As Integer = dr("TxnID")
+        Dim iTxnID As Integer = dr("TxnID")
         Dim iBadgeId As Integer = -1
 
         If NullToInteger(dr("ResponseMnemonic"), -1) <> ResponseMnemonic.DoorEntry Then
@@ -1973,8 +1973,8 @@ Public Class AMAGDataManager
             Return Nothing
         End If
 
-        If m_LastTxn < sTxnID Then
-            m_LastTxn = sTxnID
+        If m_LastTxn < iTxnID Then
+            m_LastTxn = iTxnID
         End If
 
         Return loc

@@ -746,12 +746,12 @@ Public Class JaldelixDataManager
         Dim sErr As String = ""
         Dim bSuccess As Boolean = True
         Dim bHasMore As Boolean = True
-        Dim sAllUserLastZones As List(Of BaseData)
+        Dim lstAllUserLastZones As List(Of BaseData)
 
         Dim nextPosition As Integer
         Dim offset As Integer
 
-        sAllUserLastZones = New List(Of BaseData)
+        lstAllUserLastZones = New List(Of BaseData)
         nextPosition = m_iOccupancyPosition.Item1
         offset = m_iOccupancyPosition.Item2
 
@@ -791,7 +791,7 @@ Public Class JaldelixDataManager
                             End If
                             If log.ContainsKey("Offset") AndAlso log("Offset").Type <> JTokenType.Null Then offset = NullToInteger(log("Offset"), -1)
                             Dim userLast = DirectCast(MapUserLastZoneData(log, sqlConn, sqlTrans), UserLastZoneData)
-                            sAllUserLastZones.Add(userLast)
+                            lstAllUserLastZones.Add(userLast)
                             ' Processing stops at the first entry that moves past the starting
                             ' record, or at the end of the logbook. The offset then restarts
                             ' at 0 for the new record.
@@ -817,11 +817,11 @@ Public Class JaldelixDataManager
                 ' Math.Max keeps the position from ever moving backwards.
                 nextPosition = Math.Max(currentPosition, nextPosition)
 
-                If sAllUserLastZones.Count > 0 Then
+                If lstAllUserLastZones.Count > 0 Then
                     ' Zones are raised page by page. The position is saved only after the
                     ' loop, so a later failure pulls these entries again on the next run.
-                    RaiseUsersLastZoneUpdated(sAllUserLastZones, False)
-                    sAllUserLastZones.Clear()
+                    RaiseUsersLastZoneUpdated(lstAllUserLastZones, False)
+                    lstAllUserLastZones.Clear()
                 End If
             End While
         Catch ex As Exception

@@ -1297,11 +1297,11 @@ ORDER BY trxdateutc DESC
         'Call this once to get a pull a UDF list and set was UDF is turned on for this DB
         Dim sQueryPrefix As String = "include_udf=true&"
         Try
-            Dim sTempNode As XmlDocument
-            sTempNode = GetAvigilonAPIData("/identities.xml?" & sQueryPrefix & "adv_search_and_or=%7C&adv_search_cnt=1&adv_search_exec_search=true&adv_search_field_0=&adv_search_field_1=&adv_search_udf_0=&adv_search_udf_1=&adv_search_val_0=&adv_search_val_1=&fnam=&group_id=&id=&identity_search_exec_search=true&lnam=&page=1&perpage=1&qck_search_and_or=%7C&quick_search=true&search_pattern_0=2&search_pattern_1=2&search_pattern_fnam=2&search_pattern_lnam=2&tkn=")
-            If sTempNode IsNot Nothing Then
-                If sTempNode("identities") IsNot Nothing Then
-                    Dim xd As XmlNode = sTempNode.SelectSingleNode("identities").FirstChild
+            Dim xdTemp As XmlDocument
+            xdTemp = GetAvigilonAPIData("/identities.xml?" & sQueryPrefix & "adv_search_and_or=%7C&adv_search_cnt=1&adv_search_exec_search=true&adv_search_field_0=&adv_search_field_1=&adv_search_udf_0=&adv_search_udf_1=&adv_search_val_0=&adv_search_val_1=&fnam=&group_id=&id=&identity_search_exec_search=true&lnam=&page=1&perpage=1&qck_search_and_or=%7C&quick_search=true&search_pattern_0=2&search_pattern_1=2&search_pattern_fnam=2&search_pattern_lnam=2&tkn=")
+            If xdTemp IsNot Nothing Then
+                If xdTemp("identities") IsNot Nothing Then
+                    Dim xd As XmlNode = xdTemp.SelectSingleNode("identities").FirstChild
                     For Each x As XmlNode In xd.ChildNodes
                         Dim sProcessedName = ProcessNode(x)
                         If Not String.IsNullOrEmpty(sProcessedName) Then

@@ -1163,22 +1163,22 @@ Public Class PacomGMSDataManager
         Dim sCardNo As String = ""
         Dim sSeqNo As String = ""
         Dim workTransaction As String = ""
-        Dim iSiteNo As String = ""
-        Dim iReaderNo As String = ""
+        Dim sSiteNo As String = ""
+        Dim sReaderNo As String = ""
         Dim dtTransTime As DateTime = DateTime.MinValue
 
         If dr IsNot Nothing Then
             sCardNo = dr("FormattedCardNumber").ToString
             sSeqNo = dr("SeqNo").ToString
             workTransaction = dr("Transaction").ToString
-            iSiteNo = dr("SiteNumber").ToString
-            iReaderNo = dr("ReaderNumber").ToString
+            sSiteNo = dr("SiteNumber").ToString
+            sReaderNo = dr("ReaderNumber").ToString
             dtTransTime = NullToDate(dr("TransTime")).ToUniversalTime
         ElseIf eventActivityObject IsNot Nothing Then
             sCardNo = eventActivityObject.CardID
             workTransaction = [Enum].GetName(GetType(SolleFen.CardAccessEventInfo.tCatdTxnTypes), eventActivityObject.TxnType)
-            iSiteNo = CStr(eventActivityObject.SiteNo)
-            iReaderNo = CStr(eventActivityObject.ReaderNo)
+            sSiteNo = CStr(eventActivityObject.SiteNo)
+            sReaderNo = CStr(eventActivityObject.ReaderNo)
             dtTransTime = NullToDate(eventActivityObject.TxnTime).ToUniversalTime
 
         End If
@@ -1217,7 +1217,7 @@ Public Class PacomGMSDataManager
                     retData.badge_id = bdgData.id
                 End If
 
-                Dim sMapReaderID As String = iSiteNo & "_" & iReaderNo
+                Dim sMapReaderID As String = sSiteNo & "_" & sReaderNo
 
                 retData.external_id = sCardNo & "_" & retData.timestamp.Ticks & "_" & sMapReaderID
 

@@ -336,7 +336,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             Dim sBadgeNumber As String = msg("CardNumber")
             Dim sSourceId As String = msg("SourceId")
             Dim sCardHolder As String = msg("Cardholder")
-            Dim iCardNumber As String = msg("CardNumber")
+            Dim sCardNumber As String = msg("CardNumber")
             Dim sReaderLocationName As String = msg("Location")
 
             If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sUserID) Then
@@ -379,7 +379,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
             End If
 
             If htBadges IsNot Nothing AndAlso htBadges.ContainsKey(GetExternalIDPrefix() & sBadgeID) Then
-                activityData.badge_no = iCardNumber
+                activityData.badge_no = sCardNumber
                 activityData.badge_id = CInt(htBadges(GetExternalIDPrefix() & sBadgeID))
             End If
 

@@ -430,7 +430,7 @@ Public Class GallagherDataManager
         End If
 
         'Add filters to query
-        Dim sPDFID As Integer = -1
+        Dim iPDFID As Integer = -1
         Dim pdfResponse As JObject = GetGallagherPDFID(m_sPhotoFieldName)
         If pdfResponse IsNot Nothing Then
 
@@ -439,7 +439,7 @@ Public Class GallagherDataManager
                 For Each x As JObject In results
                     ' If several personal data fields share the photo field name, the last id
                     ' returned is used.
-                    sPDFID = x("id")
+                    iPDFID = x("id")
                 Next
             End If
         End If
@@ -454,10 +454,10 @@ Public Class GallagherDataManager
         End If
 
         If Not sURL.Contains("&filters") Then
-            If sPDFID = -1 Then
+            If iPDFID = -1 Then
                 sCustomPhotoFilter = sCustomPhotoFilter & "&filter=accessgroups,firstname,lastname,shortname,cards"
             Else
-                sCustomPhotoFilter = sCustomPhotoFilter & "&filter=accessgroups,firstname,lastname,shortname,cards,pdf_" & sPDFID
+                sCustomPhotoFilter = sCustomPhotoFilter & "&filter=accessgroups,firstname,lastname,shortname,cards,pdf_" & iPDFID
             End If
 
         End If
@@ -1469,11 +1469,11 @@ Public Class GallagherDataManager
 
                             Dim sURLLastID As String = jo("href").ToString
                             Dim iLocationOfLastSlash As Integer = sURLLastID.LastIndexOf("/") + 1
-                            Dim iGroupUserID As String = sURLLastID.Substring(iLocationOfLastSlash)
+                            Dim sGroupUserID As String = sURLLastID.Substring(iLocationOfLastSlash)
                             ' external_data is the last segment of the membership href, as in
                             ' MapGroupUsers. The removal path below finds the local groups_users
                             ' row through this value.
-                            groupUser.external_data = iGroupUserID
+                            groupUser.external_data = sGroupUserID
                             If htUsers Is Nothing Then
                                 htUsers = GetTableMappingsIntoHashTable(LISTS.users.ToString, m_sExternalIDField,
                                                                             False,
@@ -2100,8 +2100,8 @@ Public Class GallagherDataManager
                             entity.external_id = sGroupUsersExternalID
                             Dim sURLLastID As String = jItem("href").ToString
                             Dim iLocationOfLastSlash2 As Integer = sURLLastID.LastIndexOf("/") + 1
-                            Dim iSecondGroupUserID As String = sURLLastID.Substring(iLocationOfLastSlash2)
-                            entity.external_data = iSecondGroupUserID
+                            Dim sSecondGroupUserID As String = sURLLastID.Substring(iLocationOfLastSlash2)
+                            entity.external_data = sSecondGroupUserID
                             entity.group_id = htGroups(sGroupID)
                             entity.user_id = htUsers(sUserID)
                             xLib.Add(entity)
