@@ -948,8 +948,8 @@ Public Class cZenbebexSyncClass
 
                     For Each dr As DataRow In dtRet.Rows
                         If dr("ModifiedDateTime") IsNot Nothing Then
-                            Dim bmod As DateTime = dr("ModifiedDateTime")
-                            If (m_dtLastUserUpdatedAt = bmod And m_dtLastUserUpdatedAt.Millisecond < bmod.Millisecond) Or m_dtLastUserUpdatedAt < bmod Then m_dtLastUserUpdatedAt = bmod
+                            Dim dtModified As DateTime = dr("ModifiedDateTime")
+                            If (m_dtLastUserUpdatedAt = dtModified And m_dtLastUserUpdatedAt.Millisecond < dtModified.Millisecond) Or m_dtLastUserUpdatedAt < dtModified Then m_dtLastUserUpdatedAt = dtModified
                         End If
                         Dim bIgnore As Boolean = False
                         ' Removal entries carry only external_id, which is enough to delete; a
@@ -1061,8 +1061,8 @@ Public Class cZenbebexSyncClass
                     lDeleted = New List(Of BaseData)
                     For Each dr As DataRow In dtRet.Rows
                         If dr("ModifiedDateTime") IsNot Nothing Then
-                            Dim bmod As DateTime = dr("ModifiedDateTime")
-                            If m_dtLastBadgeUpdatedAt < bmod Then m_dtLastBadgeUpdatedAt = bmod
+                            Dim dtModified As DateTime = dr("ModifiedDateTime")
+                            If m_dtLastBadgeUpdatedAt < dtModified Then m_dtLastBadgeUpdatedAt = dtModified
                         End If
                         Dim bIgnore As Boolean = False
                         If bPartial Then
@@ -1227,8 +1227,8 @@ Public Class cZenbebexSyncClass
                     lDeleted = New List(Of BaseData)
                     For Each dr As DataRow In dtRet.Rows
                         If dr("ModifiedDateTime") IsNot Nothing Then
-                            Dim bmod As DateTime = dr("ModifiedDateTime")
-                            If m_dtLastUserZoneUpdatedAt < bmod Then m_dtLastUserZoneUpdatedAt = bmod
+                            Dim dtModified As DateTime = dr("ModifiedDateTime")
+                            If m_dtLastUserZoneUpdatedAt < dtModified Then m_dtLastUserZoneUpdatedAt = dtModified
                         End If
                         ' A full pull already excludes deleted and blocked rows in the query, so
                         ' this is False there.
