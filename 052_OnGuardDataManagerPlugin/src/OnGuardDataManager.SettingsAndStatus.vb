@@ -173,7 +173,6 @@ Partial Public Class OnGuardDataManager
         If ht.ContainsKey("enable_record_deletion") Then m_bEnableDeleteRecords = CBool(ht("enable_record_deletion")) Else m_bEnableDeleteRecords = True
         If ht.ContainsKey("request_timeout") Then m_iRequestTimeout = CInt(ht("request_timeout")) Else m_iRequestTimeout = 30
 
-        'START ISSUE-7 MODIFICATIONS
         If ht.ContainsKey("enable_vehicle_mappings") Then m_bEnableVehicleMappings = CBool(ht("enable_vehicle_mappings")) Else m_bEnableVehicleMappings = False
         If ht.ContainsKey("vehicle_types_filter") Then m_lstVehicleTypeFilter = ParseLstOfIntegers(CStr(ht("vehicle_types_filter"))) Else m_lstVehicleTypeFilter = New List(Of Integer)
         If ht.ContainsKey("vehicle_lic_plate_field") Then m_sVehicleLicPlateField = CStr(ht("vehicle_lic_plate_field")) Else m_sVehicleLicPlateField = ""
@@ -196,12 +195,10 @@ Partial Public Class OnGuardDataManager
         If ht.ContainsKey("access_denied_events") Then m_bAccessDeniedEvents = CBool(ht("access_denied_events")) Else m_bAccessDeniedEvents = False
         If ht.ContainsKey("badge_invalid_override") Then m_sBadgeInvalidOverride = CStr(ht("badge_invalid_override")) Else m_sBadgeInvalidOverride = ""
 
-        'END ISSUE-7 MODIFICATIONS
         'Note in Settings more then just the settings are kept.
 
         m_htSettings = ht
 
-        'START ISSUE-671 CHANGES
         'Create a lnl table so we know who changed. Logic hasn't changed yet, but not also watching the LNL table.
         g_htOnGuardTableVersions("LNL_UpdatedUsers") = 0
         g_htOnGuardTableCreateStatements("LNL_UpdatedUsers") = "(ID INTEGER PRIMARY KEY, PERSONID INTEGER)"
@@ -211,7 +208,6 @@ Partial Public Class OnGuardDataManager
         If g_dbConn.CreateTableIfNecessary("LNL_UpdatedUsers", CStr(g_htOnGuardTableCreateStatements("LNL_UpdatedUsers")), CInt(g_htOnGuardTableVersions("LNL_UpdatedUsers")), "", Nothing, Nothing, Nothing, Nothing) Then
             StartUsersUpdateTimer(LOG_PRINT_PAGE_COUNT)
         End If
-        'END ISSUE-671 CHANGES
 
         Dim colWatchLists As New List(Of String)
         colWatchLists.Add("WatchListField") 'Need to trim.

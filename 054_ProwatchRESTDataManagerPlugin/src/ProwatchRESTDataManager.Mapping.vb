@@ -208,7 +208,7 @@ Partial Public Class ProwatchRESTDataManager
                                     If Not String.IsNullOrEmpty(udfIdStr) Then
                                         Dim udfId As Integer = -1
                                         Integer.TryParse(udfIdStr, udfId)
-                                        'bug#28682 - exposed by 2020.R1 where UDF fields returns the following json for Badge Type: "BadgeType": { "Description": "Employee" }
+                                        'exposed by 2020.R1 where UDF fields returns the following json for Badge Type: "BadgeType": { "Description": "Employee" }
                                         'we will assume here that the particular property we are accessing is the one we expect and we will use specific code for handling BadgeType
                                         If jprop.Name = "BadgeType" Then
                                             'end result here is we want to assign the BadgeType field with the value of Description and not the entire badgetype child Jobject
