@@ -49,7 +49,7 @@ Partial Public Class GenetecDataManager
     Private Async Function UpdateGenericTableAsync(ByVal tEntityType As EntityType, ByVal sXPETableName As String, Optional ByVal mapDataFunction As BaseDataDelegateMapData = Nothing, Optional ByVal mapDataFunctionWithCustomField As BaseDataDelegateCustomFieldMapData = Nothing, Optional ByVal mapRelatedDataFunction As BaseDataLookupTableDelegateMapData = Nothing, Optional ByVal mapDualDataFunction As BaseDataLookupTableTwoResultsDelegateMapData = Nothing, Optional ByVal mapJoinTableFromSingleRecord As BaseDataJoinTableDelegateMapDataList = Nothing, Optional ByVal mapWithHTLookup As BaseDataHTLookupTableDelegateMapData = Nothing, Optional ByVal htLookup As Hashtable = Nothing, Optional ByVal updatedFunction As DelegateRecordsUpdated = Nothing, Optional ByVal deletedFunction As DelegateRecordDeleted = Nothing) As Task(Of Boolean)
         Dim bUpdatedSuccesssfully As Boolean = False
         Dim qryEntityConfig As EntityConfigurationQuery
-        Dim bketUpdateDone As Boolean = False
+        Dim bAllPagesRead As Boolean = False
         Dim lstGenericRecords As New List(Of BaseData)
         Dim lstValidFrom As New List(Of BaseData)
         Dim lstPictures As New List(Of BaseData)
@@ -86,11 +86,10 @@ Partial Public Class GenetecDataManager
                 _conn = g_dbConn.CreateDbConnection("")
                 _conn.Open()
             End If
-            Do Until bketUpdateDone
+            Do Until bAllPagesRead
                 ' Wraps the BeginQuery/EndQuery pair in a Task. The same query object is reused
                 ' with its Page advanced.
-                Dim _task As QueryCompletedEventArgs = Await Task.Factory.FromAsync(Of QueryCompletedEventArgs)(qryEntityConfig.BeginQuery(Nothing, Nothing), AddressOf qryEntityConfig.EndQuery, TaskCreationOptions.None)
-                Dim cqea As QueryCompletedEventArgs = _task
+                Dim cqea As QueryCompletedEventArgs = Await Task.Factory.FromAsync(Of QueryCompletedEventArgs)(qryEntityConfig.BeginQuery(Nothing, Nothing), AddressOf qryEntityConfig.EndQuery, TaskCreationOptions.None)
                 If cqea.Success Then
                     ' A full page means more may follow, and a shorter one ends the loop. With a
                     ' page size of 500 and 1200 entities, pages 1 and 2 return 500 each and page 3
@@ -100,9 +99,9 @@ Partial Public Class GenetecDataManager
                         qryEntityConfig.Page += 1
                     Else
                         bUpdatedSuccesssfully = True
-                        bketUpdateDone = True
+                        bAllPagesRead = True
                     End If
-                    RaiseLoggedEvent("Downloading Next " & If(bketUpdateDone, cqea.Data.Rows.Count, m_iPageSize) & " Genetec " & tEntityType.ToString & " records.", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
+                    RaiseLoggedEvent("Downloading Next " & If(bAllPagesRead, cqea.Data.Rows.Count, m_iPageSize) & " Genetec " & tEntityType.ToString & " records.", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
 
                     For Each dr As DataRow In cqea.Data.Rows
 
