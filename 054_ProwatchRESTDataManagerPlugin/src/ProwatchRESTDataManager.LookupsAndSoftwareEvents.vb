@@ -412,7 +412,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             End If
 
             Dim readername As String = NullToString(dtReader(0)("name"))
-            Dim currDublinDate As Date = event1.EventDate
+            Dim dtEventDate As Date = event1.EventDate
             Dim sTimeZone As String = NullToString(dtReader(0)("timezone_info"))
             If String.IsNullOrEmpty(sTimeZone) Then
                 sTimeZone = TimeZoneInfo.Local.Id
@@ -422,13 +422,13 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             ' 09:00 in a zone at UTC+1 with no daylight saving becomes 08:00. An unknown timezone
             ' ID throws, and the Catch below then returns False.
             Dim tz As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(sTimeZone)
-            currDublinDate = TimeZoneInfo.ConvertTimeToUtc(currDublinDate, tz)
+            dtEventDate = TimeZoneInfo.ConvertTimeToUtc(dtEventDate, tz)
             ' The zone timestamp is set only when a zone was resolved, and keeps its default
             ' otherwise.
-            If ulz.current_zone_id > 0 Then ulz.current_zone_timestamp = currDublinDate
+            If ulz.current_zone_id > 0 Then ulz.current_zone_timestamp = dtEventDate
 
             ulz.last_seen_reader_id = lReaderID
-            ulz.last_seen_timestamp = currDublinDate
+            ulz.last_seen_timestamp = dtEventDate
 
             ' Activity mode takes precedence. An occupancy record is only produced when activities
             ' are not written here.
@@ -451,7 +451,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                         ' adding a second row. The timestamp is compared as text built from
                         ' the event time, and the FFFFFFF pattern drops trailing zero
                         ' fractions to match the stored value.
-                        Dim lID As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(currDublinDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'", lstParams, "", conn, trans)
+                        Dim lID As Integer = g_dbConn.ExecuteScalarQuery("select id from badge_activities where external_id IS NULL AND badge_no=@badge_no AND timestamp='" & Format(dtEventDate, "yyyy-MM-dd HH:mm:ss.FFFFFFF") & "'", lstParams, "", conn, trans)
                         If lID > 0 Then
                             'We already have an Activity for the user based on previous backloading method
                             Return True
@@ -467,7 +467,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                     ba.external_id = event1.EventID
                     ba.full_text = EventHelper.EventToString(event1)
                     ba.reader_id = lReaderID
-                    ba.timestamp = currDublinDate
+                    ba.timestamp = dtEventDate
                     ba.user_id = lUserID
                     If event1.Badge IsNot Nothing Then ba.user_name = event1.Badge.LastName & ", " & event1.Badge.FirstName
                     ba.zone_end_id = ulz.current_zone_id

@@ -390,9 +390,9 @@ Partial Public Class ProwatchRESTDataManager
                 Case LISTS.USERS
                     ' Only the first returned object is inspected, and its top-level property
                     ' names become the field list.
-                    Dim antrx_obj As JArray = GetAPIDataAsArray("badges/cards/paging/1/1", 0, 0)
-                    If (Not antrx_obj Is Nothing) AndAlso (antrx_obj.Count > 0) Then
-                        Dim jt As JObject = CType(antrx_obj.First, JObject)
+                    Dim jaCards As JArray = GetAPIDataAsArray("badges/cards/paging/1/1", 0, 0)
+                    If (Not jaCards Is Nothing) AndAlso (jaCards.Count > 0) Then
+                        Dim jt As JObject = CType(jaCards.First, JObject)
                         Dim p As JProperty
                         For Each p In jt.Properties()
                             ' Custom fields are skipped here because their names come from the
@@ -407,10 +407,10 @@ Partial Public Class ProwatchRESTDataManager
                     End If
 
                     'Add Custom Field Names
-                    Dim antrx_cf_obj As JArray = GetAPIDataAsArray("BadgeFields", 0, 0)
-                    If (Not antrx_cf_obj Is Nothing) Then
-                        If (antrx_cf_obj.Count > 0) Then
-                            For Each jt As JObject In antrx_cf_obj
+                    Dim jaBadgeFields As JArray = GetAPIDataAsArray("BadgeFields", 0, 0)
+                    If (Not jaBadgeFields Is Nothing) Then
+                        If (jaBadgeFields.Count > 0) Then
+                            For Each jt As JObject In jaBadgeFields
                                 ' An entry without ColumnName throws NullReferenceException. The
                                 ' catch then returns whatever fields were gathered up to that
                                 ' point.
