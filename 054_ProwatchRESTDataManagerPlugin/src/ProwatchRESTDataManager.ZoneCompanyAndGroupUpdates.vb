@@ -243,7 +243,7 @@ Partial Public Class ProwatchRESTDataManager
                                                     ' buildref and outsideref then stay False, so both
                                                     ' zones fall back to the default outside zone if
                                                     ' they are still unset.
-                                                    If NullToInteger(principle("InOut"), -1) = 1 Then
+                                                    If NullToInteger(principle("InOut"), -1) = pwInOutReader.In Then
                                                         'map all logdevs as entry doors to our zone for card access
                                                         buildref = True
                                                         door.zone_2_id = zone.id
@@ -257,7 +257,7 @@ Partial Public Class ProwatchRESTDataManager
                                                                 door.external_entry_reader_id = lpReader.id
                                                             End If
                                                         Next
-                                                    ElseIf NullToInteger(principle("InOut"), -1) = 2 Then
+                                                    ElseIf NullToInteger(principle("InOut"), -1) = pwInOutReader.Out Then
                                                         'map all logdevs as exit doors to outsidezone for card access
                                                         'set the ldvnum to the outside reader
                                                         For Each lpReader As ReaderData In lstXPEReaders
@@ -265,7 +265,7 @@ Partial Public Class ProwatchRESTDataManager
                                                                 door.external_exit_reader_id = lpReader.id
                                                             End If
                                                         Next
-                                                    ElseIf NullToInteger(principle("InOut"), -1) = 0 Then
+                                                    ElseIf NullToInteger(principle("InOut"), -1) = pwInOutReader.Internal Then
 
                                                         'not supported with dual logdevs, treat as one door
                                                         buildref = True
@@ -288,7 +288,7 @@ Partial Public Class ProwatchRESTDataManager
                                                     End If
 
                                                 Else
-                                                    If NullToInteger(principle("InOut"), -1) = 1 Then
+                                                    If NullToInteger(principle("InOut"), -1) = pwInOutReader.In Then
                                                         'map all logdevs as entry doors to our zone for card access
                                                         door.zone_2_id = zone.id
                                                         door.zone_1_id = m_iDefaultOutsideZoneIDForOccupancy
@@ -298,7 +298,7 @@ Partial Public Class ProwatchRESTDataManager
                                                                 door.external_entry_reader_id = lpReader.id
                                                             End If
                                                         Next
-                                                    ElseIf NullToInteger(principle("InOut"), -1) = 2 Then
+                                                    ElseIf NullToInteger(principle("InOut"), -1) = pwInOutReader.Out Then
                                                         'map all logdevs as exit doors to outsidezone for card access
                                                         door.zone_1_id = zone.id
                                                         door.zone_2_id = m_iDefaultOutsideZoneIDForOccupancy
@@ -308,7 +308,7 @@ Partial Public Class ProwatchRESTDataManager
                                                                 door.external_entry_reader_id = lpReader.id
                                                             End If
                                                         Next
-                                                    ElseIf NullToInteger(principle("InOut"), -1) = 0 Then
+                                                    ElseIf NullToInteger(principle("InOut"), -1) = pwInOutReader.Internal Then
                                                         'not supported with dual logdevs,  treat as one door
                                                         door.zone_1_id = zone.id
                                                         door.zone_2_id = zone.id
