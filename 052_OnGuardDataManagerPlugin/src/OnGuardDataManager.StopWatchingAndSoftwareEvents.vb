@@ -321,8 +321,8 @@ Partial Public Class OnGuardDataManager
 
                                         If String.IsNullOrEmpty(CType(user, BadgeData).invalid) Then
 
-                                            Dim iookupBadgesByPersonWhereClause As Dictionary(Of Integer, BadgeData) = New Dictionary(Of Integer, BadgeData)() 'VMS BadgeID => Badge
-                                            Dim iookupUDFAsByBadge As Dictionary(Of Integer, Hashtable) = New Dictionary(Of Integer, Hashtable)() 'VMS BadgeID => HashTable of UDFId,Value
+                                            Dim dictBadges As Dictionary(Of Integer, BadgeData) = New Dictionary(Of Integer, BadgeData)() 'VMS BadgeID => Badge
+                                            Dim dictBadgeUDFs As Dictionary(Of Integer, Hashtable) = New Dictionary(Of Integer, Hashtable)() 'VMS BadgeID => HashTable of UDFId,Value
                                             ' Group, UDF and badge lookups run on a separate
                                             ' connection, closed after the assignments are
                                             ' updated.
@@ -337,21 +337,21 @@ Partial Public Class OnGuardDataManager
 
                                             'Build up the Structures that will hold the loaded-data.
                                             '-------------------------------------------------------
-                                            NORRELIXGetBadgeUDFs(iookupBadgesByPersonWhereClause, iookupUDFAsByBadge, dbConn2, sErr, CType(user, BadgeData))
+                                            NORRELIXGetBadgeUDFs(dictBadges, dictBadgeUDFs, dbConn2, sErr, CType(user, BadgeData))
                                             '-------------------------------------------------------
 
                                             '-------------------------------------------------------
                                             'Check for Access Levels. Newer Logic Branch.
                                             If (String.IsNullOrEmpty(CType(user, BadgeData).invalid)) Then 'Only if Badge is Valid.
                                                 'This will add GROUP-Access from TimeLimits, TimeZones, as well Badge-Access Level data.
-                                                If iookupUDFAsByBadge.ContainsKey(user.external_id) Then
+                                                If dictBadgeUDFs.ContainsKey(user.external_id) Then
                                                     ' Assignments from UDFs are added only when the
                                                     ' badge has UDF values loaded.
-                                                    NORRELIXGetAssignmentsForUserOrBadge(user, Nothing, g, user.external_id, u, iookupUDFAsByBadge(user.external_id))
+                                                    NORRELIXGetAssignmentsForUserOrBadge(user, Nothing, g, user.external_id, u, dictBadgeUDFs(user.external_id))
                                                 End If
                                             End If
                                             Dim lst2 As List(Of BaseData) = New List(Of BaseData)() From {user}
-                                            NORRELIXUpdateAssignmentsFromSE(lst2, iookupUDFAsByBadge(user.external_id), Nothing, g, u)
+                                            NORRELIXUpdateAssignmentsFromSE(lst2, dictBadgeUDFs(user.external_id), Nothing, g, u)
                                             '-------------------------------------------------------
                                             dbConn2.Close()
                                             dbConn2.Dispose()

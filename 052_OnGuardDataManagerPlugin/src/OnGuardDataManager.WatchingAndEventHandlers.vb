@@ -397,10 +397,10 @@ Partial Public Class OnGuardDataManager
 
             Else
                 'Setup the watcher
-                Dim caucsScope As ManagementScope = TestScopeConnect(m_sWMIError) 'EMS SECURITY
+                Dim watchScope As ManagementScope = TestScopeConnect(m_sWMIError) 'EMS SECURITY
 
                 ' Without a scope no watcher is created, and the method returns after logging.
-                If caucsScope Is Nothing Then
+                If watchScope Is Nothing Then
                     RaiseLoggedEvent($"Failed to create WMI Connection Scope: {m_sWMIError}", LOG_TYPE.ERROR)
                     Return
                 Else 'create the watchers
@@ -409,15 +409,15 @@ Partial Public Class OnGuardDataManager
                         If m_bBadgeAndPersonSoftwareEvents Then
                             'One New Badge (creation - Lnl_Badge Insert);
                             m_oBadgeWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.BADGES, "Lnl_Badge",
-                                                                               "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                               "__InstanceOperationEvent", watchScope, Nothing)
                             If m_bCardholdersNoVisitors = True Then
                                 'Users new (creation of person via Lnl_CardHolder Insert)
                                 m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Cardholder",
-                                                                               "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                               "__InstanceOperationEvent", watchScope, Nothing)
                             Else
                                 'Users new (creation of person via Lnl_Person Insert)
                                 m_oUserWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
-                                                                               "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                               "__InstanceOperationEvent", watchScope, Nothing)
                             End If
 #End Region
                         End If
@@ -427,7 +427,7 @@ Partial Public Class OnGuardDataManager
                         If m_bActivitiesFromDM AndAlso m_bActivitySoftwareEvents Then
                             'Activities - new Activities, badge reassigns to Activites
                             m_oActivityWatcher = New TableWatcherAsync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES, "Lnl_AccessEvent",
-                                                                               "__InstanceCreationEvent", caucsScope, m_lstOccupancySegments)
+                                                                               "__InstanceCreationEvent", watchScope, m_lstOccupancySegments)
                         End If
 
                     Else
@@ -435,25 +435,25 @@ Partial Public Class OnGuardDataManager
                         If m_bBadgeAndPersonSoftwareEvents Then
                             'One New Badge (creation - Lnl_Badge Insert);
                             m_oBadgeWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.BADGES, "Lnl_Badge",
-                                                                               "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                               "__InstanceOperationEvent", watchScope, Nothing)
 
                             'Person - New Person (creation -'Lnl_Person' Insert)
                             m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
-                                                                               "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                               "__InstanceOperationEvent", watchScope, Nothing)
                             If m_bCardholdersNoVisitors = True Then
                                 'Users new (creation of person via Lnl_CardHolder Insert)
                                 m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Cardholder",
-                                                                                   "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                                   "__InstanceOperationEvent", watchScope, Nothing)
                             Else
                                 'Users new (creation of person via Lnl_Person Insert)
                                 m_oUserWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.USERS, "Lnl_Person",
-                                                                                   "__InstanceOperationEvent", caucsScope, Nothing)
+                                                                                   "__InstanceOperationEvent", watchScope, Nothing)
                             End If
                         End If
 
                         If m_bActivitiesFromDM AndAlso m_bActivitySoftwareEvents Then
                             m_oActivityWatcher = New TableWatcherSync(Me, g_dbConn, DataManagerBase.modDataManagerEnums.LISTS.ACTIVITIES, "Lnl_AccessEvent",
-                                                                                   "__InstanceCreationEvent", caucsScope, m_lstOccupancySegments)
+                                                                                   "__InstanceCreationEvent", watchScope, m_lstOccupancySegments)
                         End If
 #End Region
                     End If
