@@ -131,7 +131,7 @@ Partial Public Class OnGuardDataManager
             ElseIf (defn.Value.GetType() Is GetType(System.Management.ManagementBaseObject)) Then
                 ' Embedded objects are printed recursively, and their text is nested inside the
                 ' parent line.
-                psb.AppendLine(defn.Origin + " " + defn.Name + " : " + PrintManagementObject(DirectCast(DirectCast(defn.Value, Object), ManagementBaseObject)))
+                psb.AppendLine(defn.Origin + " " + defn.Name + " : " + PrintManagementObject(DirectCast(defn.Value, ManagementBaseObject)))
 
             ElseIf (defn.Value.GetType() Is GetType(Byte())) Then
                 ' Byte arrays are shown as spaced hex rather than the type name.
