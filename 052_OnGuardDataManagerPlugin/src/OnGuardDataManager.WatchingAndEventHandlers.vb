@@ -356,7 +356,7 @@ Partial Public Class OnGuardDataManager
                     sBadgeFilter &= ") or ("
 
                     'code the segment list
-                    If m_lstOccupancySegments.Count > 0 Then 'we want certain segments - CR 12111
+                    If m_lstOccupancySegments.Count > 0 Then 'we want certain segments
                         ' A -1 here also lifts the primary segment restriction, so only Cardholder
                         ' and Visitor types are matched.
                         If Not m_lstOccupancySegments.Contains(-1) Then 'we want random segments
