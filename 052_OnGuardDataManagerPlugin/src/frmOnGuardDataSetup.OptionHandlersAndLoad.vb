@@ -98,7 +98,7 @@ Partial Public Class frmOnGuardDataSetup
         MsgBox("List of Subscriptions related to XPressEntry: " & vbCrLf & subList)
     End Sub
 
-    Private Sub chkUserGenderSync_CheckedChanged(sender As Object, e As EventArgs) Handles chkEnableUserGenderSync.CheckedChanged
+    Private Sub chkEnableUserGenderSync_CheckedChanged(sender As Object, e As EventArgs) Handles chkEnableUserGenderSync.CheckedChanged
         cboUserGenderFields.Enabled = chkEnableUserGenderSync.Checked
     End Sub
 

@@ -254,7 +254,7 @@ Partial Public Class frmOnGuardDataSetup
     ''' <summary>
     ''' Runs only on txtNamespace changes.
     ''' </summary>
-    Private Sub txtRemoteName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNamespace.TextChanged
+    Private Sub txtNamespace_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNamespace.TextChanged
         BuildNamespaceString()
     End Sub
 
