@@ -22,7 +22,7 @@ Public Class frmOpenOptionsDataManager
     ''' <summary>
     ''' Every close, including the title-bar button, reports OK to ShowFrm.
     ''' </summary>
-    Private Sub frmOpenOptionsDataSetup_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmOpenOptionsDataManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
@@ -30,7 +30,7 @@ Public Class frmOpenOptionsDataManager
     ''' Keys missing from m_htOptions leave the designer defaults: 500 per thread, 100 per report,
     ''' both credential boxes checked.
     ''' </summary>
-    Private Sub frmOpenOptionsDataSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmOpenOptionsDataManager_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If m_htOptions.ContainsKey("APIAddress") Then
             txtAddress.Text = CStr(m_htOptions("APIAddress"))
