@@ -384,13 +384,13 @@ Public Class ZenbebexActProDataManager
         End If
 
         If (bRet = True) Then
-            Dim lstDeltedTimeZones As List(Of BaseData) = GetDeletedRecords("timezones", lstTimeZones, True)
-            If (lstDeltedTimeZones IsNot Nothing AndAlso lstDeltedTimeZones.Count > 0) Then
-                RaiseTimezonesRemoved(lstDeltedTimeZones)
+            Dim lstDeletedTimeZones As List(Of BaseData) = GetDeletedRecords("timezones", lstTimeZones, True)
+            If (lstDeletedTimeZones IsNot Nothing AndAlso lstDeletedTimeZones.Count > 0) Then
+                RaiseTimezonesRemoved(lstDeletedTimeZones)
             End If
-            Dim lstDeltedTimeZoneIntervals As List(Of BaseData) = GetDeletedRecords("timezone_intervals", lstTimeZoneIntervals, True)
-            If (lstDeltedTimeZoneIntervals IsNot Nothing AndAlso lstDeltedTimeZoneIntervals.Count > 0) Then
-                RaiseTimezoneIntervalsRemoved(lstDeltedTimeZoneIntervals)
+            Dim lstDeletedTimeZoneIntervals As List(Of BaseData) = GetDeletedRecords("timezone_intervals", lstTimeZoneIntervals, True)
+            If (lstDeletedTimeZoneIntervals IsNot Nothing AndAlso lstDeletedTimeZoneIntervals.Count > 0) Then
+                RaiseTimezoneIntervalsRemoved(lstDeletedTimeZoneIntervals)
             End If
         End If
 
@@ -966,11 +966,11 @@ Finished:
                 While (doorEnumerator.MoveNext)
                     Dim sDoorList As String
                     sDoorList = CType(doorEnumerator.Current.value, DoorData).external_id
-                    Dim sGLobaldoor As Integer
+                    Dim iGlobalDoor As Integer
                     ' Door external ids are the server's integer door numbers; logs are read one
                     ' door at a time over the same window.
-                    sGLobaldoor = CInt(RemoveDMPrefix(sDoorList))
-                    Dim activitiesList As List(Of LogValueExt) = getLogsPerDoor(sGLobaldoor, dtTime, dtNow)
+                    iGlobalDoor = CInt(RemoveDMPrefix(sDoorList))
+                    Dim activitiesList As List(Of LogValueExt) = getLogsPerDoor(iGlobalDoor, dtTime, dtNow)
                     Dim recordsArray As LogValueExt() = activitiesList.ToArray()
                     getActivities(recordsArray, htdoors, conn, False)
                 End While
@@ -1023,10 +1023,10 @@ Finished:
                 Dim lstUserLastZone As New List(Of BaseData)
                 If userTrack.Count > 0 Then
                     bRet = True
-                    For Each usTraack As UserTrackValueExt In userTrack
-                        If (usTraack IsNot Nothing) Then
+                    For Each userTrackValue As UserTrackValueExt In userTrack
+                        If (userTrackValue IsNot Nothing) Then
                             Dim bdUSerLastZONE As BaseData
-                            bdUSerLastZONE = MapUserLastZone(usTraack, htReaders, htDoors)
+                            bdUSerLastZONE = MapUserLastZone(userTrackValue, htReaders, htDoors)
                             If bdUSerLastZONE IsNot Nothing Then
                                 lstUserLastZone.Add(bdUSerLastZONE)
                             End If
@@ -1687,20 +1687,19 @@ Finished:
     End Function
 
     Friend Function getTimezone(timezoneID As Integer) As TimeZoneValue
-        Dim tz As TimeZoneValue = connection.GetTimeZone(timezoneID, False)
-        Return tz
+        Return connection.GetTimeZone(timezoneID, False)
     End Function
     Friend Function getLogsPerDoor(doorId As Integer, startDate As DateTime, endDate As DateTime) As List(Of LogValueExt)
-        Dim sigleActivityPage As LogValueExt()
+        Dim singleActivityPage As LogValueExt()
         Dim lstAllActivities As New List(Of LogValueExt)
         Dim pagesize As Integer = Me.m_pagesize
         Dim hasMore As Boolean = True
         Dim currentPage As Integer = 0
 
         Do
-            sigleActivityPage = connection.GetLogsOfGlobalDoor(startDate, endDate, doorId, currentPage, pagesize, True)
-            If sigleActivityPage.Length > 0 Then
-                lstAllActivities.AddRange(sigleActivityPage)
+            singleActivityPage = connection.GetLogsOfGlobalDoor(startDate, endDate, doorId, currentPage, pagesize, True)
+            If singleActivityPage.Length > 0 Then
+                lstAllActivities.AddRange(singleActivityPage)
             Else
                 hasMore = False
             End If
@@ -1712,8 +1711,7 @@ Finished:
     Friend Function getOccupancy() As UserTrackValueExt()
         ' The occupancy window runs from local midnight today to now.
         Dim todaysDate As DateTime = New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, 0, 0, 0)
-        Dim userTrack As UserTrackValueExt() = connection.GetLogsOfUserTracking(3UI, todaysDate, DateTime.Now, 0, False, False, 0, False, False, 0, Integer.MaxValue, False, 0)
-        Return userTrack
+        Return connection.GetLogsOfUserTracking(CUInt(UserTrackingReportType.LastLocation), todaysDate, DateTime.Now, 0, False, False, 0, False, False, 0, Integer.MaxValue, False, 0)
     End Function
 
 End Class
