@@ -1275,9 +1275,9 @@ Public Class S2DataManager
     ''' </summary>
     Private Function LoopableUpdateDoorsAndReaders(sSession As String, ByRef sErr As String, conn As DbConnection, ByRef lReaders As List(Of BaseData), ByRef lDoors As List(Of BaseData), sPartitionID As String) As Boolean
         Dim bSuccess As Boolean = True
-        Dim iNexKey As Integer = 0
-        While iNexKey > -1
-            Dim xmlCommand As XmlDocument = GetPortalXML(sSession, iNexKey)
+        Dim iNextKey As Integer = 0
+        While iNextKey > -1
+            Dim xmlCommand As XmlDocument = GetPortalXML(sSession, iNextKey)
             Dim xmlResponse As XmlDocument = XmlResponseFromXmlCommand(sPathNBAPI, xmlCommand, sErr)
             If xmlResponse Is Nothing Then
                 bSuccess = False
@@ -1314,9 +1314,9 @@ Public Class S2DataManager
                 End If
                 Dim nlNextKey As XmlNodeList = xmlResponse.GetElementsByTagName("NEXTKEY")
                 If nlNextKey IsNot Nothing AndAlso nlNextKey.Count > 0 Then
-                    Integer.TryParse(nlNextKey(0).InnerText, iNexKey)
+                    Integer.TryParse(nlNextKey(0).InnerText, iNextKey)
                 Else
-                    iNexKey = -1
+                    iNextKey = -1
                 End If
             Else
                 bSuccess = False
@@ -1334,9 +1334,9 @@ Public Class S2DataManager
     ''' </summary>
     Private Function LoopableUpdateGroups(sSession As String, ByRef sErr As String, ByRef lGroups As List(Of BaseData), Optional sPartitionID As String = "") As Boolean
         Dim bSuccess As Boolean = True
-        Dim iNexKey As Integer = 0
-        While iNexKey > -1
-            Dim xmlCommand As XmlDocument = GetAccessLevelsXML(sSession, iNexKey)
+        Dim iNextKey As Integer = 0
+        While iNextKey > -1
+            Dim xmlCommand As XmlDocument = GetAccessLevelsXML(sSession, iNextKey)
             If xmlCommand Is Nothing Then
                 sErr = "Failed to create xmlCommand"
                 bSuccess = False
@@ -1399,9 +1399,9 @@ Public Class S2DataManager
                 Dim nlNextKey As XmlNodeList = xmlResponse.GetElementsByTagName("NEXTKEY")
                 If nlNextKey IsNot Nothing AndAlso nlNextKey.Count > 0 Then
                     RaiseLoggedEvent("Hit Next Key", Logging.LOG_TYPE.DATABASE)
-                    Integer.TryParse(nlNextKey(0).InnerText, iNexKey)
+                    Integer.TryParse(nlNextKey(0).InnerText, iNextKey)
                 Else
-                    iNexKey = -1
+                    iNextKey = -1
                 End If
             Else
                 bSuccess = False
@@ -1428,9 +1428,9 @@ Public Class S2DataManager
         Dim lAllTZs As New List(Of BaseData)
         Dim lAllTZIs As New List(Of BaseData)
 
-        Dim iNexKey As Integer = 0
-        While iNexKey > -1
-            Dim xmlTimeGroupCommand As XmlDocument = GetTimeGroupSpecXML(sSession, iNexKey)
+        Dim iNextKey As Integer = 0
+        While iNextKey > -1
+            Dim xmlTimeGroupCommand As XmlDocument = GetTimeGroupSpecXML(sSession, iNextKey)
             Dim xmlTimeGroupResponse As XmlDocument = XmlResponseFromXmlCommand(sPathNBAPI, xmlTimeGroupCommand, sErr)
             If xmlTimeGroupResponse Is Nothing Then
                 bSuccess = False
@@ -1448,9 +1448,9 @@ Public Class S2DataManager
                 End If
                 Dim nlNextKey As XmlNodeList = xmlTimeGroupResponse.GetElementsByTagName("NEXTKEY")
                 If nlNextKey IsNot Nothing AndAlso nlNextKey.Count > 0 Then
-                    Integer.TryParse(nlNextKey(0).InnerText, iNexKey)
+                    Integer.TryParse(nlNextKey(0).InnerText, iNextKey)
                 Else
-                    iNexKey = -1
+                    iNextKey = -1
                 End If
             Else
                 bSuccess = False
@@ -1459,11 +1459,11 @@ Public Class S2DataManager
             End If
         End While
 
-        iNexKey = 0
+        iNextKey = 0
         ' Kept as whole documents because the time specs are walked twice below.
         Dim lAllTimeSpecs As New List(Of XmlDocument)
-        While iNexKey > -1
-            Dim xmlTimeSpecCommand As XmlDocument = GetTimeSpecXML(sSession, iNexKey)
+        While iNextKey > -1
+            Dim xmlTimeSpecCommand As XmlDocument = GetTimeSpecXML(sSession, iNextKey)
             Dim xmlTimeSpecResponse As XmlDocument = XmlResponseFromXmlCommand(sPathNBAPI, xmlTimeSpecCommand, sErr)
             If xmlTimeSpecResponse Is Nothing Then
                 bSuccess = False
@@ -1472,9 +1472,9 @@ Public Class S2DataManager
                 lAllTimeSpecs.Add(xmlTimeSpecResponse)
                 Dim nlNextKey As XmlNodeList = xmlTimeSpecResponse.GetElementsByTagName("NEXTKEY")
                 If nlNextKey IsNot Nothing AndAlso nlNextKey.Count > 0 Then
-                    Integer.TryParse(nlNextKey(0).InnerText, iNexKey)
+                    Integer.TryParse(nlNextKey(0).InnerText, iNextKey)
                 Else
-                    iNexKey = -1
+                    iNextKey = -1
                 End If
             Else
                 bSuccess = False
