@@ -448,13 +448,13 @@ Partial Public MustInherit Class cBaseDataManager
                 ' stopping the batch.
                 For Each dr As DataRow In dtRawList.Rows
 
-                    Dim mgtObj As Object = Nothing
+                    Dim softwareEventObj As Object = Nothing
                     sErr = ""
-                    ' A deserialize failure leaves mgtObj as Nothing and keeps the exception
+                    ' A deserialize failure leaves softwareEventObj as Nothing and keeps the exception
                     ' message in sErr, which the Else branch below puts after its own text.
                     Try
                         Dim sSerialized As String = NullToString(dr("serialized_data"), "")
-                        mgtObj = DeserializeSoftwareEventObject(sSerialized)
+                        softwareEventObj = DeserializeSoftwareEventObject(sSerialized)
                     Catch ex As Exception
                         sErr = ex.Message
                     End Try
@@ -468,9 +468,9 @@ Partial Public MustInherit Class cBaseDataManager
                         lType = CType(temp, LISTS)
                     End If
 
-                    If mgtObj IsNot Nothing Then
+                    If softwareEventObj IsNot Nothing Then
                         Dim lstBaseData As New List(Of BaseData)
-                        If ProcessSoftwareEvent(mgtObj, lType, lstBaseData, NullToBoolean(dr("remove_event")), sErr) Then
+                        If ProcessSoftwareEvent(softwareEventObj, lType, lstBaseData, NullToBoolean(dr("remove_event")), sErr) Then
                             ' Keyed by row id. The BaseData produced here is what later goes to
                             ' serialized_data_mapped.
                             lstProcessedEvents(NullToInteger(dr("id"), -1)) = lstBaseData
