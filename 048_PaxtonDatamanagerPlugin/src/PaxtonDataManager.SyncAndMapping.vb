@@ -623,17 +623,17 @@ Partial Public Class PaxtonDataManager
     ''' </summary>
     Private Function MapPicture(iUser As Integer, UserView As IUserView) As BaseData
         Dim pic As PictureData = Nothing
-        Dim ppp = UserView.UserImage
+        Dim userImage = UserView.UserImage
 
-        If ppp IsNot Nothing Then
+        If userImage IsNot Nothing Then
 
-            Using pic2 = New Bitmap(ppp)
+            Using pic2 = New Bitmap(userImage)
                 pic = New PictureData
                 pic.external_id = iUser
                 pic.employee_no = iUser
                 pic.picture = ImageToByteArray(pic2)
             End Using
-            RaiseLoggedEvent("This is the picture: " & ppp.Size.ToString, LOG_TYPE.DEBUG)
+            RaiseLoggedEvent("This is the picture: " & userImage.Size.ToString, LOG_TYPE.DEBUG)
         End If
 
         Return pic

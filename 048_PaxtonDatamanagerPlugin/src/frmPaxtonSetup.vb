@@ -114,8 +114,8 @@ Public Class frmPaxtonSetup
         ' The timer callback runs on a thread-pool thread, so it posts itself back to the UI
         ' thread before touching controls.
         If Me.InvokeRequired Then
-            Dim seciad As New DelayEvaluateCheckedItemsMonitorDelegate(AddressOf DelayEvaluateCheckedItemsMonitor)
-            Me.BeginInvoke(seciad)
+            Dim monitorDelegate As New DelayEvaluateCheckedItemsMonitorDelegate(AddressOf DelayEvaluateCheckedItemsMonitor)
+            Me.BeginInvoke(monitorDelegate)
         Else
             Dim sText As String = ""
             For Each itm As Ralvaria.Forms.ItemWithID In clbDoorsToMonitor.CheckedItems
