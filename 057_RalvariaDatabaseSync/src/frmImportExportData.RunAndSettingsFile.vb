@@ -338,8 +338,8 @@ Partial Public Class frmImportExportData
 
                 Dim dataCols As New DataSet
                 'get columns for INSERT statements.
-                Dim sTomedPragma As String = "PRAGMA table_info(" & row.Item("name") & ")"
-                Dim daColumns As System.Data.Common.DbDataAdapter = modDatabase.NewDbDataAdapter(sTomedPragma, conn)
+                Dim sTableInfoPragma As String = "PRAGMA table_info(" & row.Item("name") & ")"
+                Dim daColumns As System.Data.Common.DbDataAdapter = modDatabase.NewDbDataAdapter(sTableInfoPragma, conn)
                 daColumns.Fill(dataCols)
                 Dim sColumnsList As String = ""
                 ' Builds the VALUES part of each INSERT inside SQLite itself. For columns id and

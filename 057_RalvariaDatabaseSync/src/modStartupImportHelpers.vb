@@ -205,15 +205,15 @@ Public Module modStartupImportHelpers
 	Public Class ThreadedStartupImport
 		Private m_iid As Integer = -1
 		Private m_oImport As cStartupImportData = Nothing
-		Private m_levH As cStartupImportData.LoggedEventEventHandler = Nothing
-		Private m_hIR As cStartupImportData.ImportsRunEventHandler = Nothing
+		Private m_loggedEventHandler As cStartupImportData.LoggedEventEventHandler = Nothing
+		Private m_importsRunHandler As cStartupImportData.ImportsRunEventHandler = Nothing
 		Private m_raoueh As cStartupImportData.RecordsAddedOrUpdatedEventHandler
 		Private onceOffTimer As System.Threading.Timer = Nothing
 		Sub New(iid As Integer, oStartupImport As cStartupImportData, h As cStartupImportData.LoggedEventEventHandler, hIR As cStartupImportData.ImportsRunEventHandler, raoueh As cStartupImportData.RecordsAddedOrUpdatedEventHandler, iTimeToRun As Integer)
 			m_iid = iid
 			m_oImport = oStartupImport
-			m_levH = h
-			m_hIR = hIR
+			m_loggedEventHandler = h
+			m_importsRunHandler = hIR
 			m_raoueh = raoueh
 			If iTimeToRun > 0 Then
 				' A period of Timeout.Infinite makes the timer fire once, iTimeToRun milliseconds
@@ -226,18 +226,18 @@ Public Module modStartupImportHelpers
 			If m_oImport IsNot Nothing Then
 				' The old logging handler is removed before the new one is added, so events are
 				' not logged twice.
-				RemoveHandler m_oImport.LoggedEvent, m_levH
-				m_levH = loggingHandler
-				AddHandler m_oImport.LoggedEvent, m_levH
+				RemoveHandler m_oImport.LoggedEvent, m_loggedEventHandler
+				m_loggedEventHandler = loggingHandler
+				AddHandler m_oImport.LoggedEvent, m_loggedEventHandler
 			Else
-				m_levH = loggingHandler
+				m_loggedEventHandler = loggingHandler
 			End If
 			' Runs after 1 ms on a thread-pool thread; it is dropped if another import is running.
 			onceOffTimer = New System.Threading.Timer(Sub() ThreadRun(), Nothing, 1, System.Threading.Timeout.Infinite)
 		End Sub
 
 		Private Sub ThreadRun()
-			RunSingleFullStartupImport(m_iid, m_oImport, m_levH, m_hIR)
+			RunSingleFullStartupImport(m_iid, m_oImport, m_loggedEventHandler, m_importsRunHandler)
 		End Sub
 	End Class
 
