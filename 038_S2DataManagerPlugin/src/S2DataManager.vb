@@ -2233,7 +2233,7 @@ Public Class S2DataManager
                             ' A format name missing from m_htCardFormats gives a default pair with
                             ' a bit count of 0, and the search below then looks for a 0-bit
                             ' Wiegand format.
-                            Dim kvp As KeyValuePair(Of String, Integer) = m_htCardFormats(CType(sCardFormat, String))
+                            Dim kvp As KeyValuePair(Of String, Integer) = m_htCardFormats(sCardFormat)
                             Dim iNumBits As Integer = kvp.Value
                             ' Loaded from host settings once, on first use.
                             If g_aWF Is Nothing Then
