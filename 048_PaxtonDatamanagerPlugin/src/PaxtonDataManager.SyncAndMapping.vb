@@ -972,7 +972,7 @@ Partial Public Class PaxtonDataManager
                         Dim iAddress As Integer = -1
                         Integer.TryParse(sDoor, iAddress)
                         If iAddress > -1 Then
-                            If Not m_WatcherClient.MonitorAcu(CInt(iAddress)) Then
+                            If Not m_WatcherClient.MonitorAcu(iAddress) Then
                                 RaiseLoggedEvent("Failed to start monitoring ACU: " & iAddress & " Error: " & m_WatcherClient.LastErrorMessage, LOG_TYPE.ERROR)
                                 bSuccess = False
                             Else
