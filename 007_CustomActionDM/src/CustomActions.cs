@@ -114,8 +114,7 @@ namespace CustomActionDM
                     session.Log($"Old product version: {version}");
                     // This throws when the version has fewer than three fields or a non-numeric
                     // third field. The caller's catch turns that into -1.
-                    int buildNumber = int.Parse(version.Split('.')[2]);
-                    return buildNumber;
+                    return int.Parse(version.Split('.')[2]);
                 }
                 else
                 {
