@@ -443,7 +443,7 @@ namespace Ralvaria.MessageQueue
 
 			var iAppSpecific = 0;
 			object objData = null;
-			var sbErrorMessage = "";
+			var sErrorMessage = "";
 			var eResult = MessageProcessingResult.Failed;
 			var lstToSend = new List<object>();
 
@@ -452,9 +452,9 @@ namespace Ralvaria.MessageQueue
 				MSMQTrans.Begin();
 				try
 				{
-					// A null connection means it could not be created, and sbErrorMessage holds
+					// A null connection means it could not be created, and sErrorMessage holds
 					// the reason that is logged further down.
-					Conn = _dbObject.CreateDbConnection(ref sbErrorMessage);
+					Conn = _dbObject.CreateDbConnection(ref sErrorMessage);
 
 					if (Conn != null)
 					{
@@ -507,7 +507,7 @@ namespace Ralvaria.MessageQueue
 					}
 					else
 					{
-						_logger("Database Connection Failed: " + sbErrorMessage, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
+						_logger("Database Connection Failed: " + sErrorMessage, LOG_TYPE.ERROR, LOG_SOURCE.SERVICE);
 						eResult = MessageProcessingResult.Failed;
 					}
 				}
