@@ -15,7 +15,7 @@ namespace CustomActionCertificate
             {
                 // Deferred custom actions can read only CustomActionData, so the install folder
                 // must be passed in under the XPEDir key.
-                string folderPath = Convert.ToString(session.CustomActionData["XPEDir"]);
+                string folderPath = session.CustomActionData["XPEDir"];
                 string scriptName = @"Scripts\updateXPressEntryServiceCert.ps1";
 
                 if (Directory.Exists(folderPath))
