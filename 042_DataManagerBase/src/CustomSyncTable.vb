@@ -7,9 +7,9 @@ Public Class CustomSyncTable
     Private _iDMTable As LISTS
     Private _bPartial As Boolean
     Private _lstArgs As List(Of String)
-    Public Sub New(iTable As LISTS, bP As Boolean, lArgs As List(Of String))
+    Public Sub New(iTable As LISTS, bIsPartial As Boolean, lArgs As List(Of String))
         Me._iDMTable = iTable
-        Me._bPartial = bP
+        Me._bPartial = bIsPartial
         ' The list is kept as passed and not copied, so later changes by the caller show through
         ' lstArgs.
         Me._lstArgs = lArgs
