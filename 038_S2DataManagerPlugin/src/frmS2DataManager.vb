@@ -28,12 +28,12 @@ Public Class frmS2DataManager
         Return res
     End Function
 
-    Private Sub frmS2DataSetup_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmS2DataManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' Every way of closing, the window's close box included, returns OK to the caller.
         Me.DialogResult = DialogResult.OK
     End Sub
 
-    Private Sub frmS2DataSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmS2DataManager_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The card format string is kept as hidden text, and the grid is the only place it is
         ' edited.
         txtCardFormats.Visible = False
@@ -182,7 +182,7 @@ Public Class frmS2DataManager
 
 #Region "Partitions"
 
-    Private Sub clbPartitions_ItemCheck(sender As Object, e As System.Windows.Forms.ItemCheckEventArgs) Handles clbPartitionsUser.ItemCheck
+    Private Sub clbPartitionsUser_ItemCheck(sender As Object, e As System.Windows.Forms.ItemCheckEventArgs) Handles clbPartitionsUser.ItemCheck
         ' While loading, restoring the saved checks must not start rebuilds of the text.
         If m_bLoading = False Then
             ' ItemCheck fires before CheckedItems changes, so the text is rebuilt about 20 ms
