@@ -195,7 +195,7 @@ L0:
     End Sub
 
 
-    Public Sub frmSetting_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Public Sub frmImportExportData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.ApplyRTL()
 
         m_bFillingFields = True

@@ -66,11 +66,11 @@ Public Class frmODBCInfo
 
 #End Region
 
-    Private Sub frmDBInfo_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmODBCInfo_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
     End Sub
 
-    Private Sub frmDBInfo_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmODBCInfo_Load(sender As Object, e As EventArgs) Handles Me.Load
         ApplyRTL()
 
         txtDSN.Text = ""
