@@ -238,25 +238,25 @@ Public Class frmS2DataManager
         txtPartitionsSystem.Text = sPartitions
     End Sub
 
-    Private Sub btnCheckAll_Click(sender As Object, e As System.EventArgs) Handles btnCheckAllUser.Click
+    Private Sub btnCheckAllUser_Click(sender As Object, e As System.EventArgs) Handles btnCheckAllUser.Click
         For i As Integer = 0 To clbPartitionsUser.Items.Count - 1
             clbPartitionsUser.SetItemChecked(i, True)
         Next
     End Sub
 
-    Private Sub btnUncheckAll_Click(sender As Object, e As System.EventArgs) Handles btnUncheckAllUser.Click
+    Private Sub btnUncheckAllUser_Click(sender As Object, e As System.EventArgs) Handles btnUncheckAllUser.Click
         For i As Integer = 0 To clbPartitionsUser.Items.Count - 1
             clbPartitionsUser.SetItemChecked(i, False)
         Next
     End Sub
 
-    Private Sub btnCheckAllOccupancy_Click(sender As Object, e As System.EventArgs) Handles btnCheckAllSystem.Click
+    Private Sub btnCheckAllSystem_Click(sender As Object, e As System.EventArgs) Handles btnCheckAllSystem.Click
         For i As Integer = 0 To clbPartitionsSystem.Items.Count - 1
             clbPartitionsSystem.SetItemChecked(i, True)
         Next
     End Sub
 
-    Private Sub btnUncheckAllOccupancy_Click(sender As Object, e As System.EventArgs) Handles btnUncheckAllSystem.Click
+    Private Sub btnUncheckAllSystem_Click(sender As Object, e As System.EventArgs) Handles btnUncheckAllSystem.Click
         For i As Integer = 0 To clbPartitionsSystem.Items.Count - 1
             clbPartitionsSystem.SetItemChecked(i, False)
         Next
