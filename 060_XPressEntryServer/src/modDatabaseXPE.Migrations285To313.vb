@@ -357,7 +357,6 @@ Partial Module modDatabaseXPE
 
 
     Private Function RunMigration291(conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-        'XC-2909
         'The check above is different than db version because we changed the database way back with lots of migration versions between and this fix needs to run at least once
         CreateTableIfNecessary("groups", sErr, conn, trans)
 
@@ -375,7 +374,7 @@ Partial Module modDatabaseXPE
         Dim bRet As Boolean = True
 
         Try
-            'XC-3030 AMAG Custom badge Format updates
+            'AMAG Custom badge Format updates
             Dim dt As DataTable = GetDataTableBySQL("SELECT name, value FROM settings WHERE name = 'data_manager_type'", conn, trans, sErr)
             Dim eDataType As DATAMANAGER_TYPE = DATAMANAGER_TYPE.NONE
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -408,7 +407,7 @@ Partial Module modDatabaseXPE
     End Function
 
     Private Function RunMigration303(conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-        'XC-3185 GUID and setting cleanup thing
+        'GUID and setting cleanup
         Dim bRet As Boolean = False
         Try
             ' This rebuilds the one data-manager setting with a fresh GUID, replaces the global
@@ -581,7 +580,6 @@ $"
     End Function
 
     Private Function RunMigration307(conn As DbConnection, trans As DbTransaction, ByRef sErr As String) As Boolean
-        'XC-3147
         'The check above is different than db version because we changed the database way back with lots of migration versions between and this fix needs to run at least once
         CreateTableIfNecessary("readers", sErr, conn, trans)
 
