@@ -422,9 +422,9 @@ Public Class frmRdGeneral
         Dim cont() As Control = Me.Controls.Find(sender.name.ToString.Replace("btn", "cbo"), True)
         If Not cont Is Nothing AndAlso cont.Length = 1 AndAlso TypeOf cont(0) Is ComboBox Then
             Dim cbo As ComboBox = CType(cont(0), ComboBox)
-            Dim thing As ItemWithID = CType(cbo.SelectedItem, ItemWithID)
-            If thing IsNot Nothing Then
-                If thing.ID = "0" Then
+            Dim selectedSound As ItemWithID = CType(cbo.SelectedItem, ItemWithID)
+            If selectedSound IsNot Nothing Then
+                If selectedSound.ID = "0" Then
                     If sender Is btnAccessGrantedSound Then
                         playSound(baCustomAccessGrantedSound)
                     ElseIf sender Is btnAccessDeniedSound Then
@@ -435,7 +435,7 @@ Public Class frmRdGeneral
                         playSound(baCustomExitGrantedSound)
                     End If
                 Else
-                    Dim soundToPlay As String = GetAppPath() + "sounds\" + thing.Name
+                    Dim soundToPlay As String = GetAppPath() + "sounds\" + selectedSound.Name
                     playSound(soundToPlay)
                 End If
             End If
@@ -463,8 +463,8 @@ Public Class frmRdGeneral
     ''' </summary>
     Private Sub SelectCustomSound_Selected(sender As Object, e As EventArgs) Handles cboUserNotFoundSound.SelectedIndexChanged, cboAccessGrantedSound.SelectedIndexChanged, cboAccessDeniedSound.SelectedIndexChanged, cboExitGrantedSound.SelectedIndexChanged
         If Not m_bFillingFields Then
-            Dim seleppe As ItemWithID = sender.SelectedItem
-            If seleppe IsNot Nothing AndAlso seleppe.ID = 0 Then
+            Dim selectedSound As ItemWithID = sender.SelectedItem
+            If selectedSound IsNot Nothing AndAlso selectedSound.ID = 0 Then
                 If sender Is cboAccessGrantedSound Then
                     loadCustomSound(baCustomAccessGrantedSound)
                 ElseIf sender Is cboAccessDeniedSound Then
