@@ -73,7 +73,7 @@ Public Class frmDBInfo
         ParseConnTypeAndConnectionString()
 
         ' -1 means the caller passed no database type.
-        If m_iConnType <> -1 AndAlso m_sConnString <> "" Then
+        If m_iConnType <> DB_TYPES.UNSPECIFIED AndAlso m_sConnString <> "" Then
             txtDbConnectionString.Tag = m_sConnString
             txtDbConnectionString.Text = cStartupImportData.HideDBPassword(m_sConnString)
             ItemWithID.SetComboEntry(cboDBType, m_iConnType, False)
@@ -243,7 +243,7 @@ Public Class frmDBInfo
     End Sub
 
     Private m_sConnString As String = ""
-    Private m_iConnType As DB_TYPES = -1
+    Private m_iConnType As DB_TYPES = DB_TYPES.UNSPECIFIED
     ''' <summary>
     ''' When no type is given, the type passed to the dialog is used. If that is also -1,
     ''' g_iConnType is used.
@@ -253,7 +253,7 @@ Public Class frmDBInfo
         Dim sError As String = ""
 
         If db_type = -1 Then
-            If m_iConnType <> -1 Then
+            If m_iConnType <> DB_TYPES.UNSPECIFIED Then
                 db_type = m_iConnType
             Else
                 db_type = g_iConnType

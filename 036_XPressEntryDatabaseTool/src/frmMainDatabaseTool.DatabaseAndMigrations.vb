@@ -229,11 +229,11 @@ Partial Public Class frmMainDatabaseTool
     Private Sub LoadCurrentDatabaseInfo()
         Dim txt As String = ""
         ' Only types -1, 0 and 4 produce text; any other type leaves the box empty.
-        If g_iConnType = -1 Then
+        If g_iConnType = DB_TYPES.UNSPECIFIED Then
             txt &= "Not Set"
-        ElseIf g_iConnType = 0 Then
+        ElseIf g_iConnType = DB_TYPES.SQLITE Then
             txt &= "Type:" & cDb.GetDbConnNameType(g_iConnType)
-        ElseIf g_iConnType = 4 Then
+        ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
             Dim tmptxt As String = ""
             modSQLServerHelpers.ParseSQLServerConnectionString(g_sConn, sServerName, sServerInstance, sPort, sServerDatabase, bServerWinAuth, sServerUserName, sServerPassword)
             tmptxt = "SQL Server:" & sServerName
@@ -386,7 +386,7 @@ Partial Public Class frmMainDatabaseTool
         ' -1 here means settings could not be loaded; only an exact match counts as up to date, so
         ' a DB version above the app's is also shown as BAD.
         If iMigrations = -1 Then
-            If g_iConnType = -1 Then
+            If g_iConnType = DB_TYPES.UNSPECIFIED Then
                 bRet = False
                 SetPanelState(pnlDatabaseVersionUpToDate, PanelState.BAD)
                 lblDatabaseVersionIsUpToDate.Text = "Database Type Not Specified"
