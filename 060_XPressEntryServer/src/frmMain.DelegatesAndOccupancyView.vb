@@ -254,7 +254,7 @@ Partial Public Class frmMain
                                 Dim newrow As DataGridViewRow
 
                                 newrow = New DataGridViewRow()
-                                newrow.CreateCells(DirectCast(dgvFilteredAct, DataGridView))
+                                newrow.CreateCells(dgvFilteredAct)
                                 ' ToString on a DBNull gives an empty string, so missing badge,
                                 ' company or zone show as blank cells.
                                 newrow.Cells(0).Value = dref(i).Item("name").ToString

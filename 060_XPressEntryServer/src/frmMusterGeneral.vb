@@ -52,7 +52,7 @@ Public Class frmMusterGeneral : Implements ISubSettingsForm
     End Sub
 
     Public Function GetForm() As Form Implements ISubSettingsForm.GetForm
-        Return DirectCast(Me, Form)
+        Return Me
     End Function
 
     ''' <summary>

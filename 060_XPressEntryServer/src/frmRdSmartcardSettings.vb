@@ -169,8 +169,7 @@ Public Class frmRdSmartcardSettings
         ' block 2, start byte 4, byte length 3, start bit 0, bit length 26, number bits 26, KeyA,
         ' checked gives "A;2;4;3;0;1A;1A;KeyA;True". A box with non-integer text leaves its field
         ' empty.
-        Dim mifareSettingsString As String = sectorHex & ";" & blockHex & ";" & startByteHex & ";" & byteLengthHex & ";" & startBitHex & ";" & bitLengthHex & ";" & numbersOfBitHex & ";" & selectedKey & ";" & sUseWiegandMifareClassicNFC
-        Return mifareSettingsString
+        Return sectorHex & ";" & blockHex & ";" & startByteHex & ";" & byteLengthHex & ";" & startBitHex & ";" & bitLengthHex & ";" & numbersOfBitHex & ";" & selectedKey & ";" & sUseWiegandMifareClassicNFC
     End Function
     Private Sub LoadMifareSettings(ByVal sSettingsValue As String)
         ' Null or empty settings leave the MIFARE controls as they were from the previous load.

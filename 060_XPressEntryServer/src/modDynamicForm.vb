@@ -557,8 +557,7 @@ Module modDynamicForm
         dynCtrl.Control.Visible = True 		 'always visible!
         dynCtrl.Control.Parent = ctlParent 'assign our parent
         g_lstDynCtrls.Add(dynCtrl) 	 'add new dynamic control to our Object list
-        Dim retVal As String = sName
-        Return retVal
+        Return sName
     End Function
 
     ''' <summary>
