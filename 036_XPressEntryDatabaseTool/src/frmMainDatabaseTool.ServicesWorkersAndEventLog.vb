@@ -158,8 +158,8 @@ Partial Public Class frmMainDatabaseTool
             lblWebViewStatus.Text = "XPressEntry Web Not Installed"
         End If
 
-        Dim FileExistsVector As New List(Of String)
-        Dim bVerified As Boolean = VerifyWebViewConfig(FileExistsVector)
+        Dim lsKeysNotFilled As New List(Of String)
+        Dim bVerified As Boolean = VerifyWebViewConfig(lsKeysNotFilled)
         If bVerified Then
             Dim sErr As String = ""
             ' And rather than AndAlso means all three ServiceStart calls always run, even after
@@ -177,8 +177,8 @@ Partial Public Class frmMainDatabaseTool
             End If
         Else
             Dim sErr = "Web View config is missing: "
-            For Each sFile In FileExistsVector
-                sErr &= sFile & ","
+            For Each sKey In lsKeysNotFilled
+                sErr &= sKey & ","
             Next
             lblWebViewStatus.Text = sErr
             SetPanelState(pnlWebServiceIsRunning, PanelState.BAD)
