@@ -188,7 +188,7 @@ namespace CustomActionDM
             try
             {
                 String strGlobalINI_FilePath = $@"{Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)}\Ralvaria\XPressEntry\";
-                Hashtable htXPressEntry = modGlobaXPElINI.LoadGlobalINIValuesIntoHT(ref strErrMsg, strGlobalINI_FilePath);
+                Hashtable htXPressEntry = modGlobalXPEINI.LoadGlobalINIValuesIntoHT(ref strErrMsg, strGlobalINI_FilePath);
 
                 if (strErrMsg != "") //Potentially fresh install, no old settings existing
                     return null;

@@ -30,7 +30,7 @@ Public Class DatabaseToolTests
 
     ' Runs a handler of the tool's form; the config file it writes is put back as it was.
     Private Shared Sub Click(frm As frmMainDatabaseTool, sHandler As String)
-        Dim sIni = modGeneral.GetAndCreateAppDataPath(True) & modGlobaXPElINI.GLOBAL_INI_FILENAME
+        Dim sIni = modGeneral.GetAndCreateAppDataPath(True) & modGlobalXPEINI.GLOBAL_INI_FILENAME
         Dim sOld As String = If(IO.File.Exists(sIni), IO.File.ReadAllText(sIni), Nothing)
         Try
             GetType(frmMainDatabaseTool).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {Nothing, EventArgs.Empty})

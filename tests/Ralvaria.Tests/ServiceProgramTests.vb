@@ -19,11 +19,11 @@ Public Class ServiceProgramTests
         modXpressEntry.g_Settings = Nothing
         Dim sErr As String = ""
         Assert.True(modDatabaseXPE.CreateDatabaseTables(sErr, Nothing, False), sErr)
-        Dim sIni = modGeneral.GetAndCreateAppDataPath(True) & modGlobaXPElINI.GLOBAL_INI_FILENAME
+        Dim sIni = modGeneral.GetAndCreateAppDataPath(True) & modGlobalXPEINI.GLOBAL_INI_FILENAME
         Dim sOld As String = If(File.Exists(sIni), File.ReadAllText(sIni), Nothing)
         Dim svc As New XPressEntryService.XPressEntryService()
         Try
-            modGlobaXPElINI.CreateAndSaveGlobalINIIfNotExists(True, "0,Data Source=" & sFile & vbCrLf & "0," & vbCrLf, sErr)
+            modGlobalXPEINI.CreateAndSaveGlobalINIIfNotExists(True, "0,Data Source=" & sFile & vbCrLf & "0," & vbCrLf, sErr)
             modDatabase.SetGlobalConnString("", modDatabase.DB_TYPES.UNSPECIFIED)
             Assert.False(svc.Execute(Nothing))
             Assert.Equal("Data Source=" & sFile, modDatabase.g_sConn)

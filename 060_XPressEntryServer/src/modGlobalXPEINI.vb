@@ -1,13 +1,13 @@
 Imports System.IO
 Imports Ralvaria.Utilities
 
-''' modGlovalXPElINI
+''' modGlobalXPEINI
 ''' COULD Eventually be a part of modXpressEntry or modGeneral
 ''' Holds all of the global functions needed for setting up a global INI location in User.AppData at startup
 ''' Allows any EXE to load/check the default location for the XPress-EntryServer.INI
 ''' if applicable
 
-Public Module modGlobaXPElINI
+Public Module modGlobalXPEINI
 
     Public Const GLOBAL_INI_FILENAME As String = "default_settings.ini"
 
