@@ -137,8 +137,7 @@ namespace CCURE9000RESTDataManager
                 Login loginObj = new Login(this.m_sUserName, this.m_sPassword, CCURE_CLIENT_NAME, CCUREGUID, this.m_sClientVersion);
                 // temp is passed straight to ApiGenerator, which decides how the resulting session
                 // is kept.
-                bool ccureLogin = AuthenticateLogin(loginObj, ref sErr, temp);
-                return ccureLogin;
+                return AuthenticateLogin(loginObj, ref sErr, temp);
             }
             else
             {
