@@ -537,7 +537,7 @@ Public Class ProwatchDTUDataManager
 
                 lstSearchParams1.Add(g_dbConn.NewDbParameter("badge_no", Data.DbType.String, evtObject.Card.CardNumber))
 
-                Using cmd1 As Data.Common.DbCommand = g_dbConn.NewDbCommand(CStr(sSQL), conn, trans)
+                Using cmd1 As Data.Common.DbCommand = g_dbConn.NewDbCommand(sSQL, conn, trans)
                     cmd1.Parameters.AddRange(lstSearchParams1.ToArray)
 
                     Using rTemp As Data.Common.DbDataReader = cmd1.ExecuteReader
