@@ -304,13 +304,13 @@ Partial Public Class BoschSyncClass
                                     Dim sReaderId As Integer
                                     For Each readersrow As DataRow In readerstable.Rows
                                         Dim reader As New ReaderData
-                                        sReaderId = CInt(NullToInteger(readersrow("id"), -1))
+                                        sReaderId = NullToInteger(readersrow("id"), -1)
                                         reader.id = sReaderId
-                                        reader.external_id = CStr(NullToString(readersrow("external_id"), ""))
+                                        reader.external_id = NullToString(readersrow("external_id"), "")
 
                                         'importantly- we are storing the HINST property in EXT_DT_2. if it exists
                                         'on a reader, it means we "own" that reader
-                                        reader.external_data_2 = CStr(NullToString(readersrow("external_data_2"), ""))
+                                        reader.external_data_2 = NullToString(readersrow("external_data_2"), "")
 
                                         'need to split the EXT_DT_2 field out into two parts. If there is a pipe in the ext_dt_2 field string
                                         'then the ext_dt field is gonna be in the ext_dt_2 field
