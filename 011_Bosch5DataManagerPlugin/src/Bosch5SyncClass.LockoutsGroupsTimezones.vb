@@ -432,7 +432,7 @@ Partial Public Class Bosch5SyncClass
                                             Dim grp As New Ralvaria.Models.GroupData
                                             grp.id = row("id")
                                             grp.external_id = CStr(row("external_id"))
-                                            grp.external_data = CInt(NullToInteger(row("external_data"), -1))
+                                            grp.external_data = NullToInteger(row("external_data"), -1)
                                             htGroups(row("external_id")) = grp
                                         Next
                                     End If
