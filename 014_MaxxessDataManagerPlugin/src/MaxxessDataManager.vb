@@ -849,11 +849,9 @@ Partial Public Class MaxxessDataManager
         End If
 
         If bPartial Then
-            Dim bStatus = UpdateGenericTable("/EmpBadge?", "", "", True, "badges", htUsers, Nothing, Nothing, AddressOf MapBadgeData, AddressOf MyBase.RaiseBadgesUpdated, Nothing, "")
-            Return bStatus
+            Return UpdateGenericTable("/EmpBadge?", "", "", True, "badges", htUsers, Nothing, Nothing, AddressOf MapBadgeData, AddressOf MyBase.RaiseBadgesUpdated, Nothing, "")
         Else
-            Dim bStatus = UpdateGenericTable("/EmpBadge?", "", "", True, "badges", htUsers, Nothing, Nothing, AddressOf MapBadgeData, AddressOf MyBase.RaiseBadgesUpdated, AddressOf MyBase.RaiseBadgesRemoved, "")
-            Return bStatus
+            Return UpdateGenericTable("/EmpBadge?", "", "", True, "badges", htUsers, Nothing, Nothing, AddressOf MapBadgeData, AddressOf MyBase.RaiseBadgesUpdated, AddressOf MyBase.RaiseBadgesRemoved, "")
         End If
     End Function
 #End Region
