@@ -1785,22 +1785,22 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
             For Each pwhdwr In pw.LogDevHardware
 
                 If pwhdwr.HardwareType = PwDtuServiceReference.PwDeviceTypepwCategory.Reader Then
-                    Dim newReadaer As New ReaderData()
+                    Dim newReader As New ReaderData()
                     ' Readers get ids in the form prefix + LogDevID + ":" + HardwareID. For
                     ' example, device L1 with hardware H9 gives "L1:H9" after the prefix.
                     ' MapProwatchDTUDoor and MapProwatchDTUGroupsReaders find a device's readers
                     ' by this leading LogDevID.
-                    newReadaer.external_id = GetExternalIDPrefix() & pw.LogDevID & ":" & pwhdwr.HardwareID
+                    newReader.external_id = GetExternalIDPrefix() & pw.LogDevID & ":" & pwhdwr.HardwareID
                     ' external_data holds the raw HardwareID, which live events are matched
                     ' against.
-                    newReadaer.external_data = pwhdwr.HardwareID
+                    newReader.external_data = pwhdwr.HardwareID
 
-                    newReadaer.name = pwhdwr.HardwareDesc
+                    newReader.name = pwhdwr.HardwareDesc
                     'Add into DB. external_data2 is Reader Type
-                    newReadaer.external_data_2 = pwhdwr.DeviceTypeDesc
+                    newReader.external_data_2 = pwhdwr.DeviceTypeDesc
 
 
-                    lstReader.Add(newReadaer)
+                    lstReader.Add(newReader)
                 End If
             Next
 
