@@ -301,11 +301,11 @@ Partial Public Class BoschSyncClass
                                 Dim readerstable As DataTable = g_dbconn.GetDataTableBySQL(strReadersSQL, dbconn, Nothing, dbOpenError)
 
                                 If Not readerstable Is Nothing AndAlso readerstable.Rows.Count > 0 Then
-                                    Dim sReaderId As Integer
+                                    Dim iReaderId As Integer
                                     For Each readersrow As DataRow In readerstable.Rows
                                         Dim reader As New ReaderData
-                                        sReaderId = NullToInteger(readersrow("id"), -1)
-                                        reader.id = sReaderId
+                                        iReaderId = NullToInteger(readersrow("id"), -1)
+                                        reader.id = iReaderId
                                         reader.external_id = NullToString(readersrow("external_id"), "")
 
                                         'importantly- we are storing the HINST property in EXT_DT_2. if it exists
@@ -669,8 +669,8 @@ Partial Public Class BoschSyncClass
         Dim lUserIds As New List(Of String)
 
         If bPartial Then
-            For Each oUer As BaseData In lUsers
-                lUserIds.Add(oUer.external_id)
+            For Each oUser As BaseData In lUsers
+                lUserIds.Add(oUser.external_id)
             Next
         Else
             ' Get the ids to hammer.
@@ -678,9 +678,9 @@ Partial Public Class BoschSyncClass
             Dim sError As String = ""
             Dim dtUsers As DataTable = g_dbconn.GetDataTableBySQL(sSQL, Nothing, Nothing, sError)
             If Not dtUsers Is Nothing AndAlso dtUsers.Rows.Count > 0 Then
-                For Each oUerRow As DataRow In dtUsers.Rows
+                For Each oUserRow As DataRow In dtUsers.Rows
                     ' A null external_id is read as an empty string.
-                    lUserIds.Add(NullToString(oUerRow("external_id"), ""))
+                    lUserIds.Add(NullToString(oUserRow("external_id"), ""))
                 Next
             End If
         End If

@@ -53,13 +53,13 @@ Partial Public Class BoschSyncClass
         Dim colDateId As New ACEColumnValue
         Dim colDescription As New ACEColumnValue
         Dim colStartDate As New ACEColumnValue
-        Dim colDescrption As New ACEColumnValue
+        Dim colDmid As New ACEColumnValue
         ' The "description" column becomes the name, and the "dmid" column becomes the
         ' description.
         QUERY.GetRowData("sdid", colDateId)
         QUERY.GetRowData("description", colDescription)
         QUERY.GetRowData("sdate", colStartDate)
-        QUERY.GetRowData("dmid", colDescrption)
+        QUERY.GetRowData("dmid", colDmid)
 
         loHoliday.name = colDescription.value
         loHoliday.external_id = colDateId.value
@@ -86,7 +86,7 @@ Partial Public Class BoschSyncClass
 
 
         End If
-        loHoliday.description = colDescrption.value
+        loHoliday.description = colDmid.value
 
 
         'if this is set, don't overwrite it

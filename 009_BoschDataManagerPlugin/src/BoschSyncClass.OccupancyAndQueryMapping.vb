@@ -151,13 +151,13 @@ Partial Public Class BoschSyncClass
         ' The record date is dateupdated, falling back to datecreated when dateupdated is empty or
         ' "00.00.0000 00:00:00", and is then normalized by ParseCrappyDateFormat. Every mapper
         ' here applies the same rule.
-        Dim datenow As New ACEColumnValue
-        QUERY.GetRowData("dateupdated", datenow)
-        objCompany.external_data = datenow.value
+        Dim colDateUpdated As New ACEColumnValue
+        QUERY.GetRowData("dateupdated", colDateUpdated)
+        objCompany.external_data = colDateUpdated.value
         If String.IsNullOrEmpty(objCompany.external_data) OrElse objCompany.external_data = "00.00.0000 00:00:00" Then
-            Dim datenoww As New ACEColumnValue
-            QUERY.GetRowData("datecreated", datenoww)
-            objCompany.external_data = datenoww.value
+            Dim colDateCreated As New ACEColumnValue
+            QUERY.GetRowData("datecreated", colDateCreated)
+            objCompany.external_data = colDateCreated.value
         End If
         objCompany.external_data = ParseCrappyDateFormat(objCompany.external_data)
 
@@ -215,13 +215,13 @@ Partial Public Class BoschSyncClass
                 ' "12|" followed by the DEVDIRCT value.
                 objReader.external_data_2 = devgroupid.value & "|" & readerdirection
 
-                Dim datenow As New ACEColumnValue
-                QUERY.GetRowData("dateupdated", datenow)
-                objReader.external_data = datenow.value
+                Dim colDateUpdated As New ACEColumnValue
+                QUERY.GetRowData("dateupdated", colDateUpdated)
+                objReader.external_data = colDateUpdated.value
                 If String.IsNullOrEmpty(objReader.external_data) OrElse objReader.external_data = "00.00.0000 00:00:00" Then
-                    Dim datenoww As New ACEColumnValue
-                    QUERY.GetRowData("datecreated", datenoww)
-                    objReader.external_data = datenoww.value
+                    Dim colDateCreated As New ACEColumnValue
+                    QUERY.GetRowData("datecreated", colDateCreated)
+                    objReader.external_data = colDateCreated.value
                 End If
                 objReader.external_data = ParseCrappyDateFormat(objReader.external_data)
 
@@ -335,13 +335,13 @@ Partial Public Class BoschSyncClass
 
         retList.Add(objDoor)
 
-        Dim datenow As New ACEColumnValue
-        QUERY.GetRowData("dateupdated", datenow)
-        Dim dateValue = datenow.value
+        Dim colDateUpdated As New ACEColumnValue
+        QUERY.GetRowData("dateupdated", colDateUpdated)
+        Dim dateValue = colDateUpdated.value
         If String.IsNullOrEmpty(dateValue) OrElse dateValue = "00.00.0000 00:00:00" Then
-            Dim datenoww As New ACEColumnValue
-            QUERY.GetRowData("datecreated", datenoww)
-            dateValue = datenoww.value
+            Dim colDateCreated As New ACEColumnValue
+            QUERY.GetRowData("datecreated", colDateCreated)
+            dateValue = colDateCreated.value
         End If
         dateValue = ParseCrappyDateFormat(dateValue)
 
@@ -367,13 +367,13 @@ Partial Public Class BoschSyncClass
         QUERY.GetRowData("description", data3)
         QUERY.GetRowData("parentarea", data4)
 
-        Dim datenow As New ACEColumnValue
-        QUERY.GetRowData("dateupdated", datenow)
-        objZone.external_data = datenow.value
+        Dim colDateUpdated As New ACEColumnValue
+        QUERY.GetRowData("dateupdated", colDateUpdated)
+        objZone.external_data = colDateUpdated.value
         If String.IsNullOrEmpty(objZone.external_data) OrElse objZone.external_data = "00.00.0000 00:00:00" Then
-            Dim datenoww As New ACEColumnValue
-            QUERY.GetRowData("datecreated", datenoww)
-            objZone.external_data = datenoww.value
+            Dim colDateCreated As New ACEColumnValue
+            QUERY.GetRowData("datecreated", colDateCreated)
+            objZone.external_data = colDateCreated.value
         End If
         objZone.external_data = ParseCrappyDateFormat(objZone.external_data)
 
@@ -435,13 +435,13 @@ Partial Public Class BoschSyncClass
             objUser.end_date = ParseCrappyDateFormat(data9.value)
         End If
 
-        Dim datenow As New ACEColumnValue
-        QUERY.GetRowData("dateupdated", datenow)
-        objUser.external_data_2 = datenow.value
+        Dim colDateUpdated As New ACEColumnValue
+        QUERY.GetRowData("dateupdated", colDateUpdated)
+        objUser.external_data_2 = colDateUpdated.value
         If String.IsNullOrEmpty(objUser.external_data_2) OrElse objUser.external_data_2 = "00.00.0000 00:00:00" Then
-            Dim datenoww As New ACEColumnValue
-            QUERY.GetRowData("datecreated", datenoww)
-            objUser.external_data_2 = datenoww.value
+            Dim colDateCreated As New ACEColumnValue
+            QUERY.GetRowData("datecreated", colDateCreated)
+            objUser.external_data_2 = colDateCreated.value
         End If
         objUser.external_data_2 = ParseCrappyDateFormat(objUser.external_data_2)
 
@@ -541,13 +541,13 @@ Partial Public Class BoschSyncClass
 
         objbadge.external_data_2 = data3.value
 
-        Dim datenow As New ACEColumnValue
-        QUERY.GetRowData("dateupdated", datenow)
-        objbadge.external_data = datenow.value
+        Dim colDateUpdated As New ACEColumnValue
+        QUERY.GetRowData("dateupdated", colDateUpdated)
+        objbadge.external_data = colDateUpdated.value
         If String.IsNullOrEmpty(objbadge.external_data) OrElse objbadge.external_data = "00.00.0000 00:00:00" Then
-            Dim datenoww As New ACEColumnValue
-            QUERY.GetRowData("datecreated", datenoww)
-            objbadge.external_data = datenoww.value
+            Dim colDateCreated As New ACEColumnValue
+            QUERY.GetRowData("datecreated", colDateCreated)
+            objbadge.external_data = colDateCreated.value
         End If
         objbadge.external_data = ParseCrappyDateFormat(objbadge.external_data)
 
