@@ -210,7 +210,7 @@ Partial Public Class MaxxessDataManager
             strActivitySend = strActivitySend.Replace("@STATUS", sMaxxessStatus)
 
             MyBase.RaiseLoggedEvent("Attempting activity send" & vbCrLf & "Badge #:" & obj.badge_no & vbCrLf & "Reader_id = " & reader_id & ":" & directoryName & vbCrLf & "Direction = " & IIf(bEntry, "Entry", "Exit") & vbCrLf & "User_id = " & obj.user_id & vbCrLf & "Raw:" & strActivitySend, Ralvaria.Utilities.Logging.LOG_TYPE.Information)
-            Dim sandData As Byte() = System.Text.Encoding.ASCII.GetBytes(strActivitySend)
+            Dim sendData As Byte() = System.Text.Encoding.ASCII.GetBytes(strActivitySend)
             Try
                 Using Client As System.Net.Sockets.TcpClient = New System.Net.Sockets.TcpClient()
                     Client.Connect((m_sServerIP), m_sEventsPort)
@@ -219,7 +219,7 @@ Partial Public Class MaxxessDataManager
                         Return Ralvaria.Models.modXPEModelDataTypes.ACTIVITY_RESULT.TEMP_FAILURE
                     End If
                     Using stream As System.Net.Sockets.NetworkStream = Client.GetStream()
-                        stream.Write(sandData, 0, sandData.Length)
+                        stream.Write(sendData, 0, sendData.Length)
                     End Using
                 End Using
             Catch E As Exception
