@@ -363,7 +363,7 @@ namespace CCURE9000RESTDataManager
 
             badData.external_data = badgeJsonObject["ObjectID"].ToString();
             badData.external_data_2 = badgeJsonObject["PersonnelID"].ToString();
-            bool bDis = false; //cardholder disabled
+            bool bCardholderDisabled = false; //cardholder disabled
             // When users and badges arrive in the same list, a badge whose cardholder is in that
             // batch (and not marked deleted) takes its user_id through a dependency on the user
             // rather than a database lookup, because the user may not have a local id yet.
@@ -374,7 +374,7 @@ namespace CCURE9000RESTDataManager
                 {
                     bAncestorUsr = true;
                     if (!usr.active)
-                        bDis = true;
+                        bCardholderDisabled = true;
                     // The badge takes its disabled state from the in-batch user, so a disabled
                     // cardholder marks the badge "Disabled" further down.
                     usr.lstDependencies.Add(new BaseDataDependency("user_id", badData, ""));
@@ -393,19 +393,19 @@ namespace CCURE9000RESTDataManager
                     // the local user's active field, and if that lookup fails it falls back to the
                     // same field looked up by external id.
                     if (badgeJsonObject.ContainsKey("UserDisabled"))
-                        bDis = System.Convert.ToBoolean(badgeJsonObject["UserDisabled"]);
+                        bCardholderDisabled = System.Convert.ToBoolean(badgeJsonObject["UserDisabled"]);
                     else
-                        bDis = !modGeneral.NullToBoolean(g_dbConn.GetFieldFromID(badData.user_id, "users", "active", ""));
+                        bCardholderDisabled = !modGeneral.NullToBoolean(g_dbConn.GetFieldFromID(badData.user_id, "users", "active", ""));
                 }
                 catch
                 {
-                    bDis = !modGeneral.NullToBoolean(g_dbConn.GetFieldFromField(GetExternalIDPrefix() + badData.external_data_2, "users", "active", "", conn, trans, "external_id"));
+                    bCardholderDisabled = !modGeneral.NullToBoolean(g_dbConn.GetFieldFromField(GetExternalIDPrefix() + badData.external_data_2, "users", "active", "", conn, trans, "external_id"));
                 }
             }
             try
             {
                 //user has been disabled
-                if (bDis)
+                if (bCardholderDisabled)
                     badData.invalid = "Disabled";
                 else
                 { 

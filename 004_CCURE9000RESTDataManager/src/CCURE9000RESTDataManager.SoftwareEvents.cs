@@ -155,17 +155,17 @@ namespace CCURE9000RESTDataManager
         {
             string sErr = "";
             dynamic obj = JObject.Parse(eventData.dsoString);
-            string fb = "";
+            string sClassName = "";
             // The short class name is used only for log text. Journal events carry no ClassType,
             // so they get a fixed label.
             if (!eventData.isJournalEvent)
             {
-                fb = obj.ClassType.ToString();
-                fb = fb.Split('.').Last();
+                sClassName = obj.ClassType.ToString();
+                sClassName = sClassName.Split('.').Last();
             }
             else
             {
-                fb = "Journal";
+                sClassName = "Journal";
             }
 
             // Without a message queue the event is processed straight away on this notification
@@ -182,11 +182,11 @@ namespace CCURE9000RESTDataManager
             {
                 if (InsertSoftwareEventObjectIntoMessageQueue(eventData, ref sErr))
                 {
-                    RaiseLoggedEvent("Software Event Inserted for: " + fb + " at " + DateTime.Now.ToString(), LOG_TYPE.VERBOSE);
+                    RaiseLoggedEvent("Software Event Inserted for: " + sClassName + " at " + DateTime.Now.ToString(), LOG_TYPE.VERBOSE);
                 }
                 else
                 {
-                    RaiseLoggedEvent("Software Event Inserted Failed for: " + fb + " at " + DateTime.Now.ToString() + "\nError: " + sErr, LOG_TYPE.ERROR);
+                    RaiseLoggedEvent("Software Event Inserted Failed for: " + sClassName + " at " + DateTime.Now.ToString() + "\nError: " + sErr, LOG_TYPE.ERROR);
                 }
             }
         }
@@ -317,10 +317,10 @@ namespace CCURE9000RESTDataManager
                                 // Only the person's primary image is fetched, with a limit of one
                                 // result.
                                 filter = "ParentClassType = 'SoftwareHouse.NextGen.Common.SecurityObjects.Personnel' AND Primary = 'true' AND ParentID = " + objectId;
-                                var photData = ApiGenerator.ObjectCollector("Images", 1, ref sErr, false, filter, m_lImageDisplayProperties);
-                                if (photData != null && photData.Count > 0)
+                                var photoData = ApiGenerator.ObjectCollector("Images", 1, ref sErr, false, filter, m_lImageDisplayProperties);
+                                if (photoData != null && photoData.Count > 0)
                                 {
-                                    JObject first = (JObject)photData[0];
+                                    JObject first = (JObject)photoData[0];
                                     MapPictureToUser(first, ref picObj);
                                 }
                             }
@@ -399,9 +399,9 @@ namespace CCURE9000RESTDataManager
             DateTime sdt = DateTime.UtcNow.AddDays(-1);
             // A positive fixed hour window takes priority over the saved last sync time. Example:
             // 6 hours pulls activity from six hours before now on every run.
-            if (m_sHoursForJournal > 0)
+            if (m_iHoursForJournal > 0)
             {
-                sdt = DateTime.UtcNow.AddHours(-m_sHoursForJournal);
+                sdt = DateTime.UtcNow.AddHours(-m_iHoursForJournal);
             }
             else if (m_htSettings.ContainsKey("last_activity_sync"))
             {

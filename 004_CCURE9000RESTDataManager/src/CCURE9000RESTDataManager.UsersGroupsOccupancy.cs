@@ -50,9 +50,9 @@ namespace CCURE9000RESTDataManager
 
             // A positive journal window in hours overrides the stored mark. For example, 4 gives a
             // cutoff of UtcNow minus 4 hours.
-            if (m_sHoursForJournal > 0)
+            if (m_iHoursForJournal > 0)
             {
-                dSince = DateTime.UtcNow.AddHours(-m_sHoursForJournal);        //Ex: 4 hours in the past;
+                dSince = DateTime.UtcNow.AddHours(-m_iHoursForJournal);        //Ex: 4 hours in the past;
             }
             else
             {

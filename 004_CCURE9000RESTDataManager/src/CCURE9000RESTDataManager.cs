@@ -58,7 +58,7 @@ namespace CCURE9000RESTDataManager
         private bool m_bMapVisitor = false;
         private bool m_bSplitSync = false;
         private bool m_bUseV2Notifications = true;
-        private int m_sHoursForJournal = 0;
+        private int m_iHoursForJournal = 0;
         private int pageSize;
         private bool m_bUseHTTPS = true;
         private bool m_bTrimCHUID = false;
@@ -426,7 +426,7 @@ namespace CCURE9000RESTDataManager
 
             if (ht.ContainsKey("journal_hours"))
             {
-                m_sHoursForJournal = int.Parse(ht["journal_hours"].ToString());
+                m_iHoursForJournal = int.Parse(ht["journal_hours"].ToString());
             }
 
             // An empty profile setting keeps INVALID_ID (-1) and does not reach int.Parse.
