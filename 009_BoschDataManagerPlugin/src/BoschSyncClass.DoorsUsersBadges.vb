@@ -463,17 +463,17 @@ Partial Public Class BoschSyncClass
             ' Person ids go into the IN list 50 at a time, with single quotes doubled.
             Dim q_counter As Integer = 0
             While q_counter < lstLockouts.Count
-                Dim _strings As String = ""
+                Dim sPersIds As String = ""
                 For j = 0 To 49
                     If q_counter >= lstLockouts.Count Then Exit For
-                    Dim _l = lstLockouts(q_counter)
-                    _strings &= "'" & Replace(_l.PERSID, "'", "''") & "',"
+                    Dim oLockout = lstLockouts(q_counter)
+                    sPersIds &= "'" & Replace(oLockout.PERSID, "'", "''") & "',"
                     q_counter += 1
                 Next
-                _strings = _strings.TrimEnd(",")
+                sPersIds = sPersIds.TrimEnd(",")
 
 
-                rwResults = g_dbconn.GetDataRowsBySQL($"SELECT * FROM badges WHERE deleted_at IS NULL AND invalid NOT LIKE 'LOCKOUT:%'  AND external_data_2 IN ({_strings})", Nothing, Nothing, "")
+                rwResults = g_dbconn.GetDataRowsBySQL($"SELECT * FROM badges WHERE deleted_at IS NULL AND invalid NOT LIKE 'LOCKOUT:%'  AND external_data_2 IN ({sPersIds})", Nothing, Nothing, "")
                 If Not rwResults Is Nothing AndAlso rwResults.Count > 0 Then
                     For Each rw As DataRow In rwResults
                         ' Only badges whose invalid is empty are marked, so a badge already
@@ -506,10 +506,10 @@ Partial Public Class BoschSyncClass
         End If
 
         Dim sParents As String = ""
-        For Each _h As BaseData In lstParentRecords
+        For Each oParent As BaseData In lstParentRecords
             ' bParentFieldQuotes quotes each parent key for text columns and leaves it bare for
             ' numeric ones.
-            sParents &= IIf(bParentFieldQuotes, "'", "") & Replace(_h.external_id, "'", "''") & IIf(bParentFieldQuotes, "'", "") & ","
+            sParents &= IIf(bParentFieldQuotes, "'", "") & Replace(oParent.external_id, "'", "''") & IIf(bParentFieldQuotes, "'", "") & ","
         Next
         sParents = sParents.TrimEnd(",")
 

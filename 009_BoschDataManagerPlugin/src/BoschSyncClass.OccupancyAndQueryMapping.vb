@@ -260,13 +260,13 @@ Partial Public Class BoschSyncClass
         QUERY.GetRowData("orderno", orderno)
 
         Dim Parameters = data6.value
-        Dim areascr = ParseParameter(Parameters, "AREASRC")
+        Dim areasrc = ParseParameter(Parameters, "AREASRC")
         Dim areadest = ParseParameter(Parameters, "AREADEST")
 
         ' -1 marks a zone whose AREASRC or AREADEST id was not found in htZones.
         Dim zone_in_id As Integer = -1
-        If htZones.ContainsKey(m_sIDPrefix & areascr) Then
-            zone_in_id = htZones(m_sIDPrefix & areascr)
+        If htZones.ContainsKey(m_sIDPrefix & areasrc) Then
+            zone_in_id = htZones(m_sIDPrefix & areasrc)
         End If
 
         Dim zone_out_id As Integer = -1

@@ -67,11 +67,11 @@ Partial Public Class BoschSyncClass
                         End If
                     End If
                 End If
-                Dim bHasActivtyUpdate As Boolean = False
-                Dim oMdl As ActivityData = MapActivity(sMsg, bHasActivtyUpdate)
+                Dim bHasActivityUpdate As Boolean = False
+                Dim oMdl As ActivityData = MapActivity(sMsg, bHasActivityUpdate)
 
                 If (bActivitiesUpdated = False) Then
-                    bActivitiesUpdated = bHasActivtyUpdate
+                    bActivitiesUpdated = bHasActivityUpdate
                 End If
 
                 If (oMdl IsNot Nothing) Then
@@ -223,11 +223,11 @@ Partial Public Class BoschSyncClass
                                         End If
                                     End If
                                 End If
-                                Dim bHasActivtyUpdate As Boolean = False
-                                Dim oMdl As ActivityData = MapActivity(sMsg, bHasActivtyUpdate)
+                                Dim bHasActivityUpdate As Boolean = False
+                                Dim oMdl As ActivityData = MapActivity(sMsg, bHasActivityUpdate)
 
                                 If (bActivitiesUpdated = False) Then
-                                    bActivitiesUpdated = bHasActivtyUpdate
+                                    bActivitiesUpdated = bHasActivityUpdate
                                 End If
 
                                 If (oMdl IsNot Nothing) Then
