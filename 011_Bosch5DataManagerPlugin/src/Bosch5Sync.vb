@@ -107,11 +107,11 @@ Public Class Bosch5ThreadedTCPClient
 
         If Not Me.Connected Then Exit Sub
 
-        Dim disp As New StreamWriter(Me.TcpClient.GetStream, New System.Text.UTF8Encoding(False), 1024, True)
-        disp.Write(Data)
-        disp.Flush()
-        disp.Close()
-        disp.Dispose()
+        Dim writer As New StreamWriter(Me.TcpClient.GetStream, New System.Text.UTF8Encoding(False), 1024, True)
+        writer.Write(Data)
+        writer.Flush()
+        writer.Close()
+        writer.Dispose()
 
     End Sub
 

@@ -335,8 +335,8 @@ Partial Public Class Bosch5SyncClass
     Private Sub ListenForWatcherThreadConnections()
         RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEBUG)
 
-        Dim tlist As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
-        listener = New TcpListener(tlist)
+        Dim localEndPoint As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
+        listener = New TcpListener(localEndPoint)
         Try
             listener.Start()
             m_bWatcherThreadRunning = True
@@ -387,8 +387,8 @@ Partial Public Class Bosch5SyncClass
     Private Sub WatcherThread()
         RaiseloggedEvent("Starting Watcher Thread On: " & m_sMyIP & ":" & CStr(m_iEventPort), Logging.LOG_TYPE.DEBUG)
 
-        Dim tlist As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
-        Dim listener As TcpListener = New TcpListener(tlist)
+        Dim localEndPoint As IPEndPoint = New IPEndPoint(IPAddress.Any, m_iEventPort)
+        Dim listener As TcpListener = New TcpListener(localEndPoint)
         Try
             listener.Start()
             m_bWatcherThreadRunning = True
