@@ -34,17 +34,17 @@ namespace CCURE9000RESTDataManager
             {
                 return false;
             }
-            // oldData is parsed from the incoming event and newData from the stored one; both are
+            // incomingData is parsed from the incoming event and lastData from the stored one; both are
             // dynamic, so the ClassType and ObjectID comparisons run at runtime on JToken values.
-            dynamic oldData = JObject.Parse(eventData.dsoString);
-            dynamic newData = JObject.Parse(LastObjectEvent.dsoString);
+            dynamic incomingData = JObject.Parse(eventData.dsoString);
+            dynamic lastData = JObject.Parse(LastObjectEvent.dsoString);
             //Don't check events whose changed props include AreaAccessTime for duplication
             if (eventData.changedPropsString != null && eventData.changedPropsString.Contains("AreaAccessTime")) return false;
             if (eventData.NotificationType == "ObjectChanged")
             {
                 // ObjectChanged repeats must also share NotificationTime and carry a non-empty
                 // changed-property list; an empty list is never treated as a duplicate.
-                if (LastObjectEvent.NotificationType == "ObjectChanged" && LastObjectEvent.NotificationTime == eventData.NotificationTime && (oldData.ClassType == newData.ClassType) && (oldData.ObjectID == newData.ObjectID) && !string.IsNullOrEmpty(eventData.changedPropsString) && !eventData.changedPropsString.Contains("AreaAccessTime"))
+                if (LastObjectEvent.NotificationType == "ObjectChanged" && LastObjectEvent.NotificationTime == eventData.NotificationTime && (incomingData.ClassType == lastData.ClassType) && (incomingData.ObjectID == lastData.ObjectID) && !string.IsNullOrEmpty(eventData.changedPropsString) && !eventData.changedPropsString.Contains("AreaAccessTime"))
                 {
                     return true;
                 }
@@ -54,7 +54,7 @@ namespace CCURE9000RESTDataManager
             {
                 // Other notification kinds ignore time, so two same-kind events on one object
                 // always count as duplicates.
-                if(LastObjectEvent.NotificationType == eventData.NotificationType && (oldData.ClassType == newData.ClassType) && (oldData.ObjectID == newData.ObjectID))
+                if(LastObjectEvent.NotificationType == eventData.NotificationType && (incomingData.ClassType == lastData.ClassType) && (incomingData.ObjectID == lastData.ObjectID))
                 {
                     return true;
                 }
