@@ -26,10 +26,10 @@ Public Class frmBosch5DataManager
     ''' <summary>
     ''' The dialog result is OK on every close path, not only the Close button.
     ''' </summary>
-    Private Sub frmBoschDataManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmBosch5DataManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
-    Private Sub frmBoschDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmBosch5DataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
         m_bLoading = True
 
         If m_htOptions Is Nothing Then
