@@ -316,7 +316,7 @@ Partial Public Class Bosch5SyncClass
             If ActivityToAdd IsNot Nothing Then
 
                 If TypeOf ActivityToAdd Is MusterActivityData OrElse TypeOf ActivityToAdd Is BadgeActivityData Then
-                    StagedEvents.Add(CType(ActivityToAdd, BaseData))
+                    StagedEvents.Add(ActivityToAdd)
                 End If
             End If
         Next
@@ -455,7 +455,7 @@ Partial Public Class Bosch5SyncClass
                             If ActivityToAdd IsNot Nothing Then
 
                                 If TypeOf ActivityToAdd Is MusterActivityData OrElse TypeOf ActivityToAdd Is BadgeActivityData Then
-                                    StagedEvents.Add(CType(ActivityToAdd, BaseData))
+                                    StagedEvents.Add(ActivityToAdd)
                                 End If
                             End If
                         Next
