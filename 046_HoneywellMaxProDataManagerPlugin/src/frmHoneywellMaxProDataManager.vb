@@ -195,15 +195,15 @@ Public Class frmHoneywellMaxProDataManager
     Private Sub BuildOptionsHashTable()
 
         m_htOptions = If(m_htOptions Is Nothing, New Hashtable, CType(m_htOptions.Clone(), Hashtable))
-        m_htOptions("server_url") = CStr((txtHostURL.Text))
+        m_htOptions("server_url") = txtHostURL.Text
 
-        m_htOptions("userid") = CStr((txtUserName.Text))
-        m_htOptions("password") = CStr((txtPassword.Text))
-        m_htOptions("apikey") = CStr((txtAPIKey.Text))
-        m_htOptions("client_id") = CStr((txtClientID.Text))
-        m_htOptions("secret") = CStr((txtClientSecret.Text))
-        m_htOptions("verbose_api_data") = CBool((chkVerboseLog.Checked))
-        m_htOptions("apply_index_for_custom_sync") = CBool((chkCustomSync.Checked))
+        m_htOptions("userid") = txtUserName.Text
+        m_htOptions("password") = txtPassword.Text
+        m_htOptions("apikey") = txtAPIKey.Text
+        m_htOptions("client_id") = txtClientID.Text
+        m_htOptions("secret") = txtClientSecret.Text
+        m_htOptions("verbose_api_data") = chkVerboseLog.Checked
+        m_htOptions("apply_index_for_custom_sync") = chkCustomSync.Checked
 
         If nudPageSize.Value > 0 Then
             m_htOptions("pagesize") = nudPageSize.Value
@@ -235,8 +235,8 @@ Public Class frmHoneywellMaxProDataManager
             Dim item As ItemWithID = cboSiteSelected.SelectedItem
             m_htOptions("selected_site") = item.ID
         End If
-        m_htOptions("download_pictures") = CBool((chkDownloadPictures.Checked))
-        m_htOptions("enable_data_protect") = CBool((chkDataProtect.Checked))
+        m_htOptions("download_pictures") = chkDownloadPictures.Checked
+        m_htOptions("enable_data_protect") = chkDataProtect.Checked
 
         ' apikey and password are first stored as typed, then replaced by SavePasswordField's
         ' result for the Data Protect setting. An empty API key keeps the plain empty string,
