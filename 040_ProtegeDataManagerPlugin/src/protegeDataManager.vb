@@ -355,9 +355,7 @@ Public Class protegeDataManager
 
     Public Overrides Function ShowSettingsForm() As DialogResult
         Dim frm As New frmProtegeDataManager
-        Dim dlgRet As DialogResult = frm.ShowProtegeDataSetup(m_htSettings, g_dbConn)
-
-        Return dlgRet
+        Return frm.ShowProtegeDataSetup(m_htSettings, g_dbConn)
     End Function
     ''' <summary>
     ''' Reads events into users_last_zone when occupancy pulling is on. It returns True even when

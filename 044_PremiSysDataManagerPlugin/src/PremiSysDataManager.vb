@@ -193,8 +193,7 @@ Public Class PremiSysDataManager
 
     Public Overrides Function ShowSettingsForm() As DialogResult
         Dim f As New frmPremiSysDataManager
-        Dim r As DialogResult = f.ShowDataSetup(m_htSettings, g_dbConn)
-        Return r
+        Return f.ShowDataSetup(m_htSettings, g_dbConn)
     End Function
 
     Public Overrides Function UpdateActivities(sender As Object) As Boolean
