@@ -1847,8 +1847,7 @@ Public Class DSXDataManager
         End If
         Dim hour = time.Substring(0, 2)
         Dim minute = time.Substring(2, 2)
-        Dim validTime = hour + ":" + minute
-        Return validTime
+        Return hour + ":" + minute
     End Function
 #End Region
 
