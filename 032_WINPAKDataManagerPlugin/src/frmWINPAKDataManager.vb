@@ -14,7 +14,7 @@ Public Class frmWINPAKDataManager
 
     Private _WinPakDM As WINPAKDataManager = Nothing
 
-    Private Sub frmSampleDataManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmWINPAKDataManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         m_bLoadingForm = False
 
         Dim sStatus As String = ""

@@ -16,7 +16,7 @@ Public Class frmPremiSysDataManager
     Private _premiSysDM As PremiSysDataManager = Nothing
     Const DataManagerName = "Premisys Data Manager"
 
-    Private Sub frmSampleDataManager_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmPremiSysDataManager_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Try
             ''' Initialize the GUI based on the passed options

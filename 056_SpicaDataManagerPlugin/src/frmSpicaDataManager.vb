@@ -12,7 +12,7 @@ Public Class frmSpicaDataManager
     Private Const DEFAULT_SESSION_TIMEOUT As Integer = 30
 
 
-    Private Sub frmSampleDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmSpicaDataManager_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' With no table, the time zone list stays empty and the designer defaults apply (sync
         ' hours 24, SSL checked). Missing keys in a table fall back to sync hours 4 and SSL
         ' checked.
