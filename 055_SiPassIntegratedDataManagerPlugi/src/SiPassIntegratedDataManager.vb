@@ -201,7 +201,7 @@ Partial Public Class SiPassIntegratedDataManager
     End Sub
     Public Overrides Function ShowSettingsForm() As DialogResult
         Dim frm As New frmSiPassIntegratedDataManager
-        Return frm.ShowSampleDataSetup(m_htSettings, g_dbConn, m_sHRAPIToken)
+        Return frm.ShowSiPassIntegratedDataSetup(m_htSettings, g_dbConn, m_sHRAPIToken)
     End Function
     ''' <summary>
     ''' Sync Activities

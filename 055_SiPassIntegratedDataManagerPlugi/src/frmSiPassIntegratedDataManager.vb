@@ -260,7 +260,7 @@ Public Class frmSiPassIntegratedDataManager
 #End Region
 
 #Region "Accessor Methods"
-    Public Function ShowSampleDataSetup(ByRef htOptions As Hashtable, ByVal db As Ralvaria.Utilities.cDb, ByRef token As String) As System.Windows.Forms.DialogResult
+    Public Function ShowSiPassIntegratedDataSetup(ByRef htOptions As Hashtable, ByVal db As Ralvaria.Utilities.cDb, ByRef token As String) As System.Windows.Forms.DialogResult
 
         ' This table is replaced on Load, and on Test Connect and OK, so on OK the caller gets
         ' back a different table.
