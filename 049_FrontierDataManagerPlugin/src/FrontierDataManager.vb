@@ -722,11 +722,11 @@ Public Class FrontierDataManager
 
                             Next
                             For Each fguo As JObject In lstFamilyGroupUsers
-                                Dim ork As GroupUserData = MapGroupUserData(fguo, groupsHT)
-                                If ork IsNot Nothing Then
-                                    lstAllGroupUsers.Add(ork)
-                                    lstGroupUsers.Add(ork)
-                                    oUser.lstDependencies.Add(New BaseDataDependency("user_id", ork, ""))
+                                Dim oGroupUser As GroupUserData = MapGroupUserData(fguo, groupsHT)
+                                If oGroupUser IsNot Nothing Then
+                                    lstAllGroupUsers.Add(oGroupUser)
+                                    lstGroupUsers.Add(oGroupUser)
+                                    oUser.lstDependencies.Add(New BaseDataDependency("user_id", oGroupUser, ""))
                                 End If
 
                             Next
