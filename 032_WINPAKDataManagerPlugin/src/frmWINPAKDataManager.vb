@@ -26,20 +26,20 @@ Public Class frmWINPAKDataManager
             If m_htOptions.ContainsKey("enable_debug") Then chkDebugLog.Checked = m_htOptions("enable_debug")
 
             If m_htOptions.ContainsKey("sSubAccountNames") Then
-                Dim m_sSyncSubAccountNames() As String
-                Dim m_sSyncSubAccountIDs() As String
+                Dim sSyncSubAccountNames() As String
+                Dim sSyncSubAccountIDs() As String
 
                 ' Names and IDs are paired by position, so sSubAccountIDs must exist and hold at
                 ' least as many entries as the names. A name containing a comma would shift every
                 ' later pair.
-                m_sSyncSubAccountNames = m_htOptions("sSubAccountNames").ToString.Split(",")
-                m_sSyncSubAccountIDs = m_htOptions("sSubAccountIDs").ToString.Split(",")
+                sSyncSubAccountNames = m_htOptions("sSubAccountNames").ToString.Split(",")
+                sSyncSubAccountIDs = m_htOptions("sSubAccountIDs").ToString.Split(",")
 
                 ' Split always returns at least one element, so this is always true. An empty
                 ' stored string adds one blank entry.
-                If m_sSyncSubAccountNames.Count > 0 Then
-                    For i As Integer = 0 To m_sSyncSubAccountNames.Count - 1
-                        lstSubAccounts.Items.Add(New ItemWithID(m_sSyncSubAccountNames(i), m_sSyncSubAccountIDs(i)))
+                If sSyncSubAccountNames.Count > 0 Then
+                    For i As Integer = 0 To sSyncSubAccountNames.Count - 1
+                        lstSubAccounts.Items.Add(New ItemWithID(sSyncSubAccountNames(i), sSyncSubAccountIDs(i)))
                     Next
                 End If
             End If
@@ -118,14 +118,14 @@ Public Class frmWINPAKDataManager
         m_htOptions("directory") = txtDirectory.Text
 
         If cmbAccount.SelectedItem IsNot Nothing Then
-            Dim m_accounts As ItemWithID = cmbAccount.SelectedItem
-            m_htOptions("accountID") = m_accounts.ID
-            m_htOptions("accountName") = m_accounts.Name
+            Dim account As ItemWithID = cmbAccount.SelectedItem
+            m_htOptions("accountID") = account.ID
+            m_htOptions("accountName") = account.Name
         End If
         If cmbSubAccount.SelectedItem IsNot Nothing Then
-            Dim m_subaccounts As ItemWithID = cmbSubAccount.SelectedItem
-            m_htOptions("subaccountID") = m_subaccounts.ID
-            m_htOptions("subaccountName") = m_subaccounts.Name
+            Dim subAccount As ItemWithID = cmbSubAccount.SelectedItem
+            m_htOptions("subaccountID") = subAccount.ID
+            m_htOptions("subaccountName") = subAccount.Name
 
             ' The list is only written when a sub-account is selected. Emptying the list removes
             ' the previously stored names and IDs.
