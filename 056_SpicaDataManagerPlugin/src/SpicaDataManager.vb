@@ -1021,7 +1021,7 @@ Public Class SpicaDataManager
     Public Function GetActivitiesFromDM(sLastUpdate As String) As Boolean
 
         GetActivitiesFromDM = True
-        Dim m_serverConn As DbConnection = Nothing
+        Dim serverConn As DbConnection = Nothing
         Dim dtBadges As DataTable = Nothing
 
         Dim htUsersExtId As New Hashtable
@@ -1032,14 +1032,14 @@ Public Class SpicaDataManager
             Dim sSQL As String
             Dim dtUsers As DataTable
 
-            m_serverConn = g_dbConn.CreateDbConnection()
-            m_serverConn.Open()
+            serverConn = g_dbConn.CreateDbConnection()
+            serverConn.Open()
 
             'Query Users and load into hash.
 
             sSQL = "Select external_id, id, last_name, first_name FROM users WHERE external_id Is Not NULL "
 
-            dtUsers = g_dbConn.GetDataTableBySQL(sSQL, m_serverConn)
+            dtUsers = g_dbConn.GetDataTableBySQL(sSQL, serverConn)
 
             If dtUsers IsNot Nothing AndAlso dtUsers.Rows.Count > 0 Then
 
@@ -1057,7 +1057,7 @@ Public Class SpicaDataManager
             'Query badges and load into hash.
             Dim sSQLBadges As String = "Select external_id, id, badge_no, user_id FROM badges WHERE external_id Is Not NULL "
 
-            dtBadges = g_dbConn.GetDataTableBySQL(sSQLBadges, m_serverConn)
+            dtBadges = g_dbConn.GetDataTableBySQL(sSQLBadges, serverConn)
 
             If dtBadges IsNot Nothing AndAlso dtBadges.Rows.Count > 0 Then
 
@@ -1073,18 +1073,18 @@ Public Class SpicaDataManager
                 Next
             End If
 
-            dtReaders = g_dbConn.GetDataTableBySQL(sSQLReadersXPE, m_serverConn)
+            dtReaders = g_dbConn.GetDataTableBySQL(sSQLReadersXPE, serverConn)
 
         Catch ex As Exception
             GetActivitiesFromDM = False
             RaiseLoggedEvent("Error In Spica UpdateActivities:" + ex.Message)
         Finally
-            If m_serverConn IsNot Nothing Then
-                If m_serverConn.State <> Data.ConnectionState.Closed Then
-                    m_serverConn.Close()
-                    m_serverConn.Dispose()
+            If serverConn IsNot Nothing Then
+                If serverConn.State <> Data.ConnectionState.Closed Then
+                    serverConn.Close()
+                    serverConn.Dispose()
                 End If
-                m_serverConn = Nothing
+                serverConn = Nothing
             End If
 
         End Try
@@ -1455,7 +1455,7 @@ Public Class SpicaDataManager
                 If dtReaders IsNot Nothing Then
                     Dim sFilter As String
                     Dim rows As DataRow()
-                    sFilter = "exitReader = '" & sReaderID.ToString & "'"
+                    sFilter = "exitReader = '" & sReaderID & "'"
                     rows = dtReaders.Select(sFilter)
 
                     If rows.Length > 0 Then
@@ -1468,7 +1468,7 @@ Public Class SpicaDataManager
                         oActivity.zone_start_name = NullToString(rows(0)("zone_2_name"), "")
                         oActivity.zone_end_name = NullToString(rows(0)("zone_1_name"), "")
                     Else
-                        sFilter = "entryReader = '" & sReaderID.ToString & "'"
+                        sFilter = "entryReader = '" & sReaderID & "'"
                         rows = dtReaders.Select(sFilter)
 
                         If rows.Length > 0 Then
@@ -1580,7 +1580,7 @@ Public Class SpicaDataManager
                 If dtReaders IsNot Nothing Then
                     Dim sFilter As String
                     Dim rows As DataRow()
-                    sFilter = "exitReaderIdEx = '" & GetExternalIDPrefix() & sReaderID.ToString & "' OR exitReader = '" & sReaderID.ToString & "'"
+                    sFilter = "exitReaderIdEx = '" & GetExternalIDPrefix() & sReaderID & "' OR exitReader = '" & sReaderID & "'"
                     rows = dtReaders.Select(sFilter)
 
                     If rows.Length > 0 Then
@@ -1593,7 +1593,7 @@ Public Class SpicaDataManager
                         oActivity.zone_start_name = NullToString(rows(0)("zone_2_name"), "")
                         oActivity.zone_end_name = NullToString(rows(0)("zone_1_name"), "")
                     Else
-                        sFilter = "entryReaderIdEx = '" & GetExternalIDPrefix() & sReaderID.ToString & "' OR entryReader = '" & sReaderID.ToString & "'"
+                        sFilter = "entryReaderIdEx = '" & GetExternalIDPrefix() & sReaderID & "' OR entryReader = '" & sReaderID & "'"
                         rows = dtReaders.Select(sFilter)
 
                         If rows.Length > 0 Then
