@@ -1866,8 +1866,7 @@ Public Class GalaxyRestDataManager
                         Dim strItem As String = "Item" & iItemIndex.ToString()
                         If IsJsonContainsKey(generalPurposeReferenceJObject, strItem) AndAlso fieldKey = strItem Then
                            Dim referenceJObj As JObject = CType(generalPurposeReferenceJObject(strItem), JObject)
-                           Dim strText As String = CStr(referenceJObj("Text"))
-                           Dim udfSourceValue As String = strText
+                           Dim udfSourceValue As String = CStr(referenceJObj("Text"))
                            parseUDFData(destKey, udfSourceValue, htCustomFields, udType, ud)
                         End If
                      Next
