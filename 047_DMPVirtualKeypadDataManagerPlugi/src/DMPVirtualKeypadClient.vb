@@ -312,14 +312,14 @@ Public Class DMPVirtualKeypadClient
             ' and is reported through the last catch branch.
             Dim jContainer As JContainer = JToken.Parse(sResult)
 
-            jsonObj = New JObject(New JProperty("statusCode", CType(iStatusCode, Integer)), New JProperty("response", jContainer))
+            jsonObj = New JObject(New JProperty("statusCode", iStatusCode), New JProperty("response", jContainer))
         Catch ex As Exception
             ' Status 0 means no response arrived, and this is reported as 404 with an empty
             ' object.
             If iStatusCode = 0 Then
                 jsonObj = New JObject(New JProperty("statusCode", DMPVirtualKeypadClient.STATUS_CODE_NOT_FOUND), New JProperty("response", New JObject()))
             ElseIf iStatusCode <> 0 AndAlso (sResult Is Nothing OrElse sResult = "") Then
-                jsonObj = New JObject(New JProperty("statusCode", CType(iStatusCode, Integer)), New JProperty("response", New JObject()))
+                jsonObj = New JObject(New JProperty("statusCode", iStatusCode), New JProperty("response", New JObject()))
             Else
                 jsonObj = New JObject(New JProperty("statusCode", DMPVirtualKeypadClient.STATUS_CODE_INTERNAL_SERVER_ERROR), New JProperty("response", sResult))
             End If
