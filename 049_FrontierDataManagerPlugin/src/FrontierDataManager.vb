@@ -1098,7 +1098,7 @@ Public Class FrontierDataManager
                 Dim jObj As JObject = JObject.Parse(rr.Content)
                 jArr = jObj("results")
                 aRet = Models.modXPEModelDataTypes.ACTIVITY_RESULT.AT_VERSION
-            ElseIf rr.StatusCode = 500 Then
+            ElseIf rr.StatusCode = HttpStatusCode.InternalServerError Then
                 ' Failed.  Handle it.
                 sErr = "Internal server error"
                 aRet = Models.modXPEModelDataTypes.ACTIVITY_RESULT.SERVER_ERROR
