@@ -1899,7 +1899,7 @@ Public Class PremiSysDataManager
         'test that you get a user validation result of 0, which is UserValidationResult=Valid
         Dim idenResult As UserValidationResult = _queryApi.ValidateUser(m_sUserName, m_sPassword)
 
-        If idenResult = 0 Then
+        If idenResult = UserValidationResult.Valid Then
             bRet = True
         Else
             bRet = False
