@@ -684,7 +684,6 @@ Public Class VelocityDataManager
         If TypeOf oObj Is VelocitySWEvent Then
 
             Try
-                Dim u1d1ev As VelocitySWEvent = CType(oObj, VelocitySWEvent)
                 ' Only ACCESS_GRANTED events produce occupancy. Other event IDs return True
                 ' with nothing added.
                 If oObj.iEventID = TRANSACTION_EVENTS.ACCESS_GRANTED Then
@@ -1363,55 +1362,55 @@ Public Class VelocityDataManager
     End Function
 
     Private Function GetVelocityDoorGroups(vs As VelocityAdapter.VelocityServer) As System.Collections.Generic.IEnumerator(Of Object)
-        Dim vfga As New VelocityDoorGroups.VelocityDGAdapter
+        Dim vdga As New VelocityDoorGroups.VelocityDGAdapter
         ' Each call builds a new adapter. It uses Windows authentication or the stored
         ' password, depending on the setting.
         If (m_bUseWindowsAuthOnDataAdapter) Then
-            vfga.Init(vs, True, m_bEnableLog)
+            vdga.Init(vs, True, m_bEnableLog)
         Else
-            vfga.Init(vs, m_sPassword, m_bEnableLog)
+            vdga.Init(vs, m_sPassword, m_bEnableLog)
         End If
-        Return vfga.GetDoorGroups()
+        Return vdga.GetDoorGroups()
     End Function
 
     Private Function GetVelocityMasterDoorGroups(vs As VelocityAdapter.VelocityServer) As System.Collections.Generic.IEnumerator(Of Object)
-        Dim vfga As New VelocityDoorGroups.VelocityDGAdapter
+        Dim vdga As New VelocityDoorGroups.VelocityDGAdapter
         If (m_bUseWindowsAuthOnDataAdapter) Then
-            vfga.Init(vs, True, m_bEnableLog)
+            vdga.Init(vs, True, m_bEnableLog)
         Else
-            vfga.Init(vs, m_sPassword, m_bEnableLog)
+            vdga.Init(vs, m_sPassword, m_bEnableLog)
         End If
-        Return vfga.GetMasterDoorGroups()
+        Return vdga.GetMasterDoorGroups()
 
     End Function
 
     Private Function GetVelocityReaders(vs As VelocityAdapter.VelocityServer) As System.Collections.Generic.IEnumerator(Of Object)
-        Dim vfga As New VelocityDoorGroups.VelocityDGAdapter
+        Dim vdga As New VelocityDoorGroups.VelocityDGAdapter
         If (m_bUseWindowsAuthOnDataAdapter) Then
-            vfga.Init(vs, True, m_bEnableLog)
+            vdga.Init(vs, True, m_bEnableLog)
         Else
-            vfga.Init(vs, m_sPassword, m_bEnableLog)
+            vdga.Init(vs, m_sPassword, m_bEnableLog)
         End If
-        Return vfga.GetReaders()
+        Return vdga.GetReaders()
 
     End Function
     Private Function GetVelocityTimeZones(vs As VelocityAdapter.VelocityServer) As System.Collections.Generic.IEnumerator(Of Object)
-        Dim vfga As New VelocityDoorGroups.VelocityDGAdapter
+        Dim vdga As New VelocityDoorGroups.VelocityDGAdapter
         If (m_bUseWindowsAuthOnDataAdapter) Then
-            vfga.Init(vs, True, m_bEnableLog)
+            vdga.Init(vs, True, m_bEnableLog)
         Else
-            vfga.Init(vs, m_sPassword, m_bEnableLog)
+            vdga.Init(vs, m_sPassword, m_bEnableLog)
         End If
-        Return vfga.GetTimeZones()
+        Return vdga.GetTimeZones()
     End Function
     Private Function GetVelocityReaderGroups(vs As VelocityAdapter.VelocityServer) As System.Collections.Generic.IEnumerator(Of Object)
-        Dim vfga As New VelocityDoorGroups.VelocityDGAdapter
+        Dim vdga As New VelocityDoorGroups.VelocityDGAdapter
         If (m_bUseWindowsAuthOnDataAdapter) Then
-            vfga.Init(vs, True, m_bEnableLog)
+            vdga.Init(vs, True, m_bEnableLog)
         Else
-            vfga.Init(vs, m_sPassword, m_bEnableLog)
+            vdga.Init(vs, m_sPassword, m_bEnableLog)
         End If
-        Return vfga.GetReaderGroups()
+        Return vdga.GetReaderGroups()
     End Function
 
 
@@ -1515,8 +1514,8 @@ Public Class VelocityDataManager
     Private Function MapVelocityReaderFromDataRow(r As System.Data.DataRow) As BaseData
         Dim ret As ReaderData = New ReaderData()
         ret.external_id = CStr(NullToInteger(r("ReaderID"), -1))
-        ret.name = CStr(NullToString(r("Name"), ""))
-        ret.external_data = CStr(NullToString(r("Address"), "") & "&&" & NullToString(r("ReaderIndex"), ""))
+        ret.name = NullToString(r("Name"), "")
+        ret.external_data = NullToString(r("Address"), "") & "&&" & NullToString(r("ReaderIndex"), "")
         Return ret
     End Function
 
@@ -1840,9 +1839,9 @@ Public Class VelocityDataManager
             Return Nothing
         End If
 
-        Dim sEmployeeName As String = CStr(NullToString(dr(0)("EMPLOYEE_NAME"), ""))
-        Dim sEmployeeID As String = CStr(NullToString(dr(0)("EMPLOYEE_ID"), ""))
-        Dim sExternalID As String = CStr(NullToString(dr(0)("EXTERNAL_ID"), ""))
+        Dim sEmployeeName As String = NullToString(dr(0)("EMPLOYEE_NAME"), "")
+        Dim sEmployeeID As String = NullToString(dr(0)("EMPLOYEE_ID"), "")
+        Dim sExternalID As String = NullToString(dr(0)("EXTERNAL_ID"), "")
         If sExternalID = "" Then
             sErr = "Empty external ID for badge activity"
             aRet = modXPEModelDataTypes.ACTIVITY_RESULT.HARDWARE_ERROR
@@ -1856,7 +1855,7 @@ Public Class VelocityDataManager
             sErr = "Failed to convert externalID to integer"
             Return Nothing
         End If
-        Dim sHardwareName As String = CStr(NullToString(dr(0)("hh_name"), ""))
+        Dim sHardwareName As String = NullToString(dr(0)("hh_name"), "")
 
         Dim bIsEntry As Boolean = True
         ' doorZone1 holds door_zone_2_id. An activity counts as ENTRY when it ended in the
