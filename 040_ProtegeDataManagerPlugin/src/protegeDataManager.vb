@@ -668,8 +668,8 @@ Public Class protegeDataManager
         Dim bMoreRows As Boolean = False
 
         Try
-            bRet = ServiceInstance().ListRecords(logon, CInt(TableID), CInt(iSiteOrController),
-                                              lStart, iNumRequests, CInt(iRecordGroup),
+            bRet = ServiceInstance().ListRecords(logon, CInt(TableID), iSiteOrController,
+                                              lStart, iNumRequests, iRecordGroup,
                                               iSitesOnly, bGetTotalRecord, bMoreRows,
                                               deviceNames, lErrorCode, sErrorXML)
 
@@ -878,9 +878,9 @@ Public Class protegeDataManager
     Private Function GetPictures(logon As Logon, xEl As XElement) As CImageData
         Dim imageData As CImageData = Nothing
         If Not xEl Is Nothing Then
-            Dim sImageID As Integer = xEl.Descendants("ImageID").Value
+            Dim iImageID As Integer = xEl.Descendants("ImageID").Value
 
-            Dim iID As Integer = CInt(sImageID)
+            Dim iID As Integer = iImageID
 
             If iID >= 0 And iID < Int32.MaxValue Then
                 imageData = GetUserPicture(logon, iID)
@@ -1348,11 +1348,11 @@ Public Class protegeDataManager
                         ' Each explicitly listed door resolves through the local doors table to
                         ' its entry and exit reader IDs. Doors not found locally are skipped.
                         For Each xDoor As XElement In explicitReaderData
-                            Dim iDoorID As String = modGeneral.NullToString(xDoor.Descendants("AccessLevelDoor").Value, "")
+                            Dim sDoorID As String = modGeneral.NullToString(xDoor.Descendants("AccessLevelDoor").Value, "")
 
                             Dim sSQL As String = "SELECT * From doors WHERE external_id = @door AND deleted_at IS NULL"
                             Dim paramsDoor As New List(Of Common.DbParameter)
-                            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, GetExternalIDPrefix() & iDoorID))
+                            paramsDoor.Add(g_dbConn.NewDbParameter("door", DbType.String, GetExternalIDPrefix() & sDoorID))
                             Dim dtData As DataTable = g_dbConn.GetDataTableBySQL(sSQL, paramsDoor, conn, Nothing, sErr)
                             If Not dtData Is Nothing AndAlso dtData.Rows.Count > 0 Then
                                 If lrdr Is Nothing Then
@@ -1365,16 +1365,16 @@ Public Class protegeDataManager
                                 Dim gd As GroupReaderData = Nothing
                                 Dim gdOut As GroupReaderData = Nothing
 
-                                Dim iDirection As String = modGeneral.NullToString(xDoor.Descendants("AccessDirection").Value, "")
+                                Dim sDirection As String = modGeneral.NullToString(xDoor.Descendants("AccessDirection").Value, "")
                                 ' AccessDirection 1 gives both readers, 2 only the entry reader
                                 ' and 3 only the exit reader. Any other value gives no row for
                                 ' that door.
-                                If CInt(iDirection) = DOOR_DIRECTION.BOTH Then
+                                If CInt(sDirection) = DOOR_DIRECTION.BOTH Then
                                     gd = New GroupReaderData
                                     gdOut = New GroupReaderData
-                                ElseIf CInt(iDirection) = DOOR_DIRECTION.ENTRY_ONLY Then
+                                ElseIf CInt(sDirection) = DOOR_DIRECTION.ENTRY_ONLY Then
                                     gd = New GroupReaderData
-                                ElseIf CInt(iDirection) = DOOR_DIRECTION.EXIT_ONLY Then
+                                ElseIf CInt(sDirection) = DOOR_DIRECTION.EXIT_ONLY Then
                                     gdOut = New GroupReaderData
                                 End If
 
@@ -1423,12 +1423,12 @@ Public Class protegeDataManager
 
                         For Each xAccessLevel As XElement In allReaderData
                             Dim iScheduleID As Integer = xAccessLevel.Descendants("Schedule").Value
-                            Dim iDoorGroupID As String = modGeneral.NullToString(xAccessLevel.Descendants("AccessLevelDoorGroup").Value, "")
+                            Dim sDoorGroupID As String = modGeneral.NullToString(xAccessLevel.Descendants("AccessLevelDoorGroup").Value, "")
                             Dim iDoorDirection As Integer = xAccessLevel.Descendants("AccessDirection").Value
                             ' htDoorGroup stays empty when door groups came back with none. Every
                             ' door-group entry is then skipped, and only explicit doors remain.
-                            If htDoorGroup.ContainsKey(iDoorGroupID) Then
-                                Dim lDoorIDs As List(Of KeyValuePair(Of Integer, Integer)) = CType(htDoorGroup(iDoorGroupID), List(Of KeyValuePair(Of Integer, Integer)))
+                            If htDoorGroup.ContainsKey(sDoorGroupID) Then
+                                Dim lDoorIDs As List(Of KeyValuePair(Of Integer, Integer)) = CType(htDoorGroup(sDoorGroupID), List(Of KeyValuePair(Of Integer, Integer)))
 
                                 If Not lDoorIDs Is Nothing Then
                                     If m_bDebugPrintXML Then
@@ -1472,7 +1472,7 @@ Public Class protegeDataManager
                                                 ' The door group ID leads the external ID, for
                                                 ' example 9_4_17_2. The same reader reached through
                                                 ' two door groups then gives two distinct rows.
-                                                groupReaderEntry.external_id = iDoorGroupID & "_" & iGroupID & "_" & iReaderEntryID & "_" & iDoorEntryZoneID
+                                                groupReaderEntry.external_id = sDoorGroupID & "_" & iGroupID & "_" & iReaderEntryID & "_" & iDoorEntryZoneID
                                                 groupReaderEntry.timezone_id = iDoorEntryZoneID
 
 
@@ -1496,7 +1496,7 @@ Public Class protegeDataManager
 
                                                 groupReaderExit.group_id = iGroupID
                                                 groupReaderExit.reader_id = iReaderExitID
-                                                groupReaderExit.external_id = iDoorGroupID & "_" & iGroupID & "_" & iReaderExitID & "_" & iDoorEntryZoneID
+                                                groupReaderExit.external_id = sDoorGroupID & "_" & iGroupID & "_" & iReaderExitID & "_" & iDoorEntryZoneID
                                                 groupReaderExit.timezone_id = iDoorEntryZoneID
 
                                                 If lrdr Is Nothing Then
