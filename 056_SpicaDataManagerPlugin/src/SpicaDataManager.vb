@@ -97,8 +97,8 @@ Public Class SpicaDataManager
         If ht.Contains("enablePictures") Then m_bEnablePictures = ht("enablePictures")
         If ht.Contains("enableActivitySyncHour") Then m_bEnableActivityStartTime = ht("enableActivitySyncHour")
         If m_bEnableActivityStartTime = True AndAlso ht.Contains("activitySyncHour") Then
-            Dim sHours As Integer = ht("activitySyncHour")
-            m_sActivityStartDate = DateAdd(DateInterval.Hour, -1 * sHours, Now).ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
+            Dim iHours As Integer = ht("activitySyncHour")
+            m_sActivityStartDate = DateAdd(DateInterval.Hour, -1 * iHours, Now).ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
         Else
             m_sActivityStartDate = DateAdd(DateInterval.Hour, -4, Now).ToString("yyyy-MM-ddTHH:mm:ss.ffZ")
         End If
@@ -1422,19 +1422,19 @@ Public Class SpicaDataManager
         Dim oActivity As ActivityData = Nothing
 
         Dim sReaderID As String
-        Dim iPersonId As String
+        Dim sPersonId As String
         Dim sEventType As String
         Dim sNotes As String = ""
 
 
         Try
             sReaderID = -1
-            iPersonId = -1
+            sPersonId = -1
             sEventType = ""
             sNotes = ""
             If jsonObject IsNot Nothing Then
                 If jsonObject.ContainsKey("Reader") Then sReaderID = NullToString(jsonObject("Reader"), "")
-                If jsonObject.ContainsKey("User") Then iPersonId = NullToString(jsonObject("User"), "")
+                If jsonObject.ContainsKey("User") Then sPersonId = NullToString(jsonObject("User"), "")
                 If jsonObject.ContainsKey("AccessType") Then sEventType = NullToString(jsonObject("AccessType"), "")
                 If jsonObject.ContainsKey("Status") Then sNotes = NullToString(jsonObject("Status"), "")
 
@@ -1442,9 +1442,9 @@ Public Class SpicaDataManager
                 Dim oUserByExtId As UserData
 
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & iPersonId.ToString) Then
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sPersonId) Then
                     oUserByExtId = New UserData
-                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & iPersonId.ToString), UserData)
+                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & sPersonId), UserData)
                     If oUserByExtId IsNot Nothing Then
                         oActivity.user_id = oUserByExtId.id
                         oActivity.user_name = NullToString(oUserByExtId.last_name, "") & ", " & NullToString(oUserByExtId.first_name, "")
@@ -1518,7 +1518,7 @@ Public Class SpicaDataManager
                     End If
                 End If
 
-                oActivity.external_id = iPersonId & "_" & oActivity.timestamp.Ticks & "_" & sReaderID
+                oActivity.external_id = sPersonId & "_" & oActivity.timestamp.Ticks & "_" & sReaderID
 
                 If sEventType.Equals("Pass") OrElse sEventType.Equals("AccessIn") OrElse sEventType.Equals("AccessOut") Then
                     oActivity.entry_granted = True
@@ -1545,31 +1545,31 @@ Public Class SpicaDataManager
         Dim oActivity As ActivityData = Nothing
 
         Dim sReaderID As String
-        Dim iPersonId As String
+        Dim sPersonId As String
         Dim sBadgeNo As String
-        Dim iDirection As String
+        Dim sDirection As String
         Dim sNotes As String = ""
 
 
         Try
             sReaderID = -1
-            iPersonId = -1
+            sPersonId = -1
             sBadgeNo = ""
-            iDirection = ""
+            sDirection = ""
             sNotes = ""
             If jsonObject IsNot Nothing Then
                 If jsonObject.ContainsKey("ReaderId") Then sReaderID = NullToString(jsonObject("ReaderId"), "")
-                If jsonObject.ContainsKey("UserId") Then iPersonId = NullToString(jsonObject("UserId"), "")
-                If jsonObject.ContainsKey("Direction") Then iDirection = NullToInteger(jsonObject("Direction"), -1)
+                If jsonObject.ContainsKey("UserId") Then sPersonId = NullToString(jsonObject("UserId"), "")
+                If jsonObject.ContainsKey("Direction") Then sDirection = NullToInteger(jsonObject("Direction"), -1)
                 If jsonObject.ContainsKey("DetailedAccessStatus") Then sNotes = NullToString(jsonObject("DetailedAccessStatus"), "")
                 If jsonObject.ContainsKey("Badge") Then sBadgeNo = NullToString(jsonObject("Badge"), "")
 
                 oActivity = New BadgeActivityData
                 Dim oUserByExtId As UserData
 
-                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & iPersonId.ToString) Then
+                If htUsers IsNot Nothing AndAlso htUsers.ContainsKey(GetExternalIDPrefix() & sPersonId) Then
                     oUserByExtId = New UserData
-                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & iPersonId.ToString), UserData)
+                    oUserByExtId = CType(htUsers(GetExternalIDPrefix() & sPersonId), UserData)
                     If oUserByExtId IsNot Nothing Then
                         oActivity.user_id = oUserByExtId.id
                         oActivity.user_name = NullToString(oUserByExtId.last_name, "") & ", " & NullToString(oUserByExtId.first_name, "")
@@ -1644,13 +1644,13 @@ Public Class SpicaDataManager
                     End If
                 End If
 
-                oActivity.external_id = iPersonId & "_" & oActivity.timestamp.Ticks & "_" & sReaderID
+                oActivity.external_id = sPersonId & "_" & oActivity.timestamp.Ticks & "_" & sReaderID
 
                 If Not String.IsNullOrEmpty(sNotes) Then
                     oActivity.entry_granted = False
                 End If
 
-                If iDirection = 1 OrElse iDirection = 2 OrElse iDirection = 3 Then
+                If sDirection = 1 OrElse sDirection = 2 OrElse sDirection = 3 Then
                     oActivity.entry_granted = True
                 Else
                     oActivity = Nothing
