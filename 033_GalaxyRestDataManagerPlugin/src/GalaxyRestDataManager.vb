@@ -2291,12 +2291,12 @@ Public Class GalaxyRestDataManager
       Dim timezoneIntervalDataList As New List(Of TimezoneIntervalData)
       If Not jsonObject Is Nothing Then
          ' Stays "-1" when the schedule is not yet a local timezone, so timezone_id becomes -1.
-         Dim nTimezoneId As String = -1
+         Dim sTimezoneId As String = -1
          Dim loopClusterID = CStr(jsonObject("LoopClusterID"))
          Dim sTimeZoneNumber As String = CStr(jsonObject("ScheduleNumber"))
          Dim sTimeZoneExternalId As String = loopClusterID & ":" & sTimeZoneNumber
          If Not htTimeZones Is Nothing AndAlso htTimeZones.ContainsKey(sTimeZoneExternalId) Then
-            nTimezoneId = CStr(htTimeZones(sTimeZoneExternalId))
+            sTimezoneId = CStr(htTimeZones(sTimeZoneExternalId))
          End If
          Dim fifteenMinuteDetailsObjs = jsonObject("FifteenMinuteDetails")
          If TypeOf fifteenMinuteDetailsObjs Is JObject Then
@@ -2308,7 +2308,7 @@ Public Class GalaxyRestDataManager
                   Dim daytypecode = CStr(jobj("DayTypeCode"))
 
                   timezoneIntervalData.external_id = sTimeZoneExternalId & ":" & daytypecode
-                  timezoneIntervalData.timezone_id = CInt(nTimezoneId)
+                  timezoneIntervalData.timezone_id = CInt(sTimezoneId)
 
                   Dim timeinterval_array = CType(jobj("TimeIntervals"), JArray)
                   For Each tinterval In timeinterval_array
@@ -2355,7 +2355,7 @@ Public Class GalaxyRestDataManager
                      ' The suffix is the 1-based position, so reordering day types on the server
                      ' changes these external ids.
                      timezoneIntervalData.external_id = sTimeZoneExternalId & ":" & count
-                     timezoneIntervalData.timezone_id = CInt(nTimezoneId)
+                     timezoneIntervalData.timezone_id = CInt(sTimezoneId)
 
                      Dim start_time As String = ""
                      Dim end_time As String = ""
