@@ -151,10 +151,10 @@ Public Class iProtectDataManager
 
                     ' Only badges that came from the server, with an external id, take part in
                     ' matching.
-                    Dim dtBadgesSql As String = "SELECT external_id,id, badge_no, badge_type_id, user_id " & vbCrLf &
+                    Dim sBadgesSql As String = "SELECT external_id,id, badge_no, badge_type_id, user_id " & vbCrLf &
                     "        FROM badges " & vbCrLf &
                     "        WHERE external_id IS NOT NULL "
-                    Dim dt As DataTable = Me.g_dbConn.GetDataTableBySQL(dtBadgesSql, conn, Nothing, "")
+                    Dim dt As DataTable = Me.g_dbConn.GetDataTableBySQL(sBadgesSql, conn, Nothing, "")
 
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         For Each dr As DataRow In dt.Rows
