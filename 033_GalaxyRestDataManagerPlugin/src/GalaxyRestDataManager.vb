@@ -573,33 +573,33 @@ Public Class GalaxyRestDataManager
    End Function
 
    ''' <summary>
-   ''' bRet is bound to an ACTIVITY_RESULT variable, so the numbers written here (0, 2, -1) become
+   ''' sActivityResult is bound to an ACTIVITY_RESULT variable, so the numbers written here (0, 2, -1) become
    ''' that enum again on return. A 401 or any other code leaves the caller's value as it was. The
    ''' return is CInt of the text, so a non-numeric response throws here.
    ''' </summary>
-   Private Function ProcessPostDataResponse(ByVal jsonResponse As String, ByRef bRet As String, ByRef sErr As String) As HttpStatusCode
+   Private Function ProcessPostDataResponse(ByVal jsonResponse As String, ByRef sActivityResult As String, ByRef sErr As String) As HttpStatusCode
       If Not jsonResponse Is Nothing Then
          If CDbl(jsonResponse) = 201 Then
             'Activity Inserted
             RaiseLoggedEvent("Send Activity Success ", LOG_TYPE.ACTIONS)
-            bRet = 0 'OK
+            sActivityResult = 0 'OK
          ElseIf CDbl(jsonResponse) = 404 Then
             'Access Denied
             RaiseLoggedEvent("Send Activity Failed - Validation Error ", LOG_TYPE.ERROR)
-            bRet = 2 ''ACTIVITY_FAILED_FOR_DUPLICATE_DATA
+            sActivityResult = 2 ''ACTIVITY_FAILED_FOR_DUPLICATE_DATA
          ElseIf CDbl(jsonResponse) = 409 Then
             'API maximum connection limit error
             RaiseLoggedEvent("Send Activity Failed - API Max Limit Error ", LOG_TYPE.ERROR)
-            bRet = -1  'ACTIVITY_FAILED_FOR_DATA_ERROR
+            sActivityResult = -1  'ACTIVITY_FAILED_FOR_DATA_ERROR
          ElseIf CDbl(jsonResponse) = 500 Then
             'Internal Server Error 
             RaiseLoggedEvent("Send Activity Failed - " & sErr, LOG_TYPE.ERROR)
             ' sErr holds the server's Message from the failed post. A 500 whose message says
             ' "Duplicate event" is reported as duplicate data, not as a data error.
             If Not String.IsNullOrEmpty(sErr) AndAlso sErr.Contains("Duplicate event") Then
-               bRet = 2 ''ACTIVITY_FAILED_FOR_DUPLICATE_DATA
+               sActivityResult = 2 ''ACTIVITY_FAILED_FOR_DUPLICATE_DATA
             Else
-               bRet = -1  'ACTIVITY_FAILED_FOR_DATA_ERROR
+               sActivityResult = -1  'ACTIVITY_FAILED_FOR_DATA_ERROR
             End If
          ElseIf CDbl(jsonResponse) = 401 Then
             'Unauthorized
