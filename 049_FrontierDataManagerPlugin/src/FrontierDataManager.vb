@@ -19,7 +19,7 @@ Public Class FrontierDataManager
     Private m_sUserName As String = ""
     Private m_sPassword As String = ""
     Private m_bOverlyVerboseAPIData As Boolean = False
-    Private m_bIgnoreSSLErrors As Boolean = True
+    Private m_bIgnoreSSLErrors As Boolean = False
     Private m_bOnlyActivePeople As Boolean = False '*1769
     Private m_bPartialDoesPeople As Boolean = True '*1769
     Private m_bGetPictures As Boolean = True

@@ -8,8 +8,17 @@ Imports XPressEntryServicesHost
 Imports Xunit
 
 Public Class FrontierDataManagerTests
+    Implements IDisposable
 
     Private Const PORT As Integer = 21100
+
+    Public Sub New()
+        TrustStandInCert()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UntrustStandInCert()
+    End Sub
 
     ' The stand-in's seed (two people, one with a photo and a card in the Staff group; two doors), paged one record a time.
     Private Shared Function StartHost(iPort As Integer) As cFrontierHost
@@ -19,7 +28,7 @@ Public Class FrontierDataManagerTests
     End Function
 
     Private Shared Function Settings(iPort As Integer, Optional sPassword As String = "secret") As Hashtable
-        Return New Hashtable From {{"ip_address", "127.0.0.1:" & iPort}, {"username", "admin"}, {"password", sPassword}}
+        Return New Hashtable From {{"ip_address", "localhost:" & iPort}, {"username", "admin"}, {"password", sPassword}}
     End Function
 
     <Fact>
@@ -107,11 +116,19 @@ Public Class FrontierDataManagerTests
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host = StartHost(PORT + 2)
+        Dim cb = Net.ServicePointManager.ServerCertificateValidationCallback
         Try
             Dim guid As Guid
+            ' While the machine does not trust its certificate, the stand-in is refused (nor does ServicePointManager's
+            ' callback, which another plug-in in the process may have set, decide it).
+            UntrustStandInCert()
+            Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.FRONTIER, Settings(PORT + 2), guid).GetConnectedStatus(guid, ""))
+            TrustStandInCert()
             Assert.True(StartDataManager(DATAMANAGER_TYPE.FRONTIER, Settings(PORT + 2), guid).GetConnectedStatus(guid, ""))
             Assert.False(StartDataManager(DATAMANAGER_TYPE.FRONTIER, Settings(PORT + 2, "wrong"), guid).GetConnectedStatus(guid, ""))
         Finally
+            Net.ServicePointManager.ServerCertificateValidationCallback = cb
             host.Stop()
         End Try
         Dim g2 As Guid
