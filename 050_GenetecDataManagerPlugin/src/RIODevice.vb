@@ -233,6 +233,7 @@ Public Class RIODevice
 
             Dim client As RestClient
             client = New RestClient(rioXpressEntryAddress)
+            If AcceptUntrustedCert Then client.RemoteCertificateValidationCallback = AddressOf AcceptAllCertifications ' Allow untrusted certificates, for this device's requests alone.
             client.FollowRedirects = False
             Dim request As RestRequest = New RestRequest("/ExternalIntegrations/xpressentry/Update", Method.POST)
             request.AddHeader("Content-Type", "application/xml")
@@ -251,13 +252,9 @@ Public Class RIODevice
             Dim authentication As String = "username=" & Username & "&password=" & Password
             Dim rioXpressEntryAddress As String = "https://" & Server
 
-            If AcceptUntrustedCert Then
-                ' Allow untrusted certificates. 
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
-            End If
-
             Dim client As RestClient
             client = New RestClient(rioXpressEntryAddress)
+            If AcceptUntrustedCert Then client.RemoteCertificateValidationCallback = AddressOf AcceptAllCertifications ' Allow untrusted certificates, for this device's requests alone.
             Dim request As RestRequest = New RestRequest("/Login", Method.POST)
             request.AddParameter("text/plain", authentication, ParameterType.RequestBody)
 
@@ -334,6 +331,7 @@ Public Class RIODevice
 
         Dim client As RestClient
         client = New RestClient(rioXpressEntryAddress)
+        If AcceptUntrustedCert Then client.RemoteCertificateValidationCallback = AddressOf AcceptAllCertifications ' Allow untrusted certificates, for this device's requests alone.
         client.FollowRedirects = False
         Dim request As RestRequest = New RestRequest("/ExternalIntegrations/xpressentry/Update", Method.POST)
         request.AddHeader("Content-Type", "application/xml")
@@ -395,6 +393,7 @@ Public Class RIODevice
 
         Dim client As RestClient
         client = New RestClient(rioXpressEntryAddress)
+        If AcceptUntrustedCert Then client.RemoteCertificateValidationCallback = AddressOf AcceptAllCertifications ' Allow untrusted certificates, for this device's requests alone.
         client.FollowRedirects = False
         Dim request As RestRequest = New RestRequest("/ExternalIntegrations/xpressentry", Method.PUT)
         request.AddHeader("Content-Type", "application/xml")
@@ -434,6 +433,7 @@ Public Class RIODevice
 
         Dim client As RestClient
         client = New RestClient(rioXpressEntryAddress)
+        If AcceptUntrustedCert Then client.RemoteCertificateValidationCallback = AddressOf AcceptAllCertifications ' Allow untrusted certificates, for this device's requests alone.
         client.FollowRedirects = False
         Dim request As RestRequest = New RestRequest("/ExternalIntegrations/xpressentry/Update", Method.POST)
         request.AddHeader("Content-Type", "application/xml")

@@ -133,6 +133,15 @@ Public Class GenetecDataManagerTests
             Assert.Equal(ACTIVITY_RESULT.ADDED_ACTIVITY, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
             Dim x = XElement.Parse(CStr(rio.Store("updates").Single()))
             Assert.Equal({"Front", "R1", "26", "000307D3", "True"}, {"Interface", "Reader", "BitCount", "CardCode", "Granted"}.Select(Function(s) x.Descendants(s).Single().Value))
+            ' With rio_accept_untrusted_cert, RIO is reached (on a new connection) although the machine no longer trusts its
+            ' certificate, and the process's own certificate check stays as it was.
+            Dim cb = System.Net.ServicePointManager.ServerCertificateValidationCallback
+            UntrustStandInCert()
+            ht("rio_server") = "127.0.0.1:22510" : ht("rio_accept_untrusted_cert") = True
+            edm.GetInternalDM(guid).SetSettings(ht, modDatabase.GlobalDb())
+            Assert.Equal(ACTIVITY_RESULT.ADDED_ACTIVITY, edm.GetInternalDM(guid).AddActivity(act, Nothing, sErr))
+            Assert.Equal(2, rio.Store("updates").Count())
+            Assert.Same(cb, System.Net.ServicePointManager.ServerCertificateValidationCallback)
         Finally
             UntrustStandInCert()
             rio.Stop()
