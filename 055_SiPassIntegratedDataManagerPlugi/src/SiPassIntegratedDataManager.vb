@@ -1309,10 +1309,6 @@ Partial Public Class SiPassIntegratedDataManager
 
         Dim timer = New Stopwatch
         timer.Start()
-        ' Verify that any cert is allowed
-        If m_bIgnoreSSLErrors Then
-            Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
-        End If
         Dim restClient As RestClient = BuildRestClient(api)
         restClient.FollowRedirects = False
         Dim request As IRestRequest

@@ -58,6 +58,7 @@ Public Class SiPassIntegratedDataManagerTests
             Dim ht = Settings(iPort)
             If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.SIPASS_INTEGRATED, ht, guid)
+            Dim cb = System.Net.ServicePointManager.ServerCertificateValidationCallback
             Assert.True(edm.Start(""))
             For i = 1 To 2
                 Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -69,6 +70,8 @@ Public Class SiPassIntegratedDataManagerTests
             Assert.Equal(String.Format("{0}c1 Staff;{0}c1 Stores", p), Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
             Assert.Equal(String.Format("Staff {0}ap1 Office hours;Staff {0}ap2 Office hours;Stores {0}ap2 Office hours", p), Joined("SELECT g.name || ' ' || r.external_id || ' ' || t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
             Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = '" & p & "z1'"))
+            ' validate_ssl off lets this data manager's own requests through; the process's certificate check stays as it was.
+            Assert.Same(cb, System.Net.ServicePointManager.ServerCertificateValidationCallback)
             edm.Dispose()
         Finally
             hosts(0).Stop() : hosts(1).Stop()
