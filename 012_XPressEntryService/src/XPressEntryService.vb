@@ -191,7 +191,6 @@ Public Class XPressEntryService
                     strError = "SERVICE HOST DOES NOT EXIST"
                     bSinglePass = False
                 End If
-                bSinglePass = True   ' If server started ok and we have a DB, then call it good for services.
                 If bSinglePass And bPerformIDPAction Then
                     If strIDPAction = "DataManagerPartialSync" Then
                         ' Guid.Empty with SyncType.PartialDataSync runs a one-off partial sync, and its
