@@ -913,7 +913,9 @@ ORDER BY trxdateutc DESC
                     bRet = UpdateSingleTable(sender, modDataManagerEnums.LISTS.DOORS, bPartial, sErr)
                 End If
                 If bRet Then
-                    bRet = UpdateDoorsAndReaders(sErr, lstReaders, lstDoors)
+                    Dim lstNewReaders As List(Of BaseData) = Nothing, lstNewDoors As List(Of BaseData) = Nothing
+                    bRet = UpdateDoorsAndReaders(sErr, lstNewReaders, lstNewDoors)
+                    If bRet Then lstReaders = lstNewReaders : lstDoors = lstNewDoors
                 End If
             Case modDataManagerEnums.LISTS.GROUPS
                 If lstDoors Is Nothing Then
@@ -925,6 +927,7 @@ ORDER BY trxdateutc DESC
             Case modDataManagerEnums.LISTS.USERS
                 bRet = UpdateUsersBadgesPhotos(bPartial, sErr)
             Case modDataManagerEnums.LISTS.ZONES
+                lstZones = Nothing
                 bRet = UpdateZones(sErr, lstZones)
             Case modDataManagerEnums.LISTS.BADGE_TYPES
             Case modDataManagerEnums.LISTS.ACTIVITIES

@@ -7,7 +7,7 @@ Imports Xunit
 
 ' 003 against the ACM stand-in (stubs/AvigilonACM, its AvigilonACMSeed folder: areas Lobby/Lab, doors Lab Door/Lobby Door,
 ' access group Lab Access on Lab Door, role Staff holding it, Ada (1001, badge 5001, photo, Staff) and Alan (1002, visitor,
-' badge 5002 lost)) on port 21720 (the sync tests on 23100-23102 and 24510, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
+' badge 5002 lost)) on port 21720 (the sync tests on 23100-23103 and 24510, the plug-in's XML events port 28703, below the machine's ephemeral ports). The plug-in keeps its REST client for the life of an instance.
 Public Class AvigilonACMDataManagerTests
 
     Private Const PG As String = "Host=localhost;Port=5432;Username=standin;Password=standin"
@@ -89,6 +89,37 @@ Public Class AvigilonACMDataManagerTests
             Assert.Equal("Lab Door Lab Door Lobby Lab;Lobby Door Lobby Door Lab Lobby", Values("SELECT d.name, r.name, z1.name, z2.name FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id ORDER BY d.name"))
             Assert.Equal("Lab Access Lab Door", Values("SELECT g.name, r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id"))
             Assert.Equal("Ada Lab Access;Ada Role: Staff", Values("SELECT u.first_name, g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY g.name"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
+    ' A custom sync of zones and of readers, run again after an area and a door are gone from the ACM, drops them: each run
+    ' raises what its own pull holds, not that added to the pulls before it.
+    <Fact>
+    Public Sub ARepeatedSingleTableSyncDropsTheAreaAndDoorRemovedFromTheACM()
+        Dim sSeed = Path.Combine(Path.GetTempPath(), "acm_" & System.Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sSeed)
+        For Each sFile In {"areas.xml", "doors.xml"}
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AvigilonACMSeed", sFile), Path.Combine(sSeed, sFile))
+        Next
+        Dim host As New cAvigilonACMStandIn(sSeed, "admin", "secret")
+        host.Start(23103)
+        Try
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.AVIGILON_ACM, Settings(23103), guid).GetInternalDM(guid)
+            Dim sErr As String = ""
+            For iRun = 1 To 2
+                Assert.True(dm.UpdateSingleTable(Nothing, modDataManagerEnums.LISTS.ZONES, False, sErr), sErr)
+                Assert.True(dm.UpdateSingleTable(Nothing, modDataManagerEnums.LISTS.READERS, False, sErr), sErr)
+                host.Stop()
+                File.WriteAllText(Path.Combine(sSeed, "areas.xml"), "<areas><area><dn>cn=a1,ou=areas,dc=plasec</dn><plasecName>Lobby</plasecName></area></areas>")
+                File.WriteAllText(Path.Combine(sSeed, "doors.xml"), "<doors><door><dn>cn=d1,ou=doors,dc=plasec</dn><plasecName>Lab Door</plasecName><plasecdoorAccesscfg>1</plasecdoorAccesscfg></door></doors>")
+                host = New cAvigilonACMStandIn(sSeed, "admin", "secret")
+                host.Start(23103)
+            Next
+            Assert.Equal("Lobby", Values("SELECT name FROM zones WHERE deleted_at IS NULL AND external_id IS NOT NULL"))
+            Assert.Equal("Lab Door", Values("SELECT name FROM doors WHERE deleted_at IS NULL AND external_id IS NOT NULL"))
         Finally
             host.Stop()
         End Try
