@@ -127,17 +127,19 @@ namespace CCURE9000RESTDataManager
 
                             if (bSuccess)
                             {
-                                // Unlike the readers and zones branches, this runs on partial
-                                // syncs too. Rows missing from the pulled list are raised as
-                                // removed even when only changed records were fetched. If
-                                // deletedData comes back null, the Clear call below throws and is
-                                // caught by the outer handler.
-                                List<BaseData> deletedData = GetDeletedRecords("groups_users", lstGroupsUsers);
-                                if ((deletedData != null) && (deletedData.Count > 0))
-                                    RaiseGroupsUsersRemoved(deletedData);
+                                // As in the readers and zones branches, deletions are worked out
+                                // only on a full pull, since a partial pull returns just the
+                                // changed rows. If deletedData comes back null, the Clear call
+                                // below throws and is caught by the outer handler.
+                                if (!bPartial)
+                                {
+                                    List<BaseData> deletedData = GetDeletedRecords("groups_users", lstGroupsUsers);
+                                    if ((deletedData != null) && (deletedData.Count > 0))
+                                        RaiseGroupsUsersRemoved(deletedData);
 
-                                //clean up
-                                deletedData.Clear();
+                                    //clean up
+                                    deletedData.Clear();
+                                }
 
                                 string sModifiedFromLastModifiedName = "groups_users_last_modified";
                                 // The stamp is written three times: to the in-memory table used by

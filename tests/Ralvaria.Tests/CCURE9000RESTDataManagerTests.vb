@@ -66,6 +66,24 @@ Public Class CCURE9000RESTDataManagerTests
         End Try
     End Sub
 
+    ' With split sync on, a partial pull of group members brings only the changed pairs (none here); the unchanged ones stay.
+    <Fact>
+    Public Sub APartialSplitSyncOfGroupMembersKeepsTheUnchangedOnes()
+        Dim host = StartStandIn(PORT + 6)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 6)
+            ht("split_sync") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CCURE9000REST, ht, guid)
+            Assert.True(Within(Function() edm.RunSyncNow(guid, SyncType.FullSync)))
+            Dim sErr As String = ""
+            Assert.True(Within(Function() edm.GetInternalDM(guid).UpdateSingleTable(Nothing, modDataManagerEnums.LISTS.GROUPS_USERS, True, sErr)), sErr)
+            Assert.Equal("5001 Staff;5002 Staff;5002 Stores", String.Join(";", Rows("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id WHERE gu.deleted_at IS NULL ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheConnector()
         Dim host = StartStandIn(PORT + 4)
