@@ -1916,7 +1916,6 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
                 End If
             Next
 
-            bReturn = True
         Catch ex As Exception
             bReturn = False
             RaiseLoggedEvent("Error mapping PwClearCodeLD " & vbNewLine & ex.Message, Ralvaria.Utilities.Logging.LOG_TYPE.ERROR)

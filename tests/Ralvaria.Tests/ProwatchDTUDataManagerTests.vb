@@ -63,6 +63,9 @@ Public Class ProwatchDTUDataManagerTests
             Dim edm = NewManager(ht)
             Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
             Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.OccupancySync))
+            ' A server that fails the clearance-code list unlinks no reader from its group.
+            host.Store.ClearCodes = Nothing
+            Assert.False(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
         Finally
             host.Stop()
         End Try
