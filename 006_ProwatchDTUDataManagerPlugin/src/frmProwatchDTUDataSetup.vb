@@ -319,13 +319,16 @@ Public Class frmProwatchDTUDataSetup
         CreateOrLoadTestConnect()
 
         Dim sStatus As String = ""
-        ' The custom-field grid is loaded only when the server answers, because it needs the
-        ' cardholder field list. htCustomFields was read before m_htOptions was rebuilt.
+        ' The cardholder field list comes from the server, so it is offered only when the server
+        ' answers. The saved mappings are loaded either way, so OK keeps them.
+        ' htCustomFields was read before m_htOptions was rebuilt.
         If _testProwatchDTU.GetStatus(sStatus) Then
             Dim udfs As List(Of UDFData) = GetListOfUDFs()
 
             CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, _
                                                           _testProwatchDTU.GetTableDataFields(DataManagerBase.modDataManagerEnums.LISTS.USERS), Nothing, udfs)
+        Else
+            CtlCustomFields1.LoadDictionaryOfCustomFields(htCustomFields, Nothing, Nothing, GetListOfUDFs())
         End If
 
     End Sub

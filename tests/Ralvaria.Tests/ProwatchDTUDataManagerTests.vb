@@ -48,9 +48,13 @@ Public Class ProwatchDTUDataManagerTests
     <Fact>
     Public Sub SetupFormSavesTheServerSettings()
         Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.PROWATCH_DTU)), IDataManager)
-        dm.SetSettings(Settings(PORT), modDatabase.GlobalDb())
+        Dim ht = Settings(PORT)
+        ht("customFields") = New Hashtable From {{"Title", "notes"}}
+        dm.SetSettings(ht, modDatabase.GlobalDb())
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtServer", "127.0.0.1"}, {"txtServerPort", "22101"}, {"txtUserName", "dtu"}}, "btnOK"))
         Assert.Equal({"127.0.0.1", "22101", "dtu"}, {dm.GetSettings()("server_ip"), dm.GetSettings()("server_port"), dm.GetSettings()("login")})
+        ' No server answers here, and the saved custom-field mapping still comes back.
+        Assert.Equal("notes", CType(dm.GetSettings()("customFields"), Hashtable)("Title"))
     End Sub
 
     <Fact>
