@@ -20,17 +20,17 @@ Partial Public Class Bosch5SyncClass
         RaiseLoggedEvent("Begin Update Lockouts", Logging.LOG_TYPE.VERBOSE)
         Dim sArgs As String = "LOCKID, PERSID, CAUSEOFLOCK"
         Dim sTable As String = "LOCKOUTS"
-        ' The date is an eight-digit year-month-day string, so comparing it with LOCKEDFROM and
-        ' LOCKEDUNTIL as numbers or strings keeps day order.
+        ' The date is an eight-digit year-month-day string, quoted as in the card query's lockout
+        ' test, so comparing it with LOCKEDFROM and LOCKEDUNTIL keeps day order.
         Dim today As String = Format(Now, "yyyyMMdd")
-        Dim sWhere As String = String.Format("LOCKEDFROM <= {0} AND LOCKEDUNTIL >= {1}", today, today)
+        Dim sWhere As String = String.Format("LOCKEDFROM <= '{0}' AND LOCKEDUNTIL >= '{1}'", today, today)
         Try
             Dim persids As New List(Of LockoutData)
             Dim persidsToLockout As New Hashtable
             Dim rc As API_RETURN_CODES_CS
             Using qv As New ACEQuery(engine)
                 RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sArgs & " FROM " & sTable & " WHERE " & sWhere, Logging.LOG_TYPE.DEBUG)
-                rc = qv.Select(sArgs, sTable, "")
+                rc = qv.Select(sArgs, sTable, sWhere)
                 If rc <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     UpdateLockedOutBadges = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & rc.ToString, Logging.LOG_TYPE.CRITICAL)

@@ -66,10 +66,13 @@ Public Class Bosch5DataManagerTests
         Assert.Equal({"/tmp/ace.db3", "ACE_API", "21702"}, {CStr(ht("server")), CStr(ht("username")), CStr(ht("event_port"))})
     End Sub
 
+    ' Alice's lockout ended in 2020, Bob's covers today: only Bob's badge is marked locked out.
     <Fact>
     Public Sub FullSyncBringsUsersBadgesAndReadersIntoTheProgramDatabase()
         Dim guid As Guid
-        Dim ht = Settings(NewAceServer(), 21703)
+        Dim sAce = NewAceServer()
+        AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L1', 'P1', 'Lost', '20200101', '20200131', '01.01.2020 10:00:00'), ('L2', 'P2', 'Barred', '20000101', '29991231', '01.01.2020 10:00:00')")
+        Dim ht = Settings(sAce, 21703)
         ht("id_prefix") = "BF"
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
@@ -78,7 +81,16 @@ Public Class Bosch5DataManagerTests
         Assert.Equal("Front", WaitFor("SELECT name FROM readers WHERE external_id = 'BF_D1'", "Front"))
         Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
         Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
+        Assert.Equal("5001 ;5002 LOCKOUT:Barred", WaitFor("SELECT badge_no, invalid FROM badges ORDER BY badge_no", "5001 ;5002 LOCKOUT:Barred"))
         edm.GetInternalDM(guid).StopWatchingTables()
+    End Sub
+
+    Friend Shared Sub AceExecute(sAce As String, sSQL As String)
+        Using conn As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & sAce), cmd = conn.CreateCommand()
+            conn.Open()
+            cmd.CommandText = sSQL
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     ' The form's database tests: with the event log database missing, both are tested and only that one fails.
