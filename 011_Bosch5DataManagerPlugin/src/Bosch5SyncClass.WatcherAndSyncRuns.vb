@@ -408,7 +408,9 @@ Partial Public Class Bosch5SyncClass
                         Dim iReadLen As Integer = 0
                         Array.Clear(baData, 0, baData.Length)
                         iReadLen = client.GetStream.Read(baData, 0, baData.Length)
-                        If iReadLen = 0 Then Continue While
+                        ' A read of zero bytes means the peer closed the connection, so it is
+                        ' released and the next connection is accepted.
+                        If iReadLen = 0 Then client.Close() : client = Nothing : Continue While
                         Dim sMessage As String = Encoding.Unicode.GetString(baData, 0, iReadLen)
 
                         sMessage = sMessage.Trim()

@@ -93,6 +93,34 @@ Public Class Bosch5DataManagerTests
         End Using
     End Sub
 
+    ' With one listener (mt_events off), when the ACE server closes its event connection the watch takes the next.
+    <Fact>
+    Public Sub SingleListenerTakesANewEventConnectionAfterTheServerClosesItsOwn()
+        Dim guid As Guid
+        Dim sAce = NewAceServer()
+        Dim ht = Settings(sAce, 21706)
+        ht("id_prefix") = "BS" : ht("sync_dm_activities") = True : ht("mt_events") = False
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
+        Dim dm = edm.GetInternalDM(guid)
+        dm.StartWatchingTables()
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.Equal("5001;5002", WaitFor("SELECT b.badge_no FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no", "5001;5002"))
+        ' The stand-in server stops sending, and closes its connection, once its event table is gone.
+        AceExecute(sAce, "ALTER TABLE ace_events RENAME TO ace_events_gone")
+        Thread.Sleep(1000)
+        Using cli As New Net.Sockets.TcpClient("127.0.0.1", 21706)
+            Dim ba = Text.Encoding.Unicode.GetBytes("05.03.24-10:15:00.000 /acev id=7|persid=P2|cardid=K2|cardno=5002|devid=D1|state=1" & vbCr)
+            cli.GetStream().Write(ba, 0, ba.Length)
+            Const ActivitySQL = "SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
+            Assert.Equal("Bob 5002 Front True", WaitFor(ActivitySQL, "Bob 5002 Front True"))
+            ' Closing this connection once the stop is asked lets the watch see the stop.
+            Dim tStop = Threading.Tasks.Task.Run(Sub() dm.StopWatchingTables())
+            Thread.Sleep(500)
+            cli.Close()
+            tStop.Wait()
+        End Using
+    End Sub
+
     ' The form's database tests: with the event log database missing, both are tested and only that one fails.
     <Fact>
     Public Sub FormTestsBothSqlServerDatabases()
