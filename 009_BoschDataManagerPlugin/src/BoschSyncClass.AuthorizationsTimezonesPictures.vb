@@ -85,8 +85,6 @@ Partial Public Class BoschSyncClass
                         RaiseEvent RaiseloggedEventEvent("AuthPerPerson Query : " & sUserSQL, LOG_TYPE.DEBUG)
                         Dim ret As API_RETURN_CODES_CS = q.Select("ID, PERSID, AUTHID", "authperperson", sUserSQL)
                         If ret = API_RETURN_CODES_CS.API_S_SUCCESS Then
-                            bSuccess = True
-
                             RaiseEvent RaiseloggedEventEvent("AuthPerPerson Query Success", LOG_TYPE.DEBUG)
 
                             If htGroupsLookup Is Nothing Then
@@ -132,8 +130,6 @@ Partial Public Class BoschSyncClass
                         RaiseEvent RaiseloggedEventEvent("AuthPerVisitor Query : " & sVisSQL, LOG_TYPE.DEBUG)
                         Dim ret As API_RETURN_CODES_CS = q.Select("ID, PERSID, AUTHID", "AUTHPERVISITOR", sVisSQL)
                         If ret = API_RETURN_CODES_CS.API_S_SUCCESS Then
-                            bSuccess = True
-
                             RaiseEvent RaiseloggedEventEvent("AuthPerVisitor Query Success", LOG_TYPE.DEBUG)
 
                             If htGroupsLookup Is Nothing Then
