@@ -286,7 +286,6 @@ Partial Public Class Bosch5SyncClass
                         rc = qv.Select("ID, PERSID, AUTHID", "authperperson", sPWhere)
 
                         If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
-                            UpdateGroupsUsers = True
                             RaiseLoggedEvent("AuthPerPerson Query Success", Logging.LOG_TYPE.VERBOSE)
                             ' The lookups are loaded only after a successful query, and only when
                             ' the caller passed none, so tables the caller supplied are reused.
@@ -316,7 +315,6 @@ Partial Public Class Bosch5SyncClass
                         RaiseLoggedEvent("AuthPerVisitor Query : " & sVWhere, Logging.LOG_TYPE.DEBUG)
                         rc = qv.Select("ID, PERSID, AUTHID", "AUTHPERVISITOR", sVWhere)
                         If rc = API_RETURN_CODES_CS.API_S_SUCCESS Then
-                            UpdateGroupsUsers = True
                             RaiseLoggedEvent("AuthPerVisitor Query Success", Logging.LOG_TYPE.VERBOSE)
                             If htGroupsLookup Is Nothing Then
                                 htGroupsLookup = GetTableMappingsIntoHashTable.Invoke("groups")
@@ -344,8 +342,8 @@ Partial Public Class Bosch5SyncClass
                 Loop
             End Using
 
-            ' The flag holds the result of the last query that ran, and deletions are worked out
-            ' only while it is True.
+            ' The flag is False if any query failed, and deletions are worked out only while it is
+            ' True.
             If UpdateGroupsUsers Then
                 If bPartial Then
                     ' A partial run compares only the groups_users rows whose external_data
