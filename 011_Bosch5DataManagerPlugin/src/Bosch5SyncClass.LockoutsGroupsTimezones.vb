@@ -320,7 +320,7 @@ Partial Public Class Bosch5SyncClass
                                 htGroupsLookup = GetTableMappingsIntoHashTable.Invoke("groups")
                             End If
                             If htUserLookup Is Nothing Then
-                                htUserLookup = GetTableMappingsIntoHashTable.Invoke("zones")
+                                htUserLookup = GetTableMappingsIntoHashTable.Invoke("users")
                             End If
                             Do While qv.FetchNextRow
                                 iGroupsUsersFound += 1
