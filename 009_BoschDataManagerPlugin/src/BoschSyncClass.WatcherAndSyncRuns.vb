@@ -193,7 +193,9 @@ Partial Public Class BoschSyncClass
                         Array.Clear(baData, 0, baData.Length)
                         iReadLen = connectedClient.GetStream.Read(baData, 0, baData.Length)
                         If (iReadLen = 0) Then
-                            'Connection probably broken
+                            'The peer closed the connection: release it so the next one is accepted
+                            connectedClient.Close()
+                            connectedClient = Nothing
                             Continue While
                         End If
                         Dim sData As String = System.Text.Encoding.Unicode.GetString(baData, 0, iReadLen)
