@@ -50,35 +50,43 @@ Public Class ZenbebexDataManager
 		RaiseLoggedEvent("Full Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
 		' This only sets a flag; the sync thread does the work on its next pass. It returns True
 		' even when nothing is watching.
-		If m_SyncClass IsNot Nothing Then m_SyncClass.FullSyncRequested = True
+		SyncLock m_SyncClassLock
+			If m_SyncClass IsNot Nothing Then m_SyncClass.FullSyncRequested = True
+		End SyncLock
 		Return True
 	End Function
 
 	Public Overrides Function UpdatePartialTables(sender As Object) As Boolean
 		RaiseLoggedEvent("Partial Table Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
-		If m_SyncClass IsNot Nothing Then m_SyncClass.PartialSyncRequested = True
+		SyncLock m_SyncClassLock
+			If m_SyncClass IsNot Nothing Then m_SyncClass.PartialSyncRequested = True
+		End SyncLock
 		Return True
 	End Function
 
 	Public Overrides Function UpdateActivities(sender As Object) As Boolean
 		' Activity requests are acted on only when activities are pulled from the access system.
 		' If the sync class is Nothing, nothing is logged.
-		If m_SyncClass IsNot Nothing And m_bActivitiesFromDM Then
-			RaiseLoggedEvent("Activity Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
-			m_SyncClass.ActivitySyncRequested = True
-		ElseIf m_SyncClass IsNot Nothing And m_bActivitiesFromDM = False Then
-			RaiseLoggedEvent("Activity Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
-		End If
+		SyncLock m_SyncClassLock
+			If m_SyncClass IsNot Nothing And m_bActivitiesFromDM Then
+				RaiseLoggedEvent("Activity Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
+				m_SyncClass.ActivitySyncRequested = True
+			ElseIf m_SyncClass IsNot Nothing And m_bActivitiesFromDM = False Then
+				RaiseLoggedEvent("Activity Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
+			End If
+		End SyncLock
 		Return True
 	End Function
 
 	Public Overrides Function UpdateOccupancy(sender As Object) As Boolean
-		If m_SyncClass IsNot Nothing And m_bPullOccupancy Then
-			RaiseLoggedEvent("Occupancy Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
-			m_SyncClass.OccupancySyncRequested = True
-		ElseIf m_SyncClass IsNot Nothing And m_bPullOccupancy = False Then
-			RaiseLoggedEvent("Occupancy Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
-		End If
+		SyncLock m_SyncClassLock
+			If m_SyncClass IsNot Nothing And m_bPullOccupancy Then
+				RaiseLoggedEvent("Occupancy Update Requested:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
+				m_SyncClass.OccupancySyncRequested = True
+			ElseIf m_SyncClass IsNot Nothing And m_bPullOccupancy = False Then
+				RaiseLoggedEvent("Occupancy Update Not Enabled:  " & Now.ToLongTimeString(), LOG_TYPE.INFORMATION)
+			End If
+		End SyncLock
 		Return True
 	End Function
 
@@ -189,7 +197,9 @@ Public Class ZenbebexDataManager
 
 			' Once this is cleared, the Update* requests become no-ops until watching starts
 			' again.
-			m_SyncClass = Nothing
+			SyncLock m_SyncClassLock
+				m_SyncClass = Nothing
+			End SyncLock
 		End If
 		MyBase.StopWatchingTables()
 	End Sub
