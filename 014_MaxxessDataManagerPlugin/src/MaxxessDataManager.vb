@@ -572,10 +572,10 @@ Partial Public Class MaxxessDataManager
 
             ' UDFs
             Dim int As Integer = -1
-            Integer.TryParse(GetJobjectKey(jData, "allowed", ""), int)
+            If Not Integer.TryParse(GetJobjectKey(jData, "allowed", ""), int) Then int = -1
             If int = 0 Then
                 userdata.deleted_at = ParseMaxxessDateTime(System.DateTime.UtcNow)
-            ElseIf GetJobjectKey(jData, "allowed", "") = 1 Then
+            ElseIf int = 1 Then
                 userdata.deleted_at = Nothing
             End If
 

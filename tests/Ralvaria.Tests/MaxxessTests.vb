@@ -58,13 +58,16 @@ Public Class MaxxessTests
 
     <Fact>
     Public Sub FullSyncBringsCompaniesUsersBadgesPicturesReadersAndGroupsIntoTheProgramDatabase()
-        Dim host As New cMaxxessStandIn(Seed())
+        ' Alan's record has no "allowed" value: he stays a current cardholder.
+        Dim jSeed = Seed()
+        CType(jSeed("EmpPerson")(1), JObject).Remove("allowed")
+        Dim host As New cMaxxessStandIn(jSeed)
         host.Start(PORT + 1, PORT + 51)
         Try
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.MAXXESS, Settings(PORT + 1), guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("p1 Ada Lovelace Research;p2 Alan Turing ", String.Join(";", Rows("SELECT u.external_id, u.first_name, u.last_name, IFNULL(c.name, '') FROM users u LEFT JOIN companies c ON c.id = u.company_id WHERE u.external_id IS NOT NULL ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            Assert.Equal("p1 Ada Lovelace Research;p2 Alan Turing ", String.Join(";", Rows("SELECT u.external_id, u.first_name, u.last_name, IFNULL(c.name, '') FROM users u LEFT JOIN companies c ON c.id = u.company_id WHERE u.external_id IS NOT NULL AND u.deleted_at IS NULL ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal("1001 p1 ;1002 p2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal(1, Rows("SELECT p.id FROM pictures p JOIN users u ON u.picture_id = p.id WHERE u.external_id = 'p1'").Rows.Count)
             Assert.Equal("1.1.1 Front;1.1.2 Back", String.Join(";", Rows("SELECT external_data, name FROM readers WHERE external_id IN ('r1','r2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
