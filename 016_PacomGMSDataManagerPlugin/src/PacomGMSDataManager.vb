@@ -1556,6 +1556,7 @@ Public Class PacomGMSDataManager
 
             If Not dsTrans Is Nothing AndAlso dsTrans.Tables.Count > 0 Then
                 For Each draRow As DataRow In dsTrans.Tables(0).Rows
+                    iRecordCount = Math.Max(iRecordCount, CInt(draRow.Item("SeqNo")))
                     Dim activityData As BaseData = MapActivityData(draRow, htUsers, htBadges, dtReaders, Nothing)
                     If Not activityData Is Nothing Then
                         activititesAdded.Add(activityData)
@@ -1583,7 +1584,7 @@ Public Class PacomGMSDataManager
             End If
 
         End Try
-        If iRecordCount > m_iLastActivityID Then
+        If bRet AndAlso iRecordCount > m_iLastActivityID Then
             m_iLastActivityID = iRecordCount
             m_htSettings.Item("last_activity") = m_iLastActivityID
             RaiseTableStateChangedFromDataManager("last_activity", m_iLastActivityID)

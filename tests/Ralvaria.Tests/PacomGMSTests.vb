@@ -129,6 +129,8 @@ Public Class PacomGMSTests
         Assert.Equal("1001 5 0", String.Join(" ", Assert.Single(dt.Rows.Cast(Of DataRow)()).ItemArray))
         Assert.True(dm.UpdateActivities(Nothing))
         Assert.Equal("1001 Ada Lab In 81", Value(sActivity))
+        ' The next poll starts after that log row.
+        Assert.Equal(CStr(SqlDataAccess.ExecuteScalar(CommandType.Text, "SELECT MAX(SeqNo) FROM LOGDATA")), CStr(dm.GetSettings()("last_activity")))
     End Sub
 
     <Fact>
