@@ -187,7 +187,10 @@ Partial Public Class AeosDataManager
                 End If
             Else
                 Dim lDoorInfo As DataRowCollection = g_dbConn.GetDataRowsBySQL("SELECT *,entry_reader.name as entry_reader_name, exit_reader.name as exit_reader_name, entry_reader.external_data_3 as entry_reader_aepu, exit_reader.external_data_3 as exit_reader_aepu FROM doors LEFT JOIN readers as entry_reader on entry_reader.id = doors.external_entry_reader_id LEFT JOIN readers as exit_reader on exit_reader.id = doors.external_exit_reader_id  where doors.id=" & obj.door_id, conn, trans, sErr)
-                If lDoorInfo IsNot Nothing AndAlso lDoorInfo.Count > 0 Then
+                If lDoorInfo Is Nothing Then
+                    'This is a database error, so let the Push Activities handle this
+                    Return ACTIVITY_RESULT.RESULT_DBFAILURE
+                ElseIf lDoorInfo.Count > 0 Then
                     sDoorName = NullToString(lDoorInfo(0)("name"), "")
                     ' Entry means the activity ended in zone_2. A null zone_2_id becomes -1 and so
                     ' counts as an exit.

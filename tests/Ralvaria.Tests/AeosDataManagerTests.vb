@@ -124,8 +124,8 @@ Public Class AeosDataManagerTests
     End Sub
 
     ' After a full sync, sets under sKey the interface that mk makes for the row of badge 1001 (id, badge_type_id) and the
-    ' Front door (door_id, zone_2_id), and adds that badge's entry through the door.
-    Private Shared Function AddEntryThrough(ht As Hashtable, sKey As String, mk As Func(Of DataRow, Object)) As ACTIVITY_RESULT
+    ' Front door (door_id, zone_2_id), runs sBeforeSQL if given, and adds that badge's entry through the door.
+    Private Shared Function AddEntryThrough(ht As Hashtable, sKey As String, mk As Func(Of DataRow, Object), Optional sBeforeSQL As String = Nothing) As ACTIVITY_RESULT
         Dim guid As Guid
         Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -139,6 +139,7 @@ Public Class AeosDataManagerTests
         dm.SetSettings(ht, modDatabase.GlobalDb())
         Dim act As New BadgeActivityData With {.badge_id = CInt(r("id")), .badge_no = "1001", .door_id = CInt(r("door_id")), .zone_end_id = NullToInteger(r("zone_2_id"), -1), .entry_granted = True, .timestamp = Date.UtcNow}
         Dim sErr = ""
+        If sBeforeSQL IsNot Nothing Then modDatabase.ExecuteNonQuery(sBeforeSQL, sErr)
         AddEntryThrough = dm.AddActivity(act, Nothing, sErr)
         ht("sync_xpe_activities") = False
         dm.SetSettings(ht, modDatabase.GlobalDb())
@@ -155,6 +156,23 @@ Public Class AeosDataManagerTests
             Dim sEvent = host.lstCreatedEvents.Single()
             Assert.StartsWith("AEOS|210|AEPU1:Front|1015|", sEvent)
             Assert.Contains("|C1001|", sEvent)
+        Finally
+            host.StopEvents()
+            host.Stop()
+        End Try
+    End Sub
+
+    ' A door query that fails (here its table is gone) is a database failure, which the activity push retries later.
+    <Fact>
+    Public Sub AddActivityThroughTheSocketInterfaceLeavesAFailedDoorQueryToTheRetry()
+        Dim host = NewHost(PORT + 10)
+        host.StartEvents(PORT + 11)
+        Try
+            Dim ht = Settings(PORT + 10)
+            ht("sync_xpe_activities") = True
+            Assert.Equal(ACTIVITY_RESULT.RESULT_DBFAILURE, AddEntryThrough(ht, "socket_interface_settings", Function(r) New SocketInterfaceModel("localhost", "AEPU1", CStr(PORT + 11), "admin", "aeos-pw", "C", CStr(r("badge_type_id"))),
+                "ALTER TABLE doors RENAME TO doors_gone"))
+            Assert.Empty(host.lstCreatedEvents)
         Finally
             host.StopEvents()
             host.Stop()
