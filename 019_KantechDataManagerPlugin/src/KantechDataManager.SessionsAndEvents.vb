@@ -318,8 +318,11 @@ Partial Public Class KantechDataManager
         RaiseLoggedEvent("Full Path: " & sPath, LOG_TYPE.VERBOSE)
 
         Dim xEl As XElement = GetResponseFromRequestSimple(sPath, sErr, iStatusID, "GET", Nothing)
-        ' A stale status triggers one forced session restart and a single retry of the download.
+        ' A stale status triggers one forced session restart and a single retry of the download
+        ' with the new session key.
         If iStatusID = STALE_SESSION AndAlso TestSessionAndCreateIfNeeded(True, sErr) Then
+            sURIParams(0) = m_sSessionKey
+            sPath = BuildURL(sURI, sURIParams)
             xEl = GetResponseFromRequestSimple(sPath, sErr, iStatusID, "GET", Nothing)
         End If
         Return xEl

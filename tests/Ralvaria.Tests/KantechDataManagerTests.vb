@@ -196,6 +196,29 @@ Public Class KantechDataManagerTests
         End Try
     End Sub
 
+    ' A session key the service no longer knows (here one it never handed out) is stale: the download renews the session
+    ' once and retries with the new key, which the service takes.
+    <Fact>
+    Public Sub DownloadEventsRenewsAStaleSessionAndRetriesWithTheNewKey()
+        Dim host = NewHost(PORT + 9)
+        Try
+            Dim guid As Guid
+            StartDataManager(DATAMANAGER_TYPE.KANTECH, New Hashtable, guid)
+            Dim dm As Object = Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.KANTECH))
+            Dim ht = Settings(PORT + 9)
+            ht("dm_guid") = guid
+            dm.SetSettings(ht, modDatabase.GlobalDb())
+            dm.GetType().GetField("m_sSessionKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dm, "stale")
+            Dim sErr = ""
+            Dim iStatus = -1
+            Dim xEl As XElement = dm.DownloadEvents(sErr, iStatus)
+            Assert.Equal("ArrayOfSmartLinkDataRow", xEl.Name.LocalName)
+            Assert.Equal(-1, iStatus)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' GetStatus of this part is always True (nothing to check before a session); the connection the setup form
     ' tests is the site list, which comes back empty-handed from a stand-in that is down or refuses the login.
     <Fact>
