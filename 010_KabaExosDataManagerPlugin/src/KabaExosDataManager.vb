@@ -16,7 +16,7 @@ Public Class KabaExosDataManager
     Private m_sUserName As String = ""
     Private m_sPassword As String = ""
     Private m_bOverlyVerboseAPIData As Boolean = False
-    Private m_bIgnoreSSLErrors As Boolean = True
+    Private m_bIgnoreSSLErrors As Boolean = False
     Private m_bGetPictures As Boolean = True
     Private m_sIdentifier As String = ""
 

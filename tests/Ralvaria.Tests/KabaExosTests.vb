@@ -5,8 +5,18 @@ Imports Ralvaria.Models.modXPEModelDataTypes
 Imports Xunit
 
 Public Class KabaExosTests
+    Implements IDisposable
 
     Private Const PORT As Integer = 21010
+
+    ' The machine trusts the stand-in's self-signed certificate (made out to localhost), as a site trusts its server's.
+    Public Sub New()
+        TrustStandInCert()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UntrustStandInCert()
+    End Sub
 
     ' Ada (picture, badge 1001, last seen in grid "Plant") and Alan (badge 1002); profile "Staff" holding grid "Plant"
     ' (listed after it: the plug-in links a profile only to grids it has already read).
@@ -76,6 +86,24 @@ Public Class KabaExosTests
             host.Stop()
         End Try
         Assert.False(edm.GetConnectedStatus(guid, ""))
+    End Sub
+
+    ' A server whose certificate the machine does not trust gets no login (nor ServicePointManager's callback, which
+    ' another plug-in in the process may have set, decides it).
+    <Fact>
+    Public Sub GetStatusRefusesAServerWhoseCertificateIsNotTrusted()
+        UntrustStandInCert()
+        Dim host As New cKabaExosStandIn(Seed())
+        host.Start(PORT + 3)
+        Dim cb = Net.ServicePointManager.ServerCertificateValidationCallback
+        Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
+        Try
+            Dim guid As Guid
+            Assert.False(StartDataManager(DATAMANAGER_TYPE.KABA_EXOS, Settings(PORT + 3), guid).GetConnectedStatus(guid, ""))
+        Finally
+            Net.ServicePointManager.ServerCertificateValidationCallback = cb
+            host.Stop()
+        End Try
     End Sub
 
 End Class
