@@ -105,11 +105,11 @@ Public Class CALLARELMultiAccessAPI
                 bRet = True
             End If
 
-            'Ignore ssl validation errors
+            'Accept the server certificate only when the platform's check finds no fault in it
             Dim handler As HttpClientHandler = New HttpClientHandler() With {
                     .ClientCertificateOptions = ClientCertificateOption.Manual
                 }
-            handler.ServerCertificateCustomValidationCallback = Function(httpRequestMessage As HttpRequestMessage, cert As X509Certificate2, cetChain As X509Chain, policyErrors As SslPolicyErrors) True
+            handler.ServerCertificateCustomValidationCallback = Function(httpRequestMessage As HttpRequestMessage, cert As X509Certificate2, cetChain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None
 
             m_Client = New HttpClient(handler)
             m_Client.BaseAddress = validURI

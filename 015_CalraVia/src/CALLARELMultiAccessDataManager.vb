@@ -129,15 +129,14 @@ Partial Public Class CALLARELMultiAccessDataManager
         End Try
     End Sub
     Private Function ServiceCertificateCallback(message, cert, chain, errors)
-        ' Accept the server certificate so that self-signed certificates can be used
-        Return True
+        ' Accept the server certificate only when the platform's check finds no fault in it
+        Return errors = System.Net.Security.SslPolicyErrors.None
     End Function
 
     Private Function GetHttpHandlerFactory(handler)
         Dim c = TryCast(handler, System.Net.Http.HttpClientHandler)
         If c IsNot Nothing Then
             ' Setting ServerCertificateCustomValidationCallback
-            'Doing this is neccessary to avoid TRUST RELATIONSHIP issues with self-signed certs
             c.ServerCertificateCustomValidationCallback = AddressOf ServiceCertificateCallback
 
             ' Setting Tls1.2

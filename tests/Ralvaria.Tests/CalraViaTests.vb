@@ -120,6 +120,59 @@ Public Class CalraViaTests
         End Try
     End Sub
 
+    ' An HTTPS server whose certificate (the stand-ins' standin.pfx, made out to localhost) the machine does not trust;
+    ' it keeps the first line of each request that reaches it through TLS.
+    Private Shared Function StartUntrustedTls(iPort As Integer, lstLines As List(Of String)) As Net.Sockets.TcpListener
+        Dim cert As New Security.Cryptography.X509Certificates.X509Certificate2(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx"), "")
+        Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, iPort)
+        lis.Start()
+        Dim th As New Threading.Thread(Sub()
+                                           Try
+                                               While True
+                                                   Using cli = lis.AcceptTcpClient(), ssl As New Net.Security.SslStream(cli.GetStream())
+                                                       Try
+                                                           cli.ReceiveTimeout = 5000
+                                                           ssl.AuthenticateAsServer(cert)
+                                                           Dim sLine = New IO.StreamReader(ssl).ReadLine()
+                                                           SyncLock lstLines : lstLines.Add(sLine) : End SyncLock
+                                                       Catch ex As IO.IOException
+                                                       Catch ex As Security.Authentication.AuthenticationException
+                                                       End Try
+                                                   End Using
+                                               End While
+                                           Catch ex As Exception
+                                           End Try
+                                       End Sub) With {.IsBackground = True}
+        th.Start()
+        Return lis
+    End Function
+
+    ' Neither the REST login nor the hub sends a request to a server whose certificate is not trusted (nor does
+    ' ServicePointManager's callback, which another plug-in in the process may have set, decide it).
+    <Fact>
+    Public Sub AServerWhoseCertificateIsNotTrustedGetsNoRequest()
+        UntrustStandInCert()
+        Dim lstLines As New List(Of String)
+        Dim lis = StartUntrustedTls(PORT + 5, lstLines)
+        Dim cb = Net.ServicePointManager.ServerCertificateValidationCallback
+        Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5)
+            ht("use_https") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.CALLAREL_MULTIACCESS, ht, guid)
+            Assert.False(edm.GetConnectedStatus(guid, ""))
+            Dim dm = edm.GetInternalDM(guid)
+            dm.StartWatchingTables()
+            Threading.Thread.Sleep(3000)
+            dm.StopWatchingTables()
+            Assert.Empty(lstLines)
+        Finally
+            Net.ServicePointManager.ServerCertificateValidationCallback = cb
+            lis.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheSecret()
         Dim host As New cMultiAccessStandIn(Seed())
