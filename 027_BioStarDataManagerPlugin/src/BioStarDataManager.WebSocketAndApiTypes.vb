@@ -42,7 +42,7 @@ Partial Public Class BioStarDataManager
             AddHandler wsWatcher.Error, AddressOf WebsocketConnectionError
             AddHandler wsWatcher.Opened, AddressOf WebsocketConnectionOpened
 
-            wsWatcher.Security.AllowCertificateChainErrors = True
+            wsWatcher.Security.AllowCertificateChainErrors = False
             wsWatcher.Security.EnabledSslProtocols = Security.Authentication.SslProtocols.Tls12
 
             Dim coll As New X509CertificateCollection

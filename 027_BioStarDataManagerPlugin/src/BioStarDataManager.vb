@@ -55,7 +55,7 @@ Partial Public Class BioStarDataManager
     Private m_bDownloadFingerprints As Boolean = False
     Private m_iTemplateType As Integer = -1
     Private m_sSSLCertPath As String = ""
-    Private m_bIgnoreSSLErrors As Boolean = True
+    Private m_bIgnoreSSLErrors As Boolean = False
     Private m_iConcurrentThreads As Integer = 10
 
     Private tmr_APISessionRenew As System.Threading.Timer = Nothing

@@ -9,8 +9,18 @@ Imports Xunit
 
 ' 027 against stubs/BioStar: the https REST host (seeded with two people) and a throwaway MariaDB biostar2_ac.
 Public Class BioStarDataManagerTests
+    Implements IDisposable
 
     Private Const PORT As Integer = 22120
+
+    ' The machine trusts the stand-in's self-signed certificate (made out to localhost), as a site trusts its server's.
+    Public Sub New()
+        TrustStandInCert()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UntrustStandInCert()
+    End Sub
 
     Private Shared Function StartStandIn(iPort As Integer) As cBioStarHost
         Dim host As New cBioStarHost(JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BioStarSeed.json"))))
@@ -114,6 +124,29 @@ Public Class BioStarDataManagerTests
         Finally
             host.Stop()
             UntrustStandInCert()
+        End Try
+    End Sub
+
+    ' Neither the login nor the watch's web socket reaches a server whose certificate is not trusted (nor does
+    ' ServicePointManager's callback, which another plug-in in the process may have set, decide it).
+    <Fact>
+    Public Sub WatchSendsNothingToAServerWhoseCertificateIsNotTrusted()
+        UntrustStandInCert()
+        Dim lstLines As New List(Of String)
+        Dim lis = CalraViaTests.StartUntrustedTls(22914, lstLines)
+        Dim cb = Net.ServicePointManager.ServerCertificateValidationCallback
+        Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(22914)
+            ht("sync_dm_activities") = True : ht("ssl_cert") = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx")
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid).GetInternalDM(guid)
+            dm.StartWatchingTables()
+            dm.StopWatchingTables()
+            Assert.Empty(lstLines)
+        Finally
+            Net.ServicePointManager.ServerCertificateValidationCallback = cb
+            lis.Stop()
         End Try
     End Sub
 

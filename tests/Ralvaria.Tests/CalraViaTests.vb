@@ -122,7 +122,7 @@ Public Class CalraViaTests
 
     ' An HTTPS server whose certificate (the stand-ins' standin.pfx, made out to localhost) the machine does not trust;
     ' it keeps the first line of each request that reaches it through TLS.
-    Private Shared Function StartUntrustedTls(iPort As Integer, lstLines As List(Of String)) As Net.Sockets.TcpListener
+    Friend Shared Function StartUntrustedTls(iPort As Integer, lstLines As List(Of String)) As Net.Sockets.TcpListener
         Dim cert As New Security.Cryptography.X509Certificates.X509Certificate2(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx"), "")
         Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, iPort)
         lis.Start()
