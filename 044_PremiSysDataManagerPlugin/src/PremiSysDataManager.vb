@@ -1830,7 +1830,7 @@ Public Class PremiSysDataManager
 
             'changing the default open timeout from a minute to seven seconds
             _ralvariaActivityService.Endpoint.Binding.OpenTimeout = New System.TimeSpan(0, 0, 7)
-            _ralvariaActivityService.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.None
+            _ralvariaActivityService.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.ChainTrust
             SetupCredentials(_ralvariaActivityService.ClientCredentials, sDomain)
         End If
     End Sub
