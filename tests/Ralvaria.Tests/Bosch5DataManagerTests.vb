@@ -113,11 +113,13 @@ Public Class Bosch5DataManagerTests
             cli.GetStream().Write(ba, 0, ba.Length)
             Const ActivitySQL = "SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
             Assert.Equal("Bob 5002 Front True", WaitFor(ActivitySQL, "Bob 5002 Front True"))
-            ' Closing this connection once the stop is asked lets the watch see the stop.
-            Dim tStop = Threading.Tasks.Task.Run(Sub() dm.StopWatchingTables())
+            ' Closing this connection once the stop is asked lets the watch see the stop (the stop runs on a thread of
+            ' its own, which a busy thread pool cannot hold back).
+            Dim thStop As New Thread(Sub() dm.StopWatchingTables())
+            thStop.Start()
             Thread.Sleep(500)
             cli.Close()
-            tStop.Wait()
+            thStop.Join()
         End Using
     End Sub
 
