@@ -420,9 +420,13 @@ Partial Public Class OnGuardDataManager
             Dim sSql = "SELECT external_id from users where deleted_at IS NULL and external_id IS NOT NULL"
             RaiseLoggedEvent("SQL Query: " & sSql, LOG_TYPE.DATABASE)
             Dim rows = g_dbConn.GetDataRowsBySQL(sSql, sErr:=sErr)
-            For Each r As DataRow In rows
-                lstExistingLoginKeys.Add(RemoveDMPrefix(NullToString(r("external_id"), "")))
-            Next
+            If rows Is Nothing Then
+                bReturn = False
+            Else
+                For Each r As DataRow In rows
+                    lstExistingLoginKeys.Add(RemoveDMPrefix(NullToString(r("external_id"), "")))
+                Next
+            End If
             RaiseLoggedEvent("There are " & lstExistingLoginKeys.Count & " Users from OnGuard", LOG_TYPE.DATABASE)
         End If
         If m_bUseNewPicturesFunction Then

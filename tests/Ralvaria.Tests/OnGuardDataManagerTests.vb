@@ -116,6 +116,35 @@ Public Class OnGuardDataManagerTests
         End Try
     End Sub
 
+    ' The full sync's read of the synced users fails (the table is away just then): the sync says so, and the
+    ' picture check of a user queued afterwards still runs.
+    <Fact>
+    Public Sub AFullSyncWhoseUserReadFailsStillChecksQueuedUsersAfterwards()
+        Dim host As New cOnGuardStandIn(Seed())
+        host.Start(PORT + 4)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 4)
+            ht("new_pictures_function") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            AddHandler DirectCast(edm.GetInternalDM(guid), cBaseDataManager).LoggedEvent,
+                Sub(g, sMsg, l)
+                    If sMsg.StartsWith("SQL Query: SELECT external_id from users") Then modDatabase.GlobalDb().ExecuteNonQuery("ALTER TABLE users RENAME TO users_away")
+                End Sub
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            modDatabase.GlobalDb().ExecuteNonQuery("ALTER TABLE users_away RENAME TO users")
+            modDatabase.GlobalDb().ExecuteNonQuery("INSERT INTO LNL_UpdatedUsers (PERSONID) VALUES (1)")
+            Dim sw = Stopwatch.StartNew()
+            While Rows("SELECT ID FROM LNL_UpdatedUsers").Rows.Count > 0 AndAlso sw.ElapsedMilliseconds < 20000
+                Threading.Thread.Sleep(200)
+            End While
+            Assert.Equal(0, Rows("SELECT ID FROM LNL_UpdatedUsers").Rows.Count)
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim host As New cOnGuardStandIn(Seed())
