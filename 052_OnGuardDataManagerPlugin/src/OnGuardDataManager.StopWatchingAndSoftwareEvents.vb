@@ -351,7 +351,7 @@ Partial Public Class OnGuardDataManager
                                                 End If
                                             End If
                                             Dim lst2 As List(Of BaseData) = New List(Of BaseData)() From {user}
-                                            NORRELIXUpdateAssignmentsFromSE(lst2, dictBadgeUDFs(user.external_id), Nothing, g, u)
+                                            NORRELIXUpdateAssignmentsFromSE(lst2, If(dictBadgeUDFs.ContainsKey(user.external_id), dictBadgeUDFs(user.external_id), Nothing), Nothing, g, u)
                                             '-------------------------------------------------------
                                             dbConn2.Close()
                                             dbConn2.Dispose()

@@ -116,6 +116,34 @@ Public Class OnGuardDataManagerTests
         End Try
     End Sub
 
+    ' A badge change pushed through the event bridge, with the SRS custom access levels on, reaches the badge even
+    ' though the badge's holder has no custom field values.
+    <Fact>
+    Public Sub ABadgeChangeWithCustomAccessLevelsOnReachesABadgeWithoutCustomFields()
+        Dim host As New cOnGuardStandIn(Seed())
+        host.Start(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5)
+            ht("custom_access_levels") = True
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+            dm.StartWatchingTables()
+            host.PushEvent(JObject.Parse("{'business_event_class':'software_event','software_event_object_type':'Badge','software_event_operation':'modify','new_properties':{'BADGEKEY':11,'ID':1005,'PERSONID':1,'STATUS':1,'TYPE':1,'ACTIVATE':1704067200000,'DEACTIVATE':4070908800000,'LASTCHANGED':'2024-02-01T10:00:00'}}"))
+            Dim sw = Stopwatch.StartNew()
+            While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
+                Threading.Thread.Sleep(100)
+            End While
+            dm.StopWatchingTables()
+            dm.ProcessSoftwareEvents()
+            Assert.Equal("1005", CStr(Assert.Single(Rows("SELECT b.badge_no FROM badges b JOIN users u ON u.id = b.user_id WHERE u.employee_no = 'E1'").Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' The full sync's read of the synced users fails (the table is away just then): the sync says so, and the
     ' picture check of a user queued afterwards still runs.
     <Fact>
