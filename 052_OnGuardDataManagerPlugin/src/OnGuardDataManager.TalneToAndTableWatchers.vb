@@ -322,7 +322,7 @@ Partial Public Class OnGuardDataManager
                 End If
 
                 Dim bIsDeleted As Boolean = False
-                If mboTargetInstance.ClassPath.ClassName = "__InstanceDeletionEvent" Then
+                If e.NewEvent.ClassPath.ClassName = "__InstanceDeletionEvent" Then
                     bIsDeleted = True
                 End If
 

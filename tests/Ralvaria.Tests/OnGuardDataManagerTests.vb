@@ -189,6 +189,32 @@ Public Class OnGuardDataManagerTests
         Assert.False(edm.GetConnectedStatus(guid, ""))
     End Sub
 
+    ' DataConduIT's watcher sees a badge made and then deleted on the host: the deletion is queued as a removal.
+    <Fact>
+    Public Sub ABadgeDeletedOnTheHostIsQueuedAsARemoval()
+        Dim guid As Guid
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, New Hashtable From {{"remote_name", "localhost"}, {"namespace", "\\localhost\root\OnGuard"}, {"activity_software_events", False}}, guid)
+        Dim ns = New Management.ManagementClass(New Management.ManagementScope("\\localhost\root", Nothing), New Management.ManagementPath("__Namespace"), Nothing).CreateInstance()
+        ns("Name") = "OnGuard"
+        ns.Put()
+        Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
+        dm.StartWatchingTables()
+        Dim badge = New Management.ManagementClass(New Management.ManagementScope("\\localhost\root\OnGuard", Nothing), New Management.ManagementPath("Lnl_Badge"), Nothing).CreateInstance()
+        badge("BADGEKEY") = 21 : badge("ID") = 2001 : badge("PERSONID") = 1
+        Dim sw = Stopwatch.StartNew()
+        While Rows("SELECT id FROM software_event_queue").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
+            badge.Put() ' again until the watcher, which starts on a thread of its own, has seen it
+            Threading.Thread.Sleep(200)
+        End While
+        badge.Delete()
+        sw.Restart()
+        While Rows("SELECT id FROM software_event_queue WHERE remove_event <> 0").Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 10000
+            Threading.Thread.Sleep(100)
+        End While
+        dm.StopWatchingTables()
+        Assert.Equal(1, Rows("SELECT id FROM software_event_queue WHERE remove_event <> 0").Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub DataConduITStatusReportsTheNamespaceAndAHostThatIsDown()
         Dim guid As Guid
