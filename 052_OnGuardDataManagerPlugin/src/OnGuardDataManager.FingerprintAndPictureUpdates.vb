@@ -71,7 +71,7 @@ Partial Public Class OnGuardDataManager
                 End If
             Else
                 If m_bUseOpenAccess Then
-                    bSuccess = AddListOfOnGuardUsersToHTBySQL(dtUserIndex, sFullSQL, True, sErr)
+                    bSuccess = AddListOfOnGuardUsersToHTBySQL(dtUserIndex, sWhere, True, sErr)
                 Else
                     sFullSQL = sSql
                     bSuccess = AddListOfOnGuardUsersToHTBySQL(dtUserIndex, sFullSQL, False, sErr)

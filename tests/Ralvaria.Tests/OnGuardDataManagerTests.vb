@@ -144,6 +144,28 @@ Public Class OnGuardDataManagerTests
         End Try
     End Sub
 
+    ' With OpenAccess, a fingerprint check of everyone (no list of people) finds Ada's fingerprint on the host and keeps it.
+    <Fact>
+    Public Sub AFingerprintCheckOfEveryoneBringsTheHostsFingerprints()
+        Dim jSeed = Seed()
+        jSeed("instances")("Lnl_MultimediaObject") = JArray.Parse("[{""PERSONID"":1,""OBJECTTYPE"":8,""DATATYPE"":2,""LASTCHANGED"":""2024-01-01T10:00:00"",""Data"":{""data"":""AQID""}}]")
+        Dim host As New cOnGuardStandIn(jSeed)
+        host.Start(PORT + 6)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 6)
+            ht("fingerprint_type_ids") = "8"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ONGUARD, ht, guid)
+            Assert.True(edm.GetConnectedStatus(guid, ""))
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim sErr As String = ""
+            Assert.True(CObj(edm.GetInternalDM(guid)).CheckForUpdatedFingerprintsAndUpdate(Nothing, sErr), sErr)
+            Assert.Equal("1_2 Ada", CStr(Assert.Single(Rows("SELECT f.external_id || ' ' || u.first_name FROM fingerprints f JOIN users u ON u.id = f.user_id").Rows.Cast(Of DataRow)())(0)))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' The full sync's read of the synced users fails (the table is away just then): the sync says so, and the
     ' picture check of a user queued afterwards still runs.
     <Fact>
