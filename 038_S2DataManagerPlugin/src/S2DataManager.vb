@@ -460,6 +460,8 @@ Public Class S2DataManager
                             RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else
@@ -522,6 +524,8 @@ Public Class S2DataManager
                             RaiseLoggedEvent("Failed to get Readers and Doors from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else
@@ -572,6 +576,8 @@ Public Class S2DataManager
                             RaiseLoggedEvent("Failed to get Timezones from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else
@@ -682,6 +688,8 @@ Public Class S2DataManager
                             RaiseLoggedEvent("Failed to get data from partition: " & sPartitionId, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else
@@ -765,6 +773,8 @@ Public Class S2DataManager
                             RaiseLoggedEvent("Failed to get data from partition: " & sPartition, Logging.LOG_TYPE.ERROR)
                             bFailure = True
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else

@@ -83,6 +83,29 @@ Public Class S2DataManagerTests
         End Try
     End Sub
 
+    ' A user partition that cannot be switched to (here the first of two) removes none of its persons or cards.
+    <Fact>
+    Public Sub FullSyncKeepsThePersonsOfAPartitionItCannotSwitchTo()
+        Dim doc As XmlDocument = Seed()
+        doc.SelectSingleNode("/S2/PARTITIONS").InnerXml &= "<PARTITION><KEY>2</KEY><NAME>Annex</NAME></PARTITION>"
+        doc.SelectSingleNode("/S2/PEOPLE").InnerXml &= "<PERSON><PERSONID>p3</PERSONID><FIRSTNAME>Grace</FIRSTNAME><LASTNAME>Hopper</LASTNAME><PICTUREURL></PICTUREURL><CONTACTPHONE></CONTACTPHONE><CONTACTEMAIL></CONTACTEMAIL>" &
+            "<PARTITIONKEY>2</PARTITIONKEY><ACCESSCARDS><ACCESSCARD><HOTSTAMP>1003</HOTSTAMP><ENCODEDNUM>1003</ENCODEDNUM><CARDFORMAT>26 bit</CARDFORMAT><CARDEXPDATE></CARDEXPDATE>" &
+            "<DISABLED>0</DISABLED><CARDSTATUS>Active</CARDSTATUS></ACCESSCARD></ACCESSCARDS><ACCESSLEVELS/></PERSON>"
+        Dim host As New cS2NetBoxStandIn(doc)
+        host.Start(PORT + 6)
+        Try
+            Dim guid As Guid, ht = Settings(PORT + 6)
+            ht("partitions") = "2,1"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            host.Store.SelectSingleNode("/S2/PARTITIONS").RemoveChild(host.Store.SelectSingleNode("/S2/PARTITIONS/PARTITION[KEY='2']"))
+            edm.RunSyncNow(guid, SyncType.FullSync)
+            Assert.Equal("Hopper 1003", Value("SELECT u.last_name, b.badge_no FROM users u JOIN badges b ON b.user_id = u.id WHERE u.first_name = 'Grace' AND u.deleted_at IS NULL AND b.deleted_at IS NULL"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AddActivityReachesTheStandIn()
         Dim host As New cS2NetBoxStandIn(Seed())
