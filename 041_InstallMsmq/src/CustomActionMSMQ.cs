@@ -112,13 +112,13 @@ namespace InstallMsmq
                                 ( "MSMQWindows8.bat" )
                             { Verb = "runas" };
                             proc.StartInfo = startInfo;
-                            // Process.Start returns true when a new process was launched, so this
-                            // flag records the launch only. The exit code of the batch file is
-                            // never read.
-                            isMSMQAddedSuccesfully = proc.Start();
+                            proc.Start();
                             // Waiting keeps the feature installation inside this action, so later
-                            // installer steps run only after the tool has finished.
+                            // installer steps run only after the tool has finished. Its exit code
+                            // tells whether the feature was enabled; 3010 means it was, pending a
+                            // reboot.
                             proc.WaitForExit();
+                            isMSMQAddedSuccesfully = proc.ExitCode == 0 || proc.ExitCode == 3010;
                         }
                     }
                     else if ( Environment.OSVersion.Version.Major < 6 )
@@ -149,6 +149,7 @@ namespace InstallMsmq
                             proc.StartInfo = startInfo;
                             proc.Start();
                             proc.WaitForExit();
+                            isMSMQAddedSuccesfully = proc.ExitCode == 0 || proc.ExitCode == 3010;
                         }
                     }
                     else if ( Environment.OSVersion.Version.Major < 8 )
@@ -166,6 +167,7 @@ namespace InstallMsmq
                             proc.StartInfo = startInfo;
                             proc.Start();
                             proc.WaitForExit();
+                            isMSMQAddedSuccesfully = proc.ExitCode == 0 || proc.ExitCode == 3010;
                         }
                         using ( var proc = new Process() )
                         {
@@ -176,13 +178,13 @@ namespace InstallMsmq
                             proc.StartInfo = startInfo;
                             proc.Start();
                             proc.WaitForExit();
+                            isMSMQAddedSuccesfully = isMSMQAddedSuccesfully && ( proc.ExitCode == 0 || proc.ExitCode == 3010 );
                         }
                     }
 
-                    // Any path that reaches this line reports Success, whatever the launched tools
-                    // did. This includes a platform that matches no branch. Only an exception
-                    // leaves the result as Failure.
-                    result = ActionResult.Success;
+                    // Success only when the launched tools reported success; a platform that
+                    // matches no branch, a failing tool or an exception leaves Failure.
+                    result = isMSMQAddedSuccesfully ? ActionResult.Success : ActionResult.Failure;
 
                     session.Log("Installation of MSMQ Success: " + isMSMQAddedSuccesfully.ToString());
                 }
@@ -224,10 +226,11 @@ namespace InstallMsmq
                 using (Process proc = new Process())
                 {
                     proc.StartInfo = startInfo;
-                    // As in the Windows 8 branch, true means PowerShell was launched, not that the
-                    // feature was enabled.
-                    isMSMQAddedSuccessfully = proc.Start();
+                    // As in the Windows 8 branch, the exit code tells whether the feature was
+                    // enabled.
+                    proc.Start();
                     proc.WaitForExit();
+                    isMSMQAddedSuccessfully = proc.ExitCode == 0;
                 }
             }
             catch (Exception ex)

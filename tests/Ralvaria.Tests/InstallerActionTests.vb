@@ -120,8 +120,8 @@ Public Class InstallerActionTests
         Environment.SetEnvironmentVariable("GSC_SDK", Nothing)
     End Sub
 
-    ' MSMQ: the answer file and the Windows 8 script are written; on this machine no Windows tool can be started,
-    ' so the install reports Failure.
+    ' MSMQ: the answer file and the Windows 8 script are written; while no Windows tool can be started, the install
+    ' reports Failure.
     <Fact>
     Public Sub MsmqInstallWritesItsFilesAndStopsAtTheWindowsTools()
         Dim sDir = NewFolder(), sOld = Environment.CurrentDirectory
@@ -132,6 +132,20 @@ Public Class InstallerActionTests
             Assert.Contains("MSMQ-Server", File.ReadAllText(Path.Combine(sDir, "MSMQ.xml")))
             Assert.Contains("dism.exe", File.ReadAllText(Path.Combine(sDir, "MSMQWindows8.bat")))
             Assert.Contains(session.LogLines, Function(s) s.StartsWith("Installation of MSMQ failed"))
+            ' With the tools there (recorders on PATH), their exit code decides the result.
+            Dim sBin = NewFolder(), sPath = Environment.GetEnvironmentVariable("PATH")
+            Environment.SetEnvironmentVariable("PATH", sBin & ":" & sPath)
+            Try
+                For Each t In {Tuple.Create(1, ActionResult.Failure), Tuple.Create(0, ActionResult.Success)}
+                    For Each sTool In {"ocsetup.exe", "sysocmgr.exe"}
+                        File.WriteAllText(Path.Combine(sBin, sTool), "#!/bin/sh" & vbLf & "exit " & t.Item1 & vbLf)
+                        Process.Start("chmod", "+x " & Path.Combine(sBin, sTool)).WaitForExit()
+                    Next
+                    Assert.Equal(t.Item2, InstallMsmq.CustomActionMSMQ.InstallMsmq(New Session()))
+                Next
+            Finally
+                Environment.SetEnvironmentVariable("PATH", sPath)
+            End Try
         Finally
             Environment.CurrentDirectory = sOld
         End Try
