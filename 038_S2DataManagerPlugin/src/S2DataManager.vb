@@ -790,7 +790,7 @@ Public Class S2DataManager
             End If
             If m_dtLastSync < dtTimeStamp Then
                 'This assumes we got ALL of the users.
-                If bSuccess Then
+                If bSuccess And Not bFailure Then
                     m_dtLastSync = dtTimeStamp
                     m_htSettings("last_sync") = m_dtLastSync
                     RaiseTableStateChangedFromDataManager("last_sync", m_dtLastSync)

@@ -98,8 +98,11 @@ Public Class S2DataManagerTests
             ht("partitions") = "2,1"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.S2, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim oLastSync = edm.GetInternalDM(guid).GetSettings()("last_sync")
             host.Store.SelectSingleNode("/S2/PARTITIONS").RemoveChild(host.Store.SelectSingleNode("/S2/PARTITIONS/PARTITION[KEY='2']"))
             edm.RunSyncNow(guid, SyncType.FullSync)
+            ' Nor does the pass move last_sync on, so the next partial sync still asks for that partition's changes.
+            Assert.Equal(oLastSync, edm.GetInternalDM(guid).GetSettings()("last_sync"))
             Assert.Equal("Hopper 1003", Value("SELECT u.last_name, b.badge_no FROM users u JOIN badges b ON b.user_id = u.id WHERE u.first_name = 'Grace' AND u.deleted_at IS NULL AND b.deleted_at IS NULL"))
         Finally
             host.Stop()
