@@ -203,6 +203,7 @@ Partial Public MustInherit Class cBaseDataManager
                     If lstActivityIDsVerify.Count > 0 Then
                         lstVerifyAct = SendXPEActivitiesOfTypeToDM(sender, Ralvaria.Models.modXPEModelDataTypes.ActivityType.VERIFY_ACTIVITY, lstActivityIDsVerify, Nothing, Nothing, conn, trans)
                         'the badge activities are matched against these as well
+                        If lstUserAct Is Nothing Then lstUserAct = New List(Of BaseData)
                         For Each i In lstVerifyAct
                             lstUserAct.Add(i)
                         Next

@@ -15,6 +15,7 @@ Public Class DataManagerBaseTests
 
         Public iCalls As Integer
         Public iFailFirst As Integer
+        Public lstSent As New List(Of ActivityData)
 
         Public Overrides Function GetDataManagerType() As DATAMANAGER_TYPE
             Return DATAMANAGER_TYPE.SAMPLE
@@ -26,6 +27,11 @@ Public Class DataManagerBaseTests
 
         Public Overrides Function ShowSettingsForm() As DialogResult
             Return DialogResult.OK
+        End Function
+
+        Public Overrides Function AddActivity(obj As ActivityData, oSessionArgument As Object, ByRef sErr As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As modXPEModelDataTypes.ACTIVITY_RESULT
+            lstSent.Add(obj)
+            Return modXPEModelDataTypes.ACTIVITY_RESULT.SUCCESS
         End Function
 
         Public Function QueueCardholderChange(sID As String, sFirst As String, sLast As String) As Boolean
@@ -143,6 +149,22 @@ Public Class DataManagerBaseTests
         Assert.Equal(1, cBaseDataManager.ClearExternalBadgeActivities(Guid.Empty, DM_DeleteActivityInterval.Weekly, db, "M", sErr))
         Assert.Equal({"HR_2", "HR_9", "M_7N"}, Ralvaria.DatabaseSync.modDatabase.GetDataTableBySQL("SELECT external_id FROM users WHERE external_id IS NOT NULL UNION ALL " &
                      "SELECT external_id FROM badge_activities ORDER BY 1").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
+    ' A batch holding a verify activity and no muster activity sends it, and marks its queue row processed.
+    <Fact>
+    Public Sub QueuedVerifyActivityIsSentAndMarkedProcessed()
+        Dim ht = ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.SAMPLE, 0)
+        ht("sync_xpe_activities") = True
+        Dim dm As New cTestDataManager()
+        dm.SetSettings(ht, Ralvaria.DatabaseSync.modDatabase.GlobalDb())
+        For Each sSQL In {"INSERT INTO verify_activities (id, badge_no, user_id, timestamp) VALUES (5, '1001', 3, '2026-01-05 08:00:00')",
+                          "INSERT INTO activities_for_data_managers (activity_id, activity_type, dm_guid) VALUES (5, " & CInt(modXPEModelDataTypes.ActivityType.VERIFY_ACTIVITY) & ", '" & ht("dm_guid").ToString() & "')"}
+            Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sSQL))
+        Next
+        Assert.True(dm.SendXPressEntryActivitiesToDM(Nothing))
+        Assert.Equal("1001", Assert.IsType(Of VerifyActivityData)(Assert.Single(dm.lstSent)).badge_no)
+        Assert.Equal(1, CInt(Ralvaria.DatabaseSync.modDatabase.ExecuteScalarQuery("SELECT processed FROM activities_for_data_managers")))
     End Sub
 
 End Class
