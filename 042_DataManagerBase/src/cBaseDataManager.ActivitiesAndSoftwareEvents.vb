@@ -450,7 +450,7 @@ Partial Public MustInherit Class cBaseDataManager
 
                     'An activity that matches one of the given muster activities is not added
                     If Not lstMusterActs Is Nothing Then
-                        For Each actUser As MusterActivityData In lstMusterActs
+                        For Each actUser As ActivityData In lstMusterActs
                             Select Case iType
                                 Case ActivityType.BADGE_ACTIVITY, ActivityType.MUSTER_ACTIVITY, ActivityType.VERIFY_ACTIVITY
                                     With CType(act, ActivityData)

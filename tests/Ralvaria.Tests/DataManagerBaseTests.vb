@@ -151,7 +151,7 @@ Public Class DataManagerBaseTests
                      "SELECT external_id FROM badge_activities ORDER BY 1").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
     End Sub
 
-    ' A batch holding a verify activity and no muster activity sends it, and marks its queue row processed.
+    ' A batch holding a verify activity and a badge activity, and no muster activity, sends both, and marks their queue rows processed.
     <Fact>
     Public Sub QueuedVerifyActivityIsSentAndMarkedProcessed()
         Dim ht = ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.SAMPLE, 0)
@@ -159,12 +159,14 @@ Public Class DataManagerBaseTests
         Dim dm As New cTestDataManager()
         dm.SetSettings(ht, Ralvaria.DatabaseSync.modDatabase.GlobalDb())
         For Each sSQL In {"INSERT INTO verify_activities (id, badge_no, user_id, timestamp) VALUES (5, '1001', 3, '2026-01-05 08:00:00')",
-                          "INSERT INTO activities_for_data_managers (activity_id, activity_type, dm_guid) VALUES (5, " & CInt(modXPEModelDataTypes.ActivityType.VERIFY_ACTIVITY) & ", '" & ht("dm_guid").ToString() & "')"}
+                          "INSERT INTO badge_activities (id, badge_no, user_id, timestamp) VALUES (6, '1002', 4, '2026-01-05 08:01:00')",
+                          "INSERT INTO activities_for_data_managers (activity_id, activity_type, dm_guid) VALUES (5, " & CInt(modXPEModelDataTypes.ActivityType.VERIFY_ACTIVITY) & ", '" & ht("dm_guid").ToString() & "')",
+                          "INSERT INTO activities_for_data_managers (activity_id, activity_type, dm_guid) VALUES (6, " & CInt(modXPEModelDataTypes.ActivityType.BADGE_ACTIVITY) & ", '" & ht("dm_guid").ToString() & "')"}
             Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery(sSQL))
         Next
         Assert.True(dm.SendXPressEntryActivitiesToDM(Nothing))
-        Assert.Equal("1001", Assert.IsType(Of VerifyActivityData)(Assert.Single(dm.lstSent)).badge_no)
-        Assert.Equal(1, CInt(Ralvaria.DatabaseSync.modDatabase.ExecuteScalarQuery("SELECT processed FROM activities_for_data_managers")))
+        Assert.Equal({"VerifyActivityData 1001", "BadgeActivityData 1002"}, dm.lstSent.Select(Function(a) a.GetType().Name & " " & a.badge_no))
+        Assert.Equal(2, CInt(Ralvaria.DatabaseSync.modDatabase.ExecuteScalarQuery("SELECT sum(processed) FROM activities_for_data_managers")))
     End Sub
 
 End Class
