@@ -928,9 +928,9 @@ Public Class ZkTecoDataManager
         End If
 
 
-        ' eventTime is taken as a time in the configured zone (tz) and converted to UTC here.
-        ' MapActivityData converts the same field in the other direction, so changing either side
-        ' changes which stored rows match.
+        ' eventTime is taken as a time in the configured zone (tz) and converted to UTC here, as
+        ' MapActivityData converts the same field, so changing either side changes which stored
+        ' rows match.
         Dim timeStampLocal As DateTime = TimeZoneInfo.ConvertTimeToUtc(dtAccessTime, tz)
         Dim ticksVal As Long = NullToDate(timeStampLocal).Ticks
 
@@ -1021,8 +1021,8 @@ Public Class ZkTecoDataManager
                 activityData.notes = NullToString(jsonObject("eventName"), "")
 
 
-                ' Here eventTime is read as UTC and shifted into tz for the stored timestamp.
-                Dim timeStampLocal As DateTime = TimeZoneInfo.ConvertTimeFromUtc(
+                ' Here eventTime is read as a time in tz and converted to UTC for the stored timestamp.
+                Dim timeStampLocal As DateTime = TimeZoneInfo.ConvertTimeToUtc(
                         NullToDate(NullToString(jsonObject("eventTime"), "")),
                         tz
                     )

@@ -111,6 +111,27 @@ Public Class ZkTecoDataManagerTests
         End Try
     End Sub
 
+    ' A server in another time zone gives its local event time: the activity is stored at its UTC time, and once.
+    <Fact>
+    Public Sub ActivityPullInAnotherTimeZoneStoresTheUtcTimeOnce()
+        Dim host = StartStandIn(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim ht = Settings(PORT + 5, host.Database)
+            ht("sync_dm_activities") = True : ht("timezoneinfo") = "Asia/Tokyo"
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.ZKTECO, ht, guid)
+            Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            Dim dt = Date.UtcNow.AddMinutes(-5)
+            host.Store("transactions") = JArray.Parse("[{'id': 'T6', 'cardNo': '1001', 'name': 'Ada', 'lastName': 'Lovelace', 'readerName': 'Front-1', 'eventNumber': 0, 'eventName': 'Normal Verify Open', " &
+                                                      "'eventTime': '" & dt.AddHours(9).ToString("yyyy-MM-dd HH:mm:ss") & "'}]")
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
+            Assert.Equal(dt.ToString("yyyy-MM-dd HH:mm:ss"), CDate(Assert.Single(Rows("SELECT timestamp FROM badge_activities").Rows.Cast(Of DataRow)())(0)).ToString("yyyy-MM-dd HH:mm:ss"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheToken()
         Dim host = StartStandIn(PORT + 3, False)
