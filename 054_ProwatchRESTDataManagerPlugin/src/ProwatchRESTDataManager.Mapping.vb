@@ -169,8 +169,8 @@ Partial Public Class ProwatchRESTDataManager
                     ' list.
                     Dim htTempRemainingUDFFieldMaps As Hashtable = m_htUserCustomFields.Clone()
                     For Each mytoken As JObject In customFields
-                        If htTempRemainingUDFFieldMaps.ContainsKey(mytoken("ColumnName")) Then
-                            Dim myValue As String = htTempRemainingUDFFieldMaps(mytoken("ColumnName")).ToString()
+                        If htTempRemainingUDFFieldMaps.ContainsKey(NullToString(mytoken("ColumnName"))) Then
+                            Dim myValue As String = htTempRemainingUDFFieldMaps(NullToString(mytoken("ColumnName"))).ToString()
                             If myValue.Contains("(UDF") Then
                                 'Append our value to the Custom Field array which holds an id and value
                                 Dim udfIdStr As String = ParseUDFText(myValue)
@@ -184,13 +184,13 @@ Partial Public Class ProwatchRESTDataManager
                             Else
                                 'Only populate builtin user fields here for performance reasons - CustomFields will be picked up by the next foreach loop
                                 '(UDFs feel free to map to these fields causing a perf hit - please don't)
-                                Dim fieldInfo As FieldInfo = clsUserType.GetField(htTempRemainingUDFFieldMaps(mytoken("ColumnName")))
+                                Dim fieldInfo As FieldInfo = clsUserType.GetField(htTempRemainingUDFFieldMaps(NullToString(mytoken("ColumnName"))))
                                 fieldInfo.SetValue(tcaUser, mytoken("TextValue"))
                                 ' Only built-in field mappings are removed once used. A UDF
                                 ' mapping stays in the clone, so the early exit below fires only
                                 ' when every mapping is a built-in field, and a UDF column matched
                                 ' here can be matched again in the property loop.
-                                htTempRemainingUDFFieldMaps.Remove(mytoken("ColumnName"))
+                                htTempRemainingUDFFieldMaps.Remove(NullToString(mytoken("ColumnName")))
                             End If
                         End If
                         If htTempRemainingUDFFieldMaps.Count = 0 Then

@@ -268,7 +268,7 @@ Partial Public Class ProwatchRESTDataManager
                             End If
                             If bCancel = True Then Continue For
                         End If
-                        Dim oUserData As BaseData = MapUser(jToken, aBadgeFields)
+                        Dim oUserData As BaseData = MapUser(jToken, jToken("CustomBadgeFields"))
                         If oUserData IsNot Nothing Then
                             lstUserData.Add(oUserData)
                             If lastchanged < NullToDate(jToken("LastModified")) Then

@@ -103,6 +103,24 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal("Plant", Q("SELECT z.name FROM doors d JOIN zones z ON z.id = d.zone_2_id WHERE d.external_data = 'L1'"))
     End Sub
 
+    ' A badge's custom field mapped to a user-defined field becomes its cardholder's value of that field.
+    <Fact>
+    Public Sub FullSyncStoresAMappedCustomFieldAsTheCardholdersUDF()
+        Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 11)
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO udfs (id, name) VALUES (3, 'Department')"))
+        ht("customFields") = New Hashtable From {{"DEPT", "Department (UDF3)"}}
+        Dim oSeed = Seed()
+        oSeed("badges")(0)("CustomBadgeFields") = JArray.Parse("[{'ColumnName':'DEPT','TextValue':'Research'}]")
+        Dim host As New cProwatchRESTHost(oSeed)
+        host.Start(PORT + 11)
+        Try
+            Assert.True(NewManager(ht).RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
+        Finally
+            host.Stop()
+        End Try
+        Assert.Equal("Lovelace Research", Q("SELECT group_concat(u.last_name || ' ' || uu.value) FROM users_udfs uu JOIN users u ON u.id = uu.user_id WHERE uu.udf_id = 3"))
+    End Sub
+
     <Fact>
     Public Sub AddActivityPostsTheReaderEvent()
         Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 3)
