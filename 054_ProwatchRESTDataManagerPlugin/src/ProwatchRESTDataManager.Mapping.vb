@@ -185,7 +185,7 @@ Partial Public Class ProwatchRESTDataManager
                                 'Only populate builtin user fields here for performance reasons - CustomFields will be picked up by the next foreach loop
                                 '(UDFs feel free to map to these fields causing a perf hit - please don't)
                                 Dim fieldInfo As FieldInfo = clsUserType.GetField(htTempRemainingUDFFieldMaps(NullToString(mytoken("ColumnName"))))
-                                fieldInfo.SetValue(tcaUser, mytoken("TextValue"))
+                                fieldInfo.SetValue(tcaUser, NullToString(mytoken("TextValue")))
                                 ' Only built-in field mappings are removed once used. A UDF
                                 ' mapping stays in the clone, so the early exit below fires only
                                 ' when every mapping is a built-in field, and a UDF column matched
@@ -239,7 +239,7 @@ Partial Public Class ProwatchRESTDataManager
                                             RaiseLoggedEvent("BadgeType Value Not Found for " & NullToString(userJsonObject("BadgeID")), LOG_TYPE.ERROR)
                                         End If
                                     Else 'not badgetypes, do the normal thing. we negotiate this bug for now. 28681 will resolve bt
-                                        fieldInfo.SetValue(tcaUser, jprop.Value)
+                                        fieldInfo.SetValue(tcaUser, NullToString(jprop.Value))
                                     End If
                                     htTempRemainingUDFFieldMaps.Remove(jprop.Name)
                                 End If

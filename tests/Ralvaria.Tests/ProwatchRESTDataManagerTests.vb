@@ -103,14 +103,16 @@ Public Class ProwatchRESTDataManagerTests
         Assert.Equal("Plant", Q("SELECT z.name FROM doors d JOIN zones z ON z.id = d.zone_2_id WHERE d.external_data = 'L1'"))
     End Sub
 
-    ' A badge's custom field mapped to a user-defined field becomes its cardholder's value of that field.
+    ' A badge's custom field mapped to a user-defined field becomes its cardholder's value of that field; one mapped to a
+    ' user's own field, and a badge property so mapped, become those fields.
     <Fact>
     Public Sub FullSyncStoresAMappedCustomFieldAsTheCardholdersUDF()
         Dim ht = NewSettings(DATAMANAGER_TYPE.PROWATCH_REST, PORT + 11)
         Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO udfs (id, name) VALUES (3, 'Department')"))
-        ht("customFields") = New Hashtable From {{"DEPT", "Department (UDF3)"}}
+        ht("customFields") = New Hashtable From {{"DEPT", "Department (UDF3)"}, {"PHONE", "telephone"}, {"Email", "email"}}
         Dim oSeed = Seed()
-        oSeed("badges")(0)("CustomBadgeFields") = JArray.Parse("[{'ColumnName':'DEPT','TextValue':'Research'}]")
+        oSeed("badges")(0)("CustomBadgeFields") = JArray.Parse("[{'ColumnName':'DEPT','TextValue':'Research'},{'ColumnName':'PHONE','TextValue':'555-0199'}]")
+        oSeed("badges")(0)("Email") = "ada@example.org"
         Dim host As New cProwatchRESTHost(oSeed)
         host.Start(PORT + 11)
         Try
@@ -118,7 +120,7 @@ Public Class ProwatchRESTDataManagerTests
         Finally
             host.Stop()
         End Try
-        Assert.Equal("Lovelace Research", Q("SELECT group_concat(u.last_name || ' ' || uu.value) FROM users_udfs uu JOIN users u ON u.id = uu.user_id WHERE uu.udf_id = 3"))
+        Assert.Equal("Lovelace Research 555-0199 ada@example.org", Q("SELECT group_concat(u.last_name || ' ' || uu.value || ' ' || u.telephone || ' ' || u.email) FROM users_udfs uu JOIN users u ON u.id = uu.user_id WHERE uu.udf_id = 3"))
     End Sub
 
     <Fact>
