@@ -1327,7 +1327,7 @@ Public Class BluvisionDataManager
         Public projectId As Integer
         Public shopperTrackEventId As Integer
         Public timestamp As ULong
-        Public timestampCleared As ULong
+        Public timestampCleared As Long
         Public uniqueDeviceId As ULong
         Public value As String
         Public Overrides Function ToString() As String

@@ -116,7 +116,8 @@ Public Class BluvisionDataManagerTests
         Return DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
     End Function
 
-    ' With an id prefix: a geofence event moves the holder into the policy zone, a proximity alert is an activity at its BluFi's door.
+    ' With an id prefix: a geofence event moves the holder into the policy zone, a proximity alert is an activity at its BluFi's door;
+    ' both active, so not yet cleared (timestampCleared -1).
     <Fact>
     Public Sub AGeofenceEventOfTheFeedMovesTheBadgeHolderIntoThePolicyZoneAndAProximityAlertIsAnActivity()
         Dim host As New cBluvisionStandIn(Seed())
@@ -127,7 +128,7 @@ Public Class BluvisionDataManagerTests
             Dim dm = SyncedWithAHolder(ht, "BV_u1", "BV_BLU_9001")
             dm.StartWatchingTables()
             Dim lst As New List(Of BaseData), sErr As String = ""
-            Dim sEvent = "{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180}"
+            Dim sEvent = "{""metricType"":""GEOFENCE"",""policyId"":1328,""uniqueDeviceId"":9001,""newState"":""ALERT"",""timestamp"":1630353490180,""timestampCleared"":-1}"
             Assert.True(dm.ProcessSoftwareEvent(sEvent, LISTS.SOFTWARE_EVENTS, lst, False, sErr))
             Assert.True(dm.ProcessSoftwareEvent(sEvent.Replace("GEOFENCE", "PROXIMITY_ALERT").Replace("""policyId"":1328", """policyId"":1329,""blufiId"":1596"), LISTS.SOFTWARE_EVENTS, lst, False, sErr))
             dm.StopWatchingTables()
