@@ -23,7 +23,8 @@ Public Class frmBluvisionDataManager
     End Function
 
     Private Sub frmBluvisionDataSetup_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        ' Only OK accepts; Cancel or the window's close box hands back Cancel.
+        If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
 
     Private Sub frmBluvisionDataSetup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
