@@ -15,11 +15,11 @@ Public Class frmBluvisionDataManager
 
 
         m_dbConnInternal = db
-        m_htOptions = htOptions
+        m_htOptions = If(htOptions Is Nothing, Nothing, CType(htOptions.Clone(), Hashtable))
 
         ShowBluvisionDataSetup = Me.ShowDialog()
-        ' ByRef hands back the table Load creates when the caller passed Nothing.
-        htOptions = m_htOptions 'in case it is new this should return that. Plugin manager should preserve the pointer.
+        ' ByRef hands back the edited copy only on OK, so Test Connect and Cancel leave the caller's table as it was.
+        If ShowBluvisionDataSetup = DialogResult.OK Then htOptions = m_htOptions
     End Function
 
     Private Sub frmBluvisionDataSetup_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

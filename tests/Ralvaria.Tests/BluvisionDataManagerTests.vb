@@ -48,7 +48,9 @@ Public Class BluvisionDataManagerTests
             Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtKey", "k-9"}, {"txtProjectID", "43"}, {"txtMusterPolicyIDs", "1328"}}, "btnOk"))
             ht = dm.GetSettings()
             Assert.Equal("k-9 43 1328", String.Join(" ", ht("private_key"), ht("project_id"), ht("muster_policy_ids")))
-            Assert.Equal(DialogResult.Cancel, RunSetupForm(dm, New Dictionary(Of String, String), "btnCancel"))
+            ' A key tried with Test and then cancelled is not kept.
+            Assert.Equal(DialogResult.Cancel, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtKey", "k-7"}}, "btnTestConnect,btnCancel"))
+            Assert.Equal("k-9", dm.GetSettings()("private_key"))
         Finally
             host.Stop()
         End Try
