@@ -54,8 +54,8 @@ Partial Public Class BioStarDataManager
                 If JUser IsNot Nothing Then
                     userId = NullToInteger(JUser("user_id"), -1)
 
-                    If jsonObject.ContainsKey("name") Then
-                        JUser = CType(NullToString(JUser("name"), ""), JObject)
+                    If JUser.ContainsKey("name") Then
+                        Dim tmpName As String = NullToString(JUser("name"), "")
                     End If
                 End If
 

@@ -151,7 +151,7 @@ Public Class BioStarDataManagerTests
     End Sub
 
     ' The activity pull searches the granted and denied events of the last 24 hours: Ada's card at the Front door's entry
-    ' reader becomes her activity through that door; an older event stays out.
+    ' reader becomes her activity through that door, also when the event carries a name of its own; an older event stays out.
     <Fact>
     Public Sub ActivityPullStoresTheSearchedEventsWithUserBadgeReaderAndDoor()
         Dim host = StartStandIn(22912)
@@ -159,6 +159,7 @@ Public Class BioStarDataManagerTests
             For Each dt In {Date.UtcNow.AddHours(-2), Date.UtcNow.AddHours(-30)}
                 CType(host.Store("events"), JArray).Add(AccessEvent(dt, "541531001"))
             Next
+            host.Store("events")(0)("name") = "Access granted"
             Dim guid As Guid
             Dim ht = Settings(22912)
             ht("sync_dm_activities") = True
