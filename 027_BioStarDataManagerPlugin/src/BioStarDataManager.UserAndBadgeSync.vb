@@ -185,7 +185,7 @@ Partial Public Class BioStarDataManager
                                          WHERE external_id =@externalid
                                            AND deleted_at IS NULL"
                     Dim lstParams As New List(Of DbParameter)
-                    lstParams.Add(g_dbConn.NewDbParameter("externalid", DbType.Int32, userId))
+                    lstParams.Add(g_dbConn.NewDbParameter("externalid", DbType.String, GetExternalIDPrefix() & userId))
                     ' The local id is looked up by external_id among users that are not deleted. A
                     ' user not yet stored has no positive id, so the removal checks below are
                     ' skipped for them.
@@ -207,7 +207,7 @@ Partial Public Class BioStarDataManager
                         ' Every GroupUserData in lstObjects counts here, including entries the
                         ' caller added before this call. The ids are inlined as quoted literals
                         ' with single quotes doubled, so a value like O'Brien becomes 'O''Brien'.
-                        sSqlGroupsUsers = String.Format(sSqlGroupsUsers, objUserData.id, String.Join(",", lstObjects.OfType(Of GroupUserData).Select(Function(ug) "'" & Replace(ug.external_id, "'", "''") & "'")))
+                        sSqlGroupsUsers = String.Format(sSqlGroupsUsers, objUserData.id, String.Join(",", lstObjects.OfType(Of GroupUserData).Select(Function(ug) "'" & Replace(GetExternalIDPrefix() & ug.external_id, "'", "''") & "'")))
 
                         Dim dtGroupsUsers As DataTable = g_dbConn.GetDataTableBySQL(sSqlGroupsUsers, conn, , "")
                         If dtGroupsUsers IsNot Nothing Then

@@ -108,7 +108,7 @@ Public Class BioStarDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(22913)
-            ht("sync_dm_activities") = True : ht("ssl_cert") = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx")
+            ht("sync_dm_activities") = True : ht("ssl_cert") = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standin.pfx") : ht("id_prefix") = "BS"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.BIOSTAR, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             edm.GetInternalDM(guid).StartWatchingTables()
@@ -120,6 +120,10 @@ Public Class BioStarDataManagerTests
             Next
             host.AddEvent(AccessEvent(Date.UtcNow, "541531003"))
             Assert.Equal("Lovelace 7001 Store in Store", Bosch5DataManagerTests.WaitFor(ActivitySQL, "Lovelace 7001 Store in Store"))
+            ' Alan leaves Stores: the user-changed event (8704) that follows removes that membership of his.
+            CType(host.Store("users")(1)("access_groups"), JArray).RemoveAt(1)
+            host.AddEvent(New JObject From {{"id", "2"}, {"datetime", Date.UtcNow}, {"user_id", New JObject From {{"user_id", "2"}}}, {"event_type_id", New JObject From {{"code", "8704"}}}})
+            Assert.Equal("Staff", Bosch5DataManagerTests.WaitFor("SELECT g.name FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE u.external_id = 'BS_2' AND gu.deleted_at IS NULL", "Staff"))
             edm.GetInternalDM(guid).StopWatchingTables()
         Finally
             host.Stop()
