@@ -99,13 +99,13 @@ Public Class frmBrivoDataManager
             End If
 
             If m_htOptions.ContainsKey("sites") Then
+                Dim sSiteIDs = CType(m_htOptions("sites"), String)
+                txtSiteIDFilter.Text = sSiteIDs
                 ' Every field above has to be in its control before this call. FillSitesCombo
                 ' connects through CreateOrLoadTestConnect, which rebuilds m_htOptions from the
                 ' controls.
                 FillSitesCombo()
                 'set the checked state of the filters
-                Dim sSiteIDs = CType(m_htOptions("sites"), String)
-                txtSiteIDFilter.Text = sSiteIDs
                 ' The check states set below are not written back to txtSiteIDFilter, because
                 ' m_bLoadingForm is still True and ItemCheck ignores them.
                 If Not String.IsNullOrEmpty(sSiteIDs) Then

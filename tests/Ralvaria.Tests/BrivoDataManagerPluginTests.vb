@@ -50,10 +50,11 @@ Public Class BrivoDataManagerPluginTests
         Dim dm = DirectCast(Activator.CreateInstance(cDataManagePlugin.GetTypeForDataManager(DATAMANAGER_TYPE.BRIVO)), IDataManager)
         Dim guid As Guid
         StartDataManager(DATAMANAGER_TYPE.BRIVO, New Hashtable, guid)
-        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"api_url", "http://localhost:" & PORT + 9 & "/v1/api/"}}, modDatabase.GlobalDb())
+        dm.SetSettings(New Hashtable From {{"dm_guid", guid}, {"api_url", "http://localhost:" & PORT + 9 & "/v1/api/"}, {"sites", "1,40"}}, modDatabase.GlobalDb())
         Assert.Equal(DialogResult.OK, RunSetupForm(dm, New Dictionary(Of String, String) From {{"txtAPIKey", "k-9"}, {"txtUsername", "admin"}, {"txtClientID", "xpe"}}, "btnOK"))
         Dim ht = dm.GetSettings()
-        Assert.Equal({"k-9", "admin", "xpe", "http://localhost:" & PORT + 9 & "/v1/api/"}, {ht("api_key"), ht("admin_username"), ht("client_id"), ht("api_url")})
+        ' The saved site filter comes back as it was.
+        Assert.Equal({"k-9", "admin", "xpe", "http://localhost:" & PORT + 9 & "/v1/api/", "1,40"}, {ht("api_key"), ht("admin_username"), ht("client_id"), ht("api_url"), ht("sites")})
     End Sub
 
     <Fact>
