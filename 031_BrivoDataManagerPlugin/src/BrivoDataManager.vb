@@ -756,6 +756,7 @@ Public Class BrivoDataManager
                         Else
                             ' If one doesn't work then the whole thing fails, otherwise the thing can clear out 
                             bOK = False
+                            Exit For
                         End If
 
                         Dim pd As PictureData = Nothing

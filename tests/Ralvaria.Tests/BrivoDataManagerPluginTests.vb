@@ -84,6 +84,23 @@ Public Class BrivoDataManagerPluginTests
         End Try
     End Sub
 
+    ' A user's credentials that cannot be read fail the sync, and do not take that user's badge away.
+    <Fact>
+    Public Sub FullSyncKeepsTheBadgesOfAUserWhoseCredentialsCannotBeRead()
+        Dim host As New cBrivoStandIn(Seed())
+        host.Start(PORT + 5)
+        Try
+            Dim guid As Guid
+            Dim edm = StartDataManager(DATAMANAGER_TYPE.BRIVO, Settings(PORT + 5), guid)
+            Assert.True(edm.GetConnectedStatus(guid, "") AndAlso edm.RunSyncNow(guid, SyncType.FullSync))
+            CType(host.Store("api"), JObject).Remove("users/2/credentials")
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("1001;1002", Value("SELECT badge_no FROM badges WHERE deleted_at IS NULL ORDER BY badge_no"))
+        Finally
+            host.Stop()
+        End Try
+    End Sub
+
     ' With an id prefix the stored ids carry it: the API paths take them without it, a repeated sync changes nothing, and
     ' doors, group readers and pulled activities find their rows by the prefixed ids.
     <Fact>
