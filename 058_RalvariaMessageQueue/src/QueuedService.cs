@@ -258,9 +258,9 @@ namespace Ralvaria.MessageQueue
 			else
 				_queue.PeekCompleted += HandleSingleMessagePeek;
 
-			_queue.BeginPeek();
-
 			_started = true;
+
+			_queue.BeginPeek();
 		}
 
 		public void Stop()
