@@ -1651,7 +1651,7 @@ Public Class SpicaDataManager
                 End If
 
                 If sDirection = 1 OrElse sDirection = 2 OrElse sDirection = 3 Then
-                    oActivity.entry_granted = True
+                    oActivity.entry_granted = String.IsNullOrEmpty(sNotes)
                 Else
                     oActivity = Nothing
                 End If

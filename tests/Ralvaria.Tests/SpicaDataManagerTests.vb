@@ -82,7 +82,8 @@ Public Class SpicaDataManagerTests
     End Sub
 
     ' A clocking pushed through the hub is queued in the program database (or in the message queue with enable_msmq)
-    ' and becomes a badge activity of Ada and her badge, synced before with an id prefix, at the synced reader and its door, named by Id or LegacyReaderId.
+    ' and becomes a badge activity of Ada and her badge, synced before with an id prefix, at the synced reader and its door, named by Id or LegacyReaderId;
+    ' one that gives a reason (DetailedAccessStatus) is a refused one.
     <Fact>
     Public Sub AClockingPushedThroughTheHubIsQueuedAndBecomesABadgeActivity()
         For Each bMsmq In {False, True}
@@ -97,19 +98,21 @@ Public Class SpicaDataManagerTests
             Dim dm = DirectCast(edm.GetInternalDM(guid), cBaseDataManager)
             dm.StartWatchingTables()
             host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:00:00','Badge':'5001','ReaderId':'" & If(bMsmq, "101", "r1") & "','UserId':'u1','Direction':1}"))
-            Dim sActivity = "SELECT u.external_id || ' ' || b.badge_no || ' ' || r.external_id || ' ' || d.name FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id"
-            Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS))
+            ' A minute later she is refused there, the clocking giving the reason.
+            host.PushClocking(JObject.Parse("{'DateTime':'2026-02-01T08:01:00','Badge':'5001','ReaderId':'" & If(bMsmq, "101", "r1") & "','UserId':'u1','Direction':1,'DetailedAccessStatus':'Outside schedule'}"))
+            Dim sActivity = "SELECT u.external_id || ' ' || b.badge_no || ' ' || r.external_id || ' ' || d.name || ' ' || a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id JOIN doors d ON d.id = a.door_id ORDER BY a.timestamp"
+            Dim sql = If(bMsmq, sActivity, "SELECT serialized_data FROM software_event_queue WHERE type = " & CInt(LISTS.SOFTWARE_EVENTS) & " ORDER BY id")
             Dim sw = Stopwatch.StartNew()
-            While Rows(sql).Rows.Count = 0 AndAlso sw.ElapsedMilliseconds < 30000
+            While Rows(sql).Rows.Count < 2 AndAlso sw.ElapsedMilliseconds < 30000
                 Threading.Thread.Sleep(100)
             End While
             dm.StopWatchingTables()
             If Not bMsmq Then
-                Dim jClocking = JObject.Parse(CStr(Assert.Single(Rows(sql).Rows.Cast(Of DataRow)())(0)))
+                Dim jClocking = JObject.Parse(CStr(Rows(sql).Rows(0)(0)))
                 Assert.Equal({"5001", "r1", "u1"}, {CStr(jClocking("Badge")), CStr(jClocking("ReaderId")), CStr(jClocking("UserId"))})
                 dm.ProcessSoftwareEvents() ' what 042's software-event timer runs
             End If
-            Assert.Equal("SP_u1 5001 SP_r1 dr_Main entrance", CStr(Assert.Single(Rows(sActivity).Rows.Cast(Of DataRow)())(0)))
+            Assert.Equal({"SP_u1 5001 SP_r1 dr_Main entrance 1", "SP_u1 5001 SP_r1 dr_Main entrance 0"}, Rows(sActivity).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
         Finally
             host.Stop()
         End Try
