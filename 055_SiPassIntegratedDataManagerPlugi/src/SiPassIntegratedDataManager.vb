@@ -780,6 +780,8 @@ Partial Public Class SiPassIntegratedDataManager
                         End If
                     Next
                 End If
+            Else
+                bRet = False
             End If
         Catch ex As Exception
             bRet = False
