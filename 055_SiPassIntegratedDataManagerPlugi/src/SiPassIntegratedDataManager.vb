@@ -1000,6 +1000,8 @@ Partial Public Class SiPassIntegratedDataManager
                     lstTimezones.Add(timezone)
                 End If
             Next
+        ElseIf lsttimezonesvalues Is Nothing Then
+            bRet = False
         End If
         If lstTimezones.Count > 0 Then
             RaiseTimezonesUpdated(lstTimezones)

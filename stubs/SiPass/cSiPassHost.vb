@@ -97,7 +97,7 @@ Public Class cSiPassHost
                 Dim jLevel = Store("AccessLevels").FirstOrDefault(Function(l) l("Id").ToString() = a(1))
                 Return If(jLevel Is Nothing, New cReply(404), Json(jLevel))
             Case "TimeSchedules"
-                Return Json(Store("TimeSchedules"))
+                Return If(Store("TimeSchedules") Is Nothing, New cReply(404), Json(Store("TimeSchedules")))
         End Select
         Return New cReply(404)
     End Function

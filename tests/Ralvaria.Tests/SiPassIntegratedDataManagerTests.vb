@@ -72,10 +72,15 @@ Public Class SiPassIntegratedDataManagerTests
             Assert.Equal("Lobby", Joined("SELECT name FROM zones WHERE external_id = '" & p & "z1'"))
             ' validate_ssl off lets this data manager's own requests through; the process's certificate check stays as it was.
             Assert.Same(cb, System.Net.ServicePointManager.ServerCertificateValidationCallback)
-            ' A sync whose access group request fails says so and keeps the groups.
+            ' A sync whose access group or time schedule request fails says so and keeps the groups or time zones.
+            Dim jGroups = hosts(0).Store("AccessGroups")
             hosts(0).Store.Remove("AccessGroups")
             Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("Staff;Stores", Joined("SELECT name FROM groups WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY 1"))
+            hosts(0).Store("AccessGroups") = jGroups
+            hosts(0).Store.Remove("TimeSchedules")
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("Office hours", Joined("SELECT name FROM timezones WHERE external_id IS NOT NULL AND deleted_at IS NULL"))
             edm.Dispose()
         Finally
             hosts(0).Stop() : hosts(1).Stop()
