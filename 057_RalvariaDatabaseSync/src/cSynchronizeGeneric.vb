@@ -72,9 +72,9 @@ Public Class cSynchronizeGeneric
             'find
             If tableMap.DestinationMappingExists("id") AndAlso iSourceID > 0 Then
                 Try
-                    ' This query returns the number of rows with that id, not the id itself.
+                    ' This query returns the row's id, or nothing (0) when no row has that id.
                     ' iExistingID is then compared with zero to choose update or insert.
-                    cmdFindRecord = m_dbConn.NewDbCommand("SELECT COUNT(id) FROM " & sTableName & " WHERE id=@id", conn, trans)
+                    cmdFindRecord = m_dbConn.NewDbCommand("SELECT id FROM " & sTableName & " WHERE id=@id", conn, trans)
                     Dim oID = IIf(dr(tableMap.getSourceFromDestination("id")) Is Nothing, DBNull.Value, dr(tableMap.getSourceFromDestination("id")))
                     m_dbConn.AddNewDBParameter(cmdFindRecord, "@id", oID)
                     If trans IsNot Nothing Then

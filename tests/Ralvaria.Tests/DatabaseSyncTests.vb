@@ -90,4 +90,33 @@ Public Class DatabaseSyncTests
         Assert.Contains("'last_name':'Byron'", CStr(dtUpdate.Rows(0)("data_new")))
     End Sub
 
+    <Fact>
+    Public Sub SyncOfARowFoundByItsIdGivesItsDependentsThatId()
+        Dim sConn As String = "Data Source=" & Path.Combine(Path.GetTempPath(), "dbsync" & Guid.NewGuid().ToString("N") & ".db3")
+        Using c As New SQLiteConnection(sConn)
+            c.Open()
+            For Each s As String In {"CREATE TABLE users " & S_USERS, "INSERT INTO users (id, last_name) VALUES (3, 'Turing'), (5, 'Lovelace')"}
+                Using cmd As New SQLiteCommand(s, c)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+
+            ' A record synced by its id, as the service host syncs one it maps by id, with a badge waiting for the user's id.
+            Dim oUser As New Models.UserData With {.id = 5, .last_name = "Byron"}
+            Dim oBadge As New Models.BadgeData With {.badge_no = "1001"}
+            oUser.lstDependencies.Add(New Models.BaseDataDependency("user_id", oBadge))
+            Dim dt As New DataTable
+            dt.Columns.Add("id", GetType(Integer))
+            dt.Columns.Add("last_name", GetType(String))
+            Dim dr As DataRow = dt.Rows.Add(5, "Byron")
+            Dim iChanged As Integer = 0, iID As Integer = -1, sErr As String = "", sExternalID As String = ""
+            Assert.True(cSynchronizeGeneric.SynchronizeGeneric(dr, "users", "", New TableMapping(New List(Of String) From {"id", "last_name"}, New List(Of String) From {"id", "last_name"}), True, c, Nothing,
+                iChanged, sErr, True, True, False, False, False, iID, False, True, "", sExternalID, 100, 80, New Utilities.cDb(sConn, "System.Data.SQLite"), oUser), sErr)
+
+            Assert.Equal(1, iChanged)
+            Assert.Equal(5, iID)
+            Assert.Equal(5, oBadge.user_id)
+        End Using
+    End Sub
+
 End Class
