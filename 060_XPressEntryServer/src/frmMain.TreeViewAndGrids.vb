@@ -77,10 +77,13 @@ Partial Public Class frmMain
 
             ' Now add child zones
             Dim i As Integer = 0
+            Dim iSkipped As Integer = 0
             ' Each pass attaches a child zone only once its parent's node is already in the tree.
             ' Rows whose parent is not there yet are kept and retried on a later pass. This lets
-            ' zones nested several levels deep be added in any row order.
-            While drcZonesNotTopLevel.Count > 0
+            ' zones nested several levels deep be added in any row order. Once every row left has
+            ' been skipped since the last one was added, their parents are never shown (an outside
+            ' zone, a zone under one, or a loop of parents), so those rows are left out.
+            While drcZonesNotTopLevel.Count > iSkipped
                 Dim drv As DataRow = drcZonesNotTopLevel(i)
                 ' DO NOT show any outside zones - those are handled from the map.
                 ' Exit zones are shown from here, just not outside ones.
@@ -91,6 +94,7 @@ Partial Public Class frmMain
                     If tnNodeTopParent Is Nothing Then
                         ' The parent tree node hasn't been inserted into the tree yet, so try the next record...
                         i += 1
+                        iSkipped += 1
                     Else
                         Dim iOccupancy As Integer = NullToInteger(drv.Item("zone_occupancy"), 0)
                         iUserTotal += iOccupancy
@@ -99,6 +103,7 @@ Partial Public Class frmMain
                         tnNodeTopParent.Nodes.Add(tnZone)
                         Call AddDoorNodesToZoneNode(drcDoors, drcReaders, tnZone, CInt(drv.Item("id")), Connection)
                         drcZonesNotTopLevel.RemoveAt(i)
+                        iSkipped = 0
                     End If
                     ' After a removal or a skip, the index wraps to 0 so the scan starts over on
                     ' the rows that remain.

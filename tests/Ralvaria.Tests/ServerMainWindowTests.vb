@@ -92,6 +92,8 @@ Public Class ServerMainWindowTests
     <Fact>
     Public Sub ZoneTreeShowsEachZonesOccupancy()
         Dim frm = NewMainWindow()
+        ' A zone whose parent is the schema's Outside zone is not shown, as that zone is not.
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name, parent_zone_id) SELECT 11, 'Car park', id FROM zones WHERE name = 'Outside'", ""))
         Run(frm, "btnRefreshTreeView_Click")
         Dim tnRoot = frm.trvZonesDoors.Nodes(0)
         ' The schema's own Building zone is empty; its Outside zone is not shown.
