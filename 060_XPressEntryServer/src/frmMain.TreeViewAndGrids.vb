@@ -105,11 +105,11 @@ Partial Public Class frmMain
                         drcZonesNotTopLevel.RemoveAt(i)
                         iSkipped = 0
                     End If
-                    ' After a removal or a skip, the index wraps to 0 so the scan starts over on
-                    ' the rows that remain.
-                    If i >= drcZonesNotTopLevel.Count Then
-                        i = 0
-                    End If
+                End If
+                ' After a removal or a skip, the index wraps to 0 so the scan starts over on
+                ' the rows that remain.
+                If i >= drcZonesNotTopLevel.Count Then
+                    i = 0
                 End If
             End While
             g_EquipmentTreeNode.Text = "All " & g_Settings.NCPluralZone & " (" & iUserTotal & ")"

@@ -94,12 +94,15 @@ Public Class ServerMainWindowTests
         Dim frm = NewMainWindow()
         ' A zone whose parent is the schema's Outside zone is not shown, as that zone is not.
         Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name, parent_zone_id) SELECT 11, 'Car park', id FROM zones WHERE name = 'Outside'", ""))
+        ' Wing in the plant holds Annex (listed before it); the outside Yard exit, listed last, is not shown.
+        Assert.Equal(3, modDatabase.ExecuteNonQuery("INSERT INTO zones (id, name, parent_zone_id, zone_outside) VALUES (12, 'Annex', 13, 0), (13, 'Wing', 7, 0), (14, 'Yard exit', 6, 1)", ""))
         Run(frm, "btnRefreshTreeView_Click")
         Dim tnRoot = frm.trvZonesDoors.Nodes(0)
         ' The schema's own Building zone is empty; its Outside zone is not shown.
         Assert.Equal("All Zones (3)", tnRoot.Text)
         Assert.Equal({"Building (0)", "Plant (2)", "Yard (1)"}, tnRoot.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
-        Assert.Equal("Gate", tnRoot.Nodes(1).Nodes(0).Text)
+        Assert.Equal({"Gate", "Wing (0)"}, tnRoot.Nodes(1).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.Equal("Annex (0)", tnRoot.Nodes(1).Nodes(1).Nodes(0).Text)
         ' Cy walks through the gate into the plant.
         modDatabase.ExecuteNonQuery("UPDATE user_occupancy SET current_zone_id = 7 WHERE id = 9", "")
         frm.UpdateZoneOccupancies()
