@@ -130,10 +130,10 @@ Public Class frmLogin
     End Sub
 
     ''' <summary>
-    ''' This handles Enter in both boxes, so the user-name box also reaches txtUserName_KeyPress
-    ''' below.
+    ''' Enter in the password box logs in; Enter in the user-name box moves on to the password
+    ''' box (txtUserName_KeyPress below).
     ''' </summary>
-    Private Sub txtPassword_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtUserName.KeyPress, txtPassword.KeyPress
+    Private Sub txtPassword_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtPassword.KeyPress
         If e.KeyChar = ChrW(Keys.Enter) Then
             ' Both boxes empty is let through to a login attempt; only one empty box is rejected.
             If ((txtPassword.Text = "") AndAlso (txtUserName.Text = "")) OrElse UsernamePasswordFilled() Then

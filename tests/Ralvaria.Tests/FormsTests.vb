@@ -51,6 +51,20 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' Enter in the user-name box moves on to the password box, with no error about the password not typed yet.
+    <Fact>
+    Public Sub ServerLoginEnterInTheUserNameGoesToThePassword()
+        Using frm As New XPressEntryServer.frmLogin()
+            frm.Show()
+            Dim sError = frm.txtErrorMessage.Text
+            frm.txtUserName.Focus()
+            frm.txtUserName.Text = "admin"
+            GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.txtUserName, {New KeyPressEventArgs(ChrW(Keys.Enter))})
+            Assert.Equal(sError, frm.txtErrorMessage.Text)
+            Assert.Same(frm.txtPassword, frm.ActiveControl)
+        End Using
+    End Sub
+
     ' The default reports on the program's schema: Past Muster names each muster's people from their user (the rows the
     ' program files hold no name), Current Occupancy lists who is in each zone (not outside).
     <Fact>
