@@ -32,6 +32,7 @@ Public Class DynamicQuestionaireFormField
     ''' </summary>
     Private m_bFillingFields As Boolean = True
     Private m_iRecordID As Integer = -1
+    Private m_sFieldTypeData As String = Nothing
     Private m_bDirty As Boolean = False
 
    
@@ -68,6 +69,7 @@ Public Class DynamicQuestionaireFormField
 
     Public Sub Fill(ByVal dr As DataRow)
         m_iRecordID = modGeneral.NullToInteger(dr("id"), -1)
+        m_sFieldTypeData = modGeneral.NullToString(dr("field_type_data"), Nothing)
         InputFieldName = modGeneral.NullToString(dr("name"), "")
         Prompt = modGeneral.NullToString(dr("prompt"), "")
         InputFieldType = modGeneral.NullToInteger(dr("input_field_type"), -1)
@@ -260,6 +262,15 @@ Public Class DynamicQuestionaireFormField
         Set(iVal As Integer)
             m_iRecordID = iVal
         End Set
+    End Property
+
+    ''' <summary>
+    ''' The stored field_type_data of the question, kept as loaded so a save writes it back.
+    ''' </summary>
+    Public ReadOnly Property FieldTypeData As String
+        Get
+            Return m_sFieldTypeData
+        End Get
     End Property
 
     Public ReadOnly Property SuccessValue As String

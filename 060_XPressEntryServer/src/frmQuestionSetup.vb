@@ -116,7 +116,7 @@ Public Class frmQuestionSetup
                 argsInsert.AddRange({objCAF.InputFieldName,
                                      objCAF.Prompt,
                                      objCAF.InputFieldType,
-                                     objCAF.InputFieldType,
+                                     objCAF.FieldTypeData,
                                      objCAF.IsRequired,
                                      objCAF.SupportsBluetoothDevice,
                                      objCAF.ValidationType,
@@ -131,7 +131,7 @@ Public Class frmQuestionSetup
                     argsUpdate.AddRange({objCAF.InputFieldName,
                                          objCAF.Prompt,
                                          objCAF.InputFieldType,
-                                         objCAF.InputFieldType,
+                                         objCAF.FieldTypeData,
                                          objCAF.IsRequired, objCAF.SupportsBluetoothDevice, objCAF.ValidationType, objCAF.SuccessValue, nowDate})
                     Dim sWhere As String = " WHERE id='" & objCAF.RecordID & "'"
                     err = UpdateRecord(sfieldsUpdate, argsUpdate, "activity_form_fields", g_sConn, sWhere, -1, conn, trans, errStr, False)

@@ -306,6 +306,14 @@ Public Class ServerMainWindowTests
         lg.SaveData()
         Assert.Equal("True", modDatabase.GetDataTableBySQL("SELECT value FROM settings WHERE name = 'include_guid_in_dm_log'").Rows(0)(0))
 
+        ' A question's changed prompt is saved and its stored type data kept.
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("INSERT INTO activity_form_fields (id, name, prompt, input_field_type, field_type_data) VALUES (3, 'ppe', 'PPE on?', 4, 'Yes;No')", ""))
+        Dim qs As New frmQuestionSetup()
+        qs.LoadData()
+        CType(qs.flpCustomActivityField.Controls(0), DynamicQuestionaireFormField).Prompt = "Hard hat on?"
+        qs.SaveData()
+        Assert.Equal({"Hard hat on?", "Yes;No"}, modDatabase.GetDataTableBySQL("SELECT prompt, field_type_data FROM activity_form_fields WHERE id = 3").Rows(0).ItemArray.Select(Function(o) CStr(o)))
+
         ' The reader profile pages save in turn, General first: its sounds are joined as text.
         Dim dr = modDatabase.GetDataTableBySQL("SELECT * FROM reader_profiles WHERE name = 'Default'").Rows(0)
         Dim prof As New Ralvaria.Models.ReaderProfileData(dr)
