@@ -427,11 +427,15 @@ Public Class cAutoExitProcessing
                         For Each row As DataRow In typerows.Rows
                             lstUsersToExit.Add(NullToInteger(row("user_id"), -1))
                         Next
-                        userLastZone = ExitUsersNoActivity(lstUsersToExit, iServerReaderID, iEndZoneID, "Auto Exit By Badge Type", m_logDelegate, conn, trans, sError)
+                        Dim lstTypeLastZone = ExitUsersNoActivity(lstUsersToExit, iServerReaderID, iEndZoneID, "Auto Exit By Badge Type", m_logDelegate, conn, trans, sError)
                         ' Nothing here means the update changed no row or failed. sError carries
-                        ' any failure text.
-                        If userLastZone Is Nothing Then
+                        ' any failure text. Users exited by the hours pass stay in the list.
+                        If lstTypeLastZone Is Nothing Then
                             WriteLog("Error during Auto Exit: " & sError, Logging.LOG_TYPE.ERROR)
+                        ElseIf userLastZone Is Nothing Then
+                            userLastZone = lstTypeLastZone
+                        Else
+                            userLastZone.AddRange(lstTypeLastZone)
                         End If
                     Else
                         For Each row As DataRow In typerows.Rows

@@ -563,4 +563,38 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' Auto exit without activity by hours and by badge type on one tick: Ada, in the plant past the hours, is moved to the
+    ' outside zone and reported, though Grace, found by her visitor badge, has no zone time and so is not moved.
+    <Fact>
+    Public Sub AutoExitByHoursStaysWhenTheBadgeTypePassMovesNoOne()
+        CreateDatabase("UPDATE user_occupancy SET current_zone_timestamp = datetime('now', '-3 hours') WHERE id = 5",
+                       "INSERT INTO users (id, first_name, last_name) VALUES (9, 'Grace', 'Hopper')", "INSERT INTO badge_types (id, name, auto_exit_interval) VALUES (2, 'Visitor', 5)",
+                       "INSERT INTO badges (id, user_id, badge_no, badge_type_id) VALUES (4, 9, '2002', 2)",
+                       "INSERT INTO user_occupancy (id, current_zone_id, last_seen_timestamp) VALUES (9, 7, datetime('now', '-1 hours'))")
+        modXpressEntry.g_Settings.ExitUserAfterTime = 2
+        modXpressEntry.g_Settings.AutoExitBadgeTypeIDs = "2"
+        modXpressEntry.g_Settings.AutoExitWithoutActivity = True
+        Dim lstReported As New List(Of Integer)
+        Dim processor As New cAutoExitProcessing(1, Nothing)
+        AddHandler processor.UserLastZoneActivity, Sub(lst)
+                                                       SyncLock lstReported
+                                                           lstReported.AddRange(lst.Select(Function(z) z.id))
+                                                       End SyncLock
+                                                   End Sub
+        Try
+            For i = 1 To 50
+                If modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5") <> 7 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Threading.Thread.Sleep(300)
+        Finally
+            processor.StopAutoExitProcessor()
+        End Try
+        Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT zones.zone_outside FROM user_occupancy JOIN zones ON zones.id = user_occupancy.current_zone_id WHERE user_occupancy.id = 5"))
+        Assert.Equal(7, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 9"))
+        SyncLock lstReported
+            Assert.Contains(5, lstReported)
+        End SyncLock
+    End Sub
+
 End Class
