@@ -279,8 +279,8 @@ Partial Public Class cXPEServiceHost
     Public Function GetUsersForGroups(lstGroupIDs As List(Of Integer), ByRef serr As String) As List(Of UserData) Implements IXPressEntryCommonAPI.GetUsersForGroups
         WriteLog("GetUsersForGroups", LOG_TYPE.INFORMATION, LOG_SOURCE.API)
 
-        Dim SQLWhere As String = " users.deleted_at IS NULL "
-        Dim sSQLOrderByClause As String = "name ASC"
+        Dim SQLWhere As String = " users.deleted_at IS NULL AND users.id IN (SELECT groups_users.user_id FROM groups_users WHERE groups_users.deleted_at IS NULL AND groups_users.group_id IN (" & String.Join(",", lstGroupIDs) & ")) "
+        Dim sSQLOrderByClause As String = "last_name ASC, first_name ASC"
 
         Dim lst As New List(Of UserData)
 

@@ -597,4 +597,20 @@ Public Class ServicesHostTests
         End SyncLock
     End Sub
 
+    ' Users asked for by group: only the members of the given group come back, not every user.
+    <Fact>
+    Public Sub UsersForGroupsGivesOnlyTheGroupsMembers()
+        CreateDatabase("INSERT INTO groups (id, name) VALUES (40, 'Night shift')", "INSERT INTO users (id, first_name, last_name) VALUES (9, 'Grace', 'Hopper')",
+                       "INSERT INTO groups_users (id, group_id, user_id) VALUES (40, 40, 9)")
+        Dim host = NewHost()
+        Try
+            Dim sErr As String = ""
+            Dim lst = host.GetUsersForGroups(New List(Of Integer) From {40}, sErr)
+            Assert.True(lst IsNot Nothing, sErr)
+            Assert.Equal({9}, lst.Select(Function(u) u.id))
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
 End Class
