@@ -146,7 +146,7 @@ Partial Public Class cXPEServiceHost
             End If
             sSQL &= " AND " & sFilterSQL
         End If
-        sSQL = GetActivitySQLForMainView(sSQL, dMoreRecentThan, iLimit)
+        sSQL = GetActivitySQLForMainView(sSQL, dMoreRecentThan, iLimit, iOffset)
         Dim dt As DataTable = GetDataTableBySQL(sSQL, Nothing, Nothing, sErr)
         If dt Is Nothing Then
             Return Nothing

@@ -15,7 +15,7 @@ Partial Public Module modXpressEntry
     ''' "yyyy-MM-dd HH:mm:ss".
     ''' </summary>
     Public Function GetActivitySQLForMainView(sWhere As String,
-                                                   dMoreRecentThan As DateTime, iRecordLimit As Integer) As String
+                                                   dMoreRecentThan As DateTime, iRecordLimit As Integer, Optional iOffset As Integer = 0) As String
 
         Dim sSQL As String = ""
 
@@ -91,17 +91,17 @@ Partial Public Module modXpressEntry
                 & IIf(Len(sWhere) = 0, "WHERE", sWhere & "AND") & " ba.logged_out_at IS NOT NULL" _
                 & " AND " _
                 & " timestamp >= datetime('" & dMoreRecentThan.ToUniversalTime().ToString("yyyy-MM-dd HH:mm:ss") & "')" _
-                & " ORDER BY timestamp DESC LIMIT 0," & iRecordLimit
+                & " ORDER BY timestamp DESC LIMIT " & iOffset & "," & iRecordLimit
 
 
 
         ElseIf g_iConnType = DB_TYPES.SQLSERVER Then
 
             ' The MSSQL branch covers badge activities only and uses fixed column aliases instead
-            ' of the configured names. TOP takes the newest rows by timestamp, and ba.* adds every raw
-            ' column after the named ones.
+            ' of the configured names. OFFSET and FETCH take the newest rows by timestamp after the
+            ' offset, and ba.* adds every raw column after the named ones.
             sSQL =
-                "SELECT TOP " & iRecordLimit & " ba.id as ba_id, pictures.tiny  as tiny, CASE WHEN ba.notes LIKE 'WARN=%' THEN " _
+                "SELECT ba.id as ba_id, pictures.tiny  as tiny, CASE WHEN ba.notes LIKE 'WARN=%' THEN " _
                 & "'Warning: ' + SUBSTRING(ba.notes,6,100) WHEN ba.entry_granted <> 0 THEN 'True' WHEN ba.notes IS NULL or ba.notes = '' " _
                 & "THEN 'DENY' ELSE ba.notes END as Granted, u.id as id, " _
                 & " CASE WHEN u.id IS NULL THEN 'Unknown User' ELSE user_name END AS user_name, " _
@@ -119,7 +119,7 @@ Partial Public Module modXpressEntry
                 & IIf(Len(sWhere) = 0, "WHERE", sWhere & "AND") & " ba.deleted_at IS NULL" _
                 & " AND" _
                 & " ba.timestamp >= CAST('" & dMoreRecentThan.ToUniversalTime().ToString("yyyy-MM-dd HH:mm:ss") & "' AS DATETIME)" _
-                & " ORDER BY ba.timestamp DESC"
+                & " ORDER BY ba.timestamp DESC OFFSET " & iOffset & " ROWS FETCH NEXT " & iRecordLimit & " ROWS ONLY"
 
         End If
 

@@ -613,4 +613,20 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' Badge activity paged one row at a time: the second page holds the older of the two activities.
+    <Fact>
+    Public Sub BadgeActivitySecondPageHoldsTheNextRow()
+        CreateDatabase("INSERT INTO badge_activities (id, user_id, badge_no, timestamp) VALUES (1, 5, '1001', '2026-01-05 08:00:00')",
+                       "INSERT INTO badge_activities (id, user_id, badge_no, timestamp) VALUES (2, 5, '1001', '2026-01-05 09:00:00')")
+        Dim host = NewHost()
+        Try
+            Dim sErr As String = ""
+            Dim dt = host.GetBadgeActivityDataTable(Ralvaria.Models.modXPEModelDataTypes.ApplicationDataTypes.TYPE_UNKNOWN_KEY, New List(Of Integer), "", New Date(2026, 1, 1), 1, 1, sErr)
+            Assert.True(dt IsNot Nothing, sErr)
+            Assert.Equal({1}, dt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("ba_id"))))
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
 End Class
