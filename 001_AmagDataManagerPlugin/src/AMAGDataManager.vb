@@ -1159,6 +1159,14 @@ Public Class AMAGDataManager
 
             RaiseLoggedEvent("Failed to Get Users and images: " & vbCrLf & ex.Message & vbCrLf & sErrMessage, Logging.LOG_TYPE.ERROR)
 
+        Finally
+            If Not conn Is Nothing Then
+                If conn.State = ConnectionState.Open Then
+                    conn.Close()
+                End If
+                conn.Dispose()
+                conn = Nothing
+            End If
         End Try
 
         Return bRet

@@ -44,13 +44,14 @@ Public Class AmagDataManagerTests
     ' activity lands in multiMaxImport's TxnImportTable; the activity pull runs the site's query over the transactions
     ' of the last hours after the highest TxnID: a card's entry at the door's reader lands, a card without badge not.
     ' Once without and once with an id prefix: users keep their company, group users and readers their groups.
+    ' The pool holds one connection, so a connection a step leaves open makes the next step's open time out.
     <Theory>
     <InlineData("")>
     <InlineData("PX_")>
     Public Sub FullSyncSentAndPulledActivitiesGoThroughTheSqlServerDatabases(p As String)
         Dim server = Bosch5DataManagerTests.StartSqlServer("multiMAX", "multiMaxImport")
         Dim guid As Guid
-        Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX")}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2},
+        Dim ht As New Hashtable From {{"DbConnectionString", Bosch5DataManagerTests.SqlConnString(server, "multiMAX") & ";Max Pool Size=1"}, {"ConnStringPassword", "secret"}, {"FilterLostBadges", True}, {"SoftwareEdition", 2},
             {"sync_dm_activities", True}, {"HoursOfActivitiesDownload", 24}, {"ActivityPullQuery", "SELECT TxnID, DateTimeOfTxn, CardID, DeviceID, ResponseMnemonic FROM [multiMAX].[dbo].[ViewTxnTable] WHERE TxnID > {0} AND DateTimeOfTxn > DATEADD(hour, -{1}, GETDATE()) ORDER BY TxnID"}}
         If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
         Dim edm = StartDataManager(DATAMANAGER_TYPE.AMAG, ht, guid)
