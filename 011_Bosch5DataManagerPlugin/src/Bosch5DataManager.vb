@@ -328,41 +328,42 @@ Public Class Bosch5DataManager
     Private Function CheckStoredProceduresExist(ByRef sErr As String) As Boolean
         Dim sCheckStoredProcQuery As String
         Dim bDoesExist As Boolean
-        Dim conACE As DbConnection = m_BoschACEConn.CreateDbConnection(sErr)
-        Dim conEvent As DbConnection = m_BoschEventLogConn.CreateDbConnection(sErr)
+        Using conACE As DbConnection = m_BoschACEConn.CreateDbConnection(sErr),
+              conEvent As DbConnection = m_BoschEventLogConn.CreateDbConnection(sErr)
 
-        Try
-            conACE.Open()
-            conEvent.Open()
-        Catch ex As Exception
-            sErr = "Failed to connect to BOSCH DB"
-            Return False
-        End Try
+            Try
+                conACE.Open()
+                conEvent.Open()
+            Catch ex As Exception
+                sErr = "Failed to connect to BOSCH DB"
+                Return False
+            End Try
 
-        sCheckStoredProcQuery = "IF OBJECT_ID('[acedb].[dbo].[Ralvaria_updateUserAccess]', 'P') IS NOT NULL SELECT 1 ELSE SELECT 0"
-        Try
-            Using command As DbCommand = m_BoschACEConn.NewDbCommand(sCheckStoredProcQuery, conACE)
-                ' The query returns 1 or 0, which converts to True or False.
-                bDoesExist = Convert.ToBoolean(command.ExecuteScalar())
+            sCheckStoredProcQuery = "IF OBJECT_ID('[acedb].[dbo].[Ralvaria_updateUserAccess]', 'P') IS NOT NULL SELECT 1 ELSE SELECT 0"
+            Try
+                Using command As DbCommand = m_BoschACEConn.NewDbCommand(sCheckStoredProcQuery, conACE)
+                    ' The query returns 1 or 0, which converts to True or False.
+                    bDoesExist = Convert.ToBoolean(command.ExecuteScalar())
 
-                If Not bDoesExist Then
-                    sErr = "Stored procedure [acedb].[dbo].[Ralvaria_updateUserAccess] does not exist on ACE DB."
-                End If
-            End Using
+                    If Not bDoesExist Then
+                        sErr = "Stored procedure [acedb].[dbo].[Ralvaria_updateUserAccess] does not exist on ACE DB."
+                    End If
+                End Using
 
-            sCheckStoredProcQuery = "IF OBJECT_ID('[BISEventLog].[dbo].[Ralvaria_insertEvent]', 'P') IS NOT NULL SELECT 1 ELSE SELECT 0"
-            Using command As DbCommand = m_BoschEventLogConn.NewDbCommand(sCheckStoredProcQuery, conEvent)
-                bDoesExist = Convert.ToBoolean(command.ExecuteScalar())
+                sCheckStoredProcQuery = "IF OBJECT_ID('[BISEventLog].[dbo].[Ralvaria_insertEvent]', 'P') IS NOT NULL SELECT 1 ELSE SELECT 0"
+                Using command As DbCommand = m_BoschEventLogConn.NewDbCommand(sCheckStoredProcQuery, conEvent)
+                    bDoesExist = Convert.ToBoolean(command.ExecuteScalar())
 
-                If Not bDoesExist Then
-                    sErr = "Stored procedure [BISEventLog].[dbo].[Ralvaria_insertEvent] does not exist on BISEventLog DB."
-                End If
-            End Using
-        Catch ex As Exception
-            RaiseLoggedEvent("Unable to check for stored procedures with error: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.DEBUG)
-        End Try
+                    If Not bDoesExist Then
+                        sErr = "Stored procedure [BISEventLog].[dbo].[Ralvaria_insertEvent] does not exist on BISEventLog DB."
+                    End If
+                End Using
+            Catch ex As Exception
+                RaiseLoggedEvent("Unable to check for stored procedures with error: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.DEBUG)
+            End Try
 
-        Return bDoesExist
+            Return bDoesExist
+        End Using
     End Function
 
     ''' <summary>

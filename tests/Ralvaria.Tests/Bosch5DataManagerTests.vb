@@ -149,14 +149,15 @@ Public Class Bosch5DataManagerTests
     End Sub
 
     ' The SQL Server side (acedb, BISEventLog): the full sync pulls the photos of persons not deleted, and a granted
-    ' activity writes its event and the person's new area through the two procedures.
+    ' activity writes its event and the person's new area through the two procedures. Each database's pool holds one
+    ' connection, so one left open makes the next open time out.
     <Fact>
     Public Sub PicturesAndASentActivityGoThroughTheSqlServerDatabases()
         Dim server = StartSqlServer("acedb", "BISEventLog")
         Dim guid As Guid
         Dim ht = Settings(NewAceServer(), 21704)
-        ht("ACEDbConnectionString") = SqlConnString(server, "acedb") : ht("ACEDbConnStringPassword") = "ace"
-        ht("EventLogDbConnectionString") = SqlConnString(server, "BISEventLog") : ht("EventLogDbConnStringPassword") = "ace"
+        ht("ACEDbConnectionString") = SqlConnString(server, "acedb") & ";Max Pool Size=1" : ht("ACEDbConnStringPassword") = "ace"
+        ht("EventLogDbConnectionString") = SqlConnString(server, "BISEventLog") & ";Max Pool Size=1" : ht("EventLogDbConnStringPassword") = "ace"
         ht("download_pictures") = True : ht("sync_xpe_activities") = True
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
         Dim dm = edm.GetInternalDM(guid)
@@ -166,6 +167,8 @@ Public Class Bosch5DataManagerTests
             Assert.Equal("Alice 287", WaitFor("SELECT u.first_name, p.picture_size FROM pictures p JOIN users u ON u.picture_id = p.id", "Alice 287"))
             Dim r = Rows("SELECT u.id AS user_id, b.id AS badge_id, d.id AS door_id, d.zone_2_id FROM users u JOIN badges b ON b.user_id = u.id, doors d WHERE u.first_name = 'Alice' AND d.external_id = 'G1'").Rows(0)
             Dim act As New Ralvaria.Models.BadgeActivityData With {.user_id = r("user_id"), .badge_id = r("badge_id"), .badge_no = "5001", .door_id = r("door_id"), .zone_end_id = r("zone_2_id"), .entry_granted = True, .timestamp = Date.UtcNow}
+            ' The settings saved again: with activities sent, both databases' procedures are checked first.
+            dm.SetSettings(dm.GetSettings(), Ralvaria.DatabaseSync.modDatabase.GlobalDb())
             Assert.Equal(ACTIVITY_RESULT.OK, dm.AddActivity(act, Nothing, ""))
             Assert.Equal("AccessEngine.Devices.Front.Event 1 Alice Anders K1 P1 000000005001 Lobby Area A1", SqlRows(server, "BISEventLog", "SELECT address, accessGranted, firstName, lastName, cardId, persId, cardNo, areaName, areaId FROM Events"))
             Assert.Equal("P1 A1", SqlRows(server, "acedb", "SELECT PERSID, AREAID FROM ""bsuser.currentaccessstate"" WHERE AREAID IS NOT NULL"))
