@@ -513,131 +513,132 @@ Public Class Bosch5DataManager
             Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
         End If
 
-        Dim conACE As DbConnection = m_BoschACEConn.CreateDbConnection(sErr)
-        Dim conEvent As DbConnection = m_BoschEventLogConn.CreateDbConnection(sErr)
-        ' Either connection may come back Nothing from CreateDbConnection, with the reason left in
-        ' sErr.
-        If conACE Is Nothing Or conEvent Is Nothing Then
-            Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
-        End If
-
-        Try
-            conACE.Open()
-        Catch ex As Exception
-            sErr = "Could not connect to ACE DB." & vbCrLf & "Error: " & ex.Message
-            Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
-        End Try
-
-        Try
-            conEvent.Open()
-        Catch ex As Exception
-            sErr = "Could not connect to EventLog DB." & vbCrLf & "Error: " & ex.Message
-            Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
-        End Try
-
-        ' Parameter names must match the stored procedure's. userKnown and eventId are passed
-        ' typed as strings.
-        Dim params As New List(Of DbParameter) From {
-            m_BoschEventLogConn.NewDbParameter("@addressIN", DbType.String, sDeviceAddress),
-            m_BoschEventLogConn.NewDbParameter("@accessGranted", DbType.Int32, iAccessGranted),
-            m_BoschEventLogConn.NewDbParameter("@userKnown", DbType.String, iUserKnown),
-            m_BoschEventLogConn.NewDbParameter("@operatorNameIN", DbType.String, ""),
-            m_BoschEventLogConn.NewDbParameter("@eventIdIN", DbType.String, iEventId),
-            m_BoschEventLogConn.NewDbParameter("@opcEventCreationTimeIN", DbType.String, obj.timestamp.ToLocalTime),
-            m_BoschEventLogConn.NewDbParameter("@detectorTypeNameIN", DbType.String, "READER"),
-            m_BoschEventLogConn.NewDbParameter("@firstnameIN", DbType.String, sFirstName),
-            m_BoschEventLogConn.NewDbParameter("@lastnameIN", DbType.String, sLastName),
-            m_BoschEventLogConn.NewDbParameter("@cardIdIN", DbType.String, sCardID),
-            m_BoschEventLogConn.NewDbParameter("@persIdIN", DbType.String, sUserAccessExtID),
-            m_BoschEventLogConn.NewDbParameter("@cardNoIN", DbType.String, sBadgeNumStr),
-            m_BoschEventLogConn.NewDbParameter("@readerNameIN", DbType.String, sReaderNameValue),
-            m_BoschEventLogConn.NewDbParameter("@areaNameIN", DbType.String, sAreaNameValue),
-            m_BoschEventLogConn.NewDbParameter("@areaIDIN", DbType.String, sAreaID),
-            m_BoschEventLogConn.NewDbParameter("@areaOldNameIN", DbType.String, sAreaOldNameValue),
-            m_BoschEventLogConn.NewDbParameter("@customCodeIN", DbType.String, sEmpIDStr),
-            m_BoschEventLogConn.NewDbParameter("@cardVersionIN", DbType.String, "00"),
-            m_BoschEventLogConn.NewDbParameter("@devTypeIN", DbType.String, "READER"),
-            m_BoschEventLogConn.NewDbParameter("@ortsfadIN", DbType.String, "BIS.Detectors without location"),
-            m_BoschEventLogConn.NewDbParameter("@tzNAMEIN", DbType.String, stimezone),
-            m_BoschEventLogConn.NewDbParameter("@userChangeIN", DbType.String, "")
-        }
-
-        Dim command = m_BoschEventLogConn.NewDbCommand(SP_INSERT_EVENT, conEvent)
-        For Each param In params
-            command.Parameters.Add(param)
-        Next
-
-        command.CommandType = CommandType.StoredProcedure
-
-        ' -1 marks that the command did not complete.
-        Dim iRetVal As Long = -1
-        Try
-            iRetVal = command.ExecuteNonQuery()
-        Catch ex As Exception
-            sErr = ex.Message
-            ' A missing procedure is reported as ignorable. Any other error leaves iRetVal at -1,
-            ' so no location update follows and the result stays FAILED.
-            If sErr.Contains("Could not find stored procedure") Then
+        Using conACE As DbConnection = m_BoschACEConn.CreateDbConnection(sErr),
+              conEvent As DbConnection = m_BoschEventLogConn.CreateDbConnection(sErr)
+            ' Either connection may come back Nothing from CreateDbConnection, with the reason left in
+            ' sErr.
+            If conACE Is Nothing Or conEvent Is Nothing Then
                 Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
-            Else
-                eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
             End If
-        End Try
 
-        ' ExecuteNonQuery returns the rows affected. The location update is attempted only after
-        ' the event row was written.
-        If iRetVal > 0 Then
-            RaiseLoggedEvent("Event Sent: " & obj.timestamp.ToLocalTime, Logging.LOG_TYPE.VERBOSE)
+            Try
+                conACE.Open()
+            Catch ex As Exception
+                sErr = "Could not connect to ACE DB." & vbCrLf & "Error: " & ex.Message
+                Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
+            End Try
 
-            ' The integer flag is read as a Boolean, so any non-zero value counts as known.
-            If iUserKnown Then
-                If iAccessGranted = 1 Then
-                    params = New List(Of DbParameter) From {
-                        m_BoschACEConn.NewDbParameter("@persIdIN", DbType.String, sUserAccessExtID),
-                        m_BoschACEConn.NewDbParameter("@areaIDIN", DbType.String, sAreaID),
-                        m_BoschACEConn.NewDbParameter("@opcEventCreationTimeIN", DbType.String, obj.timestamp.ToLocalTime)
-                    }
+            Try
+                conEvent.Open()
+            Catch ex As Exception
+                sErr = "Could not connect to EventLog DB." & vbCrLf & "Error: " & ex.Message
+                Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
+            End Try
 
-                    command = m_BoschACEConn.NewDbCommand(SP_UPDATE_USER_ACCESS, conACE)
-                    For Each param In params
-                        command.Parameters.Add(param)
-                    Next
+            ' Parameter names must match the stored procedure's. userKnown and eventId are passed
+            ' typed as strings.
+            Dim params As New List(Of DbParameter) From {
+                m_BoschEventLogConn.NewDbParameter("@addressIN", DbType.String, sDeviceAddress),
+                m_BoschEventLogConn.NewDbParameter("@accessGranted", DbType.Int32, iAccessGranted),
+                m_BoschEventLogConn.NewDbParameter("@userKnown", DbType.String, iUserKnown),
+                m_BoschEventLogConn.NewDbParameter("@operatorNameIN", DbType.String, ""),
+                m_BoschEventLogConn.NewDbParameter("@eventIdIN", DbType.String, iEventId),
+                m_BoschEventLogConn.NewDbParameter("@opcEventCreationTimeIN", DbType.String, obj.timestamp.ToLocalTime),
+                m_BoschEventLogConn.NewDbParameter("@detectorTypeNameIN", DbType.String, "READER"),
+                m_BoschEventLogConn.NewDbParameter("@firstnameIN", DbType.String, sFirstName),
+                m_BoschEventLogConn.NewDbParameter("@lastnameIN", DbType.String, sLastName),
+                m_BoschEventLogConn.NewDbParameter("@cardIdIN", DbType.String, sCardID),
+                m_BoschEventLogConn.NewDbParameter("@persIdIN", DbType.String, sUserAccessExtID),
+                m_BoschEventLogConn.NewDbParameter("@cardNoIN", DbType.String, sBadgeNumStr),
+                m_BoschEventLogConn.NewDbParameter("@readerNameIN", DbType.String, sReaderNameValue),
+                m_BoschEventLogConn.NewDbParameter("@areaNameIN", DbType.String, sAreaNameValue),
+                m_BoschEventLogConn.NewDbParameter("@areaIDIN", DbType.String, sAreaID),
+                m_BoschEventLogConn.NewDbParameter("@areaOldNameIN", DbType.String, sAreaOldNameValue),
+                m_BoschEventLogConn.NewDbParameter("@customCodeIN", DbType.String, sEmpIDStr),
+                m_BoschEventLogConn.NewDbParameter("@cardVersionIN", DbType.String, "00"),
+                m_BoschEventLogConn.NewDbParameter("@devTypeIN", DbType.String, "READER"),
+                m_BoschEventLogConn.NewDbParameter("@ortsfadIN", DbType.String, "BIS.Detectors without location"),
+                m_BoschEventLogConn.NewDbParameter("@tzNAMEIN", DbType.String, stimezone),
+                m_BoschEventLogConn.NewDbParameter("@userChangeIN", DbType.String, "")
+            }
 
-                    command.CommandType = CommandType.StoredProcedure
+            Dim command = m_BoschEventLogConn.NewDbCommand(SP_INSERT_EVENT, conEvent)
+            For Each param In params
+                command.Parameters.Add(param)
+            Next
 
-                    iRetVal = -1
-                    Try
-                        iRetVal = command.ExecuteNonQuery()
-                    Catch ex As Exception
-                        sErr = ex.Message
-                        If sErr.Contains("Could not find stored procedure") Then
-                            Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
-                        Else
-                            eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
-                        End If
-                    Finally
-                        ' Finally also runs after the Return in the Catch above, so a missing
-                        ' procedure is still logged as a failed occupancy update.
-                        If iRetVal > 0 Then
-                            RaiseLoggedEvent("Updated user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
-                        Else
-                            RaiseLoggedEvent("Failed to update user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
-                            eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
-                        End If
-                    End Try
+            command.CommandType = CommandType.StoredProcedure
+
+            ' -1 marks that the command did not complete.
+            Dim iRetVal As Long = -1
+            Try
+                iRetVal = command.ExecuteNonQuery()
+            Catch ex As Exception
+                sErr = ex.Message
+                ' A missing procedure is reported as ignorable. Any other error leaves iRetVal at -1,
+                ' so no location update follows and the result stays FAILED.
+                If sErr.Contains("Could not find stored procedure") Then
+                    Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
+                Else
+                    eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
                 End If
-            End If
-        Else
-            RaiseLoggedEvent("Event Failed to send.", Logging.LOG_TYPE.DEBUG)
-        End If
+            End Try
 
-        ' iRetVal holds the occupancy update's result when that update ran, and the event insert's
-        ' result otherwise. So a granted event counts as OK only if both calls changed rows.
-        If iRetVal > 0 Then
-            eRes = modXPEModelDataTypes.ACTIVITY_RESULT.OK
-        End If
-        RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.DEBUG)
-        Return eRes
+            ' ExecuteNonQuery returns the rows affected. The location update is attempted only after
+            ' the event row was written.
+            If iRetVal > 0 Then
+                RaiseLoggedEvent("Event Sent: " & obj.timestamp.ToLocalTime, Logging.LOG_TYPE.VERBOSE)
+
+                ' The integer flag is read as a Boolean, so any non-zero value counts as known.
+                If iUserKnown Then
+                    If iAccessGranted = 1 Then
+                        params = New List(Of DbParameter) From {
+                            m_BoschACEConn.NewDbParameter("@persIdIN", DbType.String, sUserAccessExtID),
+                            m_BoschACEConn.NewDbParameter("@areaIDIN", DbType.String, sAreaID),
+                            m_BoschACEConn.NewDbParameter("@opcEventCreationTimeIN", DbType.String, obj.timestamp.ToLocalTime)
+                        }
+
+                        command = m_BoschACEConn.NewDbCommand(SP_UPDATE_USER_ACCESS, conACE)
+                        For Each param In params
+                            command.Parameters.Add(param)
+                        Next
+
+                        command.CommandType = CommandType.StoredProcedure
+
+                        iRetVal = -1
+                        Try
+                            iRetVal = command.ExecuteNonQuery()
+                        Catch ex As Exception
+                            sErr = ex.Message
+                            If sErr.Contains("Could not find stored procedure") Then
+                                Return modXPEModelDataTypes.ACTIVITY_RESULT.IGNORABLE_ERROR
+                            Else
+                                eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
+                            End If
+                        Finally
+                            ' Finally also runs after the Return in the Catch above, so a missing
+                            ' procedure is still logged as a failed occupancy update.
+                            If iRetVal > 0 Then
+                                RaiseLoggedEvent("Updated user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
+                            Else
+                                RaiseLoggedEvent("Failed to update user occupancy with user external ID: " & sUserAccessExtID, Logging.LOG_TYPE.DEBUG)
+                                eRes = modXPEModelDataTypes.ACTIVITY_RESULT.FAILED
+                            End If
+                        End Try
+                    End If
+                End If
+            Else
+                RaiseLoggedEvent("Event Failed to send.", Logging.LOG_TYPE.DEBUG)
+            End If
+
+            ' iRetVal holds the occupancy update's result when that update ran, and the event insert's
+            ' result otherwise. So a granted event counts as OK only if both calls changed rows.
+            If iRetVal > 0 Then
+                eRes = modXPEModelDataTypes.ACTIVITY_RESULT.OK
+            End If
+            RaiseLoggedEvent("End AddActivity", Logging.LOG_TYPE.DEBUG)
+            Return eRes
+        End Using
 
     End Function
 

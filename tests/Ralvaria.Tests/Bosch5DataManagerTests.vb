@@ -172,6 +172,8 @@ Public Class Bosch5DataManagerTests
             Assert.Equal(ACTIVITY_RESULT.OK, dm.AddActivity(act, Nothing, ""))
             Assert.Equal("AccessEngine.Devices.Front.Event 1 Alice Anders K1 P1 000000005001 Lobby Area A1", SqlRows(server, "BISEventLog", "SELECT address, accessGranted, firstName, lastName, cardId, persId, cardNo, areaName, areaId FROM Events"))
             Assert.Equal("P1 A1", SqlRows(server, "acedb", "SELECT PERSID, AREAID FROM ""bsuser.currentaccessstate"" WHERE AREAID IS NOT NULL"))
+            ' The next activity finds both connections given back.
+            Assert.Equal(ACTIVITY_RESULT.OK, dm.AddActivity(act, Nothing, ""))
         Finally
             dm.StopWatchingTables()
             server.Dispose()
