@@ -122,6 +122,12 @@ Public Class SQLImportDataManager
             ' Any exception, including a failed Open, is logged and reported as a failed import.
             RaiseLoggedEvent("Error in RunImportByID: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
             Return False
+        Finally
+            ' Still open only when the import was not found or an exception came before the close above.
+            If conn IsNot Nothing Then
+                conn.Close()
+                conn.Dispose()
+            End If
         End Try
     End Function
 

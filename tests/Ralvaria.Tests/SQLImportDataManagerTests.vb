@@ -65,6 +65,19 @@ Public Class SQLImportDataManagerTests
         Return GetDataTableBySQL(sSQL).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
     End Function
 
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Shared Function readlink(sPath As String, buf As Byte(), iSize As IntPtr) As IntPtr
+    End Function
+
+    ' How many of this process's open files (Linux' /proc/self/fd) are sFile: each open SQLite connection holds one.
+    Friend Shared Function OpenHandles(sFile As String) As Integer
+        Dim buf(4095) As Byte
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(s)
+                                                             Dim n = readlink(s, buf, New IntPtr(buf.Length)).ToInt32()
+                                                             Return n > 0 AndAlso Text.Encoding.UTF8.GetString(buf, 0, n) = sFile
+                                                         End Function)
+    End Function
+
     ' Plays the user once a form of type T is up.
     Friend Shared Function WhenShown(Of T As Form)(act As Action(Of T)) As Timer
         Dim tmr As New Timer With {.Interval = 200}
@@ -120,6 +133,17 @@ Public Class SQLImportDataManagerTests
         Dim dm = NewDataManager(DATAMANAGER_TYPE.SQL_IMPORT, New Hashtable From {{"partial_import_name", 2}})
         Assert.True(dm.UpdatePartialTables(Nothing))
         Assert.Equal({"1001 Lovelace", "1002 Turing"}, RowTexts("SELECT b.badge_no, u.last_name FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no"))
+    End Sub
+
+    ' An import chosen for the full sync and since deleted on the import screen: the sync fails and leaves no
+    ' connection to the program's database open.
+    <Fact>
+    Public Sub FullSyncOfADeletedImportFailsAndClosesTheDatabase()
+        Dim sDb = Path.Combine(Path.GetDirectoryName(NewDatabases().FileName), "xpe.db3")
+        Dim dm = NewDataManager(DATAMANAGER_TYPE.SQL_IMPORT, New Hashtable From {{"full_import_name", 7}})
+        Dim iBefore = OpenHandles(sDb)
+        Assert.False(dm.UpdateTables(Nothing))
+        Assert.Equal(iBefore, OpenHandles(sDb))
     End Sub
 
     <Fact>
