@@ -112,6 +112,8 @@ Partial Public Class PaxtonDataManager
                 End If
             Catch ex As Exception
                 RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+            Finally
+                If conn IsNot Nothing Then conn.Dispose()
             End Try
             ' Runs after the Try, so the client is disposed whether or not the sync threw.
             CloseAndDisposeClient(c)

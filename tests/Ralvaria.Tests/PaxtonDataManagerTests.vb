@@ -109,6 +109,26 @@ Public Class PaxtonDataManagerTests
         Assert.Equal("Turing, Alan Office True", String.Join(" ", Rows("SELECT a.user_name, z.name, a.entry_granted FROM badge_activities a JOIN zones z ON z.id = a.zone_end_id").Rows.Cast(Of DataRow)().Single().ItemArray))
     End Sub
 
+    ' Occupancy pulled from the event view (pull_data_manager_occupancy): an entry puts its user in the zone behind the
+    ' door, and the pull leaves no connection to the program's database open.
+    <Fact>
+    Public Sub OccupancyPulledFromTheEventViewPutsTheUserInTheZone()
+        Dim sServer = NewServer()
+        Dim guid As Guid
+        Dim ht = Settings(sServer)
+        ht("pull_data_manager_occupancy") = True
+        Dim edm = StartDataManager(DATAMANAGER_TYPE.PAXTON, ht, guid)
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Dim c As New OemClient(sServer, 8025)
+        c.AuthenticateUser(1, "net2")
+        Assert.True(c.AddEventRecord(CType(20, EventViewEnums.Net2EventTypes), 0, 1234567, 1, "6", 1002, "", 0, -1, -1, -1))
+        Dim sDb = New SqliteConnectionStringBuilder(Ralvaria.DatabaseSync.modDatabase.GlobalDb().ConnectionString).DataSource
+        Dim iOpen = SQLImportDataManagerTests.OpenHandles(sDb)
+        Assert.True(edm.GetInternalDM(guid).UpdateOccupancy(Nothing))
+        Assert.Equal("Turing Office", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id", "Turing Office"))
+        Assert.Equal(iOpen, SQLImportDataManagerTests.OpenHandles(sDb))
+    End Sub
+
     <Fact>
     Public Sub GetStatusReportsAStandInThatIsDownOrRefusesTheLogin()
         Dim sServer = NewServer()
