@@ -167,6 +167,8 @@ Partial Public Class PaxtonDataManager
                 End If
             Catch ex As Exception
                 RaiseLoggedEvent("Error in Activity Sync: " & GetExceptionText(ex, 25), LOG_TYPE.ERROR)
+            Finally
+                If conn IsNot Nothing Then conn.Dispose()
             End Try
             CloseAndDisposeClient(c)
         End If

@@ -105,8 +105,12 @@ Public Class PaxtonDataManagerTests
         Dim c As New OemClient(sServer, 8025)
         c.AuthenticateUser(1, "net2")
         Assert.True(c.AddEventRecord(CType(20, EventViewEnums.Net2EventTypes), 0, 1234567, 1, "6", 1002, "", 0, -1, -1, -1))
+        Dim sDb = New SqliteConnectionStringBuilder(Ralvaria.DatabaseSync.modDatabase.GlobalDb().ConnectionString).DataSource
+        Dim iOpen = SQLImportDataManagerTests.OpenHandles(sDb)
         Assert.True(edm.GetInternalDM(guid).UpdateActivities(Nothing))
         Assert.Equal("Turing, Alan Office True", String.Join(" ", Rows("SELECT a.user_name, z.name, a.entry_granted FROM badge_activities a JOIN zones z ON z.id = a.zone_end_id").Rows.Cast(Of DataRow)().Single().ItemArray))
+        ' The pull leaves no connection to the program's database open.
+        Assert.Equal(iOpen, SQLImportDataManagerTests.OpenHandles(sDb))
     End Sub
 
     ' Occupancy pulled from the event view (pull_data_manager_occupancy): an entry puts its user in the zone behind the
