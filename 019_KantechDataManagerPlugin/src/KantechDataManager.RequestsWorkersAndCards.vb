@@ -525,18 +525,19 @@ Partial Public Class KantechDataManager
                         End If
 
 
-                        Dim conn As Common.DbConnection = g_dbConn.CreateDbConnection()
-                        Dim pUserLastZones As New List(Of BaseData)
+                        Using conn As Common.DbConnection = g_dbConn.CreateDbConnection()
+                            Dim pUserLastZones As New List(Of BaseData)
 
-                        For Each xeDownload As XElement In dDownloadedEvents.Elements("SmartLinkDataRow")
-                            Dim pUser = KantechMapEvent(xeDownload, 0, conn, bGotOldestEvent, False)
-                            If pUser IsNot Nothing Then
-                                pUserLastZones.Add(pUser)
+                            For Each xeDownload As XElement In dDownloadedEvents.Elements("SmartLinkDataRow")
+                                Dim pUser = KantechMapEvent(xeDownload, 0, conn, bGotOldestEvent, False)
+                                If pUser IsNot Nothing Then
+                                    pUserLastZones.Add(pUser)
+                                End If
+                            Next
+                            If pUserLastZones.Count > 0 Then
+                                RaiseUsersLastZoneUpdated(pUserLastZones, False)
                             End If
-                        Next
-                        If pUserLastZones.Count > 0 Then
-                            RaiseUsersLastZoneUpdated(pUserLastZones, False)
-                        End If
+                        End Using
                     End If
                     ' An exception in the poll skips this check, so after a failure the thread
                     ' sleeps and polls again.

@@ -118,16 +118,20 @@ Public Class KantechDataManagerTests
         Return String.Join(" ", Assert.Single(dt.Rows.Cast(Of DataRow)()).ItemArray)
     End Function
 
-    ' The watch reads the events the service logs from now on: Ada's card at the Front door puts her in the Lobby.
+    ' The watch reads the events the service logs from now on: Ada's card at the Front door puts her in the Lobby. It
+    ' leaves no connection to the program's database open.
     <Fact>
     Public Sub WatchPutsTheCardholderInTheZoneOfTheDoorEvent()
         Dim host = NewHost(PORT + 4)
         Try
             Dim kv = SyncAndAddFrontDoor(PORT + 4, New Hashtable From {{"time_between_watcher_check", 200}})
+            Dim sDb = New Microsoft.Data.Sqlite.SqliteConnectionStringBuilder(modDatabase.GlobalDb().ConnectionString).DataSource
+            Dim iOpen = SQLImportDataManagerTests.OpenHandles(sDb)
             kv.Value.GetInternalDM(kv.Key).StartWatchingTables()
             host.Store.<Events>.First().Add(DoorEvent(Date.Now, "E-1"))
             Assert.Equal("Lovelace Lobby", Bosch5DataManagerTests.WaitFor("SELECT u.last_name, z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id", "Lovelace Lobby"))
             kv.Value.GetInternalDM(kv.Key).StopWatchingTables()
+            Assert.Equal(iOpen, SQLImportDataManagerTests.OpenHandles(sDb))
         Finally
             host.Stop()
         End Try
