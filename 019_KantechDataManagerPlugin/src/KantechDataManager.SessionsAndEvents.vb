@@ -337,7 +337,7 @@ Partial Public Class KantechDataManager
 
 #End Region
 #Region "Map Kantech Data"
-    Private Function KantechMapEvent(xEl As XElement, iReportID As Integer, conn As DbConnection, ByRef bFoundStop As Boolean, bUseActivity As Boolean) As BaseData
+    Private Function KantechMapEvent(xEl As XElement, iReportID As Integer, ByRef conn As DbConnection, ByRef bFoundStop As Boolean, bUseActivity As Boolean) As BaseData
         Dim LastData As BaseData = Nothing
         Dim hsValues As New Hashtable
         Dim sErr As String = ""
@@ -366,7 +366,7 @@ Partial Public Class KantechDataManager
                 Dim sNewSiteID As String = hsValues("SITE")
                 ' An empty site list accepts events from every site.
                 If m_lsSiteIDs.Contains(sNewSiteID) Or m_lsSiteIDs.Count = 0 Then
-                    ' When no connection is passed in, one is opened for this call.
+                    ' When no connection is passed in, one is opened and handed back in conn for the caller to close.
                     If conn Is Nothing Then
                         Dim sMsg As String = ""
                         conn = g_dbConn.CreateDbConnection(sMsg)

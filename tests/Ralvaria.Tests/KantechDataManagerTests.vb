@@ -139,12 +139,17 @@ Public Class KantechDataManagerTests
 
     ' The activity pull asks for a report of the last hours and reads its events until the report's end; the event's card
     ' is the cardholder, whose badge the activity carries, and its reader the one read, also as the cardholder's last seen.
+    ' The pull leaves no connection to the program's database open.
     <Fact>
     Public Sub ActivityPullStoresTheReportedEventsWithUserBadgeReaderAndDoor()
         Dim host = NewHost(PORT + 5)
         Try
             host.Store.<Events>.First().Add(DoorEvent(Date.Now.AddHours(-1), "E-2"), DoorEvent(Date.Now.AddHours(-9), "E-3"))
-            Assert.Equal("E-2 Lovelace 1001 Front door (D1) Front", PullTheActivity(SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})))
+            Dim kv = SyncAndAddFrontDoor(PORT + 5, New Hashtable From {{"sync_dm_activities", True}})
+            Dim sDb = New Microsoft.Data.Sqlite.SqliteConnectionStringBuilder(modDatabase.GlobalDb().ConnectionString).DataSource
+            Dim iOpen = SQLImportDataManagerTests.OpenHandles(sDb)
+            Assert.Equal("E-2 Lovelace 1001 Front door (D1) Front", PullTheActivity(kv))
+            Assert.Equal(iOpen, SQLImportDataManagerTests.OpenHandles(sDb))
             Assert.Equal("Front door (D1)", Rows("SELECT r.name FROM user_occupancy o JOIN readers r ON r.id = o.last_seen_reader_id").Rows(0)(0))
         Finally
             host.Stop()
