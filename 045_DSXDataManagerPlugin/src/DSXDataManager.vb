@@ -515,7 +515,7 @@ Public Class DSXDataManager
         RaiseLoggedEvent("Downloading Companies", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
-        Dim dTable As New DataTable
+        Dim dTable As DataTable = Nothing
 
         Try
             'Get the single threaded connection to the database to get the BI data
@@ -901,7 +901,7 @@ Public Class DSXDataManager
         RaiseLoggedEvent("Downloading Zones", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
-        Dim dTable As New DataTable
+        Dim dTable As DataTable = Nothing
 
         Try
             'Get the single threaded connection to the database to get the BI data
@@ -950,7 +950,7 @@ Public Class DSXDataManager
         RaiseLoggedEvent("Downloading Groups", LOG_TYPE.INFORMATION)
         Dim Err As String = ""
         Dim downConnection As DbConnection = Nothing
-        Dim dTable As New DataTable
+        Dim dTable As DataTable = Nothing
 
         Try
             'Get the single threaded connection to the database to get the BI data

@@ -81,6 +81,12 @@ Public Class DSXDataManagerTests
                     Assert.Equal("1 297 11 2002 Turing Alan", String.Join(" ", Enumerable.Range(0, rd.FieldCount).Select(Function(c) rd(c))))
                 End Using
             End Using
+            ' The DSX server goes down once the next full sync has begun: it fails, and the company stays.
+            AddHandler dm.LoggedEvent, Sub(g, sVal, lvl)
+                                           If sVal = "Downloading Companies" Then server.Dispose() : SqlClient.SqlConnection.ClearAllPools()
+                                       End Sub
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal(1, Rows("SELECT id FROM companies WHERE external_id IS NOT NULL AND deleted_at IS NULL").Rows.Count)
         Finally
             dm.StopWatchingTables()
             server.Dispose()
