@@ -78,8 +78,10 @@ Partial Public MustInherit Class cBaseDataManager
             lUdfRecords.Add(udfFromDb)
           Next
         Else
-          ' A failed extra-UDF call is logged but does not make the function return False.
+          ' A failed extra-UDF call ends the update with False before the removal pass, as the
+          ' stored extra UDFs are not in lUdfRecords and would be reported as removed.
           RaiseLoggedEvent("Failed to get Extra UDFs: " & sErr, LOG_TYPE.CRITICAL)
+          Return False
         End If
       End If
       If lUdfRecords.Count > 0 Then

@@ -169,4 +169,23 @@ Public Class DataManagerBaseTests
         Assert.Equal(2, CInt(Ralvaria.DatabaseSync.modDatabase.ExecuteScalarQuery("SELECT sum(processed) FROM activities_for_data_managers")))
     End Sub
 
+    ' A data manager's call for its extra UDFs that fails: the extra UDF already stored is kept, and the update reports the failure.
+    <Fact>
+    Public Sub FailedExtraUDFCallKeepsTheStoredExtraUDFs()
+        Dim ht = ProwatchRESTDataManagerTests.NewSettings(DATAMANAGER_TYPE.SAMPLE, 0)
+        Dim dm As New cTestDataManager()
+        dm.SetSettings(ht, Ralvaria.DatabaseSync.modDatabase.GlobalDb())
+        Assert.Equal(1, Ralvaria.DatabaseSync.modDatabase.ExecuteNonQuery("INSERT INTO udfs (external_id, name) VALUES ('PW_Shift', 'Shift')"))
+        Dim lstRemoved As New List(Of BaseData)
+        AddHandler dm.UDFsRemoved, Sub(sender, lst) lstRemoved.AddRange(lst)
+        Dim sErr As String = ""
+        Assert.False(dm.UpdateUDFs(sErr, New List(Of String) From {"PW_allowed"}, Nothing, Nothing, AddressOf ExtraUDFsDown))
+        Assert.Empty(lstRemoved)
+    End Sub
+
+    Private Function ExtraUDFsDown(ByRef sErr As String) As List(Of BaseData)
+        sErr = "outside system busy"
+        Return Nothing
+    End Function
+
 End Class
