@@ -255,7 +255,7 @@ Partial Public Class cXPEServiceHost '*must* be same in all parts
         ' The connection is closed by the Using block, even if the save throws.
         Using oConn As Data.Common.DbConnection = NewDBConnection(g_sConn, DB_TYPES.UNSPECIFIED)
             oConn.Open()
-            bRet = SaveEntryActivity(iUserID, sUserName, iBadgeID, sBadgeNo, True, iReaderID, iDoorID, dtTimestamp, iSrcZoneID, iDestZoneID, actRet, sMessage, -1, 1, "", sCompany, oConn, Nothing, sErr, sFullData, iActID, "", -1)
+            bRet = SaveEntryActivity(iUserID, sUserName, iBadgeID, sBadgeNo, bAccessGranted, iReaderID, iDoorID, dtTimestamp, iSrcZoneID, iDestZoneID, actRet, sMessage, -1, 1, "", sCompany, oConn, Nothing, sErr, sFullData, iActID, "", -1)
 
             If bRet Then
                 ' Only a successful save with access granted sends the user location update.

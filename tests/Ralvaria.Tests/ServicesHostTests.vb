@@ -629,4 +629,19 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' A badge refused at the door and entered through EnterExitUser is saved as refused, and its user stays in his zone.
+    <Fact>
+    Public Sub RefusedBadgeEnteredAtADoorIsSavedRefused()
+        CreateDatabase("INSERT INTO doors (id, name, zone_1_id, zone_2_id) VALUES (4, 'North door', 6, 7)")
+        Dim host = NewHost()
+        Try
+            Dim sErr As String = "", act As Ralvaria.Models.BadgeActivityData = Nothing
+            Assert.True(host.EnterExitUser(5, "Ada Lovelace", 3, "1001", False, 2, 4, #1/5/2026 8:00:00 AM#, True, act, "Access Denied", 1, "", "", sErr, ""), sErr)
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+        Assert.Equal(0, modDatabase.ExecuteScalarQuery("SELECT entry_granted FROM badge_activities WHERE user_id = 5"))
+        Assert.Equal(7, modDatabase.ExecuteScalarQuery("SELECT current_zone_id FROM user_occupancy WHERE id = 5"))
+    End Sub
+
 End Class
