@@ -569,11 +569,11 @@ Partial Public Class cXPEServiceHost
                                 If iMusterGroupID = -1 Then
                                     iMusterGroupID = NullToInteger(drMusterSiteRow("id"), -1)
                                 End If
-                                iSitesSB.Append(drMusterSiteRow("zone_id")).Append(",")
+                                If Not IsDBNull(drMusterSiteRow("zone_id")) Then iSitesSB.Append(drMusterSiteRow("zone_id")).Append(",")
                             Next
                             iSitesSB.Remove(iSitesSB.Length - 1, 1)
                             iSitesSB.Append(")")
-                            sMsterZoneIDs = iSitesSB.ToString
+                            If iSitesSB.Length > 1 Then sMsterZoneIDs = iSitesSB.ToString
                         End If
                     End If
                 End If

@@ -242,6 +242,11 @@ Public Class ServicesHostTests
                            "request=finish_muster&reader_id=2&timestamp=2026-01-05 08:10:00")
         Assert.Equal(7, modDatabase.ExecuteScalarQuery("SELECT zone_start_id FROM muster_activities WHERE user_id = 5"))
         Assert.Equal(1, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM musters WHERE muster_site_id = 1"))
+        ' With its zone no longer watched, the site's next muster is filed from every muster line.
+        Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE muster_sites_monitored_zones SET deleted_at = NOW()", ""))
+        PostToLegacyServer("request=muster&user_id=5&badge_no=1001&first_name=Ada&last_name=Lovelace&reader_id=2&zone_id=6&timestamp=2026-01-05 09:00:00",
+                           "request=finish_muster&reader_id=2&timestamp=2026-01-05 09:10:00")
+        Assert.Equal(2, modDatabase.ExecuteScalarQuery("SELECT COUNT(*) FROM musters WHERE muster_site_id = 1"))
     End Sub
 
     ' A reader's /reader_stream on the legacy server stays open: it gets the versions, then the versions the service
