@@ -96,7 +96,7 @@ Partial Public Class cXPEServiceHost
     Public Function GetBadgePrintingDatatable(iUserID As Integer, iBadgeID As Integer, ByRef sErr As String) As System.Data.DataTable Implements IXPressEntryCommonAPI.GetBadgePrintingDatatable
         Dim ret As DataTable = Nothing
         Dim dtQueryStrings As DataTable = GetDataTableBySQL($"SELECT TOP 1 query_string FROM users u 
-LEFT JOIN roles r ON r.id = u.role_id 
+LEFT JOIN user_profiles r ON r.id = u.user_profile_id 
 LEFT JOIN badge_layouts bl ON r.badge_layout_id = bl.id 
 WHERE r.id IS NOT NULL AND r.deleted_at IS NULL AND 
 bl.id Is Not NULL And bl.deleted_at Is NULL AND 

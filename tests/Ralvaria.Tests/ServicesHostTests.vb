@@ -634,6 +634,22 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
+    ' A user's badge prints from the query of his profile's badge layout.
+    <Fact>
+    Public Sub BadgePrintsFromTheQueryOfTheUsersLayout()
+        CreateDatabase("INSERT INTO badge_layouts (id, name, query_string) VALUES (1, 'Staff', 'SELECT badge_no AS printed_no FROM badges WHERE id = @badge_id')",
+                       "INSERT INTO user_profiles (id, name, badge_layout_id) VALUES (4, 'Staff', 1)", "UPDATE users SET user_profile_id = 4 WHERE id = 5")
+        Dim host = NewHost()
+        Try
+            Dim sErr As String = ""
+            Dim dt = host.GetBadgePrintingDatatable(5, 3, sErr)
+            Assert.True(dt IsNot Nothing, sErr)
+            Assert.Equal("1001", Assert.Single(dt.Rows.Cast(Of DataRow))("printed_no"))
+        Finally
+            Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
+        End Try
+    End Sub
+
     ' A badge refused at the door and entered through EnterExitUser is saved as refused, and its user stays in his zone.
     <Fact>
     Public Sub RefusedBadgeEnteredAtADoorIsSavedRefused()
