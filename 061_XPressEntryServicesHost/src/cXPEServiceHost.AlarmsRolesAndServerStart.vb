@@ -106,7 +106,7 @@ u.id={iUserID}", Nothing, Nothing, sErr)
             Return dtQueryStrings
         End If
         If dtQueryStrings.Rows.Count > 0 Then
-            Dim custom_query_string As String = dtQueryStrings.Rows(0)("query_string")
+            Dim custom_query_string As String = NullToString(dtQueryStrings.Rows(0)("query_string"))
 
             Dim params As New List(Of DbParameter)
             params.Add(NewDbParameter("badge_id", DbType.Int32, iBadgeID))

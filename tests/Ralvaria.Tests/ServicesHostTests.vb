@@ -634,7 +634,8 @@ Public Class ServicesHostTests
         End Try
     End Sub
 
-    ' A user's badge prints from the query of his profile's badge layout.
+    ' A user's badge prints from the query of his profile's badge layout, or from the default query when the layout
+    ' has none.
     <Fact>
     Public Sub BadgePrintsFromTheQueryOfTheUsersLayout()
         CreateDatabase("INSERT INTO badge_layouts (id, name, query_string) VALUES (1, 'Staff', 'SELECT badge_no AS printed_no FROM badges WHERE id = @badge_id')",
@@ -645,6 +646,11 @@ Public Class ServicesHostTests
             Dim dt = host.GetBadgePrintingDatatable(5, 3, sErr)
             Assert.True(dt IsNot Nothing, sErr)
             Assert.Equal("1001", Assert.Single(dt.Rows.Cast(Of DataRow))("printed_no"))
+            ' A layout with no query of its own prints from the default query.
+            Assert.Equal(1, modDatabase.ExecuteNonQuery("UPDATE badge_layouts SET query_string = NULL", ""))
+            dt = host.GetBadgePrintingDatatable(5, 3, sErr)
+            Assert.True(dt IsNot Nothing, sErr)
+            Assert.Equal("Staff", Assert.Single(dt.Rows.Cast(Of DataRow))("user_profile_name"))
         Finally
             Ralvaria.Utilities.Logging.LogQueueHandler.SetLogProcessedHandler(Nothing, Nothing, Nothing)
         End Try
