@@ -101,7 +101,7 @@ Partial Public Module modXpressEntry
                 For Each r As DataRow In dr
                     iNumRecords += 1
                     sRval.Append(r("id") & ",")
-                    sRval.Append(r("name") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("name")) & ",")
                     sRval.Append(r("allow_user_set_manway") & ",")
                     sRval.Append(r("set_manway_from_tags") & ",")
                     sRval.Append(r("inactivity_time") & ",")
@@ -116,21 +116,21 @@ Partial Public Module modXpressEntry
                     ' value, keeping its fractional part.
                     sRval.Append(FormatDoubleForReaderProfile(r("data_update_freq")) & ",")
 
-                    sRval.Append(r("startup_mode") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("startup_mode")) & ",")
                     sRval.Append(r("check_wireless") & ",")
                     sRval.Append(r("check_power_status") & ",")
                     sRval.Append(r("disable_when_not_connected") & ",")
                     sRval.Append(r("display_images") & ",")
                     sRval.Append(r("report_non_employee_badges") & ",")
                     sRval.Append(r("report_non_employee_badge_action") & ",")
-                    sRval.Append(r("default_facility_code") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("default_facility_code")) & ",")
                     sRval.Append(r("use_logo_file") & ",")
                     sRval.Append(r("logo_height") & ",")
                     sRval.Append(r("enable_quitting") & ",")
                     sRval.Append(r("enable_musters") & ",")
                     sRval.Append(r("disable_server_comms") & ",")
                     sRval.Append(r("disable_login") & ",")
-                    sRval.Append(r("result_display_time") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("result_display_time")) & ",")
                     sRval.Append(r("freedom_access") & ",")
                     sRval.Append(r("activity_view") & ",")
                     sRval.Append(r("occupancy_view") & ",")
@@ -138,7 +138,7 @@ Partial Public Module modXpressEntry
                     'Unknown freedom port data - what is this used for...
                     sRval.Append("8080,")
 
-                    sRval.Append(r("default_wiegand_format") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("default_wiegand_format")) & ",")
                     sRval.Append(r("enable_enrollment") & ",")
                     sRval.Append(r("enrollment_only") & ",")
                     sRval.Append(r("use_timekeeping") & ",")
@@ -170,7 +170,7 @@ Partial Public Module modXpressEntry
                     sRval.Append(r("use_fp_for_verify") & ",")
                     sRval.Append(r("use_fp_for_enroll") & ",")
                     sRval.Append(r("use_barcode") & ",")
-                    sRval.Append(r("setup_password") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("setup_password")) & ",")
                     sRval.Append(r("use_iclass_reader") & ",")
                     sRval.Append(r("use_pcsc_fascn_reader") & ",")
                     sRval.Append(r("use_pcsc_mifare_reader") & ",")
@@ -193,8 +193,8 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToInteger(r("bio_match_type_index"), -1) & ",")
                     sRval.Append(NullToInteger(r("bio_template_type_index"), -1) & ",")
                     sRval.Append(NullToInteger(r("bio_credential_index"), -1) & ",")
-                    sRval.Append(r("bio_read_key").ToString() & ",")
-                    sRval.Append(r("bio_write_key").ToString() & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("bio_read_key")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("bio_write_key")) & ",")
                     sRval.Append(NullToInteger(r("bio_starting_page"), -1) & ",")
                     sRval.Append(NullToInteger(r("bio_application_id"), -1) & ",")
                     sRval.Append(NullToInteger(r("bio_number_of_pages"), -1) & ",")
@@ -207,10 +207,10 @@ Partial Public Module modXpressEntry
                     sRval.Append(r("anti_passback_enabled") & ",")
                     sRval.Append(r("anti_passback_ignore_exit") & ",")
                     sRval.Append(r("use_big_keyboard") & ",")
-                    sRval.Append(r("manual_search_default") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("manual_search_default")) & ",")
                     sRval.Append(r("use_smartcard") & ",")
                     sRval.Append(r("smartcard_type") & ",")
-                    sRval.Append(r("verification_methods") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("verification_methods")) & ",")
                     sRval.Append(r("allow_finishing_muster") & ",")
                     sRval.Append(NullToBoolean(r("muster_enable_missing_search")) & ",")
                     sRval.Append(r("enable_reader_stream") & ",")
@@ -220,10 +220,10 @@ Partial Public Module modXpressEntry
                     sRval.Append(r("custom_display_sql2_enabled") & ",")
                     sRval.Append(Base64ForReaderProfile(NullToString(r("custom_display_sql1"))) & ",")
                     sRval.Append(Base64ForReaderProfile(NullToString(r("custom_display_sql2"))) & ",")
-                    sRval.Append(NullToString(r("custom_colors")) & ",")
-                    sRval.Append(NullToString(r("invalid_colors")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_colors")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("invalid_colors")) & ",")
                     sRval.Append(r("muster_antipassback") & ",")
-                    sRval.Append(NullToString(r("images_storage_location")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("images_storage_location")) & ",")
                     sRval.Append(NullToBoolean(r("search_employee_no_instead_of_badge_no")) & ",")
                     sRval.Append(NullToBoolean(r("lookup_user_by_badge_and_facility")) & ",")
                     sRval.Append(r("activity_photos") & ",")
@@ -232,7 +232,7 @@ Partial Public Module modXpressEntry
                     sRval.Append(r("visitor_name_entry") & ",")
                     sRval.Append(r("destination_entry") & ",")
                     sRval.Append(r("multiple_occupancy") & ",")
-                    sRval.Append(r("visitor_badge_types") & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("visitor_badge_types")) & ",")
                     ' freedom_key comes from the requesting reader's row, not from the profile, so
                     ' every profile row in this CSV carries the same key. A literal placeholder is
                     ' sent when the reader has none, so the column is never empty.
@@ -240,14 +240,14 @@ Partial Public Module modXpressEntry
                     If String.IsNullOrEmpty(sTemp) Then
                         sTemp = "DEFAULT_KEY_HERE"
                     End If
-                    sRval.Append(sTemp & ",")
+                    sRval.Append(CsvTextForReaderProfile(sTemp) & ",")
 
                     ' Both keys are passed through EncryptMifareKey together with this reader's
                     ' data. The output therefore belongs to iReaderID and should not be reused for
                     ' another reader.
                     sRval.Append(EncryptMifareKey(reader, NullToString(r("mifare_key_a"))) & ",")
                     sRval.Append(EncryptMifareKey(reader, NullToString(r("mifare_key_b"))) & ",")
-                    sRval.Append(NullToString(r("mifare_settings")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("mifare_settings")) & ",")
                     sRval.Append(r("show_search_users") & ",")
                     sRval.Append(r("update_lists_on_double_click") & ",")
                     ' NULL defaults differ by column. These minute and interval fields use 0,
@@ -259,7 +259,7 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToInteger(r("wipe_handheld_mins"), 0) & ",")
                     sRval.Append(NullToBoolean(r("send_xpe_to_xpress_freedom")) & ",")
 
-                    sRval.Append(NullToString(r("allow_expiration_dates_in_format")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("allow_expiration_dates_in_format")) & ",")
                     sRval.Append(NullToBoolean(r("need_pass_set_door")) & ",")
                     sRval.Append(NullToBoolean(r("need_pass_occupancy")) & ",")
                     sRval.Append(NullToBoolean(r("need_pass_activity")) & ",")
@@ -270,16 +270,16 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToBoolean(r("need_pass_set_zone")) & ",")
                     sRval.Append(NullToBoolean(r("need_pass_freedom")) & ",")
                     sRval.Append(NullToBoolean(r("need_pass_search_users")) & ",")
-                    sRval.Append(NullToString(r("pass_set_door")) & ",")
-                    sRval.Append(NullToString(r("pass_occupancy")) & ",")
-                    sRval.Append(NullToString(r("pass_activity")) & ",")
-                    sRval.Append(NullToString(r("pass_entry_exit")) & ",")
-                    sRval.Append(NullToString(r("pass_muster")) & ",")
-                    sRval.Append(NullToString(r("pass_verification")) & ",")
-                    sRval.Append(NullToString(r("pass_enroll")) & ",")
-                    sRval.Append(NullToString(r("pass_set_zone")) & ",")
-                    sRval.Append(NullToString(r("pass_freedom")) & ",")
-                    sRval.Append(NullToString(r("pass_search_users")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_set_door")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_occupancy")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_activity")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_entry_exit")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_muster")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_verification")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_enroll")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_set_zone")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_freedom")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("pass_search_users")) & ",")
                     ' NULL RFID tuning values are sent as -1. The fractional ones go through
                     ' FormatDoubleForReaderProfile instead of NullToInteger so that they are not
                     ' truncated to whole numbers.
@@ -300,17 +300,17 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToInteger(r("minimum_seconds_between_activities"), -1) & ",")
                     sRval.Append(NullToInteger(r("trend_evaluation_method"), -1) & ",")
                     sRval.Append(FormatDoubleForReaderProfile(r("difference_required_to_process")) & ",")
-                    sRval.Append(NullToString(r("override_intervals")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("override_intervals")) & ",")
                     sRval.Append(FormatDoubleForReaderProfile(r("rfid_same_side_entry_check_under")) & ",")
                     sRval.Append(FormatDoubleForReaderProfile(r("rfid_outside_scans_to_average_for_same_side")) & ",")
                     sRval.Append(NullToInteger(r("event_duration_hours"), -1) & ",")
-                    sRval.Append(NullToString(r("event_error_message")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("event_error_message")) & ",")
                     sRval.Append(NullToBoolean(r("require_scan_for_badges")) & ",")
-                    sRval.Append(NullToString(r("culture_code")) & ",")
-                    sRval.Append(NullToString(r("status_access_granted_entry")) & ",")
-                    sRval.Append(NullToString(r("status_access_granted_exit")) & ",")
-                    sRval.Append(NullToString(r("status_access_denied")) & ",")
-                    sRval.Append(NullToString(r("status_user_not_found")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("culture_code")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_access_granted_entry")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_access_granted_exit")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_access_denied")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_user_not_found")) & ",")
 
                     ' The site id comes from mustering_group_id but is written to the
                     ' muster_site_id column. A NULL becomes -1, and both muster lookups below then
@@ -363,7 +363,7 @@ Partial Public Module modXpressEntry
                     ' monitored zones it is "zone_end_id=12&zone_list=-1". If GetFieldFromDB finds
                     ' no row, zone_end_id falls back to "-1".
                     sRval.Append("zone_end_id=" & sMusterEndId & "&zone_list=" & sSiteEndID & ",")
-                    sRval.Append(sSiteName & ",")
+                    sRval.Append(CsvTextForReaderProfile(sSiteName) & ",")
                     sRval.Append(iSiteID & ",")
 
                     sRval.Append(NullToBoolean(r("enable_idscan_dotnet")) & ",")
@@ -377,8 +377,8 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToBoolean(r("allow_users_to_trust_certificates")) & ",")
                     sRval.Append(NullToInteger(r("fp_max_retries"), 0) & ",")
                     sRval.Append(NullToBoolean(r("parse_identiv_card_number")) & ",")
-                    sRval.Append(NullToString(r("identiv_formats")) & ",")
-                    sRval.Append(NullToString(r("barcode_lookup_field")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("identiv_formats")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("barcode_lookup_field")) & ",")
                     sRval.Append(NullToBoolean(r("display_employee_no_instead")) & ",")
                     sRval.Append(NullToBoolean(r("require_biometric_on_exit")) & ",")
                     sRval.Append(NullToBoolean(r("allow_search_of_invalid_badge")) & ",")
@@ -395,15 +395,15 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToBoolean(r("enable_grabba")) & ",")
                     sRval.Append(NullToBoolean(r("use_ocr_scan")) & ",")
                     sRval.Append(r("ocr_read_single_line") & ",")
-                    sRval.Append(NullToString(r("ocr_character_type_regex")) & ",")
-                    sRval.Append(NullToString(r("barcode_regex")) & ",")
-                    sRval.Append(NullToString(r("barcode_prefix")) & ",")
-                    sRval.Append(NullToString(r("barcode_postfix")) & ",")
-                    sRval.Append(NullToString(r("ocr_prefix")) & ",")
-                    sRval.Append(NullToString(r("ocr_postfix")) & ",")
-                    sRval.Append(NullToString(r("form_fields_displayed")) & ",")
-                    sRval.Append(NullToString(r("form_field_title")) & ",")
-                    sRval.Append(NullToString(r("reader_validation_sounds")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("ocr_character_type_regex")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("barcode_regex")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("barcode_prefix")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("barcode_postfix")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("ocr_prefix")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("ocr_postfix")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("form_fields_displayed")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("form_field_title")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("reader_validation_sounds")) & ",")
                     sRval.Append(NullToInteger(r("reauthentication_time"), 0) & ",")
                     sRval.Append(NullToBoolean(r("activity_on_guard_log_in_out")) & ",")
                     sRval.Append(NullToBoolean(r("disable_exit_mode")) & ",")
@@ -411,7 +411,7 @@ Partial Public Module modXpressEntry
                     sRval.Append(NullToBoolean(r("enable_form_field_on_exit")) & ",")
                     sRval.Append(NullToBoolean(r("enable_multi_user_entry_exit")) & ",")
                     sRval.Append(NullToBoolean(r("show_and_sort_by_last_reader_scan")) & ",")
-                    sRval.Append(NullToString(r("custom_badge_layouts")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_badge_layouts")) & ",")
                     sRval.Append(Base64ForReaderProfile(NullToString(r("muster_custom_list_sql"))) & ",")
                     sRval.Append(Base64ForReaderProfile(NullToString(r("muster_custom_display_sql"))) & ",")
                     ' The timestamp format comes from server-wide settings rather than the
@@ -422,23 +422,23 @@ Partial Public Module modXpressEntry
                     ' column sends the same flag so the reader knows which one it got.
                     sRval.Append(IIf(g_Settings.WebSocketSSL, g_Settings.ServerSSLPort, g_Settings.ServerPort) & ",")
                     sRval.Append(NullToBoolean(g_Settings.WebSocketSSL) & ",")
-                    sRval.Append(NullToString(r("muster_custom_list_alignment")) & ",")
-                    sRval.Append(NullToString(r("muster_custom_list_size")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("muster_custom_list_alignment")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("muster_custom_list_size")) & ",")
                     sRval.Append(NullToBoolean(r("sync_device_time_to_server")) & ",")
-                    sRval.Append(NullToString(r("custom_access_granted_sound")) & ",")
-                    sRval.Append(NullToString(r("custom_access_denied_sound")) & ",")
-                    sRval.Append(NullToString(r("custom_user_not_found_sound")) & ",")
-                    sRval.Append(NullToString(r("custom_exit_granted_sound")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_access_granted_sound")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_access_denied_sound")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_user_not_found_sound")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("custom_exit_granted_sound")) & ",")
                     sRval.Append(NullToBoolean(r("enable_validation_tts")) & ",")
                     sRval.Append(NullToInteger(r("soft_anti_passback_interval"), 0) & ",")
                     sRval.Append(NullToBoolean(r("soft_anti_passback_enabled")) & ",")
-                    sRval.Append(NullToString(r("status_anti_passback")) & ",")
-                    sRval.Append(NullToString(r("status_soft_anti_passback")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_anti_passback")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("status_soft_anti_passback")) & ",")
                     sRval.Append(NullToBoolean(r("enable_multi_user_temperature_scan")) & ",")
                     sRval.Append(NullToBoolean(r("enable_external_devices_setup")) & ",")
                     sRval.Append(NullToInteger(r("disable_form_field_prompt_hours"), -1) & ",")
-                    sRval.Append(NullToString(r("check_date_message")) & ",")
-                    sRval.Append(NullToString(r("check_date_field")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("check_date_message")) & ",")
+                    sRval.Append(CsvTextForReaderProfile(r("check_date_field")) & ",")
                     sRval.Append(NullToBoolean(r("prompt_form_field_once_daily")) & ",")
 
                     ' A stored json_settings value wins. The JSON is only rebuilt from the row
@@ -464,6 +464,14 @@ Partial Public Module modXpressEntry
             BuildReaderProfilesCSV = sRval
         End If
 
+    End Function
+
+    ''' <summary>
+    ''' A text value as one field of the reader profiles CSV, as the other lists send text: commas as ';' and line
+    ''' breaks as the text \r and \n, so the value stays in its column and its row on one line.
+    ''' </summary>
+    Private Function CsvTextForReaderProfile(o As Object) As String
+        Return NullToString(o).Replace(",", ";").Replace(vbCr, "\r").Replace(vbLf, "\n")
     End Function
 
 #End Region
