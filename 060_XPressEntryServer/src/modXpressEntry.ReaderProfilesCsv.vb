@@ -94,7 +94,7 @@ Partial Public Module modXpressEntry
                 iNumRecords += 1
 
                 sb.Append(dr("id") & ",")
-                sb.Append(dr("name") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("name")) & ",")
                 sb.Append(dr("allow_user_set_manway") & ",")
                 sb.Append(dr("set_manway_from_tags") & ",")
                 sb.Append(dr("inactivity_time") & ",")
@@ -105,21 +105,21 @@ Partial Public Module modXpressEntry
                 sb.Append(iDataUpdateFreq & ",")
                 sb.Append(FormatDoubleForReaderProfile(dr("data_update_freq")) & ",")
 
-                sb.Append(dr("startup_mode") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("startup_mode")) & ",")
                 sb.Append(dr("check_wireless") & ",")
                 sb.Append(dr("check_power_status") & ",")
                 sb.Append(dr("disable_when_not_connected") & ",")
                 sb.Append(dr("display_images") & ",")
                 sb.Append(dr("report_non_employee_badges") & ",")
                 sb.Append(dr("report_non_employee_badge_action") & ",")
-                sb.Append(dr("default_facility_code") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("default_facility_code")) & ",")
                 sb.Append(dr("use_logo_file") & ",")
                 sb.Append(dr("logo_height") & ",")
                 sb.Append(dr("enable_quitting") & ",")
                 sb.Append(dr("enable_musters") & ",")
                 sb.Append(dr("disable_server_comms") & ",")
                 sb.Append(dr("disable_login") & ",")
-                sb.Append(dr("result_display_time") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("result_display_time")) & ",")
                 sb.Append(dr("freedom_access") & ",")
                 sb.Append(dr("activity_view") & ",")
                 sb.Append(dr("occupancy_view") & ",")
@@ -127,7 +127,7 @@ Partial Public Module modXpressEntry
                 'REMOVED
                 sb.Append("8080" & ",")
 
-                sb.Append(dr("default_wiegand_format") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("default_wiegand_format")) & ",")
                 sb.Append(dr("enable_enrollment") & ",")
                 sb.Append(dr("enrollment_only") & ",")
                 sb.Append(dr("use_timekeeping") & ",")
@@ -157,7 +157,7 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("use_fp_for_verify") & ",")
                 sb.Append(dr("use_fp_for_enroll") & ",")
                 sb.Append(dr("use_barcode") & ",")
-                sb.Append(dr("setup_password") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("setup_password")) & ",")
 
                 sb.Append(dr("use_iclass_reader") & ",")
                 sb.Append(dr("use_pcsc_fascn_reader") & ",")
@@ -187,8 +187,8 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToInteger(dr("bio_credential_index"), -1) & ",")
                 ' ToString turns DBNull into an empty string, so a missing key leaves an empty
                 ' column in place.
-                sb.Append(dr("bio_read_key").ToString & ",") 'Keep the commas directly after to handle if they're empty.
-                sb.Append(dr("bio_write_key").ToString & ",") 'Keep the commas directly after to handle if they're empty.
+                sb.Append(CsvTextForReaderProfile(dr("bio_read_key")) & ",") 'Keep the commas directly after to handle if they're empty.
+                sb.Append(CsvTextForReaderProfile(dr("bio_write_key")) & ",") 'Keep the commas directly after to handle if they're empty.
                 sb.Append(NullToInteger(dr("bio_starting_page"), -1) & ",")
                 sb.Append(NullToInteger(dr("bio_application_id"), -1) & ",")
                 sb.Append(NullToInteger(dr("bio_number_of_pages"), -1) & ",")
@@ -203,10 +203,10 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("anti_passback_enabled") & ",")
                 sb.Append(dr("anti_passback_ignore_exit") & ",")
                 sb.Append(dr("use_big_keyboard") & ",")
-                sb.Append(dr("manual_search_default") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("manual_search_default")) & ",")
                 sb.Append(dr("use_smartcard") & ",")
                 sb.Append(dr("smartcard_type") & ",")
-                sb.Append(dr("verification_methods") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("verification_methods")) & ",")
                 sb.Append(dr("allow_finishing_muster") & ",")
                 sb.Append(NullToBoolean(dr("muster_enable_missing_search")) & ",")
                 sb.Append(dr("enable_reader_stream") & ",")
@@ -216,10 +216,10 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("custom_display_sql2_enabled") & ",")
                 sb.Append(Base64ForReaderProfile(NullToString(dr("custom_display_sql1"), "")) & ",")
                 sb.Append(Base64ForReaderProfile(NullToString(dr("custom_display_sql2"), "")) & ",")
-                sb.Append(NullToString(dr("custom_colors"), "") & ",")
-                sb.Append(NullToString(dr("invalid_colors"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_colors")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("invalid_colors")) & ",")
                 sb.Append(dr("muster_antipassback") & ",")
-                sb.Append(NullToString(dr("images_storage_location"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("images_storage_location")) & ",")
                 sb.Append(NullToBoolean(dr("search_employee_no_instead_of_badge_no")) & ",")
                 sb.Append(NullToBoolean(dr("lookup_user_by_badge_and_facility")) & ",")
                 sb.Append(dr("activity_photos") & ",")
@@ -228,17 +228,17 @@ Partial Public Module modXpressEntry
                 sb.Append(dr("visitor_name_entry") & ",")
                 sb.Append(dr("destination_entry") & ",")
                 sb.Append(dr("multiple_occupancy") & ",")
-                sb.Append(dr("visitor_badge_types") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("visitor_badge_types")) & ",")
                 ' freedom_key comes from the reader record, not the profile. When it is null or
                 ' empty, a fixed literal is written so the column is never blank.
                 Dim sFreedomKey = datasourceReader.freedom_key
                 If String.IsNullOrEmpty(sFreedomKey) Then sFreedomKey = "PLACEHOLDERKEY16"
-                sb.Append(sFreedomKey & ",")
+                sb.Append(CsvTextForReaderProfile(sFreedomKey) & ",")
                 ' The key columns pass through EncryptMifareKey with the requesting reader's
                 ' record, so the same profile can export differently for different readers.
                 sb.Append(EncryptMifareKey(datasourceReader, NullToString(dr("mifare_key_a"), "")) & ",")
                 sb.Append(EncryptMifareKey(datasourceReader, NullToString(dr("mifare_key_b"), "")) & ",")
-                sb.Append(NullToString(dr("mifare_settings"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("mifare_settings")) & ",")
                 sb.Append(dr("show_search_users") & ",")
                 sb.Append(dr("update_lists_on_double_click") & ",")
                 ' Null intervals in this group are written as 0, not -1, unlike the RFID and
@@ -248,7 +248,7 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToInteger(dr("disable_scan_mins"), 0) & ",")
                 sb.Append(NullToInteger(dr("wipe_handheld_mins"), 0) & ",")
                 sb.Append(NullToBoolean(dr("send_xpe_to_xpress_freedom")) & ",")
-                sb.Append(NullToString(dr("allow_expiration_dates_in_format"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("allow_expiration_dates_in_format")) & ",")
                 sb.Append(NullToBoolean(dr("need_pass_set_door")) & ",")
                 sb.Append(NullToBoolean(dr("need_pass_occupancy")) & ",")
                 sb.Append(NullToBoolean(dr("need_pass_activity")) & ",")
@@ -259,16 +259,16 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToBoolean(dr("need_pass_set_zone")) & ",")
                 sb.Append(NullToBoolean(dr("need_pass_freedom")) & ",")
                 sb.Append(NullToBoolean(dr("need_pass_search_users")) & ",")
-                sb.Append(NullToString(dr("pass_set_door"), "") & ",")
-                sb.Append(NullToString(dr("pass_occupancy"), "") & ",")
-                sb.Append(NullToString(dr("pass_activity"), "") & ",")
-                sb.Append(NullToString(dr("pass_entry_exit"), "") & ",")
-                sb.Append(NullToString(dr("pass_muster"), "") & ",")
-                sb.Append(NullToString(dr("pass_verification"), "") & ",")
-                sb.Append(NullToString(dr("pass_enroll"), "") & ",")
-                sb.Append(NullToString(dr("pass_set_zone"), "") & ",")
-                sb.Append(NullToString(dr("pass_freedom"), "") & ",")
-                sb.Append(NullToString(dr("pass_search_users"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_set_door")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_occupancy")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_activity")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_entry_exit")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_muster")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_verification")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_enroll")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_set_zone")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_freedom")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("pass_search_users")) & ",")
 
                 'RFID Settings
                 sb.Append(NullToInteger(dr("rfid_download_interval"), -1) & ",")
@@ -290,17 +290,17 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToInteger(dr("minimum_seconds_between_activities"), -1) & ",")
                 sb.Append(NullToInteger(dr("trend_evaluation_method"), -1) & ",")
                 sb.Append(FormatDoubleForReaderProfile(dr("difference_required_to_process")) & ",")
-                sb.Append(NullToString(dr("override_intervals"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("override_intervals")) & ",")
                 sb.Append(FormatDoubleForReaderProfile(dr("rfid_same_side_entry_check_under")) & ",")
                 sb.Append(FormatDoubleForReaderProfile(dr("rfid_outside_scans_to_average_for_same_side")) & ",")
                 sb.Append(NullToInteger(dr("event_duration_hours"), -1) & ",")
-                sb.Append(NullToString(dr("event_error_message"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("event_error_message")) & ",")
                 sb.Append(NullToBoolean(dr("require_scan_for_badges")) & ",")
-                sb.Append(NullToString(dr("culture_code"), "") & ",")
-                sb.Append(NullToString(dr("status_access_granted_entry"), "") & ",")
-                sb.Append(NullToString(dr("status_access_granted_exit"), "") & ",")
-                sb.Append(NullToString(dr("status_access_denied"), "") & ",")
-                sb.Append(NullToString(dr("status_user_not_found"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("culture_code")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_access_granted_entry")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_access_granted_exit")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_access_denied")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_user_not_found")) & ",")
 
                 ' The profile's mustering_group_id is exported as muster_site_id. When it is null,
                 ' -1 is used, and the name "" and the zone list "-1" remain unless the site query
@@ -343,7 +343,7 @@ Partial Public Module modXpressEntry
                 ' monitored zones 4 and 9 it reads "zone_end_id=12&zone_list=(4;9)". With no
                 ' monitored zones it reads "zone_list=-1".
                 sb.Append("zone_end_id=" & sZoneEndId & "&zone_list=" & sMusteringMonitoredZones & ",")
-                sb.Append(sMusteringSiteZoneName & ",")
+                sb.Append(CsvTextForReaderProfile(sMusteringSiteZoneName) & ",")
                 sb.Append(iMusteringSiteID & ",")
                 sb.Append(NullToBoolean(dr("enable_idscan_dotnet")) & ",")
                 sb.Append(NullToBoolean(dr("assign_temp_visitor_badges")) & ",")
@@ -356,8 +356,8 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToBoolean(dr("allow_users_to_trust_certificates")) & ",")
                 sb.Append(NullToInteger(dr("fp_max_retries"), 0) & ",")
                 sb.Append(NullToBoolean(dr("parse_identiv_card_number")) & ",")
-                sb.Append(NullToString(dr("identiv_formats"), "") & ",")
-                sb.Append(NullToString(dr("barcode_lookup_field"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("identiv_formats")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("barcode_lookup_field")) & ",")
                 sb.Append(NullToBoolean(dr("display_employee_no_instead")) & ",")
                 sb.Append(NullToBoolean(dr("require_biometric_on_exit")) & ",")
                 sb.Append(NullToBoolean(dr("allow_search_of_invalid_badge")) & ",")
@@ -374,15 +374,15 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToBoolean(dr("enable_grabba")) & ",")
                 sb.Append(NullToBoolean(dr("use_ocr_scan")) & ",")
                 sb.Append(dr("ocr_read_single_line") & ",")
-                sb.Append(NullToString(dr("ocr_character_type_regex"), "") & ",")
-                sb.Append(NullToString(dr("barcode_regex"), "") & ",")
-                sb.Append(NullToString(dr("barcode_prefix"), "") & ",")
-                sb.Append(NullToString(dr("barcode_postfix"), "") & ",")
-                sb.Append(NullToString(dr("ocr_prefix"), "") & ",")
-                sb.Append(NullToString(dr("ocr_postfix"), "") & ",")
-                sb.Append(NullToString(dr("form_fields_displayed"), "") & ",")
-                sb.Append(NullToString(dr("form_field_title"), "") & ",")
-                sb.Append(NullToString(dr("reader_validation_sounds"), "") & ",") 'Do NOT Base64!
+                sb.Append(CsvTextForReaderProfile(dr("ocr_character_type_regex")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("barcode_regex")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("barcode_prefix")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("barcode_postfix")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("ocr_prefix")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("ocr_postfix")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("form_fields_displayed")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("form_field_title")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("reader_validation_sounds")) & ",") 'Do NOT Base64!
                 sb.Append(NullToInteger(dr("reauthentication_time"), 0) & ",")
                 sb.Append(NullToBoolean(dr("activity_on_guard_log_in_out")) & ",")
                 sb.Append(NullToBoolean(dr("disable_exit_mode")) & ",")
@@ -390,7 +390,7 @@ Partial Public Module modXpressEntry
                 sb.Append(NullToBoolean(dr("enable_form_field_on_exit")) & ",")
                 sb.Append(NullToBoolean(dr("enable_multi_user_entry_exit")) & ",")
                 sb.Append(NullToBoolean(dr("show_and_sort_by_last_reader_scan")) & ",")
-                sb.Append(NullToString(dr("custom_badge_layouts"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_badge_layouts")) & ",")
                 sb.Append(Base64ForReaderProfile(NullToString(dr("muster_custom_list_sql"), "")) & ",")
                 sb.Append(Base64ForReaderProfile(NullToString(dr("muster_custom_display_sql"), "")) & ",")
                 sb.Append(Base64ForReaderProfile(NullToString(g_Settings.TimestampDisplayFormat, "")) & ",")
@@ -400,23 +400,23 @@ Partial Public Module modXpressEntry
                 ' This column repeats the same setting that chose the port above, so the two
                 ' columns always agree.
                 sb.Append(NullToBoolean(g_Settings.WebSocketSSL) & ",")
-                sb.Append(NullToString(dr("muster_custom_list_alignment"), "") & ",")
-                sb.Append(NullToString(dr("muster_custom_list_size"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("muster_custom_list_alignment")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("muster_custom_list_size")) & ",")
                 sb.Append(NullToBoolean(dr("sync_device_time_to_server")) & ",")
-                sb.Append(NullToString(dr("custom_access_granted_sound"), "") & ",")
-                sb.Append(NullToString(dr("custom_access_denied_sound"), "") & ",")
-                sb.Append(NullToString(dr("custom_user_not_found_sound"), "") & ",")
-                sb.Append(NullToString(dr("custom_exit_granted_sound"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_access_granted_sound")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_access_denied_sound")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_user_not_found_sound")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("custom_exit_granted_sound")) & ",")
                 sb.Append(NullToBoolean(dr("enable_validation_tts")) & ",")
                 sb.Append(NullToInteger(dr("soft_anti_passback_interval"), 0) & ",")
                 sb.Append(NullToBoolean(dr("soft_anti_passback_enabled")) & ",")
-                sb.Append(NullToString(dr("status_anti_passback"), "") & ",")
-                sb.Append(NullToString(dr("status_soft_anti_passback"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_anti_passback")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("status_soft_anti_passback")) & ",")
                 sb.Append(NullToBoolean(dr("enable_multi_user_temperature_scan")) & ",")
                 sb.Append(NullToBoolean(dr("enable_external_devices_setup")) & ",")
                 sb.Append(NullToInteger(dr("disable_form_field_prompt_hours"), -1) & ",")
-                sb.Append(NullToString(dr("check_date_message"), "") & ",")
-                sb.Append(NullToString(dr("check_date_field"), "") & ",")
+                sb.Append(CsvTextForReaderProfile(dr("check_date_message")) & ",")
+                sb.Append(CsvTextForReaderProfile(dr("check_date_field")) & ",")
                 sb.Append(NullToBoolean(dr("prompt_form_field_once_daily")) & ",")
 
                 ' When json_settings is null or empty, the JSON is built from the row itself
@@ -437,6 +437,14 @@ Partial Public Module modXpressEntry
 
         Return sb
 
+    End Function
+
+    ''' <summary>
+    ''' A text value as one field of the reader profiles CSV, as the other lists send text: commas as ';' and line
+    ''' breaks as the text \r and \n, so the value stays in its column and its row on one line.
+    ''' </summary>
+    Private Function CsvTextForReaderProfile(o As Object) As String
+        Return NullToString(o, "").Replace(",", ";").Replace(vbCr, "\r").Replace(vbLf, "\n")
     End Function
 
   

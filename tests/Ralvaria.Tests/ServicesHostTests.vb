@@ -672,19 +672,21 @@ Public Class ServicesHostTests
     End Sub
 
     ' A reader profile whose name holds a comma and whose refusal message a line break keeps each field in its
-    ' column of the reader profiles CSV: one line per profile, split at its commas.
+    ' column of the reader profiles CSV (the service's and the server's alike): one line per profile, split at its commas.
     <Fact>
     Public Sub ReaderProfilesCsvKeepsTextInItsColumns()
         CreateDatabase("INSERT INTO reader_profiles (id, name, status_access_denied, updated_at) VALUES (3, 'Gate, North', 'Denied' || char(13) || char(10) || 'See the guard', '2026-01-05 08:00:00')")
+        XPressEntryServer.modXpressEntry.g_Settings = New XPressEntryServer.cProgramSettings(modDatabase.GlobalDb())
         Dim sErr As String = ""
-        Dim sb = modXpressEntry.BuildReaderProfilesCSV("2026-01-01", 0, 2, Nothing, Nothing, sErr)
-        Assert.True(sb IsNot Nothing, sErr)
-        Dim saLines = sb.ToString().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-        Dim saHead = saLines(0).Split(","c)
-        Assert.All(saLines, Sub(s) Assert.Equal(saHead.Length, s.Split(","c).Length))
-        Dim saRow = saLines.Single(Function(s) s.StartsWith("3,")).Split(","c)
-        Assert.Equal("Gate; North", saRow(Array.IndexOf(saHead, "name")))
-        Assert.Equal("Denied\r\nSee the guard", saRow(Array.IndexOf(saHead, "status_access_denied")))
+        For Each sb In {modXpressEntry.BuildReaderProfilesCSV("2026-01-01", 0, 2, Nothing, Nothing, sErr), XPressEntryServer.modXpressEntry.BuildReaderProfilesCSV("2026-01-01", 0, 2, Nothing, Nothing, sErr)}
+            Assert.True(sb IsNot Nothing, sErr)
+            Dim saLines = sb.ToString().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim saHead = saLines(0).Split(","c)
+            Assert.All(saLines, Sub(s) Assert.Equal(saHead.Length, s.Split(","c).Length))
+            Dim saRow = saLines.Single(Function(s) s.StartsWith("3,")).Split(","c)
+            Assert.Equal("Gate; North", saRow(Array.IndexOf(saHead, "name")))
+            Assert.Equal("Denied\r\nSee the guard", saRow(Array.IndexOf(saHead, "status_access_denied")))
+        Next
     End Sub
 
 End Class
