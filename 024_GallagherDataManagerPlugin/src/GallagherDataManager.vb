@@ -1445,10 +1445,10 @@ Public Class GallagherDataManager
 
                     If updateMainData Then
                         newUsers.Add(newUser)
-                        ' A new user is raised at once and the user map is reloaded. Its cards and
-                        ' memberships further down in this same change need its local id from
-                        ' htUsers.
-                        If newUsers.Count > 0 AndAlso sType = "add" Then
+                        ' A new or changed user is raised at once and the user map is reloaded. Its
+                        ' cards and memberships further down in this same change need its local id
+                        ' from htUsers.
+                        If newUsers.Count > 0 Then
                             RaiseUsersUpdated(newUsers)
                             newUsers.Clear()
                             htUsers = GetTableMappingsIntoHashTable(LISTS.users.ToString, m_sExternalIDField,

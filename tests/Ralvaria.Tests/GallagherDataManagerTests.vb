@@ -91,7 +91,8 @@ Public Class GallagherDataManagerTests
     End Sub
 
     ' The activity pull reads the cardholder change feed from where it stopped: a cardholder added since comes with its
-    ' card; the occupancy feed puts a cardholder whose entry event it reads into the event's zone.
+    ' card, a renamed one takes the new name; the occupancy feed puts a cardholder whose entry event it reads into the
+    ' event's zone.
     <Fact>
     Public Sub ChangeAndOccupancyFeedsBringNewCardholdersAndTheirZones()
         Dim host = StartHost(PORT + 5)
@@ -104,10 +105,12 @@ Public Class GallagherDataManagerTests
             SyncLock host.Store
                 CType(host.Store("cardholder_changes"), JArray).Add(JObject.Parse("{'type': 'add', 'item': {'href': '{base}/cardholders/103'}, 'newValues': {'firstName': 'Grace', 'lastName': 'Hopper', " &
                                                                                   "'cards': [{'href': '{base}/cardholders/103/cards/c3', 'number': '1003', 'status': {'type': 'active'}}]}}".Replace("{base}", "https://localhost:" & (PORT + 5) & "/api")))
+                CType(host.Store("cardholder_changes"), JArray).Add(JObject.Parse("{'type': 'update', 'item': {'href': 'https://localhost:" & (PORT + 5) & "/api/cardholders/101'}, 'newValues': {'firstName': 'Augusta'}}"))
                 CType(host.Store("events"), JArray).Add(JObject.Parse("{'type': {'id': '20001'}, 'time': '2026-03-02T08:00:00', 'cardholder': {'id': '102'}, 'entryAccessZone': {'id': '302'}}"))
             End SyncLock
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
             Assert.Equal("1003 Grace Hopper", CStr(Rows("SELECT b.badge_no || ' ' || u.first_name || ' ' || u.last_name FROM badges b JOIN users u ON u.id = b.user_id WHERE u.external_id = '103'").Rows(0)(0)))
+            Assert.Equal("Augusta Lovelace", CStr(Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id = '101'").Rows(0)(0)))
             Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
             Assert.Equal("Plant", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = '102'").Rows(0)(0)))
         Finally
