@@ -698,7 +698,7 @@ namespace CyvaRo {
             PictureData pictureData = new PictureData();
 
             pictureData.external_id = GetExternalIDPrefix() + CYVELIN_PREFIX_BADGE + badge[ "id" ].ToString();
-            string data = badge[ "photoContent" ].ToString().Replace( '\\', '\0' );
+            string data = badge[ "photoContent" ].ToString().Replace( "\\", "" );
             pictureData.picture = Convert.FromBase64String( data );
             newPictures.Add( pictureData );
             return newPictures;

@@ -41,10 +41,12 @@ Public Class CyvaRoTests
         Try
             Dim guid As Guid
             Dim edm = StartDataManager(DATAMANAGER_TYPE.CYVELIN, Settings(22920), guid)
+            ' Alan's photo comes with its slashes escaped ("\/"): the backslashes are dropped before it is decoded.
+            host.Store("badges")(1)("photoContent") = host.Store("badges")(0)("photoContent").ToString().Replace("/", "\/")
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("B_1 Ada Lovelace;B_2 Alan Turing;P_9 Grace Hopper", Joined("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL ORDER BY 1"))
             Assert.Equal("5001 B_1 ;5002 B_2 DISABLED;P9009 P_9 ", Joined("SELECT b.badge_no || ' ' || u.external_id || ' ' || IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY 1"))
-            Assert.Equal("B_1", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id"))
+            Assert.Equal("B_1;B_2", Joined("SELECT u.external_id FROM pictures p JOIN users u ON u.picture_id = p.id ORDER BY 1"))
             Assert.Equal("Gate A - 11 101;Gate B - 12 102", Joined("SELECT d.name || ' ' || r.external_id FROM doors d JOIN readers r ON r.id = d.external_entry_reader_id ORDER BY 1"))
             Assert.Equal("B_1 Group 11;B_1 Group 12;B_2 Group 12;P_9 Group 11", Joined("SELECT u.external_id || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1"))
             Assert.Equal("Group 11 101 Day shift;Group 12 102 Day shift", Joined("SELECT g.name || ' ' || r.external_id || ' ' || t.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1"))
