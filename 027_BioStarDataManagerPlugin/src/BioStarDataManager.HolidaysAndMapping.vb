@@ -696,7 +696,7 @@ Partial Public Class BioStarDataManager
                     Dim currentholiday = New HolidayData()
                     Dim jt = CType(jToken(k), Newtonsoft.Json.Linq.JObject)
                     currentholiday.start_date = NullToDate(jt("start_date"))
-                    currentholiday.end_date = NullToDate(jt("start_date"))
+                    currentholiday.end_date = NullToDate(jt("end_date"), currentholiday.start_date)
                     If NullToBoolean(jt("repeat_interval")) Then
                         currentholiday.repeat_yearly = True
                     Else

@@ -52,6 +52,8 @@ Public Class BioStarDataManagerTests
     Public Sub FullSyncBringsUsersBadgesPicturesGroupsAndDoorsIntoTheProgramDatabaseAndActivityReachesTheBioStarDatabase()
         Dim host = StartStandIn(22910)
         CType(host.Store("cards"), JArray).Add(JObject.Parse("{""id"": ""13"", ""card_id"": ""7004"", ""display_card_id"": ""12-7004"", ""card_type"": {""id"": ""9"", ""name"": ""Mobile""}, ""is_assigned"": ""false""}"))
+        ' A holiday over New Year's Eve and Day keeps both days; the seed's, given by its start alone, ends where it starts.
+        CType(host.Store("holiday_groups")(0)("holidays"), JArray).Add(JObject.Parse("{""id"": ""2"", ""start_date"": ""2026-12-31T00:00:00"", ""end_date"": ""2027-01-01T00:00:00"", ""repeat_interval"": 0}"))
         Dim db As New cBioStarDatabase
         Try
             db.Start(22950)
@@ -68,6 +70,7 @@ Public Class BioStarDataManagerTests
             Assert.Equal("Staff BS_541531001;Staff BS_541531002;Staff BS_541531003;Stores BS_541531003", Joined("SELECT g.name || ' ' || r.external_id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1"))
             Assert.Equal("Always", Joined("SELECT name FROM timezones WHERE external_id = 'BS_1'"))
             Assert.Equal("BS_1_0_1 Always", Joined("SELECT i.external_id || ' ' || t.name FROM timezone_intervals i JOIN timezones t ON t.id = i.timezone_id"))
+            Assert.Equal("Public_0 0;Public_1 1", Joined("SELECT name || ' ' || CAST(julianday(end_date) - julianday(start_date) AS INTEGER) FROM holidays WHERE external_id IS NOT NULL ORDER BY 1"))
 
             ' Ada badges in at the front door, whose far side the program maps to zone 7: its entry reader logs it.
             Dim dr = Rows("SELECT d.id, u.id AS user_id, b.id AS badge_id FROM doors d, users u JOIN badges b ON b.user_id = u.id WHERE d.external_id = 'BS_1' AND u.external_id = 'BS_1'").Rows(0)
