@@ -65,8 +65,8 @@ Partial Public Class OnGuardDataManager
 
 			If m_bUseOpenAccess Then
 				' The sync is marked failure-free before reading and is cleared when no badge
-				' pages come back. ApplyOpenAccessBadgeChanges then skips user mapping and
-				' deletion detection for that empty result.
+				' pages come back or a page cannot be read. ApplyOpenAccessBadgeChanges then skips
+				' user mapping and deletion detection for that empty or partial result.
 				Me.setNoSyncFailures(syncType, True)
 
 				Dim sbAccessParameters As StringBuilder = New StringBuilder()
@@ -144,6 +144,7 @@ Partial Public Class OnGuardDataManager
 
 		Catch ex As Exception
 			RaiseLoggedEvent("UpdateBadges Exception: " & GetExceptionText(ex, 25), Logging.LOG_TYPE.ERROR)
+			Me.setNoSyncFailures(syncType, False)
 		Finally
 			If Not connTempTables Is Nothing Then
 				If connTempTables.State = ConnectionState.Open Then

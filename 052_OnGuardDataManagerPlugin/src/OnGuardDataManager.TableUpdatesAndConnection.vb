@@ -373,8 +373,11 @@ Partial Public Class OnGuardDataManager
             If m_bUseOpenAccess Then
                 Dim lstBadgeData As List(Of BaseData) = Nothing
                 Dim dictBadgeIdsUserIDs As Hashtable = New Hashtable()
+                Dim bBadgesRead As Boolean = False
                 If bReturn Then
                     lstBadgeData = GetBadgesForUpdateOpenAccess(SyncTypes.FullSync, dictBadgeIdsUserIDs)
+                    ' UpdateUsers sets the flag again for its own read, so the badge read's flag is kept here.
+                    bBadgesRead = GetNoSyncFailures(SyncTypes.FullSync)
                 End If
 
                 Dim bAnyData As Boolean = (lstBadgeData IsNot Nothing AndAlso lstBadgeData.Count > 0)
@@ -388,6 +391,7 @@ Partial Public Class OnGuardDataManager
                 If bAnyData And bReturn Then
                     'apply the badge changes that were mapped to deleted users
                     'This needs to be done after the users are assigned and after deleted users are deleted
+                    If Not bBadgesRead Then setNoSyncFailures(SyncTypes.FullSync, False)
                     bReturn = ApplyOpenAccessBadgeChanges(SyncTypes.FullSync, lstBadgeData)
                 End If
             Else

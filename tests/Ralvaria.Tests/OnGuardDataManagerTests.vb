@@ -83,6 +83,13 @@ Public Class OnGuardDataManagerTests
             Dim ev = host.Store("executed_methods")(0)
             Assert.Equal({"SendIncomingEvent", "Panel 1", "Front", "1001", "True"},
                          {CStr(ev("method_name")), CStr(ev("in_parameter_value_map")("Source")), CStr(ev("in_parameter_value_map")("Device")), CStr(ev("in_parameter_value_map")("BadgeID")), CStr(ev("in_parameter_value_map")("IsAccessGrant"))})
+
+            ' Alan's badge now comes without its DEACTIVATE, and the badge read stops there: the full sync and the badge list's
+            ' own sync say so, and neither takes the badge that was not read for one deleted on the host.
+            CType(host.Store("instances")("Lnl_Badge")(1), JObject).Remove("DEACTIVATE")
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.False(edm.GetInternalDM(guid).UpdateSingleTable(Nothing, DataManagerBase.modDataManagerEnums.LISTS.BADGE_TYPES, False, sErr))
+            Assert.Equal(2, Rows("SELECT id FROM badges WHERE deleted_at IS NULL").Rows.Count)
         Finally
             host.Stop()
         End Try
