@@ -461,6 +461,8 @@ Public Class cExternalDataManager
                 trans.Commit()
             End If
         Catch ex As Exception
+            bSuccess = False
+            sErr = ex.Message
         Finally
             If trans IsNot Nothing Then
                 trans.Dispose()
@@ -475,7 +477,7 @@ Public Class cExternalDataManager
         End Try
 
         ' Listeners hear of changes only when at least one row was added or changed. Mapping
-        ' failures are logged instead.
+        ' and database failures are logged instead.
         If bSuccess Then
             If lstAdds.Count > 0 Then
                 'There might be multiple outside added for different muster sites, so we are sending the MAPPED not the non-adds (which are just going to be ignored)

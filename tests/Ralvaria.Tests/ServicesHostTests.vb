@@ -543,11 +543,19 @@ Public Class ServicesHostTests
     Public Sub PluginLogLineReachesTheHostOnce()
         CreateDatabase()
         Dim g = Guid.NewGuid()
-        Dim edm As New cExternalDataManager(modDatabase.GlobalDb(), New List(Of Hashtable) From {New Hashtable From {{"dm_guid", g}, {"data_manager_type", CInt(DATAMANAGER_TYPE.SAMPLE)}, {"enable_data_manager", True}}}, Nothing, 0, 0)
+        Dim edm As New cExternalDataManager(modDatabase.GlobalDb(modDatabase.g_sConn & ";Default Timeout=1"), New List(Of Hashtable) From {New Hashtable From {{"dm_guid", g}, {"data_manager_type", CInt(DATAMANAGER_TYPE.SAMPLE)}, {"enable_data_manager", True}}}, Nothing, 0, 0)
         Dim lst As New List(Of String)
         AddHandler edm.LoggedEvent, Sub(dg, s, l) lst.Add(s)
         DirectCast(edm.GetInternalDM(g), cBaseDataManager).RaiseLoggedEvent("Sample reached", Ralvaria.Utilities.Logging.LOG_TYPE.INFORMATION)
         Assert.Equal({"Sample reached"}, lst)
+
+        ' A last-zone update that the database refuses, held by another writer past the host's one-second wait, is logged as an error.
+        Using connOther = modDatabase.NewDBConnection(modDatabase.g_sConn, modDatabase.DB_TYPES.SQLITE)
+            connOther.Open()
+            modDatabase.ExecuteNonQuery("BEGIN EXCLUSIVE", "", connOther, Nothing)
+            DirectCast(edm.GetInternalDM(g), cBaseDataManager).RaiseUsersLastZoneUpdated(New List(Of Ralvaria.Models.BaseData) From {New Ralvaria.Models.UserLastZoneData() With {.id = 5, .current_zone_id = 6}})
+        End Using
+        Assert.Contains(lst, Function(s) s.StartsWith("Error during Users Last Zone Mapping"))
     End Sub
 
     ' A panic alarm saved while a data manager runs is queued for it as an alarm activity.
