@@ -267,6 +267,8 @@ Public Class VerkadaDataManager
                         Dim act As Ralvaria.Models.ActivityData = MapActivityData(jobj, htUsers, htBadges, dt)
                         If act IsNot Nothing Then
                             lstActivities.Add(act)
+                        Else
+                            Continue For
                         End If
 
                         Dim downlddate = New DateTimeOffset(act.timestamp)

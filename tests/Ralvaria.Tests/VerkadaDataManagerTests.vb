@@ -175,6 +175,9 @@ Public Class VerkadaDataManagerTests
             If p <> "" Then ht("id_prefix") = p.TrimEnd("_"c)
             Dim edm = StartDataManager(DATAMANAGER_TYPE.VERKADA, ht, guid)
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+            ' An earlier event that cannot be mapped (the facility part of its input value is no number) holds back none of the others.
+            CType(host.Store("events"), JArray).Insert(0, JObject.Parse("{""timestamp"":""" & DateTime.UtcNow.AddMinutes(-6).ToString("o") & """,""event_type"":""door_keycard_entered_accepted"",
+                ""event_info"":{""entityId"":""d2"",""userId"":""u2"",""accepted"":true,""inputValue"":""HID|1002""}}"))
             Assert.True(edm.RunSyncNow(guid, SyncType.DMActivitySync))
             Dim dt = Rows("SELECT a.entry_granted, u.external_id, r.external_id AS reader, b.badge_no FROM badge_activities a JOIN users u ON u.id = a.user_id LEFT JOIN readers r ON r.id = a.reader_id LEFT JOIN badges b ON b.id = a.badge_id")
             Assert.Equal(1, dt.Rows.Count)
