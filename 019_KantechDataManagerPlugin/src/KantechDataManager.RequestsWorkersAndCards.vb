@@ -417,7 +417,7 @@ Partial Public Class KantechDataManager
         Catch ex As Exception
 
         End Try
-        Return CInt(bSuccess)
+        Return If(bSuccess, 1, -1)
     End Function
     ''' <summary>
     ''' Zero and negative values, including the -1 callers preset, count as valid.

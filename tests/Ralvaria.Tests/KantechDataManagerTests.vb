@@ -241,6 +241,8 @@ Public Class KantechDataManagerTests
             ht("dm_guid") = guid
             dm.SetSettings(ht, modDatabase.GlobalDb())
             Assert.Equal(2, dm.GetGenericAPIData("sites").Count)
+            ' A card push that the service takes reports 1, not the -1 of a failed session.
+            Assert.Equal(1, CInt(CObj(dm).PushAllCards("")))
             host.Store.@password = "other"
             Dim sErr = ""
             Assert.Null(dm.GetGenericAPIData("sites", sErr))
