@@ -285,6 +285,7 @@ Public Class RS2RestDataManager : Inherits cBaseDataManager
         Dim bSuccess As Boolean = True
         Dim lstMainActivities As New List(Of BaseData)
         Dim iLastEventID As Integer = -1
+        If jsonResponse Is Nothing Then Return False
 
         Dim jrMainQuery As JArray = JArray.Parse(jsonResponse("Messages").ToString)
 

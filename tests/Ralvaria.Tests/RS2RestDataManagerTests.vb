@@ -141,6 +141,9 @@ Public Class RS2RestDataManagerTests
             Assert.Equal("1002 RR_H2 RR_R2 41", CStr(Assert.Single(Rows("SELECT b.badge_no || ' ' || u.external_id || ' ' || r.external_id || ' ' || a.external_data FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id").Rows.Cast(Of DataRow)())(0)))
             Assert.True(edm.RunSyncNow(guid, SyncType.OccupancySync))
             Assert.Equal("Lab", CStr(Rows("SELECT z.name FROM user_occupancy o JOIN users u ON u.id = o.id JOIN zones z ON z.id = o.current_zone_id WHERE u.external_id = 'RR_H1'").Rows(0)(0)))
+            ' A message pull that the host refuses is a failed pull.
+            host.Store("public_key") = "pk-2"
+            Assert.False(edm.GetInternalDM(guid).UpdateActivities(Nothing))
         Finally
             host.Stop()
         End Try
