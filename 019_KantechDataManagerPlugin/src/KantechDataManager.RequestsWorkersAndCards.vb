@@ -409,10 +409,11 @@ Partial Public Class KantechDataManager
 
             Try
                 If xmlAddCard.Nodes.First.ToString <> "OK" Then
-
+                    bSuccess = False
                 End If
 
             Catch ex As Exception
+                bSuccess = False
             End Try
         Catch ex As Exception
 

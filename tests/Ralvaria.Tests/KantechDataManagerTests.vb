@@ -251,6 +251,8 @@ Public Class KantechDataManagerTests
             host.Stop()
         End Try
         Assert.Null(dm.GetGenericAPIData("sites"))
+        ' A card push that does not reach the service fails.
+        Assert.Equal(-1, CInt(CObj(dm).PushAllCards("")))
     End Sub
 
 End Class
