@@ -712,8 +712,7 @@ Public Class GalaxyRestDataManager
       Dim sErr As String = ""
 
       Dim bSuccess As Boolean = GetStatus(sErr)
-      ' getAllClusters gives an empty table, not Nothing, on failure. The cluster steps then
-      ' succeed with empty lists, which still go to GetDeletedRecords.
+      ' getAllClusters gives Nothing on failure. The cluster steps then fail before any removal.
       Dim htAllClusters As New Hashtable()
       htAllClusters = getAllClusters()
 
@@ -2740,7 +2739,7 @@ Public Class GalaxyRestDataManager
 
    ''' <summary>
    ''' Maps cluster name to cluster id. A repeated name keeps only the last cluster. A failed call
-   ''' gives an empty table.
+   ''' gives Nothing, which fails the cluster steps.
    ''' </summary>
    Private Function getAllClusters() As Hashtable
       Dim apiParams As New Dictionary(Of String, Object)
@@ -2755,6 +2754,8 @@ Public Class GalaxyRestDataManager
 
             oHash(NullToString(clusterName, "")) = NullToString(clusterid, "")
          Next
+      Else
+         oHash = Nothing
       End If
       Return oHash
    End Function

@@ -5,13 +5,14 @@
 ' door/getactivitiespage (paged, from a date), POST door/ralvariaevent (kept as an activity) and POST
 ' person/setcarddisabledstatus. It answers from its store: {"users", "clusters", "customers",
 ' "card_formats", "areas", "access_groups", "doors", "schedules", "special_dates", "people", "activities"}, the
-' per-cluster lists keyed by LoopClusterID; given as a JSON seed file or object.
+' per-cluster lists keyed by LoopClusterID; given as a JSON seed file or object. A route put in Failing answers 500.
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
 Public Class cGalaxyRestStandIn
     Inherits cStandInHttpListener
     Private m_lstTokens As New List(Of String)
+    Public ReadOnly Failing As New List(Of String)
 
     Public Sub New(store As JObject)
         MyBase.New(store, True)
@@ -34,6 +35,7 @@ Public Class cGalaxyRestStandIn
     Protected Overrides Function Answer(req As HttpListenerRequest, resp As HttpListenerResponse, sBody As String, ByRef iStatus As Integer) As Object
         Dim body = If(sBody = "", Nothing, JToken.Parse(sBody))
         Dim sPath = req.Url.AbsolutePath.TrimEnd("/"c).ToLower()
+        If Failing.Contains(sPath) Then Return Message(iStatus, 500, "Internal server error")
         If sPath = "/api/user/signon" Then
             Dim user = Store("users").FirstOrDefault(Function(u) CStr(u("UserName")) = CStr(body("UserName")) AndAlso CStr(u("Password")) = CStr(body("Password")))
             If user Is Nothing Then Return Message(iStatus, 401, "Invalid user name or password")

@@ -64,6 +64,10 @@ Public Class GalaxyRestDataManagerTests
             Assert.Equal("Main:Staff", Rows("SELECT name FROM groups WHERE external_id = 'GX_1:5'").Rows(0)(0))
             Assert.Equal(2, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id WHERE g.external_id = 'GX_1:5'").Rows.Count)
             Assert.Equal(1, Rows("SELECT gr.id FROM groups_readers gr JOIN readers r ON r.id = gr.reader_id JOIN groups g ON g.id = gr.group_id WHERE r.external_id = 'GX_101' AND g.external_id = 'GX_1:5'").Rows.Count)
+            ' A cluster list that fails after the sign-on fails the sync and removes none of the cluster's groups, zones or schedules.
+            host.Failing.Add("/api/cluster/get")
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal("1 1 1", String.Join(" ", {"groups", "zones", "timezones"}.Select(Function(t) Rows("SELECT id FROM " & t & " WHERE external_id LIKE 'GX_%' AND deleted_at IS NULL").Rows.Count)))
         Finally
             host.Stop()
         End Try
