@@ -1011,7 +1011,7 @@ Public Class GalaxyRestDataManager
                   Dim apiParams As New Dictionary(Of String, Object)
                   apiParams.Add("parameters.userTokenGuid", m_sTokenGuid)
                   apiParams.Add("parameters.loopClusterId", clusterId)
-                  ' A cluster whose call returns Nothing adds no zones but does not fail the step.
+                  ' A cluster whose call returns Nothing fails the step before any removal.
                   Dim jsonArray As JArray = CType(GetGalaxyRestAPIData("/area/getlist", apiParams), JArray)
                   If Not jsonArray Is Nothing Then
                      For Each jobj As JObject In jsonArray
@@ -1020,6 +1020,8 @@ Public Class GalaxyRestDataManager
                            zoneDataList.Add(zoneData)
                         End If
                      Next
+                  Else
+                     Return False
                   End If
                Next
             End If
@@ -1178,6 +1180,8 @@ Public Class GalaxyRestDataManager
                            timezoneDataList.Add(timezoneData)
                         End If
                      Next
+                  Else
+                     Return False
                   End If
                Next
             End If
@@ -1232,6 +1236,8 @@ Public Class GalaxyRestDataManager
                            End If
                         End If
                      Next
+                  Else
+                     Return False
                   End If
                Next
             End If
@@ -1280,7 +1286,7 @@ Public Class GalaxyRestDataManager
                         Next
                      End If
                   Else
-                     bSuccess = False
+                     Return False
                   End If
                Next
             End If

@@ -55,6 +55,7 @@ Public Class GalaxyRestDataManagerTests
             Dim ht = Settings(PORT)
             ht("id_prefix") = "GX"
             Dim edm = StartDataManager(DATAMANAGER_TYPE.GALAXY_REST, ht, guid)
+            CType(host.Store("special_dates"), JArray).Add(JObject.Parse("{""LoopClusterID"":""1"",""DayTypeNumber"":1,""DayTypeName"":""Holiday"",""Title"":""New Year"",""CalendarDate"":""2025-01-01T00:00:00""}"))
             Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal("Ada Lovelace;Alan Turing", String.Join(";", Rows("SELECT first_name || ' ' || last_name FROM users WHERE external_id IN ('GX_7','GX_8') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             Dim dtBadges = Rows("SELECT b.badge_no, b.facility_code, b.invalid, u.external_id FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no")
@@ -67,7 +68,12 @@ Public Class GalaxyRestDataManagerTests
             ' A cluster list that fails after the sign-on fails the sync and removes none of the cluster's groups, zones or schedules.
             host.Failing.Add("/api/cluster/get")
             Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
-            Assert.Equal("1 1 1", String.Join(" ", {"groups", "zones", "timezones"}.Select(Function(t) Rows("SELECT id FROM " & t & " WHERE external_id LIKE 'GX_%' AND deleted_at IS NULL").Rows.Count)))
+            ' So does an area, schedule or special-dates list that fails for the cluster.
+            For Each sRoute In {"/api/area/getlist", "/api/schedules/listwithdetails", "/api/schedules/specialdates"}
+                host.Failing.Clear() : host.Failing.Add(sRoute)
+                Assert.False(edm.RunSyncNow(guid, SyncType.FullSync), sRoute)
+            Next
+            Assert.Equal("1 1 1 1", String.Join(" ", {"groups", "zones", "timezones", "holidays"}.Select(Function(t) Rows("SELECT id FROM " & t & " WHERE external_id LIKE 'GX_%' AND deleted_at IS NULL").Rows.Count)))
         Finally
             host.Stop()
         End Try
