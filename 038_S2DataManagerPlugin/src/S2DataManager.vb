@@ -697,8 +697,8 @@ Public Class S2DataManager
             End If
 
             ' Stage three reads the pairs from stages one and two, so both must finish first. It
-            ' stops at the first failing partition, and bSuccess stays False, so no removals
-            ' follow.
+            ' stops at the first failing partition, and bSuccess stays False; a partition it cannot
+            ' switch to sets bFailure. Either way no removals follow.
             If m_lsSystemPartitionIDs.Count > 0 Then
                 For Each sPartitionId As String In m_lsSystemPartitionIDs
                     bSuccess = SwitchPartition(sSession, sPartitionId)
@@ -707,6 +707,8 @@ Public Class S2DataManager
                         If Not bSuccess Then
                             Exit For
                         End If
+                    Else
+                        bFailure = True
                     End If
                 Next
             Else
