@@ -11,8 +11,8 @@ Partial Public Class Bosch5SyncClass
 #Region "Generic lockout sync"
     ''' <summary>
     ''' Marks local badges of people locked out today with "LOCKOUT:&lt;cause&gt;" and clears that
-    ''' mark from badges whose lockout no longer appears. Returns False if the lockout query or any
-    ''' database step throws.
+    ''' mark from badges whose lockout no longer appears. Returns False, changing no badge, if the
+    ''' lockout query fails, and False if any database step throws.
     ''' </summary>
     Private Function UpdateLockedOutBadges(ByRef engine As AccessEngine) As Boolean
 
@@ -34,6 +34,7 @@ Partial Public Class Bosch5SyncClass
                 If rc <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     UpdateLockedOutBadges = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & rc.ToString, Logging.LOG_TYPE.CRITICAL)
+                    Exit Function
                 Else
                     UpdateLockedOutBadges = True
                     RaiseLoggedEvent("Lockout Query Success", Logging.LOG_TYPE.DEBUG)

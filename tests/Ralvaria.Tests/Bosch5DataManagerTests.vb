@@ -82,6 +82,13 @@ Public Class Bosch5DataManagerTests
         Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
         Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
         Assert.Equal("5001 ;5002 LOCKOUT:Barred", WaitFor("SELECT badge_no, invalid FROM badges ORDER BY badge_no", "5001 ;5002 LOCKOUT:Barred"))
+        ' A lockout query that the server fails clears no lockout: the sync fails and Bob's badge stays marked.
+        Dim evFailed As New ManualResetEventSlim()
+        AddHandler edm.GetInternalDM(guid).LoggedEvent, Sub(g, sMsg, l) If sMsg.StartsWith("Full Sync Failed") Then evFailed.Set()
+        AceExecute(sAce, "ALTER TABLE LOCKOUTS RENAME COLUMN LOCKID TO LOCKNO")
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.True(evFailed.Wait(30000))
+        Assert.Equal("5001 ;5002 LOCKOUT:Barred", String.Join(";", Rows("SELECT badge_no, invalid FROM badges ORDER BY badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub
 
