@@ -423,6 +423,7 @@ Partial Public Class BoschSyncClass
                 If intRes <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bResult = False
                     RaiseLoggedEvent("Failed to query Lockouts. Error message: " & intRes.ToString, LOG_TYPE.ERROR)
+                    Return False
                 Else
                     bResult = True
                     RaiseLoggedEvent("Lockout Query Success", LOG_TYPE.DATABASE)

@@ -36,6 +36,17 @@ Public Class BoschDataManagerTests
         End Using
         Const ActivitySQL = "SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
         Assert.Equal("Bob 5002 Front True", WaitFor(ActivitySQL, "Bob 5002 Front True"))
+        ' Bob is locked out; a lockout query that the server then fails clears no lockout: the sync fails, his badge stays marked.
+        AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L2', 'P2', 'Barred', '20000101', '29991231', '01.01.2020 10:00:00')")
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Const BadgesSQL = "SELECT badge_no, invalid FROM badges WHERE deleted_at IS NULL ORDER BY badge_no"
+        Assert.Equal("5001 ;5002 LOCKOUT:Barred", WaitFor(BadgesSQL, "5001 ;5002 LOCKOUT:Barred"))
+        Dim evFailed As New Threading.ManualResetEventSlim()
+        AddHandler edm.GetInternalDM(guid).LoggedEvent, Sub(g, sMsg, l) If sMsg.StartsWith("Full Sync Failed") Then evFailed.Set()
+        AceExecute(sAce, "ALTER TABLE LOCKOUTS RENAME COLUMN LOCKID TO LOCKNO")
+        Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
+        Assert.True(evFailed.Wait(30000))
+        Assert.Equal("5001 ;5002 LOCKOUT:Barred", String.Join(";", Rows(BadgesSQL).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         edm.GetInternalDM(guid).StopWatchingTables()
     End Sub
 
