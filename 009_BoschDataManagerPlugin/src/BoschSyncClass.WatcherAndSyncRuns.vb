@@ -37,15 +37,13 @@ Partial Public Class BoschSyncClass
 
     Private Sub OnProcessTcpData(tc As Bosch5ThreadedTCPClient, baData() As Byte, iReadLen As Integer)
 
-        Static m As String = "" 'Used to collect messages that are prepended to.
-
         Dim sData As String = System.Text.Encoding.Unicode.GetString(baData)
 
         sData = sData.Trim
-        If (String.IsNullOrEmpty(m) = False) Then
-            Me.RaiseloggedEvent(tc.ClientNumber & "Watcher Previous Message Prepended: " & m & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.DEBUG)
-            sData = m & sData
-            m = ""
+        If (String.IsNullOrEmpty(tc.PreviousEventMessage) = False) Then
+            Me.RaiseloggedEvent(tc.ClientNumber & "Watcher Previous Message Prepended: " & tc.PreviousEventMessage & vbCrLf & "Incoming Message: " & sData, LOG_TYPE.DEBUG)
+            sData = tc.PreviousEventMessage & sData
+            tc.PreviousEventMessage = ""
         Else
             Me.RaiseloggedEvent(tc.ClientNumber & " Watcher Message: " & sData, LOG_TYPE.DEBUG)
         End If
@@ -62,7 +60,7 @@ Partial Public Class BoschSyncClass
                     If (sMsg.Trim.StartsWith("/lgnr")) Then
                         If (String.IsNullOrEmpty(Me.ParseParameter(sMsg, "host"))) Then
                             Me.RaiseloggedEvent("Last Message on Stack Saved: " & sMsg, LOG_TYPE.DEBUG)
-                            m = sMsg
+                            tc.PreviousEventMessage = sMsg
                             Continue For
                         End If
                     End If

@@ -24,6 +24,7 @@ Public Class Bosch5ThreadedTCPClient
     Public TcpClient As TcpClient
     Public ClientThread As Thread
     Public ClientNumber As Integer
+    Public PreviousEventMessage As String = "" 'Used to collect this client's messages that are prepended to.
 
 #Region " Threading Events "
 

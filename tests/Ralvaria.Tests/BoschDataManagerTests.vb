@@ -36,6 +36,16 @@ Public Class BoschDataManagerTests
         End Using
         Const ActivitySQL = "SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id"
         Assert.Equal("Bob 5002 Front True", WaitFor(ActivitySQL, "Bob 5002 Front True"))
+        ' A second panel connection's unfinished logon line stays with that connection: Alice's card, sent after it, is stored.
+        Dim evSaved As New Threading.ManualResetEventSlim()
+        AddHandler edm.GetInternalDM(guid).LoggedEvent, Sub(g, sMsg, l) If sMsg.StartsWith("Last Message on Stack Saved") Then evSaved.Set()
+        Using cli As New Net.Sockets.TcpClient("127.0.0.1", 21713)
+            Dim ba = Text.Encoding.Unicode.GetBytes("/lgnr id=5|state=1")
+            cli.GetStream().Write(ba, 0, ba.Length)
+            Assert.True(evSaved.Wait(10000))
+            AceExecute(sAce, "INSERT INTO ace_events VALUES (8, '05.03.24-10:16:00.000 /acev id=8|persid=P1|cardid=K1|cardno=5001|devid=D1|state=1')")
+            Assert.Equal("Alice 5001 Front True", WaitFor(ActivitySQL & " WHERE b.badge_no = '5001'", "Alice 5001 Front True"))
+        End Using
         ' Bob is locked out; a lockout query that the server then fails clears no lockout: the sync fails, his badge stays marked.
         AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L2', 'P2', 'Barred', '20000101', '29991231', '01.01.2020 10:00:00')")
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
