@@ -269,15 +269,14 @@ Partial Public Class Bosch5SyncClass
     'Recurrently called function during threaded TCP connection fun
     Private Sub OnProcessTcpData(ByVal tc As Bosch5ThreadedTCPClient, ByVal baData() As Byte, ByVal iReadLen As Integer)
 
-        Static sPreviousEventMessage As String = ""
         Dim sMessage As String = Encoding.Unicode.GetString(baData)
 
         sMessage = sMessage.Trim()
 
-        If Not String.IsNullOrEmpty(sPreviousEventMessage) Then
-            RaiseloggedEvent(CStr(tc.ClientNumber) & "Watcher Previous Message Prepended: " + sPreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
-            sMessage = sPreviousEventMessage & sMessage
-            sPreviousEventMessage = ""
+        If Not String.IsNullOrEmpty(tc.PreviousEventMessage) Then
+            RaiseloggedEvent(CStr(tc.ClientNumber) & "Watcher Previous Message Prepended: " + tc.PreviousEventMessage + vbCrLf + "Incoming Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
+            sMessage = tc.PreviousEventMessage & sMessage
+            tc.PreviousEventMessage = ""
         Else
             RaiseloggedEvent(CStr(tc.ClientNumber) & " Watcher Message: " + sMessage, Logging.LOG_TYPE.DEBUG)
         End If
@@ -303,7 +302,7 @@ Partial Public Class Bosch5SyncClass
                 If Message.Trim().StartsWith("/lgnr") Then
                     If String.IsNullOrEmpty(ParseParameter(Message, "host")) Then
                         RaiseloggedEvent("Last Message on Stack Saved: " + Message, Logging.LOG_TYPE.DEBUG)
-                        sPreviousEventMessage = Message
+                        tc.PreviousEventMessage = Message
                         Continue For
                     End If
                 End If

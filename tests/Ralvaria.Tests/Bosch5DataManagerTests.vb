@@ -73,7 +73,7 @@ Public Class Bosch5DataManagerTests
         Dim sAce = NewAceServer()
         AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L1', 'P1', 'Lost', '20200101', '20200131', '01.01.2020 10:00:00'), ('L2', 'P2', 'Barred', '20000101', '29991231', '01.01.2020 10:00:00')")
         Dim ht = Settings(sAce, 21703)
-        ht("id_prefix") = "BF"
+        ht("id_prefix") = "BF" : ht("sync_dm_activities") = True
         Dim edm = StartDataManager(DATAMANAGER_TYPE.BOSCH_5_ACE, ht, guid)
         edm.GetInternalDM(guid).StartWatchingTables()
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
@@ -82,6 +82,16 @@ Public Class Bosch5DataManagerTests
         Assert.Equal("Alice STAFF: Staff;Bob STAFF: Staff", WaitFor(GroupUsersSQL, "Alice STAFF: Staff;Bob STAFF: Staff"))
         Assert.Equal("STAFF: Staff Front", WaitFor(GroupReadersSQL, "STAFF: Staff Front"))
         Assert.Equal("5001 ;5002 LOCKOUT:Barred", WaitFor("SELECT badge_no, invalid FROM badges ORDER BY badge_no", "5001 ;5002 LOCKOUT:Barred"))
+        ' A second panel connection's unfinished logon line stays with that connection: Alice's card, sent after it, is stored.
+        Dim evSaved As New ManualResetEventSlim()
+        AddHandler edm.GetInternalDM(guid).LoggedEvent, Sub(g, sMsg, l) If sMsg.StartsWith("Last Message on Stack Saved") Then evSaved.Set()
+        Using cli As New Net.Sockets.TcpClient("127.0.0.1", 21703)
+            Dim ba = Text.Encoding.Unicode.GetBytes("/lgnr id=5|state=1")
+            cli.GetStream().Write(ba, 0, ba.Length)
+            Assert.True(evSaved.Wait(10000))
+            AceExecute(sAce, "INSERT INTO ace_events VALUES (8, '05.03.24-10:16:00.000 /acev id=8|persid=P1|cardid=K1|cardno=5001|devid=D1|state=1')")
+            Assert.Equal("Alice 5001 Front True", WaitFor("SELECT u.first_name, b.badge_no, r.name, a.entry_granted FROM badge_activities a JOIN users u ON u.id = a.user_id JOIN badges b ON b.id = a.badge_id JOIN readers r ON r.id = a.reader_id", "Alice 5001 Front True"))
+        End Using
         ' A lockout query that the server fails clears no lockout: the sync fails and Bob's badge stays marked.
         Dim evFailed As New ManualResetEventSlim()
         AddHandler edm.GetInternalDM(guid).LoggedEvent, Sub(g, sMsg, l) If sMsg.StartsWith("Full Sync Failed") Then evFailed.Set()
