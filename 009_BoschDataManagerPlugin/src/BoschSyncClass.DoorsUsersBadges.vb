@@ -407,7 +407,7 @@ Partial Public Class BoschSyncClass
         Dim sFields As String = "LOCKID, PERSID, CAUSEOFLOCK"
         Dim sTable As String = "LOCKOUTS"
         Dim dtToday As String = Format(Now(), "yyyyMMdd")
-        Dim sWhereAlwaysTrue = $"LOCKEDFROM <= {dtToday} AND LOCKEDUNTIL >= {dtToday}"
+        Dim sWhereAlwaysTrue = $"LOCKEDFROM <= '{dtToday}' AND LOCKEDUNTIL >= '{dtToday}'"
 
         Try
 
@@ -418,7 +418,7 @@ Partial Public Class BoschSyncClass
                 Dim intRes As API_RETURN_CODES_CS
 
                 RaiseLoggedEvent("Querying Todays Lockouts: SELECT " & sFields & " FROM " & sTable & " WHERE " & sWhereAlwaysTrue, LOG_TYPE.DATABASE)
-                intRes = q.Select(sFields, sTable, "")
+                intRes = q.Select(sFields, sTable, sWhereAlwaysTrue)
 
                 If intRes <> API_RETURN_CODES_CS.API_S_SUCCESS Then
                     bResult = False

@@ -46,8 +46,9 @@ Public Class BoschDataManagerTests
             AceExecute(sAce, "INSERT INTO ace_events VALUES (8, '05.03.24-10:16:00.000 /acev id=8|persid=P1|cardid=K1|cardno=5001|devid=D1|state=1')")
             Assert.Equal("Alice 5001 Front True", WaitFor(ActivitySQL & " WHERE b.badge_no = '5001'", "Alice 5001 Front True"))
         End Using
-        ' Bob is locked out; a lockout query that the server then fails clears no lockout: the sync fails, his badge stays marked.
+        ' Bob is locked out (Alice's lockout has ended); a lockout query that the server then fails clears no lockout: the sync fails, his badge stays marked.
         AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L2', 'P2', 'Barred', '20000101', '29991231', '01.01.2020 10:00:00')")
+        AceExecute(sAce, "INSERT INTO LOCKOUTS VALUES ('L1', 'P1', 'Expired', '20000101', '20001231', '01.01.2000 10:00:00')")
         Assert.True(edm.RunSyncNow(guid, SyncType.FullSync))
         Const BadgesSQL = "SELECT badge_no, invalid FROM badges WHERE deleted_at IS NULL ORDER BY badge_no"
         Assert.Equal("5001 ;5002 LOCKOUT:Barred", WaitFor(BadgesSQL, "5001 ;5002 LOCKOUT:Barred"))
