@@ -365,7 +365,14 @@ Partial Public Class MaxxessDataManager
 
         Select Case listName
             Case DataManagerBase.modDataManagerEnums.LISTS.BADGES
-                Dim htUsers = GetTableMappingsIntoHashTable("users", "external_id", False, Nothing, Nothing)
+                Dim htUsers As New Hashtable
+                Dim dr As DataRowCollection = g_dbConn.GetDataRowsBySQL("Select * from users where external_id Is Not Null AND deleted_at is NULL", Nothing, Nothing, "")
+                If dr IsNot Nothing Then
+                    For Each iRow As DataRow In dr
+                        Dim ud As New Ralvaria.Models.UserData(iRow)
+                        htUsers(RemoveDMPrefix(ud.external_id)) = ud
+                    Next
+                End If
                 Return UpdateBadges(sErr, htUsers, bPartial)
             Case DataManagerBase.modDataManagerEnums.LISTS.COMPANIES
                 Return UpdateCompanies(sErr)

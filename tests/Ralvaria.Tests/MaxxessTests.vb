@@ -73,6 +73,11 @@ Public Class MaxxessTests
             Assert.Equal("1.1.1 Front;1.1.2 Back", String.Join(";", Rows("SELECT external_data, name FROM readers WHERE external_id IN ('r1','r2') ORDER BY external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal(2, Rows("SELECT gr.id FROM groups_readers gr JOIN groups g ON g.id = gr.group_id WHERE g.name = 'Staff'").Rows.Count)
             Assert.Equal(1, Rows("SELECT gu.id FROM groups_users gu JOIN groups g ON g.id = gu.group_id JOIN users u ON u.id = gu.user_id WHERE g.name = 'Staff' AND u.external_id = 'p1'").Rows.Count)
+            ' A sync of the badges list alone finds each badge's cardholder among the stored users, and takes Alan's badge's new status.
+            host.Store("EmpBadge")(1)("badgeStatus") = "1"
+            Dim sErr = ""
+            Assert.True(edm.GetInternalDM(guid).UpdateSingleTable(Nothing, modDataManagerEnums.LISTS.BADGES, False, sErr), sErr)
+            Assert.Equal("1001 p1 ;1002 p2 ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
         End Try
