@@ -307,7 +307,7 @@ Partial Public Class MaxxessDataManager
                     Next
                 End If
                 For Each ud As Ralvaria.Models.UserData In lstUsers
-                    htUsers(ud.external_id) = ud
+                    htUsers(RemoveDMPrefix(ud.external_id)) = ud
                 Next
                 bStatus = UpdateBadges(sErr, htUsers, True)
             End If

@@ -101,6 +101,11 @@ Public Class MaxxessTests
             Assert.Equal("MX_p1 1 1;MX_p1 9 A;MX_p2 1 1;MX_p2 9 B", String.Join(";", Rows("SELECT u.external_id, uu.udf_id, uu.value FROM users_udfs uu JOIN users u ON u.id = uu.user_id ORDER BY u.external_id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
             Assert.Equal("MX_allowed", Rows("SELECT external_id FROM udfs WHERE id = 1").Rows(0)(0))
             Assert.Equal("1001 MX_p1 ;1002 MX_p2 Lost", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
+            ' Alan's record and his badge change: a partial sync keeps each badge with its cardholder.
+            host.Store("EmpPerson")(1)("modifyDate") = "2025-01-03T03:04:05"
+            host.Store("EmpBadge")(1)("badgeStatus") = "1"
+            Assert.True(edm.RunSyncNow(guid, SyncType.PartialDataSync))
+            Assert.Equal("1001 MX_p1 ;1002 MX_p2 ", String.Join(";", Rows("SELECT b.badge_no, u.external_id, IFNULL(b.invalid, '') FROM badges b JOIN users u ON u.id = b.user_id ORDER BY b.badge_no").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))))
         Finally
             host.Stop()
         End Try
