@@ -311,7 +311,7 @@ Partial Public Class AeosDataManager
                                     With usrGrpData
 
                                         ' Set External ID
-                                        .external_id = "EG" & entGrpId & "_" & ruleId & "_"
+                                        .external_id = "EG" & entGrpId & "_" & ruleId & "_" & carrierId
 
                                         ' Set APS ID - not using this field for relationships
                                         .external_data = carrierId
