@@ -390,7 +390,7 @@ Partial Public Class AeosDataManager
                     If Now() - dtNow > TimeSpan.FromSeconds(5) Then Exit Do
                 Loop
 
-                bReturn = oSettings.SendingEventsClient.LoggedIn
+                bReturn = bReturn AndAlso oSettings.SendingEventsClient.LoggedIn
                 ' A client that has not logged in by the deadline is disposed and cleared, so the
                 ' next call builds a new one.
                 If Not oSettings.SendingEventsClient.LoggedIn Then

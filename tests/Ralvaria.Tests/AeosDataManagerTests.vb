@@ -158,6 +158,26 @@ Public Class AeosDataManagerTests
             Dim sEvent = host.lstCreatedEvents.Single()
             Assert.StartsWith("AEOS|210|AEPU1:Front|1015|", sEvent)
             Assert.Contains("|C1001|", sEvent)
+            ' Two socket interfaces, the server refusing one's login: the settings report it, whichever is tried first.
+            Dim guid As Guid
+            Dim dm = StartDataManager(DATAMANAGER_TYPE.AEOS, Settings(PORT + 2), guid).GetInternalDM(guid)
+            Dim lstLog As New List(Of String)
+            AddHandler DirectCast(dm, cBaseDataManager).LoggedEvent, Sub(g, sMsg, l) lstLog.Add(sMsg)
+            For Each sRefused In {"A", "B"}
+                ht("socket_interface_settings") = ""
+                For Each sType In {"A", "B"}
+                    Using sw As New StringWriter
+                        Call New XmlSerializer(GetType(SocketInterfaceModel)).Serialize(sw, New SocketInterfaceModel("localhost", "AEPU1", CStr(PORT + 3), "admin", If(sType = sRefused, "other", "aeos-pw"), "C", sType))
+                        ht("socket_interface_settings") &= sw.ToString() & vbBack
+                    End Using
+                Next
+                lstLog.Clear()
+                ht("sync_xpe_activities") = True
+                dm.SetSettings(ht, modDatabase.GlobalDb())
+                Assert.Contains("Error Logging into InterfaceServer", lstLog)
+            Next
+            ht("sync_xpe_activities") = False
+            dm.SetSettings(ht, modDatabase.GlobalDb())
         Finally
             host.StopEvents()
             host.Stop()
