@@ -274,9 +274,9 @@ Partial Public Class AeosDataManager
                     guData.user_id = NullToInteger(dr(0)("id"), -1)
                 Else
                     ' If the user is not stored locally yet, the link becomes a user_id dependency
-                    ' of every UserData in lst, whichever user that is.
+                    ' of the UserData in lst for the link's carrier.
                     For Each bdUser As BaseData In lst
-                        If TypeOf bdUser Is UserData Then
+                        If TypeOf bdUser Is UserData AndAlso RemoveDMPrefix(bdUser.external_id) = guData.external_data Then
                             DirectCast(bdUser, UserData).lstDependencies.Add(New BaseDataDependency("user_id", bd, ""))
                         End If
                     Next

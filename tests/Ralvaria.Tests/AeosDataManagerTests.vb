@@ -120,6 +120,15 @@ Public Class AeosDataManagerTests
             Dim sErr = ""
             Assert.True(DirectCast(edm.GetInternalDM(guid), AeosDataManager).ProcessSoftwareEvent("Event:GE|1|2|3|Front in|1416|20260105|101200|system|Update|Hopper, Grace|Profile|", LISTS.SOFTWARE_EVENTS, Nothing, False, sErr))
             Assert.Equal("501 Grace Hopper", CStr(Assert.Single(Rows("SELECT external_id || ' ' || first_name || ' ' || last_name FROM users WHERE external_id IS NOT NULL").Rows.Cast(Of DataRow)())(0)))
+            ' Two new visitors of one name in the window, each with a template: each link is stored with its own visitor.
+            For Each sId In {"503", "504"}
+                host.Store.Elements().First(Function(a) a.@request = "VisitorSearchInfo").Add(XElement.Parse("<Visitor xmlns=""http://www.nedap.com/aeosws/schema""><VisitorInfo><Id>" & sId & "</Id><LastName>Byron</LastName><FirstName>Ada</FirstName>" &
+                    "<CarrierType>Visitor</CarrierType><ArrivalDateTime>2026-01-05T10:00:00</ArrivalDateTime><LeaveDateTime>2026-01-05T18:00:00</LeaveDateTime><ModificationDate>2026-01-05T10:17:00</ModificationDate></VisitorInfo></Visitor>"))
+                host.Store.Elements().First(Function(a) a.@request = "CarrierIdProfile").Add(XElement.Parse("<ProfileResult xmlns=""http://www.nedap.com/aeosws/schema""><CarrierId>" & sId & "</CarrierId><AuthorisationOnline>" &
+                    "<TemplateAuthorisation><Enabled>true</Enabled><Id>7" & sId & "</Id><TemplateId>61</TemplateId><RuleId>1</RuleId></TemplateAuthorisation></AuthorisationOnline></ProfileResult>"))
+            Next
+            Assert.True(DirectCast(edm.GetInternalDM(guid), AeosDataManager).ProcessSoftwareEvent("Event:GE|1|2|3|Front in|1416|20260105|101200|system|Update|Byron, Ada|Profile|", LISTS.SOFTWARE_EVENTS, Nothing, False, sErr))
+            Assert.Equal({"503 T61_1_503", "504 T61_1_504"}, Rows("SELECT u.external_id || ' ' || gu.external_id FROM groups_users gu JOIN users u ON u.id = gu.user_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
         Finally
             host.Stop()
         End Try
