@@ -267,7 +267,7 @@ Partial Public Class AeosDataManager
                 Dim guData As GroupUserData = DirectCast(bd, GroupUserData)
 
                 'Set the user_id for group user
-                Dim sql As String = "SELECT id FROM users WHERE external_id = '" & SqlQuote(RemoveDMPrefix(guData.external_data)) & "' AND deleted_at IS NULL AND external_id IS NOT NULL"
+                Dim sql As String = "SELECT id FROM users WHERE external_id = '" & SqlQuote(GetExternalIDPrefix() & RemoveDMPrefix(guData.external_data)) & "' AND deleted_at IS NULL AND external_id IS NOT NULL"
                 Dim dr As DataRowCollection = g_dbConn.GetDataRowsBySQL(sql, conn, trans, sErr)
                 If (dr IsNot Nothing) AndAlso (dr.Count > 0) Then
                     ' If the id column is null, user_id is set to -1.
@@ -283,7 +283,7 @@ Partial Public Class AeosDataManager
                 End If
 
                 'Set the group_id for group user 
-                Dim sql1 As String = "SELECT id FROM groups WHERE external_id = '" & SqlQuote(RemoveDMPrefix(guData.external_data_2)) & "' AND deleted_at IS NULL AND external_id IS NOT NULL"
+                Dim sql1 As String = "SELECT id FROM groups WHERE external_id = '" & SqlQuote(GetExternalIDPrefix() & RemoveDMPrefix(guData.external_data_2)) & "' AND deleted_at IS NULL AND external_id IS NOT NULL"
                 Dim dr1 As DataRowCollection = g_dbConn.GetDataRowsBySQL(sql1, conn, trans, sErr)
                 ' If no local group matches, group_id is left unchanged.
                 If (dr1 IsNot Nothing) AndAlso (dr1.Count > 0) Then

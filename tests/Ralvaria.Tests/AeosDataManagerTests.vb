@@ -58,7 +58,7 @@ Public Class AeosDataManagerTests
         Try
             Dim guid As Guid
             Dim ht = Settings(PORT + 1)
-            ht("id_prefix") = "AE" : ht("sync_dm_activities") = True
+            ht("id_prefix") = "AE" : ht("sync_dm_activities") = True : ht("process_profile_update_events") = True
             ' Ada holds Alan's entrance group and rule as well.
             host.Store.Descendants(cAeosStandIn.NS + "AuthorisationOnline").First().Add(XElement.Parse("<EntranceGroupAuthorisation xmlns=""http://www.nedap.com/aeosws/schema""><Enabled>true</Enabled><Id>73</Id><EntranceGroupId>51</EntranceGroupId><RuleId>2</RuleId></EntranceGroupAuthorisation>"))
             Dim edm = StartDataManager(DATAMANAGER_TYPE.AEOS, ht, guid)
@@ -70,6 +70,10 @@ Public Class AeosDataManagerTests
             Assert.Equal(2, Rows("SELECT id FROM readers WHERE deleted_at IS NULL AND external_id IS NOT NULL").Rows.Count)
             Assert.Equal("Front", Rows("SELECT name FROM doors WHERE external_entry_reader_id > 0 AND external_exit_reader_id <> external_entry_reader_id").Rows(0)(0))
             Assert.Equal({"Main doors", "Staff"}, Rows("SELECT name FROM groups WHERE external_id IS NOT NULL AND deleted_at IS NULL ORDER BY name").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Assert.Equal({"Lovelace Main doors", "Lovelace Staff", "Turing Main doors"}, Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            ' A profile update event for Ada keeps her links with their groups.
+            Dim sErr = ""
+            Assert.True(DirectCast(edm.GetInternalDM(guid), AeosDataManager).ProcessSoftwareEvent("Event:GE|1|2|3|Front in|1416|20260105|101200|system|Update|Lovelace, Ada|Profile|", LISTS.SOFTWARE_EVENTS, Nothing, False, sErr))
             Assert.Equal({"Lovelace Main doors", "Lovelace Staff", "Turing Main doors"}, Rows("SELECT u.last_name || ' ' || g.name FROM groups_users gu JOIN users u ON u.id = gu.user_id JOIN groups g ON g.id = gu.group_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
             Assert.Equal({"Main doors Front in", "Main doors Front out", "Staff Front in Office hours", "Staff Front out Office hours"}, Rows("SELECT g.name || ' ' || r.name || COALESCE(' ' || t.name, '') FROM groups_readers gr JOIN groups g ON g.id = gr.group_id " &
                 "JOIN readers r ON r.id = gr.reader_id LEFT JOIN timezones t ON t.id = gr.timezone_id ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
