@@ -3026,7 +3026,7 @@ deleted_at IS NULL AND ((external_data = @hardware_id) OR (paired_external_data 
         Else
             Dim lstIDs As New List(Of String)
             For Each dr As DataRow In dt.Rows
-                lstIDs.Add(NullToString(dr.Item("external_id"), ""))
+                lstIDs.Add(RemoveDMPrefix(NullToString(dr.Item("external_id"), "")))
             Next
             If Not lstIDs Is Nothing AndAlso lstIDs.Count > 0 Then
                 Dim lstData As New List(Of BaseData)

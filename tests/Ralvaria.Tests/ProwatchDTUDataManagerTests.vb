@@ -67,6 +67,10 @@ Public Class ProwatchDTUDataManagerTests
             Dim edm = NewManager(ht)
             Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
             Assert.True(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.OccupancySync))
+            ' Limited to the cardholders already here (stored with the id prefix), a full sync keeps them all.
+            ht("full_sync_only_existing") = True
+            Assert.True(NewManager(ht).RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
+            Assert.Equal(2, CInt(Q("SELECT count(*) FROM users WHERE external_id LIKE 'PW_%' AND deleted_at IS NULL")))
             ' A server that fails the clearance-code list unlinks no reader from its group.
             host.Store.ClearCodes = Nothing
             Assert.False(edm.RunSyncNow(CType(ht("dm_guid"), Guid), SyncType.FullSync))
