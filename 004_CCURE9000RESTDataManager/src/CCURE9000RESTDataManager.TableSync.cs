@@ -597,10 +597,8 @@ namespace CCURE9000RESTDataManager
                         new RaiseUpdated(RaiseTimezoneIntervalsUpdated), new RaiseRemoved(RaiseTimezoneIntervalsRemoved),
                         false, ref lstTimezoneIntervals, ref sErr, new MapDelegate(MapTimeZoneInterval));
 
-                // bSuccess is overwritten here without checking the steps before it. A failure in
-                // groups through timezone intervals is lost at this point, and the users and later
-                // steps still run whenever companies succeed.
-                bSuccess = UpdateCompanies(false, false, ref sErr, ref lstCompanies, ref lstVisitorCompanies);
+                if (bSuccess)
+                    bSuccess = UpdateCompanies(false, false, ref sErr, ref lstCompanies, ref lstVisitorCompanies);
 
                 if (bSuccess)
                     bSuccess = UpdateUsers(false, lstVisitorCompanies, ref sErr);

@@ -58,9 +58,14 @@ Public Class CCURE9000RESTDataManagerTests
             Assert.Equal("Main Entrance Outside Lobby;Store Door Lobby Store room", String.Join(";", Rows("SELECT d.name || ' ' || z1.name || ' ' || z2.name FROM doors d JOIN zones z1 ON z1.id = d.zone_1_id JOIN zones z2 ON z2.id = d.zone_2_id WHERE d.external_id IS NOT NULL ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             Assert.Equal("Staff Main In;Staff Main Out;Stores Store In;Stores Store Out", String.Join(";", Rows("SELECT g.name || ' ' || r.name FROM groups_readers gr JOIN groups g ON g.id = gr.group_id JOIN readers r ON r.id = gr.reader_id WHERE gr.deleted_at IS NULL ORDER BY 1").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
             ' A server that fails the count of people removes nobody.
+            Dim jPersonnel = host.Store("objects")("Personnel")
             CType(host.Store("objects"), JObject).Remove("Personnel")
             Within(Function() edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.Equal(2, Rows("SELECT id FROM users WHERE external_id IN ('5001', '5002') AND deleted_at IS NULL").Rows.Count)
+            ' A server that fails the readers pull fails the full sync.
+            host.Store("objects")("Personnel") = jPersonnel
+            CType(host.Store("objects"), JObject).Remove("Reader")
+            Assert.False(Within(Function() edm.RunSyncNow(guid, SyncType.FullSync)))
         Finally
             host.Stop()
         End Try
