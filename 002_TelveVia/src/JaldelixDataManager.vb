@@ -1550,7 +1550,7 @@ Public Class JaldelixDataManager
                 Else
                     bRet = False
                 End If
-            Loop While bIsPaginated AndAlso (currentPage < pageCount)
+            Loop While bRet AndAlso bIsPaginated AndAlso (currentPage < pageCount)
 
             If lstData.Count > 0 Then
                 raiseUpdated(lstData)

@@ -3,7 +3,8 @@
 ' Pers/ObsoleteReasons; Graphics/MobilePicture/FileList and Graphics/ByFilename/{f}; Alarm/Texts/{lang};
 ' Logbook/Access/List) and the panel's POST /{door} (Command GetTotals/GetProfiles/GetBadges, or a badge activity,
 ' which it keeps in "Activities"). Store: {"username","password","Pers":[],"ObsoleteReasons":[],"AW146":[],"Bio10":[],
-' "Pictures":[{Name,TimeStamp,Image}],"AlarmTexts":{lang:[]},"Prof2":[],"Badges":[],"Logbook":[{Record,...}],"Activities":[]}.
+' "Pictures":[{Name,TimeStamp,Image}],"AlarmTexts":{lang:[]},"Prof2":[],"Badges":[],"Logbook":[{Record,...}],"Activities":[]}; an
+' optional "Fail" (the start of an XMP route, e.g. "Pers/All/page/2") makes those requests fail with 500.
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -56,6 +57,7 @@ Public Class cJaldelixStandIn
             Return 200
         End If
         If m_sToken = "" OrElse req.Headers("Authorization") <> "Bearer " & m_sToken Then Return 401
+        If Store("Fail") IsNot Nothing AndAlso sRoute.StartsWith(CStr(Store("Fail"))) Then Return 500
         If p.Length = 2 AndAlso p(1) = "DatabaseSize" Then
             res = New JObject From {{"Used", CType(Store(p(0)), JArray).Count}}
         ElseIf sRoute = "Pers/ObsoleteReasons" Then

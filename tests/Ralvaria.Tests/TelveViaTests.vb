@@ -97,6 +97,11 @@ Public Class TelveViaTests
             Dim tk = Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(tk.Wait(60000) AndAlso tk.Result)
             Assert.Equal(3, Rows("SELECT id FROM users WHERE external_id IS NOT NULL").Rows.Count)
+            ' A server that keeps failing the second page of people ends the full sync as a failure and removes nobody.
+            host.Store("Fail") = "Pers/All/page/2"
+            tk = Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.True(tk.Wait(60000) AndAlso Not tk.Result)
+            Assert.Equal(3, Rows("SELECT id FROM users WHERE external_id IS NOT NULL AND deleted_at IS NULL").Rows.Count)
         Finally
             host.Stop()
         End Try
