@@ -1463,8 +1463,9 @@ Public Class JaldelixDataManager
         Try
             RaiseLoggedEvent("Begin Update " & tableName, Logging.LOG_TYPE.DEBUG)
             totalCount = JaldelixRESTGetRecordCount(sErr, tableName, dtPartial)
-            ' If the count request fails (-1), Ceiling(-1 / 500) + 1 gives 1, so only the first
-            ' page is pulled.
+            ' If the count request fails (-1), the pages cannot be counted, so nothing is pulled
+            ' and nothing removed.
+            If bIsPaginated AndAlso totalCount < 0 Then Exit Try
             If bIsPaginated Then pageCount = CInt(Math.Ceiling(totalCount / pageSize)) + 1
             If tableName = "pictures" Then pageCount = 1
             If tableName = "users" Then

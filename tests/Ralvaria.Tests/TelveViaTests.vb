@@ -102,6 +102,10 @@ Public Class TelveViaTests
             tk = Task.Run(Function() edm.RunSyncNow(guid, SyncType.FullSync))
             Assert.True(tk.Wait(60000) AndAlso Not tk.Result)
             Assert.Equal(3, Rows("SELECT id FROM users WHERE external_id IS NOT NULL AND deleted_at IS NULL").Rows.Count)
+            ' Nor does one that fails the count of people (Grace stands on the second page).
+            host.Store("Fail") = "Pers/DatabaseSize"
+            Assert.False(edm.RunSyncNow(guid, SyncType.FullSync))
+            Assert.Equal(3, Rows("SELECT id FROM users WHERE external_id IS NOT NULL AND deleted_at IS NULL").Rows.Count)
         Finally
             host.Stop()
         End Try
