@@ -1,7 +1,7 @@
 ' Stands in for the EntraPass SmartLink service that 019 KantechDataManager talks to (http://<host>:<port>/SmartService/):
 ' Login (plain or EncryptUtil-encrypted credentials) hands out session keys, Logout ends them, every other call needs a
 ' live sdKey (else a StandardFault "Error Code = 62"); GET <path> answers the <Route path="..."> of its store, GetFind
-' pages the card rows by PKDATA, POST Cards/0 takes a card, POST LogAndEvents/0 keeps the posted LogEventInfo in lstLoggedEvents. EventsAndStayAlive
+' pages the card rows by PKDATA, POST Cards/0 adds the posted card as the next Cards/<id>, POST LogAndEvents/0 keeps the posted LogEventInfo in lstLoggedEvents. EventsAndStayAlive
 ' hands a session the <Events> rows added since its last poll (or its login), after the rows of its QuickReportMessages
 ' (the stored events of the asked period, then a row whose SRC is minus the report number); ListModifiedSince lists the
 ' routes of the asked component modified since the asked time.
@@ -98,7 +98,16 @@ Public Class cKantechStandIn
             End If
         End SyncLock
         If req.HttpMethod = "POST" Then
-            If sPath = "Cards/0" Then Return New XElement("Result", "OK")
+            If sPath = "Cards/0" Then
+                ' A new card gets the next card id and its own route.
+                Using sr As New StreamReader(req.InputStream)
+                    SyncLock Store
+                        Dim iID = Store.Elements("Route").Where(Function(r) r.@path.StartsWith("Cards/")).Max(Function(r) CInt(r.@path.Substring(6))) + 1
+                        Store.Add(New XElement("Route", New XAttribute("path", "Cards/" & iID), XElement.Parse(sr.ReadToEnd())))
+                    End SyncLock
+                End Using
+                Return New XElement("Result", "OK")
+            End If
             If sPath <> "LogAndEvents/0" Then Return Nothing
             Using sr As New StreamReader(req.InputStream)
                 SyncLock lstLoggedEvents : lstLoggedEvents.Add(XElement.Parse(sr.ReadToEnd())) : End SyncLock

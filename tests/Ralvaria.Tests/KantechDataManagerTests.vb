@@ -243,6 +243,7 @@ Public Class KantechDataManagerTests
             Assert.Equal(2, dm.GetGenericAPIData("sites").Count)
             ' A card push that the service takes reports 1, not the -1 of a failed session.
             Assert.Equal(1, CInt(CObj(dm).PushAllCards("")))
+            Assert.Equal("5000:30000", host.Store.Elements("Route").Single(Function(r) r.@path = "Cards/103").<CARD>.<CardNumber>.Value)
             host.Store.@password = "other"
             Dim sErr = ""
             Assert.Null(dm.GetGenericAPIData("sites", sErr))
